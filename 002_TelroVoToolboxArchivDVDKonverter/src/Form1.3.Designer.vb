@@ -1,0 +1,53 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents cbxDokumenteBewegen As ComboBox
+    Friend WithEvents CbxAufbereitung As ComboBox
+    Friend WithEvents Label17 As Label
+    Friend WithEvents CbxSpeichern As ComboBox
+    Friend WithEvents Label16 As Label
+    Friend WithEvents CbxOpverwaltung As ComboBox
+    Friend WithEvents Label15 As Label
+    Friend WithEvents CbxDokumentenAblage As ComboBox
+    Friend WithEvents CbxVersteuerungsZeitraum As ComboBox
+    Friend WithEvents CbxVersteuerungsArt As ComboBox
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Label3 As Label
+    Friend WithEvents Label2 As Label
+    Friend WithEvents GrpMeldungen As GroupBox
+    Friend WithEvents ChkMeldungBeiExport As CheckBox
+    Friend WithEvents ChkMeldungBeiImport As CheckBox
+    Friend WithEvents GroupBox1 As GroupBox
+    Friend WithEvents ChkSkipSusaSach As CheckBox
+    Friend WithEvents ChkSkipBuchungen As CheckBox
+    Friend WithEvents GrpMandantWJ As GroupBox
+    Friend WithEvents Label13 As Label
+    Friend WithEvents TxtWjBis As TextBox
+    Friend WithEvents Label11 As Label
+    Friend WithEvents TxtMandant As TextBox
+    Friend WithEvents Label12 As Label
+    Friend WithEvents TxtWjVon As TextBox
+    Friend WithEvents GrpDatenPfade As GroupBox
+    Friend WithEvents Label23 As Label
+    Friend WithEvents TxtPathExport As TextBox
+    Friend WithEvents BtnPfadExport As Button
+    Friend WithEvents Label22 As Label
+    Friend WithEvents TxtPathImport As TextBox
+    Friend WithEvents BtnPfadImport As Button
+    Friend WithEvents Label18 As Label
+    Friend WithEvents BtnPfadAkte As Button
+    Friend WithEvents TxtPPathAkteDaten As TextBox
+    Friend WithEvents Label14 As Label
+    Friend WithEvents BtnPfadAddison As Button
+    Friend WithEvents TxtPPathAddisonDaten As TextBox
+    Friend WithEvents CbxAusgabeformat As ComboBox
+    Friend WithEvents Label19 As Label
+    Friend WithEvents ChkBoxSkipOpKred As CheckBox
+    Friend WithEvents ChkBoxSkipOpDeb As CheckBox
+    Friend WithEvents ChkBoxSkipOpSach As CheckBox
+    Friend WithEvents ChkBoxSkipSusaKred As CheckBox
+    Friend WithEvents ChkBoxSkipDebitoren As CheckBox
+    Friend WithEvents ChkBoxSkipSusaDeb As CheckBox
+    Friend WithEvents ChkBoxSkipKreditoren As CheckBox
+    Friend WithEvents ChkBoxSkipSachkonten As CheckBox
+End Class

@@ -1,0 +1,54 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents LblStatistikKreditoren As System.Windows.Forms.Label
+    Friend WithEvents LblUebStatKreditoren As System.Windows.Forms.Label
+    Friend WithEvents GrpWirtschaftsJahr As System.Windows.Forms.GroupBox
+    Friend WithEvents GrpMandantAlt As System.Windows.Forms.GroupBox
+    Friend WithEvents LblMandantBezeichnung As System.Windows.Forms.Label
+    Friend WithEvents LblOrt As System.Windows.Forms.Label
+    Friend WithEvents GrpThirdPartyProvider As GroupBox
+    Friend WithEvents CbxThirdPartyProvider As ComboBox
+    Friend WithEvents GrpBereich As System.Windows.Forms.GroupBox
+    Friend WithEvents ChkOpListen As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkSaldenlisten As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkBuchungen As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkSachkonten As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkKreditoren As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkDebitoren As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkFibu As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkMandant As System.Windows.Forms.CheckBox
+    Friend WithEvents TabControlHauptseite As System.Windows.Forms.TabControl
+    Friend WithEvents LblBereichWjBis As System.Windows.Forms.Label
+    Friend WithEvents LblBereichWjVon As System.Windows.Forms.Label
+    Friend WithEvents TxtMandantNummer As System.Windows.Forms.TextBox
+    Friend WithEvents LblBereichMandantenNummer As System.Windows.Forms.Label
+    Friend WithEvents TxtVerrechnung As System.Windows.Forms.TextBox
+    Friend WithEvents LblVerrechnung As System.Windows.Forms.Label
+    Friend WithEvents TxtSvKreditor As System.Windows.Forms.TextBox
+    Friend WithEvents TxtSvDebitor As System.Windows.Forms.TextBox
+    Friend WithEvents TxtSvSach As System.Windows.Forms.TextBox
+    Friend WithEvents LblBereichSvSach As System.Windows.Forms.Label
+    Friend WithEvents LblSkrAlt As System.Windows.Forms.Label
+    Friend WithEvents CbxSkrAlt As System.Windows.Forms.ComboBox
+    Friend WithEvents TxtAltSvSach1 As System.Windows.Forms.TextBox
+    Friend WithEvents TxtAltSvKreditor1 As System.Windows.Forms.TextBox
+    Friend WithEvents TxtAltSvDebitor1 As System.Windows.Forms.TextBox
+    Friend WithEvents LblBereichSachVonBis As System.Windows.Forms.Label
+    Friend WithEvents TxtDiffSach As System.Windows.Forms.TextBox
+    Friend WithEvents LblBereichDebitorenVonBis As System.Windows.Forms.Label
+    Friend WithEvents TxtDiffKreditoren As System.Windows.Forms.TextBox
+    Friend WithEvents TxtDiffDebitoren As System.Windows.Forms.TextBox
+    Friend WithEvents LblBereichKreditorenVonBis As System.Windows.Forms.Label
+    Friend WithEvents LblAltLaengeKonten As System.Windows.Forms.Label
+    Friend WithEvents CbxSkrAltLaengeSachkonten As System.Windows.Forms.ComboBox
+    Friend WithEvents DgvSkipkonten As System.Windows.Forms.DataGridView
+    Friend WithEvents GrpEinstellungen As System.Windows.Forms.GroupBox
+    Friend WithEvents ExtrasToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EinstellungenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents LblUebStatOpDeb As System.Windows.Forms.Label
+    Friend WithEvents LblStatistikOpListeDebitoren As System.Windows.Forms.Label
+    Friend WithEvents TxtBisKreditor As System.Windows.Forms.TextBox
+    Friend WithEvents TxtVonKreditor As System.Windows.Forms.TextBox
+    Friend WithEvents TxtBisDebitor As System.Windows.Forms.TextBox
+End Class

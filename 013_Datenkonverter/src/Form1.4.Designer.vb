@@ -1,0 +1,54 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TxtVonDebitor As System.Windows.Forms.TextBox
+    Friend WithEvents TxtBisSach As System.Windows.Forms.TextBox
+    Friend WithEvents TxtVonSach As System.Windows.Forms.TextBox
+    Friend WithEvents LblBereichDifferenz As System.Windows.Forms.Label
+    Friend WithEvents LblBereichBis As System.Windows.Forms.Label
+    Friend WithEvents LblBereichVon As System.Windows.Forms.Label
+    Friend WithEvents TabPageOpKreditoren As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents DgvOpKreditoren As System.Windows.Forms.DataGridView
+    Friend WithEvents TabPageOpSachkonten As System.Windows.Forms.TabPage
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents DgvOpSachkonten As System.Windows.Forms.DataGridView
+    Friend WithEvents LblUebStatOpSach As System.Windows.Forms.Label
+    Friend WithEvents LblStatistikOpListeSachkonten As System.Windows.Forms.Label
+    Friend WithEvents LblUebStatOpKred As System.Windows.Forms.Label
+    Friend WithEvents LblStatistikOpListeKreditoren As System.Windows.Forms.Label
+    Friend WithEvents LblBereichOpVerrechnung As System.Windows.Forms.Label
+    Friend WithEvents TxtVerrechnungOpSachkonten As System.Windows.Forms.TextBox
+    Friend WithEvents TxtVerrechnungOpKreditoren As System.Windows.Forms.TextBox
+    Friend WithEvents TxtVerrechnungOpDebitoren As System.Windows.Forms.TextBox
+    Friend WithEvents TxtMandantNummerNeu As System.Windows.Forms.TextBox
+    Friend WithEvents ChkMandantNeuNr As System.Windows.Forms.CheckBox
+    Friend WithEvents LblMultiplizierenSachkonten As System.Windows.Forms.Label
+    Friend WithEvents GrpMandantNeu As System.Windows.Forms.GroupBox
+    Friend WithEvents ChkAnlag As System.Windows.Forms.CheckBox
+    Friend WithEvents LblStatistikBelegeOriginal As System.Windows.Forms.Label
+    Friend WithEvents CbxSkrAltLaengePersonenkonten As System.Windows.Forms.ComboBox
+    Friend WithEvents GrpSkrSkipBereiche As System.Windows.Forms.GroupBox
+    Friend WithEvents ChkSkipSusaSach As System.Windows.Forms.CheckBox
+    Friend WithEvents ChkSkipBuchungen As System.Windows.Forms.CheckBox
+    Friend WithEvents TxtAltSvSach2 As System.Windows.Forms.TextBox
+    Friend WithEvents TxtAltSvKreditor2 As System.Windows.Forms.TextBox
+    Friend WithEvents TxtAltSvDebitor2 As System.Windows.Forms.TextBox
+    Friend WithEvents GrpAktionen As System.Windows.Forms.GroupBox
+    Friend WithEvents BtnAufbereiten As System.Windows.Forms.Button
+    Friend WithEvents tsBtnFolderUmleitung As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsBtnFolderImport As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsBtnFolderExport As System.Windows.Forms.ToolStripButton
+    Friend WithEvents OrdnerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents KontenrahmenwechselToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ImportToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents TsLabelImportPath As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents tsTxtImportPath As System.Windows.Forms.ToolStripTextBox
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsBtnOpenImport As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TsLabelExportPath As ToolStripLabel
+End Class

@@ -1,0 +1,69 @@
+Imports TelroVo.Toolbox.Common.Parameter
+
+Partial Class Form1
+	Inherits System.Windows.Forms.Form
+
+	Friend WithEvents LblBereichPeriode As System.Windows.Forms.Label
+	Friend WithEvents CbxPeriodeBis As System.Windows.Forms.ComboBox
+	Friend WithEvents CbxPeriodeVon As System.Windows.Forms.ComboBox
+	Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+	Friend WithEvents txtSkrUmleitungHerkunft As System.Windows.Forms.TextBox
+	Friend WithEvents GrpSkrKrUmleitungDateien As System.Windows.Forms.GroupBox
+	Friend WithEvents txtSkipKontenHerkunft As System.Windows.Forms.TextBox
+	Friend WithEvents GrpSkrSkipkontenDateien As System.Windows.Forms.GroupBox
+	Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+	Friend WithEvents MandantenvorlageErstellenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+	Friend WithEvents InfoToolStripMenuItem As ToolStripMenuItem
+	Friend WithEvents HilfeToolStripMenuItem As ToolStripMenuItem
+	Friend WithEvents ToolStripSeparator12 As ToolStripSeparator
+	Friend WithEvents InfoÜberToolStripMenuItem As ToolStripMenuItem
+	Friend WithEvents LblWjMandanteninfoCsv As Label
+	Friend WithEvents LblWjGdpdu As Label
+	Friend WithEvents Label11 As Label
+	Friend WithEvents Label10 As Label
+	Friend WithEvents TabControlGDPdU As TabControl
+	Friend WithEvents TabPageGdpduName As TabPage
+	Friend WithEvents TabPageGdpduJahr As TabPage
+	Friend WithEvents LblUebStatBuchungenBelege As Label
+	Friend WithEvents LblStatistikBuchungenBelege As Label
+	Friend WithEvents LblFreieFelderJN As Label
+	Friend WithEvents CbxFreieFelderJN As ComboBox
+	Friend WithEvents GrpPraefixPerskto As GroupBox
+	Friend WithEvents TxtPraefixKreditoren As TextBox
+	Friend WithEvents TxtPraefixDebitoren As TextBox
+	Friend WithEvents ChkPraefixJN As CheckBox
+	Friend WithEvents Label16 As Label
+	Friend WithEvents Label15 As Label
+	Friend WithEvents LblUebStatKost2 As Label
+	Friend WithEvents LblStatistikBuchungenKost2 As Label
+	Friend WithEvents LblUebStatKost1 As Label
+	Friend WithEvents LblStatistikBuchungenKost1 As Label
+	Friend WithEvents LblUebStatSV As Label
+	Friend WithEvents LblStatistikBuchungenSV As Label
+	Friend WithEvents Label13 As Label
+	Friend WithEvents LblStatistikBuKr As Label
+	Friend WithEvents ToolStripSeparator13 As ToolStripSeparator
+	Friend WithEvents SaldenabgleichManuellToolStripMenuItem As ToolStripMenuItem
+	Friend WithEvents TabControlStatistik As TabControl
+	Friend WithEvents tpStatistikMain As TabPage
+	Friend WithEvents tpStatistikBelege As TabPage
+	Private WithEvents grpStatistikOriginale As GroupBox
+	Private WithEvents lblStatOrgAnzahlFormateAndere As Label
+	Private WithEvents lblStatOrgAnzahlAndere As Label
+	Private WithEvents Label14 As Label
+	Private WithEvents lblStatOrgAnzahlJpg As Label
+	Private WithEvents lblStatOrgAnzahlPdf As Label
+	Private WithEvents lblStatOrgAnzahlFormateArchivDvd As Label
+	Private WithEvents lblStatOrgAnzahlTif As Label
+	Private WithEvents Label17 As Label
+	Private WithEvents Label18 As Label
+	Private WithEvents Label19 As Label
+	Private WithEvents Label20 As Label
+	Private WithEvents Label21 As Label
+	Private WithEvents Label22 As Label
+	Private WithEvents grpStatistikAufbereitet As GroupBox
+	Private WithEvents lblStatAufbereitetAnzahlMehrseitig As Label
+	Private WithEvents Label23 As Label
+	Friend WithEvents dtpWjBis As DateTimePicker
+	Friend WithEvents dtpWjVon As DateTimePicker
+End Class

@@ -1,0 +1,439 @@
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Windows.Forms;
+
+using TelroVo.DataCube.Parameter;
+
+namespace TelroVo.DataCube.ZalvoVo
+{
+  /// <summary>
+  /// Employee record read from the employee CSV export. It also builds the list of employees for
+  /// every office and bulk-inserts them.
+  /// </summary>
+  public class KanzleiMitarbeiter : IDataItem
+  {
+    #region Constructors
+
+    public KanzleiMitarbeiter()
+      : base()
+    {
+      ;
+    }
+
+    #endregion
+    #region Properties
+    /// <summary>
+    /// Office number. It is taken from the name of the folder that holds the CSV file, not from a
+    /// column in the file.
+    /// </summary>
+    public long Kanzlei
+    {
+      get;
+      set;
+    }
+    public long MitarbeiterNr
+    {
+      get;
+      set;
+    }
+    public string BBSUser
+    {
+      get;
+      set;
+    }
+    public string Nachname
+    {
+      get;
+      set;
+    }
+    public string Vorname
+    {
+      get;
+      set;
+    }
+
+    /// <summary>
+    /// Initiales Eintrittsdatum.
+    /// </summary>
+    public DateTime Eintritt
+    {
+      get;
+      set;
+    } = DateTime.FromOADate(0);
+    /// <summary>
+    /// Initiales Austrittsdatum.
+    /// </summary>
+    public DateTime Austritt
+    {
+      get;
+      set;
+    } = DateTime.FromOADate(0);
+    public string KurzBezeichnung
+    {
+      get;
+      set;
+    }
+    public string Standort
+    {
+      get;
+      set;
+    }
+    public string Team
+    {
+      get;
+      set;
+    }
+    public string Kostenstelle
+    {
+      get;
+      set;
+    }
+    public double StundensatzExtern
+    {
+      get;
+      set;
+    }
+    public double StundensatzIntern
+    {
+      get;
+      set;
+    }
+    /// <summary>
+    /// Exportdatum der Excel-Export-Datei.
+    /// </summary>
+    public DateTime Exportdatum
+    {
+      get;
+      private set;
+    } = DateTime.Now;
+    public string OrgId
+    {
+      get;
+      private set;
+    }
+    public string OrgIdName
+    {
+      get;
+      private set;
+    }
+    public string KanzleiId
+    {
+      get;
+      private set;
+    }
+    /// <summary>
+    /// Built as "{OrgIdName}_{Kanzlei} - {MitarbeiterNr}". For example, OrgIdName "X", office 12
+    /// and employee 345 give "X_12 - 345". Duplicate employees are detected by this value.
+    /// </summary>
+    public string MitarbeiterId
+    {
+      get;
+      private set;
+    }
+    /// <summary>
+    /// Maps each header column name to its column index. Only the first column with a given name is
+    /// kept.
+    /// </summary>
+    private Dictionary<string, int> DictKanzMitarbeiter
+    {
+      get;
+      set;
+    }
+
+    #endregion
+    #region Methods
+
+    /// <summary>
+    /// Finds every datatablemitarbeiter.csv below Path_AddisonData and reads them as
+    /// semicolon-separated text in code page 1252. It bulk-inserts the records into KanzMitarbeiter
+    /// and deletes each source file and its "-konvertiert" companion. It returns an empty list
+    /// after a successful insert. If nothing was read, it returns the unsent records.
+    /// </summary>
+    public List<IDataItem> Get_Kanzlei_Mitarbeiter(
+      GallaNex gallaNex,
+      Faktoren faktoren)
+    {
+      // Counts header rows. Because it is declared outside the file loop, only the first row of
+      // the first file found is read as a header. Every later row is read as data, including the
+      // first row of later files.
+      int i = 0;
+      this.DictKanzMitarbeiter = new Dictionary<string, int>();
+      List<IDataItem> lstKanzMa = new List<IDataItem>();
+      {
+        string strSqlServer = faktoren.SqlServer;
+        string strSqlDbo = faktoren.SqlDbo;
+        string strSqlUser = faktoren.SqlUser;
+        string strSqlPassword = faktoren.SqlPassword;
+
+        // Settings hold the connection values Base64-encoded, so they must be decoded before they
+        // are used for the insert.
+        strSqlServer = Profile.Base64Decode(strSqlServer);
+        strSqlDbo = Profile.Base64Decode(strSqlDbo);
+        strSqlUser = Profile.Base64Decode(strSqlUser);
+        strSqlPassword = Profile.Base64Decode(strSqlPassword);
+
+        if (Directory.Exists(faktoren.Path_AddisonData))
+        {
+          #region Prepare data
+
+          List<string> lst_directoryFiles = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablemitarbeiter.csv".ToLower(), SearchOption.AllDirectories).ToList<string>();
+
+          foreach (string text_File in lst_directoryFiles)
+          {
+            try
+            {
+              string str = text_File;
+              List<string[]> lst_KurzBezeichnung = Faktoren.PrepareData(str, new string[] { ";" }, Encoding.GetEncoding(1252));
+
+              // The parent folder name must be a whole number, such as "12". Otherwise every row
+              // in that file is skipped.
+              DirectoryInfo dirInfo = new DirectoryInfo(text_File);
+              dirInfo = dirInfo.Parent;
+              string strDir = dirInfo.Name;
+
+              foreach (string[] string_array in lst_KurzBezeichnung)
+              {
+                KanzleiMitarbeiter konkreterMitarbeiter = new KanzleiMitarbeiter();
+
+                if (i == 0)
+                {
+                  int j = 0;
+                  foreach (string str3 in string_array)
+                  {
+                    if (!this.DictKanzMitarbeiter.ContainsKey(str3))
+                    {
+                      this.DictKanzMitarbeiter.Add(str3, j);
+                    }
+                    j++;
+                  }
+                  i++;
+                }
+                else
+                {
+                  // Any exception on a single row, such as an index past the end of a short row,
+                  // drops only that row. The rest of the file goes on.
+                  try
+                  {
+                    int num;
+                    long num2;
+
+                    if (Int64.TryParse(strDir, out num2))
+                    {
+                      konkreterMitarbeiter.Kanzlei = num2;
+                    }
+                    else
+                    {
+                      continue;
+                    }
+
+                    // A row is kept only if the MitarbeiterNr column exists and its value, with
+                    // quotes removed, parses as a long. Every other column is optional.
+                    if (DictKanzMitarbeiter.TryGetValue("MitarbeiterNr", out num))
+                    {
+                      long num4;
+
+                      if (Int64.TryParse(string_array[num].Replace("\"", string.Empty), out num4))
+                      {
+                        konkreterMitarbeiter.MitarbeiterNr = num4;
+                      }
+                      else
+                      {
+                        continue;
+                      }
+                    }
+                    else
+                    {
+                      continue;
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Vorname", out num))
+                    {
+                      konkreterMitarbeiter.Vorname = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Nachname", out num))
+                    {
+                      konkreterMitarbeiter.Nachname = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("KurzBezeichnung", out num))
+                    {
+                      konkreterMitarbeiter.KurzBezeichnung = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("BBSUser", out num))
+                    {
+                      konkreterMitarbeiter.BBSUser = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Standort", out num))
+                    {
+                      konkreterMitarbeiter.Standort = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Team", out num))
+                    {
+                      konkreterMitarbeiter.Team = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Kostenstelle", out num))
+                    {
+                      konkreterMitarbeiter.Kostenstelle = string_array[num].Replace("\"", string.Empty);
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Eintritt", out num))
+                    {
+                      DateTime dtmEintritt;
+
+                      // Dates are parsed with the current culture. Quotes are not removed here, so
+                      // a quoted date does not parse, and the default date stays.
+                      if (DateTime.TryParse(string_array[num], out dtmEintritt))
+                      {
+                        konkreterMitarbeiter.Eintritt = (DateTime)dtmEintritt;
+                      }
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("Austritt", out num))
+                    {
+                      DateTime dtmAustritt;
+
+                      if (DateTime.TryParse(string_array[num], out dtmAustritt))
+                      {
+                        konkreterMitarbeiter.Austritt = (DateTime)dtmAustritt;
+                      }
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("StundensatzIntern", out num))
+                    {
+                      double num5;
+
+                      if (double.TryParse(string_array[num].Replace("\"", string.Empty), out num5))
+                      {
+                        // Parsed with the current culture's decimal separator, then rounded to 2
+                        // places. For example, 85.456 becomes 85.46.
+                        konkreterMitarbeiter.StundensatzIntern = Math.Round(num5, 2);
+                      }
+                    }
+
+                    if (this.DictKanzMitarbeiter.TryGetValue("StundensatzExtern", out num))
+                    {
+                      double num7;
+
+                      if (double.TryParse(string_array[num].Replace("\"", string.Empty), out num7))
+                      {
+                        konkreterMitarbeiter.StundensatzExtern = Math.Round(num7, 2);
+                      }
+                    }
+
+                    konkreterMitarbeiter.OrgId = faktoren.OrgId;
+                    konkreterMitarbeiter.OrgIdName = faktoren.OrgIdName;
+
+                    konkreterMitarbeiter.MitarbeiterId = string.Format("{0}_{1} - {2}", faktoren.OrgIdName, konkreterMitarbeiter.Kanzlei, konkreterMitarbeiter.MitarbeiterNr);
+                    konkreterMitarbeiter.KanzleiId = faktoren.OrgIdName + "_" + konkreterMitarbeiter.Kanzlei;
+
+                    // The first occurrence of a MitarbeiterId wins. Later duplicates, even from
+                    // other files, are only logged. The check scans the whole list, so each row
+                    // costs time in proportion to the rows already kept.
+                    if (konkreterMitarbeiter != null && lstKanzMa != null)
+                    {
+                      bool existiert = lstKanzMa.OfType<KanzleiMitarbeiter>().Any(km => km.MitarbeiterId == konkreterMitarbeiter.MitarbeiterId);
+                      if (!existiert)
+                      {
+                        lstKanzMa.Add(konkreterMitarbeiter);
+                      }
+                      else
+                      {
+                        ErrorLogger.Log("Mitarbeiternummer " + konkreterMitarbeiter.MitarbeiterNr + " mehrfach in ADDISON vorhanden.");
+                      }
+                    }
+                  }
+                  catch (Exception ex) 
+                  {
+                    ;
+                  }
+                }
+              }
+
+              #region Skript: Datei löschen
+
+              // The file is deleted even if some of its rows were skipped. Rows are only in memory
+              // until the bulk insert below runs.
+              if (File.Exists(text_File))
+              {
+                try
+                {
+                  File.Delete(text_File);
+                }
+                catch (Exception ex)
+                {
+                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                }
+              }
+
+
+              // The converted copy is expected next to the source as "<name>-konvertiert.csv",
+              // such as datatablemitarbeiter-konvertiert.csv.
+              string dir = Path.GetDirectoryName(text_File);
+              // neu erstellte Datei löschen
+              string zieldatei = "";
+              FileInfo file = new FileInfo(str);
+              zieldatei = file.Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
+              if (File.Exists(Path.Combine(dir, zieldatei)))
+              {
+                try
+                {
+                  File.Delete(Path.Combine(dir, zieldatei));
+                }
+                catch (Exception ex)
+                {
+                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                }
+              }
+            #endregion
+            }
+            catch (Exception ex)
+            {
+              if (Statics.ApplicationRunOnpremise)
+              {
+                MessageBox.Show(ex.Message, "datatablemitarbeiter");
+              }
+
+              ErrorLogger.Log("Fehler: ", ex);
+            }
+          }
+
+
+            if (lstKanzMa != null)
+            {
+              // All employees from all files are sent in one insert, so duplicates across offices
+              // are filtered before it.
+              if (lstKanzMa.Count > 0)
+              {
+                #region BulkInsert: KanzMitarbeiter
+                BulkInsert2 bulkInsert2 = new BulkInsert2 { database = strSqlDbo, user = strSqlUser, password = strSqlPassword, server = strSqlServer };
+                bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzMa, "KanzMitarbeiter");
+
+              lstKanzMa.TrimExcess();
+              lstKanzMa.Clear();
+              lstKanzMa = null;
+              lstKanzMa = new List<IDataItem>();
+              #endregion
+            }
+          }
+          #endregion
+        }
+        else
+        {
+          MessageBox.Show(faktoren.Path_AddisonData, "Pfad nicht gefunden");
+        }
+      }
+
+      return lstKanzMa;
+    }
+    #endregion
+  }
+}

@@ -1,0 +1,13 @@
+using System.Windows.Forms;
+using DatenCube.BaseClasses;
+using DatenCube.Parameter;
+
+namespace TelroVo.DataCube.Ausgabe
+{
+	/// <summary>
+	/// Holds no members; any behaviour must be added here first.
+	/// </summary>
+	public class AsciiCsv
+	{
+	}
+}
