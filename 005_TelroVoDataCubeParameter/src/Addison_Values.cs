@@ -9,7 +9,7 @@ namespace TelroVo.DataCube.Parameter
         public void Get_Addison_Values()
         {
             AddDestinationManager _AddDestinationManager;
-            _AddDestinationManager = (AddDestinationManager)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("17FAF821-530B-4055-BDE2-9BA410881882")));
+            _AddDestinationManager = new AddDestinationManager();
             string zmisdata = _AddDestinationManager["zmisdata"].Trim();
             string serverpath = _AddDestinationManager["serverpath"].Trim();
             string accesspath = _AddDestinationManager["accesspath"].Trim();

@@ -4,7 +4,6 @@ using System.IO;
 using System.Linq;
 using System.Text.Json;
 using System.Windows.Forms;
-using TelroVo.DataCube.Enum;
 
 namespace TelroVo.DataCube.Parameter
 {

@@ -82,8 +82,8 @@ namespace TelroVo.DataCube.Parameter
                 Statics.List_ToMain = new List<ToMain>();
                 Statics.List_MultiDb = new List<DbCfg>();
 
-                Dorrinex_Values dorrinex_Values = new Dorrinex_Values();
-                dorrinex_Values.Get_Dorrinex_Values();
+                Addison_Values dorrinex_Values = new Addison_Values();
+                dorrinex_Values.Get_Addison_Values();
 
                 ToMain toMain = new ToMain();
                 toMain.Get_ToMain_Ini();
@@ -131,8 +131,8 @@ namespace TelroVo.DataCube.Parameter
                     Faktoren fak = new Faktoren();
                     string profilStandard = "standard.json";
                     fak.ProfileFile = profilStandard;
-                    fak.DorrinexUser = string.Empty;
-                    fak.DorrinexPassword = string.Empty;
+                    fak.AddisonUser = string.Empty;
+                    fak.AddisonPassword = string.Empty;
                     fak.OrgIdName = string.Empty;
                     fak.SqlUser = string.Empty;
                     fak.SqlPassword = string.Empty;
@@ -228,12 +228,12 @@ namespace TelroVo.DataCube.Parameter
                     {
                         // A missing data path defaults to Daten\OfficeProfile\5 under the registry
                         // install directory. The result becomes the global
-                        // Statics.Path_Dorrinex_Data.
-                        if (string.IsNullOrEmpty(faktoren.Path_DorrinexData))
+                        // Statics.Path_Addison_Data.
+                        if (string.IsNullOrEmpty(faktoren.Path_AddisonData))
                         {
-                            faktoren.Path_DorrinexData = Path.Combine(Path_Dorrinex_Daten, "OfficeProfile", "5");
+                            faktoren.Path_AddisonData = Path.Combine(Path_Dorrinex_Daten, "OfficeProfile", "5");
                         }
-                        Statics.Path_Dorrinex_Data = faktoren.Path_DorrinexData;
+                        Statics.Path_Addison_Data = faktoren.Path_AddisonData;
                     }
                 }
                 catch (Exception e)
@@ -249,11 +249,11 @@ namespace TelroVo.DataCube.Parameter
                         faktoren = JsonSerializer.Deserialize<Faktoren>(jsonString_Profil);
                         if (faktoren != null)
                         {
-                            if (string.IsNullOrEmpty(faktoren.Path_DorrinexData))
+                            if (string.IsNullOrEmpty(faktoren.Path_AddisonData))
                             {
-                                faktoren.Path_DorrinexData = Path.Combine(Path_Dorrinex_Daten, "OfficeProfile", "5");
+                                faktoren.Path_AddisonData = Path.Combine(Path_Dorrinex_Daten, "OfficeProfile", "5");
                             }
-                            Statics.Path_Dorrinex_Data = faktoren.Path_DorrinexData;
+                            Statics.Path_Addison_Data = faktoren.Path_AddisonData;
                         }
                     }
                     catch (Exception ex)
@@ -285,7 +285,7 @@ namespace TelroVo.DataCube.Parameter
                     faktoren = JsonSerializer.Deserialize<Faktoren>(jsonString_Profil);
                     if (faktoren != null)
                     {
-                        Statics.Path_Dorrinex_Data = faktoren.Path_DorrinexData;
+                        Statics.Path_Addison_Data = faktoren.Path_AddisonData;
                     }
                 }
                 catch (Exception e)

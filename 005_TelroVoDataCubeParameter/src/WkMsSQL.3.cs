@@ -3,7 +3,6 @@ using System.Linq;
 using System.Text;
 using System.Data.SqlClient;
 using System.Windows.Forms;
-using AnwenderDatenbankHelper;
 using System.Data.OleDb;
 using System.Text.Json;
 

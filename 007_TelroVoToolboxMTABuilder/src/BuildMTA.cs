@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.MTABuilder.Daten;
+using InventarBewegung = TelroVo.Toolbox.Common.Parameter.InventarBewegung;
 using TelroVo.Toolbox.MTABuilder.Funktion;
 
 namespace TelroVo.Toolbox.MTABuilder
@@ -295,7 +296,7 @@ namespace TelroVo.Toolbox.MTABuilder
                                 // method returns false, so no file is counted.
                                 Rückgabe = false;
                             }
-                            else if (Status == DatenEinlesen.Lesestatus.Korrekt)
+                            else if (Status == DatenEinlesen.Lesestatus.OK)
                             {
                                 // True when at least one area maps to a booking circle other than
                                 // "0". Despite its name, istInvLeer means there is data.

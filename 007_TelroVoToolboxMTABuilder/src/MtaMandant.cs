@@ -1,10 +1,7 @@
 using System;
 using System.Collections.Generic;
 using TelroVo.Toolbox.Common.Parameter;
-using TelroVo.Toolbox.DataHandling;
 using TelroVo.Toolbox.MTABuilder.Daten;
-using static TelroVo.Toolbox.Common.Parameter.Enums;
-using static TelroVo.Toolbox.Common.Parameter.StaticElements;
 
 namespace TelroVo.Toolbox.MTABuilder
 {
@@ -266,12 +263,12 @@ namespace TelroVo.Toolbox.MTABuilder
                     }
                     // The constructor flag is true only for period 1 and periods 13 to 15.
                     MtaFibBuchung mtaFibBuchung = new MtaFibBuchung(i == 1 || i > 12 ? true : false);
-                    mtaFibBuchung.sGetMtaVzBuchung(buildMtaBuchung, ListSaldoDebitoren, i, buchzeitraum, i == 1 || i >= 12 ? MtaFibBuchung.TagTyp.Erster : MtaFibBuchung.TagTyp.Mitte, Einzug + 2);
+                    mtaFibBuchung.sGetMtaVzBuchung(buildMtaBuchung, ListSaldoDebitoren, i, buchzeitraum, i == 1 || i >= 12 ? MtaFibBuchung.TagTyp.Start : MtaFibBuchung.TagTyp.Mitte, Einzug + 2);
                     mtaFibBuchung.sGetMtaVzBuchung(buildMtaBuchung, ListSaldoKreditoren, i, buchzeitraum, MtaFibBuchung.TagTyp.Mitte , Einzug + 2);
                     // & binds tighter than ||, so this reads as i == 0 || (i >= 12 && i < 15).
-                    // Periods 0 and 12 to 14 give Erster, and every other period, including 15,
-                    // gives Letzter.
-                    mtaFibBuchung.sGetMtaVzBuchung(buildMtaBuchung, ListSaldoSachkonten, i, buchzeitraum, i == 0 || i >= 12 & i < 15 ? MtaFibBuchung.TagTyp.Erster : MtaFibBuchung.TagTyp.Letzter, Einzug + 2);
+                    // Periods 0 and 12 to 14 give Start, and every other period, including 15,
+                    // gives End.
+                    mtaFibBuchung.sGetMtaVzBuchung(buildMtaBuchung, ListSaldoSachkonten, i, buchzeitraum, i == 0 || i >= 12 & i < 15 ? MtaFibBuchung.TagTyp.Start : MtaFibBuchung.TagTyp.End, Einzug + 2);
                 }
             }
 

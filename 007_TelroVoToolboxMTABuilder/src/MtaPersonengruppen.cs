@@ -1,6 +1,4 @@
-using static TelroVo.Toolbox.Common.Parameter.StaticElements;
 using TelroVo.Toolbox.Common.Parameter;
-using TelroVo.Toolbox.DataHandling;
 
 namespace TelroVo.Toolbox.MTABuilder
 {

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using TelroVo.Toolbox.Common.Parameter;
-using static TelroVo.Toolbox.Common.Parameter.Enums;
-using TelroVo.Toolbox.DataHandling;
 using TelroVo.Toolbox.MTABuilder.Daten;
 namespace TelroVo.Toolbox.MTABuilder
 {

@@ -50,6 +50,13 @@ namespace TelroVo.Toolbox.MTABuilder
             pbyBewegungsart = BestimmeBewegungArt(wjBeginn, wjEnde, inventarStamm, inventarBewegung, inventarentwicklung, true);
             pcBetragBrutto = BewegungBrutto(inventarBewegung, inventarentwicklung);
 
+            // A new acquisition (1300 with zero cost at year start) takes its gross amount from
+            // the year's addition in the development record, not from AhkBetrag.
+            if (inventarBewegung.BewegArtNr == "1300" && inventarStamm.AKHKBeginnWj == 0 && inventarentwicklung != null)
+            {
+                pcBetragBrutto = inventarentwicklung.Akhk_Zugang.ToString("0.00");
+            }
+
             pcBetrag1 = inventarBewegung.NAfa.ToString("0.00");
             pcBetrag = Convert.ToDouble(pcBetragBrutto).ToString("0.00");
 
@@ -199,7 +206,11 @@ namespace TelroVo.Toolbox.MTABuilder
                     break;
                 case "1500": pbyBewegungsart = "4";
                     break;
-                case "2100": pbyBewegungsart = "14";
+                case "2100":
+                    if (inventarStamm.AKHKBeginnWj == 0)
+                        pbyBewegungsart = "0";
+                    else
+                        pbyBewegungsart = "14";
                     break;
                 case "2300": pbyBewegungsart = "15";
                     break;

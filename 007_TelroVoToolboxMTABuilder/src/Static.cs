@@ -27,10 +27,12 @@ namespace TelroVo.Toolbox.MTABuilder
         /// <summary>
         /// Drops null or empty values, and also "0" or "0,00" unless Betrag0NichtAusgeben is false.
         /// A "0.00" value is never dropped. Each line gets two spaces on top of the indent, for
-        /// example Tiefe 4 gives six spaces before Tag=Wert.
+        /// example Tiefe 4 gives six spaces before Tag=Wert. A requiered field is always written,
+        /// also when it is empty or zero.
         /// </summary>
-        public static string AusgabeZeile(string Wert, string Tag, int Tiefe, bool Betrag0NichtAusgeben = true, bool NeueZeile = true)
+        public static string AusgabeZeile(string Wert, string Tag, int Tiefe, bool Betrag0NichtAusgeben = true, bool NeueZeile = true, bool requiered = false)
         {
+            if (requiered) { return (NeueZeile ? "\r\n  " : "  ") + Einzug(Tiefe) + Tag + "=" + Wert; }
             if (string.IsNullOrEmpty(Wert))
             {
                 return string.Empty;

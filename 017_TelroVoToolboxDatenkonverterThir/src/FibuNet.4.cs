@@ -1380,7 +1380,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // Any answer other than OK cancels the rest of the import. Postings already
                     // added to ListeBuchung stay in the list.
-                    if (Buchung.ErrorResult(ex, iRecordNumber) != DialogResult.OK)
+                    if (Buchung.ErrorResult(ex, iRecordNumber).ToString() != "OK")
                     {
                         return;
                     }

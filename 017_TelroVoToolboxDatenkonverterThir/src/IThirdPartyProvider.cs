@@ -12,7 +12,7 @@ using TelroVo.Toolbox.Common.Parameter;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {
-    interface IThirdPartyProvider
+    public interface IThirdPartyProvider
     {
         /// <summary>
         /// Text encoding the implementation uses when it reads the export files.

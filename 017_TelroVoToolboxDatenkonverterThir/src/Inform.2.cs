@@ -1947,7 +1947,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                         // Convert.ToInt64 throws on a non-numeric converted number, and the row
                         // then goes to ErrorResult.
-                        _ = oSaldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(oSaldo.KONTO), oSaldo.AltKonto, faktoren);
+                        oSaldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(oSaldo.KONTO), oSaldo.AltKonto, faktoren);
                     }
                     else { continue; }
                     if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontobezeichnung", out intColName))

@@ -696,7 +696,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // Any exception in a row, such as a missing column, opens the ErrorResult
                     // dialog. OK skips the row; any other answer stops reading and skips the sort.
-                    if (Debitoren.ErrorResult(ex, count) != DialogResult.OK) { return; }
+                    if (Debitoren.ErrorResult(ex, count).ToString() != "OK") { return; }
                     else { continue; }
                 }
             }
@@ -778,7 +778,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
-                    if (Kreditoren.ErrorResult(ex, count) != DialogResult.OK) { return; }
+                    if (Kreditoren.ErrorResult(ex, count).ToString() != "OK") { return; }
                     else { continue; }
                 }
             }
@@ -864,7 +864,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
-                    if (Sachkonten.ErrorResult(ex, count) != DialogResult.OK) { return; }
+                    if (Sachkonten.ErrorResult(ex, count).ToString() != "OK") { return; }
                     else { continue; }
                 }
             }
@@ -1011,7 +1011,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
-                    if (einzelbuchung.ErrorResult(ex, count) != DialogResult.OK) { return; }
+                    if (einzelbuchung.ErrorResult(ex, count).ToString() != "OK") { return; }
                     else { continue; }
                 }
             }
@@ -1165,7 +1165,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // An error in a later step leaves the postings already added for this row in
                     // ListeBuchung.
-                    if (einzelbuchung.ErrorResult(ex, count) != DialogResult.OK) { return; }
+                    if (einzelbuchung.ErrorResult(ex, count).ToString() != "OK") { return; }
                     else { continue; }
                 }
             }
@@ -1235,7 +1235,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
-                    if (saldoliste.ErrorResult(ex, count) != DialogResult.OK) { return; }
+                    if (saldoliste.ErrorResult(ex, count).ToString() != "OK") { return; }
                     else { continue; }
                 }
             }

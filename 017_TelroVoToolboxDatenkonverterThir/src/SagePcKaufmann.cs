@@ -4,7 +4,6 @@ using System.Text;
 using System.Windows.Forms;
 using Microsoft.VisualBasic.FileIO;
 
-using TelroVo.Toolbox.Datenkonverter.Kernfunktionen;
 
 using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.Common.Ausgabe;
@@ -28,7 +27,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
         // Systemvorgaben
-        public bool Buchungskreisverwaltung { get { return false; } }
+        public string Aufbereitungsart { get { return "Verrechnungskonto"; } }
+        public bool Buchungskreisverwaltung { get; set; } = false;
         public bool Controlling_Verwaltung { get { return false; } }
         public bool Steuerschluessel_Verwaltung { get { return false; } }
         public bool cbx_Dokumentenablage_Visible { get { return false; } }
@@ -53,6 +53,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool chk_SaldenListen_Enabled { get { return false; } }
         public bool chk_SaldenListen_Checked { get { return false; } }
         public bool Dokumente_Aufbereiten { get { return false; } }
+        public bool FreieFelder { get { return false; } }
         public bool skipKonten_Standard { get { return false; } }
         public bool Praefix_Freischalten { get { return false; } }
         public bool Praefix_Chk_Ersetzen_Checked { get { return false; } }

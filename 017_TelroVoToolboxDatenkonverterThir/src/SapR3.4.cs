@@ -6,6 +6,7 @@ using System.Linq;
 using System.Windows.Forms;
 using TelroVo.Toolbox.Common.Ausgabe;
 using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ProviderSAP;
 
 using Microsoft.VisualBasic.FileIO;
 

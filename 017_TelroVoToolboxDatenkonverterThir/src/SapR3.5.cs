@@ -6,6 +6,7 @@ using System.Linq;
 using System.Windows.Forms;
 using Microsoft.VisualBasic.FileIO;
 using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ProviderSAP;
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {
 	public partial class SapR3 : IThirdPartyProvider

@@ -9,6 +9,7 @@ using Microsoft.VisualBasic.FileIO;
 
 using TelroVo.Toolbox.Common.Ausgabe;
 using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ProviderSAP;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {

@@ -7,6 +7,7 @@ using System.Linq;
 using System.Globalization;
 using TelroVo.Toolbox.Common.Ausgabe;
 using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ProviderSAP;
 
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders

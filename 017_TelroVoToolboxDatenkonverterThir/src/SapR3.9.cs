@@ -7,6 +7,7 @@ using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ProviderSAP;
 using TelroVo.Toolbox.Common.Ausgabe;
 using Microsoft.VisualBasic.FileIO;
 

@@ -329,7 +329,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 				// When the user confirms the error dialog, the method returns right away with an
 				// empty client number. Any other answer skips all detection and goes on to the
 				// saved-master lookup at the end, still returning oMandant.
-				if (analyse.ErrorResult(ProviderName) == DialogResult.OK) {
+				if (analyse.ErrorResult(ProviderName).ToString() == "OK") {
 					oMandant.Mandantennummer = string.Empty;
 					MandantenAlle.Add(oMandant);
 					return MandantenAlle;
@@ -1744,7 +1744,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 				} catch (Exception e) {
 					// Any row error, such as a non-numeric account, opens a dialog with the row
 					// count. OK skips the row; any other answer returns before sorting.
-					if (sachkonto.ErrorResult(e, iCount) == DialogResult.OK) {
+					if (sachkonto.ErrorResult(e, iCount).ToString() == "OK") {
 						continue;
 					} else {
 						return;
@@ -2019,7 +2019,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 				} catch (Exception e) {
 					// A row error asks the user: OK skips the row, any other answer stops
 					// Buchungen and leaves the remaining rows unconverted.
-					if (strBuchung.ErrorResult(e, iCount) == DialogResult.OK) {
+					if (strBuchung.ErrorResult(e, iCount).ToString() == "OK") {
 						continue;
 					} else {
 						return;
@@ -2138,7 +2138,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 						// OK skips the row; any other answer returns from Saldenliste, so the
 						// current and all later accounts get no balance entry. iCount is not
 						// advanced in this method and is always 0 here.
-						if (saldo.ErrorResult(e, iCount) == DialogResult.OK)
+						if (saldo.ErrorResult(e, iCount).ToString() == "OK")
 							continue;
 						else {
 							return;

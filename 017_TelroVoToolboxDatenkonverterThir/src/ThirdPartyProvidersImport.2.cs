@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using TelroVo.Toolbox.Common;
 using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.Common.Ausgabe;
-using TelroVo.Toolbox.Datenkonverter.Formatkonverter;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {
@@ -98,47 +97,27 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "Agenda"
-                case "agenda":
-                case "Agenda":
+                // #region case "Agenda"
+                // case "agenda":
+                // case "Agenda":
 
-                    Agenda agenda = new Agenda();
-                    agenda.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    // Agenda agenda = new Agenda();
+                    // agenda.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    break;
-                #endregion
+                    // break;
+                // #endregion
 
-                #region case "Agrostar"
-                case "agrostar":
-                case "Agrostar":
+                // #region case "Beos"
+                // // The AS400 display names map to the same readers as their short keys, so "beos"
+                // // and "AS400-Beos" read data the same way.
+                // case "beos":
+                // case "AS400-Beos":
 
-                    Agrostar agrostar = new Agrostar();
-                    agrostar.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    // Beos beos = new Beos();
+                    // beos.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    break;
-                #endregion
-
-                #region case "Beos"
-                // The AS400 display names map to the same readers as their short keys, so "beos"
-                // and "AS400-Beos" read data the same way.
-                case "beos":
-                case "AS400-Beos":
-
-                    Beos beos = new Beos();
-                    beos.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
-                #region case "kaps"
-                case "kaps":
-                case "AS400-Kaps":
-
-                    Kaps kaps = new Kaps();
-                    kaps.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
+                    // break;
+                // #endregion
 
                 #region case "kaps2"
                 // "kaps2" and "AS400-Kaps2" use a separate reader from "kaps". Each key maps to
@@ -235,19 +214,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "buhl"
-                // Four names, including two different product names, share the Buhl reader.
-                case "buhl":
-                case "Buhl":
-                case "ERP Büro Plus":
-                case "MicroTech Büroplus":
-
-                    Buhl buhl = new Buhl();
-                    buhl.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
                 #region case "bueroeasy"
                 // This one matches only "Lexware Buero Easy". The "lexware" group below is a
                 // separate case, so this spelling never reaches the Lexware reader.
@@ -280,19 +246,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "aktesbs"
-                // Several unrelated display names share the AkteDaltetec reader. Changing that reader
-                // affects all of them.
-                case "aktesbs":
-                case "cs:Plus":
-                case "tse:nit":
-                case "ADDISON DALTETEC Rewe":
+                // #region case "aktesbs"
+                // // Several unrelated display names share the AkteDaltetec reader. Changing that reader
+                // // affects all of them.
+                // case "aktesbs":
+                // case "cs:Plus":
+                // case "tse:nit":
+                // case "ADDISON DALTETEC Rewe":
 
-                    AkteDaltetec akteDaltetec = new AkteDaltetec();
-                    akteDaltetec.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    // AkteDaltetec akteDaltetec = new AkteDaltetec();
+                    // akteDaltetec.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    break;
-                #endregion
+                    // break;
+                // #endregion
 
                 #region case "cssfixfibu"
                 case "cssfixfibu":
@@ -365,15 +331,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "eunds"
-                case "eunds":
-
-                    EundS eundS = new EundS();
-                    eundS.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
                 #region case "eurodata"
                 // This reader takes the most aliases: two casings of "edrewe-bwa" and of "microdat
                 // rodat", plus the display name.
@@ -428,29 +385,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "hamburgersoftware"
-                case "hamburgersoftware":
-                case "Hamburger Software":
-                    HamburgerSoftware hamburgerSoftware = new HamburgerSoftware();
-                    hamburgerSoftware.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-                    break;
-                #endregion
-
-                #region case "hannibal"
-                case "hannibal":
-                case "Hannibal":
-                    Hannibal hannibal = new Hannibal();
-                    hannibal.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-                    break;
-                #endregion
-
-                #region case "hmd"
-                case "hmd":
-                case "HMD":
-                    Hmd hmd = new Hmd();
-                    hmd.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-                    break;
-                #endregion
+                // #region case "hannibal"
+                // case "hannibal":
+                // case "Hannibal":
+                    // Hannibal hannibal = new Hannibal();
+                    // hannibal.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    // break;
+                // #endregion
 
                 #region case "hscfinanzplus"
                 case "hscfinanzplus":
@@ -591,17 +532,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 #endregion
 
-                #region case "microsoftdynamicsax"
-
-                case "microsoftdynamicsax":
-
-                    MicrosoftDynamicsAX microsoftDynamicsAX = new MicrosoftDynamicsAX();
-                    microsoftDynamicsAX.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-
-                #endregion
-
                 #region case "microsoftdynamicsde"
 
                 // "Navision" is routed to the German Dynamics reader.
@@ -662,17 +592,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     Netsuite netsuite = new Netsuite();
                     netsuite.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
-                #region case "nevaris"
-                case "nevaris":
-
-                case "Nevaris":
-
-                    Nevaris nevaris = new Nevaris();
-                    nevaris.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
                     break;
                 #endregion
@@ -771,26 +690,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "Sage100"
-                case "sage100":
-                case "Sage100":
+                // #region case "Sage100"
+                // case "sage100":
+                // case "Sage100":
 
-                    Sage100 sage100 = new Sage100();
-                    sage100.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    // Sage100 sage100 = new Sage100();
+                    // sage100.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    break;
-                #endregion
-
-                #region case "Sage200"
-
-                case "sage200":
-                case "Sage200":
-
-                    Sage200 sage200 = new Sage200();
-                    sage200.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
+                    // break;
+                // #endregion
 
                 #region case "sagenewclassic"
 
@@ -804,24 +712,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "sageofficeline"
-
-                case "sageofficeline":
-                case "Sage - Office Line":
-
-                    SageOfficeLine sageOfficeline = new SageOfficeLine();
-                    sageOfficeline.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
                 #region case "saperp6ec"
 
                 case "saperp6ec":
                 case "SapErp6Ec":
 
 
-                    SapErp6ec sapErp6ec = new SapErp6ec();
+                    SapR3 sapErp6ec = new SapR3();
                     sapErp6ec.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
                     break;
@@ -835,17 +732,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     SapR3 sapR3 = new SapR3();
                     sapR3.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
-                #region case "sapbusinessone"
-
-                case "sapbusinessone":
-
-                case "SAP Business One":
-                    SapBusinessOne sapBusinessOne = new SapBusinessOne();
-                    sapBusinessOne.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
                     break;
                 #endregion
@@ -871,17 +757,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "stotax"
-
-                case "stotax":
-                case "Stotax":
-
-                    Stotax stotax = new Stotax();
-                    stotax.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
                 #region case "syska"
                 case "syska":
                 case "Syska":
@@ -899,17 +774,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     SyskaEuroFibu syskaEuroFibu = new SyskaEuroFibu();
                     syskaEuroFibu.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
-                #region case "taxpool"
-
-                case "taxpool":
-                case "Taxpool":
-
-                    Taxpool taxpool = new Taxpool();
-                    taxpool.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
                     break;
                 #endregion
@@ -943,17 +807,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                #region case "unielectronic"
-                case "unielectronic":
-
-                case "Uni-Electronic":
-
-                    UniElectronic uniElectronic = new UniElectronic();
-                    uniElectronic.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
                 #region case "varial"
                 case "varial":
                 case "Varial":
@@ -972,16 +825,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     VectronKasse vectronKasse = new VectronKasse();
 
                     vectronKasse.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-
-                    break;
-                #endregion
-
-                #region case "wilkenentire"
-
-                case "wilkenentire":
-
-                    WilkenEntire wilkenEntire = new WilkenEntire();
-                    wilkenEntire.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
                     break;
                 #endregion

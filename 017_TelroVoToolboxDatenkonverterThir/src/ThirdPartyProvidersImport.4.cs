@@ -370,7 +370,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             // The exporter is chosen by the lower-case name of the target software.
-            Ausgabe thisAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo.ToLower());
+            IAusgabe thisAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo.ToLower());
             thisAusgabe.DoExport(faktoren, kontenrahmen_Alt, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren,
                 ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten,
                 ListeOffenePosten, ListeInventarstamm, ListeInventarEntwicklung, ListeInventarBewegung,

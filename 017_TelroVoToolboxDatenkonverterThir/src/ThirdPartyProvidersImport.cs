@@ -8,7 +8,7 @@ using System.Linq;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {
-    public class ThirdPartyProvidersImport
+    public partial class ThirdPartyProvidersImport
     {
         public Dictionary<string, int> Dict_Buchungen { get; set; }
         public Dictionary<string, int> Dict_Buchungen_Debitoren { get; set; }
@@ -67,17 +67,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Providers.Add(new Adata());
             Providers.Add(new Addison());
             Providers.Add(new Adnova());
-            Providers.Add(new Agenda());
-            Providers.Add(new Agrostar());
-            Providers.Add(new AkteDaltetec());
+            // Providers.Add(new Agenda());
+            // Providers.Add(new AkteDaltetec());
             Providers.Add(new Bab());
             Providers.Add(new BauAv());
-            Providers.Add(new Beos());
+            // Providers.Add(new Beos());
             Providers.Add(new Bmd());
             Providers.Add(new Brzbau());
             Providers.Add(new BueroEasy());
             Providers.Add(new BueroWare());
-            Providers.Add(new Buhl());
             Providers.Add(new Cao());
             Providers.Add(new Torderel());
             Providers.Add(new DbFibu());
@@ -89,9 +87,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Providers.Add(new FibuNet());
             Providers.Add(new Gdi());
             Providers.Add(new Gsd());
-            Providers.Add(new HamburgerSoftware());
-            Providers.Add(new Hannibal());
-            Providers.Add(new Hmd());
+            // Providers.Add(new Hannibal());
             Providers.Add(new HscFinanzPlus());
             Providers.Add(new Inform());
             Providers.Add(new Integra());
@@ -114,24 +110,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Providers.Add(new Msu());
             Providers.Add(new MyFactory());
             Providers.Add(new Netsuite());
-            Providers.Add(new Nevaris());
             Providers.Add(new Novaline());
             Providers.Add(new Parity());
             Providers.Add(new Powerbird());
             Providers.Add(new Sage50());
-            Providers.Add(new Sage100());
+            // Providers.Add(new Sage100());
             Providers.Add(new SageNewClassic());
-            Providers.Add(new SageOfficeLine());
             Providers.Add(new SapR3());
-            Providers.Add(new SapBusinessOne());
             Providers.Add(new Schilling());
             Providers.Add(new Scopevisio());
             Providers.Add(new Simba());
-            Providers.Add(new Stotax());
             Providers.Add(new Syska());
             Providers.Add(new SyskaEuroFibu());
-            Providers.Add(new Taxpool());
-            Providers.Add(new UniElectronic());
             Providers.Add(new Unitrade());
             Providers.Add(new Varial());
             Providers.Add(new VectronKasse());
@@ -148,17 +138,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Providers.Add(new CsbSystem());
                 Providers.Add(new CssFixFibu());
                 Providers.Add(new Datac());
-                Providers.Add(new EundS());
-                Providers.Add(new Kaps());
                 Providers.Add(new Kaps2());
                 Providers.Add(new Micos());
-                Providers.Add(new MicrosoftDynamicsAX());
                 Providers.Add(new Oracle());
-                Providers.Add(new Sage200());
-                Providers.Add(new SapErp6ec());
                 Providers.Add(new TimeLine());
                 Providers.Add(new Unit4Coda());
-                Providers.Add(new WilkenEntire());
                 Providers.Add(new Xba());
             }
         }
@@ -308,8 +292,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Torderel dv = new Torderel();
             dv.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
 
-            Agenda ag = new Agenda();
-            ag.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
+            // Agenda ag = new Agenda();
+            // ag.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
 
             Eurodata ed = new Eurodata();
             ed.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
@@ -351,18 +335,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Adnova":
                     tpp = new Adnova();
                     break;
-                case "Agenda":
-                    tpp = new Agenda();
-                    break;
-                case "Agrostar":
-                    tpp = new Agrostar();
-                    break;
-                case "AS400-Beos":
-                    tpp = new Beos();
-                    break;
-                case "AS400-Kaps":
-                    tpp = new Kaps();
-                    break;
+                // case "Agenda":
+                    // tpp = new Agenda();
+                    // break;
+                // case "AS400-Beos":
+                    // tpp = new Beos();
+                    // break;
                 case "AS400-Kaps2":
                     tpp = new Kaps2();
                     break;
@@ -394,22 +372,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "BRZ-Bau":
                     tpp = new Brzbau();
                     break;
-                case "Buhl":
-                case "MicroTech Büroplus":
-                case "ERP Büro Plus":
-                    tpp = new Buhl();
-                    break;
                 case "CAO":
                     tpp = new Cao();
                     break;
                 case "CSB-System":
                     tpp = new CsbSystem();
                     break;
-                case "cs:Plus":
-                case "tse:nit":
-                case "ADDISON DALTETEC Rewe":
-                    tpp = new AkteDaltetec();
-                    break;
+                // case "cs:Plus":
+                // case "tse:nit":
+                // case "ADDISON DALTETEC Rewe":
+                    // tpp = new AkteDaltetec();
+                    // break;
                 case "CssFixFibu":
                     tpp = new CssFixFibu();
                     break;
@@ -432,10 +405,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "pds":
                     tpp = new Egecko();
                     break;
-                case "eunds":
-                case "E und S":
-                    tpp = new EundS();
-                    break;
                 case "Eurodata":
                 case "edRewe-bwa":
                 case "Microdat Rodat":
@@ -453,15 +422,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "GSD":
                     tpp = new Gsd();
                     break;
-                case "Hamburger Software":
-                    tpp = new HamburgerSoftware();
-                    break;
-                case "Hannibal":
-                    tpp = new Hannibal();
-                    break;
-                case "HMD":
-                    tpp = new Hmd();
-                    break;
+                // case "Hannibal":
+                    // tpp = new Hannibal();
+                    // break;
                 case "HSC-FinanzPlus":
                     tpp = new HscFinanzPlus();
                     break;
@@ -508,7 +471,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tpp = new MesonicWinline();
                     break;
                 case "Micos":
-                    tpp = new Maxima();
+                    tpp = new Micos();
                     break;
                 case "msu":
                     tpp = new Msu();
@@ -518,10 +481,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 case "MicrosoftDynamics365":
                     tpp = new MicrosoftDynamics365();
-                    break;
-                case "MicrosoftDynamicsAX":
-                case "MicrosoftDynamicsBusinessCentral":
-                    tpp = new MicrosoftDynamicsAX();
                     break;
                 case "MicrosoftDynamicsCHE":
                 case "MicrosoftDynamicsLI":
@@ -540,9 +499,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Netsuite":
                     tpp = new Netsuite();
                     break;
-                case "Nevaris":
-                    tpp = new Nevaris();
-                    break;
                 case "Novaline":
                     tpp = new Novaline();
                     break;
@@ -558,24 +514,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Sage50":
                     tpp = new Sage50();
                     break;
-                case "Sage100":
-                    tpp = new Sage100();
-                    break;
-                case "Sage200":
-                    tpp = new Sage200();
-                    break;
+                // case "Sage100":
+                    // tpp = new Sage100();
+                    // break;
                 case "Sage - New Classic":
                 case "Sage - Classic Line":
                     tpp = new SageNewClassic();
                     break;
-                case "Sage - Office Line":
-                    tpp = new SageOfficeLine();
-                    break;
-                case "SAP Business One":
-                    tpp = new SapBusinessOne();
-                    break;
                 case "SapErp6Ec":
-                    tpp = new SapErp6ec();
+                    tpp = new SapR3();
                     break;
                 case "SAP R/3":
                     tpp = new SapR3();
@@ -586,17 +533,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Simba":
                     tpp = new Simba();
                     break;
-                case "Stotax":
-                    tpp = new Stotax();
-                    break;
                 case "Syska":
                     tpp = new Syska();
                     break;
                 case "SyskaEuroFibu":
                     tpp = new SyskaEuroFibu();
-                    break;
-                case "Taxpool":
-                    tpp = new Taxpool();
                     break;
                 case "Timeline":
                     tpp = new TimeLine();
@@ -607,17 +548,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Unitrade":
                     tpp = new Unitrade();
                     break;
-                case "Uni-Electronic":
-                    tpp = new UniElectronic();
-                    break;
                 case "Varial":
                     tpp = new Varial();
                     break;
                 case "Vectron Kassensystem":
                     tpp = new VectronKasse();
-                    break;
-                case "Wilken Entire":
-                    tpp = new WilkenEntire();
                     break;
                 case "Orgamax":
                 case "Wiso Mein Büro-Plus":

@@ -1,5 +1,4 @@
 using Microsoft.VisualBasic.FileIO;
-using MoreLinq;
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -9,7 +9,6 @@ using System.Xml.XPath;
 using TelroVo.Toolbox.Common.Ausgabe;
 using TelroVo.Toolbox.Common.Parameter;
 
-using ProviderCommon = TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.Common;
 
 #endregion
 

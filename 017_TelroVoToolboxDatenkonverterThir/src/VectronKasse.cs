@@ -363,7 +363,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // as passed.
             if (ErkennungArt == "manuell")
             {
-                analyse.FremdanbieterCheckManuell(ProviderName: ProviderName, Path: PathZeitraum, mandant: mandant);
+                analyse.FremdanbieterCheckManuell(ThirdPartyProvider: ProviderName, PathImport: PathZeitraum, mandantenstamm: mandant);
             }
             else
             {
@@ -989,7 +989,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // is the decimal separator.
             var cultureAUT = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Data = Faktoren.PrepareData(path: pathBelege,
-                                                        delimiter: new String[] { ";" },
+                                                        delimiters: new String[] { ";" },
                                                         encoding: encoding);
 
             // i is the 1-based data row number reported to ErrorResult. It is increased before the
@@ -1105,7 +1105,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (faktoren.Skr_Neu.Equals("3") || faktoren.Skr_Neu.Equals("4"))
             {
                 List<string[]> Data = Faktoren.PrepareData(path: pathBuchungen,
-                                                        delimiter: new String[] { ";" },
+                                                        delimiters: new String[] { ";" },
                                                         encoding: encoding);
 
                 int i = 0;
@@ -1271,7 +1271,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 // The file is read again, because the first pass cleared Data.
                 Data = Faktoren.PrepareData(path: pathBuchungen,
-                                       delimiter: new String[] { ";" },
+                                       delimiters: new String[] { ";" },
                                        encoding: encoding);
 
 
@@ -1538,7 +1538,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (faktoren.Skr_Neu.Equals("3") || faktoren.Skr_Neu.Equals("4"))
             {
                 List<string[]> Data = Faktoren.PrepareData(path: pathPayment,
-                                                        delimiter: new String[] { ";" },
+                                                        delimiters: new String[] { ";" },
                                                         encoding: encoding);
 
 
@@ -1638,7 +1638,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 // The file is read again before the posting pass.
                 Data = Faktoren.PrepareData(path: pathPayment,
-                                    delimiter: new String[] { ";" },
+                                    delimiters: new String[] { ";" },
                                     encoding: encoding);
 
                 int i = 0;

@@ -16,6 +16,7 @@ using Addison.Connect;
 using Addison.Connect.ABasic;
 using Addison.Connect.ALohn;
 using Addison.Connect.APers;
+using TelroVo.DataCube.Parameter;
 
 
 

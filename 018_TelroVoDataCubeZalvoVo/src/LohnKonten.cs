@@ -4,28 +4,7 @@ using System.Dynamic;
 using System.Linq;
 using Microsoft.VisualBasic.CompilerServices;
 
-using TelroVo.DataCube.ConnectionManagement;
-using TelroVo.DataCube.ExtensionMethods;
-using TelroVo.DataCube.ExtensionMethods.Linq;
-using TelroVo.DataCube.ExtensionMethods.TaxAuditExport;
-using TelroVo.DataCube.JobServer;
-using TelroVo.DataCube.JobServer.JobServerExtensions;
 using TelroVo.DataCube.Parameter;
-using TelroVo.DataCube.Parameter.Runtime;
-using TelroVo.DataCube.JALREMEX_GENERATED;
-using TelroVo.DataCube.JALREMEX_GENERATED.eAnm;
-using TelroVo.DataCube.JALREMEX_GENERATED.eAusD;
-using TelroVo.DataCube.JALREMEX_GENERATED.eErginfo;
-using TelroVo.DataCube.JALREMEX_GENERATED.eFAS;
-using TelroVo.DataCube.JALREMEX_GENERATED.eFTV;
-using TelroVo.DataCube.JALREMEX_GENERATED.eKmLstA;
-using TelroVo.DataCube.JALREMEX_GENERATED.eLstZE;
-using TelroVo.DataCube.JALREMEX_GENERATED.eLuA;
-using TelroVo.DataCube.JALREMEX_GENERATED.ePDW;
-using TelroVo.DataCube.JALREMEX_GENERATED.eProfil;
-using TelroVo.DataCube.JALREMEX_GENERATED.eSta;
-using TelroVo.DataCube.JALREMEX_GENERATED.eTkInfo;
-using TelroVo.DataCube.JALREMEX_GENERATED.eVorgabe;
 
 namespace TelroVo.DataCube.ZalvoVo
 {

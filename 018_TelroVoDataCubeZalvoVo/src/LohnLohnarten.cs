@@ -1,6 +1,5 @@
 using Addison.Connect.ABasic;
 using Addison.Connect.ALohn;
-using ADONET.Connect.Data;
 using System;
 using System.Collections.Generic;
 using TelroVo.DataCube.Parameter;

@@ -4,14 +4,9 @@ using System.Linq;
 using System.Data.SqlClient;
 using System.Runtime.InteropServices;
 using TelroVo.DataCube.Parameter;
-using TelroVo.DataCube.Reporting;
 using Addison.Connect.ABasic;
 using Addison.Connect.AFibu;
 using System.Windows.Forms;
-using ADODB;
-using Interop.DTS;
-using TelroVo.DataCube.ZalvoVo.DbApp;
-using Objekt = Addison.Connect.ALightBuchen.RwBuchungObjNrInterfaceClass;
 
 namespace TelroVo.DataCube.ZalvoVo
 {

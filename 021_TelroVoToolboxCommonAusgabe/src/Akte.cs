@@ -7,6 +7,7 @@ using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.MTABuilder;
 using TelroVo.Toolbox.MTABuilder.Daten;
 using TelroVo.Toolbox.MTABuilder.Funktion;
+using InventarBewegung = TelroVo.Toolbox.Common.Parameter.InventarBewegung;
 
 namespace TelroVo.Toolbox.Common.Ausgabe
 {
@@ -342,7 +343,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
                 // selected.
                 if (Faktoren.Chk_Debitoren && ListeKunden.Count > 0)
                 {
-                    BuildMTA Kunden = new BuildMTA(meinMandant, BuildMTA.DatenArt.Debitoren, ListeKunden, Exportpfad);
+                    BuildMTA Kunden = new BuildMTA(meinMandant, BuildMTA.DatenArt.KU, ListeKunden, Exportpfad);
 
                     bRet &= Kunden.SchreibeBuchungenMta(prg, Faktoren, BkUmlkt, KkUmlkt, MandWechsel, LastMandWj);
                     Kunden = null;
@@ -351,7 +352,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
                 Err = "Fehler beim Schreiben der Lieferantendaten";
                 if (Faktoren.Chk_Kreditoren && ListeLieferanten.Count > 0)
                 {
-                    BuildMTA Lieferanten = new BuildMTA(meinMandant, BuildMTA.DatenArt.Kreditoren, ListeLieferanten, Exportpfad);
+                    BuildMTA Lieferanten = new BuildMTA(meinMandant, BuildMTA.DatenArt.LIE, ListeLieferanten, Exportpfad);
 
                     bRet &= Lieferanten.SchreibeBuchungenMta(prg, Faktoren, BkUmlkt, KkUmlkt, MandWechsel, LastMandWj);
                     Lieferanten = null;

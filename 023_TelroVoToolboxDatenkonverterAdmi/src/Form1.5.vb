@@ -188,6 +188,20 @@ Partial Public Class Form1
         End If
     End Sub
 
+    ''' <summary>
+    ''' Creates the standard folders of the checked boxes in the program's Config folder, where the
+    ''' chart-of-accounts redirects (KrUmleitung\Standard) and skip accounts (Skipkonten\Standard)
+    ''' are read from.
+    ''' </summary>
+    Private Sub BtnFolderCreate_Click(sender As Object, e As EventArgs) Handles BtnFolderCreate.Click
+        If ChkFolderSkip.Checked = True Then
+            Directory.CreateDirectory(Path.Combine(PathLizenz, "Skipkonten", "Standard"))
+        End If
+        If ChkFolderKrUmleitung.Checked = True Then
+            Directory.CreateDirectory(Path.Combine(PathLizenz, "KrUmleitung", "Standard"))
+        End If
+    End Sub
+
     Private Sub TxtMandant_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TxtMandant.KeyPress
 
         ' Only digits 0 to 9 and backspace reach the box.

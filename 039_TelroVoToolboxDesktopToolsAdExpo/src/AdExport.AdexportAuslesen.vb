@@ -2,23 +2,6 @@ Imports TelroVo.Toolbox.DesktopTools.Parameter
 Imports afibu
 Imports addisonbasics
 Partial Public Class AdexportAuslesen
-#Region "Grunddaten"
-
-    ''' <summary>
-    ''' Dlm goes between every field, and header and data rows must keep the same field count.
-    ''' </summary>
-    Public Property Dlm As String
-    Public Property MandantenNummer As Long
-    Public Property WirtschaftsJahr As String
-    Public Property Periode As String
-    Public Property PeriodeWJ As String
-
-    Public Property SemikolonKurzbez As Boolean
-    Public Property ReplaceCharKurzBez As String
-    Public Property SkipSaldenlisten As Boolean
-    Public Property SkipKontenblaetter As Boolean
-    Public Property ExpandVerdichtung As Boolean
-#End Region
 #Region "SaldenlisteKreditoren"
     Public Sub SaldenlistenKreditoren(statusBar As StatusBarValues)
         Dim wertedlm As String()

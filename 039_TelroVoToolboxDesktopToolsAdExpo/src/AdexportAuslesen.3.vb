@@ -188,9 +188,9 @@ Partial Public Class AdexportAuslesen
 						DebitorenDaten.SPRACHSCHLUESSEL = CStr(_fibukonto.m_pPersonenKontoData.m_Sprachschluessel)
 						DebitorenDaten.KREDITLIMIT = Format(_fibukonto.m_Kreditlimit, "#,##0.00")
 						DebitorenDaten.KREDITLIMITVERSICHERT = Format(_fibukonto.m_KreditlimitVersichert, "#,##0.00")
-						DebitorenDaten.SORTSL1 = _fibukonto.m_pPersonenKontoData.m_Sortierschlüssel(1)
-						DebitorenDaten.SORTSL2 = _fibukonto.m_pPersonenKontoData.m_Sortierschlüssel(2)
-						DebitorenDaten.SORTSL3 = _fibukonto.m_pPersonenKontoData.m_Sortierschlüssel(3)
+						DebitorenDaten.SORTSL1 = _fibukonto.m_pPersonenKontoData.m_Sortierschluessel(1)
+						DebitorenDaten.SORTSL2 = _fibukonto.m_pPersonenKontoData.m_Sortierschluessel(2)
+						DebitorenDaten.SORTSL3 = _fibukonto.m_pPersonenKontoData.m_Sortierschluessel(3)
 						DebitorenDaten.KOST1EiNGABE = """" & Replace(CStr(_fibukonto.m_Kost1EingabePflicht), "0", "Nein").Replace("1", "Ja") & """"
 						DebitorenDaten.KOST2EINGABE = """" & Replace(CStr(_fibukonto.m_Kost2EingabePflicht), "0", "Nein").Replace("1", "Ja") & """"
 						DebitorenDaten.STEUERSL = _fibukonto.m_pPersonenKontoData.m_Steuerschluessel

@@ -34,7 +34,7 @@ Partial Public Class Form1
     ''' </summary>
     Public ReadOnly PathZmis As [Object] = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")
 
-    Public MandantDefault As [Long] = 0
+    Public MandantDefault As Long = 0
 
     ''' <summary>
     ''' Field initializers run in declaration order, so this uses MandantDefault while it is still 0

@@ -5,6 +5,7 @@ using Microsoft.VisualBasic.FileIO;
 using System.Windows.Forms;
 using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.MTABuilder.Daten;
+using InventarBewegung = TelroVo.Toolbox.Common.Parameter.InventarBewegung;
 
 namespace TelroVo.Toolbox.MTABuilder.Funktion
 {

@@ -51,8 +51,8 @@ namespace TelroVo.DataCube.ZalvoVo.Controlling {
         /// login. On false, reason holds a user-facing message.
         /// </summary>
         public static bool TryResolve(TelroVo.DataCube.Parameter.Faktoren faktoren, out string user, out string password, out string reason) {
-            user = TelroVo.DataCube.Parameter.Profile.Base64Decode(faktoren.DorrinexUser) ?? string.Empty;
-            password = TelroVo.DataCube.Parameter.Profile.Base64Decode(faktoren.DorrinexPassword) ?? string.Empty;
+            user = TelroVo.DataCube.Parameter.Profile.Base64Decode(faktoren.AddisonUser) ?? string.Empty;
+            password = TelroVo.DataCube.Parameter.Profile.Base64Decode(faktoren.AddisonPassword) ?? string.Empty;
             if (string.Equals(user, AkteSentinel, System.StringComparison.OrdinalIgnoreCase)) user = string.Empty;
             if (string.Equals(password, AkteSentinel, System.StringComparison.OrdinalIgnoreCase)) password = string.Empty;
             if (!string.IsNullOrEmpty(user) && !string.IsNullOrEmpty(password)) {

@@ -1,0 +1,86 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Text;
+using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.MTABuilder;
+using TelroVo.Toolbox.MTABuilder.Daten;
+using TelroVo.Toolbox.MTABuilder.Funktion;
+using Xunit;
+
+/// <summary>
+/// 007: BuildMTA writes the AKTE transfer file (MTA) for one client and fiscal year from the Daten
+/// objects, as 021 Akte.DoExport calls it; the file is ISO-8859-15.
+/// </summary>
+public class BuildMtaTests : IDisposable
+{
+    private readonly string Ausgabe = Path.Combine(Path.GetTempPath(), "CsTests007_" + Guid.NewGuid().ToString("N"));
+    private readonly Mandant mandant = new Mandant { MandNr = "10001", WjVon = "2024.01.01", WjBis = "2024.12.31" };
+    private readonly Faktoren faktoren = new Faktoren { ProviderName = "addison" };
+
+    public BuildMtaTests() => Directory.CreateDirectory(Ausgabe);
+
+    private bool Schreibe(BuildMTA build)
+    {
+        using (var m = new Meldungen())
+        {
+            BuildMTA.Init();
+            bool ok = build.SchreibeBuchungenMta("GDPdU-Konverter", faktoren, new BkUmleiten(mandant.MandNr), new KkUmleiten(mandant.MandNr), 1, false);
+            Assert.Empty(m.Texte);
+            return ok;
+        }
+    }
+
+    [Fact]
+    public void FibuBuchungen_ErgebenMtaDateiInIso885915()
+    {
+        var buchungen = new List<Buchung>
+        {
+            new Buchung { KONTO = "1200", GEGENKONTO = "8400", BETRAG = 119.5, BELEGDATUM = "15.03.2024", WjMonat = 3, BELEGNR = "R-17", BUCHUNGSTEXT = "Erlös 5 € Bonus", BUCHUNGSKREIS = 0 },
+            new Buchung { KONTO = "1200", GEGENKONTO = "1590", BETRAG = -20, BELEGDATUM = "02.07.2024", WjMonat = 7, BELEGNR = "G-3", BUCHUNGSTEXT = "Gutschrift" },
+        };
+        var sachkonten = new List<Sachkonto> { new Sachkonto { KONTO = "8400", BEZEICHNUNG = "Erlöse 19 % USt" } };
+
+        Assert.True(Schreibe(new BuildMTA(mandant, buchungen, sachkonten, Ausgabe, 0)));
+
+        string datei = Path.Combine(Ausgabe, "Buchung_Meta_10001_20240101-20241231.mta");
+        Assert.True(File.Exists(datei));
+        Assert.False(File.Exists(Path.ChangeExtension(datei, ".tmp")));
+        byte[] roh = File.ReadAllBytes(datei);
+        Assert.Contains((byte)0xA4, roh);            // € in ISO-8859-15 (0x80 in Windows-1252)
+        Assert.DoesNotContain((byte)0x80, roh);
+        string[] zeilen = Encoding.GetEncoding("ISO-8859-15").GetString(roh).Split(new[] { "\r\n" }, StringSplitOptions.None);
+
+        Assert.Equal("ExportedSystem=\"Akte\"", zeilen[0]);
+        Assert.Equal("[Mandant]", zeilen.First(z => z.Trim().StartsWith("[")));
+        Assert.Contains("  plManNr=10001", zeilen);
+        // One [FibBuchung] per month with postings, one [Buchungssatz] per posting.
+        Assert.Equal(new[] { "3", "7" }, zeilen.Where(z => z.Trim().StartsWith("pbyMonat=")).Select(z => z.Split('=')[1]));
+        Assert.Equal(2, zeilen.Count(z => z.Trim() == "[Buchungssatz]"));
+        Assert.Contains(zeilen, z => z.Trim() == "psText=Erlös 5 € Bonus");
+        Assert.Contains(zeilen, z => z.Trim() == "plSkNr_Soll=1200");
+        // A negative amount is a credit posting: the accounts swap sides.
+        Assert.Contains(zeilen, z => z.Trim() == "plSkNr_Soll=1590");
+        Assert.Contains(zeilen, z => z.Trim() == "psBezeichnung=Erlöse 19 % USt");
+        Assert.Equal("[END]", zeilen.Last(z => z.Length > 0));
+        Assert.Equal(zeilen.Count(z => z.Trim().StartsWith("[") && z.Trim() != "[END]"), zeilen.Count(z => z.Trim() == "[END]"));
+    }
+
+    [Fact]
+    public void Lieferanten_PflichtfelderAuchLeerGeschrieben()
+    {
+        var lieferanten = new List<Personenkonto> { new Personenkonto { KONTO = "70001", BEZEICHNUNG = "Müller", KURZBEZ = "Müller" } };
+
+        Assert.True(Schreibe(new BuildMTA(mandant, BuildMTA.DatenArt.LIE, lieferanten, Ausgabe)));
+
+        string[] zeilen = File.ReadAllLines(Path.Combine(Ausgabe, "Lieferant_10001_20240101-20241231.mta"), Encoding.GetEncoding("ISO-8859-15"));
+        Assert.Contains(zeilen, z => z.Trim() == "plLILiefNr=70001");
+        // Required supplier fields are written even when empty; optional ones (plSammel) are not.
+        Assert.Contains(zeilen, z => z.Trim() == "psZuHaenden=");
+        Assert.DoesNotContain(zeilen, z => z.Trim().StartsWith("plSammel="));
+        Assert.Contains(zeilen, z => z.Trim() == "psNachname=");
+    }
+
+    public void Dispose() => Directory.Delete(Ausgabe, true);
+}

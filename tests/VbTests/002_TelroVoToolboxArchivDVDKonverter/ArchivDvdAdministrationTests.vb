@@ -1,0 +1,89 @@
+Imports System.Text
+Imports System.Windows.Forms
+Imports ArchivAdminForm = TelroVo.Toolbox.ArchivDVDKonverter.Administration.Form1
+
+''' <summary>
+''' 002: the Archiv-DVD administration form loads Lizenz.tko, EinstellungenArchivDVDKonverter.ini
+''' (Base64 lines) and skr.ini from &lt;cwd&gt;\Config and PfadangabenArchivDVDKonverter.ini from
+''' Documents\DesktopToolbox, and Speichern writes them back.
+''' </summary>
+Public Class ArchivDvdAdministrationTests
+    Implements IDisposable
+
+    Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests002_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")
+    Private ReadOnly PfadDatei As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox", "PfadangabenArchivDVDKonverter.ini")
+    Private ReadOnly PfadDateiAlt As Byte()
+
+    Public Sub New()
+        Directory.CreateDirectory(Config)
+        Directory.SetCurrentDirectory(Arbeit)
+        Directory.CreateDirectory(Path.GetDirectoryName(PfadDatei))
+        If File.Exists(PfadDatei) Then PfadDateiAlt = File.ReadAllBytes(PfadDatei)
+    End Sub
+
+    Private Shared Function B64(s As String) As String
+        Return Convert.ToBase64String(Encoding.Default.GetBytes(s))
+    End Function
+
+    Private Shared Function Klar(s As String) As String
+        Return Encoding.Default.GetString(Convert.FromBase64String(s))
+    End Function
+
+    <Fact>
+    Public Sub Speichern_SchreibtGeladeneEinstellungenZurueck()
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64))
+        ' 49 values; 13 = verschlüsselt speichern, 15 = encoding index, 16-18 = client and fiscal year.
+        Dim werte = Enumerable.Repeat("0", 49).ToArray()
+        For Each i In {0, 6, 9, 12, 13, 29, 31, 34, 37}
+            werte(i) = "1"
+        Next
+        werte(15) = "6" : werte(16) = "10001" : werte(17) = "01.01.2024" : werte(18) = "31.12.2024"
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), werte.Select(AddressOf B64))
+        File.WriteAllLines(Path.Combine(Config, "skr.ini"), {
+            "Skr;FordLL;VerbLL;SvSach;SvDeb;SvKred;Verrechkto;DiffSachkto;DiffDebkto;DiffKredkto;AltSvSach1;AltSvDeb1;AltSvKred1;SachktoVon;SachktoBis;DebitorVon;DebitorBis;KreditorVon;KreditorBis;OpDebitoren;OpKreditoren;OpSachkonten;AltSvSach2;AltSvDeb2;AltSvKred2;Sachkto 4;Sachkto 5;Sachkto 6;Sachkto 7;Sachkto 8;Sachkto 9;Sachkto 10",
+            "4;1200;3300;9000;9008;9009;1460;9990;9991;9992;9000;9008;9009;0001;9999;10000;69999;70000;99999;1210;3310;1590;9001;9002;9003;1;10;100;1000;10000;100000;1000000"}.Select(AddressOf B64))
+        ' Admin mode: skr.ini is only written when this file is present (its content is not read).
+        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
+        File.WriteAllLines(PfadDatei, {Path.Combine(Arbeit, "DVD"), Path.Combine(Arbeit, "Export")}, Encoding.Default)
+
+        Using m As New Meldungen, f As New ArchivAdminForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Empty(m.Texte)
+            Assert.Equal("Muster GmbH", Meldungen.Feld(Of TextBox)(f, "TxtName1").Text)
+            Assert.Equal("10001", Meldungen.Feld(Of TextBox)(f, "TxtMandant").Text)
+            Assert.Equal(6, Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex)
+            Assert.Equal(Path.Combine(Arbeit, "DVD"), Meldungen.Feld(Of TextBox)(f, "TxtPathImport").Text)
+            Assert.Equal(1, Meldungen.Feld(Of DataGridView)(f, "DgvSkr").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+
+            Meldungen.Feld(Of TextBox)(f, "TxtStrasse").Text = "Königsallee 5"
+            Meldungen.Feld(Of TextBox)(f, "TxtMandant").Text = "20002"
+            Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex = 0
+            Meldungen.Feld(Of TextBox)(f, "TxtPathExport").Text = Path.Combine(Arbeit, "Ausgabe")
+            Meldungen.Feld(Of ToolStripButton)(f, "SpeichernToolStripButton").PerformClick()
+
+            Assert.Contains(m.Texte, Function(t) t.Contains("Neustart"))
+        End Using
+
+        Dim lizenz = File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"), Encoding.Default)
+        Assert.Equal("Königsallee 5", Klar(lizenz(3)))
+        Dim einstellungen = File.ReadAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), Encoding.Default).Select(AddressOf Klar).ToArray()
+        Assert.Equal(49, einstellungen.Length)
+        Assert.Equal("1", einstellungen(13))
+        Assert.Equal("0", einstellungen(15))
+        Assert.Equal("20002", einstellungen(16))
+        Assert.Equal("01.01.2024", einstellungen(17))
+        Dim skr = File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default)
+        Assert.StartsWith("Skr;FordLL;VerbLL", skr(0))
+        Assert.StartsWith("4;1200;3300;9000", skr(1))
+        Assert.Equal({Path.Combine(Arbeit, "DVD"), Path.Combine(Arbeit, "Ausgabe")}, File.ReadAllLines(PfadDatei, Encoding.Default))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.SetCurrentDirectory(AltesVerzeichnis)
+        If PfadDateiAlt IsNot Nothing Then File.WriteAllBytes(PfadDatei, PfadDateiAlt) Else File.Delete(PfadDatei)
+        Directory.Delete(Arbeit, True)
+    End Sub
+End Class

@@ -1,0 +1,117 @@
+Imports System.Text
+Imports System.Windows.Forms
+Imports AdminForm = TelroVo.Toolbox.Datenkonverter.Administration.Form1
+
+''' <summary>
+''' 023: the Datenkonverter administration form loads Lizenz.tko, EinstellungenDatenKonverter.ini
+''' and skr.ini from &lt;cwd&gt;\Config and the paths file from Documents\DesktopToolbox, and
+''' Speichern writes them back.
+''' </summary>
+Public Class DatenkonverterAdministrationTests
+    Implements IDisposable
+
+    Private Shared ReadOnly Namen As String() = ("ExportFormatAddison ExportFormatAkte ExportFormatHannibal ExportFormatCsv ExportFormatTxt DokDocuware DokFilesystem DokSBA MergenTiff " &
+        "AutoSpeichernJa AutoSpeichernNein BuchenAutomatisch BuchenManuell VerschluesseltJa VerschluesseltNein EncodingFormat MandantDefault WjVon WjBis SkipDebitoren SkipKreditoren " &
+        "SkipSachkonten SkipBuchungen SkipSusaSach SkipSusaDeb SkipSusaKred SkipOpSach SkipOpDeb SkipOpKred OpJa OpNein SteuerSoll SteuerIst SteuerFrei SteuerMonatlich SteuerQuartal " &
+        "SteuerJaehrlich AufbereitungBuchungssatz AufbereitungKontenblatt Ausgabeformat Aufbereitung Versteuerungsart Versteuerungszeitraum Dokumentenablage OpVerwaltung Speichern " &
+        "PruefMandantImport PruefMandantExport DokumenteBewegen").Split(" "c)
+
+    Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests023_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")
+    Private ReadOnly PfadDatei As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "DesktopToolbox", "PfadangabenDatenKonverter.ini")
+    Private ReadOnly PfadDateiAlt As Byte()
+
+    Public Sub New()
+        Directory.CreateDirectory(Config)
+        Directory.SetCurrentDirectory(Arbeit)
+        Directory.CreateDirectory(Path.GetDirectoryName(PfadDatei))
+        If File.Exists(PfadDatei) Then PfadDateiAlt = File.ReadAllBytes(PfadDatei)
+
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64))
+        Dim werte = Namen.ToDictionary(Function(n) n, Function(n) "0")
+        For Each n In {"ExportFormatAddison", "DokFilesystem", "AutoSpeichernJa", "BuchenManuell", "VerschluesseltJa", "OpJa", "SteuerSoll", "SteuerMonatlich", "AufbereitungBuchungssatz", "PruefMandantImport", "PruefMandantExport"}
+            werte(n) = "1"
+        Next
+        werte("EncodingFormat") = "6"
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), Namen.Select(Function(n) B64(werte(n))))
+        File.WriteAllLines(Path.Combine(Config, "skr.ini"), {
+            "Skr;FordLL;VerbLL;SvSach;SvDeb;SvKred;Verrechkto;DiffSachkto;DiffDebkto;DiffKredkto;AltSvSach1;AltSvDeb1;AltSvKred1;SachktoVon;SachktoBis;DebitorVon;DebitorBis;KreditorVon;KreditorBis;OpDebitoren;OpKreditoren;OpSachkonten;AltSvSach2;AltSvDeb2;AltSvKred2;Sachkto 4;Sachkto 5;Sachkto 6;Sachkto 7;Sachkto 8;Sachkto 9;Sachkto 10",
+            "3;1400;1600;9000;9008;9009;1360;9990;9991;9992;9000;9008;9009;0001;9999;10000;69999;70000;99999;1410;1610;1590;9001;9002;9003;1;10;100;1000;10000;100000;1000000"})
+        ' Admin mode: the form only writes skr.ini when this file is present (its content is not read).
+        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
+        File.WriteAllLines(PfadDatei, {Path.Combine(Arbeit, "Import"), Path.Combine(Arbeit, "Export")}, Encoding.Default)
+    End Sub
+
+    Private Shared Function B64(s As String) As String
+        Return Convert.ToBase64String(Encoding.Default.GetBytes(s))
+    End Function
+
+    Private Shared Function Klar(s As String) As String
+        Return Encoding.Default.GetString(Convert.FromBase64String(s))
+    End Function
+
+    <Fact>
+    Public Sub Speichern_SchreibtEinstellungenSkrUndPfade()
+        Using m As New Meldungen, f As New AdminForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Empty(m.Texte)
+            Assert.Equal("4711", Meldungen.Feld(Of TextBox)(f, "TxtKundenNr").Text)
+            Assert.Equal(6, Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex)
+            Assert.Equal(Path.Combine(Arbeit, "Import"), Meldungen.Feld(Of TextBox)(f, "TxtPathImport").Text)
+            Assert.Equal(1, Meldungen.Feld(Of DataGridView)(f, "DgvSkr").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+
+            Meldungen.Feld(Of TextBox)(f, "TxtName2").Text = "Steuerkanzlei Süd"
+            Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex = 4
+            Meldungen.Feld(Of TextBox)(f, "TxtPathExport").Text = Path.Combine(Arbeit, "Ausgabe")
+            Meldungen.Feld(Of ToolStripButton)(f, "SpeichernToolStripButton").PerformClick()
+
+            Assert.Contains(m.Texte, Function(t) t.Contains("Neustart"))
+        End Using
+
+        Dim lizenz = File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"), Encoding.Default)
+        Assert.Equal("Steuerkanzlei Süd", Klar(lizenz(2)))
+        Dim einstellungen = File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), Encoding.Default)
+        Assert.Equal(49, einstellungen.Length)
+        Assert.Equal("1", Klar(einstellungen(0)))
+        Assert.Equal("4", Klar(einstellungen(15)))
+        Dim skr = File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default)
+        Assert.Equal(2, skr.Length)
+        Assert.StartsWith("Skr;FordLL;VerbLL", skr(0))
+        Assert.StartsWith("3;1400;1600;9000", skr(1))
+        Assert.Equal({Path.Combine(Arbeit, "Import"), Path.Combine(Arbeit, "Ausgabe")}, File.ReadAllLines(PfadDatei, Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub FehlerhafteEinstellungen_MeldetUngueltigeDatei()
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), {"kein Base64!", "x"})
+        Using m As New Meldungen, f As New AdminForm
+            f.Show()
+            Application.DoEvents()
+            Dim meldung = Assert.Single(m.Texte)
+            Assert.Contains("Ungültige Datei", meldung)
+            Assert.Contains("EinstellungenDatenKonverter.ini", meldung)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Programmordner_AnlegenErstelltStandardOrdner()
+        Using m As New Meldungen, f As New AdminForm
+            f.Show()
+            Meldungen.Feld(Of TabControl)(f, "TabControl1").SelectedTab = Meldungen.Feld(Of TabPage)(f, "TabPageHilfs")
+            Meldungen.Feld(Of CheckBox)(f, "ChkFolderSkip").Checked = True
+            Meldungen.Feld(Of CheckBox)(f, "ChkFolderKrUmleitung").Checked = True
+            Application.DoEvents()
+            Meldungen.Feld(Of Button)(f, "BtnFolderCreate").PerformClick()
+        End Using
+        Assert.True(Directory.Exists(Path.Combine(Config, "Skipkonten", "Standard")))
+        Assert.True(Directory.Exists(Path.Combine(Config, "KrUmleitung", "Standard")))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.SetCurrentDirectory(AltesVerzeichnis)
+        If PfadDateiAlt IsNot Nothing Then File.WriteAllBytes(PfadDatei, PfadDateiAlt) Else File.Delete(PfadDatei)
+        Directory.Delete(Arbeit, True)
+    End Sub
+End Class
