@@ -2619,5 +2619,144 @@ namespace TelroVo.Toolbox.Common.Parameter
             FremdanbieterError.Clear();
             return text_1;
         }
+
+        #region Mandantenvorlage
+        /// <summary>
+        /// The client template: mandanteninfo.csv in the import folder, a header line and one line
+        /// of values separated by semicolons, in the order of CreateMandantenvorlage's parameters.
+        /// </summary>
+        private const string Mandantenvorlage = "mandanteninfo.csv";
+
+        public System.Collections.Generic.List<string> ListeMandantenInfos = new System.Collections.Generic.List<string>();
+        public string Mandantennummer { get; set; } = string.Empty;
+        public string WjBeginn { get; set; } = string.Empty;
+        public string WjEnde { get; set; } = string.Empty;
+        public string WirtschaftsJahr { get; set; } = string.Empty;
+        public int SkrAlt { get; set; }
+        public string SkrNeu { get; set; } = string.Empty;
+        public int IndexAltLaengeSachkonten { get; set; }
+        public int IndexAltLaengePersonenkonten { get; set; }
+        public int IndexNeuLaengeSachkonten { get; set; }
+        public int IndexNeuLaengePersonenkonten { get; set; }
+        public long AltSvSach1 { get; set; }
+        public long AltSvSach2 { get; set; }
+        public long AltSvDebitor1 { get; set; }
+        public long AltSvDebitor2 { get; set; }
+        public long AltSvKreditor1 { get; set; }
+        public long AltSvKreditor2 { get; set; }
+        public string VersteuerungsArt { get; set; } = string.Empty;
+        public string VersteuerungsZeitraum { get; set; } = string.Empty;
+        public string NeuSachkontoVon { get; set; } = string.Empty;
+        public string NeuSachkontoBis { get; set; } = string.Empty;
+        public string NeuSachkontoDifferenz { get; set; } = string.Empty;
+        public string NeuDebitorVon { get; set; } = string.Empty;
+        public string NeuDebitorBis { get; set; } = string.Empty;
+        public string NeuDebitorDifferenz { get; set; } = string.Empty;
+        public string NeuKreditorVon { get; set; } = string.Empty;
+        public string NeuKreditorBis { get; set; } = string.Empty;
+        public string NeuKreditorDifferenz { get; set; } = string.Empty;
+
+        /// <summary>
+        /// Position of an SKR in the chart combo boxes ("Frei", 3, 4, 13, 42, 45, 49, 51, 520,
+        /// 521, 580, 581, 585, 586), the order of ListeKontenrahmen. An unknown SKR gives 0.
+        /// </summary>
+        public int AnalyseKontenrahmen(int Skr)
+        {
+            return new Kontenrahmen().SearchSkr(0, Skr.ToString());
+        }
+
+        /// <summary>
+        /// The length combo boxes list the lengths by their own value (index 4 = four digits);
+        /// index 0 means no length. A length outside the list gives 0.
+        /// </summary>
+        public int AnalyseLaengeSachkonten(int LaengeSachkonten)
+        {
+            return LaengeSachkonten >= 0 && LaengeSachkonten <= 15 ? LaengeSachkonten : 0;
+        }
+
+        public int AnalyseLaengePersonenkonten(int LaengePersonenkonten)
+        {
+            return LaengePersonenkonten >= 0 && LaengePersonenkonten <= 16 ? LaengePersonenkonten : 0;
+        }
+
+        /// <summary>
+        /// Writes the client template into the import folder, replacing an earlier one.
+        /// </summary>
+        public void CreateMandantenvorlage(string PathImport, string MandantNummer, string MandantNummerNeu,
+                                           string SkrAlt, string AltLaengeSachkonten, string AltLaengePersonenkonten,
+                                           string WjVon, string WjBis,
+                                           string AltSvSach1, string AltSvSach2, string AltSvDebitor1, string AltSvDebitor2,
+                                           string AltSvKreditor1, string AltSvKreditor2,
+                                           int VersteuerungsArt, int VersteuerungsZeitraum,
+                                           string SachkontoVon, string SachkontoBis, string SachkontoDifferenz,
+                                           string DebitorVon, string DebitorBis, string DebitorDifferenz,
+                                           string KreditorVon, string KreditorBis, string KreditorDifferenz,
+                                           string SkrNeu, string NeuLaengeSachkonten, string NeuLaengePersonenkonten)
+        {
+            string[] werte = { MandantNummer, MandantNummerNeu, SkrAlt, AltLaengeSachkonten, AltLaengePersonenkonten, WjVon, WjBis,
+                               AltSvSach1, AltSvSach2, AltSvDebitor1, AltSvDebitor2, AltSvKreditor1, AltSvKreditor2,
+                               VersteuerungsArt.ToString(), VersteuerungsZeitraum.ToString(),
+                               SachkontoVon, SachkontoBis, SachkontoDifferenz, DebitorVon, DebitorBis, DebitorDifferenz,
+                               KreditorVon, KreditorBis, KreditorDifferenz, SkrNeu, NeuLaengeSachkonten, NeuLaengePersonenkonten };
+
+            File.WriteAllLines(Path.Combine(PathImport, Mandantenvorlage), new string[]
+            {
+                "Mandant;MandantNeu;SkrAlt;AltLaengeSachkonten;AltLaengePersonenkonten;WjVon;WjBis;AltSvSach1;AltSvSach2;AltSvDebitor1;AltSvDebitor2;AltSvKreditor1;AltSvKreditor2;" +
+                "Versteuerungsart;Versteuerungszeitraum;SachkontoVon;SachkontoBis;SachkontoDifferenz;DebitorVon;DebitorBis;DebitorDifferenz;KreditorVon;KreditorBis;KreditorDifferenz;SkrNeu;NeuLaengeSachkonten;NeuLaengePersonenkonten",
+                string.Join(";", werte.Select(w => w ?? string.Empty))
+            }, System.Text.Encoding.Default);
+        }
+
+        /// <summary>
+        /// Reads the client template of the import folder, if there is one, into
+        /// ListeMandantenInfos and the values above. The new client number of the template is the
+        /// client number to use; without one the old number is kept.
+        /// </summary>
+        public void MandanteninfosEinlesen(string PathImport)
+        {
+            ListeMandantenInfos.Clear();
+            string file = Path.Combine(PathImport, Mandantenvorlage);
+            if (!File.Exists(file))
+            {
+                return;
+            }
+
+            string[] rows = File.ReadAllLines(file, System.Text.Encoding.Default);
+            if (rows.Length < 2)
+            {
+                return;
+            }
+            ListeMandantenInfos = rows[1].Split(';').ToList();
+
+            string[] w = ListeMandantenInfos.ToArray();
+            Mandantennummer = string.IsNullOrEmpty(w[1]) ? w[0] : w[1];
+            SkrAlt = w[2] == "Frei" ? 0 : System.Convert.ToInt32(w[2]);
+            IndexAltLaengeSachkonten = AnalyseLaengeSachkonten(string.IsNullOrEmpty(w[3]) ? 0 : System.Convert.ToInt32(w[3]));
+            IndexAltLaengePersonenkonten = AnalyseLaengePersonenkonten(string.IsNullOrEmpty(w[4]) ? 0 : System.Convert.ToInt32(w[4]));
+            WjBeginn = w[5];
+            WjEnde = w[6];
+            WirtschaftsJahr = w[5] + "-" + w[6];
+            AltSvSach1 = System.Convert.ToInt64(w[7]);
+            AltSvSach2 = System.Convert.ToInt64(w[8]);
+            AltSvDebitor1 = System.Convert.ToInt64(w[9]);
+            AltSvDebitor2 = System.Convert.ToInt64(w[10]);
+            AltSvKreditor1 = System.Convert.ToInt64(w[11]);
+            AltSvKreditor2 = System.Convert.ToInt64(w[12]);
+            VersteuerungsArt = w[13] == "-1" ? string.Empty : w[13];
+            VersteuerungsZeitraum = w[14] == "-1" ? string.Empty : w[14];
+            NeuSachkontoVon = w[15];
+            NeuSachkontoBis = w[16];
+            NeuSachkontoDifferenz = w[17];
+            NeuDebitorVon = w[18];
+            NeuDebitorBis = w[19];
+            NeuDebitorDifferenz = w[20];
+            NeuKreditorVon = w[21];
+            NeuKreditorBis = w[22];
+            NeuKreditorDifferenz = w[23];
+            SkrNeu = w[24] == "Frei" ? "0" : w[24];
+            IndexNeuLaengeSachkonten = AnalyseLaengeSachkonten(string.IsNullOrEmpty(w[25]) ? 0 : System.Convert.ToInt32(w[25]));
+            IndexNeuLaengePersonenkonten = AnalyseLaengePersonenkonten(string.IsNullOrEmpty(w[26]) ? 0 : System.Convert.ToInt32(w[26]));
+        }
+        #endregion
     }
 }

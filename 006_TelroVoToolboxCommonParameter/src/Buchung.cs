@@ -536,6 +536,7 @@ public class Buchung
         {
             System.IO.Directory.CreateDirectory(text);
         }
+        faktoren.PathExportBelege = text;
 
         foreach (string ListeOriginalBeleg in ListeOriginalBelege)
         {

@@ -128,6 +128,10 @@ public class Faktoren
     public string OpVerwaltung { get; set; } = "0";
     public string Path_Import { get; set; }
     public string Path_Export_Konvertierung { get; set; }
+    /// <summary>
+    /// Folder the receipts were copied into (set by Buchung.BelegeKopieren).
+    /// </summary>
+    public string PathExportBelege { get; set; }
     public string ProviderName { get; set; }
     public string Praefix_Debitor { get; set; }
     public string Praefix_Kreditor { get; set; }

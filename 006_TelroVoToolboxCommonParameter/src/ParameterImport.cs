@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Text;
 using System.Windows.Forms;
 using Microsoft.Win32;
@@ -42,6 +43,18 @@ namespace TelroVo.Toolbox.Common.Parameter
 
         public string PathExportStandard { get; set; }
         public List<Kontenrahmen> ListeKontenrahmen = new List<Kontenrahmen>();
+
+        // Einstellungen und Lizenz aus <Arbeitsverzeichnis>\Config (Einstellungen*.ini, Lizenz.tko)
+        public List<string> ListeEinstellungen = new List<string>();
+        public int Dokumentenablage { get; set; }
+        public bool PruefMandantImport { get; set; }
+        public bool PruefMandantExport { get; set; }
+        public string LizenzKundenNummer { get; set; } = string.Empty;
+        public string LizenzName1 { get; set; } = string.Empty;
+        public string LizenzName2 { get; set; } = string.Empty;
+        public string LizenzStrasse { get; set; } = string.Empty;
+        public string LizenzPlzOrt { get; set; } = string.Empty;
+        private readonly string PathConfig = Path.Combine(Directory.GetCurrentDirectory(), "Config");
         private readonly string ToolboxData = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
 
         private string Umgebung;
@@ -269,6 +282,65 @@ namespace TelroVo.Toolbox.Common.Parameter
 
             return saveJson;
         }
+        /// <summary>
+        /// Reads the five Base64 lines of Lizenz.tko (customer number, name 1, name 2, street,
+        /// postcode and town), as the administration forms write them. A missing file leaves the
+        /// values empty.
+        /// </summary>
+        public void GetLizenz()
+        {
+            string file = Path.Combine(PathConfig, "Lizenz.tko");
+            if (!File.Exists(file))
+            {
+                return;
+            }
+
+            string[] rows = File.ReadAllLines(file, Encoding.Default);
+            string[] werte = new string[5];
+            for (int RowX = 0; RowX < werte.Length; RowX++)
+            {
+                werte[RowX] = RowX < rows.Length ? Encoding.Default.GetString(Convert.FromBase64String(rows[RowX])) : string.Empty;
+            }
+
+            LizenzKundenNummer = werte[0];
+            LizenzName1 = werte[1];
+            LizenzName2 = werte[2];
+            LizenzStrasse = werte[3];
+            LizenzPlzOrt = werte[4];
+        }
+
+        /// <summary>
+        /// Reads a settings file of the administration form line by line into ListeEinstellungen:
+        /// [Einstellungen] with the indices of Aufbereitung, Versteuerungsart, -zeitraum,
+        /// Dokumentenablage, DokumenteBewegen, OP-Verwaltung and Speichern (lines 1-7),
+        /// [Skipkonten] (lines 10-11) and [Pruefen] with the import and export checks (lines
+        /// 14-15).
+        /// </summary>
+        public void ImportEinstellungen(string Datei)
+        {
+            ListeEinstellungen = File.ReadAllLines(Path.Combine(PathConfig, Datei), Encoding.Default).ToList();
+
+            if (ListeEinstellungen.Count > 4)
+            {
+                Dokumentenablage = Convert.ToInt32(ListeEinstellungen[4]);
+            }
+            if (ListeEinstellungen.Count > 15)
+            {
+                PruefMandantImport = Convert.ToBoolean(ListeEinstellungen[14]);
+                PruefMandantExport = Convert.ToBoolean(ListeEinstellungen[15]);
+            }
+        }
+
+        /// <summary>
+        /// Reloads ListeKontenrahmen from the chart table the converter uses
+        /// (Application.StartupPath\DesktopToolbox\Config).
+        /// </summary>
+        public void ImportSKR(string Datei)
+        {
+            ListeKontenrahmen.Clear();
+            new Kontenrahmen().Kontenrahmenimport(this, Path.GetDirectoryName(Path.Combine(Application.StartupPath, "DesktopToolbox", "Config", Datei)));
+        }
+
         /// <summary>
         /// Sets default values for both tools on this object, then imports the chart of accounts
         /// and deletes the old INI files. The saveJson argument is returned without being changed.

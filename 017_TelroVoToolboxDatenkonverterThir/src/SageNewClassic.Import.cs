@@ -44,6 +44,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             DatenfelderErmitteln(thirdPartyProvidersImport, path_index);
+            thirdPartyProvidersImport.Dict_Abgleich_Saldenliste = new Dictionary<string, double>();
 
             Dict_Verdichtung.Clear();
             Dict_Beschriftungen.Clear();

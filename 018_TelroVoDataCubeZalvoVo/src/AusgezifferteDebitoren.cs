@@ -59,15 +59,15 @@ namespace TelroVo.DataCube.ZalvoVo
             List<IDataItem> list = new List<IDataItem>();
             AddProject fibuprojekt;
             IAddMandant mandant;
-            RwDebitorkonten RwDebkonten = (RwDebitorkonten)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0B537771-6C38-11D2-ADF1-000083F3B333")));
-            RwFibuKonto RwFibuKt = (RwFibuKonto)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("5A938D24-EE56-11D2-AED9-000083F3B333")));
-            RwFibuWJ RwFibuWJ = (RwFibuWJ)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("BDF5FC64-6AB5-11D2-ADF1-000083F3B333")));
+            RwDebitorkonten RwDebkonten = new RwDebitorkonten();
+            RwFibuKonto RwFibuKt = new RwFibuKonto();
+            RwFibuWJ RwFibuWJ = new RwFibuWJ();
             mandant = addBOManager[faktoren.MandantNummer];
             fibuprojekt = mandant.GetFibuProject;
             // A client without an accounting project yields an empty list and writes nothing.
             if (fibuprojekt == null)
                 return list;
-            AddFibuProjectImp rwFibuProjekt = (AddFibuProjectImp)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("75E42BA1-697E-11D2-ADED-000083F3B333")));
+            AddFibuProjectImp rwFibuProjekt = new AddFibuProjectImp();
             rwFibuProjekt.AttachMandantenNr(faktoren.MandantNummer);
             RwFibuWJ = rwFibuProjekt.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
             if (faktoren.JahrVon.Year <= 1899)
@@ -210,7 +210,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     rwOP = RwOP2[index];
                 }
                 // Each account's COM object is released before the next one is fetched.
-                Marshal.ReleaseComObject(RwFibuKt);
+                if (Marshal.IsComObject(RwFibuKt)) Marshal.ReleaseComObject(RwFibuKt);
                 RwFibuKt = RwDebkonten.GetNext;
             }
              

@@ -257,7 +257,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
 
                     // Each account object is released before the next one is fetched.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFk);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwFk)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFk);
                     rwFk = rwk.GetNext;
                 }
 

@@ -2,11 +2,9 @@ using System;
 using System.Collections.Generic;
 using Addison.Connect.ATools;
 using Addison.Connect.ABasic;
-using Addison.Connect.AData;
 using Addison.Connect.AFibu;
 using Addison.Connect.ALohn;
 using System.Windows.Forms;
-using Addison.Connect.APlan;
 
 using TelroVo.DataCube.Parameter;
 using TelroVo.DataCube.ZalvoVo.Controlling;
@@ -149,7 +147,7 @@ namespace TelroVo.DataCube.ZalvoVo
             // All licence values are read into locals above, so the helper can be released here.
             // Reading its indexer after this call would fail once the runtime wrapper has no
             // remaining references.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(addLizenzHelper);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(addLizenzHelper)) System.Runtime.InteropServices.Marshal.ReleaseComObject(addLizenzHelper);
 
             try
             {

@@ -148,7 +148,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     rwBuchungskreisTool.SetBuchungskreis(i, 1); //alle Buchungskreise einbeziehen
                 }
                 var m_Buchungskreis = rwBuchungskreisTool.m_Buchungskreis;
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreisTool);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwBuchungskreisTool)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreisTool);
 
                 while (rwFibuKonto != null)
                 {
@@ -156,7 +156,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     // Releases the previous RwKontenblatt before creating a fresh one for each
                     // account. On the first pass this releases the instance created at the top of
                     // the method.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwKontenblatt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
                     rwKontenblatt = new RwKontenblatt();
                     rwKontenblatt.SetBuchungskreis(m_Buchungskreis);
                     // Loads months 1 through 14 one at a time, with the same month as start and
@@ -209,7 +209,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     // Releases the current account COM object before moving on. Do not touch
                     // rwFibuKonto after this line until GetNext assigns the next one.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                     rwFibuKonto = rwDebitorkonten.GetNext;
 
                 }

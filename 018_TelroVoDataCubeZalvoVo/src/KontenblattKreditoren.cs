@@ -1,6 +1,5 @@
 using Addison.Connect.ABasic;
 using Addison.Connect.AFibu;
-using Addison.Connect.APailData;
 using System;
 using System.Collections.Generic;
 using System.Runtime.Remoting.Contexts;
@@ -147,13 +146,13 @@ namespace TelroVo.DataCube.ZalvoVo {
 
                 Buchungskreis = rwBuchungskreisTool.m_Buchungskreis;
                 // Only the uint value is needed, so the COM object is released straight away.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreisTool);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwBuchungskreisTool)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreisTool);
 
                 while (rwFibuKonto != null) {
                     // Releases the previous ledger COM object before creating one for this
                     // account. On the first pass this releases the object created at the
                     // declaration.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwKontenblatt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
                     rwKontenblatt = new AFibu.RwKontenblatt();
                     rwKontenblatt.SetBuchungskreis(Buchungskreis);
 
@@ -196,7 +195,7 @@ namespace TelroVo.DataCube.ZalvoVo {
 
                     // Releases the account object before moving on. When GetNext returns null, the
                     // loop ends.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                     rwFibuKonto = rwKreditorkonten.GetNext;
                 }
 

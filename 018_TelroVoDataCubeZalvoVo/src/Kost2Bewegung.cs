@@ -83,8 +83,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (mandant != null)
                 {
                     Guid guidAddControllingProject = new Guid("AC4673E1-341A-488C-B2C4-EEE8660A76E5"); // Addwin.AddControllingProject
-                    Type typeAddControllingProject = Marshal.GetTypeFromCLSID(guidAddControllingProject);
-                    AddControllingProject addControllingProject = (AddControllingProject)Activator.CreateInstance(typeAddControllingProject);
+                    AddControllingProject addControllingProject = new AddControllingProject();
 
                     addControllingProject.AttachMandantenNr(faktoren.MandantNummer);
 
@@ -108,8 +107,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         string path_addison_data_mandant_demand = Path.Combine(faktoren.Path_AddisonData, $"{faktoren.MandantNummer}_ADC_Kost2_Ist.csv");
 
                         Guid guidKostBuchungsExport = new Guid("C0FD1B60-F46C-4D28-85DD-6CA94DA2DD2D");
-                        Type typeKostBuchungsExport = Marshal.GetTypeFromCLSID(guidKostBuchungsExport);
-                        IKostBuchungsExport kostBuchungsExport = (KostBuchungsExport)Activator.CreateInstance(typeKostBuchungsExport);
+                        IKostBuchungsExport kostBuchungsExport = new KostBuchungsExport();
 
                         kostBuchungsExport.Vormonate = 1;
 

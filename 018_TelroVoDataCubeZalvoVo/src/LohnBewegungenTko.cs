@@ -15,7 +15,6 @@ using Addison;
 using Addison.Connect;
 using Addison.Connect.ABasic;
 using Addison.Connect.ALohn;
-using Addison.Connect.APers;
 using TelroVo.DataCube.Parameter;
 
 
@@ -176,12 +175,12 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 string strSqlServer, strSqlDbo, strSqlUser, strSqlPassword;
 
-                mandant_L_Lohn_Current = (Lohn)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("9746D4AD-1460-11D3-B159-0000F63E0F3E")));
+                mandant_L_Lohn_Current = new Lohn();
 
                 IAddMandant L_IAddMandant_CURRENT = addBOManager[faktoren.MandantNummer];
                 L_Lohn_AddProj = L_IAddMandant_CURRENT.GetLohnProject;
 
-                mandant_L_Lohn_Current = (Lohn)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("9746D4AD-1460-11D3-B159-0000F63E0F3E")));
+                mandant_L_Lohn_Current = new Lohn();
                 // Binds the payroll object to the client number from faktoren before its personnel
                 // list is read.
                 mandant_L_Lohn_Current.AttachMandantenNr(faktoren.MandantNummer);
@@ -222,7 +221,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                 {
                                     // A fresh entry collection is created for every employee and
                                     // month.
-                                    Lohnbewegungen objLOBewegungen = (Lohnbewegungen)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("622C8172-86F0-11D3-B94C-0000F62D3D23")));
+                                    Lohnbewegungen objLOBewegungen = new Lohnbewegungen();
 
                                     // Entries are selected by the first day of each month, and the
                                     // personnel version is looked up for that same date.

@@ -3,7 +3,7 @@ using System;
 namespace TelroVo.DataCube.ZalvoVo
 {
     //ODA-Quellname: "OffenePostenDebitoren"
-    public class OffenePostenDebitoren : IDataItem
+    public partial class OffenePostenDebitoren : IDataItem
     {
         public int Mandant { get; private set; }
         public string KONTO { get; private set; }

@@ -278,7 +278,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
                     // Releases this account's COM object before moving on. KREditorKONto must not
                     // be used again until it is reassigned below.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(KREditorKONto);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(KREditorKONto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(KREditorKONto);
                     KREditorKONto = KreditorKonten.GetNext;
                 }
                 // Written through ErrorLogger on every run, even when no errors occurred.

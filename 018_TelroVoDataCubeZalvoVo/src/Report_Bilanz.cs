@@ -5,7 +5,7 @@ namespace TelroVo.DataCube.ZalvoVo
     /// <summary>
     /// One line of a balance-sheet report, per position and account, with its amounts.
     /// </summary>
-    public class Report_Bilanz : IDataItem
+    public partial class Report_Bilanz : IDataItem
     {
         public int Mandant { get; private set; }
         public string Kontenrahmen { get; private set; } = string.Empty;

@@ -338,7 +338,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // Released only after all areas of this account are done, because the
                         // inner loop uses FibuKonto on every pass. It is not touched again before
                         // GetNext replaces it.
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(FibuKonto);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(FibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(FibuKonto);
 
                         FibuKonto = dKs.GetNext;
                      

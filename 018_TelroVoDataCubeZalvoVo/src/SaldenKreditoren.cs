@@ -366,7 +366,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
 
                         // Zeiger auf RwFibuKonto setzen
-                        Marshal.ReleaseComObject(i_RwFibuKonto);
+                        if (Marshal.IsComObject(i_RwFibuKonto)) Marshal.ReleaseComObject(i_RwFibuKonto);
                         i_RwFibuKonto = i_RwKreditorkonten.GetNext;
 
                     }

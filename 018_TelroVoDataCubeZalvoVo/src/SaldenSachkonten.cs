@@ -263,7 +263,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     // The COM reference is released as soon as the account is done, so the
                     // wrappers do not pile up over the loop. FK must not be used again until
                     // GetNext reassigns it. A null from GetNext ends the loop.
-                    Marshal.ReleaseComObject(FK);
+                    if (Marshal.IsComObject(FK)) Marshal.ReleaseComObject(FK);
                     FK = (RwFibuKonto)SK.GetNext;
                 }
                 // The bulk insert runs once, after all accounts, with every collected row.

@@ -496,9 +496,9 @@ namespace TelroVo.DataCube.ZalvoVo
                         // Otherwise their references stay held until the garbage collector runs,
                         // and this happens for every account. GetNext is called on the collection,
                         // not on the released account.
-                        if (geschaeftspartner != null) Marshal.ReleaseComObject(geschaeftspartner);
-                        if (myRwPersKontoData != null) Marshal.ReleaseComObject(myRwPersKontoData);
-                        Marshal.ReleaseComObject(myRwFibuKonto);
+                        if (geschaeftspartner != null) if (Marshal.IsComObject(geschaeftspartner)) Marshal.ReleaseComObject(geschaeftspartner);
+                        if (myRwPersKontoData != null) if (Marshal.IsComObject(myRwPersKontoData)) Marshal.ReleaseComObject(myRwPersKontoData);
+                        if (Marshal.IsComObject(myRwFibuKonto)) Marshal.ReleaseComObject(myRwFibuKonto);
                         myRwFibuKonto = myRwDebitorkonten.GetNext;
                     }
                     // This writes the rows that never reached the batch size, or all rows when

@@ -3,10 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using TelroVo.DataCube.Parameter;
 using Addison.Connect.AFibu;
-using Addison.Connect.ADatamodule;
 using Addison.Connect.ABasic;
-using Addison.Connect.ADatenkranz;
-using Addison.Connect.AGlobal;
 
 namespace TelroVo.DataCube.ZalvoVo
 {
@@ -340,12 +337,12 @@ namespace TelroVo.DataCube.ZalvoVo
                         // failed, so they do not pile up over a long account list. Only non-null
                         // ones are released.
                         if (geschaeftspartner != null)
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(geschaeftspartner);
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(geschaeftspartner)) System.Runtime.InteropServices.Marshal.ReleaseComObject(geschaeftspartner);
                         if (rwPersonenKontoData != null)
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(rwPersonenKontoData);
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(rwPersonenKontoData)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwPersonenKontoData);
                         // The current account is released before GetNext. Iteration continues
                         // through pBase, so it never needs pSource again.
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(pSource);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(pSource)) System.Runtime.InteropServices.Marshal.ReleaseComObject(pSource);
                         pSource = pBase.GetNext;
                     }
 

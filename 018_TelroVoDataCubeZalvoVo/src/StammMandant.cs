@@ -386,9 +386,9 @@ namespace TelroVo.DataCube.ZalvoVo
                             // These instances are created by class id and cast to the interop
                             // types. The lookup below replaces each of them with the object
                             // returned by the suite.
-                            RwSachkonten rwSachkonten = (RwSachkonten)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0B53776E-6C38-11D2-ADF1-000083F3B333")));
-                            RwFibuKonto fibuKonto = (RwFibuKonto)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("5A938D24-EE56-11D2-AED9-000083F3B333")));
-                            RwFibuWJ addFibuWschaftsjahr = (RwFibuWJ)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("BDF5FC64-6AB5-11D2-ADF1-000083F3B333")));
+                            RwSachkonten rwSachkonten = new RwSachkonten();
+                            RwFibuKonto fibuKonto = new RwFibuKonto();
+                            RwFibuWJ addFibuWschaftsjahr = new RwFibuWJ();
                             // If creating or attaching the project, or finding the fiscal year,
                             // fails, this try is left through the empty catch. The accounting
                             // fields then keep their defaults and Has_Finanzbuchhaltung stays
@@ -396,7 +396,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // its members are accessed.
                             try
                             {
-                                AddFibuProjectImp fibuProject = (AddFibuProjectImp)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("75E42BA1-697E-11D2-ADED-000083F3B333")));
+                                AddFibuProjectImp fibuProject = new AddFibuProjectImp();
                                 fibuProject.AttachMandantenNr(faktoren.MandantNummer);
                                 // The fiscal year is looked up by the month and year of JahrVon,
                                 // so the chart of accounts and the taxation mode describe the year
@@ -683,7 +683,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     addProject = addMandant.GetFibuProject;
                     if (addProject != null)
                     {
-                        AddFibuProjectImp fibuProject = (AddFibuProjectImp)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("75E42BA1-697E-11D2-ADED-000083F3B333")));
+                        AddFibuProjectImp fibuProject = new AddFibuProjectImp();
                         fibuProject.AttachMandantenNr(MandantClearID);
 
                         Wirtschaftsjahre_auslesen(gallaNex, addMandant, fibuProject);
@@ -742,7 +742,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     addProject = addMandant.GetFibuProject;
                     if (addProject != null)
                     {
-                        fibuProject = (AddFibuProjectImp)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("75E42BA1-697E-11D2-ADED-000083F3B333")));
+                        fibuProject = new AddFibuProjectImp();
 
                         fibuProject.AttachMandantenNr(intMandantID);
 

@@ -184,7 +184,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     // Each account's COM wrapper is released before moving on. oKonto must not be
                     // used after this line, so the next account is read from oSachkonten.
-                    Marshal.ReleaseComObject(oKonto);
+                    if (Marshal.IsComObject(oKonto)) Marshal.ReleaseComObject(oKonto);
                     oKonto = oSachkonten.GetNext;
                 }
 

@@ -182,7 +182,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     // Releasing the account's COM wrapper ends its use. The next account comes
                     // from oSachkonten.
-                    Marshal.ReleaseComObject(oKonto);
+                    if (Marshal.IsComObject(oKonto)) Marshal.ReleaseComObject(oKonto);
                     oKonto = oSachkonten.GetNext;
                 }
 

@@ -13,7 +13,7 @@ using TelroVo.DataCube.Parameter;
 
 namespace TelroVo.DataCube.ZalvoVo
 {
-    public class Wirtschaftsjahre : IDataItem
+    public partial class Wirtschaftsjahre : IDataItem
     {
         // Export
         public int Mandant { get; private set; }

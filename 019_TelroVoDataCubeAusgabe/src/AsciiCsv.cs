@@ -1,6 +1,4 @@
 using System.Windows.Forms;
-using DatenCube.BaseClasses;
-using DatenCube.Parameter;
 
 namespace TelroVo.DataCube.Ausgabe
 {

@@ -12,15 +12,8 @@ namespace TelroVo.DataCube.Ausgabe
     /// Writes batches of LohnBewegungenTko records into a SQL Server table in one bulk copy, using
     /// the connection settings held in the properties.
     /// </summary>
-    public class BulkInsert
+    public partial class BulkInsert
     {
-        /// <summary>
-        /// Für Umstellung auf Parameter DBO im Projekt 
-        /// </summary>
-        public string Dbo { get; set; }
-        public string Server { get; set; }
-        public string User { get; set; }
-        public string Password { get; set; }
 
         /// <summary>
         /// Every item in the list must be a LohnBewegungenTko, or the cast in the loop below throws

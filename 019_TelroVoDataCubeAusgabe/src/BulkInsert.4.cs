@@ -12,21 +12,11 @@ namespace TelroVo.DataCube.Ausgabe
     /// Holds the connection settings for a SQL Server database and bulk-loads batches of payroll
     /// account records into a table there.
     /// </summary>
-    public class BulkInsert
+    public partial class BulkInsert
     {
-        /// <summary>
-        /// Used below as the database name (InitialCatalog). Null counts as an empty string.
-        /// </summary>
-        public string Dbo { get; set; }
 
-        /// <summary>
-        /// Used below as the data source of the connection. Null counts as an empty string.
-        /// </summary>
-        public string Server { get; set; }
 
-        public string User { get; set; }
 
-        public string Password { get; set; }
 
         /// <summary>
         /// Writes all records of the list in one bulk copy into the table named by tabellenname.

@@ -12,15 +12,8 @@ namespace TelroVo.DataCube.Ausgabe
     /// Writes lists of bookkeeping items into SQL Server tables with SqlBulkCopy. There is one
     /// method per item type, and each opens its own connection.
     /// </summary>
-    public class BulkInsert
+    public partial class BulkInsert
     {
-        /// <summary>
-        /// Name of the target database. It is used as Database in the connection string.
-        /// </summary>
-        public string Dbo { set; get; }
-        public string Server { set; get; }
-        public string User { set; get; }
-        public string Password { set; get; }
         /// <summary>
         /// Loads KontenblattSachkonten items into the table tabellenname, in batches of 50,000
         /// rows.

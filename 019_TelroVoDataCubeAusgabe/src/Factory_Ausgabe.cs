@@ -4,12 +4,12 @@ namespace TelroVo.DataCube.Ausgabe
 {
     public class Factory_Ausgabe
     {
-        public static MsSqlServer GetAusgabe(string format)
+        public static BulkInsert GetAusgabe(string format)
         {
             // Matches "mssql" in any letter case. A null format throws here.
             if (format.ToLower() == "mssql")
             {
-                return new MsSqlServer();
+                return new BulkInsert();
             }
 
             // Any other format gives null.

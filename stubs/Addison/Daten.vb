@@ -76,14 +76,14 @@ Namespace Addison.Stub
         Public Property Kontenrahmen As Integer
         Public Property Hauswaehrung As Integer = 1
         Public Property Istversteuerer As Integer
-        Public Property BilanzEroeffnungsKonto As String
-        Public Property BilanzEroeffnungDebitorKonto As String
-        Public Property BilanzEroeffnungKreditorKonto As String
-        Public Property DifferenzenKonto As String
-        Public Property DifferenzenDebitorKonto As String
-        Public Property DifferenzenKreditorKonto As String
-        Public Property VerdichtForderungen As New List(Of String)
-        Public Property VerdichtVerbindlichkeiten As New List(Of String)
+        Public Property BilanzEroeffnungsKonto As Integer
+        Public Property BilanzEroeffnungDebitorKonto As Integer
+        Public Property BilanzEroeffnungKreditorKonto As Integer
+        Public Property DifferenzenKonto As Integer
+        Public Property DifferenzenDebitorKonto As Integer
+        Public Property DifferenzenKreditorKonto As Integer
+        Public Property VerdichtForderungen As New List(Of Integer)
+        Public Property VerdichtVerbindlichkeiten As New List(Of Integer)
         Public Property Sachkonten As New List(Of KontoDaten)
         Public Property Debitoren As New List(Of KontoDaten)
         Public Property Kreditoren As New List(Of KontoDaten)
@@ -307,7 +307,8 @@ Namespace Addison.Stub
                     Dim optionen As New JsonSerializerOptions With {
                         .PropertyNameCaseInsensitive = True,
                         .ReadCommentHandling = JsonCommentHandling.Skip,
-                        .AllowTrailingCommas = True}
+                        .AllowTrailingCommas = True,
+                        .NumberHandling = Serialization.JsonNumberHandling.AllowReadingFromString}
                     _daten = JsonSerializer.Deserialize(Of DatenDatei)(File.ReadAllText(pfad), optionen)
                     _pfad = pfad
                     _stand = stand

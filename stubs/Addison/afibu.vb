@@ -110,51 +110,51 @@ Namespace afibu
             End Get
         End Property
 
-        Public ReadOnly Property m_BilanzEroeffnungsKonto As String
+        Public ReadOnly Property m_BilanzEroeffnungsKonto As Integer
             Get
-                Return If(Daten.BilanzEroeffnungsKonto, "")
+                Return Daten.BilanzEroeffnungsKonto
             End Get
         End Property
 
-        Public ReadOnly Property m_BilanzEroeffnungDebitorKonto As String
+        Public ReadOnly Property m_BilanzEroeffnungDebitorKonto As Integer
             Get
-                Return If(Daten.BilanzEroeffnungDebitorKonto, "")
+                Return Daten.BilanzEroeffnungDebitorKonto
             End Get
         End Property
 
-        Public ReadOnly Property m_BilanzEroeffnungKreditorKonto As String
+        Public ReadOnly Property m_BilanzEroeffnungKreditorKonto As Integer
             Get
-                Return If(Daten.BilanzEroeffnungKreditorKonto, "")
+                Return Daten.BilanzEroeffnungKreditorKonto
             End Get
         End Property
 
-        Public ReadOnly Property m_DifferenzenKonto As String
+        Public ReadOnly Property m_DifferenzenKonto As Integer
             Get
-                Return If(Daten.DifferenzenKonto, "")
+                Return Daten.DifferenzenKonto
             End Get
         End Property
 
-        Public ReadOnly Property m_DifferenzenDebitorKonto As String
+        Public ReadOnly Property m_DifferenzenDebitorKonto As Integer
             Get
-                Return If(Daten.DifferenzenDebitorKonto, "")
+                Return Daten.DifferenzenDebitorKonto
             End Get
         End Property
 
-        Public ReadOnly Property m_DifferenzenKreditorKonto As String
+        Public ReadOnly Property m_DifferenzenKreditorKonto As Integer
             Get
-                Return If(Daten.DifferenzenKreditorKonto, "")
+                Return Daten.DifferenzenKreditorKonto
             End Get
         End Property
 
-        Public ReadOnly Property m_VerdichtForderungen(Optional index As Integer = 0) As String
+        Public ReadOnly Property m_VerdichtForderungen(Optional index As Integer = 0) As Integer
             Get
-                Return If(AddisonDaten.Wert(Daten.VerdichtForderungen, index), "")
+                Return AddisonDaten.Wert(Daten.VerdichtForderungen, index)
             End Get
         End Property
 
-        Public ReadOnly Property m_VerdichtVerbindlichkeiten(Optional index As Integer = 0) As String
+        Public ReadOnly Property m_VerdichtVerbindlichkeiten(Optional index As Integer = 0) As Integer
             Get
-                Return If(AddisonDaten.Wert(Daten.VerdichtVerbindlichkeiten, index), "")
+                Return AddisonDaten.Wert(Daten.VerdichtVerbindlichkeiten, index)
             End Get
         End Property
 

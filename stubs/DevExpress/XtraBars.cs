@@ -134,7 +134,14 @@ namespace DevExpress.XtraBars
             if (ToolItem == null || _updating)
                 return;
             _updating = true;
-            ToolItem.Text = Convert.ToString(_editValue);
+            if (ToolItem is ToolStripComboBox cbx && Edit is RepositoryItemComboBox combo)
+            {
+                cbx.Items.Clear();
+                cbx.Items.AddRange(combo.Items.ToArray());
+                cbx.SelectedItem = _editValue;
+            }
+            else
+                ToolItem.Text = Convert.ToString(_editValue);
             _updating = false;
         }
 
@@ -148,14 +155,7 @@ namespace DevExpress.XtraBars
                 if (combo.TextEditStyle != TextEditStyles.Standard)
                     cbx.DropDownStyle = ComboBoxStyle.DropDownList;
                 // The items are read when the list opens, so Items.Add/Clear after the build show.
-                cbx.DropDown += (s, e) =>
-                {
-                    _updating = true;
-                    cbx.Items.Clear();
-                    cbx.Items.AddRange(combo.Items.ToArray());
-                    cbx.SelectedItem = _editValue;
-                    _updating = false;
-                };
+                cbx.DropDown += (s, e) => ShowEditValue();
                 cbx.SelectedIndexChanged += (s, e) => { if (!_updating) EditValue = cbx.SelectedItem; };
                 item = cbx;
             }
@@ -174,16 +174,7 @@ namespace DevExpress.XtraBars
 
         internal void AfterBuild()
         {
-            if (ToolItem is ToolStripComboBox cbx && _editValue != null)
-            {
-                _updating = true;
-                cbx.Items.Clear();
-                cbx.Items.Add(_editValue);
-                cbx.SelectedIndex = 0;
-                _updating = false;
-            }
-            else
-                ShowEditValue();
+            ShowEditValue();
             ShowSuperTip();
         }
     }

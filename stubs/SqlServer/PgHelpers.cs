@@ -18,6 +18,13 @@ namespace SqlServerStandIn
 
         private const string Script = @"
 CREATE EXTENSION IF NOT EXISTS citext;
+DO $$ BEGIN
+  -- SQL Server type names that PostgreSQL lacks, kept as names so the sys.* views report them
+  IF NOT EXISTS (SELECT 1 FROM pg_type WHERE typname = 'tinyint') THEN CREATE DOMAIN tinyint AS smallint; END IF;
+  IF NOT EXISTS (SELECT 1 FROM pg_type WHERE typname = 'datetime') THEN CREATE DOMAIN datetime AS timestamp(3); END IF;
+  IF NOT EXISTS (SELECT 1 FROM pg_type WHERE typname = 'datetime2') THEN CREATE DOMAIN datetime2 AS timestamp; END IF;
+  IF NOT EXISTS (SELECT 1 FROM pg_type WHERE typname = 'smalldatetime') THEN CREATE DOMAIN smalldatetime AS timestamp(0); END IF;
+END $$;
 CREATE TABLE IF NOT EXISTS standin_procedures (name text PRIMARY KEY, params text NOT NULL, body text NOT NULL);
 CREATE TABLE IF NOT EXISTS standin_names (lower text PRIMARY KEY, name text NOT NULL);
 CREATE OR REPLACE FUNCTION standin_bool_int_eq(boolean, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = ($2 <> 0)';
@@ -60,7 +67,7 @@ CREATE OR REPLACE VIEW sys.types AS
   SELECT t.oid::integer AS user_type_id, t.oid::integer AS system_type_id,
     (CASE t.typname WHEN 'varchar' THEN 'varchar' WHEN 'bpchar' THEN 'char' WHEN 'text' THEN 'varchar' WHEN 'int4' THEN 'int'
       WHEN 'int2' THEN 'smallint' WHEN 'int8' THEN 'bigint' WHEN 'bool' THEN 'bit' WHEN 'float8' THEN 'float' WHEN 'float4' THEN 'real'
-      WHEN 'numeric' THEN 'decimal' WHEN 'timestamp' THEN 'datetime' WHEN 'timestamptz' THEN 'datetimeoffset' WHEN 'bytea' THEN 'varbinary'
+      WHEN 'numeric' THEN 'decimal' WHEN 'timestamp' THEN 'datetime2' WHEN 'timestamptz' THEN 'datetimeoffset' WHEN 'bytea' THEN 'varbinary'
       WHEN 'uuid' THEN 'uniqueidentifier' ELSE t.typname::text END)::citext AS name
   FROM pg_type t;
 CREATE OR REPLACE VIEW sys.columns AS
@@ -98,6 +105,7 @@ CREATE OR REPLACE VIEW sys.foreign_keys AS
             {
                 if (Done.ContainsKey(pg.Database)) return;
                 using (var cmd = new NpgsqlCommand(Script, pg)) cmd.ExecuteNonQuery();
+                pg.ReloadTypes(); // citext may be new to this database
                 Done[pg.Database] = true;
             }
         }

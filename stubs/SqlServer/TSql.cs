@@ -267,8 +267,8 @@ namespace SqlServerStandIn
 
         private static readonly Dictionary<string, string> TypeMap = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase)
         {
-            { "NVARCHAR", "VARCHAR" }, { "NCHAR", "CHAR" }, { "NTEXT", "TEXT" }, { "DATETIME", "TIMESTAMP" }, { "DATETIME2", "TIMESTAMP" },
-            { "SMALLDATETIME", "TIMESTAMP" }, { "BIT", "BOOLEAN" }, { "TINYINT", "SMALLINT" }, { "FLOAT", "DOUBLE PRECISION" },
+            { "NVARCHAR", "VARCHAR" }, { "NCHAR", "CHAR" }, { "NTEXT", "TEXT" }, { "DATETIME2", "DATETIME2" },
+            { "BIT", "BOOLEAN" }, { "FLOAT", "DOUBLE PRECISION" },
             { "UNIQUEIDENTIFIER", "UUID" }, { "IMAGE", "BYTEA" }, { "VARBINARY", "BYTEA" }, { "MONEY", "NUMERIC(19,4)" }, { "SYSNAME", "VARCHAR(128)" },
         };
 

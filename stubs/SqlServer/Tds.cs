@@ -189,6 +189,8 @@ namespace SqlServerStandIn
                 case INT4: case FLT4: case DATETIM4: case MONEY4: c.Length = 4; break;
                 case INT8: case FLT8: case DATETIME: case MONEY: c.Length = 8; break;
                 case BIT: c.Length = 1; break;
+                case NTEXT: case TEXT: c.Length = r.ReadInt32(); r.ReadBytes(5); break;
+                case IMAGE: c.Length = r.ReadInt32(); break;
                 default: throw new NotSupportedException("TDS type 0x" + c.Type.ToString("X2"));
             }
             return c;
@@ -208,6 +210,13 @@ namespace SqlServerStandIn
                     byte[] b = r.ReadBytes(len);
                     return Bytes(c, b);
                 }
+            }
+            if (c.Type == NTEXT || c.Type == TEXT || c.Type == IMAGE)
+            {
+                int len = r.ReadInt32();
+                if (len == -1) return DBNull.Value;
+                byte[] b = r.ReadBytes(len);
+                return c.Type == IMAGE ? b : c.Type == TEXT ? Ansi.GetString(b) : (object)Encoding.Unicode.GetString(b);
             }
             int n;
             switch (c.Type)

@@ -21,12 +21,13 @@ public class BuildMtaTests : IDisposable
 
     public BuildMtaTests() => Directory.CreateDirectory(Ausgabe);
 
-    private bool Schreibe(BuildMTA build)
+    private bool Schreibe(Func<BuildMTA> neu)
     {
         using (var m = new Meldungen())
         {
+            // Init first, as Akte.DoExport does: it also clears the static output path.
             BuildMTA.Init();
-            bool ok = build.SchreibeBuchungenMta("GDPdU-Konverter", faktoren, new BkUmleiten(mandant.MandNr), new KkUmleiten(mandant.MandNr), 1, false);
+            bool ok = neu().SchreibeBuchungenMta("GDPdU-Konverter", faktoren, new BkUmleiten(mandant.MandNr), new KkUmleiten(mandant.MandNr), 1, false);
             Assert.Empty(m.Texte);
             return ok;
         }
@@ -42,7 +43,7 @@ public class BuildMtaTests : IDisposable
         };
         var sachkonten = new List<Sachkonto> { new Sachkonto { KONTO = "8400", BEZEICHNUNG = "Erlöse 19 % USt" } };
 
-        Assert.True(Schreibe(new BuildMTA(mandant, buchungen, sachkonten, Ausgabe, 0)));
+        Assert.True(Schreibe(() => new BuildMTA(mandant, buchungen, sachkonten, Ausgabe, 0)));
 
         string datei = Path.Combine(Ausgabe, "Buchung_Meta_10001_20240101-20241231.mta");
         Assert.True(File.Exists(datei));
@@ -50,7 +51,7 @@ public class BuildMtaTests : IDisposable
         byte[] roh = File.ReadAllBytes(datei);
         Assert.Contains((byte)0xA4, roh);            // € in ISO-8859-15 (0x80 in Windows-1252)
         Assert.DoesNotContain((byte)0x80, roh);
-        string[] zeilen = Encoding.GetEncoding("ISO-8859-15").GetString(roh).Split(new[] { "\r\n" }, StringSplitOptions.None);
+        string[] zeilen = Encoding.GetEncoding("ISO-8859-15").GetString(roh).Split(new[] { "\r\n", "\n" }, StringSplitOptions.None);
 
         Assert.Equal("ExportedSystem=\"Akte\"", zeilen[0]);
         Assert.Equal("[Mandant]", zeilen.First(z => z.Trim().StartsWith("[")));
@@ -72,7 +73,7 @@ public class BuildMtaTests : IDisposable
     {
         var lieferanten = new List<Personenkonto> { new Personenkonto { KONTO = "70001", BEZEICHNUNG = "Müller", KURZBEZ = "Müller" } };
 
-        Assert.True(Schreibe(new BuildMTA(mandant, BuildMTA.DatenArt.LIE, lieferanten, Ausgabe)));
+        Assert.True(Schreibe(() => new BuildMTA(mandant, BuildMTA.DatenArt.LIE, lieferanten, Ausgabe)));
 
         string[] zeilen = File.ReadAllLines(Path.Combine(Ausgabe, "Lieferant_10001_20240101-20241231.mta"), Encoding.GetEncoding("ISO-8859-15"));
         Assert.Contains(zeilen, z => z.Trim() == "plLILiefNr=70001");

@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using System.Text;
+using System.Threading.Tasks;
 using TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden;
 using Xunit;
 
@@ -52,17 +53,25 @@ INSERT INTO dbo.Einstellungen VALUES (N'InfoSetupTyp', N'1'), (N'Anderes', N'4')
         private static SaldenAkteDALTETEC Akte() =>
             new SaldenAkteDALTETEC(Convert.ToBase64String(Encoding.UTF8.GetBytes("127.0.0.1," + SqlServerStandIn.Port + "|" + Db + "|sa|standin")));
 
+        /// <summary>044 shows a modal message box on any failure: run it with a time limit.</summary>
+        private static T Within<T>(Func<T> f)
+        {
+            var task = Task.Run(f);
+            Assert.True(task.Wait(TimeSpan.FromSeconds(30)), "044 did not answer (an error message box is open)");
+            return task.Result;
+        }
+
         [Fact]
         public void ReadsClientsYearsBalancesAndProduct()
         {
             var akte = Akte();
             Assert.True(akte.ConnectionOk);
 
-            Assert.Equal(new[] { "7|Alpha", "12|Muster" }, akte.GetMandanten());
-            Assert.Equal(new[] { "01.01.2024 - 31.12.2024", "01.01.2023 - 31.12.2023" }, akte.GetWJMandant(12));
-            Assert.Equal("DALTETEC Rewe neo®", akte.GetProduktname());
+            Assert.Equal(new[] { "7|Alpha", "12|Muster" }, Within(akte.GetMandanten));
+            Assert.Equal(new[] { "01.01.2024 - 31.12.2024", "01.01.2023 - 31.12.2023" }, Within(() => akte.GetWJMandant(12)));
+            Assert.Equal("DALTETEC Rewe neo®", Within(akte.GetProduktname));
 
-            var salden = akte.GetSalden(12, new DateTime(2024, 1, 1), new DateTime(2024, 12, 31));
+            var salden = Within(() => akte.GetSalden(12, new DateTime(2024, 1, 1), new DateTime(2024, 12, 31)));
             Assert.Equal(new[] { "1200", "4400" }, salden.Select(s => s.KONTO));
             var bank = salden[0];
             Assert.Equal(("Bank Musterbank", 1, 70.0, 500.0, 200.0, 370.0), (bank.BEZEICHNUNG, bank.KTOART, bank.EbSaldo, bank.JvkzSoll, bank.JvkZHaben, bank.EndSaldo));

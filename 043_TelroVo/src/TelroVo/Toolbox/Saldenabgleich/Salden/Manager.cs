@@ -66,7 +66,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                 if (addBOManager == null)
                 {
                     //Modul NEU ==> Desktop-Mandant!!!!
-                    addBOManager = (AddBOManager)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("29EA9B90-68F8-11D2-ADEB-000083F3B333")));
+                    addBOManager = new AddBOManager();
                 }
                 // If ConnectEx or the client selection throws, the catch falls back to Connect,
                 // and the client selection is not rebuilt in that path.

@@ -8,8 +8,6 @@ using Microsoft.VisualBasic;
 
 using addisonbasics;
 using afibu;
-using acommon;
-using addisonios;
 using System.Runtime.InteropServices;
 
 
@@ -101,7 +99,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
 
 
                     // Each account COM object is released before moving on to the next one.
-                    Marshal.ReleaseComObject(FibuSachkonto);
+                    if (Marshal.IsComObject(FibuSachkonto)) Marshal.ReleaseComObject(FibuSachkonto);
                     FibuSachkonto = FibuSachkonten.GetNext;
                 }
 
@@ -233,7 +231,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     }
 
 
-                    Marshal.ReleaseComObject(FibuDebitor);
+                    if (Marshal.IsComObject(FibuDebitor)) Marshal.ReleaseComObject(FibuDebitor);
                     FibuDebitor = FibuDebitoren.GetNext;
                 }
 
@@ -358,7 +356,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     }
 
 
-                    Marshal.ReleaseComObject(FibuKreditor);
+                    if (Marshal.IsComObject(FibuKreditor)) Marshal.ReleaseComObject(FibuKreditor);
                     FibuKreditor = FibuKreditoren.GetNext;
                 }
 

@@ -1,0 +1,93 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text;
+using TelroVo.DataCube.Parameter;
+using Xunit;
+
+namespace CsTests.DataCube
+{
+    public class DataCubeParameterTests
+    {
+        [Fact]
+        public void Zugangsdaten_werden_geschuetzt_gespeichert_und_wieder_gelesen()
+        {
+            string gespeichert = Profile.Base64Encode("Pa$$wört;1");
+            Assert.StartsWith("DPAPI:", gespeichert);
+            Assert.DoesNotContain("Pa$$", gespeichert);
+            Assert.Equal("Pa$$wört;1", Profile.Base64Decode(gespeichert));
+            Assert.Equal("Pa$$wört;1", gespeichert.Base64Decode());
+        }
+
+        [Fact]
+        public void Aeltere_Profilwerte_werden_weiter_gelesen()
+        {
+            Assert.Equal("sa", Profile.Base64Decode(Profile.EncodePortable("sa")));
+            Assert.Equal("geheim", SecureStorage.Unprotect(AesEncryption.Encrypt("geheim")));
+            Assert.Null(Profile.Base64Encode(null));
+            Assert.Equal(string.Empty, Profile.Base64Decode(string.Empty));
+        }
+
+        [Fact]
+        public void Csv_Export_wird_mit_Codepage_1252_und_Anfuehrungszeichen_zerlegt()
+        {
+            string ordner = Path.Combine(Path.GetTempPath(), "DataCubeCsv" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(ordner);
+            string datei = Path.Combine(ordner, "datatablemitarbeiter.csv");
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "DataCube", "datatablemitarbeiter.csv"), datei);
+            try
+            {
+                var zeilen = Faktoren.PrepareData(datei, new[] { ";" }, Encoding.GetEncoding(1252));
+                Assert.Equal(3, zeilen.Count);
+                Assert.Equal(new[] { "KanzleiNr", "Mitarbeiter", "Name" }, zeilen[0]);
+                // the quoted field keeps its separator-free comma, umlauts come from cp1252
+                Assert.Equal(new[] { "1", "Müller, Hans", "Bäcker" }, zeilen[1]);
+                // German typographic quotes are dropped, an empty last field stays
+                Assert.Equal(new[] { "2", "Losen", "" }, zeilen[2]);
+                Assert.True(File.Exists(Path.Combine(ordner, "datatablemitarbeiter-konvertiert.csv")));
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
+        public void Controlling_Schema_wird_je_Tabelle_geloescht_und_neu_angelegt()
+        {
+            var anweisungen = ControllingSchemaDefinition.BuildCreateStatements();
+            Assert.Equal(ControllingSchemaDefinition.Tabellen.Length * 2, anweisungen.Count);
+            Assert.Equal("IF OBJECT_ID('dbo.ControllingWerte', 'U') IS NOT NULL DROP TABLE dbo.[ControllingWerte];", anweisungen[0]);
+            string werte = anweisungen[1];
+            Assert.StartsWith("CREATE TABLE dbo.[ControllingWerte] (", werte);
+            Assert.Contains("[Wert] FLOAT NOT NULL", werte);
+            Assert.Contains("[Kostkreis] TINYINT NOT NULL", werte);
+            Assert.Contains("PRIMARY KEY", werte);
+            foreach (string schluessel in new[] { "Mandant", "IPS", "Kostkreis", "Alternativplan", "KstNr", "KoANr", "PeriodeDatum" })
+            {
+                Assert.Contains("[" + schluessel + "]", werte.Substring(werte.IndexOf("PRIMARY KEY", StringComparison.Ordinal)));
+            }
+            string kostkreise = anweisungen[3];
+            Assert.Contains("[Bezeichnung] VARCHAR(255) NOT NULL", kostkreise);
+            Assert.Contains("[Exportdatum] DATETIME2(0) NOT NULL", kostkreise);
+            Assert.DoesNotContain("PRIMARY KEY", kostkreise);
+        }
+
+        [Fact]
+        public void Controlling_Fingerabdruck_beschreibt_jede_Tabelle_und_bleibt_gleich()
+        {
+            string fingerabdruck = ControllingSchemaDefinition.ComputeFingerprint();
+            Assert.Equal(fingerabdruck, ControllingSchemaDefinition.ComputeFingerprint());
+            foreach (var tabelle in ControllingSchemaDefinition.Tabellen)
+            {
+                Assert.Contains("TAB:" + tabelle.Name.ToLowerInvariant() + "\n", fingerabdruck);
+            }
+            int spalten = ControllingSchemaDefinition.Tabellen.Sum(t => t.Spalten.Length);
+            int tabellen = ControllingSchemaDefinition.Tabellen.Length;
+            // one line per table, per column, per key and per compression setting
+            Assert.Equal(spalten + 3 * tabellen, fingerabdruck.Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries).Length);
+            Assert.True(ControllingSchemaDefinition.IstControllingTabelle("controllingkostenarten"));
+            Assert.False(ControllingSchemaDefinition.IstControllingTabelle("ControllingBewegungen"));
+        }
+    }
+}
