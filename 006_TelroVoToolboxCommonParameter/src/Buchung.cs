@@ -508,6 +508,60 @@ public class Buchung
     }
 
     /// <summary>
+    /// Widening by one factor, as Saldo.KontoNummernErweiternSusaSachKto/PersKto: a general
+    /// ledger account keeps its number while a chart change is active, a personal account is
+    /// always multiplied.
+    /// </summary>
+    public void KontoNummernErweiternKontoSachKto(bool KrWechselAktiv, long BuKonto, long FaktorLaengeSachkonten)
+    {
+        KONTO = Convert.ToString(KrWechselAktiv ? BuKonto : BuKonto * FaktorLaengeSachkonten);
+    }
+
+    public void KontoNummernErweiternKontoPersKto(bool KrWechselAktiv, long BuKonto, long FaktorLaengePersonenkonten)
+    {
+        KONTO = Convert.ToString(BuKonto * FaktorLaengePersonenkonten);
+    }
+
+    public void KontoNummernErweiternGgKtoSachKto(bool KrWechselAktiv, long BuGegenKonto, long FaktorLaengeSachkonten)
+    {
+        GEGENKONTO = Convert.ToString(KrWechselAktiv ? BuGegenKonto : BuGegenKonto * FaktorLaengeSachkonten);
+    }
+
+    public void KontoNummernErweiternGgktoPersKto(bool KrWechselAktiv, long BuGegenKonto, long FaktorLaengePersonenkonten)
+    {
+        GEGENKONTO = Convert.ToString(BuGegenKonto * FaktorLaengePersonenkonten);
+    }
+
+    /// <summary>
+    /// Classifies the account like KontoTypKontoEinzelbuchung (by the old number scaled with the
+    /// personal factor, inclusive bounds) and widens KONTO by the factor of its type.
+    /// </summary>
+    public void KontoTyp(long Altkonto, long FaktorLaengePersonenkonten, long VonDebitoren, long BisDebitoren, long VonKreditoren, long BisKreditoren, bool KrWechselAktiv, long FaktorLaengeSachkonten)
+    {
+        if (Altkonto * FaktorLaengePersonenkonten >= VonDebitoren && Altkonto * FaktorLaengePersonenkonten <= BisDebitoren)
+        {
+            TypKonto = "D";
+        }
+        else if (Altkonto * FaktorLaengePersonenkonten >= VonKreditoren && Altkonto * FaktorLaengePersonenkonten <= BisKreditoren)
+        {
+            TypKonto = "K";
+        }
+        else
+        {
+            TypKonto = "S";
+        }
+
+        if (TypKonto == "S")
+        {
+            KontoNummernErweiternKontoSachKto(KrWechselAktiv, Convert.ToInt64(KONTO), FaktorLaengeSachkonten);
+        }
+        else
+        {
+            KontoNummernErweiternKontoPersKto(KrWechselAktiv, Convert.ToInt64(KONTO), FaktorLaengePersonenkonten);
+        }
+    }
+
+    /// <summary>
     /// Copies receipt files into the export folder for the fiscal year. Does nothing unless
     /// Chk_Buchungen is set.
     /// </summary>

@@ -132,6 +132,16 @@ public class Faktoren
     /// Folder the receipts were copied into (set by Buchung.BelegeKopieren).
     /// </summary>
     public string PathExportBelege { get; set; }
+    /// <summary>
+    /// ADDISON data folder that document links point into ("file://" + it + client + "\Belege\").
+    /// </summary>
+    public string PathAddisonDaten { get; set; }
+    /// <summary>
+    /// First and last fiscal month (WjMonat) whose postings are taken over; by default every
+    /// period of the period list (1 to 16).
+    /// </summary>
+    public int PeriodeVon { get; set; } = 1;
+    public int PeriodeBis { get; set; } = 16;
     public string ProviderName { get; set; }
     public string Praefix_Debitor { get; set; }
     public string Praefix_Kreditor { get; set; }

@@ -392,6 +392,19 @@ namespace TelroVo.Toolbox.Common.Parameter
         }
 
         /// <summary>
+        /// Widening by one factor, as in Buchung.KontoNummernErweiternKontoSachKto/PersKto.
+        /// </summary>
+        public void KontoNummernErweiternOpSachKto(bool KrWechselAktiv, long BuKonto, long FaktorLaengeSachkonten)
+        {
+            KONTO = System.Convert.ToString(KrWechselAktiv ? BuKonto : BuKonto * FaktorLaengeSachkonten);
+        }
+
+        public void KontoNummernErweiternOpPersKto(bool KrWechselAktiv, long BuKonto, long FaktorLaengePersonenkonten)
+        {
+            KONTO = System.Convert.ToString(BuKonto * FaktorLaengePersonenkonten);
+        }
+
+        /// <summary>
         /// Sets KONTO to the account number extended to the new chart length. TypKonto becomes "S"
         /// only in the branch where the lengths differ and the product stays in the ledger range.
         /// Some paths return without setting KONTO at all.

@@ -168,6 +168,13 @@ namespace TelroVo.Toolbox.Common.Parameter
             VERDICHTKONTO = Convert.ToString(!(faktoren.KrWechselAktiv == true) ? Verdichtungskonto * faktoren.Multiplikator_Sachkonten : Verdichtungskonto);
         }
         /// <summary>
+        /// A personal account is always widened by the factor, as Saldo.KontoNummernErweiternSusaPersKto.
+        /// </summary>
+        public void KontoNummernErweitern(bool KrWechselAktiv, long BuKonto, long FaktorLaengePersonenkonten)
+        {
+            KONTO = Convert.ToString(BuKonto * FaktorLaengePersonenkonten);
+        }
+        /// <summary>
         /// Returns the string "OK" to go on with the next record. Any other answer yields an empty
         /// string, which the caller treats as abort.
         /// </summary>
@@ -191,6 +198,7 @@ namespace TelroVo.Toolbox.Common.Parameter
         public int WID_KONTO { get; set; }
         public long MANDANT { get; set; }
         public string TypKonto { get; set; } = "S";
+        public string TorderelKonto { get; set; }
         public string BUCHUNGSDATUMTAG { get; set; }
         public string AltKonto { get; set; }
         public bool Abgelehnt { get; set; }

@@ -50,7 +50,7 @@ Public Class HannibalImport
 
         ' Subfolders are searched too, so every CSV below PathImport is considered.
         For Each foundFile As String In My.Computer.FileSystem.GetFiles(
-                         faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+                         faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
 
             fi = New FileInfo(foundFile)
             ' filter Dateien werden über Kürzel unterschieden wie Konten ins Programm importiert werden
@@ -62,7 +62,7 @@ Public Class HannibalImport
 
                     ' Names containing "ks", "usk" or "pks" are not read at all.
                     If fi.Name.ToLower.Contains("ks") Or fi.Name.ToLower.Contains("usk") Or fi.Name.ToLower.Contains("pks") Then
-                    ElseIf faktoren.ChkSachkonten = True Then
+                    ElseIf faktoren.Chk_Sachkonten = True Then
                         statusBar.SetTsLabel1("Sachkonten")
                         ' DoEvents lets the status label repaint before the blocking read; it
                         ' also processes other pending UI input at this point.
@@ -86,7 +86,7 @@ Public Class HannibalImport
 
                 Case fi.Name.ToLower.Contains("p")
                     If fi.Name.ToLower.Contains("pks") Then
-                    ElseIf faktoren.ChkDebitoren = True Or faktoren.ChkKreditoren = True Then
+                    ElseIf faktoren.Chk_Debitoren = True Or faktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Personen")
                         Application.DoEvents()
                         Dim DeathString As String = fi.ToString
@@ -101,7 +101,7 @@ Public Class HannibalImport
                     End If
 
                 Case fi.Name.ToLower.Contains("b")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen")
                         Application.DoEvents()
                         Dim DeathString As String = fi.ToString
@@ -167,16 +167,16 @@ Public Class HannibalImport
             Try
 
                 ' Master records are dated at the fiscal year start WjBeginn.
-                StammPerson.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammPerson.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                 StammPerson.SATZART = "K"
-                StammPerson.MANDANT = faktoren.MandantNeu
+                StammPerson.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' Removes quotes left over from the fallback parse.
                 KuertzelText = Replace(CSVInputPersonen(0), """", "")
                 StammPerson.KONTO = krUmleitungImport.KonverterKonto(KuertzelText, faktoren.KrWechselAktiv)
 
                 ' The expansion works on the converted number, so KonverterKonto must run
                 ' first.
-                StammPerson.KontoNummernErweitern(faktoren.KrWechselAktiv, StammPerson.KONTO, faktoren.MultiplikatorPersonenkonten)
+                StammPerson.KontoNummernErweitern(faktoren.KrWechselAktiv, StammPerson.KONTO, faktoren.Multiplikator_Personenkonten)
                 StammPerson.KURZBEZ = CSVInputPersonen(1) & " " & CSVInputPersonen(2)
                 StammPerson.BEZEICHNUNG = CSVInputPersonen(1)
                 StammPerson.BEZEICHNUNG2 = CSVInputPersonen(2)
@@ -184,13 +184,13 @@ Public Class HannibalImport
                 StammPerson.ORT = CSVInputPersonen(4)
 
                 ' Personengruppierung ohne KrWechselAktiv
-                If StammPerson.KONTO < faktoren.NeuVonKreditoren Then
+                If StammPerson.KONTO < faktoren.Neu_Skr_Von_Kreditoren Then
                     ' After conversion and expansion, anything below NeuVonKreditoren counts
                     ' as a debtor; there is no lower bound here, unlike the posting ranges.
                     ' Both lists are filled even if only one of ChkDebitoren and ChkKreditoren
                     ' is set.
                     ListeStammDebitoren.Add(StammPerson)
-                ElseIf StammPerson.KONTO >= faktoren.NeuVonKreditoren Then
+                ElseIf StammPerson.KONTO >= faktoren.Neu_Skr_Von_Kreditoren Then
                     ListeStammKreditoren.Add(StammPerson)
                 End If
 
@@ -259,12 +259,12 @@ Public Class HannibalImport
             End Try
             Try
                 SachkontoStamm.SATZART = "K"
-                SachkontoStamm.MANDANT = faktoren.MandantNeu
-                SachkontoStamm.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                SachkontoStamm.MANDANT = faktoren.Mandant_Nummer_Neu
+                SachkontoStamm.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                 SachKuerzel = Replace(CSVInputSachkonten(0), """", "")
 
                 SachkontoStamm.KONTO = krUmleitungImport.KonverterKonto(SachKuerzel, faktoren.KrWechselAktiv)
-                SachkontoStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, SachkontoStamm.KONTO, faktoren.MultiplikatorSachkonten)
+                SachkontoStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, SachkontoStamm.KONTO, faktoren.Multiplikator_Sachkonten)
                 SachkontoStamm.KURZBEZ = CSVInputSachkonten(1)
                 SachkontoStamm.BEZEICHNUNG = CSVInputSachkonten(1)
 
@@ -274,7 +274,7 @@ Public Class HannibalImport
                 KontoAkt = Split(SachkontoStamm.KONTO, ".", , CompareMethod.Binary)
                 If KontoAkt.Length = 2 Then
                     SachkontoStamm.KONTO = KontoAkt(0)
-                    UnterkontoZwischenspeicher.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, KontoAkt(1), SachkontoStamm.BEZEICHNUNG, KontoAkt(0))
+                    UnterkontoZwischenspeicher.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, KontoAkt(1), SachkontoStamm.BEZEICHNUNG, KontoAkt(0))
                     SachkontoStamm.KURZBEZ = ""
                     SachkontoStamm.BEZEICHNUNG = ""
                 End If
@@ -356,7 +356,7 @@ Public Class HannibalImport
                 End If
 
                 Buchung.SATZART = "B"
-                Buchung.MANDANT = faktoren.MandantNeu
+                Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 Buchung.BetragVorzeichen = CSVInputOriginalBuchungen(0)
 
@@ -399,7 +399,7 @@ Public Class HannibalImport
                             ' filter at the end uses it, not the calendar month. Date.Parse
                             ' follows the current culture; an unreadable date throws into the
                             ' row dialog.
-                            Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                            Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
 
                             'Datum von Buchung in Monat aufteilen - Kalenderjahr 
@@ -416,9 +416,9 @@ Public Class HannibalImport
                             ' Bounds are inclusive and the debtor range is tested first.
                             ' Example: old 1234 with multiplier 10 gives 12340, a debtor if it
                             ' lies between NeuVonDebitoren and NeuBisDebitoren.
-                            If Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonDebitoren And Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisDebitoren Then
+                            If Buchung.AltKonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And Buchung.AltKonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                                 RespectKonto = "D"
-                            ElseIf Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonKreditoren And Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisKreditoren Then
+                            ElseIf Buchung.AltKonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And Buchung.AltKonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                                 RespectKonto = "K"
                             Else
                                 RespectKonto = "S"
@@ -426,11 +426,11 @@ Public Class HannibalImport
 
                             Select Case RespectKonto
                                 Case "D", "K"
-                                    Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                                    Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Personenkonten)
                                 Case "S"
-                                    Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorSachkonten)
+                                    Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Sachkonten)
                                 Case Else
-                                    Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorSachkonten)
+                                    Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Sachkonten)
                             End Select
 
                             ' The split runs after the expansion; when exactly one dot
@@ -447,12 +447,12 @@ Public Class HannibalImport
                             ' Single postings take their counter-account from the setting
                             ' AltSkrSvSach, not from the file, so all of them share one
                             ' counter-account.
-                            Buchung.AltGegenkonto = faktoren.AltSkrSvSach
+                            Buchung.AltGegenkonto = faktoren.Alt_Skr_Sv_Sach
                             Buchung.GEGENKONTO = krUmleitungImport.KonverterKonto(Buchung.AltGegenkonto, faktoren.KrWechselAktiv)
 
-                            If Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonDebitoren And Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisDebitoren Then
+                            If Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                                 RespectKonto = "D"
-                            ElseIf Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonKreditoren And Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisKreditoren Then
+                            ElseIf Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                                 RespectKonto = "K"
                             Else
                                 RespectKonto = "S"
@@ -460,11 +460,11 @@ Public Class HannibalImport
 
                             Select Case RespectKonto
                                 Case "D", "K"
-                                    Buchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.MultiplikatorPersonenkonten)
+                                    Buchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.Multiplikator_Personenkonten)
                                 Case "S"
-                                    Buchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                                    Buchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
                                 Case Else
-                                    Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                                    Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
                             End Select
                             Buchung.KOST1 = CSVInputOriginalBuchungen(11)
 
@@ -488,7 +488,7 @@ Public Class HannibalImport
                         End If
                         Buchung.BELEGDATUM = CSVInputOriginalBuchungen(3)
                         Buchung.BUCHUNGSDATUMTAG = CSVInputOriginalBuchungen(3)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         'Datum von Buchung in Monat aufteilen - Kalenderjahr 
                         Buchung.KaldenderJahrMonat = Date.Parse(Buchung.BUCHUNGSDATUMTAG).Month
@@ -498,9 +498,9 @@ Public Class HannibalImport
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(Buchung.AltKonto, faktoren.KrWechselAktiv)
 
 
-                        If Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonDebitoren And Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisDebitoren Then
+                        If Buchung.AltKonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And Buchung.AltKonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                             RespectKonto = "D"
-                        ElseIf Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonKreditoren And Buchung.AltKonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisKreditoren Then
+                        ElseIf Buchung.AltKonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And Buchung.AltKonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                             RespectKonto = "K"
                         Else
                             RespectKonto = "S"
@@ -508,11 +508,11 @@ Public Class HannibalImport
 
                         Select Case RespectKonto
                             Case "D", "K"
-                                Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                                Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Personenkonten)
                             Case "S"
-                                Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorSachkonten)
+                                Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Sachkonten)
                             Case Else
-                                Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorSachkonten)
+                                Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Sachkonten)
                         End Select
 
                         KontoAkt = Split(Buchung.KONTO, ".", , CompareMethod.Binary)
@@ -526,9 +526,9 @@ Public Class HannibalImport
                         Buchung.AltGegenkonto = CSVInputOriginalBuchungen(6)
                         Buchung.GEGENKONTO = krUmleitungImport.KonverterKonto(Buchung.AltGegenkonto, faktoren.KrWechselAktiv)
 
-                        If Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonDebitoren And Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisDebitoren Then
+                        If Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                             RespectKonto = "D"
-                        ElseIf Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonKreditoren And Buchung.AltGegenkonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisKreditoren Then
+                        ElseIf Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And Buchung.AltGegenkonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                             RespectKonto = "K"
                         Else
                             RespectKonto = "S"
@@ -536,11 +536,11 @@ Public Class HannibalImport
 
                         Select Case RespectKonto
                             Case "D", "K"
-                                Buchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.MultiplikatorPersonenkonten)
+                                Buchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.Multiplikator_Personenkonten)
                             Case "S"
-                                Buchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                                Buchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
                             Case Else
-                                Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                                Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
                         End Select
                         Buchung.KOST1 = CSVInputOriginalBuchungen(11)
                         Buchung.BUCHUNGSTEXT = """" & Replace(CSVInputOriginalBuchungen(14), """", "") & """"
@@ -565,7 +565,7 @@ Public Class HannibalImport
                 Buchung.LEISTUNGSDATUM = CSVInputOriginalBuchungen(24)
 
                 'check Kontengruppieren
-                If faktoren.SkipGrundBuchungen = 1 Then
+                If faktoren.SkipKonten_Buchungen = True Then
                     ' SkipKontoCheck overwrites AltKonto after KONTO was already derived, so
                     ' it only decides the skip; a result of "0" drops the posting.
                     Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)

@@ -11,7 +11,7 @@ Partial Public Class Form1
     ''' third-party export.
     ''' </summary>
     Private Sub AnalyseMandantenstammThirdPartyProvider(ArtAnalyse As String)
-        thirdPartyProvidersImport.MandantenDaten(CbxThirdPartyProvider.SelectedItem, tsTxtImportPath.Text)
+        thirdPartyProvidersImport.MandantenDaten(CbxThirdPartyProvider.SelectedItem, tsTxtImportPath.Text, faktoren)
         DgvMandant.DataSource = thirdPartyProvidersImport.ListeStammMandanten
         ' Marked yellow up front. Each label returns to the default color only when the export
         ' supplies its value, so missing settings stay highlighted.
@@ -225,7 +225,7 @@ Partial Public Class Form1
         Dim gefunden As Integer
         ' gefunden starts at 0, is passed in, and is replaced by the search result.
         gefunden = kontenrahmen.SearchSkr(gefunden, CStr(CbxSkrAlt.SelectedItem))
-        kontenrahmen.GetSkrAlt(parameterImport, gefunden, CStr(CbxSkrAlt.SelectedItem), kontenrahmen, CbxSkrAltLaengeSachkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
+        kontenrahmen.Get_Skr_Alt(parameterImport, gefunden, Val(CStr(CbxSkrAlt.SelectedItem)), kontenrahmen, CbxSkrAltLaengeSachkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
         TxtAltSvSach1.Text = kontenrahmen.AltSvSachkonten1
         TxtAltSvDebitor1.Text = kontenrahmen.AltSvDebitoren
         TxtAltSvKreditor1.Text = kontenrahmen.AltSvKreditoren
@@ -332,19 +332,19 @@ Partial Public Class Form1
 
         Dim gefunden As Integer
         gefunden = neuerSkr.SearchSkr(gefunden, CStr(CbxSkrNeu.SelectedItem))
-        neuerSkr.GetSkrNEU(parameterImport, gefunden, CStr(CbxSkrNeu.SelectedItem), neuerSkr, CbxSkrNeuLaengeSachkonten.SelectedIndex, CbxSkrNeuLaengePersonenkonten.SelectedIndex)
-        TxtSkrNeuAddison.Text = neuerSkr.GetAddisonSKR(parameterImport, gefunden, CStr(CbxSkrNeu.SelectedItem), CbxSkrNeuLaengeSachkonten.SelectedIndex)
+        neuerSkr.Get_Skr_Neu(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), neuerSkr, CbxSkrNeuLaengeSachkonten.SelectedIndex, CbxSkrNeuLaengePersonenkonten.SelectedIndex)
+        TxtSkrNeuAddison.Text = Kontenrahmen.Get_Addison_SKR(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), CbxSkrNeuLaengeSachkonten.SelectedIndex)
         Dim multiplikatorNeuerSkrSachkonten As Long
-        multiplikatorNeuerSkrSachkonten = neuerSkr.GetMultiplikatorErweiterungSachKonten(parameterImport, gefunden, CStr(CbxSkrNeu.SelectedItem), CbxSkrNeuLaengeSachkonten.SelectedIndex, CbxSkrAltLaengeSachkonten.SelectedIndex)
+        multiplikatorNeuerSkrSachkonten = neuerSkr.Get_Multiplikator_Erweiterung_SachKonten(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), CbxSkrNeuLaengeSachkonten.SelectedIndex, CbxSkrAltLaengeSachkonten.SelectedIndex)
 
         Dim multiplikatorNeuerSkrPersonenkonten As Long
-        multiplikatorNeuerSkrPersonenkonten = neuerSkr.GetMultiplikatorErweiterungPersonenKonten(parameterImport, gefunden, CStr(CbxSkrNeu.SelectedItem), CbxSkrNeuLaengePersonenkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
+        multiplikatorNeuerSkrPersonenkonten = neuerSkr.Get_Multiplikator_Erweiterung_PersonenKonten(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), CbxSkrNeuLaengePersonenkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
 
         ' The prefix multiplier replaces the regular one only under three conditions:
         ' prefixing is checked, the new Personenkonten and Sachkonten lengths differ, and the
         ' checkbox still reads "Ziffer voranstellen". The text is compared literally.
         If ChkPraefixJN.Checked = True And (CbxSkrNeuLaengePersonenkonten.SelectedIndex - CbxSkrNeuLaengeSachkonten.SelectedIndex) <> 0 And ChkPraefixJN.Text = "Ziffer voranstellen" Then
-            multiplikatorNeuerSkrPersonenkonten = neuerSkr.GetMultiplikatorErweiterungPersonenKontenPraefix(parameterImport, gefunden, CStr(CbxSkrNeu.SelectedItem), CbxSkrNeuLaengePersonenkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
+            multiplikatorNeuerSkrPersonenkonten = neuerSkr.Get_Multiplikator_Erweiterung_PersonenKonten(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), CbxSkrNeuLaengePersonenkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
         End If
         txtMultiplikatorSachkonten.Text = CStr(multiplikatorNeuerSkrSachkonten)
         txtMultiplikatorPersonen.Text = CStr(multiplikatorNeuerSkrPersonenkonten)

@@ -751,7 +751,7 @@ Partial Public Class Form1
             ' They are written after all grids are formatted and before Statistik.
             If CbxSpeichern.SelectedIndex = 0 Then
 
-                thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
             End If
 
             ' This runs whether or not files were written, but only when preparation was not

@@ -66,14 +66,14 @@ Partial Public Class Form1
                                 If antwort <> DialogResult.OK Then
                                     Exit Sub
                                 End If
-                                thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                                thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
                                 TsLabel2.Text = ""
                             Else
-                                thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                                thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
                                 TsLabel2.Text = ""
                             End If
                         Else
-                            thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                            thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
                             TsLabel2.Text = ""
                         End If
                     Else
@@ -105,17 +105,17 @@ Partial Public Class Form1
                             If antwort <> DialogResult.OK Then
                                 Exit Sub
                             End If
-                            thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                            thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
                             TsLabel2.Text = ""
                         Else
-                            thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                            thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
                             TsLabel2.Text = ""
                         End If
                     End If
 
                 End If
             Case False
-                thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+                thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
                 TsLabel2.Text = ""
         End Select
     End Sub
@@ -127,17 +127,17 @@ Partial Public Class Form1
         ' Counts of the original documents are refreshed only while the import folder exists.
         ' Otherwise the labels keep their earlier values.
         If Directory.Exists(tsTxtImportPath.Text) Then
-            LblStatistikBelegeOriginal.Text = Format(faktoren.AnzahlBelegeAlle, "#,##0")
-            lblStatOrgAnzahlFormateArchivDvd.Text = Format(faktoren.AnzahlBelegeFormatArchivDvd, "#,##0")
-            lblStatOrgAnzahlFormateAndere.Text = Format(faktoren.AnzahlBelegeFormatAndere, "#,##0")
-            lblStatOrgAnzahlPdf.Text = Format(faktoren.AnzahlBelegePdf, "#,##0")
-            lblStatOrgAnzahlTif.Text = Format(faktoren.AnzahlBelegeTif, "#,##0")
-            lblStatOrgAnzahlJpg.Text = Format(faktoren.AnzahlBelegeJpg, "#,##0")
-            lblStatOrgAnzahlAndere.Text = Format(faktoren.AnzahlBelegeAndere, "#,##0")
+            LblStatistikBelegeOriginal.Text = Format(faktoren.Anzahl_Belege_Alle, "#,##0")
+            lblStatOrgAnzahlFormateArchivDvd.Text = Format(faktoren.Anzahl_Belege_Format_ArchivDvd, "#,##0")
+            lblStatOrgAnzahlFormateAndere.Text = Format(faktoren.Anzahl_Belege_Format_Andere, "#,##0")
+            lblStatOrgAnzahlPdf.Text = Format(faktoren.Anzahl_Belege_Pdf, "#,##0")
+            lblStatOrgAnzahlTif.Text = Format(faktoren.Anzahl_Belege_Tif, "#,##0")
+            lblStatOrgAnzahlJpg.Text = Format(faktoren.Anzahl_Belege_Jpg, "#,##0")
+            lblStatOrgAnzahlAndere.Text = Format(faktoren.Anzahl_Belege_Andere, "#,##0")
 
             ' This first shows the stored count. If an export folder is known, it is replaced just
             ' below by a recount from disk.
-            lblStatAufbereitetAnzahlMehrseitig.Text = Format(faktoren.AnzahlBelegeAufbereitetMehrseitig, "#,##0")
+            lblStatAufbereitetAnzahlMehrseitig.Text = Format(faktoren.Anzahl_Belege_Aufbereitet_Mehrseitig, "#,##0")
 
             If Not IsNothing(faktoren.PathExportBelege) Then
                 Dim mehrseitig As New List(Of String)
@@ -148,8 +148,8 @@ Partial Public Class Form1
 
                 ' The recount is written back into faktoren, so later readers see the same figure
                 ' as the label.
-                faktoren.AnzahlBelegeAufbereitetMehrseitig = mehrseitig.Count
-                lblStatAufbereitetAnzahlMehrseitig.Text = Format(faktoren.AnzahlBelegeAufbereitetMehrseitig, "#,##0")
+                faktoren.Anzahl_Belege_Aufbereitet_Mehrseitig = mehrseitig.Count
+                lblStatAufbereitetAnzahlMehrseitig.Text = Format(faktoren.Anzahl_Belege_Aufbereitet_Mehrseitig, "#,##0")
 
                 mehrseitig.Clear()
 
@@ -183,19 +183,19 @@ Partial Public Class Form1
         ' Only output format 0 combined with save option 0 uses the counters from faktoren. Every
         ' other combination recounts from the grids shown on screen.
         If CbxAusgabeformat.SelectedIndex = 0 And CbxSpeichern.SelectedIndex = 0 Then
-            LblStatistikSachkonten.Text = Format(faktoren.AnzahlSachkonten, "#,##0")
-            LblStatistikUnterkonten.Text = Format(faktoren.AnzahlUnterkonten, "#,##0")
-            LblStatistikDebitoren.Text = Format(faktoren.AnzahlDebitoren, "#,##0")
-            LblStatistikKreditoren.Text = Format(faktoren.AnzahlKreditoren, "#,##0")
-            LblStatistikBuKr.Text = Format(faktoren.AnzahlBuchungskreise, "#,##0")
-            LblStatistikBuchungen.Text = Format(faktoren.AnzahlBuchungen, "#,##0")
-            LblStatistikBuchungenBelege.Text = Format(faktoren.AnzahlBelegkinks, "#,##0")
-            LblStatistikSaldenlisteSachkonten.Text = Format(faktoren.AnzahlSaldenSachkonten, "#,##0")
-            LblStatistikSaldenlisteDebitoren.Text = Format(faktoren.AnzahlSaldenDebitoren, "#,##0")
-            LblStatistikSaldenlisteKreditoren.Text = Format(faktoren.AnzahlSaldenKreditoren, "#,##0")
-            LblStatistikBuchungenKost1.Text = Format(faktoren.AnzahlKost1, "#,##0")
-            LblStatistikBuchungenKost2.Text = Format(faktoren.AnzahlKost2, "#,##0")
-            LblStatistikBuchungenSV.Text = Format(faktoren.AnzahlSaldovortraege, "#,##0")
+            LblStatistikSachkonten.Text = Format(faktoren.Anzahl_Sachkonten, "#,##0")
+            LblStatistikUnterkonten.Text = Format(faktoren.Anzahl_Unterkonten, "#,##0")
+            LblStatistikDebitoren.Text = Format(faktoren.Anzahl_Debitoren, "#,##0")
+            LblStatistikKreditoren.Text = Format(faktoren.Anzahl_Kreditoren, "#,##0")
+            LblStatistikBuKr.Text = Format(faktoren.Anzahl_Buchungskreise_Neu, "#,##0")
+            LblStatistikBuchungen.Text = Format(faktoren.Anzahl_Buchungen, "#,##0")
+            LblStatistikBuchungenBelege.Text = Format(faktoren.Anzahl_Belegkinks, "#,##0")
+            LblStatistikSaldenlisteSachkonten.Text = Format(faktoren.Anzahl_SaldenSachkonten, "#,##0")
+            LblStatistikSaldenlisteDebitoren.Text = Format(faktoren.Anzahl_SaldenDebitoren, "#,##0")
+            LblStatistikSaldenlisteKreditoren.Text = Format(faktoren.Anzahl_SaldenKreditoren, "#,##0")
+            LblStatistikBuchungenKost1.Text = Format(faktoren.Anzahl_Kost1, "#,##0")
+            LblStatistikBuchungenKost2.Text = Format(faktoren.Anzahl_Kost2, "#,##0")
+            LblStatistikBuchungenSV.Text = Format(faktoren.Anzahl_Saldovortraege, "#,##0")
         Else
             Dim zaehlerKost1 As Long = 0
             Dim zaehlerKost2 As Long = 0
@@ -258,9 +258,9 @@ Partial Public Class Form1
         LblStatistikOpListeKreditoren.Text = Format(DgvOpKreditoren.RowCount, "#,##0")
         LblStatistikOpListeSachkonten.Text = Format(DgvOpSachkonten.RowCount, "#,##0")
 
-        lblStatInventarAbgang.Text = Format(faktoren.AnzahlInventarstammAbgang, "#,##0")
-        lblStatInventarStamm.Text = Format(faktoren.AnzahlInventarstammBestand, "#,##0")
-        lblStatInventarZugang.Text = Format(faktoren.AnzahlInventarstammZugang, "#,##0")
+        lblStatInventarAbgang.Text = Format(faktoren.Anzahl_Inventar_Abgang, "#,##0")
+        lblStatInventarStamm.Text = Format(faktoren.Anzahl_Inventar_Stamm, "#,##0")
+        lblStatInventarZugang.Text = Format(faktoren.Anzahl_Inventar_Zugang, "#,##0")
 
         TsLabel1.Text = "Fertig"
         TsLabel2.Text = ""
@@ -584,7 +584,7 @@ Partial Public Class Form1
         Try
             ' The menu opens the configured folders from parameterImport, whereas the toolbar
             ' buttons open whatever is in the path boxes.
-            System.Diagnostics.Process.Start("explorer.exe", parameterImport.PathImport)
+            System.Diagnostics.Process.Start("explorer.exe", parameterImport.GdpduKonverter_PathImport)
         Catch ex As Exception
             MessageBox.Show("Ordner Importe nicht gefunden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -592,7 +592,7 @@ Partial Public Class Form1
 
     Private Sub ExportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start("explorer.exe", parameterImport.PathExportKonvertierung)
+            System.Diagnostics.Process.Start("explorer.exe", parameterImport.GdpduKonverter_PathExport)
         Catch ex As Exception
             MessageBox.Show("Ordner Exporte nicht gefunden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -605,7 +605,7 @@ Partial Public Class Form1
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Importpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' An invalid path is reset to the configured import folder and reselected for
             ' correction.
-            tsTxtImportPath.Text = parameterImport.PathImport
+            tsTxtImportPath.Text = parameterImport.GdpduKonverter_PathImport
             tsTxtImportPath.TextBox.Select()
             tsTxtImportPath.SelectAll()
         End If
@@ -616,7 +616,7 @@ Partial Public Class Form1
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Exportpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' An invalid path is reset to the configured export folder and reselected for
             ' correction.
-            tsTxtExportPath.Text = parameterImport.PathExportKonvertierung
+            tsTxtExportPath.Text = parameterImport.GdpduKonverter_PathExport
             tsTxtExportPath.TextBox.Select()
             tsTxtExportPath.SelectAll()
         End If

@@ -45,7 +45,7 @@ Public Class BeosImport
     End Sub
 
     ''' <summary>
-    ''' Reads every export file found below faktoren.PathImport whose checkbox flag in faktoren
+    ''' Reads every export file found below faktoren.Path_Import whose checkbox flag in faktoren
     ''' is set, filling the public lists and the open-item list.
     ''' </summary>
     Public Sub OrdnerAuslesen(ByVal statusBar As StatusBarValues)
@@ -63,7 +63,7 @@ Public Class BeosImport
         Dim ListeOpKreditoren As New List(Of String)
         Dim PathImport As String
 
-        PathImport = faktoren.PathImport
+        PathImport = faktoren.Path_Import
 
         ' Clearing keeps a second run from appending to the results of the previous one.
         ListeStammDebitoren.Clear()
@@ -87,7 +87,7 @@ Public Class BeosImport
 
             Select Case True
                 Case Datei.Name.ToLower.Contains("c_ideafsst.txt")
-                    If faktoren.ChkSachkonten = True Then
+                    If faktoren.Chk_Sachkonten = True Then
 
                         statusBar.SetTsLabel1("Sachkonten")
                         ' DoEvents lets the status label repaint before the synchronous read
@@ -106,7 +106,7 @@ Public Class BeosImport
 
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafdst.txt")
-                    If faktoren.ChkDebitoren = True Then
+                    If faktoren.Chk_Debitoren = True Then
 
                         statusBar.SetTsLabel1("Debitoren")
                         Application.DoEvents()
@@ -121,7 +121,7 @@ Public Class BeosImport
 
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafkst.txt")
-                    If faktoren.ChkKreditoren = True Then
+                    If faktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Kreditoren")
                         Application.DoEvents()
 
@@ -145,7 +145,7 @@ Public Class BeosImport
 
             Select Case True
                 Case Datei.Name.ToLower.Contains("c_ideafdko.txt")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen Debitoren")
                         Application.DoEvents()
 
@@ -159,7 +159,7 @@ Public Class BeosImport
 
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafkko.txt")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen Kreditoren")
                         Application.DoEvents()
 
@@ -172,7 +172,7 @@ Public Class BeosImport
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafsko.txt")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen Sachkonten")
                         Application.DoEvents()
 
@@ -187,7 +187,7 @@ Public Class BeosImport
                 ' The balance lists set no status label, so the label keeps the text from the
                 ' last file that set one.
                 Case Datei.Name.ToLower.Contains("c_ideafssu.txt")
-                    If faktoren.ChkSaldenlisten = True Then
+                    If faktoren.Chk_Saldenlisten = True Then
                         pathDatei = Datei.ToString
                         Try
                             ListeOriginalSaldenSachkonten = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
@@ -197,7 +197,7 @@ Public Class BeosImport
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafdsu.txt")
-                    If faktoren.ChkSaldenlisten = True Then
+                    If faktoren.Chk_Saldenlisten = True Then
                         pathDatei = Datei.ToString
                         Try
                             ListeOriginalSaldenDebitoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
@@ -207,7 +207,7 @@ Public Class BeosImport
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafksu.txt")
-                    If faktoren.ChkSaldenlisten = True Then
+                    If faktoren.Chk_Saldenlisten = True Then
                         pathDatei = Datei.ToString
                         Try
                             ListeOriginalSaldenKreditoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
@@ -217,7 +217,7 @@ Public Class BeosImport
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafdop.txt")
-                    If faktoren.ChkOpListen = True Then
+                    If faktoren.Chk_OpListen = True Then
                         statusBar.SetTsLabel1("Op Debitoren")
                         Application.DoEvents()
 
@@ -230,7 +230,7 @@ Public Class BeosImport
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafkop.txt")
-                    If faktoren.ChkOpListen = True Then
+                    If faktoren.Chk_OpListen = True Then
                         statusBar.SetTsLabel1("Op Kreditoren")
                         Application.DoEvents()
 
@@ -301,14 +301,14 @@ Public Class BeosImport
 
             Try
                 StammDebitor.SATZART = "K"
-                StammDebitor.MANDANT = faktoren.MandantNeu
+                StammDebitor.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' All spaces, inner ones included, are removed before the account goes through
                 ' KonverterKonto.
                 originalKonto = Replace(xlszeile(0), " ", "")
                 StammDebitor.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
                 ' This receives the already converted account, so it must stay after
                 ' KonverterKonto.
-                StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitor.KONTO, faktoren.Multiplikator_Personenkonten)
                 StammDebitor.BEZEICHNUNG = RTrim(xlszeile(1))
                 StammDebitor.BEZEICHNUNG2 = RTrim(xlszeile(2))
                 StammDebitor.BEZEICHNUNG3 = RTrim(xlszeile(3))
@@ -328,7 +328,7 @@ Public Class BeosImport
                 StammDebitor.STEUERNUMMER = Replace(xlszeile(10), " ", "")
                 ' Master records are dated at WjBeginn, while balances and open items use
                 ' WjEnde.
-                StammDebitor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammDebitor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ListeStammDebitoren.Add(StammDebitor)
             Catch ex As Exception
@@ -406,10 +406,10 @@ Public Class BeosImport
             Try
 
                 StammKreditor.SATZART = "K"
-                StammKreditor.MANDANT = faktoren.MandantNeu
+                StammKreditor.MANDANT = faktoren.Mandant_Nummer_Neu
                 originalKonto = Replace(xlszeile(0), " ", "")
                 StammKreditor.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                StammKreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammKreditor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                StammKreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammKreditor.KONTO, faktoren.Multiplikator_Personenkonten)
                 StammKreditor.BEZEICHNUNG = RTrim(xlszeile(1))
                 StammKreditor.BEZEICHNUNG2 = RTrim(xlszeile(2))
                 StammKreditor.BEZEICHNUNG3 = RTrim(xlszeile(3))
@@ -427,7 +427,7 @@ Public Class BeosImport
                 StammKreditor.USTID = StammKreditor.EuLand + umlautCode
 
                 StammKreditor.STEUERNUMMER = Trim(xlszeile(10))
-                StammKreditor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammKreditor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ListeStammKreditoren.Add(StammKreditor)
             Catch ex As Exception
@@ -497,14 +497,14 @@ Public Class BeosImport
 
             Try
                 StammSachkonten.SATZART = "K"
-                StammSachkonten.MANDANT = faktoren.MandantNeu
+                StammSachkonten.MANDANT = faktoren.Mandant_Nummer_Neu
                 originalKonto = Replace(xlszeile(0), " ", "")
                 StammSachkonten.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                StammSachkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, StammSachkonten.KONTO, faktoren.MultiplikatorSachkonten)
+                StammSachkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, StammSachkonten.KONTO, faktoren.Multiplikator_Sachkonten)
                 StammSachkonten.KONTO = StammSachkonten.KONTO
                 StammSachkonten.KURZBEZ = Trim(xlszeile(1))
                 StammSachkonten.BEZEICHNUNG = Trim(xlszeile(1))
-                StammSachkonten.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammSachkonten.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ' An account that still contains exactly one dot after conversion is split:
                 ' "1200.5" keeps "1200" as KONTO and passes "5" on to the Unterkonto.
@@ -514,7 +514,7 @@ Public Class BeosImport
 
                 If StrArr.Length = 2 Then
                     StammSachkonten.KONTO = StrArr(0)
-                    StammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, StrArr(1), StammSachkonten.BEZEICHNUNG, StrArr(0))
+                    StammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, StrArr(1), StammSachkonten.BEZEICHNUNG, StrArr(0))
                     ' The main account record is kept with empty descriptions, and the
                     ' description goes to the Unterkonto instead.
                     StammSachkonten.KURZBEZ = ""
@@ -604,7 +604,7 @@ Public Class BeosImport
 
             Try
                 Buchung.SATZART = "B"
-                Buchung.MANDANT = faktoren.MandantNeu
+                Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' AltKonto keeps the account as exported, untrimmed and before redirection.
                 ' KontoTyp below classifies by this value, not by KONTO.
                 Buchung.AltKonto = xlszeile(0)
@@ -612,7 +612,7 @@ Public Class BeosImport
                 ' When enabled, SkipKontoCheck may replace AltKonto. A result of "0" drops the
                 ' posting before any conversion. Otherwise the returned value is what
                 ' KonverterKonto and KontoTyp see.
-                If faktoren.SkipGrundBuchungen = 1 Then
+                If faktoren.SkipKonten_Buchungen = True Then
                     Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                     If Buchung.AltKonto = "0" Then
                         Continue For
@@ -673,10 +673,10 @@ Public Class BeosImport
                 Buchung.AltGegenkonto = xlszeile(18)
                 Buchung.BU_FREIESFELD1 = Buchung.AltGegenkonto
 
-                Buchung.KontoTyp(Buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                Buchung.KontoTyp(Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
                 ' KontenblattGegenkonto is given BETRAG, so it must stay after the amount is
                 ' set.
-                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, faktoren.AltSkrSvSach, faktoren.AltSkrSvSach2, faktoren.AltSkrSvDeb, faktoren.AltSkrSvDeb2, faktoren.AltSkrSvKred, faktoren.AltSkrSvKred2, faktoren.NeuSkrSvSach, faktoren.NeuSkrSvDeb, faktoren.NeuSkrSvKred, faktoren.NeuSkrVerrechnungsKonto)
+                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, faktoren.Alt_Skr_Sv_Sach, faktoren.Alt_Skr_Sv_Sach2, faktoren.Alt_Skr_Sv_Deb, faktoren.Alt_Skr_Sv_Deb2, faktoren.Alt_Skr_Sv_Kred, faktoren.Alt_Skr_Sv_Kred2, faktoren.Neu_Skr_Sv_Sach, faktoren.Neu_Skr_Sv_Deb, faktoren.Neu_Skr_Sv_Kred, faktoren.Neu_Skr_VerrechnungsKonto)
 
                 ' Only postings whose month lies within PeriodeVon to PeriodeBis, both ends
                 ' inclusive, are kept. Others are dropped without a message. A non-numeric
@@ -757,13 +757,13 @@ Public Class BeosImport
 
             Try
                 AddOp.SATZART = "B"
-                AddOp.MANDANT = faktoren.MandantNeu
+                AddOp.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' Open items are dated at WjEnde, like the balance lists.
-                AddOp.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                AddOp.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 originalKonto = Trim(xlszeile(0))
                 AddOp.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                AddOp.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, AddOp.KONTO, faktoren.MultiplikatorPersonenkonten)
+                AddOp.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, AddOp.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 AddOp.KURZBEZ = Trim(xlszeile(1))
 
@@ -830,7 +830,7 @@ Public Class BeosImport
 
                 ' Every open item gets the debtor counter-account from faktoren and the fixed
                 ' BUCHUNGSSL "90".
-                AddOp.GEGENKONTO = faktoren.NeuSkrVerrechnungOpDebitoren
+                AddOp.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
                 AddOp.BUCHUNGSSL = "90"
 
                 ' The same OffenerPosten instance goes into both lists, so a later change made
@@ -910,12 +910,12 @@ Public Class BeosImport
 
             Try
                 AddOp.SATZART = "B"
-                AddOp.MANDANT = faktoren.MandantNeu
-                AddOp.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                AddOp.MANDANT = faktoren.Mandant_Nummer_Neu
+                AddOp.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 originalKonto = Trim(xlszeile(0))
                 AddOp.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                AddOp.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, AddOp.KONTO, faktoren.MultiplikatorPersonenkonten)
+                AddOp.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, AddOp.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 AddOp.KURZBEZ = Trim(xlszeile(1))
 
@@ -971,7 +971,7 @@ Public Class BeosImport
 
                 ' Creditor items differ from debtor items only in this counter-account and in
                 ' the list they are added to.
-                AddOp.GEGENKONTO = faktoren.NeuSkrVerrechnungOpKreditoren
+                AddOp.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Kreditoren
                 AddOp.BUCHUNGSSL = "90"
 
                 ListeOffenePosten.Add(AddOp)
@@ -1038,14 +1038,14 @@ Public Class BeosImport
 
             Try
                 Saldo.SATZART = "B"
-                Saldo.MANDANT = faktoren.MandantNeu
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Saldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 ' The account is taken exactly as parsed. Unlike the debtor and creditor
                 ' balance readers, no quotes are stripped here.
                 originalKonto = xlszeile(0)
                 Saldo.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                Saldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.MultiplikatorSachkonten)
+                Saldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.Multiplikator_Sachkonten)
                 Saldo.KONTO = Saldo.KONTO
 
                 Saldo.BEZEICHNUNG = xlszeile(1)
@@ -1069,7 +1069,7 @@ Public Class BeosImport
 
                 originalSaldo = xlszeile(6)
                 ' The closing balance follows the same "H" rule but is kept only as text in
-                ' Saldo.Saldo.
+                ' Saldo.EndSaldo.
                 If xlszeile(7) = "H" Then
                     originalSaldo = CType(originalSaldo, Double) * -1
                 Else
@@ -1079,7 +1079,7 @@ Public Class BeosImport
                 Saldo.BuKr = "0"
 
                 Saldo.EbSaldo = originalEbSaldo
-                Saldo.Saldo = originalSaldo
+                Saldo.EndSaldo = originalSaldo
 
                 ListeSaldenSachkonten.Add(Saldo)
             Catch ex As Exception
@@ -1150,13 +1150,13 @@ Public Class BeosImport
 
             Try
                 Saldo.SATZART = "B"
-                Saldo.MANDANT = faktoren.MandantNeu
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Saldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 ' Quotes remain in a field only when the row fell back to unquoted parsing.
                 ' They are removed from the account before conversion.
                 originalKonto = Replace(xlszeile(0), """", "")
                 Saldo.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                Saldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Saldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.Multiplikator_Personenkonten)
                 Saldo.KONTO = Saldo.KONTO
 
                 Saldo.BEZEICHNUNG = xlszeile(1)
@@ -1183,7 +1183,7 @@ Public Class BeosImport
                 Saldo.BuKr = "0"
 
                 Saldo.EbSaldo = originalEbSaldo
-                Saldo.Saldo = originalSaldo
+                Saldo.EndSaldo = originalSaldo
 
                 ListeSaldenDebitoren.Add(Saldo)
             Catch ex As Exception
@@ -1252,12 +1252,12 @@ Public Class BeosImport
 
             Try
                 Saldo.SATZART = "B"
-                Saldo.MANDANT = faktoren.MandantNeu
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Saldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 ' Same quote removal as for debtor balances.
                 originalKonto = Replace(xlszeile(0), """", "")
                 Saldo.KONTO = krUmleitungImport.KonverterKonto(originalKonto, faktoren.KrWechselAktiv)
-                Saldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Saldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.Multiplikator_Personenkonten)
                 Saldo.KONTO = Saldo.KONTO
 
                 Saldo.BEZEICHNUNG = xlszeile(1)
@@ -1284,7 +1284,7 @@ Public Class BeosImport
                 Saldo.BuKr = "0"
 
                 Saldo.EbSaldo = originalEbSaldo
-                Saldo.Saldo = originalSaldo
+                Saldo.EndSaldo = originalSaldo
 
                 ListeSaldenKreditoren.Add(Saldo)
             Catch ex As Exception

@@ -12,11 +12,12 @@ Partial Public Class Form1
     ReadOnly DateiSKR As String = "skr.ini"
     ReadOnly DateiPfadangaben As String = "PfadangabenDatenKonverter.ini"
     ''' <summary>
-    ''' On export only the settings file keeps its name. The licence changes from .tko to .txt and
-    ''' the chart of accounts from .ini to .csv.
+    ''' The plain (unencrypted) export files get their own names, so they never replace the Base64
+    ''' files the form reads: .txt for the licence, FREI.ini for the settings, .csv for the chart of
+    ''' accounts.
     ''' </summary>
     ReadOnly ExportdateiLizenz_FREI As String = "Lizenz.txt"
-    ReadOnly ExportdateiEinstellungenFREI As String = "EinstellungenDatenKonverter.ini"
+    ReadOnly ExportdateiEinstellungenFREI As String = "EinstellungenDatenKonverterFREI.ini"
     ReadOnly ExportdateiSKR_FREI As String = "skr.csv"
     ReadOnly DateiAdmin As String = "Administration.ini"
 

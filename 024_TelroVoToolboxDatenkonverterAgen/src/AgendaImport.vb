@@ -129,7 +129,7 @@ Public Class AgendaImport
                         ValueMandantenstamm.WjBeginn = DataSplit(6)
                         ValueMandantenstamm.WjEnde = DataSplit(7)
                         ValueMandantenstamm.Jahr = DataSplit(8)
-                        ValueMandantenstamm.Besteuerungsart = DataSplit(9)
+                        ValueMandantenstamm.VersteuerungsArt = DataSplit(9)
                         ValueMandantenstamm.SKR = DataSplit(10)
                         ValueMandantenstamm.Hauswaehrung = DataSplit(13)
                         ValueMandantenstamm.LaengeSachkonten = DataSplit(14)
@@ -174,7 +174,7 @@ Public Class AgendaImport
         ' Matching files from all subdirectories are concatenated into one list in the order
         ' GetFiles returns them.
         For Each FoundFile As String In My.Computer.FileSystem.
-                                        GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "AGF_DEB.csv")
+                                        GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "AGF_DEB.csv")
 
             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FoundFile)
 
@@ -221,8 +221,8 @@ Public Class AgendaImport
                 'Beratungsabhängige Daten
 
                 ValueStammDebitoren.SATZART = "K"
-                ValueStammDebitoren.MANDANT = faktoren.MandantNeu
-                ValueStammDebitoren.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                ValueStammDebitoren.MANDANT = faktoren.Mandant_Nummer_Neu
+                ValueStammDebitoren.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 'If KrUeb is Active, change Konto with Konverter
 
@@ -230,7 +230,7 @@ Public Class AgendaImport
                 ' AltKonto keeps the number as exported. KONTO is remapped first and then
                 ' extended with the person-account multiplier, so this order must stay.
                 ValueStammDebitoren.KONTO = krUmleitungImport.KonverterKonto(ValueStammDebitoren.AltKonto, faktoren.KrWechselAktiv)
-                ValueStammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, ValueStammDebitoren.KONTO, faktoren.MultiplikatorPersonenkonten)
+                ValueStammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, ValueStammDebitoren.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 'Adressdaten
                 ValueStammDebitoren.ANSPRECHPARTNER = Split(2)
@@ -282,7 +282,7 @@ Public Class AgendaImport
         Application.DoEvents()
 
         For Each FoundFile As String In My.Computer.FileSystem.
-                                        GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "AGF_KRE.csv")
+                                        GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "AGF_KRE.csv")
 
             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FoundFile)
 
@@ -321,14 +321,14 @@ Public Class AgendaImport
                 'Beratungsabhängige Daten
 
                 ValueStammKreditoren.SATZART = "K"
-                ValueStammKreditoren.MANDANT = faktoren.MandantNeu
-                ValueStammKreditoren.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                ValueStammKreditoren.MANDANT = faktoren.Mandant_Nummer_Neu
+                ValueStammKreditoren.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 'If KrUeb is Active, change Konto with Konverter
 
                 ValueStammKreditoren.AltKonto = Trim(Split(0))
                 ValueStammKreditoren.KONTO = krUmleitungImport.KonverterKonto(ValueStammKreditoren.AltKonto, faktoren.KrWechselAktiv)
-                ValueStammKreditoren.KontoNummernErweitern(faktoren.KrWechselAktiv, ValueStammKreditoren.KONTO, faktoren.MultiplikatorPersonenkonten)
+                ValueStammKreditoren.KontoNummernErweitern(faktoren.KrWechselAktiv, ValueStammKreditoren.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 'Adressdaten
                 ValueStammKreditoren.ANSPRECHPARTNER = Split(2)
@@ -379,7 +379,7 @@ Public Class AgendaImport
         Application.DoEvents()
 
         For Each FoundFile As String In My.Computer.FileSystem.
-                                        GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "AGF_SAK.csv")
+                                        GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "AGF_SAK.csv")
 
             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FoundFile)
 
@@ -421,14 +421,14 @@ Public Class AgendaImport
                 'Beratungsabhängige Daten
 
                 ValueStammSachkonto.SATZART = "K"
-                ValueStammSachkonto.MANDANT = faktoren.MandantNeu
-                ValueStammSachkonto.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                ValueStammSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                ValueStammSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 'If KrUeb is Active, change Konto with Konverter
 
                 ValueStammSachkonto.AltKonto = Trim(Split(0))
                 ValueStammSachkonto.KONTO = krUmleitungImport.KonverterKonto(ValueStammSachkonto.AltKonto, faktoren.KrWechselAktiv)
-                ValueStammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, ValueStammSachkonto.KONTO, faktoren.MultiplikatorSachkonten)
+                ValueStammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, ValueStammSachkonto.KONTO, faktoren.Multiplikator_Sachkonten)
                 ValueStammSachkonto.KONTO = ValueStammSachkonto.KONTO
                 ' Rows with "0" in column 2 are skipped entirely, after the account has been
                 ' converted but before anything is added.
@@ -447,7 +447,7 @@ Public Class AgendaImport
                 If SKonto.Length = 2 Then
 
                     ValueStammSachkonto.KONTO = SKonto(0)
-                    ValueStammUnterkonte.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, SKonto(1), ValueStammSachkonto.BEZEICHNUNG, SKonto(0))
+                    ValueStammUnterkonte.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, SKonto(1), ValueStammSachkonto.BEZEICHNUNG, SKonto(0))
 
                     'Uberschriebene Sachkontendaten flushen
                     ValueStammSachkonto.KURZBEZ = ""
@@ -553,7 +553,7 @@ Public Class AgendaImport
         Dim CntRowTotal As Integer = 0
 
         For Each FoundFile As String In My.Computer.FileSystem.
-                                        GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "AGF_KBU.csv")
+                                        GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "AGF_KBU.csv")
 
             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FoundFile)
 
@@ -598,7 +598,7 @@ Public Class AgendaImport
                         currentRow = MyReader.ReadFields()
 
                         ValueBuchungen.SATZART = "B"
-                        ValueBuchungen.MANDANT = faktoren.MandantNeu
+                        ValueBuchungen.MANDANT = faktoren.Mandant_Nummer_Neu
                         BelNr2 = currentRow(0)
                         ValueBuchungen.BUCHUNGSKREIS = currentRow(1)
                         ValueBuchungen.Buchungssatznummer = currentRow(3)
@@ -650,17 +650,17 @@ Public Class AgendaImport
                         ValueBuchungen.BUCHUNGSDATUMTAG = ValueBuchungen.BELEGDATUM
 
                         'Gegenkonto
-                        If ValueBuchungen.BU_FREIESFELD1 = faktoren.AltSkrSvSach Or ValueBuchungen.BU_FREIESFELD1 = faktoren.AltSkrSvSach2 Then
-                            ValueBuchungen.GEGENKONTO = faktoren.NeuSkrSvSach
-                        ElseIf ValueBuchungen.BU_FREIESFELD1 = faktoren.AltSkrSvDeb Or ValueBuchungen.BU_FREIESFELD1 = faktoren.AltSkrSvDeb2 Then
-                            ValueBuchungen.GEGENKONTO = faktoren.NeuSkrSvDeb
-                        ElseIf ValueBuchungen.BU_FREIESFELD1 = faktoren.AltSkrSvKred Or ValueBuchungen.BU_FREIESFELD1 = faktoren.AltSkrSvKred2 Then
-                            ValueBuchungen.GEGENKONTO = faktoren.NeuSkrSvKred
+                        If ValueBuchungen.BU_FREIESFELD1 = faktoren.Alt_Skr_Sv_Sach Or ValueBuchungen.BU_FREIESFELD1 = faktoren.Alt_Skr_Sv_Sach2 Then
+                            ValueBuchungen.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach
+                        ElseIf ValueBuchungen.BU_FREIESFELD1 = faktoren.Alt_Skr_Sv_Deb Or ValueBuchungen.BU_FREIESFELD1 = faktoren.Alt_Skr_Sv_Deb2 Then
+                            ValueBuchungen.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb
+                        ElseIf ValueBuchungen.BU_FREIESFELD1 = faktoren.Alt_Skr_Sv_Kred Or ValueBuchungen.BU_FREIESFELD1 = faktoren.Alt_Skr_Sv_Kred2 Then
+                            ValueBuchungen.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred
                         Else
-                            ValueBuchungen.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                            ValueBuchungen.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                         End If
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             ' Here the skip check runs after conversion. The GdpDu reader
                             ' checks before conversion.
                             ValueBuchungen.AltKonto = skipKontenImport.SkipKontoCheck(ValueBuchungen.AltKonto)
@@ -745,7 +745,7 @@ Public Class AgendaImport
         Dim CntRowTotal As Integer = 0
 
         For Each FoundFile As String In My.Computer.FileSystem.
-                                        GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "AGF_SDK.csv")
+                                        GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "AGF_SDK.csv")
 
             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FoundFile)
 
@@ -791,14 +791,14 @@ Public Class AgendaImport
                         If currentRow(0) = "ID" Then Exit Try
 
                         ValueBuchungen.SATZART = "B"
-                        ValueBuchungen.MANDANT = faktoren.MandantNeu
+                        ValueBuchungen.MANDANT = faktoren.Mandant_Nummer_Neu
                         Ueberschr = currentRow(0)
                         BelNr2 = currentRow(1)
                         ValueBuchungen.BUCHUNGSKREIS = currentRow(3)
                         ValueBuchungen.Buchungssatznummer = currentRow(4)
                         ValueBuchungen.AltKonto = Replace(currentRow(7), "DIV", "0")
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             ValueBuchungen.AltKonto = skipKontenImport.SkipKontoCheck(ValueBuchungen.AltKonto)
                             ' Accounts marked for skipping are dropped before remapping, so
                             ' they never reach the account converter.
@@ -858,19 +858,19 @@ Public Class AgendaImport
                         ValueBuchungen.KaldenderJahrMonat = DateTime.Parse(ValueBuchungen.BUCHUNGSDATUMTAG).Month
                         ValueBuchungen.KaldenderJahrJahr = DateTime.Parse(ValueBuchungen.BUCHUNGSDATUMTAG).Year
 
-                        If ValueBuchungen.BELEGDATUM = "" Then ValueBuchungen.BELEGDATUM = faktoren.WjBeginn
-                        If ValueBuchungen.BUCHUNGSDATUMTAG = "" Then ValueBuchungen.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                        If ValueBuchungen.BELEGDATUM = "" Then ValueBuchungen.BELEGDATUM = faktoren.Wj_Beginn
+                        If ValueBuchungen.BUCHUNGSDATUMTAG = "" Then ValueBuchungen.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
-                        ValueBuchungen.KontoTyp(ValueBuchungen.AltKonto, faktoren.MultiplikatorPersonenkonten,
-                                faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren,
-                                faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                        ValueBuchungen.KontoTyp(ValueBuchungen.AltKonto, faktoren.Multiplikator_Personenkonten,
+                                faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren,
+                                faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
                         ValueBuchungen.KontenblattGegenkonto(ValueBuchungen.AltGegenkonto, ValueBuchungen.BETRAG,
-                                    faktoren.AltSkrSvSach, faktoren.AltSkrSvSach2,
-                                    faktoren.AltSkrSvDeb, faktoren.AltSkrSvDeb2,
-                                    faktoren.AltSkrSvKred, faktoren.AltSkrSvKred2,
-                                    faktoren.NeuSkrSvSach, faktoren.NeuSkrSvDeb, faktoren.NeuSkrSvKred,
-                                    faktoren.NeuSkrVerrechnungsKonto)
+                                    faktoren.Alt_Skr_Sv_Sach, faktoren.Alt_Skr_Sv_Sach2,
+                                    faktoren.Alt_Skr_Sv_Deb, faktoren.Alt_Skr_Sv_Deb2,
+                                    faktoren.Alt_Skr_Sv_Kred, faktoren.Alt_Skr_Sv_Kred2,
+                                    faktoren.Neu_Skr_Sv_Sach, faktoren.Neu_Skr_Sv_Deb, faktoren.Neu_Skr_Sv_Kred,
+                                    faktoren.Neu_Skr_VerrechnungsKonto)
 
                         ' Only bookings whose period lies within PeriodeVon..PeriodeBis, both
                         ' inclusive, are kept. Other rows are read but dropped.
@@ -943,7 +943,7 @@ Public Class AgendaImport
         End If
 
         For Each FoundFile As String In My.Computer.FileSystem.
-                                        GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "AGF_JVZ.csv")
+                                        GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "AGF_JVZ.csv")
 
             Dim fi As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FoundFile)
 
@@ -997,8 +997,8 @@ Public Class AgendaImport
             ValueSaldo = New Parameter.Saldo
 
             ValueSaldo.SATZART = "B"
-            ValueSaldo.MANDANT = faktoren.MandantNeu
-            ValueSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+            ValueSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
+            ValueSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
             ValueSaldo.AltKonto = DtlKontoNummern.Rows(KtoNummern).Item(0)
             ValueSaldo.KONTO = krUmleitungImport.KonverterKonto(ValueSaldo.AltKonto, faktoren.KrWechselAktiv)
             ValueSaldo.BEZEICHNUNG = ""
@@ -1170,9 +1170,9 @@ Public Class AgendaImport
             ValueSaldo.JahrBewegung = Math.Round(ValueSaldo.JvkzSoll - ValueSaldo.JvkZHaben, 2)
 
             ' With the figures above, 600 + 500 + (−200) gives a closing Saldo of 900.
-            ValueSaldo.Saldo = Math.Round(ValueSaldo.EbSaldo + ValueSaldo.JvkzSoll + ValueSaldo.JvkZHaben, 2)
+            ValueSaldo.EndSaldo = Math.Round(ValueSaldo.EbSaldo + ValueSaldo.JvkzSoll + ValueSaldo.JvkZHaben, 2)
 
-            ValueSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+            ValueSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
             ValueSaldo.BuKr = "0"
 
             'Saldoliten in Datentypen splitten
@@ -1184,19 +1184,19 @@ Public Class AgendaImport
             ' and multiplier 10, the value 100010 is tested against
             ' NeuVonDebitoren..NeuBisDebitoren. AltKonto must be numeric, otherwise this
             ' throws and nothing in this method catches it.
-            If ValueSaldo.AltKonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonDebitoren And ValueSaldo.AltKonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisDebitoren Then
+            If ValueSaldo.AltKonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And ValueSaldo.AltKonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                 ValueKontoTyp = "D"
-            ElseIf ValueSaldo.AltKonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonKreditoren And ValueSaldo.AltKonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisKreditoren Then
+            ElseIf ValueSaldo.AltKonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And ValueSaldo.AltKonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                 ValueKontoTyp = "K"
             Else
                 ValueKontoTyp = "S"
             End If
 
             If ValueKontoTyp = "D" Or ValueKontoTyp = "K" Then
-                ValueSaldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, ValueSaldo.KONTO, faktoren.MultiplikatorPersonenkonten)
+                ValueSaldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, ValueSaldo.KONTO, faktoren.Multiplikator_Personenkonten)
                 ValueSaldo.KONTO = ValueSaldo.KONTO
             ElseIf ValueKontoTyp = "S" Then
-                ValueSaldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, ValueSaldo.KONTO, faktoren.MultiplikatorSachkonten)
+                ValueSaldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, ValueSaldo.KONTO, faktoren.Multiplikator_Sachkonten)
                 ValueSaldo.KONTO = ValueSaldo.KONTO
             End If
 
@@ -1204,11 +1204,11 @@ Public Class AgendaImport
             ' that falls in both ranges counts as a Sachkonto. Creditors have no upper bound.
             ' A KONTO above NeuBisSachkonten that is in neither the debtor range nor at or
             ' above NeuVonKreditoren is added to no list.
-            If ValueSaldo.KONTO <= faktoren.NeuBisSachkonten Then
+            If ValueSaldo.KONTO <= faktoren.Neu_Skr_Bis_Sachkonten Then
                 ListeSaldenSachkonten.Add(ValueSaldo)
-            ElseIf ValueSaldo.KONTO >= faktoren.NeuVonDebitoren And ValueSaldo.KONTO <= faktoren.NeuBisDebitoren Then
+            ElseIf ValueSaldo.KONTO >= faktoren.Neu_Skr_Von_Debitoren And ValueSaldo.KONTO <= faktoren.Neu_Skr_Bis_Debitoren Then
                 ListeSaldenDebitoren.Add(ValueSaldo)
-            ElseIf ValueSaldo.KONTO >= faktoren.NeuVonKreditoren Then
+            ElseIf ValueSaldo.KONTO >= faktoren.Neu_Skr_Von_Kreditoren Then
                 ListeSaldenKreditoren.Add(ValueSaldo)
             End If
 

@@ -70,14 +70,14 @@ Public Class AkteDALTETECImport
         ListeAddOpSachkonten.Clear()
         ListeOffenePosten.Clear()
 
-        PathAkteImport = faktoren.PathImport
+        PathAkteImport = faktoren.Path_Import
 
-        For Each FileName As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+        For Each FileName As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
             fiImportListe = New FileInfo(FileName)
             ' FirstRun is True here, so the test is just whether the lower-cased name contains
             ' "saldenliste".
             If FirstRun = fiImportListe.Name.ToLower.Contains("saldenliste") Then
-                If faktoren.ChkSachkonten = True Or faktoren.ChkDebitoren = True Or faktoren.ChkKreditoren = True Or faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Sachkonten = True Or faktoren.Chk_Debitoren = True Or faktoren.Chk_Kreditoren = True Or faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Konten")
                     Application.DoEvents()
                     PathImportListe = fiImportListe.ToString
@@ -94,33 +94,33 @@ Public Class AkteDALTETECImport
             End If
 
         Next
-        For Each FileName As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+        For Each FileName As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
             fiImportListe = New FileInfo(FileName)
             ' Reset each time so the comparisons below stay plain "name contains" checks.
             FirstRun = True
             If FirstRun = fiImportListe.Name.ToLower.Contains("buchungsliste") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
-                    ' From here on faktoren.PathImport holds this journal file's path, not the
+                    ' From here on faktoren.Path_Import holds this journal file's path, not the
                     ' import folder. The file list for this loop was fetched before the loop
                     ' started, so the files visited here don't change. PathAkteImport still
                     ' holds the folder.
-                    faktoren.PathImport = fiImportListe.ToString
+                    faktoren.Path_Import = fiImportListe.ToString
                     DirectoryName = fiImportListe.DirectoryName
                     ' Example: a journal in C:\Import\A with MandantAlt "123" gives
                     ' C:\Import\A\Dokumente\123.
-                    PathBelegeOriginal = Path.Combine(Path.GetDirectoryName(FileName), "Dokumente", faktoren.MandantAlt)
+                    PathBelegeOriginal = Path.Combine(Path.GetDirectoryName(FileName), "Dokumente", faktoren.Mandant_Nummer_Alt)
                     If Directory.Exists(PathBelegeOriginal) Then
                         ' The list is replaced, not extended, so with several journals only
                         ' the last one's document folder is kept.
                         ListeOriginalBelege = FileIO.FileSystem.GetFiles(PathBelegeOriginal, FileIO.SearchOption.SearchTopLevelOnly).ToList
                     End If
-                    BuchungenEinlesen(faktoren.PathImport, DirectoryName)
+                    BuchungenEinlesen(faktoren.Path_Import, DirectoryName)
                 End If
             Else
                 If FirstRun = fiImportListe.Name.ToLower.Contains("opliste") Then
-                    If faktoren.ChkOpListen = True Then
+                    If faktoren.Chk_OpListen = True Then
                         statusBar.SetTsLabel1("OP")
                         Application.DoEvents()
                         PathImportListe = fiImportListe.ToString
@@ -191,12 +191,12 @@ Public Class AkteDALTETECImport
             End Try
             Try
                 stammSachkonten.SATZART = "K"
-                stammSachkonten.MANDANT = faktoren.MandantNeu
-                stammSachkonten.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammSachkonten.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammSachkonten.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 stammPersonenkonten.SATZART = "K"
-                stammPersonenkonten.MANDANT = faktoren.MandantNeu
-                stammPersonenkonten.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammPersonenkonten.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammPersonenkonten.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ' Column layout: 5 old account, 6 name, 7–9 opening balance
                 ' total/debit/credit, 11–12 yearly debit/credit, 13 closing balance.
@@ -204,10 +204,10 @@ Public Class AkteDALTETECImport
                 ' The string account number is converted implicitly to a number. A non-numeric
                 ' value throws and goes to the message box below. Example: "10000" times 10
                 ' gives 100000, which is compared against the debtor range.
-                If SachPersonenkonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonDebitoren And SachPersonenkonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisDebitoren Then
+                If SachPersonenkonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And SachPersonenkonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                     sst_Buchungsklasse = "D"
                 Else
-                    If SachPersonenkonto * faktoren.MultiplikatorPersonenkonten >= faktoren.NeuVonKreditoren And SachPersonenkonto * faktoren.MultiplikatorPersonenkonten <= faktoren.NeuBisKreditoren Then
+                    If SachPersonenkonto * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And SachPersonenkonto * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                         sst_Buchungsklasse = "K"
                     Else
                         sst_Buchungsklasse = "S"
@@ -216,11 +216,11 @@ Public Class AkteDALTETECImport
                 stammBuchungen.KONTO = krUmleitungImport.KonverterKonto(SachPersonenkonto, faktoren.KrWechselAktiv)
 
                 If sst_Buchungsklasse = "S" Then
-                    stammSachkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, stammBuchungen.KONTO, faktoren.MultiplikatorSachkonten)
+                    stammSachkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, stammBuchungen.KONTO, faktoren.Multiplikator_Sachkonten)
                     stammSachkonten.KONTO = stammSachkonten.KONTO
                 Else
                     If sst_Buchungsklasse = "D" Or sst_Buchungsklasse = "K" Then
-                        stammPersonenkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, stammBuchungen.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        stammPersonenkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, stammBuchungen.KONTO, faktoren.Multiplikator_Personenkonten)
                         stammSachkonten.KONTO = stammPersonenkonten.KONTO
                     End If
                 End If
@@ -233,14 +233,14 @@ Public Class AkteDALTETECImport
                 Dim stammBreakTmp() As String = Split(stammBuchungen.KONTO, ".")
                 If stammBreakTmp.Length = 2 Then
                     stammSachkonten.KONTO = stammBreakTmp(0)
-                    stammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, stammBreakTmp(1), stammSachkonten.BEZEICHNUNG, stammBreakTmp(0))
+                    stammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, stammBreakTmp(1), stammSachkonten.BEZEICHNUNG, stammBreakTmp(0))
                     stammSachkonten.KURZBEZ = ""
                     stammSachkonten.BEZEICHNUNG = ""
                 End If
 
                 stammSaldo.SATZART = "B"
-                stammSaldo.MANDANT = faktoren.MandantNeu
-                stammSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                stammSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 stammSaldo.KONTO = stammSachkonten.KONTO
                 stammSaldo.BEZEICHNUNG = CsvZeileSplit(6)
                 stammSaldo.BuKr = "0"
@@ -252,13 +252,13 @@ Public Class AkteDALTETECImport
                 ' Yearly movement is debit minus credit, rounded to two places. Example:
                 ' 1200.50 − 300.25 = 900.25.
                 stammSaldo.JahrBewegung = Math.Round(stammSaldo.JvkzSoll - stammSaldo.JvkZHaben, 2)
-                stammSaldo.Saldo = CsvZeileSplit(13)
+                stammSaldo.EndSaldo = CsvZeileSplit(13)
 
                 ' Routing uses the converted number, not sst_Buchungsklasse. Boundaries: a
                 ' number equal to NeuBisSachkonten goes to the general ledger, and one equal
                 ' to NeuVonKreditoren goes to debtors, because the earlier branch is checked
                 ' first.
-                If CDbl(stammSachkonten.KONTO) <= faktoren.NeuBisSachkonten Then
+                If CDbl(stammSachkonten.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten Then
                     ListeStammSachkonten.Add(stammSachkonten)
                     ListeSaldenSachkonten.Add(stammSaldo)
                     ' Only sub-accounts marked "UK" by UnterkontoSachkontoErmitteln are kept.
@@ -266,14 +266,14 @@ Public Class AkteDALTETECImport
                         ListeStammUnterkonten.Add(stammUnterkonten)
                     End If
                 Else
-                    If CDbl(stammSachkonten.KONTO) >= faktoren.NeuBisSachkonten And CDbl(stammSachkonten.KONTO) <= faktoren.NeuVonKreditoren Then
+                    If CDbl(stammSachkonten.KONTO) >= faktoren.Neu_Skr_Bis_Sachkonten And CDbl(stammSachkonten.KONTO) <= faktoren.Neu_Skr_Von_Kreditoren Then
                         stammPersonenkonten.KONTO = stammSachkonten.KONTO
                         stammPersonenkonten.KURZBEZ = stammSachkonten.KURZBEZ
                         stammPersonenkonten.BEZEICHNUNG = stammSachkonten.BEZEICHNUNG
                         ListeStammDebitoren.Add(stammPersonenkonten)
                         ListeSaldenDebitoren.Add(stammSaldo)
                     Else
-                        If CDbl(stammSachkonten.KONTO) >= faktoren.NeuVonKreditoren Then
+                        If CDbl(stammSachkonten.KONTO) >= faktoren.Neu_Skr_Von_Kreditoren Then
                             stammPersonenkonten.KONTO = stammSachkonten.KONTO
                             stammPersonenkonten.KURZBEZ = stammSachkonten.KURZBEZ
                             stammPersonenkonten.BEZEICHNUNG = stammSachkonten.BEZEICHNUNG
@@ -383,11 +383,11 @@ Public Class AkteDALTETECImport
                         ' "Id" is skipped, not only the header.
                         If CsvCurrentRow(0).Contains("Id") Then Continue Do
                         stammBuchungen.SATZART = "B"
-                        stammBuchungen.MANDANT = faktoren.MandantNeu
+                        stammBuchungen.MANDANT = faktoren.Mandant_Nummer_Neu
                         '-----------------------------------------------------------------------------
                         Dim test = CsvCurrentRow(0)
                         stammBuchungen.AltKonto = Replace(CsvCurrentRow(7), "DIV", "0")
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             stammBuchungen.AltKonto = skipKontenImport.SkipKontoCheck(stammBuchungen.AltKonto)
                             ' With skipping active, a result of "0" drops the whole posting.
                             If stammBuchungen.AltKonto = "0" Then Continue Do
@@ -431,17 +431,17 @@ Public Class AkteDALTETECImport
                         ' class-level buchung, not to stammBuchungen.
                         BelegLinkFinden(ListeBeleglinkOhneErsteZeile)
 
-                        stammBuchungen.KontoTyp(stammBuchungen.AltKonto, faktoren.MultiplikatorPersonenkonten,
-                                                faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren,
-                                                faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren,
-                                                faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                        stammBuchungen.KontoTyp(stammBuchungen.AltKonto, faktoren.Multiplikator_Personenkonten,
+                                                faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren,
+                                                faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren,
+                                                faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
                         stammBuchungen.KontenblattGegenkonto(stammBuchungen.AltGegenkonto, stammBuchungen.BETRAG,
-                                                             faktoren.AltSkrSvSach, faktoren.AltSkrSvSach2,
-                                                             faktoren.AltSkrSvDeb, faktoren.AltSkrSvDeb2,
-                                                             faktoren.AltSkrSvKred, faktoren.AltSkrSvKred2,
-                                                             faktoren.NeuSkrSvSach, faktoren.NeuSkrSvDeb,
-                                                             faktoren.NeuSkrSvKred, faktoren.NeuSkrVerrechnungsKonto)
+                                                             faktoren.Alt_Skr_Sv_Sach, faktoren.Alt_Skr_Sv_Sach2,
+                                                             faktoren.Alt_Skr_Sv_Deb, faktoren.Alt_Skr_Sv_Deb2,
+                                                             faktoren.Alt_Skr_Sv_Kred, faktoren.Alt_Skr_Sv_Kred2,
+                                                             faktoren.Neu_Skr_Sv_Sach, faktoren.Neu_Skr_Sv_Deb,
+                                                             faktoren.Neu_Skr_Sv_Kred, faktoren.Neu_Skr_VerrechnungsKonto)
                         ' Only fiscal months from PeriodeVon to PeriodeBis, inclusive, are
                         ' kept. A non-numeric month throws and goes to the message box.
                         If Convert.ToInt32(stammBuchungen.WjMonat) * 1 >= faktoren.PeriodeVon And Convert.ToInt32(stammBuchungen.WjMonat) * 1 <= faktoren.PeriodeBis Then
@@ -503,7 +503,7 @@ Public Class AkteDALTETECImport
             Try
                 If CsvZeileSplit(0).Contains("ID") Then Continue For
                 stammOffenerPosten.SATZART = "B"
-                stammOffenerPosten.MANDANT = faktoren.MandantNeu
+                stammOffenerPosten.MANDANT = faktoren.Mandant_Nummer_Neu
                 rowFieldStringOffenePosten = CsvZeileSplit(2)
                 stammOffenerPosten.KONTO = krUmleitungImport.KonverterKonto(rowFieldStringOffenePosten,
                                                                  faktoren.KrWechselAktiv)
@@ -512,10 +512,10 @@ Public Class AkteDALTETECImport
                 ' KontenEinlesen scales by MultiplikatorPersonenkonten. For example, "12000"
                 ' times 10 gives 120000, which is then checked against the debtor range and
                 ' then the creditor range.
-                If rowFieldStringOffenePosten * faktoren.AltLaengePersonenkonten >= faktoren.NeuVonDebitoren And rowFieldStringOffenePosten * faktoren.AltLaengePersonenkonten <= faktoren.NeuBisDebitoren Then
+                If rowFieldStringOffenePosten * faktoren.Alt_Skr_Laenge_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren And rowFieldStringOffenePosten * faktoren.Alt_Skr_Laenge_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren Then
                     sst_OpKtoKennzeichen = "D"
                 Else
-                    If rowFieldStringOffenePosten * faktoren.AltLaengePersonenkonten >= faktoren.NeuVonKreditoren And rowFieldStringOffenePosten * faktoren.AltLaengePersonenkonten <= faktoren.NeuBisKreditoren Then
+                    If rowFieldStringOffenePosten * faktoren.Alt_Skr_Laenge_Personenkonten >= faktoren.Neu_Skr_Von_Kreditoren And rowFieldStringOffenePosten * faktoren.Alt_Skr_Laenge_Personenkonten <= faktoren.Neu_Skr_Bis_Kreditoren Then
                         sst_OpKtoKennzeichen = "K"
                     Else
                         sst_OpKtoKennzeichen = "S"
@@ -525,13 +525,13 @@ Public Class AkteDALTETECImport
                 If sst_OpKtoKennzeichen = "S" Then
                     stammOffenerPosten.KontoNummernErweiternOpSachKto(
                                      faktoren.KrWechselAktiv, stammOffenerPosten.KONTO,
-                                     faktoren.MultiplikatorSachkonten)
+                                     faktoren.Multiplikator_Sachkonten)
                     stammOffenerPosten.KONTO = stammOffenerPosten.KONTO
                 Else
                     If sst_OpKtoKennzeichen = "D" Or sst_OpKtoKennzeichen = "K" Then
                         stammOffenerPosten.KontoNummernErweiternOpPersKto(
                                         faktoren.KrWechselAktiv, stammOffenerPosten.KONTO,
-                                        faktoren.MultiplikatorPersonenkonten)
+                                        faktoren.Multiplikator_Personenkonten)
                         stammOffenerPosten.KONTO = stammOffenerPosten.KONTO
                     End If
                 End If
@@ -553,16 +553,16 @@ Public Class AkteDALTETECImport
                 If stammOffenerPosten.BETRAG = 0 Then Continue For
                 ' Items whose converted number falls in none of the three ranges go into no
                 ' per-type list. They still reach ListeOffenePosten below.
-                If CDbl(stammOffenerPosten.KONTO) >= faktoren.NeuVonDebitoren And CDbl(stammOffenerPosten.KONTO) <= faktoren.NeuBisDebitoren Then
-                    stammOffenerPosten.GEGENKONTO = faktoren.NeuSkrVerrechnungOpDebitoren
+                If CDbl(stammOffenerPosten.KONTO) >= faktoren.Neu_Skr_Von_Debitoren And CDbl(stammOffenerPosten.KONTO) <= faktoren.Neu_Skr_Bis_Debitoren Then
+                    stammOffenerPosten.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
                     ListeAddOpDebitoren.Add(stammOffenerPosten)
                 Else
-                    If CDbl(stammOffenerPosten.KONTO) >= faktoren.NeuVonKreditoren And CDbl(stammOffenerPosten.KONTO) <= faktoren.NeuBisKreditoren Then
-                        stammOffenerPosten.GEGENKONTO = faktoren.NeuSkrVerrechnungOpKreditoren
+                    If CDbl(stammOffenerPosten.KONTO) >= faktoren.Neu_Skr_Von_Kreditoren And CDbl(stammOffenerPosten.KONTO) <= faktoren.Neu_Skr_Bis_Kreditoren Then
+                        stammOffenerPosten.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Kreditoren
                         ListeAddOpKreditoren.Add(stammOffenerPosten)
                     Else
-                        If CDbl(stammOffenerPosten.KONTO) >= faktoren.NeuVonSachkonten And CDbl(stammOffenerPosten.KONTO) <= faktoren.NeuBisSachkonten Then
-                            stammOffenerPosten.GEGENKONTO = faktoren.NeuSkrVerrechnungOpSachkonten
+                        If CDbl(stammOffenerPosten.KONTO) >= faktoren.Neu_Skr_Von_Sachkonten And CDbl(stammOffenerPosten.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten Then
+                            stammOffenerPosten.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Sachkonten
                             ListeAddOpSachkonten.Add(stammOffenerPosten)
                         End If
                     End If
@@ -606,13 +606,13 @@ Public Class AkteDALTETECImport
                 ' Only one document source is used, in the priority filesystem, then SBA, then
                 ' Docuware. If none is set, TempBeleglink is stored and BELEGLINK is left as
                 ' it was.
-                If faktoren.DokumenteFilesystem = 1 Then
+                If faktoren.Dokumente_Filesystem = 1 Then
                     BeleglinkFileSystemErmitteln(TempBeleglink)
                     Exit Sub
-                ElseIf faktoren.DokumenteSBA = 1 Then
+                ElseIf faktoren.Dokumente_SBA = 1 Then
                     BeleglinkSbaErmitteln(TempBeleglink)
                     Exit Sub
-                ElseIf faktoren.DokumenteDocuware = 1 Then
+                ElseIf faktoren.Dokumente_Docuware = 1 Then
                     BeleglinkDocuwareErmitteln(TempBeleglink)
                     Exit Sub
                 Else
@@ -625,30 +625,30 @@ Public Class AkteDALTETECImport
     End Sub
 
     Private Sub BeleglinkFileSystemErmitteln(TempBeleglink)
-        PathBelegeOriginal = Path.Combine(PathAkteImport, "Dokumente", faktoren.MandantAlt)
+        PathBelegeOriginal = Path.Combine(PathAkteImport, "Dokumente", faktoren.Mandant_Nummer_Alt)
         ' This trims MandantNeu in the shared faktoren, so the trimmed value is also what
         ' later output uses.
-        faktoren.MandantNeu = Trim(faktoren.MandantNeu)
+        faktoren.Mandant_Nummer_Neu = Trim(faktoren.Mandant_Nummer_Neu)
         buchung.BELEGLINK = TempBeleglink
         ' Every occurrence of MandantAlt is removed, including any inside the file name. After
         ' that all remaining backslashes are dropped, so any subfolder names run together with
         ' the file name.
-        buchung.BELEGLINK = Replace(buchung.BELEGLINK, faktoren.MandantAlt, "").Replace("Dokumente\", "").Replace("\", "")
-        If faktoren.AusgabeFormat = "Addison" Then
-            buchung.BELEGLINK = "file://" & faktoren.PathAddisonDaten & faktoren.MandantNeu & "\Belege\" & buchung.BELEGLINK
-        ElseIf faktoren.AusgabeFormat = "Akte" Then
+        buchung.BELEGLINK = Replace(buchung.BELEGLINK, faktoren.Mandant_Nummer_Alt, "").Replace("Dokumente\", "").Replace("\", "")
+        If faktoren.ZalvoVo = "Addison" Then
+            buchung.BELEGLINK = "file://" & faktoren.PathAddisonDaten & faktoren.Mandant_Nummer_Neu & "\Belege\" & buchung.BELEGLINK
+        ElseIf faktoren.ZalvoVo = "Akte" Then
             buchung.BELEGLINK = buchung.BELEGLINK
         End If
     End Sub
 
     Private Sub BeleglinkSbaErmitteln(TempBeleglink)
-        PathBelegeOriginal = Path.Combine(PathAkteImport, "Dokumente", faktoren.MandantAlt)
-        faktoren.MandantNeu = Trim(faktoren.MandantNeu)
+        PathBelegeOriginal = Path.Combine(PathAkteImport, "Dokumente", faktoren.Mandant_Nummer_Alt)
+        faktoren.Mandant_Nummer_Neu = Trim(faktoren.Mandant_Nummer_Neu)
         buchung.BELEGLINK = TempBeleglink
-        If faktoren.AusgabeFormat = "Addison" Then
-            buchung.BELEGLINK = Replace(buchung.BELEGLINK, faktoren.MandantAlt, "").Replace("Dokumente\", "").Replace("\", "")
-        ElseIf faktoren.AusgabeFormat = "Akte" Then
-            buchung.BELEGLINK = Replace(buchung.BELEGLINK, faktoren.MandantAlt, "").Replace("Dokumente\", "").Replace("\", "")
+        If faktoren.ZalvoVo = "Addison" Then
+            buchung.BELEGLINK = Replace(buchung.BELEGLINK, faktoren.Mandant_Nummer_Alt, "").Replace("Dokumente\", "").Replace("\", "")
+        ElseIf faktoren.ZalvoVo = "Akte" Then
+            buchung.BELEGLINK = Replace(buchung.BELEGLINK, faktoren.Mandant_Nummer_Alt, "").Replace("Dokumente\", "").Replace("\", "")
         End If
     End Sub
 
@@ -662,7 +662,7 @@ Public Class AkteDALTETECImport
     Sub DateienErstellen()
         Dim ausgabe As New TelroVo.Toolbox.Common.Ausgabe.Ausgabe
         'Dokumente kopieren
-        If Directory.Exists(Path.Combine(PathAkteImport, "Dokumente", faktoren.MandantAlt)) Then
+        If Directory.Exists(Path.Combine(PathAkteImport, "Dokumente", faktoren.Mandant_Nummer_Alt)) Then
             buchung.BelegeKopieren(faktoren, ListeOriginalBelege)
         End If
         ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten,

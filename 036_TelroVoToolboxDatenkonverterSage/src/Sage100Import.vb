@@ -102,9 +102,9 @@ Public Class Sage100Import
 
         ' All subdirectories are searched and each matching file is read in turn. BankenEinlesen
         ' clears its table first, so only the last file found remains.
-        For Each KhkBankverbindungEnd As String In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "khkbankverbindungend.csv".ToLower)
+        For Each KhkBankverbindungEnd As String In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "khkbankverbindungend.csv".ToLower)
             dateiSage100AdressenBank = New IO.FileInfo(KhkBankverbindungEnd)
-            If faktoren.ChkDebitoren Or faktoren.ChkKreditoren Then
+            If faktoren.Chk_Debitoren Or faktoren.Chk_Kreditoren Then
                 statusBar.SetTsLabel1("Banken")
                 Application.DoEvents()
                 Dim pfadSageAdressenBank As String
@@ -123,9 +123,9 @@ Public Class Sage100Import
         Next
 
 
-        For Each KhkAdressen As String In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "khkadressen.csv".ToLower)
+        For Each KhkAdressen As String In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "khkadressen.csv".ToLower)
             dateiSage100Adressen = New IO.FileInfo(KhkAdressen)
-            If faktoren.ChkDebitoren Or faktoren.ChkKreditoren Then
+            If faktoren.Chk_Debitoren Or faktoren.Chk_Kreditoren Then
                 statusBar.SetTsLabel1("Adressen")
                 Application.DoEvents()
                 Dim pfadSageAdressen As String
@@ -142,9 +142,9 @@ Public Class Sage100Import
 
         ' Runs only when debtors or creditors are selected. It relies on the address and bank
         ' tables from the two loops above; without them, accounts get no names or bank data.
-        For Each KhkKontokorrent As String In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "khkkontokorrent.csv".ToLower)
+        For Each KhkKontokorrent As String In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "khkkontokorrent.csv".ToLower)
             dateiSage100Kontokorrent = New IO.FileInfo(KhkKontokorrent)
-            If faktoren.ChkDebitoren Or faktoren.ChkKreditoren Then
+            If faktoren.Chk_Debitoren Or faktoren.Chk_Kreditoren Then
                 statusBar.SetTsLabel1("Kontokorrent")
                 Application.DoEvents()
                 Dim pfadSageKontokorrent As String
@@ -159,9 +159,9 @@ Public Class Sage100Import
             End If
         Next
 
-        For Each KhkSachkonten As String In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "khksachkonten.csv".ToLower)
+        For Each KhkSachkonten As String In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "khksachkonten.csv".ToLower)
             dateiSage100Sachkonto = New IO.FileInfo(KhkSachkonten)
-            If faktoren.ChkSachkonten Then
+            If faktoren.Chk_Sachkonten Then
                 statusBar.SetTsLabel1("Konten")
                 Application.DoEvents()
                 Dim pfadSageSachkonto As String
@@ -178,12 +178,12 @@ Public Class Sage100Import
 
         ' Every CSV file is visited once. Select Case True picks the handler by the lower-cased
         ' file name, and all other files are ignored.
-        For Each sDatei As String In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+        For Each sDatei As String In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
             dateiSage100Buchung = New IO.FileInfo(sDatei)
 
             Select Case True
                 Case dateiSage100Buchung.Name.ToLower.Equals("khkbuchungsjournal.csv")
-                    If faktoren.ChkBuchungen Then
+                    If faktoren.Chk_Buchungen Then
                         statusBar.SetTsLabel1("Buchungen")
                         Application.DoEvents()
                         Dim pfadSageBuchung As String
@@ -198,7 +198,7 @@ Public Class Sage100Import
                     End If
 
                 Case dateiSage100Buchung.Name.ToLower.Equals("khkkontenumsatz.csv")
-                    If faktoren.ChkSaldenlisten Then
+                    If faktoren.Chk_Saldenlisten Then
                         statusBar.SetTsLabel1("Saldenlisten")
                         Application.DoEvents()
                         Dim pfadSageSaldenliste As String
@@ -213,7 +213,7 @@ Public Class Sage100Import
                     End If
 
                 Case dateiSage100Buchung.Name.ToLower.Equals("khkophauptsatz.csv")
-                    If faktoren.ChkOpListen Then
+                    If faktoren.Chk_OpListen Then
                         statusBar.SetTsLabel1("Offene Posten")
                         Application.DoEvents()
                         Dim pfadSageOpHauptsaetze As String
@@ -569,8 +569,8 @@ Public Class Sage100Import
                 If Not IsNumeric(AdressID) Then Continue For
 
                 stammPerson.SATZART = "K"
-                stammPerson.MANDANT = faktoren.MandantNeu
-                stammPerson.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammPerson.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammPerson.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ' The D or K marker is removed here; the account kind is read from cells(2).
                 stammPerson.AltKonto = Replace(cells(0), Chr(34), "")
@@ -582,9 +582,9 @@ Public Class Sage100Import
                 ' Example with AltLaengePersonenkonten 5: "D1234" becomes "1234" and then "11234",
                 ' and "K1234" becomes "71234". "D123456" is cut to "12345". Only one digit is ever
                 ' added, so a number two digits short stays short.
-                If laengeAltKonto > faktoren.AltLaengePersonenkonten Then
-                    stammPerson.AltKonto = stammPerson.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
-                ElseIf laengeAltKonto < faktoren.AltLaengePersonenkonten Then
+                If laengeAltKonto > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    stammPerson.AltKonto = stammPerson.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
+                ElseIf laengeAltKonto < faktoren.Alt_Skr_Laenge_Personenkonten Then
                     If SachPer = "D" Then
                         stammPerson.AltKonto = 1 & stammPerson.AltKonto
                     ElseIf SachPer = "K" Then
@@ -603,7 +603,7 @@ Public Class Sage100Import
                 ' open items, or the same account gets different new numbers.
                 stammPerson.KONTO = krUmleitungImport.KonverterKonto(stammPerson.AltKonto, faktoren.KrWechselAktiv)
 
-                stammPerson.KontoNummernErweitern(faktoren.KrWechselAktiv, stammPerson.KONTO, faktoren.MultiplikatorPersonenkonten)
+                stammPerson.KontoNummernErweitern(faktoren.KrWechselAktiv, stammPerson.KONTO, faktoren.Multiplikator_Personenkonten)
                 stammPerson.KURZBEZ = cells(4)
 
                 stammPerson.EuLand = cells(11)
@@ -699,8 +699,8 @@ Public Class Sage100Import
 
                 ' Kontendaten abholen
                 stammKonto.SATZART = "K"
-                stammKonto.MANDANT = faktoren.MandantNeu
-                stammKonto.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammKonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammKonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 'Alt-Konto ermitteln nur als Hilfsmerkmal
                 stammKonto.AltKonto = Replace(cells(0), Chr(34), "")
@@ -709,8 +709,8 @@ Public Class Sage100Import
                 stammKonto.AltKonto = Replace(stammKonto.AltKonto, "S", "")
                 ' altes Konto auf AltLaengeSachkonten formatieren
 
-                If stammKonto.AltKonto.Length > faktoren.AltLaengeSachkonten Then
-                    stammKonto.AltKonto = stammKonto.AltKonto.Substring(0, faktoren.AltLaengeSachkonten)
+                If stammKonto.AltKonto.Length > faktoren.Alt_Skr_Laenge_Sachkonten Then
+                    stammKonto.AltKonto = stammKonto.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                 Else
                     stammKonto.AltKonto = stammKonto.AltKonto
                 End If
@@ -723,7 +723,7 @@ Public Class Sage100Import
                 stammKonto.KONTO = krUmleitungImport.KonverterKonto(stammKonto.AltKonto, faktoren.KrWechselAktiv)
 
                 'Neue Konto Laenge ermitteln inkl. SK-/PK-Kennung
-                stammKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammKonto.KONTO, faktoren.MultiplikatorSachkonten)
+                stammKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammKonto.KONTO, faktoren.Multiplikator_Sachkonten)
 
                 stammKonto.KONTO = stammKonto.KONTO
 
@@ -738,7 +738,7 @@ Public Class Sage100Import
 
                 If ktoUkto.Length = 2 Then
                     stammKonto.KONTO = ktoUkto(0)
-                    stammUktos.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, ktoUkto(1), stammKonto.BEZEICHNUNG, ktoUkto(0))
+                    stammUktos.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, ktoUkto(1), stammKonto.BEZEICHNUNG, ktoUkto(0))
                     stammKonto.KURZBEZ = ""
                     stammKonto.BEZEICHNUNG = ""
                 End If
@@ -833,7 +833,7 @@ Public Class Sage100Import
             Try
 
                 stammBuchung.SATZART = "B"
-                stammBuchung.MANDANT = faktoren.MandantNeu
+                stammBuchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' cells(5) needs at least three comma-separated parts; the third is the fiscal
                 ' month.
                 cellsDatum = Split(cells(5), ",")
@@ -852,7 +852,7 @@ Public Class Sage100Import
                 ' account throws into the row dialog.
                 stammBuchung.AltKonto = CDbl(stammBuchung.AltKonto) * 1
                 ' Grundbuchungen überspringen
-                If faktoren.SkipGrundBuchungen = 1 Then
+                If faktoren.SkipKonten_Buchungen = True Then
                     ' A returned "0" drops the row; any other value replaces AltKonto.
                     stammBuchung.AltKonto = skipKontenImport.SkipKontoCheck(stammBuchung.AltKonto)
                     If stammBuchung.AltKonto = "0" Then
@@ -866,9 +866,9 @@ Public Class Sage100Import
 
                 ' altes Konto formatieren
                 Dim laengeAltKonto = stammBuchung.AltKonto.Length
-                If laengeAltKonto > faktoren.AltLaengePersonenkonten Then
-                    stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
-                ElseIf laengeAltKonto < faktoren.AltLaengePersonenkonten Then
+                If laengeAltKonto > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
+                ElseIf laengeAltKonto < faktoren.Alt_Skr_Laenge_Personenkonten Then
                     If ukonto_konto = "1" Then
                         stammBuchung.AltKonto = 1 & stammBuchung.AltKonto
                         SachPer = "D"
@@ -890,20 +890,20 @@ Public Class Sage100Import
                 Select Case ukonto_konto
                     Case "1"
                         ' ggf. FaktorAltKonto festlegen
-                        If stammBuchung.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                            stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                        If stammBuchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                             SachPer = "D"
                         End If
                     Case "2"
                         ' ggf. FaktorAltKonto festlegen
-                        If stammBuchung.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                            stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                        If stammBuchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                             SachPer = "K"
                         End If
                     Case "3"
                         ' ggf. FaktorAltKonto festlegen
-                        If stammBuchung.AltKonto.Length > faktoren.AltLaengeSachkonten Then
-                            stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.AltLaengeSachkonten)
+                        If stammBuchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Sachkonten Then
+                            stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                             SachPer = "S"
                         End If
                     Case Else
@@ -918,13 +918,13 @@ Public Class Sage100Import
                 Select Case SachPer
                     ' Personenkontonummer faktorisieren
                     Case "D", "K"
-                        stammBuchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, stammBuchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        stammBuchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, stammBuchung.KONTO, faktoren.Multiplikator_Personenkonten)
                     Case "S"
                         ' Sachkontonummer faktorisieren
-                        stammBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, stammBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                        stammBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, stammBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
                     Case Else
                         ' Sachkontonummer faktorisieren
-                        stammBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, stammBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                        stammBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, stammBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
 
                 End Select
 
@@ -951,9 +951,9 @@ Public Class Sage100Import
 
                 ukonto_gegenkonto = cells(9)
                 Dim laengeAltGegenkonto = stammBuchung.AltGegenkonto.Length
-                If laengeAltGegenkonto > faktoren.AltLaengePersonenkonten Then
-                    stammBuchung.AltGegenkonto = stammBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengePersonenkonten)
-                ElseIf laengeAltGegenkonto < faktoren.AltLaengePersonenkonten Then
+                If laengeAltGegenkonto > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    stammBuchung.AltGegenkonto = stammBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
+                ElseIf laengeAltGegenkonto < faktoren.Alt_Skr_Laenge_Personenkonten Then
                     If ukonto_gegenkonto = "1" Then
                         stammBuchung.AltGegenkonto = 1 & stammBuchung.AltGegenkonto
                         SachPer = "D"
@@ -978,31 +978,31 @@ Public Class Sage100Import
                     Case "1"
                         ' ggf. FaktorAltKonto festlegen
                         If IsNumeric(stammBuchung.AltGegenkonto) Then
-                            If stammBuchung.AltGegenkonto.Length > faktoren.AltLaengePersonenkonten Then
-                                stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengePersonenkonten)) * faktoren.MultiplikatorPersonenkonten
+                            If stammBuchung.AltGegenkonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                                stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)) * faktoren.Multiplikator_Personenkonten
                                 SachPer = "D"
                             End If
                         End If
                     Case "2"
                         ' ggf. FaktorAltKonto festlegen
                         If IsNumeric(stammBuchung.AltGegenkonto) Then
-                            If stammBuchung.AltGegenkonto.Length > faktoren.AltLaengePersonenkonten Then
-                                stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengePersonenkonten)) * faktoren.MultiplikatorPersonenkonten
+                            If stammBuchung.AltGegenkonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                                stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)) * faktoren.Multiplikator_Personenkonten
                                 SachPer = "K"
                             End If
                         End If
                     Case "3"
                         ' ggf. FaktorAltKonto festlegen
                         If IsNumeric(stammBuchung.AltGegenkonto) Then
-                            If stammBuchung.AltGegenkonto.Length > faktoren.AltLaengeSachkonten Then
-                                stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                            If stammBuchung.AltGegenkonto.Length > faktoren.Alt_Skr_Laenge_Sachkonten Then
+                                stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                                 SachPer = "S"
                             End If
                         End If
                     Case Else
                         ' Kein Kennzeichen - Korrigieren für Buchungen
                         If IsNumeric(stammBuchung.AltGegenkonto) Then
-                            stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto) * faktoren.MultiplikatorSachkonten
+                            stammBuchung.AltGegenkonto = CDbl(stammBuchung.AltGegenkonto) * faktoren.Multiplikator_Sachkonten
                         Else
                             stammBuchung.AltGegenkonto = stammBuchung.AltGegenkonto
                         End If
@@ -1030,12 +1030,12 @@ Public Class Sage100Import
                 ' Bestimmen berechneter Buchungsbetrag
                 If stammBuchung.BetragSoll <> 0 Then
                     stammBuchung.BETRAG = stammBuchung.BetragSoll
-                    stammBuchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                    stammBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                     stammBuchung.BUCHUNGSSL = "4"
                 Else
                     If stammBuchung.BetragHaben <> 0 Then
                         stammBuchung.BETRAG = stammBuchung.BetragHaben * -1
-                        stammBuchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                        stammBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                         stammBuchung.BUCHUNGSSL = "4"
                     Else
                         If stammBuchung.BetragSaldovortrag <> 0 Then
@@ -1044,11 +1044,11 @@ Public Class Sage100Import
                             ' kind throws here, and kinds other than 1 to 3 leave GEGENKONTO
                             ' unset.
                             If CDbl(ukonto_konto) = 1 Then
-                                stammBuchung.GEGENKONTO = faktoren.NeuSkrSvDeb
+                                stammBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb
                             ElseIf CDbl(ukonto_konto) = 2 Then
-                                stammBuchung.GEGENKONTO = faktoren.NeuSkrSvKred
+                                stammBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred
                             ElseIf CDbl(ukonto_konto) = 3 Then
-                                stammBuchung.GEGENKONTO = faktoren.NeuSkrSvSach
+                                stammBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach
                             End If
                             stammBuchung.BUCHUNGSSL = "7"
                         End If
@@ -1171,9 +1171,9 @@ Public Class Sage100Import
             ' Same rule as for personal accounts: longer numbers are cut to
             ' AltLaengePersonenkonten, and shorter ones get one leading 1 (kind 1) or 7 (kind 2).
             ' Kind 3 and any other kind stay unchanged.
-            If altKontoLaenge > faktoren.AltLaengePersonenkonten Then
-                kontoNummerSaldo = kontoNummerSaldo.Substring(0, faktoren.AltLaengePersonenkonten)
-            ElseIf altKontoLaenge < faktoren.AltLaengePersonenkonten Then
+            If altKontoLaenge > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                kontoNummerSaldo = kontoNummerSaldo.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
+            ElseIf altKontoLaenge < faktoren.Alt_Skr_Laenge_Personenkonten Then
                 If kontoArt = "1" Then
                     kontoNummerSaldo = 1 & kontoNummerSaldo
                 ElseIf kontoArt = "2" Then
@@ -1285,8 +1285,8 @@ Public Class Sage100Import
 
             ' Kontostammdaten werden mit ermittelten Kontonummernkennzeichen gefüllt
             stammSaldo.SATZART = "B"
-            stammSaldo.MANDANT = faktoren.MandantNeu
-            stammSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+            stammSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
+            stammSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
             ' Kontenliste
             Dim kontoKtoSaldo As String = CStr(DtlKontenListeEinfach.Rows(i)(0))
@@ -1390,29 +1390,29 @@ Public Class Sage100Import
             stammSaldo.JvkzSoll = Math.Round((stammSaldo.Soll01 + stammSaldo.Soll02 + stammSaldo.Soll03 + stammSaldo.Soll04 + stammSaldo.Soll05 + stammSaldo.Soll06 + stammSaldo.Soll07 + stammSaldo.Soll08 + stammSaldo.Soll09 + stammSaldo.Soll10 + stammSaldo.Soll11 + stammSaldo.Soll12 + stammSaldo.Soll13 + stammSaldo.Soll14 + stammSaldo.Soll15), 2)
             stammSaldo.JvkZHaben = Math.Round((stammSaldo.Haben01 + stammSaldo.Haben02 + stammSaldo.Haben03 + stammSaldo.Haben04 + stammSaldo.Haben05 + stammSaldo.Haben06 + stammSaldo.Haben07 + stammSaldo.Haben08 + stammSaldo.Haben09 + stammSaldo.Haben10 + stammSaldo.Haben11 + stammSaldo.Haben12 + stammSaldo.Haben13 + stammSaldo.Haben14 + stammSaldo.Haben15), 2)
             stammSaldo.JahrBewegung = Math.Round(stammSaldo.JvkzSoll - stammSaldo.JvkZHaben, 2)
-            stammSaldo.Saldo = Math.Round((stammSaldo.EbSaldo + stammSaldo.JvkzSoll - stammSaldo.JvkZHaben), 2)
+            stammSaldo.EndSaldo = Math.Round((stammSaldo.EbSaldo + stammSaldo.JvkzSoll - stammSaldo.JvkZHaben), 2)
 
             ' Nur Konten mit Eröffnungssaldo oder Saldo übernehmen
-            If (stammSaldo.EbSaldo = 0 And stammSaldo.Saldo = 0) = False Then
+            If (stammSaldo.EbSaldo = 0 And stammSaldo.EndSaldo = 0) = False Then
                 ' The kind decides the list: 3 general ledger, 1 debtor, 2 creditor. Other numeric
                 ' kinds go to no list, and a non-numeric kind throws outside any handler in this
                 ' method.
                 If kontoArtSaldo = 3 Then
-                    stammSaldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, stammSaldo.KONTO, faktoren.MultiplikatorSachkonten)
+                    stammSaldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, stammSaldo.KONTO, faktoren.Multiplikator_Sachkonten)
 
                     stammSaldo.KONTO = stammSaldo.KONTO
 
                     ' In die Liste der Sachkontensalden übergeben
                     Call ListeSaldenSachkonten.Add(stammSaldo)
                 ElseIf kontoArtSaldo = 1 Then
-                    stammSaldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, stammSaldo.KONTO, faktoren.MultiplikatorPersonenkonten)
+                    stammSaldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, stammSaldo.KONTO, faktoren.Multiplikator_Personenkonten)
 
                     stammSaldo.KONTO = stammSaldo.KONTO
 
                     ' In die Liste der Debitorensalden übergeben
                     Call ListeSaldenDebitoren.Add(stammSaldo)
                 ElseIf kontoArtSaldo = 2 Then
-                    stammSaldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, stammSaldo.KONTO, faktoren.MultiplikatorPersonenkonten)
+                    stammSaldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, stammSaldo.KONTO, faktoren.Multiplikator_Personenkonten)
 
                     stammSaldo.KONTO = stammSaldo.KONTO
 
@@ -1488,7 +1488,7 @@ Public Class Sage100Import
             Try
 
                 stammOpMitKto.SATZART = "B"
-                stammOpMitKto.MANDANT = faktoren.MandantNeu
+                stammOpMitKto.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' The booking date is today's date in the current culture's short format.
                 stammOpMitKto.BUCHUNGSDATUMTAG = CStr(DateAndTime.Today)
                 Dim opStatus As String = cells(37)
@@ -1509,9 +1509,9 @@ Public Class Sage100Import
                         stammOpMitKto.AltKonto = Replace(stammOpMitKto.AltKonto, "S", "")
                         Dim laengeAltKonto = stammOpMitKto.AltKonto.Length
                         ' Prüfung für Personenkontonummer aufbereiten
-                        If laengeAltKonto > faktoren.AltLaengePersonenkonten Then
-                            stammOpMitKto.AltKonto = stammOpMitKto.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
-                        ElseIf laengeAltKonto < faktoren.AltLaengePersonenkonten Then
+                        If laengeAltKonto > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            stammOpMitKto.AltKonto = stammOpMitKto.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
+                        ElseIf laengeAltKonto < faktoren.Alt_Skr_Laenge_Personenkonten Then
                             If altKonto = "D" Then
                                 stammOpMitKto.AltKonto = 1 & stammOpMitKto.AltKonto
                             ElseIf altKonto = "K" Then
@@ -1524,9 +1524,9 @@ Public Class Sage100Import
                         ' Neu ermitteln das Konto umsetzen
                         stammOpMitKto.KONTO = krUmleitungImport.KonverterKonto(stammOpMitKto.AltKonto, faktoren.KrWechselAktiv)
                         If altKonto = "D" OrElse altKonto = "K" Then
-                            stammOpMitKto.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, stammOpMitKto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                            stammOpMitKto.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, stammOpMitKto.KONTO, faktoren.Multiplikator_Personenkonten)
                         Else
-                            stammOpMitKto.KontoNummernErweiternOpSachKto(faktoren.KrWechselAktiv, stammOpMitKto.KONTO, faktoren.MultiplikatorSachkonten)
+                            stammOpMitKto.KontoNummernErweiternOpSachKto(faktoren.KrWechselAktiv, stammOpMitKto.KONTO, faktoren.Multiplikator_Sachkonten)
                         End If
                         stammOpMitKto.LfdNummer = cells(1)
                         stammOpMitKto.BELEGDATUM = cells(7)
@@ -1567,17 +1567,17 @@ Public Class Sage100Import
                         ' 30.12.1899 is the OLE Automation date for the value zero.
                         stammOpMitKto.MahnDatum = Replace(cells(45), "30.12.1899", "") ' Leeres Datum entfernen
                         If altKonto = "D" Then
-                            stammOpMitKto.GEGENKONTO = faktoren.NeuSkrVerrechnungOpDebitoren
+                            stammOpMitKto.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
                             stammOpMitKto.BETRAG = stammOpMitKto.BETRAG
                             ' In die Liste der Debitoren-OP übergeben
                             Call ListeAddOpDebitoren.Add(stammOpMitKto)
                         ElseIf altKonto = "K" Then
-                            stammOpMitKto.GEGENKONTO = faktoren.NeuSkrVerrechnungOpKreditoren
+                            stammOpMitKto.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Kreditoren
                             stammOpMitKto.BETRAG = stammOpMitKto.BETRAG * -1
                             ' In die Liste der Kreditoren-OP übergeben
                             Call ListeAddOpKreditoren.Add(stammOpMitKto)
                         Else
-                            stammOpMitKto.GEGENKONTO = faktoren.NeuSkrVerrechnungOpSachkonten
+                            stammOpMitKto.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Sachkonten
                             ' In die Liste der Sachkonten-OP übergeben
                             Call ListeAddOpSachkonten.Add(stammOpMitKto)
                         End If

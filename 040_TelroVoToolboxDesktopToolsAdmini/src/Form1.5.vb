@@ -514,6 +514,7 @@ Partial Public Class Form1
         _ReplaceText = TxtPfadeErsetze.Text
 
         For _Pos = 0 To DgvPfadeExport.RowCount - 1
+            If DgvPfadeExport.Rows(_Pos).IsNewRow Then Exit For
             ' Only column 1 is changed. A start of 1 and a count of -1 replace every occurrence in
             ' the cell.
             DgvPfadeExport.Rows(_Pos).Cells(1).Value = Replace(DgvPfadeExport.Rows(_Pos).Cells(1).Value, _SearchText,

@@ -1,10 +1,12 @@
 // Stand-in for the ADDISON host's COM library addisonbasics (Addison.Connect.ABasic and
 // Addison.Connect.ATools) as far as the DataCube (018 ZalvoVo, 005 Parameter) calls it: the
 // business-object manager with its clients, the licence helper (every feature answers
-// "not licensed") and the destination manager (install paths).
+// "not licensed") and the destination manager (install paths). Clients and users come from the
+// ADDISON stand-in's data file (ConnectDataCubeDaten.cs).
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using Addison.Connect;
 
 namespace Addison.Connect.ABasic
 {
@@ -12,9 +14,12 @@ namespace Addison.Connect.ABasic
     public class AddBOManager
     {
         public static List<IAddMandant> Mandanten { get; } = new List<IAddMandant>();
-        public static string Organisation { get; set; } = string.Empty;
-        public static string Benutzer { get; set; } = string.Empty;
-        public static string Kennwort { get; set; } = string.Empty;
+        public static string Organisation { get; set; } = "ADDISON";
+
+        public AddBOManager()
+        {
+            ConnectDaten.Aktualisieren();
+        }
 
         public int IsOpen { get; private set; }
         public string OrganisationId => IsOpen != 0 ? Organisation : string.Empty;
@@ -23,12 +28,15 @@ namespace Addison.Connect.ABasic
 
         public void ConnectEx(string user, string password)
         {
-            IsOpen = string.Equals(user, Benutzer, StringComparison.OrdinalIgnoreCase) && password == Kennwort ? 1 : 0;
+            ConnectDaten.Aktualisieren();
+            IsOpen = ConnectDaten.Benutzer.Any(b => string.Equals(b.Name, user, StringComparison.OrdinalIgnoreCase) && b.Passwort == password) ? 1 : 0;
         }
 
         public void Connect()
         {
-            IsOpen = Benutzer.Length == 0 ? 1 : 0;
+            // without credentials: the signed-in operating system user
+            ConnectDaten.Aktualisieren();
+            IsOpen = ConnectDaten.Benutzer.Any(b => string.Equals(b.Name, Environment.UserName, StringComparison.OrdinalIgnoreCase)) ? 1 : 0;
         }
 
         public void SetDefaultDB(string section, string folder)

@@ -1,6 +1,7 @@
 // Stand-in for the ADDISON host's COM library afibu (Addison.Connect.AFibu) as far as the DataCube
 // loaders (018 ZalvoVo) call it: fiscal years of a client with their accounts, account sheets
-// (postings), open items, tax keys and payment terms, read from in-memory lists.
+// (postings), open items, tax keys and payment terms; ConnectDataCubeDaten.cs fills the lists from
+// the ADDISON stand-in's data file.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -17,7 +18,7 @@ namespace Addison.Connect.AFibu
         public int MandantenNr { get; private set; }
 
         /// <summary>0 when the client has a fibu project.</summary>
-        public int AttachMandantenNr(int mandantenNr) { MandantenNr = mandantenNr; return Wirtschaftsjahre.ContainsKey(mandantenNr) ? 0 : 1; }
+        public int AttachMandantenNr(int mandantenNr) { ConnectDaten.Aktualisieren(); MandantenNr = mandantenNr; return Wirtschaftsjahre.ContainsKey(mandantenNr) ? 0 : 1; }
 
         private List<RwFibuWJ> Liste => Wirtschaftsjahre.TryGetValue(MandantenNr, out List<RwFibuWJ> liste) ? liste : new List<RwFibuWJ>();
 

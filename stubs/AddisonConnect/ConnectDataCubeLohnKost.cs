@@ -1,7 +1,8 @@
 // Stand-in for the ADDISON host's COM libraries AddisonLohn (Addison.Connect.ALohn) and AKOSTLib
 // (Addison.Connect.AKost) as far as the DataCube loaders (018 ZalvoVo) call them: payroll staff
 // with their versions and movements, wage types, health insurers and processing status; cost
-// circles with their cost centres and the cost-posting export file.
+// circles with their cost centres and the cost-posting export file. Staff and cost centres come
+// from the ADDISON stand-in's data file (ConnectDataCubeDaten.cs).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -22,7 +23,7 @@ namespace Addison.Connect.ALohn
         public int MandantenNr { get; private set; }
         public DateTime Monat { get; private set; }
 
-        public void AttachMandantenNr(int mandantenNr) { MandantenNr = mandantenNr; }
+        public void AttachMandantenNr(int mandantenNr) { Addison.Connect.ConnectDaten.Aktualisieren(); MandantenNr = mandantenNr; }
         /// <summary>Month as "1.M.yyyy".</summary>
         public void SelectMonat(string monat) { DateTime tag = DateTime.Parse(monat, System.Globalization.CultureInfo.GetCultureInfo("de-DE")); Monat = new DateTime(tag.Year, tag.Month, 1); }
 
@@ -122,7 +123,7 @@ namespace Addison.Connect.AKost
         public static Dictionary<int, List<AddKostkreis>> KostkreiseJeMandant { get; } = new Dictionary<int, List<AddKostkreis>>();
 
         public int MandantenNr { get; private set; }
-        public void AttachMandantenNr(int mandantenNr) { MandantenNr = mandantenNr; }
+        public void AttachMandantenNr(int mandantenNr) { Addison.Connect.ConnectDaten.Aktualisieren(); MandantenNr = mandantenNr; }
 
         public AddKostkreis this[int index] => KostkreiseJeMandant.TryGetValue(MandantenNr, out List<AddKostkreis> liste) && index >= 0 && index < liste.Count ? liste[index] : null;
     }

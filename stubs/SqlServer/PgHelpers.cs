@@ -62,7 +62,7 @@ CREATE OR REPLACE FUNCTION standin_name(n text) RETURNS citext LANGUAGE sql STAB
 CREATE OR REPLACE VIEW sys.schemas AS SELECT 1 AS schema_id, 'dbo'::citext AS name;
 CREATE OR REPLACE VIEW sys.tables AS
   SELECT c.oid::integer AS object_id, standin_name(c.relname) AS name, 1 AS schema_id
-  FROM pg_class c JOIN pg_namespace s ON s.oid = c.relnamespace WHERE s.nspname = 'public' AND c.relkind IN ('r', 'p');
+  FROM pg_class c JOIN pg_namespace s ON s.oid = c.relnamespace WHERE s.nspname = 'public' AND c.relkind IN ('r', 'p') AND c.relname NOT LIKE 'standin\_%';
 CREATE OR REPLACE VIEW sys.types AS
   SELECT t.oid::integer AS user_type_id, t.oid::integer AS system_type_id,
     (CASE t.typname WHEN 'varchar' THEN 'varchar' WHEN 'bpchar' THEN 'char' WHEN 'text' THEN 'varchar' WHEN 'int4' THEN 'int'
@@ -92,6 +92,15 @@ CREATE OR REPLACE VIEW sys.indexes AS
 CREATE OR REPLACE VIEW sys.index_columns AS
   SELECT i.indrelid::integer AS object_id, i.indexrelid::integer AS index_id, k.attnum::integer AS column_id, k.ord::smallint AS key_ordinal
   FROM pg_index i CROSS JOIN LATERAL unnest(i.indkey::smallint[]) WITH ORDINALITY AS k(attnum, ord);
+CREATE SCHEMA IF NOT EXISTS standin_information_schema;
+CREATE OR REPLACE VIEW standin_information_schema.tables AS
+  SELECT current_database()::citext AS table_catalog, 'dbo'::citext AS table_schema, standin_name(table_name) AS table_name, table_type::citext AS table_type
+  FROM information_schema.tables WHERE table_schema = 'public' AND table_name NOT LIKE 'standin\_%';
+CREATE OR REPLACE VIEW standin_information_schema.columns AS
+  SELECT current_database()::citext AS table_catalog, 'dbo'::citext AS table_schema, standin_name(table_name) AS table_name,
+    standin_name(column_name) AS column_name, ordinal_position, is_nullable::citext AS is_nullable, data_type::citext AS data_type,
+    character_maximum_length, numeric_precision, numeric_scale
+  FROM information_schema.columns WHERE table_schema = 'public';
 CREATE OR REPLACE VIEW sys.foreign_keys AS
   SELECT c.oid::integer AS object_id, standin_name(c.conname) AS name, c.conrelid::integer AS parent_object_id, c.confrelid::integer AS referenced_object_id,
     false AS is_disabled

@@ -121,7 +121,7 @@ namespace SqlServerStandIn
 
         private static bool StartsHere(Tok t, Tok first, Tok prev, List<Tok> cur)
         {
-            if (prev != null && (prev.Is("ON") || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT") || prev.Is("BEGIN") && !t.Is("END"))) return false;
+            if (prev != null && (prev.Is("ON") && (t.Is("DELETE") || t.Is("UPDATE")) || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT") || prev.Is("BEGIN") && !t.Is("END"))) return false;
             if (t.Is("SET") && (first.Is("UPDATE") || prev.Is("ALTER") || prev.Is("SET") || cur.Any(x => x.Is("ALTER")) && cur.Any(x => x.Is("COLUMN") || x.Is("DATABASE")))) return false;
             if (t.Is("SELECT") && (first.Is("INSERT") || first.Is("IF") || first.Is("CREATE") && cur.Any(x => x.Is("VIEW")))) return false;
             if (t.Is("DROP") && first.Is("ALTER")) return false;
@@ -141,12 +141,12 @@ namespace SqlServerStandIn
             if (w0 == "SET" || w0 == "PRINT" || w0 == "DECLARE" || (w0 == "BEGIN" || w0 == "COMMIT" || w0 == "ROLLBACK")) { st.Kind = Kind.Skip; return st; }
             if (w0 == "USE") { st.Kind = Kind.Use; st.Text = c[1].Text; return st; }
             if (w0 == "SELECT" && c.Count == 2 && c[1].Text.Equals("@@trancount", StringComparison.OrdinalIgnoreCase)) { st.Kind = Kind.TranCount; return st; }
-            if (w0 == "SELECT" && fmtOnly) { st.Kind = Kind.FmtOnly; st.Text = Emit(c.Skip(3).ToList()); return st; }
+            if (w0 == "SELECT" && fmtOnly) { st.Kind = Kind.FmtOnly; st.Text = Emit(Expressions(c.Skip(3).ToList())); return st; }
             if ((w0 == "EXEC" || w0 == "EXECUTE") && c.Any(x => x.Text.StartsWith("sp_tablecollations", StringComparison.OrdinalIgnoreCase))) { st.Kind = Kind.TableCollations; return st; }
             if (w0 == "INSERT" && w1 == "BULK")
             {
                 int open = c.FindIndex(x => x.Text == "(");
-                st.Kind = Kind.InsertBulk; st.Text = Emit(c.Skip(2).Take((open < 0 ? c.Count : open) - 2).ToList()); return st;
+                st.Kind = Kind.InsertBulk; st.Text = Emit(Expressions(c.Skip(2).Take((open < 0 ? c.Count : open) - 2).ToList())); return st;
             }
             if (w0 == "IF")
             {
@@ -223,6 +223,19 @@ namespace SqlServerStandIn
                     {
                         o.Add(new Tok(T.Quoted, parts.Last().Text)); i = j; continue;
                     }
+                }
+                // INFORMATION_SCHEMA.X: views that compare names as SQL Server does, case-insensitively
+                if (t.Is("INFORMATION_SCHEMA") && i + 2 < c.Count && c[i + 1].Text == ".")
+                {
+                    o.Add(new Tok(T.Word, "standin_information_schema")); o.Add(c[i + 1]); o.Add(c[i + 2]); i += 2; continue;
+                }
+                // COUNT is int in SQL Server (callers unbox it as int), bigint in PostgreSQL
+                if (t.Is("COUNT") && i + 1 < c.Count && c[i + 1].Text == "(")
+                {
+                    int close = Close(c, i + 1);
+                    o.AddRange(Tokens("CAST(COUNT(")); o.AddRange(Expressions(c.Skip(i + 2).Take(close - i - 2).ToList())); o.AddRange(Tokens(") AS INTEGER)"));
+                    i = close;
+                    continue;
                 }
                 if (t.Type == T.Quoted) { o.Add(t); continue; }
                 if (t.Is("ISNULL")) { o.Add(new Tok(T.Word, "COALESCE")); continue; }

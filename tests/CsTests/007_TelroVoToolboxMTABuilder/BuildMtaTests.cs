@@ -8,6 +8,7 @@ using TelroVo.Toolbox.MTABuilder;
 using TelroVo.Toolbox.MTABuilder.Daten;
 using TelroVo.Toolbox.MTABuilder.Funktion;
 using Xunit;
+using InventarBewegung = TelroVo.Toolbox.Common.Parameter.InventarBewegung;
 
 /// <summary>
 /// 007: BuildMTA writes the AKTE transfer file (MTA) for one client and fiscal year from the Daten
@@ -81,6 +82,30 @@ public class BuildMtaTests : IDisposable
         Assert.Contains(zeilen, z => z.Trim() == "psZuHaenden=");
         Assert.DoesNotContain(zeilen, z => z.Trim().StartsWith("plSammel="));
         Assert.Contains(zeilen, z => z.Trim() == "psNachname=");
+    }
+
+    [Fact]
+    public void Wirtschaftsgut_Neuzugang_BruttoAusEntwicklung_AbgangOhneAnfangswertEntfaellt()
+    {
+        faktoren.ProviderName = "bab";
+        var stamm = new List<Wirtschaftsgut> { new Wirtschaftsgut { WgId = "7", Inventarnummer = "INV-7", InventarBezeichnung = "Stapler", FibuKonto = 420, Buchungskreis = 0, AKHKBeginnWj = 0 } };
+        var entwicklung = new List<Inventarentwicklung> { new Inventarentwicklung { Inventarnummer = "INV-7", FibuKonto = 420, Akhk_Zugang = 1500 } };
+        var bewegungen = new List<InventarBewegung>
+        {
+            // New acquisition: AhkBetrag is replaced by the year's addition from the development record.
+            new InventarBewegung { WgId = "7", KontoNrNeu = 420, BewegArtNr = "1300", KzIntExt = "E", AhkBetrag = "999", BewegDatum = "01.04.2024", BuchTxt = "Kauf" },
+            // Disposal (2100) of an asset without cost at year start is not exported.
+            new InventarBewegung { WgId = "7", KontoNrNeu = 420, BewegArtNr = "2100", KzIntExt = "E", AhkBetrag = "100", BewegDatum = "01.10.2024", BuchTxt = "Abgang" },
+        };
+
+        Assert.True(Schreibe(() => new BuildMTA("1", mandant, faktoren, stamm, entwicklung, bewegungen,
+            new List<Investitionsabzugsbetrag>(), new List<InvestitionsabzugsbetragInvZuordnung>(), "", Ausgabe, Ausgabe)));
+
+        string[] zeilen = File.ReadAllLines(Path.Combine(Ausgabe, "Wirtschaftsgut_10001_20240101-20241231.mta"), Encoding.GetEncoding("ISO-8859-15"));
+        Assert.Equal(1, zeilen.Count(z => z.Trim() == "[Bewegung]"));
+        Assert.Contains(zeilen, z => z.Trim() == "pbyBewegungsart=1");
+        Assert.Contains(zeilen, z => z.Trim() == "pcBetragBrutto=1500,00");
+        Assert.DoesNotContain(zeilen, z => z.Trim() == "psText=Abgang");
     }
 
     public void Dispose() => Directory.Delete(Ausgabe, true);

@@ -96,6 +96,24 @@ Public Class DatenkonverterAdministrationTests
     End Sub
 
     <Fact>
+    Public Sub Unverschluesselt_SchreibtKlartextNebenDieEinstellungen()
+        Using m As New Meldungen, f As New AdminForm
+            f.Show()
+            Meldungen.Feld(Of CheckBox)(f, "ChkVerschluesseltNein").Checked = True
+            Meldungen.Feld(Of ToolStripButton)(f, "SpeichernToolStripButton").PerformClick()
+        End Using
+        Assert.Equal("1", File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverterFREI.ini"), Encoding.Default)(0))
+        Assert.Equal("4711", File.ReadAllLines(Path.Combine(Config, "Lizenz.txt"), Encoding.Default)(0))
+        ' The Base64 settings the form reads stay readable for the next start.
+        Using m As New Meldungen, f As New AdminForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Empty(m.Texte)
+            Assert.Equal(6, Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Programmordner_AnlegenErstelltStandardOrdner()
         Using m As New Meldungen, f As New AdminForm
             f.Show()
