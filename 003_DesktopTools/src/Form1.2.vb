@@ -828,7 +828,7 @@ Partial Public Class Form1
         array = LblMandantNr.Text.Split("|"c)
 
         LblMandantNr.Text = ""
-        LblMandantNr.Text = array(0)
+        LblMandantNr.Text = Trim(array(0))
 
         LblMandantName.Text = array(1)
         GroupBoxProgramme.Enabled = True

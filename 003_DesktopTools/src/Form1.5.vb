@@ -265,7 +265,7 @@ Partial Public Class Form1
         GrpAusgeziffertKontoVonBis.Enabled = False
         GrpAusgeziffertDatum.Enabled = False
         NeuToolStripButton.Enabled = True
-        DatenabrufeDorrinex()
+        DatenabrufeAddison()
 
         Statistik()
 
@@ -275,7 +275,7 @@ Partial Public Class Form1
         TsProgressBar1.Visible = False
         TsLabel2.Text = TimeOfDay
         TsLabel3.Text = ""
-        ' The confirmation appears only if Abrufart is still 0 after DatenabrufeDorrinex() and
+        ' The confirmation appears only if Abrufart is still 0 after DatenabrufeAddison() and
         ' Statistik().
         If Abrufart = 0 Then
             MessageBox.Show("Daten wurden bereitgestellt.", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -189,7 +189,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
             {
                 theDialog.InitialDirectory = bar_Txt_Datei.EditValue.ToString();
                 // Only the part after '|' filters, so the dialog lists files named
-                // saldenliste.csv. The text before it is just the label.
+                // Saldenliste.csv, the name the Datenkonverter writes. The text before it is just the label.
                 theDialog.Filter = "Saldenliste (Sal*.csv)|saldenliste.csv";
                 if (theDialog.ShowDialog() == DialogResult.OK)
                 {

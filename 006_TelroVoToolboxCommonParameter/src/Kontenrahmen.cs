@@ -1399,7 +1399,7 @@ namespace TelroVo.Toolbox.Common.Parameter
 
                     // The tables ship under the application folder, not PathImport. All rows are
                     // data rows, with no header.
-                    string Pfad = Path.Combine(new string[] {Application.StartupPath, "desktoptoolbox", "Config" ,"KrUmleitung", "Standard"});
+                    string Pfad = Path.Combine(new string[] {Application.StartupPath, "DesktopToolbox", "Config" ,"KrUmleitung", "Standard"});
                     List<string> rows = new List<string>();
                     if (File.Exists(System.IO.Path.Combine(Pfad, file)))
                     {

@@ -117,13 +117,13 @@ namespace TelroVo.Toolbox.Common.Parameter
         public SaveJson Set_Values(SaveJson saveJson)
         {
 
-            if (File.Exists(Path.Combine(ToolboxData, "desktoptoolbox", "konverter.json")))
+            if (File.Exists(Path.Combine(ToolboxData, "DesktopToolbox", "konverter.json")))
             {
                 try
                 {
                     // Encoding.Default is the system ANSI code page on .NET Framework, so the file
                     // is read with the machine's local code page rather than UTF-8.
-                    saveJson=JsonSerializer.Deserialize<SaveJson>(File.ReadAllText(Path.Combine(ToolboxData, "desktoptoolbox", "konverter.json"),Encoding.Default));
+                    saveJson=JsonSerializer.Deserialize<SaveJson>(File.ReadAllText(Path.Combine(ToolboxData, "DesktopToolbox", "konverter.json"),Encoding.Default));
 
                     // The default export folder depends on which executable hosts the AppDomain,
                     // for example "archivkonverter.exe". Under any other host name,

@@ -230,6 +230,14 @@ namespace TelroVo.Toolbox.Common.Parameter
             return sachkonto;
         }
         /// <summary>
+        /// Sets KONTO from BuKonto: kept while a chart change is active, else widened by the
+        /// factor, as Saldo.KontoNummernErweiternSusaSachKto.
+        /// </summary>
+        public void KontoNummernErweitern(bool KrWechselAktiv, long BuKonto, long FaktorLaengeSachkonten)
+        {
+            KONTO = Convert.ToString(KrWechselAktiv ? BuKonto : BuKonto * FaktorLaengeSachkonten);
+        }
+        /// <summary>
         /// Returns "OK" for the next record, or an empty string to abort the preparation.
         /// </summary>
         public object ErrorResult(Exception e, long i)

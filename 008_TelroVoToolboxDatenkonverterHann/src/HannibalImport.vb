@@ -609,9 +609,9 @@ nextRecord:
     ''' </summary>
     Public Sub DateienErstellen()
 
-        Dim AusgabeExtra As New Ausgabe
+        Dim AusgabeExtra As IAusgabe = Factory.GetAusgabe(faktoren.ZalvoVo)
 
-        AusgabeExtra.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        AusgabeExtra.DoExport(faktoren, New Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of Wirtschaftsgut), New List(Of Inventarentwicklung), New List(Of InventarBewegung), New List(Of Investitionsabzugsbetrag), New List(Of InvestitionsabzugsbetragInvZuordnung), New List(Of InvAhkAbzInv), New List(Of Mandantenstamm))
 
     End Sub
 

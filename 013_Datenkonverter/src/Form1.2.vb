@@ -350,11 +350,11 @@ Partial Public Class Form1
 
                 ' The string is compared numerically, so 0, 1 and 2 map straight to the combo
                 ' index. A value that cannot be read as a number throws into the caller's Catch.
-                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = 0 Then
+                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "0" Then
                     CbxVersteuerungsArt.SelectedIndex = 0
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = 1 Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "1" Then
                     CbxVersteuerungsArt.SelectedIndex = 1
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = 2 Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "2" Then
                     CbxVersteuerungsArt.SelectedIndex = 2
                 ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "" Then
                     CbxVersteuerungsArt.SelectedIndex = 2
@@ -371,11 +371,11 @@ Partial Public Class Form1
             If Not String.IsNullOrEmpty(thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum) Then
 
                 ' Same mapping as VersteuerungsArt: 0, 1 and 2 select the matching combo index.
-                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = 0 Then
+                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "0" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 0
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = 1 Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "1" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 1
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = 2 Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "2" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 2
                 ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 2

@@ -30,7 +30,7 @@ Public Class BeosImport
     ''' Holds debtor and creditor open items together. It is only handed out through
     ''' DateienErstellen.
     ''' </summary>
-    Private ListeOffenePosten As New List(Of OffenerPosten)
+    Public ListeOffenePosten As New List(Of OffenerPosten)
 
 #End Region
 
@@ -676,7 +676,7 @@ Public Class BeosImport
                 Buchung.KontoTyp(Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
                 ' KontenblattGegenkonto is given BETRAG, so it must stay after the amount is
                 ' set.
-                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, faktoren.Alt_Skr_Sv_Sach, faktoren.Alt_Skr_Sv_Sach2, faktoren.Alt_Skr_Sv_Deb, faktoren.Alt_Skr_Sv_Deb2, faktoren.Alt_Skr_Sv_Kred, faktoren.Alt_Skr_Sv_Kred2, faktoren.Neu_Skr_Sv_Sach, faktoren.Neu_Skr_Sv_Deb, faktoren.Neu_Skr_Sv_Kred, faktoren.Neu_Skr_VerrechnungsKonto)
+                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, faktoren)
 
                 ' Only postings whose month lies within PeriodeVon to PeriodeBis, both ends
                 ' inclusive, are kept. Others are dropped without a message. A non-numeric
@@ -1310,8 +1310,8 @@ Public Class BeosImport
     ''' replace the list objects. Open items are passed as the combined ListeOffenePosten.
     ''' </summary>
     Public Sub DateienErstellen()
-        Dim Ausgabe As New Ausgabe
-        Ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim Ausgabe As IAusgabe = Factory.GetAusgabe(faktoren.ZalvoVo)
+        Ausgabe.DoExport(faktoren, New Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of Wirtschaftsgut), New List(Of Inventarentwicklung), New List(Of InventarBewegung), New List(Of Investitionsabzugsbetrag), New List(Of InvestitionsabzugsbetragInvZuordnung), New List(Of InvAhkAbzInv), New List(Of Mandantenstamm))
     End Sub
 
 #End Region

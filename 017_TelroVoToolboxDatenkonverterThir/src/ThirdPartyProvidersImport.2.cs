@@ -97,27 +97,27 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                // #region case "Agenda"
-                // case "agenda":
-                // case "Agenda":
+                #region case "Agenda"
+                case "agenda":
+                case "Agenda":
 
-                    // Agenda agenda = new Agenda();
-                    // agenda.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    Agenda agenda = new Agenda();
+                    agenda.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    // break;
-                // #endregion
+                    break;
+                #endregion
 
-                // #region case "Beos"
-                // // The AS400 display names map to the same readers as their short keys, so "beos"
-                // // and "AS400-Beos" read data the same way.
-                // case "beos":
-                // case "AS400-Beos":
+                #region case "Beos"
+                // The AS400 display names map to the same readers as their short keys, so "beos"
+                // and "AS400-Beos" read data the same way.
+                case "beos":
+                case "AS400-Beos":
 
-                    // Beos beos = new Beos();
-                    // beos.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    Beos beos = new Beos();
+                    beos.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    // break;
-                // #endregion
+                    break;
+                #endregion
 
                 #region case "kaps2"
                 // "kaps2" and "AS400-Kaps2" use a separate reader from "kaps". Each key maps to
@@ -246,19 +246,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                // #region case "aktesbs"
-                // // Several unrelated display names share the AkteDaltetec reader. Changing that reader
-                // // affects all of them.
-                // case "aktesbs":
-                // case "cs:Plus":
-                // case "tse:nit":
-                // case "ADDISON DALTETEC Rewe":
+                #region case "aktesbs"
+                // Several unrelated display names share the AkteDaltetec reader. Changing that reader
+                // affects all of them.
+                case "aktesbs":
+                case "cs:Plus":
+                case "tse:nit":
+                case "ADDISON DALTETEC Rewe":
 
-                    // AkteDaltetec akteDaltetec = new AkteDaltetec();
-                    // akteDaltetec.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    AkteDaltetec akteDaltetec = new AkteDaltetec();
+                    akteDaltetec.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    // break;
-                // #endregion
+                    break;
+                #endregion
 
                 #region case "cssfixfibu"
                 case "cssfixfibu":
@@ -385,13 +385,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                // #region case "hannibal"
-                // case "hannibal":
-                // case "Hannibal":
-                    // Hannibal hannibal = new Hannibal();
-                    // hannibal.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
-                    // break;
-                // #endregion
+                #region case "hannibal"
+                case "hannibal":
+                case "Hannibal":
+                    Hannibal hannibal = new Hannibal();
+                    hannibal.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    break;
+                #endregion
 
                 #region case "hscfinanzplus"
                 case "hscfinanzplus":
@@ -690,15 +690,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     break;
                 #endregion
 
-                // #region case "Sage100"
-                // case "sage100":
-                // case "Sage100":
+                #region case "Sage100"
+                case "sage100":
+                case "Sage100":
 
-                    // Sage100 sage100 = new Sage100();
-                    // sage100.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
+                    Sage100 sage100 = new Sage100();
+                    sage100.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
 
-                    // break;
-                // #endregion
+                    break;
+                #endregion
 
                 #region case "sagenewclassic"
 

@@ -67,11 +67,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Providers.Add(new Adata());
             Providers.Add(new Addison());
             Providers.Add(new Adnova());
-            // Providers.Add(new Agenda());
-            // Providers.Add(new AkteDaltetec());
+            Providers.Add(new Agenda());
+            Providers.Add(new AkteDaltetec());
             Providers.Add(new Bab());
             Providers.Add(new BauAv());
-            // Providers.Add(new Beos());
+            Providers.Add(new Beos());
             Providers.Add(new Bmd());
             Providers.Add(new Brzbau());
             Providers.Add(new BueroEasy());
@@ -87,7 +87,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Providers.Add(new FibuNet());
             Providers.Add(new Gdi());
             Providers.Add(new Gsd());
-            // Providers.Add(new Hannibal());
+            Providers.Add(new Hannibal());
             Providers.Add(new HscFinanzPlus());
             Providers.Add(new Inform());
             Providers.Add(new Integra());
@@ -114,7 +114,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Providers.Add(new Parity());
             Providers.Add(new Powerbird());
             Providers.Add(new Sage50());
-            // Providers.Add(new Sage100());
+            Providers.Add(new Sage100());
             Providers.Add(new SageNewClassic());
             Providers.Add(new SapR3());
             Providers.Add(new Schilling());
@@ -292,8 +292,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Torderel dv = new Torderel();
             dv.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
 
-            // Agenda ag = new Agenda();
-            // ag.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
+            Agenda ag = new Agenda();
+            ag.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
 
             Eurodata ed = new Eurodata();
             ed.MandantenAlleEinlesen(this, parameterImport, faktoren, Path_Import_Archiv);
@@ -335,12 +335,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Adnova":
                     tpp = new Adnova();
                     break;
-                // case "Agenda":
-                    // tpp = new Agenda();
-                    // break;
-                // case "AS400-Beos":
-                    // tpp = new Beos();
-                    // break;
+                case "Agenda":
+                    tpp = new Agenda();
+                    break;
+                case "AS400-Beos":
+                    tpp = new Beos();
+                    break;
                 case "AS400-Kaps2":
                     tpp = new Kaps2();
                     break;
@@ -378,11 +378,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "CSB-System":
                     tpp = new CsbSystem();
                     break;
-                // case "cs:Plus":
-                // case "tse:nit":
-                // case "ADDISON DALTETEC Rewe":
-                    // tpp = new AkteDaltetec();
-                    // break;
+                case "cs:Plus":
+                case "tse:nit":
+                case "ADDISON DALTETEC Rewe":
+                    tpp = new AkteDaltetec();
+                    break;
                 case "CssFixFibu":
                     tpp = new CssFixFibu();
                     break;
@@ -422,9 +422,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "GSD":
                     tpp = new Gsd();
                     break;
-                // case "Hannibal":
-                    // tpp = new Hannibal();
-                    // break;
+                case "Hannibal":
+                    tpp = new Hannibal();
+                    break;
                 case "HSC-FinanzPlus":
                     tpp = new HscFinanzPlus();
                     break;
@@ -514,9 +514,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Sage50":
                     tpp = new Sage50();
                     break;
-                // case "Sage100":
-                    // tpp = new Sage100();
-                    // break;
+                case "Sage100":
+                    tpp = new Sage100();
+                    break;
                 case "Sage - New Classic":
                 case "Sage - Classic Line":
                     tpp = new SageNewClassic();

@@ -141,6 +141,7 @@ Public Class AgendaImport
                         ValueMandantenstamm.Ort = DataSplit(31)
                         ValueMandantenstamm.SteuerNummer = DataSplit(34)
                         ValueMandantenstamm.UstID = DataSplit(35)
+                        ValueMandantenstamm.PathOriginalFibu = Path.GetDirectoryName(FoundFile)
 
                         ListMandantenstamm.Add(ValueMandantenstamm)
 
@@ -865,12 +866,7 @@ Public Class AgendaImport
                                 faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren,
                                 faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
-                        ValueBuchungen.KontenblattGegenkonto(ValueBuchungen.AltGegenkonto, ValueBuchungen.BETRAG,
-                                    faktoren.Alt_Skr_Sv_Sach, faktoren.Alt_Skr_Sv_Sach2,
-                                    faktoren.Alt_Skr_Sv_Deb, faktoren.Alt_Skr_Sv_Deb2,
-                                    faktoren.Alt_Skr_Sv_Kred, faktoren.Alt_Skr_Sv_Kred2,
-                                    faktoren.Neu_Skr_Sv_Sach, faktoren.Neu_Skr_Sv_Deb, faktoren.Neu_Skr_Sv_Kred,
-                                    faktoren.Neu_Skr_VerrechnungsKonto)
+                        ValueBuchungen.KontenblattGegenkonto(ValueBuchungen.AltGegenkonto, ValueBuchungen.BETRAG, faktoren)
 
                         ' Only bookings whose period lies within PeriodeVon..PeriodeBis, both
                         ' inclusive, are kept. Other rows are read but dropped.
@@ -1267,8 +1263,8 @@ Public Class AgendaImport
     ''' </summary>
     Public Sub DateienErstellen()
 
-        Dim Ausgabe As New Ausgabe
-        Ausgabe.DateienErstellen(faktoren,
+        Dim Ausgabe As IAusgabe = Factory.GetAusgabe(faktoren.ZalvoVo)
+        Ausgabe.DoExport(faktoren, New Kontenrahmen,
                                  ListeStammSachkonten,
                                  ListeStammUnterkonten,
                                  ListeStammDebitoren,
@@ -1277,7 +1273,7 @@ Public Class AgendaImport
                                  ListeSaldenDebitoren,
                                  ListeSaldenKreditoren,
                                  ListeSaldenSachkonten,
-                                 ListeOffenePosten)
+                                 ListeOffenePosten, New List(Of Wirtschaftsgut), New List(Of Inventarentwicklung), New List(Of InventarBewegung), New List(Of Investitionsabzugsbetrag), New List(Of InvestitionsabzugsbetragInvZuordnung), New List(Of InvAhkAbzInv), New List(Of Mandantenstamm))
 
     End Sub
 

@@ -15,7 +15,7 @@ Public Class AkteDALTETECImport
     Dim faktoren As New Parameter.Faktoren
     Dim buchung As New Parameter.Buchung
 
-    Dim ListeOriginalBelege As New List(Of String)
+    Public ListeOriginalBelege As New List(Of String)
 
     Public ListeStammDebitoren As New List(Of Parameter.Personenkonto)
     Public ListeStammKreditoren As New List(Of Parameter.Personenkonto)
@@ -28,7 +28,7 @@ Public Class AkteDALTETECImport
     Public ListeAddOpDebitoren As New List(Of Parameter.OffenerPosten)
     Public ListeAddOpKreditoren As New List(Of Parameter.OffenerPosten)
     Public ListeAddOpSachkonten As New List(Of Parameter.OffenerPosten)
-    Dim ListeOffenePosten As New List(Of Parameter.OffenerPosten)
+    Public ListeOffenePosten As New List(Of Parameter.OffenerPosten)
 
     Dim PathAkteImport As String = ""
     Public PathBelegeOriginal As String = ""
@@ -436,12 +436,7 @@ Public Class AkteDALTETECImport
                                                 faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren,
                                                 faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
-                        stammBuchungen.KontenblattGegenkonto(stammBuchungen.AltGegenkonto, stammBuchungen.BETRAG,
-                                                             faktoren.Alt_Skr_Sv_Sach, faktoren.Alt_Skr_Sv_Sach2,
-                                                             faktoren.Alt_Skr_Sv_Deb, faktoren.Alt_Skr_Sv_Deb2,
-                                                             faktoren.Alt_Skr_Sv_Kred, faktoren.Alt_Skr_Sv_Kred2,
-                                                             faktoren.Neu_Skr_Sv_Sach, faktoren.Neu_Skr_Sv_Deb,
-                                                             faktoren.Neu_Skr_Sv_Kred, faktoren.Neu_Skr_VerrechnungsKonto)
+                        stammBuchungen.KontenblattGegenkonto(stammBuchungen.AltGegenkonto, stammBuchungen.BETRAG, faktoren)
                         ' Only fiscal months from PeriodeVon to PeriodeBis, inclusive, are
                         ' kept. A non-numeric month throws and goes to the message box.
                         If Convert.ToInt32(stammBuchungen.WjMonat) * 1 >= faktoren.PeriodeVon And Convert.ToInt32(stammBuchungen.WjMonat) * 1 <= faktoren.PeriodeBis Then
@@ -660,14 +655,14 @@ Public Class AkteDALTETECImport
     ''' copied files are the list taken from the last journal's folder.
     ''' </summary>
     Sub DateienErstellen()
-        Dim ausgabe As New TelroVo.Toolbox.Common.Ausgabe.Ausgabe
+        Dim ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
         'Dokumente kopieren
         If Directory.Exists(Path.Combine(PathAkteImport, "Dokumente", faktoren.Mandant_Nummer_Alt)) Then
             buchung.BelegeKopieren(faktoren, ListeOriginalBelege)
         End If
-        ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten,
+        ausgabe.DoExport(faktoren, New Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten,
                                  ListeStammDebitoren, ListeStammKreditoren, ListeBuchung,
                                  ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten,
-                                 ListeOffenePosten)
+                                 ListeOffenePosten, New List(Of Parameter.Wirtschaftsgut), New List(Of Parameter.Inventarentwicklung), New List(Of Parameter.InventarBewegung), New List(Of Parameter.Investitionsabzugsbetrag), New List(Of Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of Parameter.InvAhkAbzInv), New List(Of Parameter.Mandantenstamm))
     End Sub
 End Class

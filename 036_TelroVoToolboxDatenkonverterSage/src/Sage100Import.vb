@@ -53,7 +53,7 @@ Public Class Sage100Import
     Public ListeAddOpDebitoren As New List(Of Common.Parameter.OffenerPosten)
     Public ListeAddOpKreditoren As New List(Of Common.Parameter.OffenerPosten)
     Public ListeAddOpSachkonten As New List(Of Common.Parameter.OffenerPosten)
-    Private ListeOffenePosten As New List(Of Common.Parameter.OffenerPosten)
+    Public ListeOffenePosten As New List(Of Common.Parameter.OffenerPosten)
 
 #End Region
 
@@ -1701,8 +1701,8 @@ Public Class Sage100Import
     ''' split by kind are not passed.
     ''' </summary>
     Public Sub DateienErstellen()
-        Dim objausgabe As New Ausgabe
-        objausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim objausgabe As IAusgabe = Factory.GetAusgabe(faktoren.ZalvoVo)
+        objausgabe.DoExport(faktoren, New Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of Wirtschaftsgut), New List(Of Inventarentwicklung), New List(Of InventarBewegung), New List(Of Investitionsabzugsbetrag), New List(Of InvestitionsabzugsbetragInvZuordnung), New List(Of InvAhkAbzInv), New List(Of Mandantenstamm))
     End Sub
 
 End Class

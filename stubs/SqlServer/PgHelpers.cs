@@ -1,7 +1,8 @@
 // Stand-in for Microsoft SQL Server: what SQL Server has built in and PostgreSQL lacks, installed
-// once per database: "+" on strings, bit/string = integer comparisons, OBJECT_ID, DB_ID,
-// GETDATE, LEN, a table for CREATE PROCEDURE texts, a table of names as written (SQL Server
-// keeps the case of names, PostgreSQL folds them) and the sys.* catalog views the suite reads.
+// once per database: "+" on strings, bit/string = integer comparisons, the type names tinyint and
+// datetime(2), OBJECT_ID, DB_ID, GETDATE, LEN, IS_SRVROLEMEMBER, a table for CREATE PROCEDURE
+// texts, a table of names as written (SQL Server keeps the case of names, PostgreSQL folds them)
+// and the sys.* / INFORMATION_SCHEMA views the suite reads.
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
@@ -54,6 +55,8 @@ CREATE OR REPLACE FUNCTION object_id(n text, t text DEFAULT NULL) RETURNS intege
     (SELECT -1 FROM standin_procedures p WHERE p.name = standin_simple_name(n) AND (t IS NULL OR upper(t) = 'P'))) $f$;
 CREATE OR REPLACE FUNCTION db_id(n text) RETURNS integer LANGUAGE sql STABLE AS
   $f$ SELECT oid::integer FROM pg_database WHERE datname = lower(n) $f$;
+CREATE OR REPLACE FUNCTION is_srvrolemember(r text) RETURNS integer LANGUAGE sql STABLE AS
+  $f$ SELECT CASE WHEN lower(r) = 'sysadmin' THEN (SELECT rolsuper::integer FROM pg_roles WHERE rolname = current_user) ELSE 0 END $f$;
 CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE AS 'SELECT localtimestamp';
 CREATE OR REPLACE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 CREATE SCHEMA IF NOT EXISTS sys;
@@ -171,28 +174,35 @@ CREATE OR REPLACE VIEW sys.foreign_keys AS
             });
         }
 
-        public static void Learn(NpgsqlConnection pg, string db, List<string> identifiers)
+        public static void Learn(NpgsqlConnection pg, string db, List<string> identifiers, List<string> columns)
         {
             var d = Load(pg, db);
+            var names = new List<KeyValuePair<string, string>>();
             foreach (var n in identifiers.Distinct())
+                if (!Keywords.Contains(n.ToLowerInvariant())) names.Add(new KeyValuePair<string, string>(n.ToLowerInvariant(), n));
+            // table.column keys: the same name may be written differently in two tables
+            foreach (var tc in columns)
+                names.Add(new KeyValuePair<string, string>(tc.ToLowerInvariant(), tc.Substring(tc.IndexOf('.') + 1)));
+            foreach (var kv in names)
             {
-                string l = n.ToLowerInvariant();
-                if (l == n || Keywords.Contains(l) || (d.TryGetValue(l, out string had) && had == n)) continue;
+                if (kv.Key == kv.Value || (d.TryGetValue(kv.Key, out string had) && had == kv.Value)) continue;
                 using (var cmd = new NpgsqlCommand("INSERT INTO standin_names (lower, name) VALUES (@l, @n) ON CONFLICT (lower) DO UPDATE SET name = EXCLUDED.name", pg))
                 {
-                    cmd.Parameters.AddWithValue("l", l); cmd.Parameters.AddWithValue("n", n);
+                    cmd.Parameters.AddWithValue("l", kv.Key); cmd.Parameters.AddWithValue("n", kv.Value);
                     cmd.ExecuteNonQuery();
                 }
-                d[l] = n;
+                d[kv.Key] = kv.Value;
             }
         }
 
-        public static string Restore(string name, List<string> identifiers, string db)
+        public static string Restore(string name, List<string> identifiers, string db, string table = null)
         {
             if (name == "?column?") return "";
             string own = identifiers.LastOrDefault(x => x.Equals(name, StringComparison.OrdinalIgnoreCase));
             if (own != null) return own;
-            return ByDb.TryGetValue(db.ToLowerInvariant(), out var d) && d.TryGetValue(name, out string n) ? n : name;
+            if (!ByDb.TryGetValue(db.ToLowerInvariant(), out var d)) return name;
+            if (table != null && d.TryGetValue(table.Trim('"').ToLowerInvariant() + "." + name, out string tn)) return tn;
+            return d.TryGetValue(name, out string n) ? n : name;
         }
 
         public static void Ensure(NpgsqlConnection pg, string db) => Load(pg, db);

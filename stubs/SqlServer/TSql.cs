@@ -27,6 +27,8 @@ namespace SqlServerStandIn
             public string Params = "", Body0 = "";
             public List<KeyValuePair<string, string>> Args = new List<KeyValuePair<string, string>>();
             public List<string> Identifiers = new List<string>();
+            /// <summary>table.column names as a CREATE/ALTER TABLE or sp_rename writes them</summary>
+            public List<string> Columns = new List<string>();
         }
 
         private enum T { Word, Quoted, Str, Num, Param, Sym, Space }
@@ -166,6 +168,7 @@ namespace SqlServerStandIn
                         ? "ALTER TABLE " + Ident(parts[0]) + " RENAME COLUMN " + Ident(parts[1]) + " TO " + Ident(to)
                         : "ALTER TABLE " + Ident(parts[0]) + " RENAME TO " + Ident(to);
                     st.IsDdl = true; st.Identifiers.Add(to);
+                    if (column) st.Columns.Add(parts[0] + "." + to);
                     return st;
                 }
                 st.Kind = Kind.Exec; st.Text = LastPart(c.Skip(1).TakeWhile((x, i) => i == 0 || x.Text == "." || x.Type == T.Word || x.Type == T.Quoted).ToList());
@@ -199,6 +202,7 @@ namespace SqlServerStandIn
 
             st.IsDdl = w0 == "CREATE" || w0 == "ALTER";
             st.Counts = w0 == "INSERT" || w0 == "UPDATE" || w0 == "DELETE";
+            if (w0 == "CREATE" && w1 == "TABLE" || w0 == "ALTER" && w1 == "TABLE" && c.Count > 3 && c[3].Is("ADD")) st.Columns = DefinedColumns(c);
             var toks = Expressions(c);
             if (w0 == "CREATE" && (w1 == "TABLE" || c.Take(4).Any(x => x.Is("INDEX")))) toks = TableOptions(toks);
             if (w0 == "ALTER" && w1 == "TABLE") toks = AlterTable(toks);
@@ -369,6 +373,25 @@ namespace SqlServerStandIn
                 return o;
             }
             return head.Concat(TableOptions(rest)).ToList();
+        }
+
+        /// <summary>table.column for each column that CREATE TABLE t (...) or ALTER TABLE t ADD ... defines.</summary>
+        private static List<string> DefinedColumns(List<Tok> c)
+        {
+            var names = new List<string>();
+            bool create = c[0].Is("CREATE");
+            int open = create ? c.FindIndex(x => x.Text == "(" && x.Type == T.Sym) : 3;
+            if (open < 0) return names;
+            string table = LastPart(c.Skip(2).Take(open - 2).ToList());
+            var body = create ? c.Skip(open + 1).Take(Close(c, open) - open - 1).ToList() : c.Skip(4).ToList();
+            foreach (var item in SplitTop(body))
+            {
+                var first = item.FirstOrDefault();
+                if (first == null || first.Type != T.Word && first.Type != T.Quoted) continue;
+                if (first.Type == T.Word && Regex.IsMatch(first.Text, "^(CONSTRAINT|PRIMARY|FOREIGN|UNIQUE|CHECK|INDEX)$", RegexOptions.IgnoreCase)) continue;
+                names.Add(table + "." + first.Text);
+            }
+            return names;
         }
 
         // ---- helpers ----

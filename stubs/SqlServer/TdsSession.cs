@@ -10,6 +10,7 @@ using System.IO;
 using System.Linq;
 using System.Net.Sockets;
 using System.Text;
+using System.Text.RegularExpressions;
 using Npgsql;
 
 namespace SqlServerStandIn
@@ -311,7 +312,7 @@ namespace SqlServerStandIn
                     using (var rd = cmd.ExecuteReader())
                     {
                         var cols = Columns(rd, new List<object[]>(), true);
-                        foreach (var c in cols) c.Name = Names.Restore(c.Name, new List<string>(), _database);
+                        foreach (var c in cols) c.Name = Names.Restore(c.Name, new List<string>(), _database, st.Text);
                         _bulkColumns = cols;
                         WriteResult(w, cols, new List<object[]>());
                     }
@@ -405,7 +406,7 @@ namespace SqlServerStandIn
                         Tds.Done(w, doneToken, (ushort)(n >= 0 && st.Counts ? 0x11 : 0x01), 0, Math.Max(n, 0));
                     }
                 }
-                if (st.IsDdl) Names.Learn(_pg, _database, st.Identifiers);
+                if (st.IsDdl) Names.Learn(_pg, _database, st.Identifiers, st.Columns);
                 return 0;
             });
         }
@@ -473,14 +474,18 @@ namespace SqlServerStandIn
         /// <summary>The TDS column of each PostgreSQL result column.</summary>
         private static List<TdsColumn> Columns(NpgsqlDataReader rd, List<object[]> rows, bool table)
         {
-            var schema = rd.GetColumnSchema();
+            // a table's columns (SqlBulkCopy's FMTONLY query) with their nullability; else the
+            // row description alone, which needs no catalog query
+            var schema = table ? rd.GetColumnSchema() : null;
             var list = new List<TdsColumn>();
             for (int i = 0; i < rd.FieldCount; i++)
             {
-                var s = schema[i];
-                var c = new TdsColumn { Name = rd.GetName(i), Nullable = s.AllowDBNull ?? true };
-                string t = rd.GetDataTypeName(i);
-                int p = t.IndexOf('('); if (p > 0) t = t.Substring(0, p);
+                var c = new TdsColumn { Name = rd.GetName(i), Nullable = schema?[i].AllowDBNull ?? true };
+                string full = rd.GetDataTypeName(i);
+                var mod = Regex.Match(full, @"\(([0-9]+)(?:,\s*([0-9]+))?\)");
+                int size = mod.Success ? int.Parse(mod.Groups[1].Value) : -1;
+                int scale2 = mod.Success && mod.Groups[2].Success ? int.Parse(mod.Groups[2].Value) : 0;
+                string t = Regex.Replace(full, @"\([^)]*\)", "").Trim();
                 switch (t)
                 {
                     case "smallint": c.Type = Tds.INTN; c.Length = 2; break;
@@ -491,7 +496,7 @@ namespace SqlServerStandIn
                     case "double precision": c.Type = Tds.FLTN; c.Length = 8; break;
                     case "numeric":
                         c.Type = Tds.DECIMALN;
-                        if (s.NumericPrecision > 0) { c.Precision = (byte)s.NumericPrecision; c.Scale = (byte)(s.NumericScale ?? 0); }
+                        if (size > 0) { c.Precision = (byte)size; c.Scale = (byte)scale2; }
                         else
                         {
                             int scale = rows.Select(r => r[i]).OfType<decimal>().Select(d => (int)((decimal.GetBits(d)[3] >> 16) & 0xFF)).DefaultIfEmpty(0).Max();
@@ -507,7 +512,6 @@ namespace SqlServerStandIn
                         break;
                     default:
                         c.Type = Tds.NVARCHAR;
-                        int size = s.ColumnSize ?? -1;
                         if (size > 0 && size <= 4000) c.Length = size * 2;
                         else if (!table && rows.All(r => !(r[i] is string x) || x.Length <= 4000)) c.Length = 8000;
                         else c.Length = 0xFFFF;

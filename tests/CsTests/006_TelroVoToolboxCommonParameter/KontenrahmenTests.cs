@@ -15,8 +15,8 @@ public class KontenrahmenTests : IDisposable
 {
     private readonly string Arbeit = Path.Combine(Path.GetTempPath(), "CsTests006_" + Guid.NewGuid().ToString("N"));
     private readonly string Import;
-    // The standard tables ship beside the program: Application.StartupPath\desktoptoolbox\Config\KrUmleitung\Standard.
-    private readonly string StandardOrdner = Path.Combine(Application.StartupPath, "desktoptoolbox", "Config", "KrUmleitung", "Standard");
+    // The standard tables ship beside the program: Application.StartupPath\DesktopToolbox\Config\KrUmleitung\Standard.
+    private readonly string StandardOrdner = Path.Combine(Application.StartupPath, "DesktopToolbox", "Config", "KrUmleitung", "Standard");
     private readonly string StandardErster;
     private readonly ParameterImport parameterImport = new ParameterImport();
     private readonly Kontenrahmen kontenrahmen = new Kontenrahmen();
@@ -25,7 +25,7 @@ public class KontenrahmenTests : IDisposable
     {
         Import = Path.Combine(Arbeit, "Import");
         Directory.CreateDirectory(Path.Combine(Import, "Fibu"));
-        StandardErster = Path.Combine(Application.StartupPath, "desktoptoolbox");
+        StandardErster = Path.Combine(Application.StartupPath, "DesktopToolbox");
         if (Directory.Exists(StandardErster)) StandardErster = null;
 
         // Header, then the rows in the order the lookups expect: Frei, 3, 4. 66 columns each:
