@@ -422,7 +422,7 @@ Partial Public Class Form1
             ' The Administration program is looked up in the current working directory, which need
             ' not be the folder of this executable. If it fails to start, the install hint is
             ' shown.
-            System.Diagnostics.Process.Start(Directory.GetCurrentDirectory & "\TelroVo.Toolbox.DesktopTools.Administration.exe")
+            System.Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory, "TelroVo.Toolbox.DesktopTools.Administration.exe"))
         Catch ex As Exception
             MessageBox.Show("Datei nicht vorhanden. Bitte Installation prüfen !")
         End Try

@@ -190,7 +190,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
                 theDialog.InitialDirectory = bar_Txt_Datei.EditValue.ToString();
                 // Only the part after '|' filters, so the dialog lists files named
                 // Saldenliste.csv, the name the Datenkonverter writes. The text before it is just the label.
-                theDialog.Filter = "Saldenliste (Sal*.csv)|saldenliste.csv";
+                theDialog.Filter = "Saldenliste (Sal*.csv)|Saldenliste.csv";
                 if (theDialog.ShowDialog() == DialogResult.OK)
                 {
                     var fileinfo = new FileInfo(theDialog.FileName);

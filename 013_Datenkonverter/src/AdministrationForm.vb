@@ -18,7 +18,7 @@ Public Class AdministrationForm
     ''' Field initializers run in declaration order, so PathInstallation must be declared above this
     ''' line.
     ''' </summary>
-    Private PathExportStandard As String = IO.Path.Combine(PathInstallation, "Daten", "DesktopToolbox", "DatenKonverter")
+    Private PathExportStandard As String = IO.Path.Combine(Convert.ToString(PathInstallation), "Daten", "DesktopToolbox", "DatenKonverter")
 
 #Region "Laden"
 

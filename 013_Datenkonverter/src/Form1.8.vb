@@ -153,8 +153,8 @@ Partial Public Class Form1
             ChkSkipSusaSach.Checked = CBool(parameterImport.ListeEinstellungen.Item(11))
         End If
         CbxFreieFelderJN.SelectedIndex = 1
-        CbxPeriodeVon.SelectedIndex = 0
         CbxPeriodeBis.SelectedIndex = 15
+        CbxPeriodeVon.SelectedIndex = 0
         CbxSkrAlt.SelectedIndex = 0
 
         ' Pfadangaben

@@ -762,6 +762,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					break;
 				}
 				case "fibunet":
+				case "fibu.net":
 				{
 					switch (gruppe.Count())
 					{

@@ -251,7 +251,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             server = _sqlServer,
                         };
 
-                        bulkInsert.BulkInsert_To_SqlDatabase(_freieFelderMandantArray, "FreieFelderStamm");
+                        bulkInsert.BulkInsert_To_SqlDatabase(_freieFelderMandantArray, "FreieFelderMandant");
 
                         _freieFelderMandantArray.TrimExcess();
                         _freieFelderMandantArray.Clear();

@@ -256,8 +256,7 @@ Public Class AkteDALTETECImport
 
                 ' Routing uses the converted number, not sst_Buchungsklasse. Boundaries: a
                 ' number equal to NeuBisSachkonten goes to the general ledger, and one equal
-                ' to NeuVonKreditoren goes to debtors, because the earlier branch is checked
-                ' first.
+                ' to NeuVonKreditoren goes to creditors.
                 If CDbl(stammSachkonten.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten Then
                     ListeStammSachkonten.Add(stammSachkonten)
                     ListeSaldenSachkonten.Add(stammSaldo)
@@ -266,7 +265,7 @@ Public Class AkteDALTETECImport
                         ListeStammUnterkonten.Add(stammUnterkonten)
                     End If
                 Else
-                    If CDbl(stammSachkonten.KONTO) >= faktoren.Neu_Skr_Bis_Sachkonten And CDbl(stammSachkonten.KONTO) <= faktoren.Neu_Skr_Von_Kreditoren Then
+                    If CDbl(stammSachkonten.KONTO) >= faktoren.Neu_Skr_Bis_Sachkonten And CDbl(stammSachkonten.KONTO) < faktoren.Neu_Skr_Von_Kreditoren Then
                         stammPersonenkonten.KONTO = stammSachkonten.KONTO
                         stammPersonenkonten.KURZBEZ = stammSachkonten.KURZBEZ
                         stammPersonenkonten.BEZEICHNUNG = stammSachkonten.BEZEICHNUNG

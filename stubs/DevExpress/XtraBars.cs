@@ -161,7 +161,7 @@ namespace DevExpress.XtraBars
             }
             else if (Edit is RepositoryItemTextEdit text)
             {
-                var txt = new ToolStripTextBox { AutoSize = false, Width = width, ReadOnly = text.ReadOnly };
+                var txt = new ToolStripTextBox { AutoSize = false, Size = new Size(width, 21), ReadOnly = text.ReadOnly };
                 txt.TextChanged += (s, e) => { if (!_updating) EditValue = txt.Text; };
                 item = txt;
             }
@@ -219,7 +219,7 @@ namespace DevExpress.XtraBars
 
         internal ToolStrip BuildToolStrip()
         {
-            var strip = new ToolStrip { Name = BarName, Text = Text, Dock = System.Windows.Forms.DockStyle.Fill, GripStyle = ToolStripGripStyle.Hidden };
+            var strip = new ToolStrip { Name = BarName, Text = Text, Dock = System.Windows.Forms.DockStyle.Fill, GripStyle = ToolStripGripStyle.Hidden, Font = Control.DefaultFont };
             foreach (var link in LinksPersistInfo)
             {
                 if (link.BeginGroup && strip.Items.Count > 0)

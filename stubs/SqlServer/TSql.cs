@@ -89,14 +89,16 @@ namespace SqlServerStandIn
             int depth = 0;
             Tok First() => cur.FirstOrDefault(t => t.Type != T.Space);
             Tok Prev() => cur.LastOrDefault(t => t.Type != T.Space);
-            foreach (var t in toks)
+            for (int ti = 0; ti < toks.Count; ti++)
             {
+                var t = toks[ti];
+                var next = toks.Skip(ti + 1).FirstOrDefault(x => x.Type != T.Space);
                 if (t.Type == T.Sym && t.Text == "(") depth++;
                 if (t.Type == T.Sym && t.Text == ")") depth--;
                 if (t.Type == T.Sym && t.Text == ";" && depth == 0) { chunks.Add(cur); cur = new List<Tok>(); continue; }
                 var f = First();
                 bool opaque = f != null && f.Is("CREATE") && cur.Any(x => x.Is("PROCEDURE") || x.Is("PROC") || x.Is("FUNCTION") || x.Is("VIEW") || x.Is("TRIGGER"));
-                if (depth == 0 && t.Type == T.Word && Starters.Contains(t.Text) && f != null && !opaque && StartsHere(t, f, Prev(), cur))
+                if (depth == 0 && t.Type == T.Word && Starters.Contains(t.Text) && f != null && !opaque && !(t.Is("ALTER") && next != null && next.Is("COLUMN")) && StartsHere(t, f, Prev(), cur))
                 {
                     chunks.Add(cur); cur = new List<Tok>();
                 }

@@ -217,17 +217,30 @@ namespace SqlServerStandIn
             string proc = nameLen == 0xFFFF ? "#" + r.ReadUInt16() : Encoding.Unicode.GetString(r.ReadBytes(nameLen * 2));
             r.ReadUInt16(); // option flags
             var values = new List<KeyValuePair<string, object>>();
+            string missing = null;
             while (r.BaseStream.Position < end)
             {
                 string name = Tds.ReadBVarchar(r);
-                r.ReadByte(); // status
+                byte status = r.ReadByte();
                 var t = Tds.ReadTypeInfo(r);
                 values.Add(new KeyValuePair<string, object>(name, Tds.ReadValue(r, t)));
+                if ((status & 0x02) != 0 && missing == null) missing = name; // default value: a parameter whose Value is null
             }
             if (proc == "#10" || proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
             {
                 string sql = values[0].Value as string ?? "";
                 var prms = values.Skip(2).ToList();
+                if (missing != null)
+                {
+                    string query = "(" + values[1].Value + ")" + sql;
+                    Send(w =>
+                    {
+                        Tds.Error(w, 8178, 16, "The parameterized query '" + (query.Length > 100 ? query.Substring(0, 100) : query) + "' expects the parameter '" + missing + "', which was not supplied.");
+                        w.Write((byte)0x79); w.Write(0);
+                        Tds.Done(w, 0xFE, 0x02, 0, 0);
+                    });
+                    return;
+                }
                 Batch(sql, prms, true);
             }
             else
@@ -251,7 +264,12 @@ namespace SqlServerStandIn
             {
                 try
                 {
-                    Execute(stmts[i], prms, w, doneToken);
+                    // each statement's tokens go out only whole, so a failure leaves no partial result
+                    var part = new MemoryStream();
+                    var pw = new BinaryWriter(part, Encoding.Unicode);
+                    Execute(stmts[i], prms, pw, doneToken);
+                    pw.Flush();
+                    w.Write(part.ToArray());
                 }
                 catch (Exception ex)
                 {

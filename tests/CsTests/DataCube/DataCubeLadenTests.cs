@@ -100,5 +100,81 @@ CREATE TABLE KanzMitarbeiter (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Export
                 Directory.Delete(ordner, true);
             }
         }
+
+        [Fact]
+        public void Elster_Auftraege_werden_mit_Status_Projekt_und_Zeitraum_geladen()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS TaxElster;
+CREATE TABLE TaxElster (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VARCHAR(100), Exportdatum DATETIME, Mandant BIGINT,
+  AuftragStatus INT, AuftragStatusBezeichnung VARCHAR(255), ProjektNr INT, ProjektBezeichnung VARCHAR(255), Name1 VARCHAR(255), Nr_Name1 VARCHAR(255),
+  Auftragsname VARCHAR(255), AuftragsDatum DATE, AuftragsDatum_Jahr INT, AuftragsDatum_Monat INT, AuftragsDatum_Tag INT, ZeitraumValue VARCHAR(10),
+  Zeitraum DATE, Zeitraum_Jahr INT, Zeitraum_Monat INT, Zeitraum_Tag INT, UnterfallArt INT, UnterfallArtBezeichnung VARCHAR(255), Gesamtbetrag FLOAT,
+  Transferticket VARCHAR(255), Betreff VARCHAR(255), GeaendertAm DATE, GeaendertAm_Jahr INT, GeaendertAm_Monat INT, GeaendertAm_Tag INT, GeaendertVon VARCHAR(255),
+  DatenuebermittlungAm DATE, DatenuebermittlungAm_Jahr INT, DatenuebermittlungAm_Monat INT, DatenuebermittlungAm_Tag INT,
+  ArchiviertAm DATE, ArchiviertAm_Jahr INT, ArchiviertAm_Monat INT, ArchiviertAm_Tag INT)");
+            string ordner = Ordner();
+            File.WriteAllText(Path.Combine(ordner, "datatableelsterauftraege.csv"),
+                "MandantNr;Mandant;AuftragStatus;ProjektNr;AuftragsName;AuftragsDatum;Zeitraum;Gesamtbetrag\r\n" +
+                "1000;Muster GmbH;16;2;UStVA Januar;15.02.2024;2401;1234,56\r\n" +
+                "1000;Muster GmbH;3;1;ESt 2023;2024-00-00;2023;0\r\n" +
+                "1000;Muster GmbH;1;2;UStVA Q1;10.04.2024;2441;\r\n" +
+                "abc;Ohne Nummer;1;2;x;10.04.2024;2401;\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                new GallaNex().Get_Tax_Elster(Faktoren(ordner));
+
+                var zeilen = Zeilen("SELECT Auftragsname, AuftragStatusBezeichnung, ProjektBezeichnung, AuftragsDatum, ZeitraumValue, Zeitraum, Gesamtbetrag, MandantId, Nr_Name1 FROM TaxElster ORDER BY Auftragsname");
+                Assert.Equal(3, zeilen.Count);
+                // "YYMM": the month's last day
+                Assert.Equal(new object[] { "UStVA Januar", "Gesendet", "USt", new DateTime(2024, 2, 15), "Monat", new DateTime(2024, 1, 31), 1234.56, "Kanzlei Test_1000", "1000 - Muster GmbH" },
+                    new object[] { zeilen[1][0], zeilen[1][1], zeilen[1][2], Convert.ToDateTime(zeilen[1][3]), zeilen[1][4], Convert.ToDateTime(zeilen[1][5]), Math.Round(Convert.ToDouble(zeilen[1][6]), 2), zeilen[1][7], zeilen[1][8] });
+                // a combined status stays "unbekannt"; "yyyy-00-00" is December; a four-digit year is its 31 December
+                Assert.Equal("unbekannt", zeilen[0][1]);
+                Assert.Equal("ESt", zeilen[0][2]);
+                Assert.Equal(new DateTime(2024, 12, 1), Convert.ToDateTime(zeilen[0][3]));
+                Assert.Equal("Jahr", zeilen[0][4]);
+                Assert.Equal(new DateTime(2023, 12, 31), Convert.ToDateTime(zeilen[0][5]));
+                // "YYMM" with a month above 12 is a quarter, dated like the order
+                Assert.Equal("Erzeugt", zeilen[2][1]);
+                Assert.Equal("Quartal", zeilen[2][4]);
+                Assert.Equal(new DateTime(2024, 4, 10), Convert.ToDateTime(zeilen[2][5]));
+                Assert.Empty(Directory.GetFiles(ordner));
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
+        public void Daltetec_Lohnarten_werden_aus_der_Textdatei_geladen()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnLohnarten;
+CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, ID VARCHAR(255), PlanLoA INT, Nummer INT, Bezeichnung VARCHAR(255),
+  Nr_Bezeichnung VARCHAR(255), Kostenart INT, Sachkonto INT, AbrufBetrag INT, AbrufKostenart INT, AbrufKostenstelle INT, AbrufKostentraeger INT,
+  AbrufLohnsatz INT, AbrufProzent INT, AbrufStunden INT, AbrufTage INT)");
+            string ordner = Ordner();
+            File.WriteAllText(Path.Combine(ordner, "datacubelohnarten.txt"),
+                "PlanLoA;Nummer;Bezeichnung;AbrufKostenstelle;AbrufKostentraeger\r\n" +
+                "1;100;Gehalt;1;0\r\n" +
+                "2;\"200\";Überstunden \"25%\";x;1\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnArten(Faktoren(ordner));
+
+                var zeilen = Zeilen("SELECT PlanLoA, Nummer, Bezeichnung, Nr_Bezeichnung, AbrufKostenstelle, AbrufKostentraeger, ID, OrgIdName FROM LohnLohnarten ORDER BY Nummer");
+                Assert.Equal(2, zeilen.Count);
+                Assert.Equal(new object[] { 1, 100, "Gehalt", "100 - Gehalt", 1, 0, "Kanzlei Test_1_100", "Kanzlei Test" }, zeilen[0]);
+                // quotes are dropped; an unreadable number leaves the field at 0
+                Assert.Equal(200, zeilen[1][1]);
+                Assert.Equal("Überstunden 25%", zeilen[1][2]);
+                Assert.Equal(0, zeilen[1][4]);
+                Assert.Equal(1, zeilen[1][5]);
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
     }
 }

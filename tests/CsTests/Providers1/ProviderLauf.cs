@@ -49,6 +49,7 @@ public abstract class ProviderLauf : IDisposable
         {
             tpi.MandantenDaten(uiName, Import, faktoren);
             mandant = tpi.ListeStammMandanten.Single();
+            // A provider that the list holds only under Statics.IsVorabstand gives no flags: no prefix, no open items.
             IThirdPartyProvider provider = tpi.SetControls(uiName);
 
             faktoren.ProviderName = uiName;
@@ -86,13 +87,15 @@ public abstract class ProviderLauf : IDisposable
             faktoren.Chk_Kreditoren = true;
             faktoren.Chk_Buchungen = true;
             faktoren.Chk_Saldenlisten = true;
-            faktoren.Chk_OpListen = provider.chk_OpListen_Checked;
-            faktoren.Aufbereitung_Buchungssatz = 0;
-            faktoren.Chk_PraefixPerskto = provider.Praefix_Chk_Voranstellen_Checked || provider.Praefix_Chk_Ersetzen_Checked;
-            faktoren.Praefix_Debitor = provider.Praefix_Txt_Debitoren_Value.ToString();
-            faktoren.Praefix_Kreditor = provider.Praefix_Txt_Kreditoren_Value.ToString();
-            faktoren.Praefix_Personen_Voranstellen = provider.Praefix_Chk_Voranstellen_Checked;
-            faktoren.Praefix_Personen_Ersetzen = provider.Praefix_Chk_Ersetzen_Checked;
+            if (provider != null)
+            {
+                faktoren.Chk_OpListen = provider.chk_OpListen_Checked;
+                faktoren.Chk_PraefixPerskto = provider.Praefix_Chk_Voranstellen_Checked || provider.Praefix_Chk_Ersetzen_Checked;
+                faktoren.Praefix_Debitor = provider.Praefix_Txt_Debitoren_Value.ToString();
+                faktoren.Praefix_Kreditor = provider.Praefix_Txt_Kreditoren_Value.ToString();
+                faktoren.Praefix_Personen_Voranstellen = provider.Praefix_Chk_Voranstellen_Checked;
+                faktoren.Praefix_Personen_Ersetzen = provider.Praefix_Chk_Ersetzen_Checked;
+            }
 
             var kontenrahmen = new Kontenrahmen();
             tpi.Ordnerauslesen(faktoren, kontenrahmen, kontenrahmen);

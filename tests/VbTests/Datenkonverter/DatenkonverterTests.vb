@@ -82,10 +82,11 @@ Public Class DatenkonverterTests
 
     ''' <summary>
     ''' Messages the environment of the test gives on every start (no ADDISON registry entry, a
-    ''' host that is not Datenkonverter.exe); any other message is a fault.
+    ''' host that is not Datenkonverter.exe) and the notices for the taxation that a BAB export
+    ''' leaves open ("unbekannt"); any other message is a fault.
     ''' </summary>
     Private Shared Function Fehler(m As Meldungen) As String()
-        Return m.Texte.Where(Function(t) Not t.Contains("Ausgabeverzeichnis") AndAlso Not t.Contains("Ermittlung der .exe")).ToArray()
+        Return m.Texte.Where(Function(t) Not t.Contains("Ausgabeverzeichnis") AndAlso Not t.Contains("Ermittlung der .exe") AndAlso Not t.StartsWith("Versteuerung")).ToArray()
     End Function
 
     ''' <summary>
@@ -127,6 +128,224 @@ Public Class DatenkonverterTests
             Assert.Empty(Fehler(m))
             Assert.Equal("BAB", Feld(Of ComboBox)(f, "CbxThirdPartyProvider").SelectedItem)
             PruefeMandant(f)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Aufbereiten_NachAddison()
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f)
+            Assert.Equal("3", Feld(Of ComboBox)(f, "CbxSkrAlt").SelectedItem)
+            Assert.Equal(0, Feld(Of ComboBox)(f, "CbxSpeichern").SelectedIndex)
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+            Dim fibu = Path.Combine(Export, "1001", "Fibu", "01012024")
+            Dim zeilen = File.ReadAllLines(Path.Combine(fibu, "Addisonimport.csv"), Encoding.Default)
+            Assert.Contains("B;1001;01.3.2024;0;10000;;RE1;;15.03.2024;119;;;8400;;""Rechnung 1"";4;;;;;;;;;;", zeilen)
+            Assert.Contains(zeilen, Function(z) z.StartsWith("K;1001;01.01.2024;1200;""Bank"""))
+            Assert.True(File.Exists(Path.Combine(fibu, "Saldenliste.csv")))
+            Assert.True(File.Exists(Path.Combine(Export, "mandantenAlle.csv")))
+            ' Statistics and review grids show what was converted.
+            Assert.Equal("3", Feld(Of Label)(f, "LblStatistikBuchungen").Text)
+            Assert.Equal("3", Feld(Of Label)(f, "LblStatistikSachkonten").Text)
+            Assert.Equal("4", Feld(Of Label)(f, "LblStatistikSaldenlisteSachkonten").Text)
+            Assert.Equal(3, Feld(Of DataGridView)(f, "DgvBuchungen").Rows.Count)
+            Assert.False(Feld(Of Button)(f, "BtnAufbereiten").Parent.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Kontenrahmenwechsel_StandardIndividuellSkipkonten()
+        File.WriteAllLines(Path.Combine(Import, "dtb_skipkonten.csv"), {"4930"}, Encoding.Default)
+        File.WriteAllLines(Path.Combine(Import, "dtb_umleitung.csv"), {"1200;1890"}, Encoding.Default)
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f)
+            Dim kr = Feld(Of TelroVo.Toolbox.Common.Parameter.Kontenrahmen)(f, "kontenrahmen")
+            Assert.Equal("Datei", Feld(Of TextBox)(f, "txtSkipKontenHerkunft").Text)
+            Assert.Equal({"4930"}, kr.dictSkipkonten.Keys.ToArray())
+
+            ' SKR 03 -> 04: the standard table beside the program.
+            Feld(Of ComboBox)(f, "CbxSkrNeu").SelectedItem = "4"
+            Application.DoEvents()
+            kr = Feld(Of TelroVo.Toolbox.Common.Parameter.Kontenrahmen)(f, "kontenrahmen")
+            Assert.Equal("Standard", Feld(Of TextBox)(f, "txtSkrUmleitungHerkunft").Text)
+            Assert.Equal("1800", kr.dictKrUmleitung("1200"))
+            Assert.Equal(3, Feld(Of DataGridView)(f, "DgvKrUmleitung").Rows.Count)
+
+            ' "Umleitung einlesen" with the client's own file replaces the standard table.
+            Aufrufen(f, "KrUmleitungEinlesen", Import, "dtb_umleitung.csv", True)
+            Assert.Equal("Datei", Feld(Of TextBox)(f, "txtSkrUmleitungHerkunft").Text)
+            Assert.Equal(1, Feld(Of DataGridView)(f, "DgvKrUmleitung").Rows.Count)
+
+            Feld(Of CheckBox)(f, "ChkSkipBuchungen").Checked = True
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Dim zeilen = File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Contains("B;1001;01.4.2024;0;1890;;BA1;;02.04.2024;119;;;10000;;""Zahlung RE1"";4;;;;;;;;;;", zeilen)
+        Assert.Contains(zeilen, Function(z) z.StartsWith("B;1001;01.3.2024;0;10000;;RE1;"))
+        ' The posting on the skip account 4930 is left out.
+        Assert.DoesNotContain(zeilen, Function(z) z.StartsWith("B;") AndAlso z.Contains(";4930;"))
+    End Sub
+
+    Private Shared Function B64(s As String) As String
+        Return Convert.ToBase64String(Encoding.Default.GetBytes(s))
+    End Function
+
+    <Fact>
+    Public Sub Einstellungen_LadenUndSpeichern()
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"),
+                           {"[Einstellungen]", "1", "0", "2", "1", "0", "0", "1", "", "[Skipkonten]", "True", "False", "", "[Pruefen]", "True", "False"}, Encoding.Default)
+
+        Using m As New Meldungen, a As New Datenkonverter.AdministrationForm
+            a.Show()
+            Application.DoEvents()
+            Assert.Empty(m.Texte)
+            Assert.Equal("Steuerberatung", Feld(Of TextBox)(a, "TxtName2").Text)
+            Assert.Equal("Verrechnungskonto", Feld(Of ComboBox)(a, "CbxAufbereitung").SelectedItem)
+            Assert.Equal("Jährlich", Feld(Of ComboBox)(a, "CbxVersteuerungsZeitraum").SelectedItem)
+            Assert.Equal("Manuell", Feld(Of ComboBox)(a, "CbxSpeichern").SelectedItem)
+            Assert.True(Feld(Of CheckBox)(a, "ChkMeldungBeiImport").Checked)
+            Assert.Equal(14, Feld(Of DataGridView)(a, "DgvSkr").Rows.Count)
+            ' Without Config\Administration.ini the licence holder stays locked.
+            Assert.False(Feld(Of GroupBox)(a, "GroupBoxLizenz").Enabled)
+
+            Feld(Of ComboBox)(a, "CbxSpeichern").SelectedIndex = 0
+            Feld(Of CheckBox)(a, "ChkMeldungBeiExport").Checked = True
+            Feld(Of TextBox)(a, "TxtName2").Text = "Steuerkanzlei Süd"
+            Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
+            Assert.Contains(m.Texte, Function(t) t.Contains("Neustart"))
+        End Using
+
+        Dim einstellungen = File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), Encoding.Default)
+        Assert.Equal({"[Einstellungen]", "1", "0", "2", "1", "0", "0", "0", "", "[Skipkonten]", "True", "False", "", "[Pruefen]", "True", "True"}, einstellungen)
+        ' The licence file is only written in admin mode.
+        Assert.Equal(B64("Steuerberatung"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
+
+        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
+        Using m As New Meldungen, a As New Datenkonverter.AdministrationForm
+            a.Show()
+            Application.DoEvents()
+            Assert.True(Feld(Of GroupBox)(a, "GroupBoxLizenz").Enabled)
+            Feld(Of TextBox)(a, "TxtName2").Text = "Steuerkanzlei Süd"
+            Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
+        End Using
+        Assert.Equal(B64("Steuerkanzlei Süd"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
+
+        ' The main form takes its defaults from the saved settings.
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Equal(1, Feld(Of ComboBox)(f, "CbxAufbereitung").SelectedIndex)
+            Assert.Equal(1, Feld(Of ComboBox)(f, "CbxDokumentenAblage").SelectedIndex)
+            Assert.Equal(0, Feld(Of ComboBox)(f, "CbxSpeichern").SelectedIndex)
+            Assert.True(Feld(Of CheckBox)(f, "ChkSkipBuchungen").Checked)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Beenden_SpeichertPfade_Info()
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Feld(Of ToolStripTextBox)(f, "tsTxtImportPath").Text = Import
+            Feld(Of ToolStripTextBox)(f, "tsTxtExportPath").Text = Export
+
+            Feld(Of ToolStripMenuItem)(f, "InfoÜberToolStripMenuItem").PerformClick()
+            Application.DoEvents()
+            Dim info = Application.OpenForms.Cast(Of Form).Single(Function(x) x.GetType().Name = "AboutForm")
+            Assert.Equal("4711", Feld(Of TextBox)(info, "TxtKundenNummer").Text)
+            Assert.Equal("Muster GmbH", Feld(Of TextBox)(info, "TxtName1").Text)
+            info.Close()
+
+            Feld(Of ToolStripMenuItem)(f, "BeendenToolStripMenuItem").PerformClick()
+            Application.DoEvents()
+            Assert.True(f.IsDisposed)
+            Assert.Empty(Fehler(m))
+        End Using
+        Assert.Contains("""GdpduKonverter_PathImport"":""" & Import & """", File.ReadAllText(Json))
+
+        ' The next start shows the saved paths.
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Equal(Import, Feld(Of ToolStripTextBox)(f, "tsTxtImportPath").Text)
+            Assert.Equal(Export, Feld(Of ToolStripTextBox)(f, "tsTxtExportPath").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mandantenvorlage_ErstellenUndEinlesen()
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f)
+            Feld(Of CheckBox)(f, "ChkMandantNeuNr").Checked = True
+            Feld(Of TextBox)(f, "TxtMandantNummerNeu").Text = "2002"
+            Feld(Of ComboBox)(f, "CbxVersteuerungsArt").SelectedIndex = 1
+            Feld(Of ToolStripMenuItem)(f, "MandantenvorlageErstellenToolStripMenuItem").PerformClick()
+            Assert.True(File.Exists(Path.Combine(Import, "mandanteninfo.csv")))
+
+            ' Read again: the template's client number and taxation replace the export's.
+            Feld(Of ToolStripButton)(f, "tsBtnNeu").PerformClick()
+            Einlesen(f)
+            Assert.Empty(Fehler(m))
+            Assert.Equal("2002", Feld(Of TextBox)(f, "TxtMandantNummer").Text)
+            Assert.False(Feld(Of CheckBox)(f, "ChkMandantNeuNr").Checked)
+            Assert.Equal(1, Feld(Of ComboBox)(f, "CbxVersteuerungsArt").SelectedIndex)
+            Assert.Equal("01.01.2024-31.12.2024", Feld(Of Label)(f, "LblWjMandanteninfoCsv").Text)
+            Assert.Equal("3", Feld(Of ComboBox)(f, "CbxSkrAlt").SelectedItem)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Aufbereiten_NachAkte()
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f)
+            Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedIndex = 1
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Dim datei = Path.Combine(Export, "1001", "Fibu", "01012024", "Buchung_Meta_1001_20240101-20241231.mta")
+        Assert.True(File.Exists(datei), String.Join(", ", Directory.GetFiles(Export, "*", SearchOption.AllDirectories)))
+        Assert.Equal(3, File.ReadAllLines(datei, Encoding.GetEncoding("ISO-8859-15")).Count(Function(z) z.Trim() = "[Buchungssatz]"))
+    End Sub
+
+    <Fact>
+    Public Sub SpeichernManuell_FragtVorDemUeberschreiben()
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"),
+                           {"[Einstellungen]", "0", "0", "0", "0", "0", "0", "1", "", "[Skipkonten]", "False", "False", "", "[Pruefen]", "False", "True"}, Encoding.Default)
+        Dim fibu = Path.Combine(Export, "1001", "Fibu", "01012024")
+        Directory.CreateDirectory(fibu)
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f)
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            ' Manual saving: nothing is written until Speichern.
+            Assert.Empty(Directory.GetFiles(fibu))
+            Assert.True(Feld(Of ToolStripButton)(f, "tsBtnSpeichern").Enabled)
+
+            ' The year folder exists: the prompt is closed without OK, so nothing is written.
+            Feld(Of ToolStripButton)(f, "tsBtnSpeichern").PerformClick()
+            Assert.Contains(m.Texte, Function(t) t.Contains("OK = Daten werden überschrieben"))
+            Assert.Empty(Directory.GetFiles(fibu))
+
+            Directory.Delete(fibu)
+            Feld(Of ToolStripButton)(f, "tsBtnSpeichern").PerformClick()
+            Assert.True(File.Exists(Path.Combine(fibu, "Addisonimport.csv")))
         End Using
     End Sub
 

@@ -38,7 +38,7 @@ Public Class VbImportUmwandlung
         Dim mandant As Mandantenstamm = tpi.ListeStammMandanten.Single()
 
         faktoren.ProviderName = providerName
-        faktoren.ZalvoVo = "addison"
+        faktoren.ZalvoVo = "Addison"
         faktoren.Path_Import = mandant.PathOriginalFibu
         faktoren.Path_Export_Konvertierung = Export
         faktoren.Mandant_Nummer_Alt = mandant.Mandantennummer

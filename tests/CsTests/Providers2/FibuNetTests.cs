@@ -1,0 +1,25 @@
+using Xunit;
+
+/// <summary>Fibu.Net: mandant.txt, fibukonto.txt (accounts and persons), debitor/kreditor.txt, fibujournal.txt, *vz.txt balance lists.</summary>
+public class FibuNetTests : Providers2Lauf
+{
+    [Fact]
+    public void FibuNet_NachAddison()
+    {
+        Lauf("Fibu.Net", Daten("FibuNet"));
+
+        Assert.Equal("FibuNet Muster GmbH", mandant.Name1);
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
+        Assert.DoesNotContain(import, z => z.Contains("Nie bebucht"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
+        EnthaeltBuchung(b, "70001", "ER7", "-50", "4930");
+        EnthaeltSaldo("1200", "1119");
+        EnthaeltSaldo("8400", "-119");
+    }
+}

@@ -1,0 +1,25 @@
+using Xunit;
+
+/// <summary>Gdi: sachkonten, kunden, lieferanten, buchung .csv with header rows; each line is posted against the clearing account, opening balances with key 7.</summary>
+public class GdiTests : Providers2Lauf
+{
+    [Fact]
+    public void Gdi_NachAddison()
+    {
+        Lauf("Gdi", Daten("Gdi"));
+
+        Assert.Equal("Gdi Muster GmbH", mandant.Name1);
+        Assert.Equal("Hamburg", mandant.Ort);
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
+        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
+        EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "9000");
+        Assert.Equal(5, b.Length);
+    }
+}

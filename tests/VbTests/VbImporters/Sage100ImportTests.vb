@@ -1,0 +1,43 @@
+Imports TelroVo.Toolbox.Common.Parameter
+
+''' <summary>
+''' 036 Sage100Import, joined as provider "Sage100" of 017: the khk*.csv tables go to
+''' Addisonimport.csv, Saldenliste.csv and OpListe.csv. Persons take name, address and bank from
+''' khkadressen/khkbankverbindungend by their address id; amounts in the tables are en-US.
+''' </summary>
+Public Class Sage100ImportTests
+    <Fact>
+    Public Sub Sage100_NachAddison_PersonenBuchungenSaldenOp()
+        Using u As New VbImportUmwandlung("Sage100"), m As New Meldungen
+            Dim faktoren As New Faktoren()
+            Dim tpi = u.Umwandeln("Sage100", faktoren)
+            Assert.Empty(m.Texte)
+
+            Dim import = u.Addisonimport(faktoren.Mandant_Nummer_Neu)
+            Dim konten = import.Where(Function(z) z(0) = "K").ToDictionary(Function(z) z(3))
+            Assert.Equal("""Erlöse 19%""", konten("8400")(5))
+            ' KURZBEZ from khkkontokorrent, the rest from the address with id 1 and its bank.
+            Assert.Equal({"""Kunde""", """Kunde Muster GmbH""", """Hauptstr. 1""", "12345", """Berlin""", "DE123456789", "10010010", "123456", "DE02100100100000123456", "PBNKDEFF"},
+                         {4, 5, 8, 9, 10, 18, 26, 27, 28, 29}.Select(Function(i) konten("10000")(i)))
+            Assert.Equal("""Lieferant Beispiel KG""", konten("70000")(5))
+            Assert.Single(tpi.ListeStammKreditoren)
+
+            ' Debit and credit go against the clearing account (key 4), a carry-forward amount
+            ' against the general ledger carry-forward account (key 7); the date is the first day
+            ' of the period.
+            Dim buchungen = import.Where(Function(z) z(0) = "B" AndAlso z(1) = "99999").ToDictionary(Function(z) z(4))
+            Assert.Equal({"01.03.2024", "RE1", "15.03.2024", "119", "1360", "4"}, {2, 6, 8, 9, 12, 15}.Select(Function(i) buchungen("10000")(i)))
+            Assert.Equal({"-119", "1360"}, {9, 12}.Select(Function(i) buchungen("8400")(i)))
+            Assert.Equal({"1000", "9000", "7"}, {9, 12, 15}.Select(Function(i) buchungen("1200")(i)))
+
+            Dim fibu As String = Path.Combine(u.Export, "99999", "Fibu", "01012024")
+            Dim salden = File.ReadAllLines(Path.Combine(fibu, "Saldenliste.csv"), System.Text.Encoding.GetEncoding(1252))
+            Assert.Equal({"1200;"""";1000;1000", "8400;"""";0;-119", "10000;"""";0;119"}, salden.Skip(1))
+
+            ' Open amount = invoice minus payment; creditor items change sign.
+            Dim op = File.ReadAllLines(Path.Combine(fibu, "OpListe.csv"), System.Text.Encoding.GetEncoding(1252)).Skip(1).Select(Function(z) z.Split(";"c)).ToDictionary(Function(z) z(3))
+            Assert.Equal({"15.03.2024", "RE1", "100", "1410"}, {5, 6, 8, 18}.Select(Function(i) op("10000")(i)))
+            Assert.Equal({"-50", "1610"}, {8, 18}.Select(Function(i) op("70000")(i)))
+        End Using
+    End Sub
+End Class
