@@ -147,6 +147,44 @@ CREATE TABLE TaxElster (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VA
         }
 
         [Fact]
+        public void Freie_Felder_werden_als_Stamm_und_je_Mandant_geladen()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS FreieFelderStamm, FreieFelderMandant;
+CREATE TABLE FreieFelderStamm (OrgId VARCHAR(100), OrgIdName VARCHAR(100), ID VARCHAR(255), Exportdatum DATETIME, FF VARCHAR(255), Nummer INT);
+CREATE TABLE FreieFelderMandant (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VARCHAR(100), ID INT, Exportdatum DATETIME, Mandant BIGINT, FF VARCHAR(255), Wert VARCHAR(255))");
+            string ordner = Ordner();
+            File.WriteAllText(Path.Combine(ordner, "datatablefreiefelder.csv"),
+                "Nummer;Branche;Berater\r\n" +
+                "1000;Handel;\"Meier; Hans\"\r\n" +
+                "1002;Dienst\r\n" +
+                ";Mayer\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                Faktoren faktoren = Faktoren(ordner);
+                GallaNex gallaNex = new GallaNex();
+                gallaNex.Get_FreieFelderStamm(faktoren);
+                gallaNex.Get_FreieFelderMandant(faktoren);
+
+                var stamm = Zeilen("SELECT ID, FF FROM FreieFelderStamm ORDER BY ID");
+                Assert.Equal(2, stamm.Count);
+                Assert.Equal(new object[] { "Kanzlei Test_1", "Branche" }, stamm[0]);
+                Assert.Equal(new object[] { "Kanzlei Test_2", "Berater" }, stamm[1]);
+
+                var werte = Zeilen("SELECT Mandant, ID, FF, Wert FROM FreieFelderMandant WHERE FF <> 'Nummer' ORDER BY Mandant, ID");
+                Assert.Equal(4, werte.Count);
+                // a quoted value keeps its separator; a record broken over two lines is joined
+                Assert.Equal(new object[] { 1000L, 2, "Berater", "Meier; Hans" }, werte[1]);
+                Assert.Equal(new object[] { 1002L, 1, "Branche", "Dienst" }, werte[2]);
+                Assert.Equal(new object[] { 1002L, 2, "Berater", "Mayer" }, werte[3]);
+                Assert.False(File.Exists(Path.Combine(ordner, "datatablefreiefelder.csv")));
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
         public void Daltetec_Lohnarten_werden_aus_der_Textdatei_geladen()
         {
             SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnLohnarten;

@@ -18,6 +18,9 @@ namespace CsTests.Saldenabgleich
                 SaldenabgleichTests.MandantWaehlen(form, "Beispiel");
                 SaldenabgleichTests.SaldenlisteOeffnen(form, ordner.Pfad);
                 Bild("ergebnis");
+                var sb = new System.Text.StringBuilder();
+                foreach (var st in Ablauf.Alle(form).OfType<ToolStrip>()) foreach (ToolStripItem it in st.Items) sb.AppendLine(it.GetType().Name + " " + it.Name + " [" + it.Text + "] " + it.Bounds + " vis=" + it.Visible + " avail=" + it.Available + " ovf=" + it.IsOnOverflow + " pl=" + it.Placement);
+                System.IO.File.WriteAllText("/tmp/E/items.txt", sb.ToString());
                 Ablauf.Feld<DevExpress.XtraBars.Navigation.TabPane>(form, "tabPane1").SelectedIndex = 5;
                 Bild("alle");
                 form.Close();

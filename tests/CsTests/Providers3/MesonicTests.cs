@@ -1,0 +1,22 @@
+using Xunit;
+
+/// <summary>Mesonic (cp1252, no index.xml): saldenliste.txt (accounts, customers and suppliers with opening and year balances), kontoblatt.txt (one line per account side), journal.txt (only recognised).</summary>
+public class MesonicTests : Providers3Lauf
+{
+    [Fact]
+    public void Mesonic_NachAddison()
+    {
+        Lauf("Mesonic", Daten("Mesonic"));
+
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        EnthaeltSaldo("1200", "1119");
+        EnthaeltSaldo("8400", "-119");
+    }
+}
