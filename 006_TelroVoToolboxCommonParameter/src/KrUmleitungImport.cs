@@ -530,6 +530,14 @@ namespace TelroVo.Toolbox.Common.Parameter
 
 
         /// <summary>
+        /// For callers that pass Faktoren.KrWechselAktiv: an active chart change is value 1.
+        /// </summary>
+        public String KonverterKonto(String KontoAlt, bool KrWechsel)
+        {
+            return KonverterKonto(KontoAlt, KrWechsel ? 1 : 0);
+        }
+
+        /// <summary>
         /// With KrWechsel 1 returns the mapped account, or the input when it has no mapping; every
         /// other value returns the input unchanged. KontoAlt must not be null for value 1, as
         /// ContainsKey throws on a null key.

@@ -348,13 +348,13 @@ Partial Public Class Form1
             'Versteuerungsart
             If Not String.IsNullOrEmpty(thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt) Then
 
-                ' The string is compared numerically, so 0, 1 and 2 map straight to the combo
-                ' index. A value that cannot be read as a number throws into the caller's Catch.
-                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "0" Then
+                ' 0, 1 and 2 (or the providers' words soll, ist, frei) map straight to the combo
+                ' index. Any other value, such as "unbekannt", shows the notice below.
+                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "0" Or thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "soll" Then
                     CbxVersteuerungsArt.SelectedIndex = 0
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "1" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "1" Or thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "ist" Then
                     CbxVersteuerungsArt.SelectedIndex = 1
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "2" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "2" Or thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "frei" Then
                     CbxVersteuerungsArt.SelectedIndex = 2
                 ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsArt = "" Then
                     CbxVersteuerungsArt.SelectedIndex = 2
@@ -370,12 +370,13 @@ Partial Public Class Form1
 
             If Not String.IsNullOrEmpty(thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum) Then
 
-                ' Same mapping as VersteuerungsArt: 0, 1 and 2 select the matching combo index.
-                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "0" Then
+                ' Same mapping as VersteuerungsArt: 0, 1 and 2 (monatlich, quartal, jahr) select the
+                ' matching combo index.
+                If thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "0" Or thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "monatlich" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 0
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "1" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "1" Or thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "quartal" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 1
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "2" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "2" Or thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "jahr" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 2
                 ElseIf thirdPartyProvidersImport.ListeStammMandanten(0).VersteuerungsZeitraum = "" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 2

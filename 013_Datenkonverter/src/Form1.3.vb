@@ -75,11 +75,11 @@ Partial Public Class Form1
             End If
             If Not String.IsNullOrEmpty(thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt) Then
                 'Versteuerungsart
-                If thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "0" Then
+                If thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "0" Or thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "soll" Then
                     CbxVersteuerungsArt.SelectedIndex = 0
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "1" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "1" Or thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "ist" Then
                     CbxVersteuerungsArt.SelectedIndex = 1
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "2" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "2" Or thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "frei" Then
                     CbxVersteuerungsArt.SelectedIndex = 2
                 ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsArt = "" Then
                     CbxVersteuerungsArt.SelectedIndex = 2
@@ -91,11 +91,11 @@ Partial Public Class Form1
             End If
             If Not String.IsNullOrEmpty(thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum) Then
 
-                If thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "0" Then
+                If thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "0" Or thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "monatlich" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 0
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "1" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "1" Or thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "quartal" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 1
-                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "2" Then
+                ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "2" Or thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "jahr" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 2
                 ElseIf thirdPartyProvidersImport.ListeStammMandanten.Item(0).VersteuerungsZeitraum = "" Then
                     CbxVersteuerungsZeitraum.SelectedIndex = 2

@@ -421,7 +421,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         string name = FI.Name.ToLower();
                         path = FI.FullName;
 
-                        if (path.Contains("Firmenstamm.csv"))
+                        if (name.Contains("firmenstamm.csv"))
                         {
                             csv_lines = File.ReadAllLines(path, encoding: encoding).ToList();
 

@@ -393,7 +393,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				{
 					MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
 				}
-				foreach (string _sDir in Directory.EnumerateFiles(PathZeitraum, "FDGOBD.csv", System.IO.SearchOption.AllDirectories))
+				foreach (string _sDir in Directory.EnumerateFiles(PathZeitraum, "FDGOBD.csv".ToLower(), System.IO.SearchOption.AllDirectories))
 				{
 					fi = new FileInfo(_sDir);													
 					string fdgbd = fi.Name.ToLower();

@@ -266,7 +266,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // Searches the whole subtree under PathZeitraum; more than one company file is
                 // reported through Error_AnzahlJahre_Result with the file count and ends the
                 // method with Result false.
-                SourceFileFirma = Directory.EnumerateFiles(PathZeitraum, "firma.txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                SourceFileFirma = Directory.EnumerateFiles(PathZeitraum, "Firma.txt", System.IO.SearchOption.AllDirectories).ToList();
 
                 if (SourceFileFirma.Count > 1)
                 {
@@ -284,7 +284,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // Enumerates again instead of reusing SourceFileFirma; after the count check
                     // at most one file matches.
-                    foreach (var inputFileFirma in Directory.EnumerateFiles(PathZeitraum, "firma.txt".ToLower(), System.IO.SearchOption.AllDirectories))
+                    foreach (var inputFileFirma in Directory.EnumerateFiles(PathZeitraum, "Firma.txt", System.IO.SearchOption.AllDirectories))
                     {
                         fi = new FileInfo(inputFileFirma);
                         string fiName = fi.Name.ToLower();
@@ -371,7 +371,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // Only the first kontenplan.txt found is read; the loops below start at row 1,
                     // so row 0 is never examined.
-                    SourceFileKontenplan = Directory.EnumerateFiles(PathZeitraum, "kontenplan.txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                    SourceFileKontenplan = Directory.EnumerateFiles(PathZeitraum, "Kontenplan.txt", System.IO.SearchOption.AllDirectories).ToList();
                     if (SourceFileKontenplan.Count > 0)
                     {
                         // Column indexes shared by all searches: posi is the description column,
@@ -502,7 +502,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // In the customer file, column 1 of every row after the first is the personal
                     // account number; it is normalised through double, so 010001 becomes 10001
                     // with length 5, while a non-numeric value keeps its raw length.
-                    SourceFileDebitoren = Directory.EnumerateFiles(PathZeitraum, "debitoren.txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                    SourceFileDebitoren = Directory.EnumerateFiles(PathZeitraum, "Debitoren.txt", System.IO.SearchOption.AllDirectories).ToList();
                     if(SourceFileDebitoren.Count > 0)
                     { 
                         Lines_Debitoren = System.IO.File.ReadAllLines(SourceFileDebitoren[0], encoding).ToList();
@@ -531,7 +531,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Supplier lengths are collected the same way; every length also goes into the
                     // combined list, so Personen_Laengen receives debtor, creditor and combined
                     // lengths.
-                    SourceFileKreditoren = Directory.EnumerateFiles(PathZeitraum, "kreditoren.txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                    SourceFileKreditoren = Directory.EnumerateFiles(PathZeitraum, "Kreditoren.txt", System.IO.SearchOption.AllDirectories).ToList();
                     if (SourceFileKreditoren.Count > 0)
                     { 
                         Lines_Kreditoren = System.IO.File.ReadAllLines(SourceFileKreditoren[0], encoding).ToList();

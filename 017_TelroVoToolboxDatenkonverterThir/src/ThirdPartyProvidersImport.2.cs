@@ -236,9 +236,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #endregion
 
                 #region case "csbsystem"
-                // Only the lower-case key is accepted for this reader, so a capitalised name lands
-                // in the default branch.
                 case "csbsystem":
+                case "CSB-System":
 
                     CsbSystem csbSystem = new CsbSystem();
                     csbSystem.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -521,9 +520,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 #region case "microsoftdynamics365"
 
-                // The Dynamics readers each take only their lower-case key, so the selected name
-                // must already be in that form.
+                // The Dynamics readers take their lower-case key and the name the form lists.
                 case "microsoftdynamics365":
+                case "MicrosoftDynamics365":
 
                     MicrosoftDynamics365 microsoftDynamics365 = new MicrosoftDynamics365();
                     microsoftDynamics365.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -536,6 +535,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 // "Navision" is routed to the German Dynamics reader.
                 case "microsoftdynamicsde":
+                case "MicrosoftDynamicsDE":
                 case "Navision":
                     MicrosoftDynamicsDE microsoftDynamicsDE = new MicrosoftDynamicsDE();
                     microsoftDynamicsDE.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -546,6 +546,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "microsoftdynamicsbtr"
 
                 case "microsoftdynamicsbtr":
+                case "MicrosoftDynamicsBTR":
 
                     MicrosoftDynamicsBTR microsoftdynamicsbtr = new MicrosoftDynamicsBTR();
                     microsoftdynamicsbtr.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -557,6 +558,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "microsoftdynamicsus"
 
                 case "microsoftdynamicsus":
+                case "MicrosoftDynamicsUS":
 
 
                     MicrosoftDynamicsUS microsoftDynamicsUS = new MicrosoftDynamicsUS();
@@ -568,6 +570,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "microsoftdynamicsche"
 
                 case "microsoftdynamicsche":
+                case "MicrosoftDynamicsCHE":
+                case "MicrosoftDynamicsLI":
 
                     MicrosoftDynamicsCHE microsoftDynamicsCHE = new MicrosoftDynamicsCHE();
                     microsoftDynamicsCHE.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);

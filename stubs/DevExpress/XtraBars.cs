@@ -1,7 +1,8 @@
 // Stand-in for DevExpress.XtraBars and DevExpress.XtraBars.Navigation (DevExpress WinForms, not
 // served by NuGet): the bar manager with its bars and items, and the tab pane, as thin classes over
-// Windows Forms (ToolStrip, TabControl). Only the members that 004 Saldenabgleich calls.
-// BarManager.EndInit builds one ToolStrip per visible bar into the dock control of its side.
+// Windows Forms (a FlowLayoutPanel of buttons, labels, text and combo boxes; TabControl). Only the
+// members that 004 Saldenabgleich calls. BarManager.EndInit builds one panel per visible bar into
+// the dock control of its side.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -40,40 +41,41 @@ namespace DevExpress.XtraBars
 
         public string Name { get; set; }
         public int Id { get; set; }
-        public string Caption { get => _caption; set { _caption = value; if (ToolItem != null && !(this is BarEditItem)) ToolItem.Text = value; } }
+        public string Caption { get => _caption; set { _caption = value; if (Ctl != null && !(this is BarEditItem)) Ctl.Text = value; } }
         public BarItemImageOptions ImageOptions { get; } = new BarItemImageOptions();
 
         public bool Enabled
         {
             get => _enabled;
-            set { _enabled = value; if (ToolItem != null) ToolItem.Enabled = value; }
+            set { _enabled = value; if (Ctl != null) Ctl.Enabled = value; }
         }
 
         public event ItemClickEventHandler ItemClick;
         public event ItemClickEventHandler ItemDoubleClick;
 
-        /// <summary>The Windows Forms item that shows this bar item, once the bar is built.</summary>
-        internal ToolStripItem ToolItem { get; private set; }
+        /// <summary>The Windows Forms control that shows this bar item, once the bar is built.</summary>
+        internal Control Ctl { get; private set; }
 
-        internal ToolStripItem BuildToolItem()
+        internal Control BuildControl()
         {
-            ToolItem = CreateToolItem();
-            ToolItem.Name = Name;
-            ToolItem.Enabled = _enabled;
-            ToolItem.Click += (s, e) => ItemClick?.Invoke(this, new ItemClickEventArgs(this));
-            ToolItem.DoubleClickEnabled = true;
-            ToolItem.DoubleClick += (s, e) => ItemDoubleClick?.Invoke(this, new ItemClickEventArgs(this));
-            return ToolItem;
+            Ctl = CreateControl();
+            Ctl.Name = Name;
+            Ctl.Enabled = _enabled;
+            Ctl.Click += (s, e) => ItemClick?.Invoke(this, new ItemClickEventArgs(this));
+            Ctl.DoubleClick += (s, e) => ItemDoubleClick?.Invoke(this, new ItemClickEventArgs(this));
+            return Ctl;
         }
 
-        protected abstract ToolStripItem CreateToolItem();
+        protected abstract Control CreateControl();
     }
 
     public class BarButtonItem : BarItem
     {
-        protected override ToolStripItem CreateToolItem()
+        protected override Control CreateControl()
         {
-            return new ToolStripButton(Caption, ImageOptions.Image) { DisplayStyle = ToolStripItemDisplayStyle.ImageAndText };
+            var button = new Button { Text = Caption, Image = ImageOptions.Image, AutoSize = true, FlatStyle = FlatStyle.Flat, TextImageRelation = TextImageRelation.ImageBeforeText };
+            button.FlatAppearance.BorderSize = 0;
+            return button;
         }
     }
 
@@ -81,15 +83,16 @@ namespace DevExpress.XtraBars
     {
         public int LeftIndent { get; set; }
 
-        protected override ToolStripItem CreateToolItem()
+        protected override Control CreateControl()
         {
-            return new ToolStripLabel(Caption) { Margin = new Padding(LeftIndent, 1, 0, 2) };
+            return new Label { Text = Caption, AutoSize = true, Margin = new Padding(LeftIndent, 7, 3, 0) };
         }
     }
 
     /// <summary>A bar item that hosts an editor; its repository item (Edit) says which.</summary>
     public class BarEditItem : BarItem
     {
+        private static readonly ToolTip Tips = new ToolTip();
         private object _editValue;
         private SuperToolTip _superTip;
         private bool _updating;
@@ -125,51 +128,46 @@ namespace DevExpress.XtraBars
 
         private void ShowSuperTip()
         {
-            if (ToolItem != null)
-                ToolItem.ToolTipText = _superTip?.Text;
+            if (Ctl != null)
+                Tips.SetToolTip(Ctl, _superTip?.Text);
         }
 
         private void ShowEditValue()
         {
-            if (ToolItem == null || _updating)
+            if (Ctl == null || _updating)
                 return;
             _updating = true;
-            if (ToolItem is ToolStripComboBox cbx && Edit is RepositoryItemComboBox combo)
+            if (Ctl is ComboBox cbx && Edit is RepositoryItemComboBox combo)
             {
                 cbx.Items.Clear();
                 cbx.Items.AddRange(combo.Items.ToArray());
                 cbx.SelectedItem = _editValue;
             }
             else
-                ToolItem.Text = Convert.ToString(_editValue);
+                Ctl.Text = Convert.ToString(_editValue);
             _updating = false;
         }
 
-        protected override ToolStripItem CreateToolItem()
+        protected override Control CreateControl()
         {
             int width = Size.Width > 0 ? Size.Width : 100;
-            ToolStripItem item;
             if (Edit is RepositoryItemComboBox combo)
             {
-                var cbx = new ToolStripComboBox { AutoSize = false, Width = width };
+                var cbx = new ComboBox { Width = width };
                 if (combo.TextEditStyle != TextEditStyles.Standard)
                     cbx.DropDownStyle = ComboBoxStyle.DropDownList;
                 // The items are read when the list opens, so Items.Add/Clear after the build show.
                 cbx.DropDown += (s, e) => ShowEditValue();
                 cbx.SelectedIndexChanged += (s, e) => { if (!_updating) EditValue = cbx.SelectedItem; };
-                item = cbx;
+                return cbx;
             }
-            else if (Edit is RepositoryItemTextEdit text)
+            if (Edit is RepositoryItemTextEdit text)
             {
-                var txt = new ToolStripTextBox { AutoSize = false, Size = new Size(width, 21), ReadOnly = text.ReadOnly };
+                var txt = new TextBox { Width = width, ReadOnly = text.ReadOnly };
                 txt.TextChanged += (s, e) => { if (!_updating) EditValue = txt.Text; };
-                item = txt;
+                return txt;
             }
-            else
-            {
-                item = new ToolStripLabel();
-            }
-            return item;
+            return new Label { AutoSize = false, Width = 0 };
         }
 
         internal void AfterBuild()
@@ -217,17 +215,18 @@ namespace DevExpress.XtraBars
         public LinksInfo LinksPersistInfo { get; } = new LinksInfo();
         public BarOptions OptionsBar { get; } = new BarOptions();
 
-        internal ToolStrip BuildToolStrip()
+        internal FlowLayoutPanel BuildPanel()
         {
-            var strip = new ToolStrip { Name = BarName, Text = Text, Dock = System.Windows.Forms.DockStyle.Fill, GripStyle = ToolStripGripStyle.Hidden, Font = Control.DefaultFont };
+            var panel = new FlowLayoutPanel { Name = BarName, Text = Text, Dock = System.Windows.Forms.DockStyle.Fill, WrapContents = OptionsBar.MultiLine };
             foreach (var link in LinksPersistInfo)
             {
-                if (link.BeginGroup && strip.Items.Count > 0)
-                    strip.Items.Add(new ToolStripSeparator());
-                strip.Items.Add(link.Item.BuildToolItem());
+                var ctl = link.Item.BuildControl();
+                if (link.BeginGroup && panel.Controls.Count > 0)
+                    ctl.Margin = new Padding(ctl.Margin.Left + 12, ctl.Margin.Top, ctl.Margin.Right, ctl.Margin.Bottom);
+                panel.Controls.Add(ctl);
                 (link.Item as BarEditItem)?.AfterBuild();
             }
-            return strip;
+            return panel;
         }
     }
 
@@ -274,8 +273,21 @@ namespace DevExpress.XtraBars
             {
                 var side = bar.DockStyle == BarDockStyle.Bottom ? DockStyle.Bottom : DockStyle.Top;
                 var dock = DockControls.FirstOrDefault(d => d.Dock == side);
-                if (dock != null)
-                    dock.Controls.Add(bar.BuildToolStrip());
+                if (dock == null)
+                    continue;
+                var panel = bar.BuildPanel();
+                dock.Controls.Add(panel);
+                // A multi-line bar wraps its items; the rows it needs beyond the dock control's
+                // height are added to the form, and the form's other controls move down.
+                panel.PerformLayout();
+                int mehr = panel.Controls.Cast<Control>().Select(c => c.Bottom + c.Margin.Bottom).DefaultIfEmpty(0).Max() - dock.Height;
+                if (mehr <= 0 || Form == null)
+                    continue;
+                dock.Height += mehr;
+                Form.Height += mehr;
+                foreach (Control c in Form.Controls)
+                    if (c.Dock == DockStyle.None && side == DockStyle.Top)
+                        c.Top += mehr;
             }
         }
     }

@@ -185,6 +185,33 @@ CREATE TABLE FreieFelderMandant (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Man
         }
 
         [Fact]
+        public void Offene_Posten_der_Debitoren_kommen_vom_Host_in_den_Cube()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS OffenePostenDebitoren;
+CREATE TABLE OffenePostenDebitoren (OrgIdName VARCHAR(100), MandantId VARCHAR(100), WjId VARCHAR(100), Mandant BIGINT, Wirtschaftsjahr VARCHAR(255), Exportdatum DATETIME,
+  KONTO VARCHAR(255), KURZBEZ VARCHAR(255), Konto_KurzBez VARCHAR(255), BELEGDATUM DATE, BELEGDATUM_Jahr INT, BELEGDATUM_Monat INT, BELEGDATUM_Tag INT,
+  BELEGNUMMER1 VARCHAR(255), BELEGNUMMER2 VARCHAR(255), NETTODATUM DATE, GEGENKONTO VARCHAR(255), BETRAG FLOAT, BUCHUNGSTEXT VARCHAR(255), KOST1 VARCHAR(255), KOST2 VARCHAR(255),
+  MAHNSTUFE INT, MAHNDATUM0 DATE, MAHNDATUM1 DATE, MAHNDATUM2 DATE, MAHNSTATUS VARCHAR(255), MAHNSPERRE INT, STEUERART VARCHAR(255), STEUERPROZENT FLOAT, WHRGID INT,
+  WKURS FLOAT, ZAHLSTATUS VARCHAR(255), ZAHLUNGSART VARCHAR(255), VERMERK VARCHAR(255), Auszifferungsdatum DATE, WirtschaftsjahrAnfang DATE)");
+            Environment.SetEnvironmentVariable("ADDISON_DATEN", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "DataCube", "AddisonDaten.json"));
+            Faktoren faktoren = Faktoren(Path.GetTempPath());
+            faktoren.AddisonUser = Profile.Base64Encode("ADMIN");
+            faktoren.AddisonPassword = Profile.Base64Encode("geheim");
+            faktoren.MandantNummer = 1000;
+            faktoren.JahrVon = new DateTime(2024, 1, 1);
+            faktoren.JahrBis = new DateTime(2024, 12, 31);
+            GallaNex gallaNex = new GallaNex();
+            gallaNex.DatenbankVerbinden(faktoren);
+            gallaNex.Get_Op_Debitoren(faktoren);
+
+            var zeilen = Zeilen("SELECT KONTO, BELEGNUMMER1, BETRAG, BUCHUNGSTEXT, BELEGDATUM, NETTODATUM, MAHNSTUFE, MAHNDATUM0, MAHNDATUM1, Konto_KurzBez, MandantId FROM OffenePostenDebitoren");
+            // the cleared item stays out; the separator leaves the text; missing dates are NULL
+            Assert.Single(zeilen);
+            Assert.Equal(new object[] { "10000", "R1", 119.0, "Rechnung 1", new DateTime(2024, 3, 1), DBNull.Value, 1, new DateTime(2024, 4, 1), DBNull.Value, "10000 - Kunde A", "Kanzlei Test_1000" },
+                new object[] { zeilen[0][0], zeilen[0][1], Convert.ToDouble(zeilen[0][2]), zeilen[0][3], Convert.ToDateTime(zeilen[0][4]), zeilen[0][5], Convert.ToInt32(zeilen[0][6]), Convert.ToDateTime(zeilen[0][7]), zeilen[0][8], zeilen[0][9], zeilen[0][10] });
+        }
+
+        [Fact]
         public void Daltetec_Lohnarten_werden_aus_der_Textdatei_geladen()
         {
             SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnLohnarten;

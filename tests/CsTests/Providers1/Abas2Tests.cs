@@ -14,8 +14,8 @@ public class Abas2Tests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
         EnthaeltBuchung(b, "1200", "SV", "1000", "9000");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");

@@ -14,8 +14,8 @@ public class AbasTests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Muster"));
         Assert.Contains(import, z => z.Contains(";70002;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
         EnthaeltBuchung(b, "1200", "SV", "1000", "9000");
         EnthaeltSaldo("1200", "1119");
     }

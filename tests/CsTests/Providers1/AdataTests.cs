@@ -15,9 +15,9 @@ public class AdataTests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";160001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
         EnthaeltBuchung(b, "1200", "EB", "1000", "9000");
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
-        EnthaeltBuchung(b, "160001", "ER7", "-50", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
+        EnthaeltBuchung(b, "160001", "ER7", "-50", "1590");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }

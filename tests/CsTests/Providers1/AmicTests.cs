@@ -15,8 +15,8 @@ public class AmicTests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
         EnthaeltBuchung(b, "1200", "SV", "1000", "9000");
-        EnthaeltBuchung(b, "1200", "Saldenvortrag", "119", "9000");
-        EnthaeltBuchung(b, "8400", "Saldenvortrag", "-119", "9000");
+        EnthaeltBuchung(b, "1200", "Saldenvortrag", "119", "1590");
+        EnthaeltBuchung(b, "8400", "Saldenvortrag", "-119", "1590");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }

@@ -15,8 +15,8 @@ public class BmdTests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
         EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
-        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
+        EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
     }
 }

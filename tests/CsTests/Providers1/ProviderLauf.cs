@@ -74,7 +74,7 @@ public abstract class ProviderLauf : IDisposable
             faktoren.Neu_Skr_Bis_Debitoren = 69999;
             faktoren.Neu_Skr_Von_Kreditoren = 70000;
             faktoren.Neu_Skr_Bis_Kreditoren = 99999;
-            faktoren.Neu_Skr_VerrechnungsKonto = 9000;
+            faktoren.Neu_Skr_VerrechnungsKonto = 1590;
             faktoren.Neu_Skr_Sv_Sach = 9000;
             faktoren.Neu_Skr_Sv_Deb = 9008;
             faktoren.Neu_Skr_Sv_Kred = 9009;

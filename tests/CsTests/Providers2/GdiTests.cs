@@ -15,11 +15,11 @@ public class GdiTests : Providers2Lauf
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
-        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
-        EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
-        EnthaeltBuchung(b, "4930", "ER7", "50", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", Verrechnung);
+        EnthaeltBuchung(b, "8400", "RE1", "-119", Verrechnung);
+        EnthaeltBuchung(b, "70001", "ER7", "-50", Verrechnung);
+        EnthaeltBuchung(b, "1200", "EB1", "1000", Vortrag);
+        EnthaeltBuchung(b, "4930", "ER7", "50", Verrechnung);
         Assert.Equal(5, b.Length);
     }
 }

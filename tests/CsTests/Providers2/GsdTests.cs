@@ -16,7 +16,7 @@ public class GsdTests : Providers2Lauf
         string[][] b = Buchungen();
         EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
         EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
-        EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
+        EnthaeltBuchung(b, "1200", "EB1", "1000", Vortrag);
         Assert.Equal(3, b.Length);
     }
 }

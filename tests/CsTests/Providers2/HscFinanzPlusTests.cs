@@ -16,9 +16,9 @@ public class HscFinanzPlusTests : Providers2Lauf
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
-        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", Verrechnung);
+        EnthaeltBuchung(b, "8400", "RE1", "-119", Verrechnung);
+        EnthaeltBuchung(b, "70001", "ER7", "-50", Verrechnung);
         Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[15] == "7");
         Assert.Equal(4, b.Length);
     }

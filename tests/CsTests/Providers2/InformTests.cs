@@ -17,10 +17,10 @@ public class InformTests : Providers2Lauf
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         Assert.DoesNotContain(import, z => z.Contains("Kasse"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
-        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
-        Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[12] == "9000" && z[15] == "7");
+        EnthaeltBuchung(b, "10001", "RE1", "119", Verrechnung);
+        EnthaeltBuchung(b, "8400", "RE1", "-119", Verrechnung);
+        EnthaeltBuchung(b, "70001", "ER7", "-50", Verrechnung);
+        Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[12] == Vortrag && z[15] == "7");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }

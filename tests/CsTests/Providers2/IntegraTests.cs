@@ -14,10 +14,10 @@ public class IntegraTests : Providers2Lauf
         Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
         Assert.Contains(import, z => z.Contains(";1200;") && z.Contains("Bank"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "9000");
-        EnthaeltBuchung(b, "8400", "RE1", "-119", "9000");
-        EnthaeltBuchung(b, "70001", "ER7", "-50", "9000");
-        EnthaeltBuchung(b, "4930", "ER7", "50", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", Verrechnung);
+        EnthaeltBuchung(b, "8400", "RE1", "-119", Verrechnung);
+        EnthaeltBuchung(b, "70001", "ER7", "-50", Verrechnung);
+        EnthaeltBuchung(b, "4930", "ER7", "50", Verrechnung);
         Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[15] == "7");
     }
 }

@@ -8,6 +8,10 @@ using System.IO;
 /// </summary>
 public abstract class Providers2Lauf : ProviderLauf
 {
+    /// <summary>The clearing account and the opening-balance account the run set in Faktoren.</summary>
+    protected string Verrechnung => faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+    protected string Vortrag => faktoren.Neu_Skr_Sv_Sach.ToString();
+
     protected static string Daten(string beispiel)
     {
         return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers2", beispiel);

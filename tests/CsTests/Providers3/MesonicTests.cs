@@ -1,6 +1,6 @@
 using Xunit;
 
-/// <summary>Mesonic (cp1252, no index.xml): saldenliste.txt (accounts, customers and suppliers with opening and year balances), kontoblatt.txt (one line per account side), journal.txt (only recognised).</summary>
+/// <summary>Mesonic (cp1252, no index.xml): saldenliste.txt (accounts, customers and suppliers with opening and year balances), kontoblatt.txt (one line per account side, each posted against the clearing account), journal.txt (only recognised).</summary>
 public class MesonicTests : Providers3Lauf
 {
     [Fact]
@@ -13,9 +13,11 @@ public class MesonicTests : Providers3Lauf
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
-        EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
-        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
+        EnthaeltBuchung(b, "1200", "BA1", "119", "1590");
+        EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
+        Assert.Equal(6, b.Length);
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }

@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Diagnostics;
 using System.Windows.Forms;
 using Xunit;
@@ -19,7 +20,7 @@ namespace CsTests.Saldenabgleich
                 SaldenabgleichTests.SaldenlisteOeffnen(form, ordner.Pfad);
                 Bild("ergebnis");
                 var sb = new System.Text.StringBuilder();
-                foreach (var st in Ablauf.Alle(form).OfType<ToolStrip>()) foreach (ToolStripItem it in st.Items) sb.AppendLine(it.GetType().Name + " " + it.Name + " [" + it.Text + "] " + it.Bounds + " vis=" + it.Visible + " avail=" + it.Available + " ovf=" + it.IsOnOverflow + " pl=" + it.Placement);
+                foreach (var st in Ablauf.Alle(form).OfType<FlowLayoutPanel>()) foreach (Control it in st.Controls) sb.AppendLine(it.GetType().Name + " " + it.Name + " [" + it.Text + "] " + it.Bounds + " vis=" + it.Visible);
                 System.IO.File.WriteAllText("/tmp/E/items.txt", sb.ToString());
                 Ablauf.Feld<DevExpress.XtraBars.Navigation.TabPane>(form, "tabPane1").SelectedIndex = 5;
                 Bild("alle");

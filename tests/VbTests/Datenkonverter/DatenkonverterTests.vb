@@ -8,7 +8,8 @@ Imports HauptForm = Datenkonverter.Form1
 ''' (index.xml, fib_prisum.unl, bil_bk.unl): read it with the provider chosen by hand and found by
 ''' AutoFinder, convert it (Aufbereiten) into ADDISON files with and without a change of the chart
 ''' of accounts, the settings form, New, Exit and About. The chart table skr.ini and the standard
-''' redirect table lie beside the program (Application.StartupPath\DesktopToolbox\Config).
+''' redirect table lie beside the program (Application.StartupPath\DesktopToolbox\Config); the
+''' tests write them there and leave them (other test classes may read them at the same time).
 ''' </summary>
 Public Class DatenkonverterTests
     Implements IDisposable

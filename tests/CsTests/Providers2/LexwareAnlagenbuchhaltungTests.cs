@@ -1,0 +1,25 @@
+using System.IO;
+using System.Linq;
+using System.Text;
+using Xunit;
+
+/// <summary>Lexware Anlagenbuchhaltung Pro (TAB, header and sum rows): firma_bp, listeas_bp2024 (assets), spiegeas_bp2024 (asset schedule) into the ANL files.</summary>
+public class LexwareAnlagenbuchhaltungTests : Providers2Lauf
+{
+    [Fact]
+    public void LexwareAnlagenbuchhaltung_NachAddison()
+    {
+        faktoren.Chk_Anlagenbuchhaltung = true;
+        var tpi = Lauf("Lexware Anlagenbuchhaltung Pro", Daten("LexwareAnlagenbuchhaltung"));
+
+        Assert.Equal("Anlagen Muster GmbH", mandant.Name1);
+        Assert.Equal("3", mandant.SKR);
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        Assert.Equal(new[] { "4201", "4202" }, tpi.ListeInventarstamm.Select(w => w.WgId));
+        string[] stamm = File.ReadAllLines(Directory.GetFiles(Export, "InventarStamm.csv", SearchOption.AllDirectories).Single(), Encoding.GetEncoding(1252));
+        Assert.Equal(2, stamm.Length);
+        Assert.Contains(stamm, z => z.Contains("PKW") && z.Contains("30000"));
+        string[] entwicklung = File.ReadAllLines(Directory.GetFiles(Export, "Inventarentwicklung.csv", SearchOption.AllDirectories).Single(), Encoding.GetEncoding(1252));
+        Assert.Contains(entwicklung, z => z.Contains("Laptop") && z.Contains("750"));
+    }
+}

@@ -1,0 +1,35 @@
+using System.Linq;
+using Xunit;
+
+/// <summary>Simba (cp1252, GDPdU): kontenplan.asc (accounts that the balance file names), *_bb.asc (postings), *_kw.asc (balances: opening against 9000 in month 1, year movements in month 12), *_an.asc (assets, US decimals). The postings and the asset also go to AKTE.</summary>
+public class SimbaTests : Providers4Lauf
+{
+    [Fact]
+    public void Simba_NachAddisonUndAkte()
+    {
+        var tpi = Lauf("Simba", Daten("Simba"));
+
+        Assert.Equal("Simba Muster GmbH", mandant.Name1);
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";4930;") && z.Contains("Bürobedarf"));
+        Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        EnthaeltSaldo("1200", "1119");
+        EnthaeltSaldo("8400", "-119");
+        Assert.Equal("PC Buero", tpi.ListeInventarstamm.Single().InventarBezeichnung);
+
+        faktoren.Chk_Anlagenbuchhaltung = true;
+        string[] mta = Akte(tpi, "Buchung_Meta");
+        Assert.Equal(3, mta.Count(z => z == "[Buchungssatz]"));
+        Assert.Contains("plSkNr_Soll=10001", mta);
+        Assert.Contains("plSkNr_Haben=8400", mta);
+        Assert.Contains("psText=Zahlung Müller", mta);
+        string[] anlagen = Akte(tpi, "Wirtschaftsgut");
+        Assert.True(anlagen.Contains("PC Buero"), string.Join("\n", anlagen));
+    }
+}
