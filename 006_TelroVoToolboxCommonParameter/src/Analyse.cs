@@ -1230,6 +1230,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     break;
 
                 case "LexOffice":
+                case "Lexware Office":
                     Buchungsdatei = "export_buchungen_von";
                     StammKontenplan = "export_konten_von";
 
@@ -1251,6 +1252,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     break;
 
                 case "LexOfficeMac":
+                case "Lexware Office Mac":
                     Buchungsdatei = "export_journal.csv";
                     StammKontenplan = "export_kontenplan.csv";
 
@@ -1308,6 +1310,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                 case "Lexware Buchhalter":
                 case "Lexware Professional":
                 case "Lexware neue Steuerkanzlei":
+                case "Lexware Financial Office":
                     StammFirmendaten1 = "firma_";
                     Buchungsdatei = "jour_bp";
                     StammKontenplan = "ktpl_bp";

@@ -142,6 +142,10 @@ public class Faktoren
     /// </summary>
     public int PeriodeVon { get; set; } = 1;
     public int PeriodeBis { get; set; } = 16;
+    /// <summary>
+    /// Field separator of the CSV files an importer writes itself.
+    /// </summary>
+    public string Dlm { get; set; } = ";";
     public string ProviderName { get; set; }
     public string Praefix_Debitor { get; set; }
     public string Praefix_Kreditor { get; set; }

@@ -58,6 +58,7 @@ namespace TelroVo.Toolbox.Common.Parameter
         public string DatumGebuchtHoechst { get; set; }
         public long Gegenkonto { get; set; }
         public string TypKonto { get; set; }
+        public string TorderelKonto { get; set; }
 
         /// <summary>
         /// Neues KontoNummern erweitern.

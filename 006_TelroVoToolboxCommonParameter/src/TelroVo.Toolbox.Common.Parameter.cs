@@ -12,6 +12,7 @@ namespace TelroVo.Toolbox.Common.Parameter
         public string SATZART { get; set; } = "K";
         public string AltKonto { get; set; }
         public string KONTO { get; set; }
+        public string TorderelKonto { get; set; }
         public string KURZBEZ { get; set; }
         public string VERDICHTKONTO { get; set; }
         public string STRASSE { get; set; }

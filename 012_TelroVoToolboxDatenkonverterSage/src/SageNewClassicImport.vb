@@ -2,7 +2,7 @@ Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Common.Ausgabe
 Imports System.Globalization
 ''' <summary>
-''' Reads the CSV exports of the old system from faktoren.PathImport into the public lists
+''' Reads the CSV exports of the old system from faktoren.Path_Import into the public lists
 ''' below, which DateienErstellen hands to Ausgabe. The call order is FaktorenImportieren, then
 ''' OrdnerAuslesen, then DateienErstellen. Every list is filled by appending, and OrdnerAuslesen
 ''' is the only place that empties them.
@@ -53,7 +53,7 @@ Public Class SageNewClassicImport
     End Sub
 
     ''' <summary>
-    ''' Reads all known export files below faktoren.PathImport, including subfolders. It runs
+    ''' Reads all known export files below faktoren.Path_Import, including subfolders. It runs
     ''' synchronously on the UI thread. Each Try covers one file, so a failing file is reported
     ''' and the next one is still read.
     ''' </summary>
@@ -96,7 +96,7 @@ Public Class SageNewClassicImport
         ' the file order of the second loop cannot guarantee that bankverbindungen.csv is read
         ' first.
         For Each foundFile As String In My.Computer.FileSystem.GetFiles _
-                        (faktoren.PathImport,
+                        (faktoren.Path_Import,
                          FileIO.SearchOption.SearchAllSubDirectories,
                          "bankverbindungen.csv".ToLower)
 
@@ -128,14 +128,14 @@ Public Class SageNewClassicImport
         ' read the same way and appends to the same lists, so several export versions in one
         ' folder are merged.
         For Each foundFile As String In My.Computer.FileSystem.GetFiles _
-                        (faktoren.PathImport,
+                        (faktoren.Path_Import,
                          FileIO.SearchOption.SearchAllSubDirectories,
                          "*.csv")
 
             di = New IO.FileInfo(foundFile)
 
             If di.Name.ToLower.Equals("v00_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -152,7 +152,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v01_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -169,7 +169,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v02_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -186,7 +186,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v03_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -202,7 +202,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v04_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -219,7 +219,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v05_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -236,7 +236,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v06_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -253,7 +253,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v07_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -270,7 +270,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v08_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -286,7 +286,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v09_sachkonten.csv") Then
-                If faktoren.ChkSachkonten = True Then
+                If faktoren.Chk_Sachkonten = True Then
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
@@ -303,7 +303,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("kunden.csv") Then
-                If faktoren.ChkDebitoren = True Then
+                If faktoren.Chk_Debitoren = True Then
                     statusBar.SetTsLabel1("Debitoren")
                     Application.DoEvents()
 
@@ -319,7 +319,7 @@ Public Class SageNewClassicImport
 
                 End If
             ElseIf di.Name.ToLower.Equals("lieferanten.csv") Then
-                If faktoren.ChkKreditoren = True Then
+                If faktoren.Chk_Kreditoren = True Then
                     statusBar.SetTsLabel1("Kreditoren")
                     Application.DoEvents()
                     Dim Datei03 As String = di.ToString
@@ -335,7 +335,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("opdebitoren.csv") Then
-                If faktoren.ChkOpListen = True Then
+                If faktoren.Chk_OpListen = True Then
                     statusBar.SetTsLabel1("OP Debitoren")
                     Application.DoEvents()
 
@@ -352,7 +352,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("opkreditoren.csv") Then
-                If faktoren.ChkOpListen = True Then
+                If faktoren.Chk_OpListen = True Then
                     statusBar.SetTsLabel1("OP Kreditoren")
                     Application.DoEvents()
 
@@ -368,7 +368,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v00_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -385,7 +385,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v01_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -403,7 +403,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v02_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -421,7 +421,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v03_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -439,7 +439,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v04_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -457,7 +457,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v05_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -475,7 +475,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v06_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -493,7 +493,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v07_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -511,7 +511,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v08_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -529,7 +529,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v09_buchungsjournal.csv") Then
-                If faktoren.ChkBuchungen = True Then
+                If faktoren.Chk_Buchungen = True Then
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
@@ -548,7 +548,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v00_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -564,7 +564,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v01_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -580,7 +580,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v02_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -596,7 +596,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v03_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -612,7 +612,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v04_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -628,7 +628,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v05_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -644,7 +644,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v06_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -660,7 +660,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v07_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -676,7 +676,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v08_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -692,7 +692,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v09_periodenumsaetzesachkonten.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -709,7 +709,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v00_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -725,7 +725,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v01_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -741,7 +741,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v02_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -757,7 +757,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v03_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -773,7 +773,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v04_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -789,7 +789,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v05_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -805,7 +805,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v06_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -821,7 +821,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v07_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -837,7 +837,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v08_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -853,7 +853,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v09_periodenumsaetzedebitoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -870,7 +870,7 @@ Public Class SageNewClassicImport
                 End If
 
             ElseIf di.Name.ToLower.Equals("v00_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -886,7 +886,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v01_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -902,7 +902,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v02_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -918,7 +918,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v03_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -934,7 +934,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v04_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -950,7 +950,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v05_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -966,7 +966,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v06_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -982,7 +982,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v07_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -998,7 +998,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v08_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -1014,7 +1014,7 @@ Public Class SageNewClassicImport
                     End Try
                 End If
             ElseIf di.Name.ToLower.Equals("v09_periodenumsaetzekreditoren.csv") Then
-                If faktoren.ChkSaldenlisten = True Then
+                If faktoren.Chk_Saldenlisten = True Then
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
@@ -1141,8 +1141,8 @@ Public Class SageNewClassicImport
                         ' dialog. Every method that reads personal accounts repeats this rule.
                         ' The copies must stay alike, or bank details, masters, postings and
                         ' balances stop landing on the same account.
-                        If faktoren.AltLaengePersonenkonten > 5 And kontenNummer.Length > faktoren.AltLaengePersonenkonten Then
-                            kontenNummer = kontenNummer.Substring(0, faktoren.AltLaengePersonenkonten)
+                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And kontenNummer.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            kontenNummer = kontenNummer.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             kontenNummer = kontenNummer.Substring(0, 6)
                         End If
@@ -1158,8 +1158,8 @@ Public Class SageNewClassicImport
                     Case "K"
                         kontenNummer = Replace(CurrentRow(1), Chr(34), "",,, vbBinaryCompare)
                         kontenNummer = "7" & kontenNummer
-                        If faktoren.AltLaengePersonenkonten > 5 And kontenNummer.Length > faktoren.AltLaengePersonenkonten Then
-                            kontenNummer = kontenNummer.Substring(0, faktoren.AltLaengePersonenkonten)
+                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And kontenNummer.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            kontenNummer = kontenNummer.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             kontenNummer = kontenNummer.Substring(0, 6)
                         End If
@@ -1307,13 +1307,13 @@ Public Class SageNewClassicImport
                 ' Master records carry SATZART "K"; postings, open items and balances carry
                 ' "B".
                 StammDebitor.SATZART = "K"
-                StammDebitor.MANDANT = faktoren.MandantNeu
-                StammDebitor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammDebitor.MANDANT = faktoren.Mandant_Nummer_Neu
+                StammDebitor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 StammDebitor.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                 StammDebitor.AltKonto = "1" & StammDebitor.AltKonto
-                If faktoren.AltLaengePersonenkonten > 5 And StammDebitor.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                    StammDebitor.AltKonto = StammDebitor.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammDebitor.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    StammDebitor.AltKonto = StammDebitor.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                 Else
                     StammDebitor.AltKonto = StammDebitor.AltKonto.Substring(0, 6)
                 End If
@@ -1322,7 +1322,7 @@ Public Class SageNewClassicImport
                 ' shortened old number.
                 StammDebitor.KONTO = krUmleitungImport.KonverterKonto(StammDebitor.AltKonto, faktoren.KrWechselAktiv) 'Kontonummer
 
-                StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitor.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 ' Name, street and place are taken as parsed; their quotes are stripped only
                 ' by the quoted pass.
@@ -1429,20 +1429,20 @@ Public Class SageNewClassicImport
             Try
 
                 StammKreditor.SATZART = "K"
-                StammKreditor.MANDANT = faktoren.MandantNeu
-                StammKreditor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammKreditor.MANDANT = faktoren.Mandant_Nummer_Neu
+                StammKreditor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 StammKreditor.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                 ' Suppliers get "7" ahead of the number; the shortening rule is the same as
                 ' for customers.
                 StammKreditor.AltKonto = "7" & StammKreditor.AltKonto
-                If faktoren.AltLaengePersonenkonten > 5 And StammKreditor.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                    StammKreditor.AltKonto = StammKreditor.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammKreditor.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    StammKreditor.AltKonto = StammKreditor.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                 Else
                     StammKreditor.AltKonto = StammKreditor.AltKonto.Substring(0, 6)
                 End If
                 StammKreditor.KONTO = krUmleitungImport.KonverterKonto(StammKreditor.AltKonto, faktoren.KrWechselAktiv)
-                StammKreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammKreditor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                StammKreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, StammKreditor.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 StammKreditor.BEZEICHNUNG = CurrentRow(1) 'Bezeichnung
                 StammKreditor.BEZEICHNUNG2 = CurrentRow(2) 'Bezeichnung2
@@ -1543,17 +1543,17 @@ Public Class SageNewClassicImport
             Try
 
                 StammSachkonten.SATZART = "K"
-                StammSachkonten.MANDANT = faktoren.MandantNeu
-                StammSachkonten.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammSachkonten.MANDANT = faktoren.Mandant_Nummer_Neu
+                StammSachkonten.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 StammSachkonten.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                 ' The number is cut to AltLaengeSachkonten characters, then *1 makes it
                 ' numeric, which drops leading zeros. With length 4, "04801234" becomes "0480"
                 ' and then "480". A number shorter than the setting makes Substring throw.
-                StammSachkonten.AltKonto = StammSachkonten.AltKonto.Substring(0, faktoren.AltLaengeSachkonten) * 1
+                StammSachkonten.AltKonto = StammSachkonten.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten) * 1
                 StammSachkonten.KONTO = krUmleitungImport.KonverterKonto(StammSachkonten.AltKonto, faktoren.KrWechselAktiv)
 
-                StammSachkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, StammSachkonten.KONTO, faktoren.MultiplikatorSachkonten)
+                StammSachkonten.KontoNummernErweitern(faktoren.KrWechselAktiv, StammSachkonten.KONTO, faktoren.Multiplikator_Sachkonten)
 
                 StammSachkonten.BEZEICHNUNG = CurrentRow(1) 'langtext
                 StammSachkonten.KURZBEZ = CurrentRow(1) 'kurzbezeichnung
@@ -1564,7 +1564,7 @@ Public Class SageNewClassicImport
 
                 If KontoTeile.Length = 2 Then
                     StammSachkonten.KONTO = KontoTeile(0)
-                    StammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, KontoTeile(1), StammSachkonten.BEZEICHNUNG, KontoTeile(0))
+                    StammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, KontoTeile(1), StammSachkonten.BEZEICHNUNG, KontoTeile(0))
 
                     ' When the number is split, the name moves to the subaccount and the main
                     ' account is kept without text.
@@ -1672,7 +1672,7 @@ Public Class SageNewClassicImport
             Try
 
                 Buchung.SATZART = "B"
-                Buchung.MANDANT = faktoren.MandantNeu
+                Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 ' Column 20 is the fiscal period. BuchungsMonat turns it into the booking
                 ' date, and the period filter at the end uses it too.
@@ -1712,13 +1712,13 @@ Public Class SageNewClassicImport
                             ' Ledger accounts are shortened and stripped of leading zeros
                             ' exactly as in SachkontenEinlesen, so postings match the chart of
                             ' accounts.
-                            Buchung.AltKonto = Buchung.AltKonto.ToString.Substring(0, faktoren.AltLaengeSachkonten) * 1
+                            Buchung.AltKonto = Buchung.AltKonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten) * 1
                             AltKontenTyp = "S"
                         End If
 
                         If KontenNummer = 1 Or KontenNummer = 2 Then
-                            If faktoren.AltLaengePersonenkonten > 5 And Buchung.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                                Buchung.AltKonto = Buchung.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And Buchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                                Buchung.AltKonto = Buchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                             Else
                                 Buchung.AltKonto = Buchung.AltKonto.Substring(0, 6)
                             End If
@@ -1730,7 +1730,7 @@ Public Class SageNewClassicImport
                     ' With the skip list active, a result of "0" drops the row. This happens
                     ' before any amount is parsed, so a skipped row never raises a dialog for
                     ' bad amounts.
-                    If faktoren.SkipGrundBuchungen = 1 Then
+                    If faktoren.SkipKonten_Buchungen = True Then
                         Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                         If Buchung.AltKonto = "0" Then
                             Continue For
@@ -1743,13 +1743,13 @@ Public Class SageNewClassicImport
                     ' ledger extension.
                     Select Case AltKontenTyp
                         Case "D"
-                            Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                            Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Personenkonten)
                         Case "K"
-                            Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                            Buchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Personenkonten)
                         Case "S"
-                            Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorSachkonten)
+                            Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Sachkonten)
                         Case Else
-                            Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.MultiplikatorSachkonten)
+                            Buchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Sachkonten)
                     End Select
 
                     UkBuchung = Split(Buchung.KONTO, ".")
@@ -1784,11 +1784,11 @@ Public Class SageNewClassicImport
                             ' AltLaengePersonenkonten makes Substring throw, and the row goes
                             ' to the dialog. A counter account of "0" (or "DIV") skips this
                             ' block and stays "0".
-                            Buchung.AltGegenkonto = 1 & Buchung.AltGegenkonto.ToString.Substring(0, faktoren.AltLaengePersonenkonten) * faktoren.MultiplikatorPersonenkonten
+                            Buchung.AltGegenkonto = 1 & Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten) * faktoren.Multiplikator_Personenkonten
                         ElseIf KontenSaldo = 2 Then
-                            Buchung.AltGegenkonto = 7 & Buchung.AltGegenkonto.ToString.Substring(0, faktoren.AltLaengePersonenkonten) * faktoren.MultiplikatorPersonenkonten
+                            Buchung.AltGegenkonto = 7 & Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten) * faktoren.Multiplikator_Personenkonten
                         ElseIf KontenSaldo = 3 Then
-                            Buchung.AltGegenkonto = Buchung.AltGegenkonto.ToString.Substring(0, faktoren.AltLaengePersonenkonten) * faktoren.MultiplikatorSachkonten
+                            Buchung.AltGegenkonto = Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten) * faktoren.Multiplikator_Sachkonten
                         End If
 
                     End If
@@ -1860,7 +1860,7 @@ Public Class SageNewClassicImport
                     Buchung.BUCH_USTID = Replace(CurrentRow(44), Chr(34), "",,, vbBinaryCompare)
 
                     'Gegenkonto für Saldenübertrag umsetzen
-                    If KontenNummer = 3 And Buchung.AltGegenkonto = Convert.ToString(faktoren.AltSkrSvSach) Or Buchung.AltGegenkonto = Convert.ToString(faktoren.AltSkrSvSach2) Then
+                    If KontenNummer = 3 And Buchung.AltGegenkonto = Convert.ToString(faktoren.Alt_Skr_Sv_Sach) Or Buchung.AltGegenkonto = Convert.ToString(faktoren.Alt_Skr_Sv_Sach2) Then
                         ' In the condition above, And binds tighter than Or. It therefore
                         ' reads (KontenNummer = 3 And AltGegenkonto = AltSkrSvSach) Or
                         ' AltGegenkonto = AltSkrSvSach2, and the same shape holds for the two
@@ -1869,21 +1869,21 @@ Public Class SageNewClassicImport
                         ' be given in that transformed form ("1234560" in the example there).
                         ' The first branch that matches wins. Carry-forward rows get key 7 and
                         ' keep their amount in BetragSaldovortrag.
-                        Buchung.GEGENKONTO = faktoren.NeuSkrSvSach
+                        Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach
                         Buchung.BUCHUNGSSL = 7
                         Buchung.BetragSaldovortrag = Buchung.BETRAG
-                    ElseIf KontenNummer = 1 And Buchung.AltGegenkonto = Convert.ToString(faktoren.AltSkrSvDeb) Or Buchung.AltGegenkonto = Convert.ToString(faktoren.AltSkrSvDeb2) Then
-                        Buchung.GEGENKONTO = faktoren.NeuSkrSvDeb
+                    ElseIf KontenNummer = 1 And Buchung.AltGegenkonto = Convert.ToString(faktoren.Alt_Skr_Sv_Deb) Or Buchung.AltGegenkonto = Convert.ToString(faktoren.Alt_Skr_Sv_Deb2) Then
+                        Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb
                         Buchung.BUCHUNGSSL = 7
                         Buchung.BetragSaldovortrag = Buchung.BETRAG
-                    ElseIf KontenNummer = 2 And Buchung.AltGegenkonto = Convert.ToString(faktoren.AltSkrSvKred) Or Buchung.AltGegenkonto = Convert.ToString(faktoren.AltSkrSvKred2) Then
-                        Buchung.GEGENKONTO = faktoren.NeuSkrSvKred
+                    ElseIf KontenNummer = 2 And Buchung.AltGegenkonto = Convert.ToString(faktoren.Alt_Skr_Sv_Kred) Or Buchung.AltGegenkonto = Convert.ToString(faktoren.Alt_Skr_Sv_Kred2) Then
+                        Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred
                         Buchung.BUCHUNGSSL = 7
                         Buchung.BetragSaldovortrag = Buchung.BETRAG
                     Else
                         ' All other rows are booked against the configured clearing account
                         ' with key 4.
-                        Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto 'Gegenkonto
+                        Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto 'Gegenkonto
                         Buchung.BUCHUNGSSL = 4
                     End If
 
@@ -1962,7 +1962,7 @@ Public Class SageNewClassicImport
             Try
 
                 addOP.SATZART = "B"
-                addOP.MANDANT = faktoren.MandantNeu
+                addOP.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' The booking date is the day of the run, so runs on different days give
                 ' different output for the same files.
                 addOP.BUCHUNGSDATUMTAG = Today
@@ -1975,14 +1975,14 @@ Public Class SageNewClassicImport
 
                     addOP.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                     addOP.AltKonto = "1" & addOP.AltKonto
-                    If faktoren.AltLaengePersonenkonten > 5 And addOP.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                        addOP.AltKonto = addOP.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And addOP.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        addOP.AltKonto = addOP.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                     Else
                         addOP.AltKonto = addOP.AltKonto.Substring(0, 6)
                     End If
                     addOP.KONTO = krUmleitungImport.KonverterKonto(addOP.AltKonto, faktoren.KrWechselAktiv) 'Kontonummer
 
-                    addOP.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, addOP.KONTO, faktoren.MultiplikatorPersonenkonten) 'Kontonummer
+                    addOP.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, addOP.KONTO, faktoren.Multiplikator_Personenkonten) 'Kontonummer
 
                     addOP.KONTO = addOP.KONTO
 
@@ -2011,7 +2011,7 @@ Public Class SageNewClassicImport
                     ' goes to the dialog.
                     addOP.BUCHUNGSKREIS = Replace(CurrentRow(40), Chr(34), "",,, vbBinaryCompare) * 1 'Buchungskreis
                     addOP.BETRAG = Convert.ToString(Convert.ToDouble(CurrentRow(47), MyCulture) * 1) 'Buchungsbetrag
-                    addOP.GEGENKONTO = faktoren.NeuSkrVerrechnungOpDebitoren
+                    addOP.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
                     addOP.BUCHUNGSSL = "90"
 
                     ListeAddOpDebitoren.Add(addOP)
@@ -2084,7 +2084,7 @@ Public Class SageNewClassicImport
 
 
                     addOP.SATZART = "B"
-                    addOP.MANDANT = faktoren.MandantNeu
+                    addOP.MANDANT = faktoren.Mandant_Nummer_Neu
                     addOP.BUCHUNGSDATUMTAG = Today
                     addOP.LfdNummer = Replace(CurrentRow(1), Chr(34), "",,, vbBinaryCompare)
 
@@ -2094,13 +2094,13 @@ Public Class SageNewClassicImport
 
                         addOP.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                         addOP.AltKonto = "7" & addOP.AltKonto
-                        If faktoren.AltLaengePersonenkonten > 5 And addOP.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                            addOP.AltKonto = addOP.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And addOP.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            addOP.AltKonto = addOP.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             addOP.AltKonto = addOP.AltKonto.Substring(0, 6)
                         End If
                         addOP.KONTO = krUmleitungImport.KonverterKonto(addOP.AltKonto, faktoren.KrWechselAktiv) 'Kontonummer
-                        addOP.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, addOP.KONTO, faktoren.MultiplikatorPersonenkonten) 'Kontonummer
+                        addOP.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, addOP.KONTO, faktoren.Multiplikator_Personenkonten) 'Kontonummer
 
 
                         addOP.OpNummer = Replace(CurrentRow(3), Chr(34), "",,, vbBinaryCompare) 'OP-Nummer
@@ -2123,7 +2123,7 @@ Public Class SageNewClassicImport
                         ' The sign is reversed compared with the customer side: an export
                         ' amount of 150.00 is stored as -150.
                         addOP.BETRAG = Convert.ToString(Convert.ToDouble(CurrentRow(47), MyCulture) * -1) 'Buchungsbetrag
-                        addOP.GEGENKONTO = faktoren.NeuSkrVerrechnungOpDebitoren
+                        addOP.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
                         addOP.BUCHUNGSSL = "90"
                         ListeAddOpKreditoren.Add(addOP)
                         ListeOffenePosten.Add(addOP)
@@ -2213,16 +2213,16 @@ Public Class SageNewClassicImport
 
 
                     SaldoSachkonto.SATZART = "B"
-                    SaldoSachkonto.MANDANT = faktoren.MandantNeu
+                    SaldoSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
 
 
                     SaldoSachkonto.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                     ' This uses the same shortening as the chart of accounts, so balances
                     ' match the Sachkonto numbers.
-                    SaldoSachkonto.AltKonto = SaldoSachkonto.AltKonto.Substring(0, faktoren.AltLaengeSachkonten) * 1
+                    SaldoSachkonto.AltKonto = SaldoSachkonto.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten) * 1
                     SaldoSachkonto.KONTO = krUmleitungImport.KonverterKonto(SaldoSachkonto.AltKonto, faktoren.KrWechselAktiv) 'Kontonummer
 
-                    SaldoSachkonto.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, SaldoSachkonto.KONTO, faktoren.MultiplikatorSachkonten) 'Kontonummer
+                    SaldoSachkonto.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, SaldoSachkonto.KONTO, faktoren.Multiplikator_Sachkonten) 'Kontonummer
 
                     ' BuKr is taken raw from column 1, with quotes included when the line fell
                     ' back to the unquoted pass.
@@ -2275,7 +2275,7 @@ Public Class SageNewClassicImport
 
                     ' Saldo takes EbSaldo and all 28 period values. Credit values are added
                     ' like the debit values, not subtracted.
-                    SaldoSachkonto.Saldo = Math.Round(SaldoSachkonto.EbSaldo + SaldoSachkonto.Soll01 + SaldoSachkonto.Soll02 + SaldoSachkonto.Soll03 + SaldoSachkonto.Soll04 + SaldoSachkonto.Soll05 + SaldoSachkonto.Soll06 _
+                    SaldoSachkonto.EndSaldo = Math.Round(SaldoSachkonto.EbSaldo + SaldoSachkonto.Soll01 + SaldoSachkonto.Soll02 + SaldoSachkonto.Soll03 + SaldoSachkonto.Soll04 + SaldoSachkonto.Soll05 + SaldoSachkonto.Soll06 _
                     + SaldoSachkonto.Soll07 + SaldoSachkonto.Soll08 + SaldoSachkonto.Soll09 + SaldoSachkonto.Soll10 + SaldoSachkonto.Soll11 + SaldoSachkonto.Soll12 + SaldoSachkonto.Soll13 + SaldoSachkonto.Soll14 _
                     + SaldoSachkonto.Haben01 + SaldoSachkonto.Haben02 + SaldoSachkonto.Haben03 + SaldoSachkonto.Haben04 + SaldoSachkonto.Haben05 + SaldoSachkonto.Haben06 _
                     + SaldoSachkonto.Haben07 + SaldoSachkonto.Haben08 + SaldoSachkonto.Haben09 + SaldoSachkonto.Haben10 + SaldoSachkonto.Haben11 + SaldoSachkonto.Haben12 + SaldoSachkonto.Haben13 + SaldoSachkonto.Haben14, 2)
@@ -2362,7 +2362,7 @@ Public Class SageNewClassicImport
                     End If
 
                     StammDebitoren.SATZART = "B"
-                    StammDebitoren.MANDANT = faktoren.MandantNeu
+                    StammDebitoren.MANDANT = faktoren.Mandant_Nummer_Neu
 
                     StammDebitoren.AltKonto = CurrentRow(0)
                     StammDebitoren.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
@@ -2371,14 +2371,14 @@ Public Class SageNewClassicImport
                     ' end up on different accounts.
                     StammDebitoren.AltKonto = 1 & StammDebitoren.AltKonto
 
-                    If faktoren.AltLaengePersonenkonten > 5 And StammDebitoren.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                        StammDebitoren.AltKonto = StammDebitoren.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammDebitoren.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        StammDebitoren.AltKonto = StammDebitoren.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                     Else
                         StammDebitoren.AltKonto = StammDebitoren.AltKonto.Substring(0, 6)
                     End If
                     StammDebitoren.KONTO = krUmleitungImport.KonverterKonto(StammDebitoren.AltKonto, faktoren.KrWechselAktiv) 'Kontonummer
 
-                    StammDebitoren.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, StammDebitoren.KONTO, faktoren.MultiplikatorPersonenkonten) 'Kontonummer
+                    StammDebitoren.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, StammDebitoren.KONTO, faktoren.Multiplikator_Personenkonten) 'Kontonummer
 
 
                     StammDebitoren.BuKr = CurrentRow(1)
@@ -2424,7 +2424,7 @@ Public Class SageNewClassicImport
 
                     StammDebitoren.JahrBewegung = StammDebitoren.JvkzSoll + StammDebitoren.JvkZHaben
 
-                    StammDebitoren.Saldo = Math.Round(StammDebitoren.EbSaldo + StammDebitoren.Soll01 + StammDebitoren.Soll02 + StammDebitoren.Soll03 + StammDebitoren.Soll04 + StammDebitoren.Soll05 + StammDebitoren.Soll06 _
+                    StammDebitoren.EndSaldo = Math.Round(StammDebitoren.EbSaldo + StammDebitoren.Soll01 + StammDebitoren.Soll02 + StammDebitoren.Soll03 + StammDebitoren.Soll04 + StammDebitoren.Soll05 + StammDebitoren.Soll06 _
                     + StammDebitoren.Soll07 + StammDebitoren.Soll08 + StammDebitoren.Soll09 + StammDebitoren.Soll10 + StammDebitoren.Soll11 + StammDebitoren.Soll12 + StammDebitoren.Soll13 + StammDebitoren.Soll14 _
                     + StammDebitoren.Haben01 + StammDebitoren.Haben02 + StammDebitoren.Haben03 + StammDebitoren.Haben04 + StammDebitoren.Haben05 + StammDebitoren.Haben06 _
                     + StammDebitoren.Haben07 + StammDebitoren.Haben08 + StammDebitoren.Haben09 + StammDebitoren.Haben10 + StammDebitoren.Haben11 + StammDebitoren.Haben12 + StammDebitoren.Haben13 + StammDebitoren.Haben14, 2)
@@ -2508,20 +2508,20 @@ Public Class SageNewClassicImport
                     End If
 
                     StammKreditoren.SATZART = "B"
-                    StammKreditoren.MANDANT = faktoren.MandantNeu
+                    StammKreditoren.MANDANT = faktoren.Mandant_Nummer_Neu
 
                     StammKreditoren.AltKonto = CurrentRow(0)
                     StammKreditoren.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
 
                     StammKreditoren.AltKonto = 7 & StammKreditoren.AltKonto
-                    If faktoren.AltLaengePersonenkonten > 5 And StammKreditoren.AltKonto.Length > faktoren.AltLaengePersonenkonten Then
-                        StammKreditoren.AltKonto = StammKreditoren.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammKreditoren.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        StammKreditoren.AltKonto = StammKreditoren.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                     Else
                         StammKreditoren.AltKonto = StammKreditoren.AltKonto.Substring(0, 6)
                     End If
                     StammKreditoren.KONTO = krUmleitungImport.KonverterKonto(StammKreditoren.AltKonto, faktoren.KrWechselAktiv) 'Kontonummer
 
-                    StammKreditoren.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, StammKreditoren.KONTO, faktoren.MultiplikatorPersonenkonten) 'Kontonummer
+                    StammKreditoren.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, StammKreditoren.KONTO, faktoren.Multiplikator_Personenkonten) 'Kontonummer
                     StammKreditoren.KONTO = StammKreditoren.KONTO
 
                     StammKreditoren.BuKr = CurrentRow(1)
@@ -2567,7 +2567,7 @@ Public Class SageNewClassicImport
 
                     StammKreditoren.JahrBewegung = StammKreditoren.JvkzSoll + StammKreditoren.JvkZHaben
 
-                    StammKreditoren.Saldo = Math.Round(StammKreditoren.EbSaldo + StammKreditoren.Soll01 + StammKreditoren.Soll02 + StammKreditoren.Soll03 + StammKreditoren.Soll04 + StammKreditoren.Soll05 + StammKreditoren.Soll06 _
+                    StammKreditoren.EndSaldo = Math.Round(StammKreditoren.EbSaldo + StammKreditoren.Soll01 + StammKreditoren.Soll02 + StammKreditoren.Soll03 + StammKreditoren.Soll04 + StammKreditoren.Soll05 + StammKreditoren.Soll06 _
                     + StammKreditoren.Soll07 + StammKreditoren.Soll08 + StammKreditoren.Soll09 + StammKreditoren.Soll10 + StammKreditoren.Soll11 + StammKreditoren.Soll12 + StammKreditoren.Soll13 + StammKreditoren.Soll14 _
                     + StammKreditoren.Haben01 + StammKreditoren.Haben02 + StammKreditoren.Haben03 + StammKreditoren.Haben04 + StammKreditoren.Haben05 + StammKreditoren.Haben06 _
                     + StammKreditoren.Haben07 + StammKreditoren.Haben08 + StammKreditoren.Haben09 + StammKreditoren.Haben10 + StammKreditoren.Haben11 + StammKreditoren.Haben12 + StammKreditoren.Haben13 + StammKreditoren.Haben14, 2)
@@ -2648,13 +2648,12 @@ Public Class SageNewClassicImport
 
     Public Sub DateienErstellen()
 
-        Dim Ausgabe As New Ausgabe
+        Dim Ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
 
         ' Only the combined ListeOffenePosten is passed on; ListeAddOpDebitoren and
         ' ListeAddOpKreditoren are not. Call this after OrdnerAuslesen, since the lists are
         ' handed over as they stand.
-        Ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren,
-                                 ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Ausgabe.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
     End Sub
 
 

@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Ausgabe
 
 ''' <summary>
-''' Reads the tab-separated exports under faktoren.PathImport into the public lists and hands them
+''' Reads the tab-separated exports under faktoren.Path_Import into the public lists and hands them
 ''' to Ausgabe in DateienErstellen. Every reader skips the first line as a header row and uses fixed
 ''' 0-based column positions, so a column added or removed in an export shifts every field after it.
 ''' </summary>
@@ -79,7 +79,7 @@ Public Class NetsuiteImport
         ListeOffenePosten.Clear()
 
 
-        Select Case faktoren.Aufbereitung
+        Select Case faktoren.Aufbereitung_Buchungssatz
 
             ' Each pattern is searched in PathImport and all its subfolders. Every matching file
             ' is read and appended, so exports of the same kind in several folders all end up in
@@ -87,7 +87,7 @@ Public Class NetsuiteImport
             Case 1 ' Eine Datei
 
                 'Ordner auslesen SACHKONTEN
-                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "accountslist*.txt")
+                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "accountslist*.txt")
 
                     ReadDateiInfo = New FileInfo(pfad)
                     ' bb is always True, so Case True runs exactly when the lower-cased file name
@@ -96,7 +96,7 @@ Public Class NetsuiteImport
 
                         Case True
 
-                            If faktoren.ChkSachkonten Then
+                            If faktoren.Chk_Sachkonten Then
 
                                 statusBar.SetTsLabel1("Sachkonten")
                                 ' DoEvents processes pending window messages so the new status
@@ -128,14 +128,14 @@ Public Class NetsuiteImport
                 Next
 
                 'Ordner auslesen DEBITOREN
-                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "receivable_master_data*.txt")
+                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "receivable_master_data*.txt")
 
                     ReadDateiInfo = New FileInfo(pfad)
                     Select Case bb = ReadDateiInfo.Name.ToLower.Contains("receivable_master_data")
 
                         Case True
 
-                            If faktoren.ChkDebitoren Then
+                            If faktoren.Chk_Debitoren Then
 
                                 statusBar.SetTsLabel1("Debitoren")
                                 Application.DoEvents()
@@ -161,14 +161,14 @@ Public Class NetsuiteImport
                 Next
 
                 'Ordner auslesen KREDITOREN
-                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "payable_master_data*.txt")
+                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "payable_master_data*.txt")
 
                     ReadDateiInfo = New FileInfo(pfad)
                     Select Case bb = ReadDateiInfo.Name.ToLower.Contains("payable_master_data")
 
                         Case True
 
-                            If faktoren.ChkKreditoren Then
+                            If faktoren.Chk_Kreditoren Then
 
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
@@ -195,7 +195,7 @@ Public Class NetsuiteImport
 
 
                 'Ordner auslesen BUCHUNGEN und SALDEN
-                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+                For Each pfad In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
 
                     ReadDateiInfo = New FileInfo(pfad)
                     ' The first matching Case wins, so a name containing both "genledger" and
@@ -206,7 +206,7 @@ Public Class NetsuiteImport
 
                         Case ReadDateiInfo.Name.ToLower.Contains("genledger")
 
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
 
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
@@ -231,7 +231,7 @@ Public Class NetsuiteImport
 
                         Case ReadDateiInfo.Name.ToLower.Contains("receivables")
 
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
 
                                 statusBar.SetTsLabel1("Buchungen Debitoren")
                                 Application.DoEvents()
@@ -256,7 +256,7 @@ Public Class NetsuiteImport
 
                         Case ReadDateiInfo.Name.ToLower.Contains("payables")
 
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
 
                                 statusBar.SetTsLabel1("Buchungen Kreditoren")
                                 Application.DoEvents()
@@ -280,7 +280,7 @@ Public Class NetsuiteImport
 
                         Case ReadDateiInfo.Name.ToLower.Contains("account_balances")
 
-                            If faktoren.ChkSaldenlisten Then
+                            If faktoren.Chk_Saldenlisten Then
 
                                 statusBar.SetTsLabel1("Salden")
                                 Application.DoEvents()
@@ -482,8 +482,8 @@ Public Class NetsuiteImport
                     Else
                         'Daten auslesen
                         SachKontoStamm.SATZART = "K"
-                        SachKontoStamm.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                        SachKontoStamm.MANDANT = faktoren.MandantNeu
+                        SachKontoStamm.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                        SachKontoStamm.MANDANT = faktoren.Mandant_Nummer_Neu
                         ' Going through Double drops leading zeros, e.g. "001200" becomes "1200".
                         ' Values below 1 were sent out of the Try above, so 0 and negative numbers
                         ' never become accounts.
@@ -491,7 +491,7 @@ Public Class NetsuiteImport
                         ' Redirection runs on the raw number first; the extension by
                         ' MultiplikatorSachkonten then works on the redirected value.
                         SachKontoStamm.KONTO = krUmleitungImport.KonverterKonto(konto, faktoren.KrWechselAktiv)
-                        SachKontoStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, SachKontoStamm.KONTO, faktoren.MultiplikatorSachkonten)
+                        SachKontoStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, SachKontoStamm.KONTO, faktoren.Multiplikator_Sachkonten)
 
                         'Sondenationen am Konto bzw. Kontoumleitung
                         SachKontoStamm.KONTO = SachKontoStamm.KONTO
@@ -509,7 +509,7 @@ Public Class NetsuiteImport
                             ' The description is passed on here before it is cleared on the main
                             ' account below, so this call has to stay ahead of the two clearing
                             ' lines.
-                            UnterKontoStamm.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, UnterKontoSplit(1), SachKontoStamm.BEZEICHNUNG, UnterKontoSplit(0))
+                            UnterKontoStamm.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, UnterKontoSplit(1), SachKontoStamm.BEZEICHNUNG, UnterKontoSplit(0))
 
                             SachKontoStamm.KURZBEZ = ""
                             SachKontoStamm.BEZEICHNUNG = ""
@@ -614,13 +614,13 @@ Public Class NetsuiteImport
 
                         'Daten auslesen
                         DebitorenStamm.SATZART = "K"
-                        DebitorenStamm.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                        DebitorenStamm.MANDANT = faktoren.MandantNeu
+                        DebitorenStamm.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                        DebitorenStamm.MANDANT = faktoren.Mandant_Nummer_Neu
                         konto = CStr(CDbl(splitZeile(0) * 1))
                         DebitorenStamm.KONTO = krUmleitungImport.KonverterKonto(konto, faktoren.KrWechselAktiv)
                         ' Personal accounts use MultiplikatorPersonenkonten, not the ledger
                         ' multiplier.
-                        DebitorenStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, DebitorenStamm.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        DebitorenStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, DebitorenStamm.KONTO, faktoren.Multiplikator_Personenkonten)
 
                         'Sondenationen am Konto bzw. Kontoumleitung
                         DebitorenStamm.KONTO = DebitorenStamm.KONTO
@@ -701,11 +701,11 @@ Public Class NetsuiteImport
 
                         'Daten auslesen
                         KreditorenStamm.SATZART = "K"
-                        KreditorenStamm.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                        KreditorenStamm.MANDANT = faktoren.MandantNeu
+                        KreditorenStamm.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                        KreditorenStamm.MANDANT = faktoren.Mandant_Nummer_Neu
                         konto = CStr(CDbl(splitZeile(0) * 1))
                         KreditorenStamm.KONTO = krUmleitungImport.KonverterKonto(konto, faktoren.KrWechselAktiv)
-                        KreditorenStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenStamm.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenStamm.KONTO, faktoren.Multiplikator_Personenkonten)
 
                         'Sondenationen am Konto bzw. Kontoumleitung
                         KreditorenStamm.KONTO = KreditorenStamm.KONTO
@@ -793,12 +793,12 @@ Public Class NetsuiteImport
                 If IsNumeric(splitZeile(0)) Then
 
                     Buchungsstamm.SATZART = "B"
-                    Buchungsstamm.MANDANT = faktoren.MandantNeu
+                    Buchungsstamm.MANDANT = faktoren.Mandant_Nummer_Neu
                     Buchungsstamm.AltKonto = splitZeile(0)
 
 
                     'Bevor etwas anderes erfolgt, checken, ob Altkonto übernommen werden soll
-                    If faktoren.SkipGrundBuchungen = 1 Then
+                    If faktoren.SkipKonten_Buchungen = True Then
 
                         Buchungsstamm.AltKonto = skipKontenImport.SkipKontoCheck(Buchungsstamm.AltKonto)
 
@@ -812,7 +812,7 @@ Public Class NetsuiteImport
 
                             'Konto konvertieren
                             Buchungsstamm.KONTO = krUmleitungImport.KonverterKonto(Buchungsstamm.AltKonto, faktoren.KrWechselAktiv)
-                            Buchungsstamm.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.MultiplikatorSachkonten)
+                            Buchungsstamm.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.Multiplikator_Sachkonten)
 
                             'Sondenationen am Konto bzw. Kontoumleitung
                             Buchungsstamm.KONTO = Buchungsstamm.KONTO
@@ -840,7 +840,7 @@ Public Class NetsuiteImport
                             ' cannot read throws, and the row goes to the handler below.
                             Buchungsstamm.BELEGDATUM = splitZeile(3)
                             Buchungsstamm.BUCHUNGSDATUMTAG = splitZeile(3)
-                            Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchungsstamm.BUCHUNGSDATUMTAG)
+                            Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchungsstamm.BUCHUNGSDATUMTAG)
                             Buchungsstamm.KaldenderJahrMonat = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Month
                             Buchungsstamm.KaldenderJahrJahr = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Year
                             Buchungsstamm.BELEGNR = splitZeile(4)
@@ -878,7 +878,7 @@ Public Class NetsuiteImport
                             Buchungsstamm.BETRAG = Math.Round(Buchungsstamm.BetragSoll - Buchungsstamm.BetragHaben, 2)
                             ' Every accepted line gets the same offset account, whatever file it
                             ' comes from.
-                            Buchungsstamm.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                            Buchungsstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                             Buchungsstamm.BUCHUNGSSL = 4
 
                             ' Both bounds are inclusive: with PeriodeVon 1 and PeriodeBis 3, lines
@@ -896,7 +896,7 @@ Public Class NetsuiteImport
 
                         'Konto konvertieren
                         Buchungsstamm.KONTO = krUmleitungImport.KonverterKonto(Buchungsstamm.AltKonto, faktoren.KrWechselAktiv)
-                        Buchungsstamm.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.MultiplikatorSachkonten)
+                        Buchungsstamm.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.Multiplikator_Sachkonten)
 
                         'Sondenationen am Konto bzw. Kontoumleitung
                         Buchungsstamm.KONTO = Buchungsstamm.KONTO
@@ -919,7 +919,7 @@ Public Class NetsuiteImport
 
                         Buchungsstamm.BELEGDATUM = splitZeile(3)
                         Buchungsstamm.BUCHUNGSDATUMTAG = splitZeile(3)
-                        Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchungsstamm.BUCHUNGSDATUMTAG)
+                        Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchungsstamm.BUCHUNGSDATUMTAG)
                         Buchungsstamm.KaldenderJahrMonat = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Month
                         Buchungsstamm.KaldenderJahrJahr = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Year
                         Buchungsstamm.BELEGNR = splitZeile(4)
@@ -947,7 +947,7 @@ Public Class NetsuiteImport
                         End If
 
                         Buchungsstamm.BETRAG = Math.Round(Buchungsstamm.BetragSoll - Buchungsstamm.BetragHaben, 2)
-                        Buchungsstamm.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                        Buchungsstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                         Buchungsstamm.BUCHUNGSSL = 4
 
                         If Convert.ToInt32(Buchungsstamm.WjMonat) * 1 >= faktoren.PeriodeVon And Convert.ToInt32(Buchungsstamm.WjMonat) * 1 <= faktoren.PeriodeBis Then
@@ -1045,12 +1045,12 @@ Public Class NetsuiteImport
                 If IsNumeric(splitZeile(3)) Then
 
                     Buchungsstamm.SATZART = "B"
-                    Buchungsstamm.MANDANT = faktoren.MandantNeu
+                    Buchungsstamm.MANDANT = faktoren.Mandant_Nummer_Neu
 
                     Buchungsstamm.AltKonto = splitZeile(3)
 
                     'Bevor etwas anderes erfolgt, checken, ob Altkonto übernommen werden soll
-                    If faktoren.SkipGrundBuchungen = 1 Then
+                    If faktoren.SkipKonten_Buchungen = True Then
 
                         Buchungsstamm.AltKonto = skipKontenImport.SkipKontoCheck(Buchungsstamm.AltKonto)
 
@@ -1062,12 +1062,12 @@ Public Class NetsuiteImport
 
                             'Konto konvertieren
                             Buchungsstamm.KONTO = krUmleitungImport.KonverterKonto(Buchungsstamm.AltKonto, faktoren.KrWechselAktiv)
-                            Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.MultiplikatorPersonenkonten)
+                            Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                             Buchungsstamm.BELEGDATUM = splitZeile(5)
                             Buchungsstamm.BUCHUNGSDATUMTAG = splitZeile(5)
-                            Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchungsstamm.BUCHUNGSDATUMTAG)
+                            Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchungsstamm.BUCHUNGSDATUMTAG)
                             Buchungsstamm.KaldenderJahrMonat = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Month
                             Buchungsstamm.KaldenderJahrJahr = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Year
                             Buchungsstamm.BELEGNR = splitZeile(6)
@@ -1095,7 +1095,7 @@ Public Class NetsuiteImport
                             End If
 
                             Buchungsstamm.BETRAG = Math.Round(Buchungsstamm.BetragSoll - Buchungsstamm.BetragHaben, 2)
-                            Buchungsstamm.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                            Buchungsstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                             Buchungsstamm.BUCHUNGSSL = 4
 
 
@@ -1111,12 +1111,12 @@ Public Class NetsuiteImport
 
                         'Konto konvertieren
                         Buchungsstamm.KONTO = krUmleitungImport.KonverterKonto(Buchungsstamm.AltKonto, faktoren.KrWechselAktiv)
-                        Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                         Buchungsstamm.BELEGDATUM = splitZeile(5)
                         Buchungsstamm.BUCHUNGSDATUMTAG = splitZeile(5)
-                        Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchungsstamm.BUCHUNGSDATUMTAG)
+                        Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchungsstamm.BUCHUNGSDATUMTAG)
                         Buchungsstamm.KaldenderJahrMonat = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Month
                         Buchungsstamm.KaldenderJahrJahr = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Year
                         Buchungsstamm.BELEGNR = splitZeile(6)
@@ -1144,7 +1144,7 @@ Public Class NetsuiteImport
                         End If
 
                         Buchungsstamm.BETRAG = Math.Round(Buchungsstamm.BetragSoll - Buchungsstamm.BetragHaben, 2)
-                        Buchungsstamm.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                        Buchungsstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                         Buchungsstamm.BUCHUNGSSL = 4
 
 
@@ -1237,11 +1237,11 @@ Public Class NetsuiteImport
                 If IsNumeric(splitZeile(3)) Then
 
                     Buchungsstamm.SATZART = "B"
-                    Buchungsstamm.MANDANT = faktoren.MandantNeu
+                    Buchungsstamm.MANDANT = faktoren.Mandant_Nummer_Neu
                     Buchungsstamm.AltKonto = splitZeile(3)
 
                     'Bevor etwas anderes erfolgt, checken, ob Altkonto übernommen werden soll
-                    If faktoren.SkipGrundBuchungen = 1 Then
+                    If faktoren.SkipKonten_Buchungen = True Then
 
                         Buchungsstamm.AltKonto = skipKontenImport.SkipKontoCheck(Buchungsstamm.AltKonto)
 
@@ -1253,12 +1253,12 @@ Public Class NetsuiteImport
 
                             'Konto konvertieren
                             Buchungsstamm.KONTO = krUmleitungImport.KonverterKonto(Buchungsstamm.AltKonto, faktoren.KrWechselAktiv)
-                            Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.MultiplikatorPersonenkonten)
+                            Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                             Buchungsstamm.BELEGDATUM = splitZeile(5)
                             Buchungsstamm.BUCHUNGSDATUMTAG = splitZeile(5)
-                            Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchungsstamm.BUCHUNGSDATUMTAG)
+                            Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchungsstamm.BUCHUNGSDATUMTAG)
                             Buchungsstamm.KaldenderJahrMonat = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Month
                             Buchungsstamm.KaldenderJahrJahr = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Year
                             Buchungsstamm.BELEGNR = splitZeile(6)
@@ -1286,7 +1286,7 @@ Public Class NetsuiteImport
                             End If
 
                             Buchungsstamm.BETRAG = Math.Round(Buchungsstamm.BetragSoll - Buchungsstamm.BetragHaben, 2)
-                            Buchungsstamm.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                            Buchungsstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                             Buchungsstamm.BUCHUNGSSL = 4
 
 
@@ -1302,12 +1302,12 @@ Public Class NetsuiteImport
 
                         'Konto konvertieren
                         Buchungsstamm.KONTO = krUmleitungImport.KonverterKonto(Buchungsstamm.AltKonto, faktoren.KrWechselAktiv)
-                        Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Buchungsstamm.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, Buchungsstamm.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                         Buchungsstamm.BELEGDATUM = splitZeile(5)
                         Buchungsstamm.BUCHUNGSDATUMTAG = splitZeile(5)
-                        Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchungsstamm.BUCHUNGSDATUMTAG)
+                        Buchungsstamm.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchungsstamm.BUCHUNGSDATUMTAG)
                         Buchungsstamm.KaldenderJahrMonat = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Month
                         Buchungsstamm.KaldenderJahrJahr = Date.Parse(Buchungsstamm.BUCHUNGSDATUMTAG).Year
                         Buchungsstamm.BELEGNR = splitZeile(6)
@@ -1335,7 +1335,7 @@ Public Class NetsuiteImport
                         End If
 
                         Buchungsstamm.BETRAG = Math.Round(Buchungsstamm.BetragSoll - Buchungsstamm.BetragHaben, 2)
-                        Buchungsstamm.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto
+                        Buchungsstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto
                         Buchungsstamm.BUCHUNGSSL = 4
 
 
@@ -1434,13 +1434,13 @@ Public Class NetsuiteImport
 
                 SaldoStamm.SATZART = "B"
                 ' Every balance row is dated to the fiscal year end, not to a date from the file.
-                SaldoStamm.BUCHUNGSDATUMTAG = faktoren.WjEnde
-                SaldoStamm.MANDANT = faktoren.MandantNeu
+                SaldoStamm.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
+                SaldoStamm.MANDANT = faktoren.Mandant_Nummer_Neu
                 konto = splitZeile(0)
                 SaldoStamm.KONTO = krUmleitungImport.KonverterKonto(konto, faktoren.KrWechselAktiv)
                 ' Every balance row gets the ledger-style extension with MultiplikatorSachkonten,
                 ' including rows later sorted into the customer and vendor lists.
-                SaldoStamm.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, SaldoStamm.KONTO, faktoren.MultiplikatorSachkonten)
+                SaldoStamm.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, SaldoStamm.KONTO, faktoren.Multiplikator_Sachkonten)
 
                 'Sondenationen am Konto bzw. Kontoumleitung
                 SaldoStamm.KONTO = SaldoStamm.KONTO
@@ -1452,8 +1452,8 @@ Public Class NetsuiteImport
                 ' Only years are compared, not full dates. A row is kept when the year of its last
                 ' posting lies between the years of WjBeginn and WjEnde, both included. The year
                 ' strings are compared as numbers through late conversion.
-                wjEnde = Date.Parse(faktoren.WjEnde).Year.ToString
-                wjBeginn = Date.Parse(faktoren.WjBeginn).Year.ToString
+                wjEnde = Date.Parse(faktoren.Wj_Ende).Year.ToString
+                wjBeginn = Date.Parse(faktoren.Wj_Beginn).Year.ToString
 
                 If Date.Parse(SaldoStamm.DatumGebuchtHoechst).Year < wjBeginn Then
 
@@ -1487,7 +1487,7 @@ Public Class NetsuiteImport
 
 
                 'Aufteilung der Salden nach Konten
-                If CDbl(SaldoStamm.KONTO) <= faktoren.NeuBisSachkonten Then
+                If CDbl(SaldoStamm.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten Then
 
                     ' The ranges are checked in order. Accounts up to NeuBisSachkonten are general
                     ' ledger, those above it and below NeuVonKreditoren are customers, and those
@@ -1495,11 +1495,11 @@ Public Class NetsuiteImport
                     ' without notice.
                     ListeSaldenSachkonten.Add(SaldoStamm)
 
-                ElseIf CDbl(SaldoStamm.KONTO) < faktoren.NeuVonKreditoren And CDbl(SaldoStamm.KONTO) > faktoren.NeuBisSachkonten Then
+                ElseIf CDbl(SaldoStamm.KONTO) < faktoren.Neu_Skr_Von_Kreditoren And CDbl(SaldoStamm.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten Then
 
                     ListeSaldenDebitoren.Add(SaldoStamm)
 
-                ElseIf CDbl(SaldoStamm.KONTO) > faktoren.NeuBisDebitoren Then
+                ElseIf CDbl(SaldoStamm.KONTO) > faktoren.Neu_Skr_Bis_Debitoren Then
 
                     ListeSaldenKreditoren.Add(SaldoStamm)
 
@@ -1538,9 +1538,8 @@ Public Class NetsuiteImport
     ''' </summary>
     Public Sub DateienErstellen()
 
-        Dim Ausgabe As New Ausgabe
-        Ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung,
-                                     ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim Ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
+        Ausgabe.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
 
     End Sub
 

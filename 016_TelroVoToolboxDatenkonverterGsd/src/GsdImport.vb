@@ -62,17 +62,17 @@ Public Class GsdImport
 
         ' Only 1 runs the import. For 0 or any other value the lists are left empty after the
         ' Clear calls above.
-        Select Case importFaktoren.Aufbereitung
+        Select Case importFaktoren.Aufbereitung_Buchungssatz
             Case 1
                 '-----------Startet Sachkonen Abarbeitung-----------
                 For Each FoundFile As String In FileIO.FileSystem.GetFiles(
-                                importFaktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+                                importFaktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
                     FileInfoImport = New IO.FileInfo(FoundFile)
                     '------------------------------------------------------------------------------
                     'Sachkonten
                     '------------------------------------------------------------------------------
                     If Ok = FileInfoImport.Name.ToLower.Contains("sachkontenstamm") Then
-                        If importFaktoren.ChkSachkonten = True Then
+                        If importFaktoren.Chk_Sachkonten = True Then
                             statusBar.SetTsLabel1("Sachkonten")
                             ' DoEvents lets the status label repaint during the synchronous read.
                             ' It also processes pending user input, so other UI events can run
@@ -100,10 +100,10 @@ Public Class GsdImport
                 '------------------------------------------------------------------------------
                 '------------------------------------------------------------------------------
                 For Each FoundFile As String In FileIO.FileSystem.GetFiles(
-                                importFaktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+                                importFaktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
                     FileInfoImport = New IO.FileInfo(FoundFile)
                     If Ok = FileInfoImport.Name.ToLower.Contains("debitorenstamm") Then
-                        If importFaktoren.ChkDebitoren = True Then
+                        If importFaktoren.Chk_Debitoren = True Then
                             statusBar.SetTsLabel1("Debitoren")
                             Application.DoEvents()
                             StrOriginalDebitoren = FileInfoImport.ToString
@@ -123,10 +123,10 @@ Public Class GsdImport
                 '------------------------------------------------------------------------------
                 '------------------------------------------------------------------------------
                 For Each FoundFile As String In FileIO.FileSystem.GetFiles(
-                                importFaktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+                                importFaktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
                     FileInfoImport = New IO.FileInfo(FoundFile)
                     If Ok = FileInfoImport.Name.ToLower.Contains("kreditorenstamm") Then
-                        If importFaktoren.ChkKreditoren = True Then
+                        If importFaktoren.Chk_Kreditoren = True Then
                             statusBar.SetTsLabel1("Kreditoren")
                             Application.DoEvents()
                             StrOriginalKreditoren = FileInfoImport.ToString
@@ -146,13 +146,13 @@ Public Class GsdImport
                 '------------------------------------------------------------------------------
                 '------------------------------------------------------------------------------
                 For Each FoundFile As String In FileIO.FileSystem.GetFiles(
-                                importFaktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "2*.csv")
+                                importFaktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "2*.csv")
                     FileInfoImport = New IO.FileInfo(FoundFile)
                     '------------------------------------------------------------------------------
                     'Buchungen
                     '------------------------------------------------------------------------------
                     If Ok = FileInfoImport.Name.ToLower.StartsWith("2") Then
-                        If importFaktoren.ChkBuchungen = True Then
+                        If importFaktoren.Chk_Buchungen = True Then
                             statusBar.SetTsLabel1("Buchungen")
                             Application.DoEvents()
                             StrOriginalBuchungen = FileInfoImport.ToString
@@ -227,13 +227,13 @@ Public Class GsdImport
             End Try
             Try
                 StammSachkonto.SATZART = "K"
-                StammSachkonto.BUCHUNGSDATUMTAG = importFaktoren.WjBeginn
-                StammSachkonto.MANDANT = importFaktoren.MandantNeu
+                StammSachkonto.BUCHUNGSDATUMTAG = importFaktoren.Wj_Beginn
+                StammSachkonto.MANDANT = importFaktoren.Mandant_Nummer_Neu
                 Kontonummer = Replace(Fields(0), Chr(34), "")
                 ' Redirection runs before widening, so KontoNummernErweitern always works on the
                 ' redirected number.
                 StammSachkonto.KONTO = krUmleitungImport.KonverterKonto(Kontonummer, importFaktoren.KrWechselAktiv)
-                StammSachkonto.KontoNummernErweitern(importFaktoren.KrWechselAktiv, StammSachkonto.KONTO, importFaktoren.MultiplikatorSachkonten)
+                StammSachkonto.KontoNummernErweitern(importFaktoren.KrWechselAktiv, StammSachkonto.KONTO, importFaktoren.Multiplikator_Sachkonten)
                 StammSachkonto.KONTO = StammSachkonto.KONTO
                 StammSachkonto.BEZEICHNUNG = Replace(Fields(1), Chr(34), "")
                 StammSachkonto.KURZBEZ = Replace(Fields(1), Chr(34), "")
@@ -246,7 +246,7 @@ Public Class GsdImport
                 pos1 = Split(StammSachkonto.KONTO, ".")
                 If pos1.Length = 2 Then
                     StammSachkonto.KONTO = pos1(0)
-                    UnterkontoSachkonto.UnterkontoSachkontoErmitteln(importFaktoren.MandantNeu, importFaktoren.WjBeginn, pos1(1), StammSachkonto.BEZEICHNUNG, pos1(0))
+                    UnterkontoSachkonto.UnterkontoSachkontoErmitteln(importFaktoren.Mandant_Nummer_Neu, importFaktoren.Wj_Beginn, pos1(1), StammSachkonto.BEZEICHNUNG, pos1(0))
 
                     StammSachkonto.KURZBEZ = ""
                     StammSachkonto.BEZEICHNUNG = ""
@@ -328,11 +328,11 @@ Public Class GsdImport
             End Try
             Try
                 StammDebitoren.SATZART = "K"
-                StammDebitoren.BUCHUNGSDATUMTAG = importFaktoren.WjBeginn
-                StammDebitoren.MANDANT = importFaktoren.MandantNeu
+                StammDebitoren.BUCHUNGSDATUMTAG = importFaktoren.Wj_Beginn
+                StammDebitoren.MANDANT = importFaktoren.Mandant_Nummer_Neu
                 Kontonummer = Replace(Fields(0), Chr(34), "")
                 StammDebitoren.KONTO = krUmleitungImport.KonverterKonto(Kontonummer, importFaktoren.KrWechselAktiv)
-                StammDebitoren.KontoNummernErweitern(importFaktoren.KrWechselAktiv, StammDebitoren.KONTO, importFaktoren.MultiplikatorPersonenkonten)
+                StammDebitoren.KontoNummernErweitern(importFaktoren.KrWechselAktiv, StammDebitoren.KONTO, importFaktoren.Multiplikator_Personenkonten)
                 StammDebitoren.KONTO = StammDebitoren.KONTO
                 StammDebitoren.USTID = Replace(Fields(2), Chr(34), "")
                 StammDebitoren.BEZEICHNUNG = Replace(Fields(1), Chr(34), "")
@@ -423,11 +423,11 @@ Public Class GsdImport
             End Try
             Try
                 StammKreditoren.SATZART = "K"
-                StammKreditoren.BUCHUNGSDATUMTAG = importFaktoren.WjBeginn
-                StammKreditoren.MANDANT = importFaktoren.MandantNeu
+                StammKreditoren.BUCHUNGSDATUMTAG = importFaktoren.Wj_Beginn
+                StammKreditoren.MANDANT = importFaktoren.Mandant_Nummer_Neu
                 Kontonummer = Replace(Fields(0), Chr(34), "")
                 StammKreditoren.KONTO = krUmleitungImport.KonverterKonto(Kontonummer, importFaktoren.KrWechselAktiv)
-                StammKreditoren.KontoNummernErweitern(importFaktoren.KrWechselAktiv, StammKreditoren.KONTO, importFaktoren.MultiplikatorPersonenkonten)
+                StammKreditoren.KontoNummernErweitern(importFaktoren.KrWechselAktiv, StammKreditoren.KONTO, importFaktoren.Multiplikator_Personenkonten)
                 StammKreditoren.KONTO = StammKreditoren.KONTO
 
                 StammKreditoren.BEZEICHNUNG = Replace(Fields(1), Chr(34), "")
@@ -522,14 +522,14 @@ Public Class GsdImport
             End Try
             Try
                 StammBuchungen.SATZART = "B"
-                StammBuchungen.MANDANT = importFaktoren.MandantNeu
+                StammBuchungen.MANDANT = importFaktoren.Mandant_Nummer_Neu
                 StammBuchungen.Buchungssatznummer = Replace(Fields(11), Chr(34), "")
 
                 StammBuchungen.AltKonto = Replace(Fields(0), Chr(34), "")
                 ' When SkipKontoCheck returns "0", the whole line is dropped before redirection
                 ' and before the period filter. Any other return value replaces the old account
                 ' number.
-                If importFaktoren.SkipGrundBuchungen = 1 Then
+                If importFaktoren.SkipKonten_Buchungen = True Then
                     StammBuchungen.AltKonto = skipKontenImport.SkipKontoCheck(StammBuchungen.AltKonto)
                     If StammBuchungen.AltKonto = "0" Then
                         Continue For
@@ -562,7 +562,7 @@ Public Class GsdImport
                 ' the period filter. KaldenderJahrMonat and KaldenderJahrJahr are plain calendar
                 ' values. DateTime.Parse uses the current culture, so an unparsable date throws
                 ' and the line is reported.
-                StammBuchungen.WjMonat = importFaktoren.ErmittelnWirtschaftJahresMonat(importFaktoren.WjBeginn, StammBuchungen.BUCHUNGSDATUMTAG)
+                StammBuchungen.WjMonat = importFaktoren.ErmittelnWirtschaftJahresMonat(importFaktoren.Wj_Beginn, StammBuchungen.BUCHUNGSDATUMTAG)
                 StammBuchungen.KaldenderJahrMonat = DateTime.Parse(StammBuchungen.BUCHUNGSDATUMTAG).Month
                 StammBuchungen.KaldenderJahrJahr = DateTime.Parse(StammBuchungen.BUCHUNGSDATUMTAG).Year
 
@@ -583,26 +583,24 @@ Public Class GsdImport
                 StammBuchungen.KennungEB = Replace(Fields(24), Chr(34), "")
                 StammBuchungen.BUCH_USTID = Replace(Fields(26), Chr(34), "")
 
-                StammBuchungen.KontoTyp(KontoVorher, importFaktoren.MultiplikatorPersonenkonten, importFaktoren.NeuVonDebitoren, importFaktoren.NeuBisDebitoren,
-                                        importFaktoren.NeuVonKreditoren, importFaktoren.NeuBisKreditoren, importFaktoren.KrWechselAktiv, importFaktoren.MultiplikatorSachkonten)
+                StammBuchungen.KontoTyp(KontoVorher, importFaktoren.Multiplikator_Personenkonten, importFaktoren.Neu_Skr_Von_Debitoren, importFaktoren.Neu_Skr_Bis_Debitoren,
+                                        importFaktoren.Neu_Skr_Von_Kreditoren, importFaktoren.Neu_Skr_Bis_Kreditoren, importFaktoren.KrWechselAktiv, importFaktoren.Multiplikator_Sachkonten)
 
                 ' Opening balance lines ("EB") get their counter account from
                 ' KontenblattGegenkonto using the full old-to-new mapping. All other lines get one
                 ' of two fixed counter accounts.
                 Select Case StammBuchungen.KennungEB
                     Case "EB"
-                        StammBuchungen.KontenblattGegenkonto(StammBuchungen.AltGegenkonto, StammBuchungen.BETRAG, importFaktoren.AltSkrSvSach, importFaktoren.AltSkrSvSach2,
-                                                             importFaktoren.AltSkrSvDeb, importFaktoren.AltSkrSvDeb2, importFaktoren.AltSkrSvKred, importFaktoren.AltSkrSvKred2, importFaktoren.NeuSkrSvSach,
-                                                             importFaktoren.NeuSkrSvDeb, importFaktoren.NeuSkrSvKred, importFaktoren.NeuSkrVerrechnungsKonto)
+                        StammBuchungen.KontenblattGegenkonto(StammBuchungen.AltGegenkonto, StammBuchungen.BETRAG, importFaktoren)
                     Case Else
                         ' Only the two old Sachkonten counter accounts map to NeuSkrSvSach with
                         ' key 7. Every other old counter account, including empty, goes to the
                         ' clearing account with key 4.
-                        If StammBuchungen.AltGegenkonto = importFaktoren.AltSkrSvSach Or StammBuchungen.AltGegenkonto = importFaktoren.AltSkrSvSach2 Then
-                            StammBuchungen.GEGENKONTO = importFaktoren.NeuSkrSvSach
+                        If StammBuchungen.AltGegenkonto = importFaktoren.Alt_Skr_Sv_Sach Or StammBuchungen.AltGegenkonto = importFaktoren.Alt_Skr_Sv_Sach2 Then
+                            StammBuchungen.GEGENKONTO = importFaktoren.Neu_Skr_Sv_Sach
                             StammBuchungen.BUCHUNGSSL = 7
                         Else
-                            StammBuchungen.GEGENKONTO = importFaktoren.NeuSkrVerrechnungsKonto
+                            StammBuchungen.GEGENKONTO = importFaktoren.Neu_Skr_VerrechnungsKonto
                             StammBuchungen.BUCHUNGSSL = 4
                         End If
                 End Select
@@ -633,9 +631,8 @@ Public Class GsdImport
     ''' </summary>
     Public Sub DateienErstellen()
 
-        Dim ausgabe As New TelroVo.Toolbox.Common.Ausgabe.Ausgabe
-        ausgabe.DateienErstellen(importFaktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung,
-                                 ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(importFaktoren.ZalvoVo)
+        ausgabe.DoExport(importFaktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
 
     End Sub
 

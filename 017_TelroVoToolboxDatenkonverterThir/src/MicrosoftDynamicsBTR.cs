@@ -548,9 +548,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         #region Ermittlen Felder per Dict
                         // Default column positions are used when the dictionary has no entry:
-                        // number in column 0, name in column 1. Ledger field names keep their dots
-                        // in Dict_Sachkonten, so a "Nr." key exists there and overrides a plain
-                        // "Nr".
+                        // number in column 0, name in column 1.
                         int Feld_Name = 1;
                         int Feld_Nr = 0;
 
@@ -1248,12 +1246,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         Datenfeld datenfeld = new Datenfeld();
                                         try
                                         {
-                                            // Unlike the other tables, ledger field names keep
-                                            // their dots. Sachkontenstamm looks up "Nr", while the
-                                            // detection in MandantenstammAusWirtschaftsjahr also
-                                            // accepts "Nr.".
-                                            datenfeld.Feld = item2.SelectSingleNode("Name").InnerText;
-                                            datenfeld.Description = item2.SelectSingleNode("Name").InnerText;
+                                            // As in the other tables the dots are dropped, so "Nr." is the
+                                            // "Nr" that Sachkontenstamm looks up.
+                                            datenfeld.Feld = item2.SelectSingleNode("Name").InnerText.Replace(".", string.Empty);
+                                            datenfeld.Description = item2.SelectSingleNode("Name").InnerText.Replace(".", string.Empty);
                                         }
                                         catch (Exception)
                                         {
@@ -2408,8 +2404,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     #endregion
 
                     #region Hier die erste / für die Erkennung und die Zusatzinformationen
-                    // Only a column named exactly "Nr" is used. Without it every line is skipped,
-                    // because Dict_Sachkonten keeps dots in field names.
+                    // Only a column named "Nr" ("Nr." in index.xml) is used. Without it every line is skipped.
                     if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out var column))
                     {
                         sk.AltKonto = item[column].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().ToString();

@@ -434,6 +434,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "lexoffice"
                 case "lexoffice":
                 case "LexOffice":
+                case "Lexware Office":
 
                     LexOffice lexOffice = new LexOffice();
                     lexOffice.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -444,6 +445,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "lexofficemac"
                 case "lexofficemac":
                 case "LexOfficeMac":
+                case "Lexware Office Mac":
 
                     LexOfficeMac lexOfficeMac = new LexOfficeMac();
                     lexOfficeMac.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -471,6 +473,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Lexware Premium":
                 case "Lexware Professional":
                 case "Lexware neue Steuerkanzlei":
+                case "Lexware Financial Office":
 
                     Lexware lexware = new Lexware();
                     lexware.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);

@@ -438,9 +438,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tpp = new IsfFibu();
                     break;
                 case "LexOffice":
+                case "Lexware Office":
                     tpp = new LexOffice();
                     break;
                 case "LexOfficeMac":
+                case "Lexware Office Mac":
                     tpp = new LexOfficeMac();
                     break;
                 case "Lexware Anlagenbuchhaltung Pro":
@@ -450,6 +452,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 case "Lexware Buchhalter":
                 case "Lexware Professional":
                 case "Lexware neue Steuerkanzlei":
+                case "Lexware Financial Office":
                     tpp = new Lexware();
                     break;
                 case "Loco-Soft":

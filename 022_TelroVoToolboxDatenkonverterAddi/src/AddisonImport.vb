@@ -107,11 +107,11 @@ Public Class AddisonImport
         ListeOffenePosten.Clear()
 
         ' *** 5  Import der Kontenstammdaten
-        For Each foundFile As String In FileIO.FileSystem.GetFiles(aktFaktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "konto.csv".ToLower)
+        For Each foundFile As String In FileIO.FileSystem.GetFiles(aktFaktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "konto.csv".ToLower)
 
             fiMain = New IO.FileInfo(foundFile)
             ' Master data is read only when at least one of the three account types is selected.
-            If aktFaktoren.ChkSachkonten Or aktFaktoren.ChkDebitoren Or aktFaktoren.ChkKreditoren Then
+            If aktFaktoren.Chk_Sachkonten Or aktFaktoren.Chk_Debitoren Or aktFaktoren.Chk_Kreditoren Then
                 statusBar.SetTsLabel1("Konten")
 
                 ' DoEvents lets the status label repaint before the long read blocks the UI
@@ -138,14 +138,14 @@ Public Class AddisonImport
 REM *** 06 Import der Daten und
 REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
 
-        For Each foundFile As String In FileIO.FileSystem.GetFiles(aktFaktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+        For Each foundFile As String In FileIO.FileSystem.GetFiles(aktFaktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
             fiMain = New IO.FileInfo(foundFile)
 
             Select Case True
                 ' File names match case-insensitively. Every buchung.csv, op.csv and svliste.csv
                 ' in any subfolder is read, and its rows are added to the same lists.
                 Case fiMain.Name.ToLower.Equals("buchung.csv")
-                    If aktFaktoren.ChkBuchungen Then
+                    If aktFaktoren.Chk_Buchungen Then
                         statusBar.SetTsLabel1("Buchungen")
                         System.Windows.Forms.Application.DoEvents()
                         StrBuchung = fiMain.ToString()
@@ -161,15 +161,15 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                         ListeOriginalBuchungen = IO.File.ReadAllLines(StrBuchung, System.Text.Encoding.Default).ToList()
                         ' With any value other than 0 or 1, postings are neither read nor passed
                         ' on.
-                        If aktFaktoren.Aufbereitung = 1 Then
+                        If aktFaktoren.Aufbereitung_Buchungssatz = 1 Then
                             Verrechnungskonto(ListeOriginalBuchungen, ListeOriginalBelege)
-                        ElseIf aktFaktoren.Aufbereitung = 0 Then
+                        ElseIf aktFaktoren.Aufbereitung_Buchungssatz = 0 Then
                             Buchungssatz(ListeOriginalBuchungen, ListeOriginalBelege)
                         End If
                     End If
 
                 Case fiMain.Name.ToLower.Equals("op.csv")
-                    If aktFaktoren.ChkOpListen Then
+                    If aktFaktoren.Chk_OpListen Then
                         statusBar.SetTsLabel1("OP")
                         System.Windows.Forms.Application.DoEvents()
                         StrOp = fiMain.ToString()
@@ -182,7 +182,7 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                         End Try
                     End If
                 Case fiMain.Name.ToLower.Equals("svliste.csv")
-                    If aktFaktoren.ChkSaldenlisten Then
+                    If aktFaktoren.Chk_Saldenlisten Then
                         statusBar.SetTsLabel1("Salden")
                         System.Windows.Forms.Application.DoEvents()
                         StrSaldo = fiMain.ToString()
@@ -273,13 +273,13 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                 Select Case sachKto.KONTENART
                     Case "S" 'Sachkonto
                         sachKto.SATZART = "K"
-                        sachKto.MANDANT = aktFaktoren.MandantNeu
+                        sachKto.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         sachKto.BUCHUNGSDATUMTAG = csvRow(5)
 
                         ' Widening starts from the converted number carried in aktBuchung.KONTO
                         ' and writes the result into sachKto.KONTO. The subaccount split below
                         ' works on that widened result.
-                        sachKto.KontoNummernErweitern(aktFaktoren.KrWechselAktiv, aktBuchung.KONTO, aktFaktoren.MultiplikatorSachkonten)
+                        sachKto.KontoNummernErweitern(aktFaktoren.KrWechselAktiv, aktBuchung.KONTO, aktFaktoren.Multiplikator_Sachkonten)
 
                         sachKto.KONTO = sachKto.KONTO
 
@@ -299,7 +299,7 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                             ' The subaccount must receive the ledger name before the name is
                             ' cleared on the next lines. Swapping the two steps would give the
                             ' subaccount an empty name.
-                            uKonto.UnterkontoSachkontoErmitteln(aktFaktoren.MandantNeu, aktFaktoren.WjBeginn, AlleSaldodataen(1), sachKto.BEZEICHNUNG, AlleSaldodataen(0))
+                            uKonto.UnterkontoSachkontoErmitteln(aktFaktoren.Mandant_Nummer_Neu, aktFaktoren.Wj_Beginn, AlleSaldodataen(1), sachKto.BEZEICHNUNG, AlleSaldodataen(0))
 
                             ' When a subaccount is split off, the ledger account keeps no name of
                             ' its own.
@@ -320,10 +320,10 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                     ' K in the file means debtor and is stored with TypKonto "D".
                     Case "K" 'Debitor
                         persKonto.SATZART = "K"
-                        persKonto.MANDANT = aktFaktoren.MandantNeu
+                        persKonto.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         persKonto.BUCHUNGSDATUMTAG = csvRow(5)
 
-                        persKonto.KontoNummernErweitern(aktFaktoren.KrWechselAktiv, aktBuchung.KONTO, aktFaktoren.MultiplikatorPersonenkonten)
+                        persKonto.KontoNummernErweitern(aktFaktoren.KrWechselAktiv, aktBuchung.KONTO, aktFaktoren.Multiplikator_Personenkonten)
 
                         persKonto.KONTO = persKonto.KONTO
 
@@ -342,7 +342,7 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
 
                         ' The collective account is a ledger account, so it is widened with the
                         ' ledger multiplier, not the personal one.
-                        persKonto.VerdichtungskontoErweitern(aktFaktoren.KrWechselAktiv, persKonto.VERDICHTKONTO, aktFaktoren.MultiplikatorSachkonten)
+                        persKonto.VerdichtungskontoErweitern(persKonto.VERDICHTKONTO, aktFaktoren)
 
                         persKonto.VERDICHTKONTO = persKonto.VERDICHTKONTO
 
@@ -354,10 +354,10 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                     ' L in the file means creditor and is stored with TypKonto "K".
                     Case "L" 'Kreditor
                         persKonto.SATZART = "K"
-                        persKonto.MANDANT = aktFaktoren.MandantNeu
+                        persKonto.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         persKonto.BUCHUNGSDATUMTAG = csvRow(5)
 
-                        persKonto.KontoNummernErweitern(aktFaktoren.KrWechselAktiv, aktBuchung.KONTO, aktFaktoren.MultiplikatorPersonenkonten)
+                        persKonto.KontoNummernErweitern(aktFaktoren.KrWechselAktiv, aktBuchung.KONTO, aktFaktoren.Multiplikator_Personenkonten)
 
                         persKonto.KONTO = persKonto.KONTO
 
@@ -371,7 +371,7 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                         persKonto.Landname = csvRow(9)
                         persKonto.VERDICHTKONTO = krUmleitungImport.KonverterKonto(csvRow(10), aktFaktoren.KrWechselAktiv)
 
-                        persKonto.VerdichtungskontoErweitern(aktFaktoren.KrWechselAktiv, persKonto.VERDICHTKONTO, aktFaktoren.MultiplikatorSachkonten)
+                        persKonto.VerdichtungskontoErweitern(persKonto.VERDICHTKONTO, aktFaktoren)
 
                         persKonto.VERDICHTKONTO = persKonto.VERDICHTKONTO
 
@@ -478,10 +478,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                     Case Is >= 41 '42
 
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         ' Date.Parse uses the current culture, so the booking date must be in a
                         ' format that culture accepts. Otherwise the row goes to the Catch below.
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
@@ -539,15 +539,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(39), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
@@ -556,10 +556,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
 
                     Case 40 '41
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -605,25 +605,25 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(38), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
 
                     Case 39 '40
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -668,25 +668,25 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(37), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
 
                     Case 33
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -732,15 +732,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                                 If aktBuchung.SuchstringBelegLink <> "" Then
 
                                     aktBuchung.BELEGLINK = Trim(Replace(csvRow(31), ".\Dokumente\", "", 1, -1))
-                                    If aktFaktoren.DokumenteFilesystem = 1 Then
-                                        If aktFaktoren.AusgabeFormat = "Addison" Then
-                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                        ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                                    If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                        If aktFaktoren.ZalvoVo = "Addison" Then
+                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                        ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                             aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                         End If
 
-                                    ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                                    ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                                     End If
 
                                 End If
@@ -769,15 +769,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                                 If aktBuchung.SuchstringBelegLink <> "" Then
 
                                     aktBuchung.BELEGLINK = Trim(Replace(csvRow(31), ".\Dokumente\", "", 1, -1))
-                                    If aktFaktoren.DokumenteFilesystem = 1 Then
-                                        If aktFaktoren.AusgabeFormat = "Addison" Then
-                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                        ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                                    If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                        If aktFaktoren.ZalvoVo = "Addison" Then
+                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                        ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                             aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                         End If
 
-                                    ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                                    ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                                     End If
 
                                 End If
@@ -786,10 +786,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
 
                     Case 32
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -828,15 +828,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(30), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
@@ -851,7 +851,7 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
 
 REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
-                If aktFaktoren.SkipGrundBuchungen = 1 Then
+                If aktFaktoren.SkipKonten_Buchungen = True Then
                     ' SkipKontoCheck returns "0" for an account to be skipped. That row is then
                     ' dropped before typing and period filtering. Otherwise AltKonto takes
                     ' whatever value the check returns.
@@ -863,17 +863,13 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
                 ' The account type is taken from the old number, AltKonto, and not from the
                 ' converted KONTO.
-                aktBuchung.KontoTyp(CLng(aktBuchung.AltKonto), aktFaktoren.MultiplikatorPersonenkonten,
-                                         aktFaktoren.NeuVonDebitoren, aktFaktoren.NeuBisDebitoren,
-                                         aktFaktoren.NeuVonKreditoren, aktFaktoren.NeuBisKreditoren,
-                                         aktFaktoren.KrWechselAktiv, aktFaktoren.MultiplikatorSachkonten)
+                aktBuchung.KontoTyp(CLng(aktBuchung.AltKonto), aktFaktoren.Multiplikator_Personenkonten,
+                                         aktFaktoren.Neu_Skr_Von_Debitoren, aktFaktoren.Neu_Skr_Bis_Debitoren,
+                                         aktFaktoren.Neu_Skr_Von_Kreditoren, aktFaktoren.Neu_Skr_Bis_Kreditoren,
+                                         aktFaktoren.KrWechselAktiv, aktFaktoren.Multiplikator_Sachkonten)
                 ' Only this mode maps the counter account through the balance-carryforward and
                 ' clearing accounts. Buchungssatz does not call it.
-                aktBuchung.KontenblattGegenkonto(aktBuchung.AltGegenkonto, aktBuchung.BETRAG,
-                                             aktFaktoren.AltSkrSvSach, aktFaktoren.AltSkrSvSach2,
-                                             aktFaktoren.AltSkrSvDeb, aktFaktoren.AltSkrSvDeb2,
-                                             aktFaktoren.AltSkrSvKred, aktFaktoren.AltSkrSvKred2,
-                                             aktFaktoren.NeuSkrSvSach, aktFaktoren.NeuSkrSvDeb, aktFaktoren.NeuSkrSvKred, aktFaktoren.NeuSkrVerrechnungsKonto)
+                aktBuchung.KontenblattGegenkonto(aktBuchung.AltGegenkonto, aktBuchung.BETRAG, aktFaktoren)
 
                 ' Prüfung ob WJ-Periode in Export enthalten ist. Wenn ja, dann Übergabe
                 If (Convert.ToInt32(aktBuchung.WjMonat) * 1) >= aktFaktoren.PeriodeVon And (Convert.ToInt32(aktBuchung.WjMonat) * 1) <= aktFaktoren.PeriodeBis Then
@@ -956,10 +952,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                     Case Is >= 41 '42
 
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -1006,15 +1002,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(39), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
@@ -1022,10 +1018,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
 
                     Case 40 '41
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -1071,25 +1067,25 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(38), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
 
                     Case 39 '40
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -1146,25 +1142,25 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(37), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
 
                     Case 33
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -1206,15 +1202,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                                 If aktBuchung.SuchstringBelegLink <> "" Then
 
                                     aktBuchung.BELEGLINK = Trim(Replace(csvRow(31), ".\Dokumente\", "", 1, -1))
-                                    If aktFaktoren.DokumenteFilesystem = 1 Then
-                                        If aktFaktoren.AusgabeFormat = "Addison" Then
-                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                        ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                                    If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                        If aktFaktoren.ZalvoVo = "Addison" Then
+                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                        ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                             aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                         End If
 
-                                    ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                                    ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                                     End If
 
                                 End If
@@ -1243,15 +1239,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                                 If aktBuchung.SuchstringBelegLink <> "" Then
 
                                     aktBuchung.BELEGLINK = Trim(Replace(csvRow(31), ".\Dokumente\", "", 1, -1))
-                                    If aktFaktoren.DokumenteFilesystem = 1 Then
-                                        If aktFaktoren.AusgabeFormat = "Addison" Then
-                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                        ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                                    If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                        If aktFaktoren.ZalvoVo = "Addison" Then
+                                            aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                        ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                             aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                         End If
 
-                                    ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                                    ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                                    ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                                     End If
 
                                 End If
@@ -1260,10 +1256,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
 
                     Case 32
                         aktBuchung.SATZART = "B"
-                        aktBuchung.MANDANT = aktFaktoren.MandantNeu
+                        aktBuchung.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         aktBuchung.Buchungssatznummer = csvRow(0)
                         aktBuchung.BUCHUNGSDATUMTAG = csvRow(1)
-                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.WjBeginn, aktBuchung.BUCHUNGSDATUMTAG)
+                        aktBuchung.WjMonat = aktFaktoren.ErmittelnWirtschaftJahresMonat(aktFaktoren.Wj_Beginn, aktBuchung.BUCHUNGSDATUMTAG)
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
@@ -1302,15 +1298,15 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If aktBuchung.SuchstringBelegLink <> "" Then
 
                             aktBuchung.BELEGLINK = Trim(Replace(csvRow(30), ".\Dokumente\", "", 1, -1))
-                            If aktFaktoren.DokumenteFilesystem = 1 Then
-                                If aktFaktoren.AusgabeFormat = "Addison" Then
-                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.MandantNeu & "\Belege\" & aktBuchung.BELEGLINK
-                                ElseIf aktFaktoren.AusgabeFormat = "Akte" Then
+                            If aktFaktoren.Dokumente_Filesystem = 1 Then
+                                If aktFaktoren.ZalvoVo = "Addison" Then
+                                    aktBuchung.BELEGLINK = "file://" & aktFaktoren.PathAddisonDaten & aktFaktoren.Mandant_Nummer_Neu & "\Belege\" & aktBuchung.BELEGLINK
+                                ElseIf aktFaktoren.ZalvoVo = "Akte" Then
                                     aktBuchung.BELEGLINK = aktBuchung.BELEGLINK
                                 End If
 
-                            ElseIf aktFaktoren.DokumenteSBA = 1 Then
-                            ElseIf aktFaktoren.DokumenteDocuware = 1 Then
+                            ElseIf aktFaktoren.Dokumente_SBA = 1 Then
+                            ElseIf aktFaktoren.Dokumente_Docuware = 1 Then
                             End If
 
                         End If
@@ -1326,7 +1322,7 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
 REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
 
-                If aktFaktoren.SkipGrundBuchungen = 1 Then
+                If aktFaktoren.SkipKonten_Buchungen = True Then
                     ' Skipped accounts are dropped before the grouping. An entry therefore loses
                     ' those rows, and its row count can shrink below three.
                     aktBuchung.AltKonto = skipKontenImport.SkipKontoCheck(aktBuchung.AltKonto)
@@ -1335,10 +1331,10 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                     End If
                 End If
 
-                aktBuchung.KontoTyp(CLng(aktBuchung.AltKonto), aktFaktoren.MultiplikatorPersonenkonten,
-                                         aktFaktoren.NeuVonDebitoren, aktFaktoren.NeuBisDebitoren,
-                                         aktFaktoren.NeuVonKreditoren, aktFaktoren.NeuBisKreditoren,
-                                         aktFaktoren.KrWechselAktiv, aktFaktoren.MultiplikatorSachkonten)
+                aktBuchung.KontoTyp(CLng(aktBuchung.AltKonto), aktFaktoren.Multiplikator_Personenkonten,
+                                         aktFaktoren.Neu_Skr_Von_Debitoren, aktFaktoren.Neu_Skr_Bis_Debitoren,
+                                         aktFaktoren.Neu_Skr_Von_Kreditoren, aktFaktoren.Neu_Skr_Bis_Kreditoren,
+                                         aktFaktoren.KrWechselAktiv, aktFaktoren.Multiplikator_Sachkonten)
 
                 ' Prüfung ob WJ-Periode in Export enthalten ist. Wenn ja, dann Übergabe
                 If (Convert.ToInt32(aktBuchung.WjMonat) * 1) >= aktFaktoren.PeriodeVon And (Convert.ToInt32(aktBuchung.WjMonat) * 1) <= aktFaktoren.PeriodeBis Then
@@ -1469,23 +1465,23 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                                 ' NeuBisDebitoren. With 19 the key is 9 for a creditor and 3 for a
                                 ' debtor; with 7 it is 8 or 2; with 0 it is 50 or 1. Any other
                                 ' rate, or a number in neither range, leaves OPSTEUERSL as copied.
-                                If Convert.ToDouble(neueBuchung.TorderelSteuersatz) * 1 = 19 Then
-                                    If lngMerkeGegenkonto >= aktFaktoren.NeuVonKreditoren Then
+                                If Convert.ToDouble(neueBuchung.Torderel_Steuersatz) * 1 = 19 Then
+                                    If lngMerkeGegenkonto >= aktFaktoren.Neu_Skr_Von_Kreditoren Then
                                         ' For a 19% creditor entry the key is 9.
                                         neueBuchung.OPSTEUERSL = 9
-                                    ElseIf (lngMerkeGegenkonto) > aktFaktoren.NeuVonSachkonten And (lngMerkeGegenkonto) <= aktFaktoren.NeuBisDebitoren Then
+                                    ElseIf (lngMerkeGegenkonto) > aktFaktoren.Neu_Skr_Von_Sachkonten And (lngMerkeGegenkonto) <= aktFaktoren.Neu_Skr_Bis_Debitoren Then
                                         neueBuchung.OPSTEUERSL = 3
                                     End If
-                                ElseIf Convert.ToDouble(neueBuchung.TorderelSteuersatz) * 1 = 7 Then
-                                    If lngMerkeGegenkonto >= aktFaktoren.NeuVonKreditoren Then
+                                ElseIf Convert.ToDouble(neueBuchung.Torderel_Steuersatz) * 1 = 7 Then
+                                    If lngMerkeGegenkonto >= aktFaktoren.Neu_Skr_Von_Kreditoren Then
                                         neueBuchung.OPSTEUERSL = 8
-                                    ElseIf lngMerkeGegenkonto > aktFaktoren.NeuVonSachkonten And lngMerkeGegenkonto <= aktFaktoren.NeuBisDebitoren Then
+                                    ElseIf lngMerkeGegenkonto > aktFaktoren.Neu_Skr_Von_Sachkonten And lngMerkeGegenkonto <= aktFaktoren.Neu_Skr_Bis_Debitoren Then
                                         neueBuchung.OPSTEUERSL = 2
                                     End If
-                                ElseIf Convert.ToDouble(neueBuchung.TorderelSteuersatz) * 1 = 0 Then
-                                    If lngMerkeGegenkonto >= aktFaktoren.NeuVonKreditoren Then
+                                ElseIf Convert.ToDouble(neueBuchung.Torderel_Steuersatz) * 1 = 0 Then
+                                    If lngMerkeGegenkonto >= aktFaktoren.Neu_Skr_Von_Kreditoren Then
                                         neueBuchung.OPSTEUERSL = 50
-                                    ElseIf lngMerkeGegenkonto > aktFaktoren.NeuVonSachkonten And lngMerkeGegenkonto <= aktFaktoren.NeuBisDebitoren Then
+                                    ElseIf lngMerkeGegenkonto > aktFaktoren.Neu_Skr_Von_Sachkonten And lngMerkeGegenkonto <= aktFaktoren.Neu_Skr_Bis_Debitoren Then
                                         neueBuchung.OPSTEUERSL = 1
                                     End If
                                 End If
@@ -1539,8 +1535,8 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
             .KOST1 = existing.KOST1,
             .KOST2 = existing.KOST2,
             .KOSTMENGE = existing.KOSTMENGE,
-            .TorderelSteuersatz = existing.TorderelSteuersatz,
-            .TorderelEuSteuersatz = existing.TorderelEuSteuersatz,
+            .Torderel_Steuersatz = existing.Torderel_Steuersatz,
+            .Torderel_Eu_Steuersatz = existing.Torderel_Eu_Steuersatz,
             .BUCHUNGSTEXT = existing.BUCHUNGSTEXT,
             .BELEGLINK = existing.BELEGLINK,
             .BETRAG = existing.BETRAG,
@@ -1649,10 +1645,10 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
             Try
 
                 SaldoDaten.SATZART = "B"
-                SaldoDaten.MANDANT = aktFaktoren.MandantNeu
+                SaldoDaten.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                 ' Every balance row gets the end of the fiscal year as its booking date, whatever
                 ' period the file covers.
-                SaldoDaten.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                SaldoDaten.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                 SaldoDaten.AltKonto = csvRow(0)
                 SaldoDaten.KONTO = krUmleitungImport.KonverterKonto(SaldoDaten.AltKonto, aktFaktoren.KrWechselAktiv)
@@ -1718,7 +1714,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 ' The balance is the signed opening balance plus all twelve debit and all twelve
                 ' credit columns, rounded to two decimals. The credit columns are added, not
                 ' subtracted, so they must already carry their sign in the file.
-                SaldoDaten.Saldo = Math.Round(SaldoDaten.EbSaldo + SaldoDaten.Soll01 + SaldoDaten.Soll02 + SaldoDaten.Soll03 + SaldoDaten.Soll04 + SaldoDaten.Soll05 + SaldoDaten.Soll06 + SaldoDaten.Soll07 + SaldoDaten.Soll08 + SaldoDaten.Soll09 + SaldoDaten.Soll10 + SaldoDaten.Soll11 + SaldoDaten.Soll12 + SaldoDaten.Haben01 + SaldoDaten.Haben02 + SaldoDaten.Haben03 + SaldoDaten.Haben04 + SaldoDaten.Haben05 + SaldoDaten.Haben06 + SaldoDaten.Haben07 + SaldoDaten.Haben08 + SaldoDaten.Haben09 + SaldoDaten.Haben10 + SaldoDaten.Haben11 + SaldoDaten.Haben12, 2)
+                SaldoDaten.EndSaldo = Math.Round(SaldoDaten.EbSaldo + SaldoDaten.Soll01 + SaldoDaten.Soll02 + SaldoDaten.Soll03 + SaldoDaten.Soll04 + SaldoDaten.Soll05 + SaldoDaten.Soll06 + SaldoDaten.Soll07 + SaldoDaten.Soll08 + SaldoDaten.Soll09 + SaldoDaten.Soll10 + SaldoDaten.Soll11 + SaldoDaten.Soll12 + SaldoDaten.Haben01 + SaldoDaten.Haben02 + SaldoDaten.Haben03 + SaldoDaten.Haben04 + SaldoDaten.Haben05 + SaldoDaten.Haben06 + SaldoDaten.Haben07 + SaldoDaten.Haben08 + SaldoDaten.Haben09 + SaldoDaten.Haben10 + SaldoDaten.Haben11 + SaldoDaten.Haben12, 2)
 
                 ' The order of these two replacements matters. K must become D before L becomes K.
                 ' In the reverse order an L would turn into K and then into D, and every creditor
@@ -1729,11 +1725,11 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 ' Type codes other than D, K and S are not widened, and they go into none of the
                 ' three balance lists. Such rows are dropped without a message.
                 If SaldoDaten.TypKonto = "D" Or SaldoDaten.TypKonto = "K" Then
-                    SaldoDaten.KontoNummernErweiternSusaPersKto(aktFaktoren.KrWechselAktiv, SaldoDaten.KONTO, aktFaktoren.MultiplikatorPersonenkonten)
+                    SaldoDaten.KontoNummernErweiternSusaPersKto(aktFaktoren.KrWechselAktiv, SaldoDaten.KONTO, aktFaktoren.Multiplikator_Personenkonten)
                     SaldoDaten.KONTO = SaldoDaten.KONTO
 
                 ElseIf SaldoDaten.TypKonto = "S" Then
-                    SaldoDaten.KontoNummernErweiternSusaSachKto(aktFaktoren.KrWechselAktiv, SaldoDaten.KONTO, aktFaktoren.MultiplikatorSachkonten)
+                    SaldoDaten.KontoNummernErweiternSusaSachKto(aktFaktoren.KrWechselAktiv, SaldoDaten.KONTO, aktFaktoren.Multiplikator_Sachkonten)
                     SaldoDaten.KONTO = SaldoDaten.KONTO
 
                 End If
@@ -1744,7 +1740,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
                     ' The skip list is applied to ledger accounts only, and only after the number
                     ' has been widened. Debtor and creditor balances are never skipped.
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         SaldoDaten.AltKonto = skipKonten.SkipKontoCheck(SaldoDaten.AltKonto)
                         If SaldoDaten.AltKonto = "0" Then
                             Continue For
@@ -1825,7 +1821,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 Select Case csvRow.Length
                     Case 13
                         OffenesPostenDaten.SATZART = "B"
-                        OffenesPostenDaten.MANDANT = aktFaktoren.MandantNeu
+                        OffenesPostenDaten.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         ' In the 13-field layout the booking date sits in column 8; in the 12- and
                         ' 10-field layouts it sits in column 7.
                         OffenesPostenDaten.BUCHUNGSDATUMTAG = csvRow(8)
@@ -1855,7 +1851,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
                     Case 12
                         OffenesPostenDaten.SATZART = "B"
-                        OffenesPostenDaten.MANDANT = aktFaktoren.MandantNeu
+                        OffenesPostenDaten.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         OffenesPostenDaten.BUCHUNGSDATUMTAG = csvRow(7)
 
                         OffenesPostenDaten.AltKonto = csvRow(0)
@@ -1876,7 +1872,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
                     Case 10
                         OffenesPostenDaten.SATZART = "B"
-                        OffenesPostenDaten.MANDANT = aktFaktoren.MandantNeu
+                        OffenesPostenDaten.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                         OffenesPostenDaten.BUCHUNGSDATUMTAG = csvRow(7)
 
                         OffenesPostenDaten.AltKonto = csvRow(0)
@@ -1905,7 +1901,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 '*** *** 15 Multiplikatoren: Konten, Steuerkonten
                 '          .AltKonto - Multiplikator
 
-                If CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.MultiplikatorPersonenkonten >= aktFaktoren.NeuVonDebitoren And CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.MultiplikatorPersonenkonten <= aktFaktoren.NeuBisDebitoren Then
+                If CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.Multiplikator_Personenkonten >= aktFaktoren.Neu_Skr_Von_Debitoren And CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.Multiplikator_Personenkonten <= aktFaktoren.Neu_Skr_Bis_Debitoren Then
 
                     ' The type is found by multiplying the old number by the personal account
                     ' multiplier and checking the new debtor and creditor ranges. For example,
@@ -1913,31 +1909,31 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                     ' NeuVonDebitoren to NeuBisDebitoren. Anything in neither range counts as a
                     ' ledger account.
                     OffenesPostenDaten.TypKonto = "D"
-                ElseIf CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.MultiplikatorPersonenkonten >= aktFaktoren.NeuVonKreditoren And CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.MultiplikatorPersonenkonten <= aktFaktoren.NeuBisKreditoren Then
+                ElseIf CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.Multiplikator_Personenkonten >= aktFaktoren.Neu_Skr_Von_Kreditoren And CDbl(OffenesPostenDaten.AltKonto) * aktFaktoren.Multiplikator_Personenkonten <= aktFaktoren.Neu_Skr_Bis_Kreditoren Then
                     OffenesPostenDaten.TypKonto = "K"
                 Else
                     OffenesPostenDaten.TypKonto = "S"
                 End If
 
                 If OffenesPostenDaten.TypKonto = "D" Or OffenesPostenDaten.TypKonto = "K" Then
-                    OffenesPostenDaten.KontoNummernErweiternOpPersKto(aktFaktoren.KrWechselAktiv, OffenesPostenDaten.KONTO, aktFaktoren.MultiplikatorPersonenkonten)
+                    OffenesPostenDaten.KontoNummernErweiternOpPersKto(aktFaktoren.KrWechselAktiv, OffenesPostenDaten.KONTO, aktFaktoren.Multiplikator_Personenkonten)
                 ElseIf OffenesPostenDaten.TypKonto = "S" Then
-                    OffenesPostenDaten.KontoNummernErweiternOpSachKto(aktFaktoren.KrWechselAktiv, OffenesPostenDaten.KONTO, aktFaktoren.MultiplikatorSachkonten)
+                    OffenesPostenDaten.KontoNummernErweiternOpSachKto(aktFaktoren.KrWechselAktiv, OffenesPostenDaten.KONTO, aktFaktoren.Multiplikator_Sachkonten)
                 End If
 
                 ' The widened number is classified a second time to choose the clearing account
                 ' and the split list. Debtors are tested first, then creditors, then ledger
                 ' accounts. A number in none of the three ranges gets no GEGENKONTO and joins no
                 ' split list, but it still goes into ListeOffenePosten.
-                If CDbl(OffenesPostenDaten.KONTO) >= aktFaktoren.NeuVonDebitoren And CDbl(OffenesPostenDaten.KONTO) <= aktFaktoren.NeuBisDebitoren Then
+                If CDbl(OffenesPostenDaten.KONTO) >= aktFaktoren.Neu_Skr_Von_Debitoren And CDbl(OffenesPostenDaten.KONTO) <= aktFaktoren.Neu_Skr_Bis_Debitoren Then
                     ' Each range gets its own clearing account as counter account.
-                    OffenesPostenDaten.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungOpDebitoren
+                    OffenesPostenDaten.GEGENKONTO = aktFaktoren.Neu_Skr_Verrechnung_Op_Debitoren
                     ListeAddOpDebitoren.Add(OffenesPostenDaten)
-                ElseIf CDbl(OffenesPostenDaten.KONTO) >= aktFaktoren.NeuVonKreditoren And CDbl(OffenesPostenDaten.KONTO) <= aktFaktoren.NeuBisKreditoren Then
-                    OffenesPostenDaten.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungOpKreditoren
+                ElseIf CDbl(OffenesPostenDaten.KONTO) >= aktFaktoren.Neu_Skr_Von_Kreditoren And CDbl(OffenesPostenDaten.KONTO) <= aktFaktoren.Neu_Skr_Bis_Kreditoren Then
+                    OffenesPostenDaten.GEGENKONTO = aktFaktoren.Neu_Skr_Verrechnung_Op_Kreditoren
                     ListeAddOpKreditoren.Add(OffenesPostenDaten)
-                ElseIf CDbl(OffenesPostenDaten.KONTO) >= aktFaktoren.NeuVonSachkonten And CDbl(OffenesPostenDaten.KONTO) <= aktFaktoren.NeuBisSachkonten Then
-                    OffenesPostenDaten.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungOpSachkonten
+                ElseIf CDbl(OffenesPostenDaten.KONTO) >= aktFaktoren.Neu_Skr_Von_Sachkonten And CDbl(OffenesPostenDaten.KONTO) <= aktFaktoren.Neu_Skr_Bis_Sachkonten Then
+                    OffenesPostenDaten.GEGENKONTO = aktFaktoren.Neu_Skr_Verrechnung_Op_Sachkonten
                     ListeAddOpSachkonten.Add(OffenesPostenDaten)
                 End If
 
@@ -1963,7 +1959,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
     Public Sub DateienErstellen()
         ' *** 23 Ausgabe
-        Dim dateiAusgabe As New Ausgabe
+        Dim dateiAusgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(aktFaktoren.ZalvoVo)
 
         ' Kopieren Originalbelege
         If IO.Directory.Exists(PathBelegeOriginal) Then
@@ -1974,16 +1970,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
         ' The lists are passed as they stand after the last OrdnerAuslesen, including the sorted
         ' replacements made during reading.
-        dateiAusgabe.DateienErstellen(aktFaktoren,
-                                 ListeStammSachkonten,
-                                 ListeStammUnterkonten,
-                                 ListeStammDebitoren,
-                                 ListeStammKreditoren,
-                                 ListeBuchung,
-                                 ListeSaldenDebitoren,
-                                 ListeSaldenKreditoren,
-                                 ListeSaldenSachkonten,
-                                 ListeOffenePosten)
+        dateiAusgabe.DoExport(aktFaktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
 
     End Sub
 

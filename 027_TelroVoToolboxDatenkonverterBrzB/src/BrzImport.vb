@@ -42,7 +42,7 @@ Public Class BrzImport
 
     Sub OrdnerAuslesen(statusBar As StatusBarValues)
         Dim Datei As FileInfo
-        Dim Ordner As String = faktoren.PathImport
+        Dim Ordner As String = faktoren.Path_Import
         Dim OrdnerExBu As String
         Dim ListeOriginal As New List(Of String)
         Dim OrdnerExBuPaste As String
@@ -67,7 +67,7 @@ Public Class BrzImport
             Datei = New FileInfo(foundFile)
             Select Case True
                 Case Datei.Name.ToLower = "sachkonten.csv"
-                    If faktoren.ChkSachkonten = True Then
+                    If faktoren.Chk_Sachkonten = True Then
                         statusBar.SetTsLabel1("Sachkonten")
                         ' Lets the status label repaint. Pending UI input is processed as well,
                         ' while the read itself runs on the UI thread.
@@ -86,7 +86,7 @@ Public Class BrzImport
                         End Try
                     End If
                 Case Datei.Name.ToLower = "debitoren.csv"
-                    If faktoren.ChkDebitoren = True Then
+                    If faktoren.Chk_Debitoren = True Then
                         statusBar.SetTsLabel1("Debitoren")
                         Application.DoEvents()
                         OrdnerExBu = Datei.ToString
@@ -99,7 +99,7 @@ Public Class BrzImport
                         End Try
                     End If
                 Case Datei.Name.ToLower = "kreditoren.csv"
-                    If faktoren.ChkKreditoren = True Then
+                    If faktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Kreditoren")
                         Application.DoEvents()
                         OrdnerExBu = Datei.ToString
@@ -117,11 +117,11 @@ Public Class BrzImport
         ' Master data is read in the pass above, before postings and balance lists. Within this
         ' pass, buchungen.csv has to come before the two balance list files, because they filter
         ' on the company number the postings leave in MandantSusaBRZ.
-        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
             Datei = New FileInfo(foundFile)
             Select Case True
                 Case Datei.Name.ToLower = "buchungen.csv"
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen")
                         Application.DoEvents()
                         OrdnerExBuPaste = Datei.ToString
@@ -133,7 +133,7 @@ Public Class BrzImport
                         End Try
                     End If
                 Case Datei.Name.ToLower = "sachkontenjahresverkehrszahlen.csv"
-                    If faktoren.ChkSaldenlisten = True Then
+                    If faktoren.Chk_Saldenlisten = True Then
                         statusBar.SetTsLabel1("Salden")
                         Application.DoEvents()
                         OrdnerExBuPaste = Datei.ToString
@@ -145,7 +145,7 @@ Public Class BrzImport
                         End Try
                     End If
                 Case Datei.Name.ToLower = "personenkontenverkehrszahlen.csv"
-                    If faktoren.ChkSaldenlisten = True Then
+                    If faktoren.Chk_Saldenlisten = True Then
                         statusBar.SetTsLabel1("Salden")
                         Application.DoEvents()
                         OrdnerExBuPaste = Datei.ToString
@@ -271,8 +271,8 @@ Public Class BrzImport
 
             Try
                 Sachkonto.SATZART = "K"
-                Sachkonto.MANDANT = faktoren.MandantNeu
-                Sachkonto.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                Sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                Sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                 Sachkonto.AltKonto = Replace(CurrentRow(1), """", "")
                 Sachkonto.KONTO = krUmleitungImport.KonverterKonto(Sachkonto.AltKonto, faktoren.KrWechselAktiv)
 
@@ -283,12 +283,12 @@ Public Class BrzImport
                 'if unterkonto
                 If Dokunder.Length = 2 Then
                     Sachkonto.KONTO = Dokunder(0)
-                    Unterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, Dokunder(1), Sachkonto.BEZEICHNUNG, Dokunder(0))
+                    Unterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, Dokunder(1), Sachkonto.BEZEICHNUNG, Dokunder(0))
                     Sachkonto.KURZBEZ = ""
                     Sachkonto.BEZEICHNUNG = ""
                 End If
                 ' Extension runs after the split, on the main account only.
-                Sachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, Sachkonto.KONTO, faktoren.MultiplikatorSachkonten)
+                Sachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, Sachkonto.KONTO, faktoren.Multiplikator_Sachkonten)
                 Sachkonto.KONTO = Sachkonto.KONTO
                 Sachkonto.KURZBEZ = CurrentRow(2)
                 Sachkonto.BEZEICHNUNG = CurrentRow(2)
@@ -359,17 +359,17 @@ Public Class BrzImport
 
             Try
                 Debitor.SATZART = "K"
-                Debitor.MANDANT = faktoren.MandantNeu
+                Debitor.MANDANT = faktoren.Mandant_Nummer_Neu
                 KontomitKurznummer = Replace(CurrentRow(1), """", "")
                 Debitor.KONTO = krUmleitungImport.KonverterKonto(KontomitKurznummer, faktoren.KrWechselAktiv)
-                Debitor.KontoNummernErweitern(faktoren.KrWechselAktiv, Debitor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Debitor.KontoNummernErweitern(faktoren.KrWechselAktiv, Debitor.KONTO, faktoren.Multiplikator_Personenkonten)
                 ' The debtor name comes from column 6 and the creditor name from column 8, because
                 ' the two exports differ in layout.
                 Debitor.KURZBEZ = CurrentRow(6)
                 Debitor.BEZEICHNUNG = CurrentRow(6)
                 Debitor.BEZEICHNUNG2 = CurrentRow(6)
 
-                Debitor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                Debitor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ListeStammDebitoren.Add(Debitor)
             Catch ex As Exception
@@ -431,15 +431,15 @@ Public Class BrzImport
 
             Try
                 Kreditor.SATZART = "K"
-                Kreditor.MANDANT = faktoren.MandantNeu
+                Kreditor.MANDANT = faktoren.Mandant_Nummer_Neu
                 KontomitKurznummer = Replace(CurrentRow(1), """", "")
                 Kreditor.KONTO = krUmleitungImport.KonverterKonto(KontomitKurznummer, faktoren.KrWechselAktiv)
-                Kreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, Kreditor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Kreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, Kreditor.KONTO, faktoren.Multiplikator_Personenkonten)
                 Kreditor.KURZBEZ = CurrentRow(8)
                 Kreditor.BEZEICHNUNG = CurrentRow(8)
                 Kreditor.BEZEICHNUNG2 = CurrentRow(8)
 
-                Kreditor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                Kreditor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ListeStammKreditoren.Add(Kreditor)
             Catch ex As Exception
@@ -516,10 +516,10 @@ Public Class BrzImport
                 ' data row. The balance list readers filter on that value.
                 MandantSusaBRZ = Replace(CurrentRow(0), """", "")
 
-                Buchung.MANDANT = faktoren.MandantNeu
+                Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 Buchung.BELEGLINK = CurrentRow(1)
                 Buchung.AltKonto = Replace(CurrentRow(2), """", "")
-                If faktoren.SkipGrundBuchungen = 1 Then
+                If faktoren.SkipKonten_Buchungen = True Then
                     Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                     ' When SkipKontoCheck returns "0", every posting on that account is left out.
                     If Buchung.AltKonto = "0" Then Continue For
@@ -543,7 +543,7 @@ Public Class BrzImport
                 ' come out right only under a culture that reads the day first.
                 BuchDatum = CurrentRow(7).Split("-"c)
                 Buchung.BUCHUNGSDATUMTAG = BuchDatum(2) + "." + BuchDatum(1) + "." + BuchDatum(0)
-                Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                 Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                 Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
                 Buchung.BELEGDATUM = BuchDatum(2) + "." + BuchDatum(1) + "." + BuchDatum(0)
@@ -581,9 +581,9 @@ Public Class BrzImport
 
                 ' Classifies by the account as it was before redirection (AltKonto), not by the
                 ' converted KONTO.
-                Buchung.KontoTyp(Buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                Buchung.KontoTyp(Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
                 ' Must stay after the sign step, since it receives the signed BETRAG.
-                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, faktoren.AltSkrSvSach, faktoren.AltSkrSvSach2, faktoren.AltSkrSvDeb, faktoren.AltSkrSvDeb2, faktoren.AltSkrSvKred, faktoren.AltSkrSvKred2, faktoren.NeuSkrSvSach, faktoren.NeuSkrSvDeb, faktoren.NeuSkrSvKred, faktoren.NeuSkrVerrechnungsKonto)
+                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, faktoren)
                 ' Inclusive filter on the fiscal year month, not the calendar month. Rows outside
                 ' the range are fully parsed and then discarded.
                 If Convert.ToInt32(Buchung.WjMonat) * 1 >= faktoren.PeriodeVon And Convert.ToInt32(Buchung.WjMonat) * 1 <= faktoren.PeriodeBis Then ListeBuchung.Add(Buchung)
@@ -602,7 +602,7 @@ Public Class BrzImport
     End Sub
 
     ''' <summary>
-    ''' Reads the ledger account balance list for the fiscal year ending at faktoren.WjEnde,
+    ''' Reads the ledger account balance list for the fiscal year ending at faktoren.Wj_Ende,
     ''' restricted to the company of the postings.
     ''' </summary>
     Private Sub SaldenlistenSachEinlesen(ListeOriginalSaldenSachkonten As List(Of String))
@@ -610,9 +610,9 @@ Public Class BrzImport
         Dim Unterkonto As New Unterkonto
         Dim WjEnde As String
         Dim BuchungsartTYP As String
-        ' Takes the year from a date in dd.MM.yyyy form. faktoren.WjEnde must be at least ten
+        ' Takes the year from a date in dd.MM.yyyy form. faktoren.Wj_Ende must be at least ten
         ' characters in that layout, or this throws before any row is read.
-        WjEnde = faktoren.WjEnde.Substring(6, 4)
+        WjEnde = faktoren.Wj_Ende.Substring(6, 4)
 
         For i = 0 To ListeOriginalSaldenSachkonten.Count - 1
             If Saldo IsNot Nothing Then
@@ -652,7 +652,7 @@ Public Class BrzImport
 
             Try
                 Saldo.SATZART = "B"
-                Saldo.MANDANT = faktoren.MandantNeu
+                Saldo.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 ' The company number goes through a numeric conversion and is stored back as text,
                 ' so leading zeros vanish: "0042" becomes "42". MandantSusaBRZ is normalised the
@@ -668,18 +668,18 @@ Public Class BrzImport
 
                 'wegen Vortrag haben sie am 01.01. um 00.00 Uhr gebucht
                 'zum importieren der Saldenliste muss in der Fehlerliste was mit dem WJEnde und dem Vortrag am öffnen der Buchhaltung des neuen Jahres passieren
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 WjSusaBRZ = CurrentRow(1)
                 ' Keeps only rows whose period field, up to the first "-", equals the year of the
                 ' fiscal year end.
                 If Replace(WjSusaBRZ, """", "").Split("-"c)(0) <> WjEnde Then Continue For
                 ' WjEnde above serves only for the year filter; every row that is added carries
                 ' WjBeginn.
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                 WjSusaBRZ = CurrentRow(1)
                 BuchungsartTYP = Replace(CurrentRow(2), """", "")
                 Saldo.KONTO = krUmleitungImport.KonverterKonto(BuchungsartTYP, faktoren.KrWechselAktiv)
-                Saldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.MultiplikatorSachkonten)
+                Saldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.Multiplikator_Sachkonten)
                 Saldo.KONTO = Saldo.KONTO
                 Dim Dokunder As String()
                 Dokunder = Split(Saldo.KONTO, ".")
@@ -699,7 +699,7 @@ Public Class BrzImport
                 ' The closing balance is the opening balance plus debits minus credits; credits
                 ' were negated above. Opening 1000, debit 250.50 and credit 100 give Saldo 1150.50
                 ' and JahrBewegung 150.50. Math.Round rounds halves to even.
-                Saldo.Saldo = Round(Saldo.EbSaldo + Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
+                Saldo.EndSaldo = Round(Saldo.EbSaldo + Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
                 Saldo.JahrBewegung = Round(Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
                 ListeSaldenSachkonten.Add(Saldo)
             Catch ex As Exception
@@ -725,7 +725,7 @@ Public Class BrzImport
         Dim Unterkonto As New Unterkonto
         Dim WjEnde As String
         Dim BuchungsartTYP As String
-        WjEnde = faktoren.WjEnde.Substring(6, 4)
+        WjEnde = faktoren.Wj_Ende.Substring(6, 4)
 
         For i = 0 To ListeOriginalSaldenPersonen.Count - 1
             Dim KontomitKurznummer As String = ""
@@ -767,7 +767,7 @@ Public Class BrzImport
 
             Try
                 Saldo.SATZART = "B"
-                Saldo.MANDANT = faktoren.MandantNeu
+                Saldo.MANDANT = faktoren.Mandant_Nummer_Neu
                 MandantBRZ = Replace(CurrentRow(0), """", "") * 1
 
                 MandantSusaBRZ = MandantSusaBRZ * 1
@@ -777,7 +777,7 @@ Public Class BrzImport
                 'wegen Vortrag haben sie am 01.01. um 00.00 Uhr gebucht
                 'zum importieren der Saldenliste muss in der Fehlerliste was mit dem WJEnde und dem Vortrag am öffnen der Buchhaltung des neuen Jahres passieren
 
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 WjSusaBRZ = Replace(CurrentRow(1), """", "")
                 If WjSusaBRZ.Split("-"c)(0) <> WjEnde Then Continue For
                 WjSusaBRZ = CurrentRow(1)
@@ -786,7 +786,7 @@ Public Class BrzImport
                 Saldo.KONTO = krUmleitungImport.KonverterKonto(BuchungsartTYP, faktoren.KrWechselAktiv)
                 ' There is no subaccount split here, so a KONTO still containing "." makes the
                 ' sort at the end throw.
-                Saldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Saldo.KontoNummernErweiternSusaPersKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.Multiplikator_Personenkonten)
                 Saldo.KONTO = Saldo.KONTO
                 Saldo.BEZEICHNUNG = ""
                 ' Here BuKr comes from column 3, while the ledger balance list always sets "0".
@@ -796,7 +796,7 @@ Public Class BrzImport
                 Saldo.JvkzSoll = Replace(CurrentRow(5), """", "")
                 Saldo.JvkZHaben = Replace(CurrentRow(6), """", "") * -1
                 Saldo.EbSaldo = Replace(CurrentRow(7), """", "")
-                Saldo.Saldo = Round(Saldo.EbSaldo + Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
+                Saldo.EndSaldo = Round(Saldo.EbSaldo + Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
                 Saldo.JahrBewegung = Round(Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
 
                 ' Type "D" goes to debtors and "K" to creditors. A row with any other type is
@@ -827,7 +827,7 @@ Public Class BrzImport
     End Sub
 
     Public Sub DateienErstellen()
-        Dim ausgabe As New Ausgabe
-        ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
+        ausgabe.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
     End Sub
 End Class

@@ -47,13 +47,13 @@ Public Class MesonicImport
         Dim Bezeichnung As String
 
         For Each foundFile As String In FileIO.FileSystem.GetFiles(
-        _faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+        _faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
 
             Dim fileinfo As IO.FileInfo = New IO.FileInfo(foundFile)
 
             Select Case True
                 Case fileinfo.Name.ToLower.Contains("saldenliste")
-                    If (_faktoren.ChkSachkonten = True) Then
+                    If (_faktoren.Chk_Sachkonten = True) Then
                         statusBar.SetTsLabel1("Sachkonten")
                         Application.DoEvents()
 
@@ -69,7 +69,7 @@ Public Class MesonicImport
                         End Try
                     End If
                 Case fileinfo.Name.ToLower.Contains("kontoblatt")
-                    If (_faktoren.ChkBuchungen = True) Then
+                    If (_faktoren.Chk_Buchungen = True) Then
                         statusBar.SetTsLabel1("Buchungen")
                         Application.DoEvents()
 
@@ -162,8 +162,8 @@ Public Class MesonicImport
             End Try
             Try
                 Konto.SATZART = "K"
-                Konto.MANDANT = _faktoren.MandantNeu
-                Konto.BUCHUNGSDATUMTAG = _faktoren.WjBeginn
+                Konto.MANDANT = _faktoren.Mandant_Nummer_Neu
+                Konto.BUCHUNGSDATUMTAG = _faktoren.Wj_Beginn
                 kontoZeichen = Sachkontenfelder(0)
 
                 ' The redirected number is the one that gets expanded below, while the type
@@ -174,21 +174,21 @@ Public Class MesonicImport
                 ' to Double and scaled by the person-account multiplier. With a multiplier of
                 ' 10, "1234" is compared as 12340. A non-numeric number throws and goes to the
                 ' row handler.
-                If (kontoZeichen * _faktoren.MultiplikatorPersonenkonten >= _faktoren.NeuVonDebitoren And kontoZeichen * _faktoren.MultiplikatorPersonenkonten <= _faktoren.NeuBisDebitoren) Then
+                If (kontoZeichen * _faktoren.Multiplikator_Personenkonten >= _faktoren.Neu_Skr_Von_Debitoren And kontoZeichen * _faktoren.Multiplikator_Personenkonten <= _faktoren.Neu_Skr_Bis_Debitoren) Then
                     KontoArt = "D"
-                ElseIf (kontoZeichen * _faktoren.MultiplikatorPersonenkonten >= _faktoren.NeuVonKreditoren And kontoZeichen * _faktoren.MultiplikatorPersonenkonten <= _faktoren.NeuBisKreditoren) Then
+                ElseIf (kontoZeichen * _faktoren.Multiplikator_Personenkonten >= _faktoren.Neu_Skr_Von_Kreditoren And kontoZeichen * _faktoren.Multiplikator_Personenkonten <= _faktoren.Neu_Skr_Bis_Kreditoren) Then
                     KontoArt = "K"
                 Else
                     KontoArt = "S"
                 End If
 
                 If (KontoArt = "S") Then
-                    Konto.KontoNummernErweitern(_faktoren.KrWechselAktiv, Buchung.KONTO, _faktoren.MultiplikatorSachkonten)
+                    Konto.KontoNummernErweitern(_faktoren.KrWechselAktiv, Buchung.KONTO, _faktoren.Multiplikator_Sachkonten)
                     Konto.KONTO = Konto.KONTO
 
 
                 ElseIf KontoArt = "D" Or KontoArt = "K" Then
-                    Personenkonto.KontoNummernErweitern(_faktoren.KrWechselAktiv, Buchung.KONTO, _faktoren.MultiplikatorPersonenkonten)
+                    Personenkonto.KontoNummernErweitern(_faktoren.KrWechselAktiv, Buchung.KONTO, _faktoren.Multiplikator_Personenkonten)
 
                     Konto.KONTO = Personenkonto.KONTO
                 End If
@@ -203,14 +203,14 @@ Public Class MesonicImport
 
                 If UKonto.Length = 2 Then
                     Konto.KONTO = UKonto(0)
-                    Unterkonto.UnterkontoSachkontoErmitteln(_faktoren.MandantNeu, _faktoren.WjBeginn, UKonto(1), Konto.BEZEICHNUNG, UKonto(0))
+                    Unterkonto.UnterkontoSachkontoErmitteln(_faktoren.Mandant_Nummer_Neu, _faktoren.Wj_Beginn, UKonto(1), Konto.BEZEICHNUNG, UKonto(0))
                     Konto.KURZBEZ = ""
                     Konto.BEZEICHNUNG = ""
                 End If
 
                 Saldo.SATZART = "B"
-                Saldo.MANDANT = _faktoren.MandantNeu
-                Saldo.BUCHUNGSDATUMTAG = _faktoren.WjEnde
+                Saldo.MANDANT = _faktoren.Mandant_Nummer_Neu
+                Saldo.BUCHUNGSDATUMTAG = _faktoren.Wj_Ende
                 Saldo.KONTO = Konto.KONTO
                 Saldo.BEZEICHNUNG = Konto.KURZBEZ
                 ' CDbl uses the current culture, so the dot is swapped for a comma to be read
@@ -226,30 +226,30 @@ Public Class MesonicImport
                 Saldo.SaldoJahrSoll = CDbl(Replace(Sachkontenfelder(7), ".", ","))
                 Saldo.SaldoJahrHaben = CDbl(Replace(Sachkontenfelder(8), ".", ","))
                 Saldo.BuKr = "0"
-                Saldo.Saldo = Math.Round(Saldo.SaldoJahrSoll - Saldo.SaldoJahrHaben, 2)
+                Saldo.EndSaldo = Math.Round(Saldo.SaldoJahrSoll - Saldo.SaldoJahrHaben, 2)
                 ' The movement for the year is the closing balance minus the opening balance.
                 ' A Saldo of 150.00 and an EbSaldo of 69.50 give 80.50.
-                Saldo.JahrBewegung = Math.Round(Saldo.Saldo - Saldo.EbSaldo, 2)
+                Saldo.JahrBewegung = Math.Round(Saldo.EndSaldo - Saldo.EbSaldo, 2)
 
                 ' The first matching branch wins, tested on the expanded main account number.
                 ' A number that matches none of the ranges lands in no list, though its
                 ' sub-account is still kept below.
-                If (CDbl(Konto.KONTO) < _faktoren.NeuVonDebitoren) Then
+                If (CDbl(Konto.KONTO) < _faktoren.Neu_Skr_Von_Debitoren) Then
                     ListeStammSachkonten.Add(Konto)
                     ListeSaldenSachkonten.Add(Saldo)
-                ElseIf (CDbl(Konto.KONTO) > _faktoren.NeuBisSachkonten And CDbl(Konto.KONTO) < _faktoren.NeuVonKreditoren) Then
+                ElseIf (CDbl(Konto.KONTO) > _faktoren.Neu_Skr_Bis_Sachkonten And CDbl(Konto.KONTO) < _faktoren.Neu_Skr_Von_Kreditoren) Then
                     Personenkonto.SATZART = "K"
-                    Personenkonto.MANDANT = _faktoren.MandantNeu
-                    Personenkonto.BUCHUNGSDATUMTAG = _faktoren.WjBeginn
+                    Personenkonto.MANDANT = _faktoren.Mandant_Nummer_Neu
+                    Personenkonto.BUCHUNGSDATUMTAG = _faktoren.Wj_Beginn
                     Personenkonto.KONTO = Konto.KONTO
                     Personenkonto.KURZBEZ = Konto.KURZBEZ
                     Personenkonto.BEZEICHNUNG = Konto.BEZEICHNUNG
                     ListeStammDebitoren.Add(Personenkonto)
                     ListeSaldenDebitoren.Add(Saldo)
-                ElseIf (CDbl(Konto.KONTO) > _faktoren.NeuBisDebitoren) Then
+                ElseIf (CDbl(Konto.KONTO) > _faktoren.Neu_Skr_Bis_Debitoren) Then
                     Personenkonto.SATZART = "K"
-                    Personenkonto.MANDANT = _faktoren.MandantNeu
-                    Personenkonto.BUCHUNGSDATUMTAG = _faktoren.WjBeginn
+                    Personenkonto.MANDANT = _faktoren.Mandant_Nummer_Neu
+                    Personenkonto.BUCHUNGSDATUMTAG = _faktoren.Wj_Beginn
                     Personenkonto.KONTO = Konto.KONTO
                     Personenkonto.KURZBEZ = Konto.KURZBEZ
                     Personenkonto.BEZEICHNUNG = Konto.BEZEICHNUNG
@@ -371,20 +371,20 @@ Public Class MesonicImport
 
             Try
                 Buchung.SATZART = "B"
-                Buchung.MANDANT = _faktoren.MandantNeu
+                Buchung.MANDANT = _faktoren.Mandant_Nummer_Neu
 
                 ' Hyphens in the date become dots before DateTime.Parse, which uses the
                 ' current culture. An unparsable date throws and goes to the row handler.
                 Buchung.BUCHUNGSDATUMTAG = Replace(Buchungsfelder(2), "-", ".")
 
-                Buchung.WjMonat = _faktoren.ErmittelnWirtschaftJahresMonat(_faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                Buchung.WjMonat = _faktoren.ErmittelnWirtschaftJahresMonat(_faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                 Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                 Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
 
                 Buchung.AltKonto = Buchungsfelder(0)
 
                 'Falls ausgewählt wurde, Buchung zu löschen, dann die Konten rausfiltern
-                If (_faktoren.SkipGrundBuchungen = 1) Then
+                If (_faktoren.SkipKonten_Buchungen = True) Then
                     Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                     If (Buchung.AltKonto = "0") Then
                         Continue For
@@ -444,16 +444,11 @@ Public Class MesonicImport
                 ' handler.
                 Buchung.Buchungssatznummer = Buchungsfelder(12)
 
-                Buchung.KontoTyp(Buchung.AltKonto, _faktoren.MultiplikatorPersonenkonten,
-                                 _faktoren.NeuVonDebitoren, _faktoren.NeuBisDebitoren, _faktoren.NeuVonKreditoren,
-                                 _faktoren.NeuBisKreditoren, _faktoren.KrWechselAktiv, _faktoren.MultiplikatorSachkonten)
+                Buchung.KontoTyp(Buchung.AltKonto, _faktoren.Multiplikator_Personenkonten,
+                                 _faktoren.Neu_Skr_Von_Debitoren, _faktoren.Neu_Skr_Bis_Debitoren, _faktoren.Neu_Skr_Von_Kreditoren,
+                                 _faktoren.Neu_Skr_Bis_Kreditoren, _faktoren.KrWechselAktiv, _faktoren.Multiplikator_Sachkonten)
 
-                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG,
-                                                 _faktoren.AltSkrSvSach, _faktoren.AltSkrSvSach2,
-                                                 _faktoren.AltSkrSvDeb, _faktoren.AltSkrSvDeb2,
-                                                 _faktoren.AltSkrSvKred, _faktoren.AltSkrSvKred2,
-                                                 _faktoren.NeuSkrSvSach, _faktoren.NeuSkrSvDeb,
-                                                 _faktoren.NeuSkrSvKred, _faktoren.NeuSkrVerrechnungsKonto)
+                Buchung.KontenblattGegenkonto(Buchung.AltGegenkonto, Buchung.BETRAG, _faktoren)
 
                 ' Only postings whose business-year month lies within PeriodeVon to PeriodeBis
                 ' inclusive are kept. Von 1 and Bis 3 keep the first three months. All others
@@ -478,9 +473,9 @@ Public Class MesonicImport
 
 
     Public Sub DateienErstellen()
-        Dim AusgabeDateien As Ausgabe = New Ausgabe()
+        Dim AusgabeDateien As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(_faktoren.ZalvoVo)
 
-        AusgabeDateien.DateienErstellen(_faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        AusgabeDateien.DoExport(_faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
 
 
     End Sub

@@ -75,12 +75,12 @@ Public Class MicrosoftImport
         ' Every .txt file in the import folder and all its subfolders is checked. Names are
         ' matched by substring and the first matching Case wins. A file such as "alt_debitor.txt"
         ' is therefore read too, and several matching files are appended to the same lists.
-        For Each foundFiles As String In FileIO.FileSystem.GetFiles(faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+        For Each foundFiles As String In FileIO.FileSystem.GetFiles(faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
             ConFileinfo = New FileInfo(foundFiles)
 
             Select Case True
                 Case ConFileinfo.Name.ToLower.Contains("debitor.txt")
-                    If faktoren.ChkDebitoren = True Then
+                    If faktoren.Chk_Debitoren = True Then
                         ' DoEvents processes pending window messages so the new label text can be
                         ' painted before the file is read.
                         statusBar.SetTsLabel1("Debitoren")
@@ -101,7 +101,7 @@ Public Class MicrosoftImport
                     End If
 
                 Case ConFileinfo.Name.ToLower.Contains("kreditor.txt")
-                    If faktoren.ChkKreditoren = True Then
+                    If faktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Kreditoren")
                         Application.DoEvents()
                         filePathKreditoren = ConFileinfo.ToString
@@ -115,7 +115,7 @@ Public Class MicrosoftImport
                     End If
 
                 Case ConFileinfo.Name.ToLower.Contains("sachkonto.txt")
-                    If faktoren.ChkSachkonten = True Then
+                    If faktoren.Chk_Sachkonten = True Then
                         statusBar.SetTsLabel1("Sachkonten")
                         Application.DoEvents()
                         filePathSachkonten = ConFileinfo.ToString
@@ -128,7 +128,7 @@ Public Class MicrosoftImport
                     End If
 
                 Case ConFileinfo.Name.ToLower.Contains("debitorenposten.txt")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen Debitor")
                         Application.DoEvents()
                         filePathBuchungenDebitoren = ConFileinfo.ToString
@@ -141,7 +141,7 @@ Public Class MicrosoftImport
                     End If
 
                 Case ConFileinfo.Name.ToLower.Contains("kreditorenposten.txt")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen Kreditor")
                         Application.DoEvents()
                         filePathBuchungenKreditoren = ConFileinfo.ToString
@@ -158,7 +158,7 @@ Public Class MicrosoftImport
                 ' Unlike the other cases, this one matches "sachposten" without ".txt". Any text
                 ' file whose name contains it is read as ledger postings.
                 Case ConFileinfo.Name.ToLower.Contains("sachposten")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen Sachkonten")
                         Application.DoEvents()
                         filePathBuchungenSach = ConFileinfo.ToString
@@ -246,8 +246,8 @@ Public Class MicrosoftImport
                 stammDebitor.SATZART = "K"
                 ' Master records are dated at the fiscal year start. The balance records below are
                 ' dated at the fiscal year end.
-                stammDebitor.MANDANT = faktoren.MandantNeu
-                stammDebitor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammDebitor.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammDebitor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ' The quotes are stripped because the fallback parse keeps them. Unlike the ledger
                 ' and posting readers, this number is not passed through Double, so leading zeros
@@ -259,7 +259,7 @@ Public Class MicrosoftImport
 
                 ' Personen/Kreditorenkonten erweitern auf :..... oder Faktor 100 oder kein
 
-                stammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, stammDebitor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                stammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, stammDebitor.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 ' Column layout: 0 number, 1 name, 2 short name, 3 second name, 4 street, 6 city,
                 ' 7 country, 10 VAT id, 11 postcode, 12 debit, 13 credit. Columns 5, 8 and 9 are
@@ -273,8 +273,8 @@ Public Class MicrosoftImport
                 stammDebitor.USTID = fields(10)
                 stammDebitor.PLZ = fields(11)
 
-                saldoDebitor.MANDANT = faktoren.MandantNeu
-                saldoDebitor.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                saldoDebitor.MANDANT = faktoren.Mandant_Nummer_Neu
+                saldoDebitor.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 saldoDebitor.KONTO = stammDebitor.KONTO
                 saldoDebitor.BEZEICHNUNG = stammDebitor.KURZBEZ
                 saldoDebitor.BuKr = "0"
@@ -391,15 +391,15 @@ Public Class MicrosoftImport
             Try
 
                 stammKreditor.SATZART = "K"
-                stammKreditor.MANDANT = faktoren.MandantNeu
-                stammKreditor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammKreditor.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammKreditor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 kontoZeichnung = Replace(Expression:=fields(0), Find:=Chr(34), Replacement:="")
                 stammKreditor.KONTO = krUmleitungImport.KonverterKonto(kontoZeichnung, faktoren.KrWechselAktiv)
 
                 ' Personen/Kreditorenkonten erweitern auf :..... oder Faktor 100 oder kein
 
-                stammKreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, stammKreditor.KONTO, faktoren.MultiplikatorPersonenkonten)
+                stammKreditor.KontoNummernErweitern(faktoren.KrWechselAktiv, stammKreditor.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 ' The supplier file has one column fewer than the customer file. The name doubles
                 ' as the short name, and every later column sits one position to the left: street
@@ -413,8 +413,8 @@ Public Class MicrosoftImport
                 stammKreditor.USTID = fields(9)
                 stammKreditor.PLZ = fields(10)
 
-                saldoKreditor.MANDANT = faktoren.MandantNeu
-                saldoKreditor.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                saldoKreditor.MANDANT = faktoren.Mandant_Nummer_Neu
+                saldoKreditor.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 saldoKreditor.KONTO = stammKreditor.KONTO
                 saldoKreditor.BEZEICHNUNG = stammKreditor.KURZBEZ
                 saldoKreditor.BuKr = "0"
@@ -540,8 +540,8 @@ Public Class MicrosoftImport
                 If fields(4).Contains("Summe") = True Then Continue For
 
                 stammSachkonto.SATZART = "K"
-                stammSachkonto.MANDANT = faktoren.MandantNeu
-                stammSachkonto.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                stammSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                stammSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
                 ' The layout is chosen by field count. With 14 columns, the type is in 2, the
                 ' balance in 5 and the year movement in 6. With 10 columns, the type is in 4, the
@@ -564,7 +564,7 @@ Public Class MicrosoftImport
 
                         ' Sachkonten erweitern auf :..... oder Faktor 100 oder kein
 
-                        stammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammSachkonto.KONTO, faktoren.MultiplikatorSachkonten)
+                        stammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammSachkonto.KONTO, faktoren.Multiplikator_Sachkonten)
 
                         stammSachkonto.KONTO = stammSachkonto.KONTO
                         stammSachkonto.BEZEICHNUNG = fields(1)
@@ -580,8 +580,8 @@ Public Class MicrosoftImport
 
                             stammSachkonto.KONTO = tmpKonto(0)
 
-                            stammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu,
-                                                                     faktoren.WjBeginn,
+                            stammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu,
+                                                                     faktoren.Wj_Beginn,
                                                                      tmpKonto(1),
                                                                      stammSachkonto.BEZEICHNUNG,
                                                                      tmpKonto(0))
@@ -594,12 +594,12 @@ Public Class MicrosoftImport
 
                         End If
 
-                        saldoSachkonto.MANDANT = faktoren.MandantNeu
-                        saldoSachkonto.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                        saldoSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                        saldoSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                         saldoSachkonto.KONTO = stammSachkonto.KONTO
                         saldoSachkonto.BEZEICHNUNG = stammSachkonto.KURZBEZ
                         saldoSachkonto.BuKr = "0"
-                        saldoSachkonto.Saldo = fields(5)
+                        saldoSachkonto.EndSaldo = fields(5)
                         saldoSachkonto.JahrBewegung = fields(6)
 
 
@@ -614,7 +614,7 @@ Public Class MicrosoftImport
 
                         ' Sachkonten erweitern auf :..... oder Faktor 100 oder kein
 
-                        stammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammSachkonto.KONTO, faktoren.MultiplikatorSachkonten)
+                        stammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammSachkonto.KONTO, faktoren.Multiplikator_Sachkonten)
 
                         stammSachkonto.KONTO = stammSachkonto.KONTO
                         stammSachkonto.BEZEICHNUNG = fields(1)
@@ -625,8 +625,8 @@ Public Class MicrosoftImport
 
                             stammSachkonto.KONTO = tmpKonto(0)
 
-                            stammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu,
-                                                                     faktoren.WjBeginn,
+                            stammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu,
+                                                                     faktoren.Wj_Beginn,
                                                                      tmpKonto(1),
                                                                      stammSachkonto.BEZEICHNUNG,
                                                                      tmpKonto(0))
@@ -637,8 +637,8 @@ Public Class MicrosoftImport
 
                         End If
 
-                        saldoSachkonto.MANDANT = faktoren.MandantNeu
-                        saldoSachkonto.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                        saldoSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                        saldoSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                         saldoSachkonto.KONTO = stammSachkonto.KONTO
                         saldoSachkonto.BEZEICHNUNG = stammSachkonto.KURZBEZ
                         saldoSachkonto.BuKr = "0"
@@ -660,7 +660,7 @@ Public Class MicrosoftImport
 
                         ' Sachkonten erweitern auf :..... oder Faktor 100 oder kein
 
-                        stammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammSachkonto.KONTO, faktoren.MultiplikatorSachkonten)
+                        stammSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, stammSachkonto.KONTO, faktoren.Multiplikator_Sachkonten)
 
                         stammSachkonto.KONTO = stammSachkonto.KONTO
                         stammSachkonto.BEZEICHNUNG = fields(1)
@@ -671,8 +671,8 @@ Public Class MicrosoftImport
 
                             stammSachkonto.KONTO = tmpKonto(0)
 
-                            stammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu,
-                                                                     faktoren.WjBeginn,
+                            stammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu,
+                                                                     faktoren.Wj_Beginn,
                                                                      tmpKonto(1),
                                                                      stammSachkonto.BEZEICHNUNG,
                                                                      tmpKonto(0))
@@ -683,8 +683,8 @@ Public Class MicrosoftImport
 
                         End If
 
-                        saldoSachkonto.MANDANT = faktoren.MandantNeu
-                        saldoSachkonto.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                        saldoSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                        saldoSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                         saldoSachkonto.KONTO = stammSachkonto.KONTO
                         saldoSachkonto.BuKr = "0"
                         saldoSachkonto.BEZEICHNUNG = stammSachkonto.KURZBEZ
@@ -702,7 +702,7 @@ Public Class MicrosoftImport
 
                 ' The 10-column layout never assigns Saldo. For those lines the test rests on
                 ' Saldo's initial value together with JahrBewegung.
-                If saldoSachkonto.Saldo = "0" And saldoSachkonto.JahrBewegung = "0" Then
+                If saldoSachkonto.EndSaldo = "0" And saldoSachkonto.JahrBewegung = "0" Then
                 Else
                     ListeSaldenSachkonten.Add(saldoSachkonto)
                 End If
@@ -794,7 +794,7 @@ Public Class MicrosoftImport
             Try
 
                 satzBuch.SATZART = "B"
-                satzBuch.MANDANT = faktoren.MandantNeu
+                satzBuch.MANDANT = faktoren.Mandant_Nummer_Neu
                 Select Case True
                     ' Only the 13-column layout is read: account 0, date 1, document number 2,
                     ' text 3, amount 5, net date 6, offset account 8, document date 12.
@@ -809,7 +809,7 @@ Public Class MicrosoftImport
                         ' In this reader the skip check runs before the redirect, so KONTO is
                         ' built from whatever SkipKontoCheck returns. A return of "0" drops the
                         ' line, and any other return replaces AltKonto.
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             'Skippen von Buchungen bestimmter Konten
                             satzBuch.AltKonto = skipKontenImport.SkipKontoCheck(satzBuch.AltKonto)
                             If satzBuch.AltKonto = "0" Then
@@ -825,7 +825,7 @@ Public Class MicrosoftImport
                         ' WjMonat is derived from WjBeginn and the posting date, and the period
                         ' filter below compares against it. The calendar month and year are stored
                         ' separately.
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         ' Date.Parse uses the current culture. A date it cannot read throws and
                         ' goes to the per-line message.
@@ -866,26 +866,15 @@ Public Class MicrosoftImport
                 End Select
 
                 satzBuch.KontoTyp(satzBuch.AltKonto,
-                                  faktoren.MultiplikatorPersonenkonten,
-                                  faktoren.NeuVonDebitoren,
-                                  faktoren.NeuBisDebitoren,
-                                  faktoren.NeuVonKreditoren,
-                                  faktoren.NeuBisKreditoren,
+                                  faktoren.Multiplikator_Personenkonten,
+                                  faktoren.Neu_Skr_Von_Debitoren,
+                                  faktoren.Neu_Skr_Bis_Debitoren,
+                                  faktoren.Neu_Skr_Von_Kreditoren,
+                                  faktoren.Neu_Skr_Bis_Kreditoren,
                                   faktoren.KrWechselAktiv,
-                                  faktoren.MultiplikatorSachkonten)
+                                  faktoren.Multiplikator_Sachkonten)
 
-                satzBuch.KontenblattGegenkonto(satzBuch.AltGegenkonto,
-                                               satzBuch.BETRAG,
-                                               faktoren.AltSkrSvSach,
-                                               faktoren.AltSkrSvSach2,
-                                               faktoren.AltSkrSvDeb,
-                                               faktoren.AltSkrSvDeb2,
-                                               faktoren.AltSkrSvKred,
-                                               faktoren.AltSkrSvKred2,
-                                               faktoren.NeuSkrSvSach,
-                                               faktoren.NeuSkrSvDeb,
-                                               faktoren.NeuSkrSvKred,
-                                               faktoren.NeuSkrVerrechnungsKonto)
+                satzBuch.KontenblattGegenkonto(satzBuch.AltGegenkonto, satzBuch.BETRAG, faktoren)
 
                 ' Prüfen auf Perioden-Buchung
 
@@ -963,7 +952,7 @@ Public Class MicrosoftImport
             Try
 
 
-                satzBuch.MANDANT = faktoren.MandantNeu
+                satzBuch.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 Select Case True
                     ' There are two supplier layouts. With 14 columns, the amount is in 6, the net
@@ -984,7 +973,7 @@ Public Class MicrosoftImport
                         ' Here the redirect has already run on the unfiltered number. The skip
                         ' check only decides whether the line is dropped and which AltKonto
                         ' KontoTyp receives.
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             'Skippen von Buchungen bestimmter Konten
                             satzBuch.AltKonto = skipKontenImport.SkipKontoCheck(satzBuch.AltKonto)
                             If satzBuch.AltKonto = "0" Then
@@ -996,7 +985,7 @@ Public Class MicrosoftImport
 
                         satzBuch.BUCHUNGSDATUMTAG = fields(1)
 
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         satzBuch.KaldenderJahrMonat = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Month
                         satzBuch.KaldenderJahrJahr = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Year
@@ -1025,7 +1014,7 @@ Public Class MicrosoftImport
 
                         satzBuch.KONTO = krUmleitungImport.KonverterKonto(satzBuch.AltKonto, faktoren.KrWechselAktiv)
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             'Skippen von Buchungen bestimmter Konten
                             satzBuch.AltKonto = skipKontenImport.SkipKontoCheck(satzBuch.AltKonto)
                             If satzBuch.AltKonto = "0" Then
@@ -1036,7 +1025,7 @@ Public Class MicrosoftImport
                         End If
 
                         satzBuch.BUCHUNGSDATUMTAG = fields(1)
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         satzBuch.KaldenderJahrMonat = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Month
                         satzBuch.KaldenderJahrJahr = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Year
@@ -1066,26 +1055,15 @@ Public Class MicrosoftImport
                 End Select
 
                 satzBuch.KontoTyp(satzBuch.AltKonto,
-                                  faktoren.MultiplikatorPersonenkonten,
-                                  faktoren.NeuVonDebitoren,
-                                  faktoren.NeuBisDebitoren,
-                                  faktoren.NeuVonKreditoren,
-                                  faktoren.NeuBisKreditoren,
+                                  faktoren.Multiplikator_Personenkonten,
+                                  faktoren.Neu_Skr_Von_Debitoren,
+                                  faktoren.Neu_Skr_Bis_Debitoren,
+                                  faktoren.Neu_Skr_Von_Kreditoren,
+                                  faktoren.Neu_Skr_Bis_Kreditoren,
                                   faktoren.KrWechselAktiv,
-                                  faktoren.MultiplikatorSachkonten)
+                                  faktoren.Multiplikator_Sachkonten)
 
-                satzBuch.KontenblattGegenkonto(satzBuch.AltGegenkonto,
-                                               satzBuch.BETRAG,
-                                               faktoren.AltSkrSvSach,
-                                               faktoren.AltSkrSvSach2,
-                                               faktoren.AltSkrSvDeb,
-                                               faktoren.AltSkrSvDeb2,
-                                               faktoren.AltSkrSvKred,
-                                               faktoren.AltSkrSvKred2,
-                                               faktoren.NeuSkrSvSach,
-                                               faktoren.NeuSkrSvDeb,
-                                               faktoren.NeuSkrSvKred,
-                                               faktoren.NeuSkrVerrechnungsKonto)
+                satzBuch.KontenblattGegenkonto(satzBuch.AltGegenkonto, satzBuch.BETRAG, faktoren)
 
                 ' Prüfen auf Perioden-Buchung
 
@@ -1164,7 +1142,7 @@ Public Class MicrosoftImport
             Try
 
                 satzBuch.SATZART = "B"
-                satzBuch.MANDANT = faktoren.MandantNeu
+                satzBuch.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 Select Case True
                     ' The 20- and 19-column layouts share booking number 0, account 1, date 2,
@@ -1200,7 +1178,7 @@ Public Class MicrosoftImport
 
                         satzBuch.BUCHUNGSDATUMTAG = fields(2)
 
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         satzBuch.KaldenderJahrMonat = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Month
                         satzBuch.KaldenderJahrJahr = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Year
@@ -1239,7 +1217,7 @@ Public Class MicrosoftImport
 
                         satzBuch.BUCHUNGSDATUMTAG = fields(2)
 
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         satzBuch.KaldenderJahrMonat = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Month
                         satzBuch.KaldenderJahrJahr = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Year
@@ -1282,7 +1260,7 @@ Public Class MicrosoftImport
 
                         satzBuch.BUCHUNGSDATUMTAG = fields(1)
 
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         satzBuch.KaldenderJahrMonat = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Month
                         satzBuch.KaldenderJahrJahr = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Year
@@ -1321,7 +1299,7 @@ Public Class MicrosoftImport
                         End If
 
                         satzBuch.BUCHUNGSDATUMTAG = fields(1)
-                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn,
+                        satzBuch.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn,
                                                                                  satzBuch.BUCHUNGSDATUMTAG)
                         satzBuch.KaldenderJahrMonat = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Month
                         satzBuch.KaldenderJahrJahr = Date.Parse(satzBuch.BUCHUNGSDATUMTAG).Year
@@ -1349,30 +1327,19 @@ Public Class MicrosoftImport
                 End Select
 
                 satzBuch.KontoTyp(satzBuch.AltKonto,
-                                  faktoren.MultiplikatorPersonenkonten,
-                                  faktoren.NeuVonDebitoren,
-                                  faktoren.NeuBisDebitoren,
-                                  faktoren.NeuVonKreditoren,
-                                  faktoren.NeuBisKreditoren,
+                                  faktoren.Multiplikator_Personenkonten,
+                                  faktoren.Neu_Skr_Von_Debitoren,
+                                  faktoren.Neu_Skr_Bis_Debitoren,
+                                  faktoren.Neu_Skr_Von_Kreditoren,
+                                  faktoren.Neu_Skr_Bis_Kreditoren,
                                   faktoren.KrWechselAktiv,
-                                  faktoren.MultiplikatorSachkonten)
+                                  faktoren.Multiplikator_Sachkonten)
 
-                satzBuch.KontenblattGegenkonto(satzBuch.AltGegenkonto,
-                                               satzBuch.BETRAG,
-                                               faktoren.AltSkrSvSach,
-                                               faktoren.AltSkrSvSach2,
-                                               faktoren.AltSkrSvDeb,
-                                               faktoren.AltSkrSvDeb2,
-                                               faktoren.AltSkrSvKred,
-                                               faktoren.AltSkrSvKred2,
-                                               faktoren.NeuSkrSvSach,
-                                               faktoren.NeuSkrSvDeb,
-                                               faktoren.NeuSkrSvKred,
-                                               faktoren.NeuSkrVerrechnungsKonto)
+                satzBuch.KontenblattGegenkonto(satzBuch.AltGegenkonto, satzBuch.BETRAG, faktoren)
 
                 ' The skip check runs after KontoTyp and KontenblattGegenkonto, so both were given
                 ' the unfiltered AltKonto. Here it only decides whether the line is dropped.
-                If faktoren.SkipGrundBuchungen = 1 Then
+                If faktoren.SkipKonten_Buchungen = True Then
                     'Skippen von Buchungen bestimmter Konten
                     satzBuch.AltKonto = skipKontenImport.SkipKontoCheck(satzBuch.AltKonto)
                     If satzBuch.AltKonto = "0" Then
@@ -1411,14 +1378,9 @@ Public Class MicrosoftImport
     ''' </summary>
     Public Sub DateienErstellen()
 
-        Dim ausgabe As New Ausgabe
+        Dim ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
 
-        ausgabe.DateienErstellen(faktoren,
-                                 ListeStammSachkonten, ListeStammUnterkonten,
-                                 ListeStammDebitoren, ListeStammKreditoren,
-                                 ListeBuchung,
-                                 ListeSaldenDebitoren, ListeSaldenKreditoren,
-                                 ListeSaldenSachkonten, ListeOffenePosten)
+        ausgabe.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
 
     End Sub
 

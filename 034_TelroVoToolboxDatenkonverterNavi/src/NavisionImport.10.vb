@@ -61,7 +61,7 @@ Partial Public Class NavisionImport
       End Try
       Try
         _Buchung.SATZART = "B"
-        _Buchung.MANDANT = faktoren.MandantNeu
+        _Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
         ' The field count picks the layout. A 20-field line carries the booking text in fields 5
         ' and 6, so every later field sits one index higher than in the 19-field layout. For
         ' example, the amount is field 7 with 19 fields and field 8 with 20.
@@ -84,7 +84,7 @@ Partial Public Class NavisionImport
             ' KONTO is derived before the skip check because SkipKontoCheck overwrites AltKonto
             ' with its own result. That result is what KontoTyp receives later.
             _Buchung.KONTO = krUmleitungImport.KonverterKonto(_Buchung.AltKonto, faktoren.KrWechselAktiv)
-            If faktoren.SkipGrundBuchungen = 1 Then
+            If faktoren.SkipKonten_Buchungen = True Then
               _Buchung.AltKonto = skipKontenImport.SkipKontoCheck(_Buchung.AltKonto)
               ' A returned "0" marks an excluded account. The line is dropped silently, with no
               ' dialog and no entry in ListeBuchung.
@@ -96,7 +96,7 @@ Partial Public Class NavisionImport
             ' WjMonat counts months from the fiscal year start WjBeginn and drives the period
             ' filter below. The calendar month and year are kept separately. Date.Parse uses the
             ' current culture, so the date text must match it.
-            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, _Buchung.BUCHUNGSDATUMTAG)
+            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, _Buchung.BUCHUNGSDATUMTAG)
             _Buchung.KaldenderJahrMonat = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Month
             _Buchung.KaldenderJahrJahr = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -142,14 +142,14 @@ Partial Public Class NavisionImport
               _Buchung.AltKonto = _Buchung.AltKonto
             End Try
             _Buchung.KONTO = krUmleitungImport.KonverterKonto(_Buchung.AltKonto, faktoren.KrWechselAktiv)
-            If faktoren.SkipGrundBuchungen = 1 Then
+            If faktoren.SkipKonten_Buchungen = True Then
               _Buchung.AltKonto = skipKontenImport.SkipKontoCheck(_Buchung.AltKonto)
               If _Buchung.AltKonto = "0" Then
                 Continue For
               End If
             End If
             _Buchung.BUCHUNGSDATUMTAG = ListeFelder(2)
-            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, _Buchung.BUCHUNGSDATUMTAG)
+            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, _Buchung.BUCHUNGSDATUMTAG)
             _Buchung.KaldenderJahrMonat = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Month
             _Buchung.KaldenderJahrJahr = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -194,13 +194,13 @@ Partial Public Class NavisionImport
         End Select
 
         'Sachkonten und Personenkonten auswählen 
-        _Buchung.KontoTyp(_Buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+        _Buchung.KontoTyp(_Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
         ' AT: Gegenkonto bei Offen-Posten- Buchungen ermitteln
         Try
           _Buchung.KontenblattGegenkonto(Convert.ToInt64(_Buchung.AltGegenkonto), _Buchung.BETRAG, faktoren)
         Catch ex As Exception
-          _Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+          _Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
           _Buchung.BUCHUNGSSL = "4"
         End Try
 
@@ -270,7 +270,7 @@ Partial Public Class NavisionImport
       End Try
 
       Try
-        _Buchung.MANDANT = faktoren.MandantNeu
+        _Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
         _Buchung.SATZART = "B"
         Select Case ListeFelder.Length
           Case 19
@@ -286,14 +286,14 @@ Partial Public Class NavisionImport
               _Buchung.AltKonto = _Buchung.AltKonto
             End Try
             _Buchung.KONTO = krUmleitungImport.KonverterKonto(_Buchung.AltKonto, faktoren.KrWechselAktiv)
-            If faktoren.SkipGrundBuchungen = 1 Then
+            If faktoren.SkipKonten_Buchungen = True Then
               _Buchung.AltKonto = skipKontenImport.SkipKontoCheck(_Buchung.AltKonto)
               If _Buchung.AltKonto = "0" Then
                 Continue For
               End If
             End If
             _Buchung.BUCHUNGSDATUMTAG = ListeFelder(2)
-            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, _Buchung.BUCHUNGSDATUMTAG)
+            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, _Buchung.BUCHUNGSDATUMTAG)
             _Buchung.KaldenderJahrMonat = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Month
             _Buchung.KaldenderJahrJahr = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Year
             _Buchung.BELEGNR = RTrim(ListeFelder(4))
@@ -332,14 +332,14 @@ Partial Public Class NavisionImport
               _Buchung.AltKonto = _Buchung.AltKonto
             End Try
             _Buchung.KONTO = krUmleitungImport.KonverterKonto(_Buchung.AltKonto, faktoren.KrWechselAktiv)
-            If faktoren.SkipGrundBuchungen = 1 Then
+            If faktoren.SkipKonten_Buchungen = True Then
               _Buchung.AltKonto = skipKontenImport.SkipKontoCheck(_Buchung.AltKonto)
               If _Buchung.AltKonto = "0" Then
                 Continue For
               End If
             End If
             _Buchung.BUCHUNGSDATUMTAG = ListeFelder(2)
-            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, _Buchung.BUCHUNGSDATUMTAG)
+            _Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, _Buchung.BUCHUNGSDATUMTAG)
             _Buchung.KaldenderJahrMonat = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Month
             _Buchung.KaldenderJahrJahr = Date.Parse(_Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -379,13 +379,13 @@ Partial Public Class NavisionImport
         End Select
 
         'Sachkonten und Personenkonten auswählen 
-        _Buchung.KontoTyp(_Buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+        _Buchung.KontoTyp(_Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
         ' AT: Gegenkonto bei Offen-Posten- Buchungen ermitteln
         Try
           _Buchung.KontenblattGegenkonto(Convert.ToInt64(_Buchung.AltGegenkonto), _Buchung.BETRAG, faktoren)
         Catch ex As Exception
-          _Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+          _Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
           _Buchung.BUCHUNGSSL = "4"
         End Try
 

@@ -54,7 +54,7 @@ Partial Public Class NavisionImport
             Try
                 ' Client and record type are set before the layout switch, so they are filled in
                 ' for every column count.
-                buchung.MANDANT = faktoren.MandantNeu
+                buchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 buchung.SATZART = "B"
                 ' The field count selects the column layout. 25 columns have one more column after
                 ' the document number and two text columns. 24 columns also have two text columns.
@@ -90,7 +90,7 @@ Partial Public Class NavisionImport
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
                         'Übergang in den Kontokorrentdatei => Abprüfen, ob Buchung übernommen werden soll.
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             ' SkipKontoCheck returns "0" for a posting that must not be taken
                             ' over. The GoTo then skips the account type and offsetting account
                             ' steps for this line. KONTO was already converted from the unchecked
@@ -117,7 +117,7 @@ Partial Public Class NavisionImport
                         ' come from the same date text. DateTime.Parse uses the current thread
                         ' culture, so the date must be in that culture's format. A parse failure
                         ' lands in the outer Catch.
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year
 
@@ -199,7 +199,7 @@ Partial Public Class NavisionImport
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
                         'Übergang in den Kontokorrentdatei => Abprüfen, ob Buchung übernommen werden soll.
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             If buchung.AltKonto = "0" Then GoTo Ueberlespreis
                         End If
@@ -213,7 +213,7 @@ Partial Public Class NavisionImport
 
 
                         buchung.BUCHUNGSDATUMTAG = fields(2)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year
                         buchung.BELEGNR = fields(4)
@@ -284,7 +284,7 @@ Partial Public Class NavisionImport
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
                         'Übergang in den Kontokorrentdatei => Abprüfen, ob Buchung übernommen werden soll.
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             If buchung.AltKonto = "0" Then GoTo Ueberlespreis
                         End If
@@ -298,7 +298,7 @@ Partial Public Class NavisionImport
 
 
                         buchung.BUCHUNGSDATUMTAG = fields(2)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year
                         buchung.BELEGNR = fields(4)
@@ -354,7 +354,7 @@ Partial Public Class NavisionImport
                 End Select
 
                 'Kontoart ermitteln
-                buchung.KontoTyp(buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                buchung.KontoTyp(buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
                 'Abprüfen, ob es eine Gegenbuchung gibt
                 Try
@@ -368,7 +368,7 @@ Partial Public Class NavisionImport
                     buchung.KontenblattGegenkonto(Convert.ToInt64(buchung.AltGegenkonto), buchung.BETRAG, faktoren)
 
                 Catch ex As Exception
-                    buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     buchung.BUCHUNGSSL = "4"
 
                 End Try

@@ -67,11 +67,11 @@ Partial Public Class NavisionImport
 
             Try
                 StammDebitoren.SATZART = "K"
-                StammDebitoren.MANDANT = faktoren.MandantNeu
-                StammDebitoren.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammDebitoren.MANDANT = faktoren.Mandant_Nummer_Neu
+                StammDebitoren.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
-                SaldoDebitoren.MANDANT = faktoren.MandantNeu
-                SaldoDebitoren.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                SaldoDebitoren.MANDANT = faktoren.Mandant_Nummer_Neu
+                SaldoDebitoren.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 ' The field count selects the export layout. The 22-field layout has one extra
                 ' column after the second name, so street, place, postcode, tax id, country and
@@ -85,7 +85,7 @@ Partial Public Class NavisionImport
                             DebitorenStammKorrektur = Replace(DebitorenStammKorrektur, "KT", "")
                         End If
                         StammDebitoren.KONTO = krUmleitungImport.KonverterKonto(DebitorenStammKorrektur, faktoren.KrWechselAktiv)
-                        StammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitoren.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        StammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitoren.KONTO, faktoren.Multiplikator_Personenkonten)
                         Try
                             ' The round trip through Double drops leading zeros, so "0010050"
                             ' becomes 10050. A number that is not numeric throws and keeps its
@@ -148,7 +148,7 @@ Partial Public Class NavisionImport
                             DebitorenStammKorrektur = Replace(DebitorenStammKorrektur, "KT", "")
                         End If
                         StammDebitoren.KONTO = krUmleitungImport.KonverterKonto(DebitorenStammKorrektur, faktoren.KrWechselAktiv)
-                        StammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitoren.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        StammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, StammDebitoren.KONTO, faktoren.Multiplikator_Personenkonten)
                         Try
                             StammDebitoren.KONTO = Convert.ToDouble(StammDebitoren.KONTO) * 1
                         Catch ex As Exception
@@ -302,11 +302,11 @@ Partial Public Class NavisionImport
             End Try
             Try
                 StammKreditoren.SATZART = "K"
-                StammKreditoren.MANDANT = faktoren.MandantNeu
-                StammKreditoren.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammKreditoren.MANDANT = faktoren.Mandant_Nummer_Neu
+                StammKreditoren.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
-                SaldoKreditoren.MANDANT = faktoren.MandantNeu
-                SaldoKreditoren.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                SaldoKreditoren.MANDANT = faktoren.Mandant_Nummer_Neu
+                SaldoKreditoren.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 Select Case fields.Length
                     Case 22
                         ' Lines whose first field is not numeric, such as a header, are skipped
@@ -317,7 +317,7 @@ Partial Public Class NavisionImport
                                 KreditorenStammKorrektur = Replace(KreditorenStammKorrektur, "KT", "")
                             End If
                             StammKreditoren.KONTO = krUmleitungImport.KonverterKonto(KreditorenStammKorrektur, faktoren.KrWechselAktiv)
-                            StammKreditoren.KontoNummernErweitern(faktoren.KrWechselAktiv, StammKreditoren.KONTO, faktoren.MultiplikatorPersonenkonten)
+                            StammKreditoren.KontoNummernErweitern(faktoren.KrWechselAktiv, StammKreditoren.KONTO, faktoren.Multiplikator_Personenkonten)
                             Try
                                 ' Leading zeros are dropped here as in the customer import.
                                 ' Non-numeric text keeps its original form.

@@ -81,13 +81,13 @@ Partial Public Class NavisionImport
                 If SachWork(3).Contains("Summe") Then Continue For
                 If SachWork(3).Contains("Ueberschrift") Then Continue For
                 SachkontoStamm.SATZART = "K"
-                SachkontoStamm.MANDANT = faktoren.MandantNeu
+                SachkontoStamm.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' The account master is dated at the start of the business year, and its balance
                 ' at the end.
-                SachkontoStamm.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                SachkontoStamm.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
-                SaldoSachkonto.MANDANT = faktoren.MandantNeu
-                SaldoSachkonto.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                SaldoSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                SaldoSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
                 Select Case SachWork.Length
                     Case Is = 11
                         If Not IsNumeric(Replace(SachWork(0), """", "")) Then Continue For
@@ -111,14 +111,14 @@ Partial Public Class NavisionImport
                         uWork = Split(SachkontoStamm.KONTO, ".")
                         If uWork.Length = 2 Then
                             SachkontoStamm.KONTO = uWork(0)
-                            Unterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, uWork(1), SachkontoStamm.BEZEICHNUNG, uWork(0))
+                            Unterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, uWork(1), SachkontoStamm.BEZEICHNUNG, uWork(0))
                             SachkontoStamm.KURZBEZ = ""
                             SachkontoStamm.BEZEICHNUNG = ""
                         End If
-                        SachkontoStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, CULng(SachkontoStamm.KONTO), faktoren.MultiplikatorSachkonten)
+                        SachkontoStamm.KontoNummernErweitern(faktoren.KrWechselAktiv, CULng(SachkontoStamm.KONTO), faktoren.Multiplikator_Sachkonten)
                         ' Accounts that end up as 0 or above NeuBisSachkonten are dropped
                         ' silently.
-                        If CDbl(SachkontoStamm.KONTO) * 1 = CDbl("0") Or CDbl(SachkontoStamm.KONTO) > faktoren.NeuBisSachkonten Then Continue For
+                        If CDbl(SachkontoStamm.KONTO) * 1 = CDbl("0") Or CDbl(SachkontoStamm.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten Then Continue For
                         SaldoSachkonto.KONTO = SachkontoStamm.KONTO
                         SaldoSachkonto.BEZEICHNUNG = SachkontoStamm.BEZEICHNUNG
                         SaldoSachkonto.BuKr = "0"
@@ -242,7 +242,7 @@ Partial Public Class NavisionImport
 
             Try
                 BuchungDebitoren53.SATZART = "B"
-                BuchungDebitoren53.MANDANT = faktoren.MandantNeu
+                BuchungDebitoren53.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 Select Case BuchungKreditoren.Length
                     Case Is = 28
@@ -264,10 +264,10 @@ Partial Public Class NavisionImport
                         ' culture. A date that cannot be parsed throws, and the error dialog is
                         ' shown.
                         BuchungDebitoren53.BUCHUNGSDATUMTAG = BuchungKreditoren(2)
-                        BuchungDebitoren53.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, BuchungDebitoren53.BUCHUNGSDATUMTAG)
+                        BuchungDebitoren53.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, BuchungDebitoren53.BUCHUNGSDATUMTAG)
                         BuchungDebitoren53.KaldenderJahrMonat = CStr(DateTime.Parse(BuchungDebitoren53.BUCHUNGSDATUMTAG).Month)
                         BuchungDebitoren53.KaldenderJahrJahr = CStr(DateTime.Parse(BuchungDebitoren53.BUCHUNGSDATUMTAG).Year)
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             ' SkipKontoCheck's result replaces AltKonto. A result of "0" drops the
                             ' line.
                             BuchungDebitoren53.AltKonto = skipKontenImport.SkipKontoCheck(BuchungDebitoren53.AltKonto)
@@ -328,16 +328,16 @@ Partial Public Class NavisionImport
                 End Select
                 ' CULng throws for an AltKonto that is negative, fractional or non-numeric. The
                 ' line then goes to the error dialog instead of the list.
-                BuchungDebitoren53.KontoTyp(CULng(BuchungDebitoren53.AltKonto), faktoren.MultiplikatorPersonenkonten,
-                                              faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren,
-                                              faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                BuchungDebitoren53.KontoTyp(CULng(BuchungDebitoren53.AltKonto), faktoren.Multiplikator_Personenkonten,
+                                              faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren,
+                                              faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
                 ' Clearingkonten und weitere ARA zur Fa.-Nr. 4 machen
                 Try
                     ' Any exception, including an empty or non-numeric counter account, sends the
                     ' booking to the clearing account with BUCHUNGSSL "4".
                     BuchungDebitoren53.KontenblattGegenkonto(Convert.ToInt64(BuchungDebitoren53.AltGegenkonto), BuchungDebitoren53.BETRAG, faktoren)
                 Catch exArithm As Exception
-                    BuchungDebitoren53.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    BuchungDebitoren53.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     BuchungDebitoren53.BUCHUNGSSL = "4"
                 End Try
 

@@ -75,7 +75,7 @@ Partial Public Class NavisionImport
 
             Try
                 temp_Buchung.SATZART = "B"
-                temp_Buchung.MANDANT = Me.faktoren.MandantNeu
+                temp_Buchung.MANDANT = Me.faktoren.Mandant_Nummer_Neu
 
                 Select Case ausgelesenerDatensatz.Length
 
@@ -108,7 +108,7 @@ Partial Public Class NavisionImport
                         temp_Buchung.KONTO = krUmleitungImport.KonverterKonto(temp_Buchung.AltKonto, Me.faktoren.KrWechselAktiv)
 
 
-                        If Me.faktoren.SkipGrundBuchungen = 1 Then
+                        If Me.faktoren.SkipKonten_Buchungen = True Then
 
                             temp_Buchung.AltKonto = skipKontenImport.SkipKontoCheck(temp_Buchung.AltKonto)
 
@@ -126,7 +126,7 @@ Partial Public Class NavisionImport
                         ' current culture, and a date it cannot read throws into the error
                         ' dialog below.
                         temp_Buchung.BUCHUNGSDATUMTAG = ausgelesenerDatensatz(2) 'Buchungsdatum von 3
-                        temp_Buchung.WjMonat = Me.faktoren.ErmittelnWirtschaftJahresMonat(Me.faktoren.WjBeginn, temp_Buchung.BUCHUNGSDATUMTAG)
+                        temp_Buchung.WjMonat = Me.faktoren.ErmittelnWirtschaftJahresMonat(Me.faktoren.Wj_Beginn, temp_Buchung.BUCHUNGSDATUMTAG)
                         temp_Buchung.KaldenderJahrMonat = DateTime.Parse(temp_Buchung.BUCHUNGSDATUMTAG).Month
                         temp_Buchung.KaldenderJahrJahr = DateTime.Parse(temp_Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -166,9 +166,9 @@ Partial Public Class NavisionImport
                 End Select
 
 
-                temp_Buchung.KontoTyp(temp_Buchung.AltKonto, Me.faktoren.MultiplikatorPersonenkonten,
-                                      Me.faktoren.NeuVonDebitoren, Me.faktoren.NeuBisDebitoren, Me.faktoren.NeuVonKreditoren, Me.faktoren.NeuBisKreditoren,
-                                      Me.faktoren.KrWechselAktiv, Me.faktoren.MultiplikatorSachkonten)
+                temp_Buchung.KontoTyp(temp_Buchung.AltKonto, Me.faktoren.Multiplikator_Personenkonten,
+                                      Me.faktoren.Neu_Skr_Von_Debitoren, Me.faktoren.Neu_Skr_Bis_Debitoren, Me.faktoren.Neu_Skr_Von_Kreditoren, Me.faktoren.Neu_Skr_Bis_Kreditoren,
+                                      Me.faktoren.KrWechselAktiv, Me.faktoren.Multiplikator_Sachkonten)
 
                 ' A counter account that is empty or not an integer makes Convert.ToInt64
                 ' throw. The posting is then booked against NeuSkrVerrechnungsKonto with
@@ -180,7 +180,7 @@ Partial Public Class NavisionImport
 
                 Catch ex As Exception
 
-                    temp_Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    temp_Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     temp_Buchung.BUCHUNGSSL = "4"
 
                 End Try
@@ -279,7 +279,7 @@ Partial Public Class NavisionImport
 
             Try
                 temp_Buchung.SATZART = "B"
-                temp_Buchung.MANDANT = Me.faktoren.MandantNeu
+                temp_Buchung.MANDANT = Me.faktoren.Mandant_Nummer_Neu
 
                 Select Case ausgelesenerDatensatz.Length
 
@@ -310,7 +310,7 @@ Partial Public Class NavisionImport
 
                         temp_Buchung.KONTO = krUmleitungImport.KonverterKonto(temp_Buchung.AltKonto, Me.faktoren.KrWechselAktiv)
 
-                        If Me.faktoren.SkipGrundBuchungen = 1 Then
+                        If Me.faktoren.SkipKonten_Buchungen = True Then
 
                             temp_Buchung.AltKonto = skipKontenImport.SkipKontoCheck(temp_Buchung.AltKonto)
 
@@ -338,7 +338,7 @@ Partial Public Class NavisionImport
 
 
                         temp_Buchung.BUCHUNGSDATUMTAG = ausgelesenerDatensatz(2) 'Buchungsdatum von 3
-                        temp_Buchung.WjMonat = Me.faktoren.ErmittelnWirtschaftJahresMonat(Me.faktoren.WjBeginn, temp_Buchung.BUCHUNGSDATUMTAG)
+                        temp_Buchung.WjMonat = Me.faktoren.ErmittelnWirtschaftJahresMonat(Me.faktoren.Wj_Beginn, temp_Buchung.BUCHUNGSDATUMTAG)
                         temp_Buchung.KaldenderJahrMonat = DateTime.Parse(temp_Buchung.BUCHUNGSDATUMTAG).Month
                         temp_Buchung.KaldenderJahrJahr = DateTime.Parse(temp_Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -389,9 +389,9 @@ Partial Public Class NavisionImport
 
                 End Select
 
-                temp_Buchung.KontoTyp(temp_Buchung.AltKonto, Me.faktoren.MultiplikatorPersonenkonten,
-                                      Me.faktoren.NeuVonDebitoren, Me.faktoren.NeuBisDebitoren, Me.faktoren.NeuVonKreditoren, Me.faktoren.NeuBisKreditoren,
-                                      Me.faktoren.KrWechselAktiv, Me.faktoren.MultiplikatorSachkonten)
+                temp_Buchung.KontoTyp(temp_Buchung.AltKonto, Me.faktoren.Multiplikator_Personenkonten,
+                                      Me.faktoren.Neu_Skr_Von_Debitoren, Me.faktoren.Neu_Skr_Bis_Debitoren, Me.faktoren.Neu_Skr_Von_Kreditoren, Me.faktoren.Neu_Skr_Bis_Kreditoren,
+                                      Me.faktoren.KrWechselAktiv, Me.faktoren.Multiplikator_Sachkonten)
 
                 Try
 
@@ -399,7 +399,7 @@ Partial Public Class NavisionImport
 
                 Catch ex As Exception
 
-                    temp_Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    temp_Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     temp_Buchung.BUCHUNGSSL = "4"
 
                 End Try
@@ -513,7 +513,7 @@ Partial Public Class NavisionImport
 
                 End If
 
-                temp_Inventarstamm.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(temp_Inventarstamm.FibuKonto), faktoren.MultiplikatorSachkonten)
+                temp_Inventarstamm.NEU_KontoNummernErweiternKonto(Convert.ToUInt64(temp_Inventarstamm.FibuKonto), faktoren)
 
                 For x As Integer = 0 To ListeOriginalAnlagenPosten.Count - 1
 
@@ -597,7 +597,7 @@ Partial Public Class NavisionImport
                 temp_InventarBewegung.Buchungskreis = 0
                 temp_InventarBewegung.WgId = temp_Inventarstamm.Inventarnummer
                 temp_InventarBewegung.BewegKey = "1"
-                temp_InventarBewegung.BewegDatum = faktoren.WjBeginn
+                temp_InventarBewegung.BewegDatum = faktoren.Wj_Beginn
                 temp_InventarBewegung.BewegArtNr = "100"
                 temp_InventarBewegung.BewegArtText = Chr(34) & "Vortrag" & Chr(34)
                 temp_InventarBewegung.IntNrBeweg = "1"
@@ -681,7 +681,7 @@ Partial Public Class NavisionImport
                 temp_InventarBewegung.WgId = ausgelesenerDatensatzNavision(0).Replace(Chr(34), "")
 
                 temp_InventarBewegung.BewegKey = "1"
-                temp_InventarBewegung.BewegDatum = faktoren.WjBeginn
+                temp_InventarBewegung.BewegDatum = faktoren.Wj_Beginn
                 temp_InventarBewegung.BewegArtNr = "1300"
                 temp_InventarBewegung.BewegArtText = Chr(34) & "Teilzugang" & Chr(34)
                 temp_InventarBewegung.IntNrBeweg = "1"
@@ -704,7 +704,7 @@ Partial Public Class NavisionImport
 
                 End If
 
-                temp_InventarBewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(temp_InventarBewegung.KontoNrNeu), faktoren.MultiplikatorSachkonten)
+                temp_InventarBewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(temp_InventarBewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten)
 
                 ' A movement is kept only when field 6 reads as zero; all other lines produce
                 ' no entry.

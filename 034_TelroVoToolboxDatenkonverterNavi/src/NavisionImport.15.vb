@@ -50,7 +50,7 @@ Partial Public Class NavisionImport
                 ' use.
                 Bewegung.WgId = line(0).Replace(Chr(34), "")  'wg-id
                 Bewegung.BewegKey = "1"                    '일련번호 001부터 시작
-                Bewegung.BewegDatum = faktoren.WjBeginn    '결산기간시작일
+                Bewegung.BewegDatum = faktoren.Wj_Beginn    '결산기간시작일
                 Bewegung.BewegArtNr = "8000"  'Grundwert 취득가액
                 Bewegung.BewegArtText = Chr(34) & "Summe" & Chr(34)
                 Bewegung.IntNrBeweg = "1"
@@ -66,7 +66,7 @@ Partial Public Class NavisionImport
                 Bewegung.KontoNrNeu = Convert.ToUInt64(krUmleitungImport.KonverterKonto(Convert.ToString(quellKonto), faktoren.KrWechselAktiv)) 'KR korrigieren
                 Dim einzelkonten As String() = Bewegung.KontoNrNeu.ToString.Split(".")
                 If einzelkonten.Length > 1 Then Bewegung.KontoNrNeu = Convert.ToUInt64(einzelkonten(0))
-                Bewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(Bewegung.KontoNrNeu), faktoren.MultiplikatorSachkonten)
+                Bewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(Bewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten)
                 ListeInventarBewegung.Add(Bewegung)
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
@@ -79,9 +79,8 @@ Partial Public Class NavisionImport
     ''' All collected lists are passed in their current state to the shared output routine.
     ''' </summary>
     Public Sub DateienErstellen()
-        Dim ausgabe As New Ausgabe
-        ausgabe.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten,
-                                 ListeInventarStamm, ListeInventarentwicklung, ListeInventarBewegung, ListeStammMandanten)
+        Dim ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
+        ausgabe.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, ListeInventarStamm, ListeInventarentwicklung, ListeInventarBewegung, New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), ListeStammMandanten)
     End Sub
 
 End Class

@@ -5,7 +5,7 @@ Imports TelroVo.Toolbox.Common.Ausgabe
 Imports TelroVo.Toolbox.Common.Parameter
 Partial Public Class NavisionImport
     ''' <summary>
-    ''' Reads every .txt file under faktoren.PathImport, including subfolders. It picks the
+    ''' Reads every .txt file under faktoren.Path_Import, including subfolders. It picks the
     ''' German, Swiss or US layout from the posting file found and hands each known file to the
     ''' reader for that layout. The faktoren check flags decide which kinds are read.
     ''' Fixed-asset files are handled last.
@@ -38,7 +38,7 @@ Partial Public Class NavisionImport
 
         ' These FileInfo entries are used only for layout detection. Each later block
         ' enumerates the folder again.
-        For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+        For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
             Datei = New System.IO.FileInfo(dir)
             ListeDateienPfad.Add(Datei)
         Next
@@ -72,13 +72,13 @@ Partial Public Class NavisionImport
                 ' so postings can be read before the matching customers or accounts. A file
                 ' with a matching name in any subfolder is read, and two such files in
                 ' different subfolders are both processed.
-                For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+                For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
                     Datei = New System.IO.FileInfo(dir)
                     ' Select Case True takes the first Case whose condition is true. Names are
                     ' compared after ToLower, so file-name case does not matter.
                     Select Case True
                         Case Datei.Name.ToLower.Equals("debitor.txt")
-                            If faktoren.ChkDebitoren = True Then
+                            If faktoren.Chk_Debitoren = True Then
                                 statusBar.SetTsLabel1("Debitoren")
                                 ' The loop runs on the UI thread. DoEvents lets the status
                                 ' label repaint before a possibly long read, and it also
@@ -96,7 +96,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("kreditor.txt")
-                            If faktoren.ChkKreditoren = True Then
+                            If faktoren.Chk_Kreditoren = True Then
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -108,7 +108,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("sachkonto.txt")
-                            If faktoren.ChkSachkonten = True Then
+                            If faktoren.Chk_Sachkonten = True Then
                                 statusBar.SetTsLabel1("Sachkonten")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -124,7 +124,7 @@ Partial Public Class NavisionImport
                         Case Datei.Name.ToLower.Equals("debitorposten.txt")
                             ' One flag, ChkBuchungen, controls customer, vendor and
                             ' general-ledger postings together.
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -136,7 +136,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("debitorenposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -150,7 +150,7 @@ Partial Public Class NavisionImport
                         ' Both spellings, kreditorposten.txt and kreditorenposten.txt, go to
                         ' the same reader. If both exist, both are read.
                         Case Datei.Name.ToLower.Equals("kreditorposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -162,7 +162,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("kreditorenposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -176,7 +176,7 @@ Partial Public Class NavisionImport
                         ' sachposten.txt is both the German detection file and the German
                         ' general-ledger posting file.
                         Case Datei.Name.ToLower.Equals("sachposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -194,11 +194,11 @@ Partial Public Class NavisionImport
             ' file goes to a Swiss-specific reader.
             Case "swiss"
 
-                For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+                For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
                     Datei = New System.IO.FileInfo(dir)
                     Select Case True
                         Case Datei.Name.ToLower.Equals("debitor.txt")
-                            If faktoren.ChkDebitoren = True Then
+                            If faktoren.Chk_Debitoren = True Then
                                 statusBar.SetTsLabel1("Debitoren")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -210,7 +210,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("kreditor.txt")
-                            If faktoren.ChkKreditoren = True Then
+                            If faktoren.Chk_Kreditoren = True Then
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -224,7 +224,7 @@ Partial Public Class NavisionImport
                         ' In the Swiss layout the general-ledger accounts come from
                         ' fibukonto.txt, not sachkonto.txt.
                         Case Datei.Name.ToLower.Equals("fibukonto.txt")
-                            If faktoren.ChkSachkonten = True Then
+                            If faktoren.Chk_Sachkonten = True Then
                                 statusBar.SetTsLabel1("Sachkonten")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -238,7 +238,7 @@ Partial Public Class NavisionImport
                         ' Both spellings, debitorposten.txt and debitorenposten.txt, go to the
                         ' Swiss reader. If both exist, both are read.
                         Case Datei.Name.ToLower.Equals("debitorposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -250,7 +250,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("debitorenposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -264,7 +264,7 @@ Partial Public Class NavisionImport
                         ' Both spellings, kreditorposten.txt and kreditorenposten.txt, go to
                         ' the Swiss reader. If both exist, both are read.
                         Case Datei.Name.ToLower.Equals("kreditorposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -276,7 +276,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("kreditorenposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -288,7 +288,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("fibuposten.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -305,11 +305,11 @@ Partial Public Class NavisionImport
             ' accepted name.
             Case "usa"
 
-                For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+                For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
                     Datei = New System.IO.FileInfo(dir)
                     Select Case True
                         Case Datei.Name.ToLower.Equals("customer.txt")
-                            If faktoren.ChkDebitoren = True Then
+                            If faktoren.Chk_Debitoren = True Then
                                 statusBar.SetTsLabel1("Debitoren")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -321,7 +321,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("vendor.txt")
-                            If faktoren.ChkKreditoren = True Then
+                            If faktoren.Chk_Kreditoren = True Then
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -333,7 +333,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("gl_account.txt")
-                            If faktoren.ChkSachkonten = True Then
+                            If faktoren.Chk_Sachkonten = True Then
                                 statusBar.SetTsLabel1("Sachkonten")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -345,7 +345,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("cust_ledger.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -357,7 +357,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("vend_ledger.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -369,7 +369,7 @@ Partial Public Class NavisionImport
                                 End Try
                             End If
                         Case Datei.Name.ToLower.Equals("gl_entry.txt")
-                            If faktoren.ChkBuchungen Then
+                            If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
                                 diesDas = Datei.ToString
@@ -386,12 +386,12 @@ Partial Public Class NavisionImport
         ' The fixed-asset files are read for every layout, and also when no layout was
         ' detected. Both files are fully collected before the single call below, so it does
         ' not matter which one GetFiles returns first.
-        If faktoren.ChkAnlag Then
-            For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.PathImport, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
+        If faktoren.Chk_Anlagenbuchhaltung Then
+            For Each dir As String In FileIO.FileSystem.GetFiles(Me.faktoren.Path_Import, FileIO.SearchOption.SearchAllSubDirectories, "*.txt")
                 Datei = New System.IO.FileInfo(dir)
                 Select Case True
                     Case Datei.Name.ToLower.Equals("afa.txt")
-                        If faktoren.ChkAnlag = True Then
+                        If faktoren.Chk_Anlagenbuchhaltung = True Then
                             statusBar.SetTsLabel1("Anlag Afa")
                             Application.DoEvents()
                             diesDas = Datei.ToString
@@ -403,7 +403,7 @@ Partial Public Class NavisionImport
                             End Try
                         End If
                     Case Datei.Name.ToLower.Equals("anlagenposten.txt")
-                        If faktoren.ChkAnlag = True Then
+                        If faktoren.Chk_Anlagenbuchhaltung = True Then
                             statusBar.SetTsLabel1("Anlag Posten")
                             Application.DoEvents()
                             diesDas = Datei.ToString

@@ -80,10 +80,10 @@ Partial Public Class NavisionImport
             Try
                 Stammdaten.SATZART = "K"
 
-                Stammdaten.MANDANT = faktoren.MandantNeu
-                Stammdaten.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                Saldendaten.MANDANT = faktoren.MandantNeu
-                Saldendaten.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Stammdaten.MANDANT = faktoren.Mandant_Nummer_Neu
+                Stammdaten.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                Saldendaten.MANDANT = faktoren.Mandant_Nummer_Neu
+                Saldendaten.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
 
                 Select Case delimStrings.Length
@@ -100,7 +100,7 @@ Partial Public Class NavisionImport
                         ' KonverterKonto remaps first and KontoNummernErweitern then works on
                         ' the remapped number; keep this order.
                         Stammdaten.KONTO = krUmleitungImport.KonverterKonto(delimStringW, faktoren.KrWechselAktiv)
-                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.Multiplikator_Personenkonten)
                         Try
                             ' Normalizes KONTO again to its plain numeric form after the
                             ' remapping; a non-numeric account stays as it is.
@@ -177,7 +177,7 @@ Partial Public Class NavisionImport
                             delimStringW = delimStringW
                         End Try
                         Stammdaten.KONTO = krUmleitungImport.KonverterKonto(delimStringW, faktoren.KrWechselAktiv)
-                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                         Try
@@ -242,7 +242,7 @@ Partial Public Class NavisionImport
                         End Try
                         Stammdaten.KONTO = krUmleitungImport.KonverterKonto(delimStringW, faktoren.KrWechselAktiv)
 
-                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.Multiplikator_Personenkonten)
 
                         Try
                             Stammdaten.KONTO = Convert.ToDouble(Stammdaten.KONTO) * 1
@@ -304,7 +304,7 @@ Partial Public Class NavisionImport
                             delimStringW = delimStringW
                         End Try
                         Stammdaten.KONTO = krUmleitungImport.KonverterKonto(delimStringW, faktoren.KrWechselAktiv)
-                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.Multiplikator_Personenkonten)
                         Saldendaten.JahrBewegung = Replace(delimStrings(1), Chr(34), "")
 
                     Case 21 'Leerzeile
@@ -336,7 +336,7 @@ Partial Public Class NavisionImport
                             delimStringW = delimStringW
                         End Try
                         Stammdaten.KONTO = krUmleitungImport.KonverterKonto(delimStringW, faktoren.KrWechselAktiv)
-                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        Stammdaten.KontoNummernErweitern(faktoren.KrWechselAktiv, Stammdaten.KONTO, faktoren.Multiplikator_Personenkonten)
 
                         Try
                             Stammdaten.KONTO = Convert.ToDouble(Stammdaten.KONTO) * 1

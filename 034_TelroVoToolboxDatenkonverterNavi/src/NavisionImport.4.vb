@@ -63,10 +63,10 @@ Partial Public Class NavisionImport
             ' start of the financial year and the balance record at its end.
             Try
                 KreditorenKonto.SATZART = "K"
-                KreditorenKonto.MANDANT = faktoren.MandantNeu
-                KreditorenKonto.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                KreditorenSaldo.MANDANT = faktoren.MandantNeu
-                KreditorenSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                KreditorenKonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                KreditorenKonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                KreditorenSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                KreditorenSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 ' The field count is the only thing that identifies the export layout. A line of
                 ' any other length falls to Case Else.
@@ -105,7 +105,7 @@ Partial Public Class NavisionImport
                         ' The redirection works on the padded, converted number. The extension
                         ' step then receives the redirected account.
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         KreditorenKonto.BEZEICHNUNG = RTrim(Replace(KundenArray(1), Chr(34), ""))
                         KreditorenKonto.KURZBEZ = RTrim(Replace(KundenArray(1), Chr(34), ""))
                         KreditorenKonto.BEZEICHNUNG2 = RTrim(Replace(KundenArray(2), Chr(34), ""))
@@ -178,7 +178,7 @@ Partial Public Class NavisionImport
                         End Try
 
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         KreditorenKonto.BEZEICHNUNG = RTrim(Replace(KundenArray(1), Chr(34), ""))
                         KreditorenKonto.KURZBEZ = RTrim(Replace(KundenArray(1), Chr(34), ""))
                         KreditorenKonto.BEZEICHNUNG2 = RTrim(Replace(KundenArray(2), Chr(34), ""))
@@ -243,7 +243,7 @@ Partial Public Class NavisionImport
                         End Try
 
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         KreditorenKonto.BEZEICHNUNG = RTrim(Replace(KundenArray(1), Chr(34), ""))
                         KreditorenKonto.KURZBEZ = RTrim(Replace(KundenArray(1), Chr(34), ""))
                         KreditorenKonto.BEZEICHNUNG2 = RTrim(Replace(KundenArray(2), Chr(34), ""))
@@ -294,7 +294,7 @@ Partial Public Class NavisionImport
                             KontoNummer = KontoNummer
                         End Try
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         Try
                             KreditorenKonto.KONTO = Convert.ToDouble(KreditorenKonto.KONTO) * 1
                         Catch ex As Exception
@@ -347,7 +347,7 @@ Partial Public Class NavisionImport
                             KontoNummer = KontoNummer
                         End Try
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         Try
                             KreditorenKonto.KONTO = Convert.ToDouble(KreditorenKonto.KONTO) * 1
                         Catch ex As Exception
@@ -399,7 +399,7 @@ Partial Public Class NavisionImport
                             KontoNummer = KontoNummer
                         End Try
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         Try
                             KreditorenKonto.KONTO = Convert.ToDouble(KreditorenKonto.KONTO) * 1
                         Catch ex As Exception
@@ -452,7 +452,7 @@ Partial Public Class NavisionImport
                         End Try
 
                         KreditorenKonto.KONTO = krUmleitungImport.KonverterKonto(KontoNummer, faktoren.KrWechselAktiv)
-                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        KreditorenKonto.KontoNummernErweitern(faktoren.KrWechselAktiv, KreditorenKonto.KONTO, faktoren.Multiplikator_Personenkonten)
                         ' Only JahrBewegung is filled from this layout. Name, address and the
                         ' Soll/Haben values stay at their defaults.
                         KreditorenSaldo.JahrBewegung = Replace(KundenArray(1), Chr(34), "")

@@ -98,10 +98,10 @@ Partial Public Class NavisionImport
                 ' The master record is dated at the start of the fiscal year and the balance
                 ' at its end.
                 StammSachkonto.SATZART = "K"
-                StammSachkonto.MANDANT = Faktoren.MandantNeu
-                StammSachkonto.BUCHUNGSDATUMTAG = Faktoren.WjBeginn
-                SaldoSachkonten.MANDANT = Faktoren.MandantNeu
-                SaldoSachkonten.BUCHUNGSDATUMTAG = Faktoren.WjEnde
+                StammSachkonto.MANDANT = Faktoren.Mandant_Nummer_Neu
+                StammSachkonto.BUCHUNGSDATUMTAG = Faktoren.Wj_Beginn
+                SaldoSachkonten.MANDANT = Faktoren.Mandant_Nummer_Neu
+                SaldoSachkonten.BUCHUNGSDATUMTAG = Faktoren.Wj_Ende
 
                 ' The layout is recognised only by its field count; each count has its own
                 ' column positions for name, account type and amounts.
@@ -125,7 +125,7 @@ Partial Public Class NavisionImport
                         Dim Unterkontosplit = Split(StammSachkonto.KONTO, ".")
                         If Unterkontosplit.Length = 2 Then
                             StammSachkonto.KONTO = Unterkontosplit(0)
-                            StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.MandantNeu, Faktoren.WjBeginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
+                            StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.Mandant_Nummer_Neu, Faktoren.Wj_Beginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
                             ' The name has already been handed to the sub-account, so the main
                             ' account and its balance keep empty names.
                             StammSachkonto.KURZBEZ = ""
@@ -133,11 +133,11 @@ Partial Public Class NavisionImport
                         End If
                         ' This runs after the split, so it works on the main part of the
                         ' number only.
-                        StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.MultiplikatorSachkonten)
+                        StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.Multiplikator_Sachkonten)
                         StammSachkonto.KONTO = StammSachkonto.KONTO
                         Dim DC = sachkontenspalten(3)
-                        SaldoSachkonten.MANDANT = Faktoren.MandantNeu
-                        SaldoSachkonten.BUCHUNGSDATUMTAG = Faktoren.WjEnde
+                        SaldoSachkonten.MANDANT = Faktoren.Mandant_Nummer_Neu
+                        SaldoSachkonten.BUCHUNGSDATUMTAG = Faktoren.Wj_Ende
                         SaldoSachkonten.KONTO = StammSachkonto.KONTO
                         ' When the number was split, KURZBEZ is already empty, so the balance
                         ' gets no name.
@@ -164,14 +164,14 @@ Partial Public Class NavisionImport
                             Dim Unterkontosplit = Split(StammSachkonto.KONTO, ".")
                             If Unterkontosplit.Length = 2 Then
                                 StammSachkonto.KONTO = Unterkontosplit(0)
-                                StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.MandantNeu, Faktoren.WjBeginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
+                                StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.Mandant_Nummer_Neu, Faktoren.Wj_Beginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
                                 StammSachkonto.KURZBEZ = ""
                                 StammSachkonto.BEZEICHNUNG = ""
                             End If
-                            StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.MultiplikatorSachkonten)
+                            StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.Multiplikator_Sachkonten)
                             ' Accounts that evaluate to zero or lie above NeuBisSachkonten are
                             ' dropped before anything is added to the lists.
-                            If StammSachkonto.KONTO * 1 = "0" Or StammSachkonto.KONTO > Faktoren.NeuBisSachkonten Then
+                            If StammSachkonto.KONTO * 1 = "0" Or StammSachkonto.KONTO > Faktoren.Neu_Skr_Bis_Sachkonten Then
                                 Continue For
                             End If
                             DC = sachkontenspalten(4)
@@ -216,15 +216,15 @@ Partial Public Class NavisionImport
                         Dim Unterkontosplit = Split(StammSachkonto.KONTO, ".")
                         If Unterkontosplit.Length = 2 Then
                             StammSachkonto.KONTO = Unterkontosplit(0)
-                            StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.MandantNeu, Faktoren.WjBeginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
+                            StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.Mandant_Nummer_Neu, Faktoren.Wj_Beginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
                             StammSachkonto.KURZBEZ = ""
                             StammSachkonto.BEZEICHNUNG = ""
                         End If
-                        StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.MultiplikatorSachkonten)
+                        StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.Multiplikator_Sachkonten)
                         StammSachkonto.KONTO = StammSachkonto.KONTO
                         Dim DC = sachkontenspalten(3)
-                        SaldoSachkonten.MANDANT = Faktoren.MandantNeu
-                        SaldoSachkonten.BUCHUNGSDATUMTAG = Faktoren.WjEnde
+                        SaldoSachkonten.MANDANT = Faktoren.Mandant_Nummer_Neu
+                        SaldoSachkonten.BUCHUNGSDATUMTAG = Faktoren.Wj_Ende
                         SaldoSachkonten.KONTO = StammSachkonto.KONTO
                         SaldoSachkonten.BEZEICHNUNG = StammSachkonto.KURZBEZ
                         SaldoSachkonten.BuKr = "0"
@@ -266,12 +266,12 @@ Partial Public Class NavisionImport
                         Dim Unterkontosplit = Split(StammSachkonto.KONTO, ".")
                         If Unterkontosplit.Length = 2 Then
                             StammSachkonto.KONTO = Unterkontosplit(0)
-                            StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.MandantNeu, Faktoren.WjBeginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
+                            StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.Mandant_Nummer_Neu, Faktoren.Wj_Beginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
                             StammSachkonto.KURZBEZ = ""
                             StammSachkonto.BEZEICHNUNG = ""
                         End If
-                        StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.MultiplikatorSachkonten)
-                        If StammSachkonto.KONTO * 1 = "0" Or StammSachkonto.KONTO > Faktoren.NeuBisSachkonten Then
+                        StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.Multiplikator_Sachkonten)
+                        If StammSachkonto.KONTO * 1 = "0" Or StammSachkonto.KONTO > Faktoren.Neu_Skr_Bis_Sachkonten Then
                             Continue For
                         End If
                         Dim DC = sachkontenspalten(3)
@@ -308,11 +308,11 @@ Partial Public Class NavisionImport
                             Dim Unterkontosplit = Split(StammSachkonto.KONTO, ".")
                             If Unterkontosplit.Length = 2 Then
                                 StammSachkonto.KONTO = Unterkontosplit(0)
-                                StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.MandantNeu, Faktoren.WjBeginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
+                                StammUnterkonto.UnterkontoSachkontoErmitteln(Faktoren.Mandant_Nummer_Neu, Faktoren.Wj_Beginn, Unterkontosplit(1), StammSachkonto.BEZEICHNUNG, Unterkontosplit(0))
                                 StammSachkonto.KURZBEZ = ""
                                 StammSachkonto.BEZEICHNUNG = ""
                             End If
-                            StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.MultiplikatorSachkonten)
+                            StammSachkonto.KontoNummernErweitern(Faktoren.KrWechselAktiv, StammSachkonto.KONTO, Faktoren.Multiplikator_Sachkonten)
                             Dim DC = sachkontenspalten(3)
                             Dim DC2 = sachkontenspalten(4)
 
@@ -332,7 +332,7 @@ Partial Public Class NavisionImport
                             ' Here the limit check comes after the balance fields are filled,
                             ' but it still runs before anything is added, so a dropped line
                             ' leaves no entry. This layout has no zero-balance check.
-                            If StammSachkonto.KONTO * 1 = "0" Or StammSachkonto.KONTO > Faktoren.NeuBisSachkonten Then
+                            If StammSachkonto.KONTO * 1 = "0" Or StammSachkonto.KONTO > Faktoren.Neu_Skr_Bis_Sachkonten Then
                                 Continue For
                             End If
                         Else

@@ -61,7 +61,7 @@ Partial Public Class NavisionImport
                 Buchung.SATZART = "B"
                 ' Every posting gets the new client number from faktoren, not a value from the
                 ' file.
-                Buchung.MANDANT = faktoren.MandantNeu
+                Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 Select Case Spalte.Length
                     Case 28
@@ -83,14 +83,14 @@ Partial Public Class NavisionImport
                         ' SkipKontoCheck returning "0" drops the line silently, with no dialog
                         ' and no entry in ListeBuchung. Otherwise its return value replaces
                         ' AltKonto, and KontoTyp later works with that value.
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If Buchung.AltKonto = "0" Then Continue For
                         End If
                         Buchung.BUCHUNGSDATUMTAG = Spalte(2)
                         ' DateTime.Parse uses the current culture. A date it cannot read
                         ' throws, and the line goes to the error dialog.
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
                         Buchung.BELEGDATUM = Spalte(3)
@@ -150,13 +150,13 @@ Partial Public Class NavisionImport
                         End Try
 
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(Buchung.AltKonto, faktoren.KrWechselAktiv)
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
 
                             If Buchung.AltKonto = "0" Then Continue For
                         End If
                         Buchung.BUCHUNGSDATUMTAG = Spalte(2)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -203,13 +203,13 @@ Partial Public Class NavisionImport
                         End Try
 
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(Buchung.AltKonto, faktoren.KrWechselAktiv)
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
 
                             If Buchung.AltKonto = "0" Then Continue For
                         End If
                         Buchung.BUCHUNGSDATUMTAG = Spalte(2)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -249,13 +249,13 @@ Partial Public Class NavisionImport
                         End Try
 
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(Buchung.AltKonto, faktoren.KrWechselAktiv)
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
 
                             If Buchung.AltKonto = "0" Then Continue For
                         End If
                         Buchung.BUCHUNGSDATUMTAG = Spalte(1)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -293,14 +293,14 @@ Partial Public Class NavisionImport
 
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(Buchung.AltKonto, faktoren.KrWechselAktiv)
 
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
 
                             If Buchung.AltKonto = "0" Then Continue For
                         End If
                         'Spalte(1)	= Buchungsdatum
                         Buchung.BUCHUNGSDATUMTAG = Spalte(1)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -328,7 +328,7 @@ Partial Public Class NavisionImport
                         End If
                 End Select
                 ' KontoTyp receives AltKonto as returned by the skip check, not the raw field.
-                Buchung.KontoTyp(Buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                Buchung.KontoTyp(Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
                 ' If the counter-account is empty or not a whole number, Convert.ToInt64
                 ' throws. The same fallback applies if KontenblattGegenkonto throws. The
                 ' posting then goes to the clearing account NeuSkrVerrechnungsKonto with
@@ -336,7 +336,7 @@ Partial Public Class NavisionImport
                 Try
                     Buchung.KontenblattGegenkonto(Convert.ToInt64(Buchung.AltGegenkonto), Buchung.BETRAG, faktoren)
                 Catch e As Exception
-                    Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     Buchung.BUCHUNGSSL = "4"
                 End Try
 

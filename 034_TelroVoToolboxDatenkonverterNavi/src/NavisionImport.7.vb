@@ -58,7 +58,7 @@ Partial Public Class NavisionImport
 
 
             Try
-                buchung.MANDANT = faktoren.MandantNeu
+                buchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 buchung.SATZART = "B"
                 ' The field count alone picks the export layout: 28, 19, 15, 14 or 13 columns.
                 ' Each layout keeps account, date, amount and offsetting account in different
@@ -79,7 +79,7 @@ Partial Public Class NavisionImport
                         ' sees further down.
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             ' "0" from SkipKontoCheck means the line is dropped without any
                             ' message.
@@ -87,7 +87,7 @@ Partial Public Class NavisionImport
                         End If
 
                         buchung.BUCHUNGSDATUMTAG = datenliste(2)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
                         buchung.BELEGDATUM = datenliste(3)
@@ -131,13 +131,13 @@ Partial Public Class NavisionImport
                         End Try
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             If buchung.AltKonto = "0" Then Continue For
                         End If
 
                         buchung.BUCHUNGSDATUMTAG = datenliste(2)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
 
@@ -179,13 +179,13 @@ Partial Public Class NavisionImport
                         End Try
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             If buchung.AltKonto = "0" Then Continue For
                         End If
 
                         buchung.BUCHUNGSDATUMTAG = datenliste(1)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
 
@@ -216,13 +216,13 @@ Partial Public Class NavisionImport
                         End Try
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             If buchung.AltKonto = "0" Then Continue For
                         End If
 
                         buchung.BUCHUNGSDATUMTAG = datenliste(1)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
 
@@ -244,14 +244,14 @@ Partial Public Class NavisionImport
                         End Try
                         buchung.KONTO = krUmleitungImport.KonverterKonto(buchung.AltKonto, faktoren.KrWechselAktiv)
 
-                        If faktoren.SkipGrundBuchungen = 1 Then
+                        If faktoren.SkipKonten_Buchungen = True Then
                             buchung.AltKonto = skipKontenImport.SkipKontoCheck(buchung.AltKonto)
                             If buchung.AltKonto = "0" Then Continue For
                         End If
 
 
                         buchung.BUCHUNGSDATUMTAG = datenliste(1)
-                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, buchung.BUCHUNGSDATUMTAG)
+                        buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, buchung.BUCHUNGSDATUMTAG)
                         buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                         buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
 
@@ -274,10 +274,10 @@ Partial Public Class NavisionImport
 
                 End Select
 
-                buchung.KontoTyp(buchung.AltKonto, faktoren.MultiplikatorPersonenkonten,
-                faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren,
-                faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren,
-                faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                buchung.KontoTyp(buchung.AltKonto, faktoren.Multiplikator_Personenkonten,
+                faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren,
+                faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren,
+                faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
                 Try
                     ' The offsetting account must convert to Int64. If it is empty, non-numeric or
@@ -285,7 +285,7 @@ Partial Public Class NavisionImport
                     ' the clearing account with BUCHUNGSSL "4".
                     buchung.KontenblattGegenkonto(Convert.ToInt64(buchung.AltGegenkonto), buchung.BETRAG, faktoren)
                 Catch ex As Exception
-                    buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     buchung.BUCHUNGSSL = "4"
                 End Try
 

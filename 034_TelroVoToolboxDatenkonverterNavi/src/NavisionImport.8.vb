@@ -113,7 +113,7 @@ Partial Public Class NavisionImport
             Try
 
 
-                Buchung.MANDANT = faktoren.MandantNeu
+                Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 Buchung.SATZART = "B"
 
                 'Version 77.00 oder 77.01 alt.
@@ -217,7 +217,7 @@ Partial Public Class NavisionImport
                         ' dropped even if its date would not parse. The value SkipKontoCheck
                         ' returns replaces AltKonto, and KontoTyp after the Select uses that
                         ' value.
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 ' An excluded line is dropped without a message and never reaches
@@ -242,7 +242,7 @@ Partial Public Class NavisionImport
                         ' WjMonat is the month counted from WjBeginn. This value, not the calendar
                         ' month, decides at the end whether the booking lies within the period
                         ' range.
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         ' DateTime.Parse uses the current culture, not CultureUS, so the posting
                         ' date has to be written in the format of the machine's culture. A date it
@@ -305,7 +305,7 @@ Partial Public Class NavisionImport
                         '
                         '   Konto auf 0 setzen, wenn es leer oder &nbsp: ist.
                         '   ------------------------------------------------
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 Continue For
@@ -323,7 +323,7 @@ Partial Public Class NavisionImport
 
                         '      3	Posting Date	Date
                         Buchung.BUCHUNGSDATUMTAG = ArrBuchung(2)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -418,7 +418,7 @@ Partial Public Class NavisionImport
                             '
                             '   Konto auf 0 setzen, wenn es leer oder &nbsp: ist.
                             '   ------------------------------------------------
-                            If (faktoren.SkipGrundBuchungen = 1) Then
+                            If (faktoren.SkipKonten_Buchungen = True) Then
                                 Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                                 If (Buchung.AltKonto = "0") Then
                                     Continue For
@@ -433,7 +433,7 @@ Partial Public Class NavisionImport
 
                             Buchung.BUCHUNGSDATUMTAG = ArrBuchung(2)
 
-                            Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                            Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                             Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                             Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -485,7 +485,7 @@ Partial Public Class NavisionImport
                             '
                             '   Konto auf 0 setzen, wenn es leer oder &nbsp: ist.
                             '   ------------------------------------------------
-                            If (faktoren.SkipGrundBuchungen = 1) Then
+                            If (faktoren.SkipKonten_Buchungen = True) Then
                                 Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                                 If (Buchung.AltKonto = "0") Then
                                     Continue For
@@ -499,7 +499,7 @@ Partial Public Class NavisionImport
                             End If
                             '3	Posting Date	Date
                             Buchung.BUCHUNGSDATUMTAG = ArrBuchung(2)
-                            Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                            Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                             Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                             Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -553,7 +553,7 @@ Partial Public Class NavisionImport
                         End If
                         '   4 3	Posting Date	Date
                         Buchung.BUCHUNGSDATUMTAG = ArrBuchung(2)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -581,7 +581,7 @@ Partial Public Class NavisionImport
                         ' In this layout the skip check comes after the date is parsed, so an
                         ' excluded line whose date cannot be parsed still raises the error
                         ' message.
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 Continue For
@@ -616,7 +616,7 @@ Partial Public Class NavisionImport
                         '   4 3	Posting Date	Date
                         Buchung.BUCHUNGSDATUMTAG = ArrBuchung(2)
 
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -638,7 +638,7 @@ Partial Public Class NavisionImport
                         '  14/14 Document Date	Date		
                         Buchung.BELEGDATUM = ArrBuchung(14)
 
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 Continue For
@@ -656,7 +656,7 @@ Partial Public Class NavisionImport
                         ' The date is read before the Try below. A date that cannot be parsed goes
                         ' straight to the outer handler, and the alternative column layout in the
                         ' Catch is never tried.
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
 
@@ -747,7 +747,7 @@ Partial Public Class NavisionImport
                             Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2)
 
                         End Try
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 Continue For
@@ -781,7 +781,7 @@ Partial Public Class NavisionImport
                         End If
                         '2	Buchung	20.07.04	Posting Date	Date			
                         Buchung.BUCHUNGSDATUMTAG = ArrBuchung(1)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -803,7 +803,7 @@ Partial Public Class NavisionImport
                         'Source Type	Option			
                         Buchung.Herkunftskz = ArrBuchung(15)
 
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 Continue For
@@ -837,7 +837,7 @@ Partial Public Class NavisionImport
                         End If
                         '   2	Posting Date	Date
                         Buchung.BUCHUNGSDATUMTAG = ArrBuchung(1)
-                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.WjBeginn, Buchung.BUCHUNGSDATUMTAG)
+                        Buchung.WjMonat = faktoren.ErmittelnWirtschaftJahresMonat(faktoren.Wj_Beginn, Buchung.BUCHUNGSDATUMTAG)
 
                         Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month
                         Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year
@@ -854,7 +854,7 @@ Partial Public Class NavisionImport
                         '   2	Posting Date als Belegdatum
                         Buchung.BELEGDATUM = ArrBuchung(1)
 
-                        If (faktoren.SkipGrundBuchungen = 1) Then
+                        If (faktoren.SkipKonten_Buchungen = True) Then
                             Buchung.AltKonto = skipKontenImport.SkipKontoCheck(Buchung.AltKonto)
                             If (Buchung.AltKonto = "0") Then
                                 Continue For
@@ -876,7 +876,7 @@ Partial Public Class NavisionImport
                 ' folgenden Buchungsdaten zuzuweisen.
                 ' ...............................................
 
-                Buchung.KontoTyp(Buchung.AltKonto, faktoren.MultiplikatorPersonenkonten, faktoren.NeuVonDebitoren, faktoren.NeuBisDebitoren, faktoren.NeuVonKreditoren, faktoren.NeuBisKreditoren, faktoren.KrWechselAktiv, faktoren.MultiplikatorSachkonten)
+                Buchung.KontoTyp(Buchung.AltKonto, faktoren.Multiplikator_Personenkonten, faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren, faktoren.Neu_Skr_Von_Kreditoren, faktoren.Neu_Skr_Bis_Kreditoren, faktoren.KrWechselAktiv, faktoren.Multiplikator_Sachkonten)
 
                 ' KontoTyp above runs after the skip check, so it gets AltKonto as SkipKontoCheck
                 ' returned it. Convert.ToInt64 turns the balance account into a number, so 00107
@@ -886,7 +886,7 @@ Partial Public Class NavisionImport
                     Buchung.KontenblattGegenkonto(Convert.ToInt64(Buchung.AltGegenkonto), Buchung.BETRAG, faktoren)
 
                 Catch ex As Exception
-                    Buchung.GEGENKONTO = faktoren.NeuSkrVerrechnungsKonto.ToString
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString
                     Buchung.BUCHUNGSSL = "4"
                 End Try
 

@@ -73,15 +73,15 @@ Partial Public Class NavisionImport
 
             Try
                 Debitorsatz.SATZART = "K"
-                Debitorsatz.MANDANT = faktoren.MandantNeu
+                Debitorsatz.MANDANT = faktoren.Mandant_Nummer_Neu
                 ' Master records carry the fiscal-year start date and balances the fiscal-year end
                 ' date.
-                Debitorsatz.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                DebitorSaldo.MANDANT = faktoren.MandantNeu
-                DebitorSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Debitorsatz.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                DebitorSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                DebitorSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 Debitorsatz.KONTO = krUmleitungImport.KonverterKonto(Debconto, faktoren.KrWechselAktiv)
-                Debitorsatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Debitorsatz.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Debitorsatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Debitorsatz.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                 ' A record with no account number after conversion is added to neither list.
@@ -194,13 +194,13 @@ Partial Public Class NavisionImport
             Try
 
                 Kreditorsatz.SATZART = "K"
-                Kreditorsatz.MANDANT = faktoren.MandantNeu
-                Kreditorsatz.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                KreditorSaldo.MANDANT = faktoren.MandantNeu
-                KreditorSaldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Kreditorsatz.MANDANT = faktoren.Mandant_Nummer_Neu
+                Kreditorsatz.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                KreditorSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                KreditorSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
                 Kreditorsatz.KONTO = krUmleitungImport.KonverterKonto(KrKonto, faktoren.KrWechselAktiv)
-                Kreditorsatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Kreditorsatz.KONTO, faktoren.MultiplikatorPersonenkonten)
+                Kreditorsatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Kreditorsatz.KONTO, faktoren.Multiplikator_Personenkonten)
 
                 If Kreditorsatz.KONTO = "" Then
                     Continue For
@@ -355,10 +355,10 @@ Partial Public Class NavisionImport
 
 
                 Sachkontosatz.SATZART = "K"
-                Sachkontosatz.MANDANT = faktoren.MandantNeu
-                Sachkontosatz.BUCHUNGSDATUMTAG = faktoren.WjBeginn
-                SaldoSachkonto.MANDANT = faktoren.MandantNeu
-                SaldoSachkonto.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Sachkontosatz.MANDANT = faktoren.Mandant_Nummer_Neu
+                Sachkontosatz.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
+                SaldoSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                SaldoSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
 
                 ' Only seven-field records are converted. Field 0 is the account number, field 1
@@ -383,17 +383,17 @@ Partial Public Class NavisionImport
                             AltKontoFelder = Split(Sachkontosatz.KONTO, ".")
                             If AltKontoFelder.Length = 2 Then
                                 Sachkontosatz.KONTO = AltKontoFelder(0)
-                                Unterkontosatz.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, AltKontoFelder(1), Sachkontosatz.BEZEICHNUNG, AltKontoFelder(0))
+                                Unterkontosatz.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, AltKontoFelder(1), Sachkontosatz.BEZEICHNUNG, AltKontoFelder(0))
                                 Sachkontosatz.KURZBEZ = ""
                                 Sachkontosatz.BEZEICHNUNG = ""
                             End If
                             ' KontoNummer hinzufügen, die mit den Zahlen aus L6 aufgefüllt wird.
-                            Sachkontosatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Sachkontosatz.KONTO, faktoren.MultiplikatorSachkonten)
+                            Sachkontosatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Sachkontosatz.KONTO, faktoren.Multiplikator_Sachkonten)
 
                             ' Accounts that evaluate to zero or lie above NeuBisSachkonten are
                             ' dropped. A non-numeric KONTO makes this comparison throw, and the
                             ' outer Catch reports it.
-                            If Sachkontosatz.KONTO * 1 = "0" Or Sachkontosatz.KONTO > faktoren.NeuBisSachkonten Then
+                            If Sachkontosatz.KONTO * 1 = "0" Or Sachkontosatz.KONTO > faktoren.Neu_Skr_Bis_Sachkonten Then
                                 ' bei leeren oder falschen Konto den Datensatz nicht importieren
                                 Continue For
                             End If

@@ -63,14 +63,14 @@ Public Class NavisionExcelImport
         ' Every .csv file below PathImport, subfolders included, is examined. Its type comes from
         ' the file name alone, and files matching no pattern are ignored.
         For Each foundFile As String In My.Computer.FileSystem.GetFiles(
-           aktFaktoren.PathImport, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+           aktFaktoren.Path_Import, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
 
             dateiInfo = New IO.FileInfo(foundFile)
 
             ' Typ Stammdaten
             Select Case True
                 Case dateiInfo.Name.ToLower.Contains("stammdatenliste debitor")
-                    If aktFaktoren.ChkDebitoren = True Then
+                    If aktFaktoren.Chk_Debitoren = True Then
                         statusBar.SetTsLabel1("Debitoren")
                         ' DoEvents lets the status label repaint before the blocking read starts.
                         Application.DoEvents()
@@ -97,7 +97,7 @@ Public Class NavisionExcelImport
                     End If
 
                 Case dateiInfo.Name.ToLower.Contains("stammdatenliste kreditor")
-                    If aktFaktoren.ChkKreditoren = True Then
+                    If aktFaktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Kreditoren")
                         Application.DoEvents()
 
@@ -118,7 +118,7 @@ Public Class NavisionExcelImport
                     End If
 
                 Case dateiInfo.Name.ToLower.Contains("stammdatenliste sachkonten")
-                    If aktFaktoren.ChkSachkonten = True Then
+                    If aktFaktoren.Chk_Sachkonten = True Then
                         statusBar.SetTsLabel1("Sachkonten")
                         Application.DoEvents()
 
@@ -140,7 +140,7 @@ Public Class NavisionExcelImport
 
                     ' Typ Saldenlisten
                 Case dateiInfo.Name.ToLower.Contains("sach-sal")
-                    If aktFaktoren.ChkSaldenlisten = True Then
+                    If aktFaktoren.Chk_Saldenlisten = True Then
                         statusBar.SetTsLabel1("Salden")
                         Application.DoEvents()
 
@@ -161,7 +161,7 @@ Public Class NavisionExcelImport
                     End If
 
                 Case dateiInfo.Name.ToLower.Contains("deb-sal")
-                    If aktFaktoren.ChkSaldenlisten = True Then
+                    If aktFaktoren.Chk_Saldenlisten = True Then
                         statusBar.SetTsLabel1("Salden")
                         Application.DoEvents()
 
@@ -182,7 +182,7 @@ Public Class NavisionExcelImport
                     End If
 
                 Case dateiInfo.Name.ToLower.Contains("kred-sal")
-                    If aktFaktoren.ChkSaldenlisten = True Then
+                    If aktFaktoren.Chk_Saldenlisten = True Then
                         statusBar.SetTsLabel1("Salden")
                         Application.DoEvents()
 
@@ -236,10 +236,10 @@ Public Class NavisionExcelImport
                             CompareMethod.Binary)
 
                 persKonto.SATZART = "K"
-                persKonto.MANDANT = aktFaktoren.MandantNeu
+                persKonto.MANDANT = aktFaktoren.Mandant_Nummer_Neu
                 ' Master data is dated to the start of the fiscal year, while balance bookings use
                 ' WjEnde.
-                persKonto.BUCHUNGSDATUMTAG = aktFaktoren.WjBeginn
+                persKonto.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Beginn
 
                 Replace(SplitArray(0), Chr(34), "")
                 ' Field positions are fixed: 1 account, 2 name, 3 street, 4 postcode, 5 town, 6
@@ -306,8 +306,8 @@ Public Class NavisionExcelImport
                             CompareMethod.Binary)
 
                 persKonto.SATZART = "K"
-                persKonto.MANDANT = aktFaktoren.MandantNeu
-                persKonto.BUCHUNGSDATUMTAG = aktFaktoren.WjBeginn
+                persKonto.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                persKonto.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Beginn
 
                 Replace(SplitArray(0), Chr(34), "")
                 persKonto.KONTO = Replace(SplitArray(1), Chr(34), "")
@@ -375,8 +375,8 @@ Public Class NavisionExcelImport
                             CompareMethod.Binary)
 
                 sachKto.SATZART = "K"
-                sachKto.MANDANT = aktFaktoren.MandantNeu
-                sachKto.BUCHUNGSDATUMTAG = aktFaktoren.WjBeginn
+                sachKto.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                sachKto.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Beginn
 
                 Replace(SplitArray(0), Chr(34), "")
                 sachKto.KONTO = Replace(SplitArray(1), Chr(34), "")
@@ -397,7 +397,7 @@ Public Class NavisionExcelImport
                 ' with sub-account 05.
                 If aufsplitten.Length = 2 Then
                     sachKto.KONTO = aufsplitten(0)
-                    unterKto.UnterkontoSachkontoErmitteln(aktFaktoren.MandantNeu, aktFaktoren.WjBeginn, aufsplitten(1),
+                    unterKto.UnterkontoSachkontoErmitteln(aktFaktoren.Mandant_Nummer_Neu, aktFaktoren.Wj_Beginn, aufsplitten(1),
                                                             sachKto.BEZEICHNUNG, aufsplitten(0))
                     sachKto.KURZBEZ = ""
                     sachKto.BEZEICHNUNG = ""
@@ -537,8 +537,8 @@ Public Class NavisionExcelImport
                     ' Balance bookings carry record type "B", while master data uses "K" and
                     ' sub-accounts "UK".
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     konto = Replace(SplitArray(0), Chr(34), "")
                     ' The redirection sees the full number including any ".suffix". A redirect
@@ -638,8 +638,8 @@ Public Class NavisionExcelImport
                     ' Every carry-forward books against the one clearing account from the
                     ' settings. svKonto depends on the list type: NeuSkrSvSach here, NeuSkrSvDeb
                     ' and NeuSkrSvKred in the person lists.
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvSach
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Sach
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
@@ -676,8 +676,8 @@ Public Class NavisionExcelImport
                     End If
 
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     konto = Replace(SplitArray(0), Chr(34), "")
                     buchSatz.KONTO = krUmleitungImport.KonverterKonto(konto, aktFaktoren.KrWechselAktiv)
@@ -762,7 +762,7 @@ Public Class NavisionExcelImport
                     ' The skip list is checked against the number as read, before redirection. Its
                     ' result replaces konto, which then appears in the table's Konto column. Rows
                     ' of the 20-field layout do not pass through this check.
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         konto = skipKontenImport.SkipKontoCheck(konto)
                         ' Unterkonten verwerfen überprüfen
                         If konto = "0" Then
@@ -774,8 +774,8 @@ Public Class NavisionExcelImport
                         Continue For
                     End If
 
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvSach
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Sach
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
@@ -810,8 +810,8 @@ Public Class NavisionExcelImport
                     End If
 
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     konto = Replace(SplitArray(0), Chr(34), "")
                     buchSatz.KONTO = krUmleitungImport.KonverterKonto(konto, aktFaktoren.KrWechselAktiv)
@@ -881,7 +881,7 @@ Public Class NavisionExcelImport
 
                     End If
 
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         konto = skipKontenImport.SkipKontoCheck(konto)
                         ' Unterkonten verwerfen überprüfen
                         If konto = "0" Then
@@ -893,8 +893,8 @@ Public Class NavisionExcelImport
                         Continue For
                     End If
 
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvSach
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Sach
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
@@ -1028,8 +1028,8 @@ Public Class NavisionExcelImport
                     End If
 
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     ' Quotes are stripped before redirection, so the redirect lookup sees the bare
                     ' number.
@@ -1042,12 +1042,12 @@ Public Class NavisionExcelImport
                     habenSaldo = SplitArray(10)
                     saldo = SplitArray(11)
 
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvDeb
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Deb
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         konto = skipKontenImport.SkipKontoCheck(konto)
                         ' Unterkonten verwerfen überprüfen
                         If konto = "0" Then
@@ -1087,8 +1087,8 @@ Public Class NavisionExcelImport
                     End If
 
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     konto = Replace(SplitArray(0), Chr(34), "")
                     buchSatz.KONTO = krUmleitungImport.KonverterKonto(konto, aktFaktoren.KrWechselAktiv)
@@ -1161,7 +1161,7 @@ Public Class NavisionExcelImport
 
                     End If
 
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         konto = skipKontenImport.SkipKontoCheck(konto)
                         ' Unterkonten verwerfen überprüfen
                         If konto = "0" Then
@@ -1174,8 +1174,8 @@ Public Class NavisionExcelImport
                         Continue For
                     End If
 
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvDeb
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Deb
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
@@ -1272,8 +1272,8 @@ Public Class NavisionExcelImport
                     End If
 
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     konto = Replace(SplitArray(0), Chr(34), "")
                     buchSatz.KONTO = krUmleitungImport.KonverterKonto(konto, aktFaktoren.KrWechselAktiv)
@@ -1284,14 +1284,14 @@ Public Class NavisionExcelImport
                     habenSaldo = SplitArray(11)
                     saldo = SplitArray(12)
 
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvKred
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Kred
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
                     buchSatz.KONTO = buchSatz.KONTO
 
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         konto = skipKontenImport.SkipKontoCheck(konto)
                         ' Unterkonten verwerfen überprüfen
                         If konto = "0" Then
@@ -1331,8 +1331,8 @@ Public Class NavisionExcelImport
                     End If
 
                     buchSatz.SATZART = "B"
-                    buchSatz.MANDANT = aktFaktoren.MandantNeu
-                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.WjEnde
+                    buchSatz.MANDANT = aktFaktoren.Mandant_Nummer_Neu
+                    buchSatz.BUCHUNGSDATUMTAG = aktFaktoren.Wj_Ende
 
                     konto = Replace(SplitArray(0), Chr(34), "")
                     buchSatz.KONTO = krUmleitungImport.KonverterKonto(konto, aktFaktoren.KrWechselAktiv)
@@ -1394,7 +1394,7 @@ Public Class NavisionExcelImport
 
                     End If
 
-                    If aktFaktoren.SkipGrundSusaSachkonten = 1 Then
+                    If aktFaktoren.SkipKonten_SusaSachkonten = True Then
                         konto = skipKontenImport.SkipKontoCheck(konto)
                         ' Unterkonten verwerfen überprüfen
                         If konto = "0" Then
@@ -1406,8 +1406,8 @@ Public Class NavisionExcelImport
                         Continue For
                     End If
 
-                    buchSatz.GEGENKONTO = aktFaktoren.NeuSkrVerrechnungsKonto
-                    svKonto = aktFaktoren.NeuSkrSvKred
+                    buchSatz.GEGENKONTO = aktFaktoren.Neu_Skr_VerrechnungsKonto
+                    svKonto = aktFaktoren.Neu_Skr_Sv_Kred
                     buchSatz.BELEGNR = "SV"
                     buchSatz.BUCHUNGSTEXT = "Saldovortrag"
 
@@ -1450,10 +1450,10 @@ Public Class NavisionExcelImport
         Dim dataName_SusaSachkonten As String = "SusaSachkonten.csv"
         Dim dataName_SusaPersonen As String = "SusaPersonen.csv"
 
-        zielPfad = aktFaktoren.PathExportKonvertierung
-        IO.Path.Combine(zielPfad, aktFaktoren.MandantNeu)
+        zielPfad = aktFaktoren.Path_Export_Konvertierung
+        IO.Path.Combine(zielPfad, aktFaktoren.Mandant_Nummer_Neu)
         ' Target folder: PathExportKonvertierung\<MandantNeu>\Fibu.
-        zielPfad = IO.Path.Combine(zielPfad, aktFaktoren.MandantNeu, "Fibu")
+        zielPfad = IO.Path.Combine(zielPfad, aktFaktoren.Mandant_Nummer_Neu, "Fibu")
 
         Encoding.GetEncoding(1252)
         If Not IO.Directory.Exists(zielPfad) Then

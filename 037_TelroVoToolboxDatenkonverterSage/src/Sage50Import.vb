@@ -59,7 +59,7 @@ Public Class Sage50Import
 
 #Region "Daten Importieren"
     ''' <summary>
-    ''' Reads all exports under faktoren.PathImport and its subfolders into the public lists. The
+    ''' Reads all exports under faktoren.Path_Import and its subfolders into the public lists. The
     ''' order is fixed. Bank details come first because AdressenEinlesen attaches them through
     ''' KonverterBanken. Addresses come next because KontenEinlesen attaches them through
     ''' KonverterAdressen. Then the chart of accounts is read, and finally postings and open items,
@@ -101,12 +101,12 @@ Public Class Sage50Import
         ' The search pattern is a full file name, so only files with exactly this name match, in
         ' any subfolder. When several are found, each one is read in turn, and BankenEinlesen
         ' clears the table each time, so only the last file found remains.
-        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "sg_adr_bankverb.csv".ToLower)
+        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "sg_adr_bankverb.csv".ToLower)
 
 
             Dim m_File As New System.IO.FileInfo(foundFile)
 
-            If faktoren.ChkDebitoren = True Or faktoren.ChkKreditoren = True Then
+            If faktoren.Chk_Debitoren = True Or faktoren.Chk_Kreditoren = True Then
                 statusBar.SetTsLabel1("Banken")
                 ' Application.DoEvents lets the status bar repaint during the long synchronous
                 ' read. It also handles other pending input such as clicks.
@@ -131,12 +131,12 @@ Public Class Sage50Import
         Next
         ' Each call to AdressenEinlesen clears DtlAdressen, so with several matching files only
         ' the last one found is kept.
-        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "sg_adressen.csv".ToLower)
+        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "sg_adressen.csv".ToLower)
 
 
             Dim m_File As New System.IO.FileInfo(foundFile)
 
-            If faktoren.ChkDebitoren = True Or faktoren.ChkKreditoren = True Then
+            If faktoren.Chk_Debitoren = True Or faktoren.Chk_Kreditoren = True Then
                 statusBar.SetTsLabel1("Adressen")
                 Application.DoEvents()
                 AdressenDatei = m_File.ToString
@@ -153,14 +153,14 @@ Public Class Sage50Import
 
         ' Unlike the bank and address tables, the account lists are not cleared per file. Several
         ' sg_fib_konten.csv files in subfolders add up, and each file is followed by a fresh sort.
-        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "sg_fib_konten.csv")
+        For Each foundFile As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "sg_fib_konten.csv")
             Dim m_File As New System.IO.FileInfo(foundFile)
             ' KontenAuslesen is always True here, so the test reduces to a case-insensitive match
             ' on the file name.
             If KontenAuslesen = m_File.Name.ToLower.Equals("sg_fib_konten.csv") Then
                 ' The file holds G/L, debtor and creditor accounts alike, so it is read when any
                 ' of the three is selected. Rows of unselected kinds are still imported.
-                If faktoren.ChkSachkonten = True Or faktoren.ChkDebitoren = True Or faktoren.ChkKreditoren = True Then
+                If faktoren.Chk_Sachkonten = True Or faktoren.Chk_Debitoren = True Or faktoren.Chk_Kreditoren = True Then
                     statusBar.SetTsLabel1("Konten")
                     Application.DoEvents()
                     ImportDatei = m_File.ToString
@@ -178,11 +178,11 @@ Public Class Sage50Import
         Next
         ' One pass over every CSV file, dispatched by name. Postings and open items come in
         ' enumeration order; neither depends on the other.
-        For Each foundfile As String In My.Computer.FileSystem.GetFiles(faktoren.PathImport, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
+        For Each foundfile As String In My.Computer.FileSystem.GetFiles(faktoren.Path_Import, Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "*.csv")
             Dim m_file As New System.IO.FileInfo(foundfile)
             Select Case True
                 Case m_file.Name.ToLower.Equals("sg_fib_buch.csv")
-                    If faktoren.ChkBuchungen = True Then
+                    If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen")
                         Application.DoEvents()
                         BuchungenDatei = m_file.ToString
@@ -196,7 +196,7 @@ Public Class Sage50Import
 
                     End If
                 Case m_file.Name.ToLower.Equals("sg_fib_opos.csv")
-                    If faktoren.ChkOpListen = True Then
+                    If faktoren.Chk_OpListen = True Then
                         statusBar.SetTsLabel1("Offene Posten")
                         Application.DoEvents()
                         OpenPostenDatei = m_file.ToString
@@ -564,7 +564,7 @@ Public Class Sage50Import
                             ' number's length, or Substring throws. Example with
                             ' AltLaengePersonenkonten = 5: 112345 becomes 11234.
                             If OrgNr.Length > 5 Then
-                                OrgNr = OrgNr.Substring(0, faktoren.AltLaengePersonenkonten)
+                                OrgNr = OrgNr.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                             Else
                                 OrgNr = OrgNr
                             End If
@@ -625,7 +625,7 @@ Public Class Sage50Import
                             OrgNr = CDbl(OrgNr) * 1
                             If OrgNr.Length > 5 Then
 
-                                OrgNr = OrgNr.Substring(0, faktoren.AltLaengePersonenkonten)
+                                OrgNr = OrgNr.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                             Else
                                 OrgNr = OrgNr
                             End If
@@ -767,16 +767,16 @@ Public Class Sage50Import
             End Try
 
             Try
-                ' Master records are dated to faktoren.WjBeginn and balances to faktoren.WjEnde.
+                ' Master records are dated to faktoren.Wj_Beginn and balances to faktoren.Wj_Ende.
                 SmplSachkonto.SATZART = "K"
-                SmplSachkonto.MANDANT = faktoren.MandantNeu
-                SmplSachkonto.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                SmplSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu
+                SmplSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                 StammDebitor.SATZART = "K"
-                StammDebitor.MANDANT = faktoren.MandantNeu
-                StammDebitor.BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                StammDebitor.MANDANT = faktoren.Mandant_Nummer_Neu
+                StammDebitor.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
 
-                Saldo.MANDANT = faktoren.MandantNeu
-                Saldo.BUCHUNGSDATUMTAG = faktoren.WjEnde
+                Saldo.MANDANT = faktoren.Mandant_Nummer_Neu
+                Saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
 
                 ' Same normalization as in AdressenEinlesen. KonverterAdressen finds the address
@@ -792,21 +792,21 @@ Public Class Sage50Import
                     Case "S"
                         If Konto.Length > 4 Then
 
-                            Konto = Konto.Substring(0, faktoren.AltLaengeSachkonten)
+                            Konto = Konto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                         Else
                             Konto = Konto
                         End If
                     Case "D"
                         If Konto.Length > 5 Then
 
-                            Konto = Konto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            Konto = Konto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             Konto = Konto
                         End If
                     Case "K"
                         If Konto.Length > 5 Then
 
-                            Konto = Konto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            Konto = Konto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             Konto = Konto
                         End If
@@ -830,7 +830,7 @@ Public Class Sage50Import
                     Case "S"
                         ' The lines below read SmplSachkonto.KONTO, so they depend on this call to
                         ' set it.
-                        SmplSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                        SmplSachkonto.KontoNummernErweitern(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
                         SmplSachkonto.KONTO = SmplSachkonto.KONTO
                         SmplSachkonto.KURZBEZ = Replace(sfields_Konten(2), """", "")
                         SmplSachkonto.BEZEICHNUNG = Replace(sfields_Konten(2), """", "")
@@ -841,7 +841,7 @@ Public Class Sage50Import
                         Dim Unterkonto As String() = Split(SmplSachkonto.KONTO, ".")
                         If Unterkonto.Length = 2 Then
                             SmplSachkonto.KONTO = Unterkonto(0)
-                            StammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, Unterkonto(1), SmplSachkonto.BEZEICHNUNG, Unterkonto(0))
+                            StammUnterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, Unterkonto(1), SmplSachkonto.BEZEICHNUNG, Unterkonto(0))
                             SmplSachkonto.KURZBEZ = ""
                             SmplSachkonto.BEZEICHNUNG = ""
                         End If
@@ -865,7 +865,7 @@ Public Class Sage50Import
                         ' Rounded to cents to drop binary floating-point noise. As a Double,
                         ' 100.10 minus 100.00 gives 0.09999999999999432, which is stored as 0.1.
                         Saldo.JahrBewegung = Math.Round(Saldo.JvkzSoll - Saldo.JvkZHaben, 2)
-                        Saldo.Saldo = Convert.ToDouble(sfields_Konten(58)) + Convert.ToDouble(sfields_Konten(89))
+                        Saldo.EndSaldo = Convert.ToDouble(sfields_Konten(58)) + Convert.ToDouble(sfields_Konten(89))
                         Saldo.Soll01 = Convert.ToDouble(sfields_Konten(59)) + Convert.ToDouble(sfields_Konten(90))
                         Saldo.Haben01 = Convert.ToDouble(sfields_Konten(60)) + Convert.ToDouble(sfields_Konten(91))
                         Saldo.Soll02 = Convert.ToDouble(sfields_Konten(61)) + Convert.ToDouble(sfields_Konten(92))
@@ -902,7 +902,7 @@ Public Class Sage50Import
                             ListeSaldenSachkonten.Add(Saldo)
                         End If
                     Case "D"
-                        StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Personenkonten)
                         StammDebitor.KONTO = StammDebitor.KONTO
                         StammDebitor.KURZBEZ = Replace(sfields_Konten(2), """", "")
                         StammDebitor.BEZEICHNUNG = Replace(sfields_Konten(2), """", "")
@@ -921,7 +921,7 @@ Public Class Sage50Import
                         Saldo.JvkzSoll = Convert.ToDouble(sfields_Konten(56)) + Convert.ToDouble(sfields_Konten(87))
                         Saldo.JvkZHaben = Convert.ToDouble(sfields_Konten(57)) + Convert.ToDouble(sfields_Konten(88))
                         Saldo.JahrBewegung = Math.Round(Saldo.JvkzSoll - Saldo.JvkZHaben, 2)
-                        Saldo.Saldo = Convert.ToDouble(sfields_Konten(58)) + Convert.ToDouble(sfields_Konten(89))
+                        Saldo.EndSaldo = Convert.ToDouble(sfields_Konten(58)) + Convert.ToDouble(sfields_Konten(89))
                         Saldo.Soll01 = Convert.ToDouble(sfields_Konten(59)) + Convert.ToDouble(sfields_Konten(90))
                         Saldo.Haben01 = Convert.ToDouble(sfields_Konten(60)) + Convert.ToDouble(sfields_Konten(91))
                         Saldo.Soll02 = Convert.ToDouble(sfields_Konten(61)) + Convert.ToDouble(sfields_Konten(92))
@@ -957,7 +957,7 @@ Public Class Sage50Import
                     ' Creditors use the same Personenkonto variable as debtors and differ only in
                     ' their target lists.
                     Case "K"
-                        StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        StammDebitor.KontoNummernErweitern(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Personenkonten)
                         StammDebitor.KONTO = StammDebitor.KONTO
                         StammDebitor.KURZBEZ = Replace(sfields_Konten(2), """", "")
                         StammDebitor.BEZEICHNUNG = Replace(sfields_Konten(2), """", "")
@@ -974,7 +974,7 @@ Public Class Sage50Import
                         Saldo.JvkzSoll = Convert.ToDouble(sfields_Konten(56)) + Convert.ToDouble(sfields_Konten(87))
                         Saldo.JvkZHaben = Convert.ToDouble(sfields_Konten(57)) + Convert.ToDouble(sfields_Konten(88))
                         Saldo.JahrBewegung = Math.Round(Saldo.JvkzSoll - Saldo.JvkZHaben, 2)
-                        Saldo.Saldo = Convert.ToDouble(sfields_Konten(58)) + Convert.ToDouble(sfields_Konten(89))
+                        Saldo.EndSaldo = Convert.ToDouble(sfields_Konten(58)) + Convert.ToDouble(sfields_Konten(89))
                         Saldo.Soll01 = Convert.ToDouble(sfields_Konten(59)) + Convert.ToDouble(sfields_Konten(90))
                         Saldo.Haben01 = Convert.ToDouble(sfields_Konten(60)) + Convert.ToDouble(sfields_Konten(91))
                         Saldo.Soll02 = Convert.ToDouble(sfields_Konten(61)) + Convert.ToDouble(sfields_Konten(92))
@@ -1121,7 +1121,7 @@ Public Class Sage50Import
             Try
 
                 smplBuchung.SATZART = "B"
-                smplBuchung.MANDANT = faktoren.MandantNeu
+                smplBuchung.MANDANT = faktoren.Mandant_Nummer_Neu
                 smplBuchung.Buchungssatznummer = Replace(sfields_Buchungen(5), """", "") * 1
                 smplBuchung.WjMonat = sfields_Buchungen(6)
                 ' BuchungsMonat turns the fiscal month into a date string, which Date.Parse reads
@@ -1147,21 +1147,21 @@ Public Class Sage50Import
                     Case "S"
                         If smplBuchung.AltKonto.Length > 4 Then
 
-                            smplBuchung.AltKonto = smplBuchung.AltKonto.Substring(0, faktoren.AltLaengeSachkonten)
+                            smplBuchung.AltKonto = smplBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                         Else
                             smplBuchung.AltKonto = smplBuchung.AltKonto
                         End If
                     Case "D"
                         If smplBuchung.AltKonto.Length > 5 Then
 
-                            smplBuchung.AltKonto = smplBuchung.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            smplBuchung.AltKonto = smplBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             smplBuchung.AltKonto = smplBuchung.AltKonto
                         End If
                     Case "K"
                         If smplBuchung.AltKonto.Length > 5 Then
 
-                            smplBuchung.AltKonto = smplBuchung.AltKonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            smplBuchung.AltKonto = smplBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             smplBuchung.AltKonto = smplBuchung.AltKonto
                         End If
@@ -1170,7 +1170,7 @@ Public Class Sage50Import
                 End Select
                 smplBuchung.AltKonto = smplBuchung.AltKonto * 1
                 ' Only the account side goes through the skip check; the counter account does not.
-                If faktoren.SkipGrundBuchungen = 1 Then
+                If faktoren.SkipKonten_Buchungen = True Then
                     smplBuchung.AltKonto = skipKontenImport.SkipKontoCheck(smplBuchung.AltKonto)
                     If smplBuchung.AltKonto = "0" Then
                         Continue For
@@ -1184,13 +1184,13 @@ Public Class Sage50Import
                 Select Case Herkunftskz
 
                     Case "S"
-                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
                     Case "D"
-                        smplBuchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        smplBuchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Personenkonten)
                     Case "K"
-                        smplBuchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                        smplBuchung.KontoNummernErweiternKontoPersKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Personenkonten)
                     Case Else
-                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
 
                 End Select
                 ' Keeps the extended account before any sub-account split. A tax line on the
@@ -1219,21 +1219,21 @@ Public Class Sage50Import
                     Case "S"
                         If smplBuchung.AltGegenkonto.Length > 4 Then
 
-                            smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengeSachkonten)
+                            smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                         Else
                             smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto
                         End If
                     Case "D"
                         If smplBuchung.AltGegenkonto.Length > 5 Then
 
-                            smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto
                         End If
                     Case "K"
                         If smplBuchung.AltGegenkonto.Length > 5 Then
 
-                            smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto.Substring(0, faktoren.AltLaengePersonenkonten)
+                            smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             smplBuchung.AltGegenkonto = smplBuchung.AltGegenkonto
                         End If
@@ -1254,15 +1254,15 @@ Public Class Sage50Import
                 Select Case Herkunftskz2
 
                     Case "S"
-                        smplBuchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                        smplBuchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
 
                     Case "D"
-                        smplBuchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.MultiplikatorPersonenkonten)
+                        smplBuchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.Multiplikator_Personenkonten)
 
                     Case "K"
-                        smplBuchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.MultiplikatorPersonenkonten)
+                        smplBuchung.KontoNummernErweiternGgktoPersKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.Multiplikator_Personenkonten)
                     Case Else
-                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
 
                 End Select
                 ' Keeps the final counter account. A tax line on the counter side books it as its
@@ -1271,17 +1271,17 @@ Public Class Sage50Import
 
                 Select Case smplBuchung.GEGENKONTO
 
-                    Case 1564 * faktoren.MultiplikatorSachkonten
+                    Case 1564 * faktoren.Multiplikator_Sachkonten
                         smplBuchung.BUCHUNGSSL = 4
-                    Case 1570 * faktoren.MultiplikatorSachkonten
+                    Case 1570 * faktoren.Multiplikator_Sachkonten
                         smplBuchung.BUCHUNGSSL = 4
-                    Case 1571 * faktoren.MultiplikatorSachkonten
+                    Case 1571 * faktoren.Multiplikator_Sachkonten
                         smplBuchung.BUCHUNGSSL = 4
-                    Case 1574 * faktoren.MultiplikatorSachkonten
+                    Case 1574 * faktoren.Multiplikator_Sachkonten
                         smplBuchung.BUCHUNGSSL = 4
-                    Case 1575 * faktoren.MultiplikatorSachkonten
+                    Case 1575 * faktoren.Multiplikator_Sachkonten
                         smplBuchung.BUCHUNGSSL = 4
-                    Case 1576 * faktoren.MultiplikatorSachkonten
+                    Case 1576 * faktoren.Multiplikator_Sachkonten
                         smplBuchung.BUCHUNGSSL = 4
                 End Select
                 ' The amount fields keep their quotes. Only BETRAG is converted, from field 16,
@@ -1309,9 +1309,9 @@ Public Class Sage50Import
                         smplBuchung.BU_FREIESFELD11 = smplBuchung.BU_FREIESFELD11.Replace("S", "")
                     End If
                     If smplBuchung.BU_FREIESFELD11.Length > 4 Then
-                        smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                        smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                     Else
-                        smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11) * faktoren.MultiplikatorSachkonten
+                        smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11) * faktoren.Multiplikator_Sachkonten
                     End If
                 End If
 
@@ -1322,9 +1322,9 @@ Public Class Sage50Import
                         smplBuchung.BU_FREIESFELD13 = smplBuchung.BU_FREIESFELD13.Replace("S", "")
                     End If
                     If smplBuchung.BU_FREIESFELD13.Length > 4 Then
-                        smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                        smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                     Else
-                        smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13) * faktoren.MultiplikatorSachkonten
+                        smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13) * faktoren.Multiplikator_Sachkonten
                     End If
                 End If
 
@@ -1356,7 +1356,7 @@ Public Class Sage50Import
                 ' is below the threshold, and 3 above it. Keys 2 and 38 give 8 or 2 in the same
                 ' way. Key 0, an empty key or any other key sets no code here, so no tax line
                 ' follows.
-                Select Case faktoren.SkrAlt
+                Select Case faktoren.Skr_Alt
 
 
                     Case 3
@@ -1604,7 +1604,7 @@ Public Class Sage50Import
 
                 ' BUCHUNGSSL is 7 when either side equals one of the three configured SV accounts,
                 ' compared as strings; otherwise it is 4.
-                If smplBuchung.KONTO = Convert.ToString(faktoren.NeuSkrSvDeb) Or smplBuchung.KONTO = Convert.ToString(faktoren.NeuSkrSvKred) Or smplBuchung.KONTO = Convert.ToString(faktoren.NeuSkrSvSach) Or smplBuchung.GEGENKONTO = Convert.ToString(faktoren.NeuSkrSvDeb) Or smplBuchung.GEGENKONTO = Convert.ToString(faktoren.NeuSkrSvKred) Or smplBuchung.GEGENKONTO = Convert.ToString(faktoren.NeuSkrSvSach) Then
+                If smplBuchung.KONTO = Convert.ToString(faktoren.Neu_Skr_Sv_Deb) Or smplBuchung.KONTO = Convert.ToString(faktoren.Neu_Skr_Sv_Kred) Or smplBuchung.KONTO = Convert.ToString(faktoren.Neu_Skr_Sv_Sach) Or smplBuchung.GEGENKONTO = Convert.ToString(faktoren.Neu_Skr_Sv_Deb) Or smplBuchung.GEGENKONTO = Convert.ToString(faktoren.Neu_Skr_Sv_Kred) Or smplBuchung.GEGENKONTO = Convert.ToString(faktoren.Neu_Skr_Sv_Sach) Then
                     smplBuchung.BUCHUNGSSL = 7
                 Else
                     smplBuchung.BUCHUNGSSL = 4
@@ -1636,7 +1636,7 @@ Public Class Sage50Import
 
 
                     smplBuchung.SATZART = "B"
-                    smplBuchung.MANDANT = faktoren.MandantNeu
+                    smplBuchung.MANDANT = faktoren.Mandant_Nummer_Neu
                     smplBuchung.WjMonat = sfields_Buchungen(6)
                     ' The tax account is read again here: S removed, leading zeros dropped, then
                     ' cut to AltLaengeSachkonten beyond four digits. An empty field throws at the
@@ -1649,7 +1649,7 @@ Public Class Sage50Import
                         SteuerKeyFeld = SteuerKeyFeld * 1
 
                         If SteuerKeyFeld.Length > 4 Then
-                            SteuerKeyFeld = SteuerKeyFeld.Substring(0, faktoren.AltLaengeSachkonten)
+                            SteuerKeyFeld = SteuerKeyFeld.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                         Else
                             SteuerKeyFeld = SteuerKeyFeld
                         End If
@@ -1662,7 +1662,7 @@ Public Class Sage50Import
                         SteuerGegenkontoFeld = SteuerGegenkontoFeld * 1
 
                         If SteuerGegenkontoFeld.Length > 4 Then
-                            SteuerGegenkontoFeld = SteuerGegenkontoFeld.Substring(0, faktoren.AltLaengeSachkonten)
+                            SteuerGegenkontoFeld = SteuerGegenkontoFeld.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                         Else
                             SteuerGegenkontoFeld = SteuerGegenkontoFeld
                         End If
@@ -1675,7 +1675,7 @@ Public Class Sage50Import
                     If CDbl(SteuerKeyFeld) <> 0 Then
 
                         smplBuchung.KONTO = krUmleitungImport.KonverterKonto(SteuerKeyFeld, faktoren.KrWechselAktiv)
-                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                        smplBuchung.KontoNummernErweiternKontoSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
 
                         smplBuchung.BETRAG = Convert.ToDouble(Replace(sfields_Buchungen(26), """", ""))
                         smplBuchung.GEGENKONTO = Gegenkonto
@@ -1701,9 +1701,9 @@ Public Class Sage50Import
                                 smplBuchung.BU_FREIESFELD11 = smplBuchung.BU_FREIESFELD11.Replace("S", "")
                             End If
                             If smplBuchung.BU_FREIESFELD11.Length > 4 Then
-                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                             Else
-                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11) * faktoren.Multiplikator_Sachkonten
                             End If
                         End If
 
@@ -1714,9 +1714,9 @@ Public Class Sage50Import
                                 smplBuchung.BU_FREIESFELD13 = smplBuchung.BU_FREIESFELD13.Replace("S", "")
                             End If
                             If smplBuchung.BU_FREIESFELD13.Length > 4 Then
-                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                             Else
-                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13) * faktoren.Multiplikator_Sachkonten
                             End If
                         End If
 
@@ -1752,7 +1752,7 @@ Public Class Sage50Import
                         smplBuchung.KONTO = Kennung
                         smplBuchung.BETRAG = Convert.ToDouble(Replace(sfields_Buchungen(29), """", ""))
                         smplBuchung.GEGENKONTO = krUmleitungImport.KonverterKonto(SteuerGegenkontoFeld, faktoren.KrWechselAktiv)
-                        smplBuchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.MultiplikatorSachkonten)
+                        smplBuchung.KontoNummernErweiternGgKtoSachKto(faktoren.KrWechselAktiv, smplBuchung.GEGENKONTO, faktoren.Multiplikator_Sachkonten)
                         smplBuchung.BUCHUNGSTEXT = """" & Replace(sfields_Buchungen(18), """", "") & """"
                         smplBuchung.BELEGNR = sfields_Buchungen(19)
                         smplBuchung.BELEGDATUM = sfields_Buchungen(24)
@@ -1776,9 +1776,9 @@ Public Class Sage50Import
                                 smplBuchung.BU_FREIESFELD11 = smplBuchung.BU_FREIESFELD11.Replace("S", "")
                             End If
                             If smplBuchung.BU_FREIESFELD11.Length > 4 Then
-                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                             Else
-                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD11 = CDbl(smplBuchung.BU_FREIESFELD11) * faktoren.Multiplikator_Sachkonten
                             End If
                         End If
 
@@ -1789,9 +1789,9 @@ Public Class Sage50Import
                                 smplBuchung.BU_FREIESFELD13 = smplBuchung.BU_FREIESFELD13.Replace("S", "")
                             End If
                             If smplBuchung.BU_FREIESFELD13.Length > 4 Then
-                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13.Substring(0, faktoren.AltLaengeSachkonten)) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)) * faktoren.Multiplikator_Sachkonten
                             Else
-                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13) * faktoren.MultiplikatorSachkonten
+                                smplBuchung.BU_FREIESFELD13 = CDbl(smplBuchung.BU_FREIESFELD13) * faktoren.Multiplikator_Sachkonten
                             End If
                         End If
 
@@ -1935,7 +1935,7 @@ Public Class Sage50Import
                 Dim Konto2 As String = ""
                 Dim Typ As String = ""
                 smplOffenePosten.SATZART = "B"
-                smplOffenePosten.MANDANT = faktoren.MandantNeu
+                smplOffenePosten.MANDANT = faktoren.Mandant_Nummer_Neu
 
                 ' The booking date is the day of the run, not a value from the file, so runs on
                 ' different days give different output.
@@ -1970,7 +1970,7 @@ Public Class Sage50Import
                             Case 0
                                 If Konto.Length > 5 Then
 
-                                    Konto = Konto.Substring(0, faktoren.AltLaengePersonenkonten)
+                                    Konto = Konto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                                 Else
                                     Konto = Konto
                                 End If
@@ -1978,14 +1978,14 @@ Public Class Sage50Import
                             Case 1
                                 If Konto.Length > 5 Then
 
-                                    Konto = Konto.Substring(0, faktoren.AltLaengePersonenkonten)
+                                    Konto = Konto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                                 Else
                                     Konto = Konto
                                 End If
                                 Typ = "K"
                             Case Else
                                 If Konto.Length > 4 Then
-                                    Konto = Konto.Substring(0, faktoren.AltLaengeSachkonten)
+                                    Konto = Konto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
                                 Else
                                     Konto = Konto
                                 End If
@@ -1997,10 +1997,10 @@ Public Class Sage50Import
 
                         Select Case Typ
                             Case "D", "K"
-                                smplOffenePosten.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorPersonenkonten)
+                                smplOffenePosten.KontoNummernErweiternOpPersKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Personenkonten)
                                 smplOffenePosten.KONTO = smplOffenePosten.KONTO
                             Case Else
-                                smplOffenePosten.KontoNummernErweiternOpSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.MultiplikatorSachkonten)
+                                smplOffenePosten.KontoNummernErweiternOpSachKto(faktoren.KrWechselAktiv, smplBuchung.KONTO, faktoren.Multiplikator_Sachkonten)
                                 smplOffenePosten.KONTO = smplOffenePosten.KONTO
 
                         End Select
@@ -2029,13 +2029,13 @@ Public Class Sage50Import
                         smplOffenePosten.BUCHUNGSSL = 90
                         Select Case Typ
                             Case "D"
-                                smplOffenePosten.GEGENKONTO = faktoren.NeuSkrVerrechnungOpDebitoren
+                                smplOffenePosten.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
                                 ListeAddOpDebitoren.Add(smplOffenePosten)
                             Case "K"
-                                smplOffenePosten.GEGENKONTO = faktoren.NeuSkrVerrechnungOpKreditoren
+                                smplOffenePosten.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Kreditoren
                                 ListeAddOpKreditoren.Add(smplOffenePosten)
                             Case Else
-                                smplOffenePosten.GEGENKONTO = faktoren.NeuSkrVerrechnungOpSachkonten
+                                smplOffenePosten.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Sachkonten
                                 ListeAddOpSachkonten.Add(smplOffenePosten)
                         End Select
                         ' The same object sits in two lists, so a change made through one list
@@ -2214,8 +2214,8 @@ Public Class Sage50Import
     ''' </summary>
     Public Sub DateienErstellen()
 
-        Dim ausgabeDateien As New Common.Ausgabe.Ausgabe
-        ausgabeDateien.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim ausgabeDateien As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
+        ausgabeDateien.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
 
     End Sub
 

@@ -53,7 +53,7 @@ Public Class SapImport
         ' same marker are both read, and their records are appended in the order GetFiles returns
         ' them.
         For Each object1 As String In My.Computer.FileSystem.GetFiles(
-            faktoren.PathImport,
+            faktoren.Path_Import,
             Microsoft.VisualBasic.FileIO.SearchOption.SearchAllSubDirectories, "*.*")
             Dim fi As New System.IO.FileInfo(object1)
 
@@ -63,7 +63,7 @@ Public Class SapImport
                 ' takes the first Case that matches, so a name holding two markers is read only as
                 ' Debitoren.
                 Case fi.Name.ToLower.Contains("txw_cust_es") 'Debitorenstamm
-                    If faktoren.ChkDebitoren = True Then
+                    If faktoren.Chk_Debitoren = True Then
                         statusBar.SetTsLabel1("Debitoren")
                         ' Lets the status label repaint before the blocking file read.
                         Application.DoEvents()
@@ -80,7 +80,7 @@ Public Class SapImport
                     End If
 
                 Case fi.Name.ToLower.Contains("txw_vendor_es") 'Kreditorenstamm
-                    If faktoren.ChkKreditoren = True Then
+                    If faktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Kreditoren")
                         Application.DoEvents()
                         StrDatei = fi.ToString
@@ -94,7 +94,7 @@ Public Class SapImport
                     End If
 
                 Case fi.Name.ToLower.Contains("txw_glacc_es") 'Sachkonten
-                    If faktoren.ChkSachkonten = True Then
+                    If faktoren.Chk_Sachkonten = True Then
                         statusBar.SetTsLabel1("Sachkonten")
                         Application.DoEvents()
                         StrDatei = fi.ToString
@@ -156,8 +156,8 @@ Public Class SapImport
 
                 With Debitor
                     .SATZART = "K"
-                    .MANDANT = faktoren.MandantNeu
-                    .BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                    .MANDANT = faktoren.Mandant_Nummer_Neu
+                    .BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                     Dim Mandant As String = itemRowSplitted(0)
                     ' Quotes are stripped because the quote-free fallback parse leaves them in the
                     ' field.
@@ -165,7 +165,7 @@ Public Class SapImport
                     ' The redirection runs first, so the extension and multiplier apply to the
                     ' redirected number.
                     .KONTO = krUmleitungImport.KonverterKonto(strBeraterequnrNeu, faktoren.KrWechselAktiv)
-                    .KontoNummernErweitern(faktoren.KrWechselAktiv, .KONTO, faktoren.MultiplikatorPersonenkonten)
+                    .KontoNummernErweitern(faktoren.KrWechselAktiv, .KONTO, faktoren.Multiplikator_Personenkonten)
                     .BEZEICHNUNG = itemRowSplitted(2)
                     .KURZBEZ = itemRowSplitted(2)
                     .BEZEICHNUNG2 = itemRowSplitted(3)
@@ -254,12 +254,12 @@ Public Class SapImport
 
                 With Kreditor
                     .SATZART = "K"
-                    .MANDANT = faktoren.MandantNeu
-                    .BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                    .MANDANT = faktoren.Mandant_Nummer_Neu
+                    .BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                     Dim Mandant As String = itemRowSplitted(0)
                     Dim strBeraterequnrNeu As String = Replace(itemRowSplitted(2), Chr(34), "")
                     .KONTO = krUmleitungImport.KonverterKonto(strBeraterequnrNeu, faktoren.KrWechselAktiv)
-                    .KontoNummernErweitern(faktoren.KrWechselAktiv, .KONTO, faktoren.MultiplikatorPersonenkonten)
+                    .KontoNummernErweitern(faktoren.KrWechselAktiv, .KONTO, faktoren.Multiplikator_Personenkonten)
                     .BEZEICHNUNG = itemRowSplitted(3)
                     .KURZBEZ = itemRowSplitted(3)
                     .BEZEICHNUNG2 = itemRowSplitted(4)
@@ -343,12 +343,12 @@ Public Class SapImport
 
                 With Sachkonto
                     .SATZART = "K"
-                    .MANDANT = faktoren.MandantNeu
-                    .BUCHUNGSDATUMTAG = faktoren.WjBeginn
+                    .MANDANT = faktoren.Mandant_Nummer_Neu
+                    .BUCHUNGSDATUMTAG = faktoren.Wj_Beginn
                     Dim Mandant As String = itemRowSplitted(0)
                     Dim strGl_Account As String = Replace(itemRowSplitted(1), Chr(34), "")
                     .KONTO = krUmleitungImport.KonverterKonto(strGl_Account, faktoren.KrWechselAktiv)
-                    .KontoNummernErweitern(faktoren.KrWechselAktiv, .KONTO, faktoren.MultiplikatorSachkonten)
+                    .KontoNummernErweitern(faktoren.KrWechselAktiv, .KONTO, faktoren.Multiplikator_Sachkonten)
                     .KONTO = .KONTO
                     .KURZBEZ = itemRowSplitted(2)
                     .BEZEICHNUNG = itemRowSplitted(3)
@@ -358,7 +358,7 @@ Public Class SapImport
                     ' numeric sort fail.
                     If strTokens.Length = 2 Then
                         .KONTO = strTokens(0)
-                        Unterkonto.UnterkontoSachkontoErmitteln(faktoren.MandantNeu, faktoren.WjBeginn, strTokens(1), .BEZEICHNUNG, strTokens(0))
+                        Unterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, strTokens(1), .BEZEICHNUNG, strTokens(0))
                         .KURZBEZ = ""
                         .BEZEICHNUNG = ""
                     End If
@@ -397,9 +397,8 @@ Public Class SapImport
 
 
     Public Sub DateienErstellen()
-        Dim Output As New Ausgabe
-        Output.DateienErstellen(faktoren, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren,
-                                ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten)
+        Dim Output As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)
+        Output.DoExport(faktoren, New TelroVo.Toolbox.Common.Parameter.Kontenrahmen, ListeStammSachkonten, ListeStammUnterkonten, ListeStammDebitoren, ListeStammKreditoren, ListeBuchung, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeOffenePosten, New List(Of TelroVo.Toolbox.Common.Parameter.Wirtschaftsgut), New List(Of TelroVo.Toolbox.Common.Parameter.Inventarentwicklung), New List(Of TelroVo.Toolbox.Common.Parameter.InventarBewegung), New List(Of TelroVo.Toolbox.Common.Parameter.Investitionsabzugsbetrag), New List(Of TelroVo.Toolbox.Common.Parameter.InvestitionsabzugsbetragInvZuordnung), New List(Of TelroVo.Toolbox.Common.Parameter.InvAhkAbzInv), New List(Of TelroVo.Toolbox.Common.Parameter.Mandantenstamm))
     End Sub
 
 End Class

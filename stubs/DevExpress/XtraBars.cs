@@ -73,7 +73,7 @@ namespace DevExpress.XtraBars
     {
         protected override Control CreateControl()
         {
-            var button = new Button { Text = Caption, Image = ImageOptions.Image, AutoSize = true, FlatStyle = FlatStyle.Flat, TextImageRelation = TextImageRelation.ImageBeforeText };
+            var button = new Button { Text = Caption, Image = ImageOptions.Image, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, FlatStyle = FlatStyle.Flat, TextImageRelation = TextImageRelation.ImageBeforeText };
             button.FlatAppearance.BorderSize = 0;
             return button;
         }

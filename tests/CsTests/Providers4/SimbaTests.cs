@@ -30,6 +30,10 @@ public class SimbaTests : Providers4Lauf
         Assert.Contains("plSkNr_Haben=8400", mta);
         Assert.Contains("psText=Zahlung Müller", mta);
         string[] anlagen = Akte(tpi, "Wirtschaftsgut");
-        Assert.True(anlagen.Contains("PC Buero"), string.Join("\n", anlagen));
+        Assert.Contains("psBezeichnung=PC Buero", anlagen);
+        Assert.Contains("plAnlStammKontoNr=420", anlagen);
+        Assert.Contains("pdtAnschaffungsdatum=15.01.2023", anlagen);
+        Assert.Contains("pcAnschaffungskosten=3000,00", anlagen);
+        Assert.Contains("pcBuchwertAnfangWJ=2000,00", anlagen);
     }
 }

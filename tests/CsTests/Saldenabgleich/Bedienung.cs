@@ -11,12 +11,12 @@ namespace CsTests.Saldenabgleich
 {
     /// <summary>
     /// Test helper: a working folder with the test data, the ADDISON stand-in pointed at its data
-    /// file and the registry's ZMISDATA pointed at the folder (restored on Dispose).
+    /// file and the registry's ZMISDATA and WACDATEN pointed at the folder (restored on Dispose).
     /// </summary>
     public sealed class Arbeitsordner : IDisposable
     {
         private const string Schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations";
-        private readonly object _altZmisdata;
+        private readonly object _altZmisdata, _altWacdaten;
         private readonly string _altDaten;
         public readonly string Pfad;
 
@@ -30,11 +30,14 @@ namespace CsTests.Saldenabgleich
             Environment.SetEnvironmentVariable("ADDISON_DATEN", Path.Combine(Pfad, "AddisonDaten.json"));
             _altZmisdata = Registry.GetValue(Schluessel, "ZMISDATA", null);
             Registry.SetValue(Schluessel, "ZMISDATA", Pfad);
+            _altWacdaten = Registry.GetValue(Schluessel, "WACDATEN", null);
+            Registry.SetValue(Schluessel, "WACDATEN", Pfad);
         }
 
         public void Dispose()
         {
             Registry.SetValue(Schluessel, "ZMISDATA", _altZmisdata ?? "");
+            Registry.SetValue(Schluessel, "WACDATEN", _altWacdaten ?? "");
             Environment.SetEnvironmentVariable("ADDISON_DATEN", _altDaten);
             try { Directory.Delete(Pfad, true); } catch (IOException) { }
         }
@@ -69,7 +72,7 @@ namespace CsTests.Saldenabgleich
                     }
                     else if (DateTime.Now - _seit > TimeSpan.FromSeconds(20))
                     {
-                        Fehler = "Schritt " + _schritte.Count + " kam nicht zustande";
+                        Fehler = "Ein Schritt kam nicht zustande (" + _schritte.Count + " standen noch aus)";
                         _schritte.Clear();
                         foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToList())
                             f.Close();

@@ -8,8 +8,8 @@ Imports HauptForm = Datenkonverter.Form1
 ''' (index.xml, fib_prisum.unl, bil_bk.unl): read it with the provider chosen by hand and found by
 ''' AutoFinder, convert it (Aufbereiten) into ADDISON files with and without a change of the chart
 ''' of accounts, the settings form, New, Exit and About. The chart table skr.ini and the standard
-''' redirect table lie beside the program (Application.StartupPath\DesktopToolbox\Config); the
-''' tests write them there and leave them (other test classes may read them at the same time).
+''' redirect table lie beside the program (Application.StartupPath\DesktopToolbox\Config). Also:
+''' AKTE output, saving by hand and the client template.
 ''' </summary>
 Public Class DatenkonverterTests
     Implements IDisposable
@@ -22,6 +22,7 @@ Public Class DatenkonverterTests
     Private ReadOnly ProgrammConfig As String = Path.Combine(Application.StartupPath, "DesktopToolbox", "Config")
     Private ReadOnly Json As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "DesktopToolbox", "konverter.json")
     Private ReadOnly JsonAlt As Byte()
+    Private ReadOnly ProgrammOrdnerNeu As Boolean = Not Directory.Exists(Path.Combine(Application.StartupPath, "DesktopToolbox"))
 
     Public Sub New()
         Directory.CreateDirectory(Import)
@@ -44,6 +45,7 @@ Public Class DatenkonverterTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.SetCurrentDirectory(AltesVerzeichnis)
         If JsonAlt IsNot Nothing Then File.WriteAllBytes(Json, JsonAlt) Else File.Delete(Json)
+        If ProgrammOrdnerNeu Then Directory.Delete(Path.Combine(Application.StartupPath, "DesktopToolbox"), True)
         Try
             Directory.Delete(Arbeit, True)
         Catch ex As IOException
