@@ -466,7 +466,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #endregion
 
                 #region case "lexware"
-                // Four display names plus the key share the Lexware reader.
+                // Five display names plus the key share the Lexware reader.
                 case "lexware":
 
                 case "Lexware Buchhalter":

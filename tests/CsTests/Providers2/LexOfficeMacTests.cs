@@ -1,12 +1,12 @@
 using Xunit;
 
-/// <summary>LexOfficeMac (UTF-8, header rows): export_kontenplan, export_debitoren-/kreditorenstammdaten, export_journal (postings of later years left out, input tax as its own posting); client and fiscal year from index.xml.</summary>
+/// <summary>LexOfficeMac, chosen as "Lexware Office Mac" (UTF-8, header rows): export_kontenplan, export_debitoren-/kreditorenstammdaten, export_journal (postings of later years left out, input tax as its own posting); client and fiscal year from index.xml.</summary>
 public class LexOfficeMacTests : Providers2Lauf
 {
     [Fact]
     public void LexOfficeMac_NachAddison()
     {
-        Lauf("LexOfficeMac", Daten("LexOfficeMac"));
+        Lauf("Lexware Office Mac", Daten("LexOfficeMac"));
 
         Assert.Equal("LexMac Muster GmbH", mandant.Name1);
         Assert.Equal("20095", mandant.Plz);

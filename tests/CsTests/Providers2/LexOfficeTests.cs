@@ -1,12 +1,12 @@
 using Xunit;
 
-/// <summary>LexOffice (TAB, header rows): export_konten_von_*, export_personenkonten_von_*, export_buchungen_von_* (fiscal year from the file name, columns by header, sales tax as its own posting).</summary>
+/// <summary>LexOffice, chosen as "Lexware Office" (TAB, header rows): export_konten_von_*, export_personenkonten_von_*, export_buchungen_von_* (fiscal year from the file name, columns by header, sales tax as its own posting).</summary>
 public class LexOfficeTests : Providers2Lauf
 {
     [Fact]
     public void LexOffice_NachAddison()
     {
-        Lauf("LexOffice", Daten("LexOffice"));
+        Lauf("Lexware Office", Daten("LexOffice"));
 
         Assert.Equal("01.01.2024", mandant.WjBeginn);
         Assert.Equal("31.12.2024", mandant.WjEnde);

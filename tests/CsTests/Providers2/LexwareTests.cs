@@ -1,12 +1,12 @@
 using Xunit;
 
-/// <summary>Lexware Premium (TAB, header rows): firma_bp2024 (client, chart, fiscal year), ktpl_bp2024 (only accounts of the balance list), jour_bp2024 (period in the last column, tax account as its own posting), sald_bp2024.</summary>
+/// <summary>Lexware, chosen as "Lexware Financial Office" (TAB, header rows): firma_bp2024 (client, chart, fiscal year), ktpl_bp2024 (only accounts of the balance list), jour_bp2024 (period in the last column, tax account as its own posting), sald_bp2024.</summary>
 public class LexwareTests : Providers2Lauf
 {
     [Fact]
     public void Lexware_NachAddison()
     {
-        Lauf("Lexware Premium", Daten("Lexware"));
+        Lauf("Lexware Financial Office", Daten("Lexware"));
 
         Assert.Equal("Lexware Muster GmbH", mandant.Name1);
         Assert.Equal("3", mandant.SKR);
