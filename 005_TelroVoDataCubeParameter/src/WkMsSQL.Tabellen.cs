@@ -14,6 +14,32 @@ namespace TelroVo.DataCube.Parameter
         private string password;
 
         /// <summary>
+        /// Creates the cube's base tables (Properties/_001_Datacube_CreateTables_WithDB.sql) in a
+        /// database that has no StammMandant yet. Returns true when it created them; the caller
+        /// then runs Update_2025_01_NEU and Update_2025_07 on the new cube.
+        /// </summary>
+        public bool Anlegen_Datenbank(string dbo, string server, string user, string password)
+        {
+            database = dbo;
+            this.server = server;
+            this.user = user;
+            this.password = password;
+            using (SqlConnection conn = new SqlConnection(Sql_Helper.BuildConnectionString(server, dbo, user, password)))
+            {
+                conn.Open();
+                using (SqlCommand command = new SqlCommand("SELECT OBJECT_ID(N'StammMandant', N'U')", conn))
+                {
+                    if (command.ExecuteScalar() != DBNull.Value) { return false; }
+                }
+                using (SqlCommand command = new SqlCommand(Properties.Resources._001_Datacube_CreateTables_WithDB, conn))
+                {
+                    command.ExecuteNonQuery();
+                }
+            }
+            return true;
+        }
+
+        /// <summary>
         /// Creates one table from its Create_Table_* text when it does not exist yet. The
         /// connection is opened when closed and stays open for the caller's next step.
         /// </summary>

@@ -52,8 +52,7 @@ Public Class Form1
 
         CbxFreieFelderJN.Items.Add("Ja")
         CbxFreieFelderJN.Items.Add("Nein")
-        ' Index 0 is yes and 1 is no. FaktorenErmitteln passes the index on unchanged as
-        ' FreieFelderUebernehmen.
+        ' Index 0 is yes and 1 is no. FaktorenErmitteln sets FreieFelderUebernehmen for index 0.
         CbxFreieFelderJN.SelectedIndex = 1
 
 
@@ -117,7 +116,10 @@ Public Class Form1
     Private Sub ParameterEinlesen()
 
         parameterImport.SetUmgebung(Umgebung)
-        parameterImport.OrdnerAuslesen()
+        parameterImport.Set_Values(New SaveJson)
+        If File.Exists(Path.Combine(Directory.GetCurrentDirectory, "Config", "EinstellungenArchivDVDKonverter.ini")) Then
+            parameterImport.ImportEinstellungen("EinstellungenArchivDVDKonverter.ini")
+        End If
 
         'Einstellungen Kombofelder Setzen
         Me.CbxAusgabeformat.SelectedIndex = parameterImport.Ausgabeformat
@@ -126,11 +128,11 @@ Public Class Form1
         Me.cbxDokumenteBewegen.SelectedIndex = parameterImport.DokumenteBewegen
 
         ' Pfadangaben einlesen
-        TsTxtImportPath.Text = parameterImport.PathImport
+        TsTxtImportPath.Text = parameterImport.ArchivKonverter_PathImport
         ' An empty saved import path falls back to the user's Documents folder. An empty export
         ' path falls back to the standard export path.
         If TsTxtImportPath.Text = "" Then TsTxtImportPath.Text = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-        TsTxtExportPath.Text = parameterImport.PathExportKonvertierung
+        TsTxtExportPath.Text = parameterImport.ArchivKonverter_PathExport
         If TsTxtExportPath.Text = "" Then TsTxtExportPath.Text = parameterImport.PathExportStandard
 
     End Sub
@@ -211,7 +213,7 @@ Public Class Form1
 
                 'Analyse des Archivpfades
 
-                thirdPartyProvidersImport.AnalyseArchivDVD(TsTxtImportPath.Text)
+                thirdPartyProvidersImport.Analyse_Archiv(parameterImport, faktoren, TsTxtImportPath.Text)
 
 
                 'Tab visible und actiev setzen
@@ -371,11 +373,11 @@ Public Class Form1
             FaktorenErmitteln(i, endeAutomatik)
 
             'Ordnerstuktur einlesen
-            thirdPartyProvidersImport.MandantenDaten("Torderel", faktoren.PathImport)
-            thirdPartyProvidersImport.Ordnerauslesen(faktoren, kontenrahmen)
+            thirdPartyProvidersImport.MandantenDaten("Torderel", faktoren.Path_Import, faktoren)
+            thirdPartyProvidersImport.Ordnerauslesen(faktoren, kontenrahmen, kontenrahmen)
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
-            thirdPartyProvidersImport.DateienErstellen(faktoren, kontenrahmen)
+            thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
 
@@ -410,48 +412,50 @@ Public Class Form1
         'Versteurungsart TORDEREL zu Kane Istversteuerung = 0 oder Sollversteuerung = 1 CBE bei 2?
         strVersteurungsArt = thirdPartyProvidersImport.ListeMandantenAlle(index).VersteuerungsArt
 
-        ' The source code for VersteuerungsArt maps with 0 and 1 swapped: 0 becomes 1, 1 becomes
-        ' 0, and 2 stays 2. Any other value leaves the default of the fresh Faktoren.
+        ' The source code for VersteuerungsArt (soll, ist, frei) maps with the first two swapped:
+        ' soll becomes 1, ist becomes 0, and frei becomes 2. Any other value leaves the default of
+        ' the fresh Faktoren.
         Select Case strVersteurungsArt
-            Case 0
-                faktoren.VersteuerungsArt = 1
-            Case 1
-                faktoren.VersteuerungsArt = 0
-            Case 2
-                faktoren.VersteuerungsArt = 2
+            Case "soll"
+                faktoren.Versteuerung_Art = 1
+            Case "ist"
+                faktoren.Versteuerung_Art = 0
+            Case "frei"
+                faktoren.Versteuerung_Art = 2
         End Select
 
         strVersteuerungsZeitraum = thirdPartyProvidersImport.ListeMandantenAlle(index).VersteuerungsZeitraum
 
-        ' Same idea for the tax period: 0 stays 0, while 1 and 2 swap places.
+        ' Same idea for the tax period (monatlich, quartal, jahr): monatlich becomes 0, while
+        ' quartal and jahr swap places.
         Select Case strVersteuerungsZeitraum
-            Case 0
-                faktoren.VersteuerungsZeitraum = 0
-            Case 1
-                faktoren.VersteuerungsZeitraum = 2
-            Case 2
-                faktoren.VersteuerungsZeitraum = 1
+            Case "monatlich"
+                faktoren.Versteuerung_Zeitraum = 0
+            Case "quartal"
+                faktoren.Versteuerung_Zeitraum = 2
+            Case "jahr"
+                faktoren.Versteuerung_Zeitraum = 1
         End Select
 
         'Ausgabeformat
 
         Select Case CbxAusgabeformat.SelectedIndex
             Case 0 'Addison
-                faktoren.AusgabeFormat = "Addison"
+                faktoren.ZalvoVo = "Addison"
             Case 1 'Akte
 
-                faktoren.AusgabeFormat = "Akte"
+                faktoren.ZalvoVo = "Akte"
         End Select
 
         Select Case CbxDokumentenAblage.SelectedIndex
             Case 0 'Filesystem
-                faktoren.DokumenteSBA = 0
-                faktoren.DokumenteDocuware = 0
-                faktoren.DokumenteFilesystem = 1
+                faktoren.Dokumente_SBA = 0
+                faktoren.Dokumente_Docuware = 0
+                faktoren.Dokumente_Filesystem = 1
             Case 1 'Sba
-                faktoren.DokumenteSBA = 1
-                faktoren.DokumenteDocuware = 0
-                faktoren.DokumenteFilesystem = 0
+                faktoren.Dokumente_SBA = 1
+                faktoren.Dokumente_Docuware = 0
+                faktoren.Dokumente_Filesystem = 0
         End Select
 
         Select Case kontenrahmen.dictKrUmleitung.Count
@@ -465,31 +469,31 @@ Public Class Form1
         'Daten aus Tabelle holen
         faktoren.ProviderName = "Torderel"
         faktoren.Beraternummer = thirdPartyProvidersImport.ListeMandantenAlle(index).Beraternummer
-        faktoren.MandantNummerAlt = thirdPartyProvidersImport.ListeMandantenAlle(index).Mandantennummer
+        faktoren.Mandant_Nummer_Alt = thirdPartyProvidersImport.ListeMandantenAlle(index).Mandantennummer
 
         'Neue Mandantennummer aus Tabelle
 
         For i = 0 To dgvBearbeiten.Rows.Count - 1
 
-            If faktoren.MandantNummerAlt = dgvBearbeiten.Rows(i).Cells(1).Value Then
-                faktoren.MandantNummerNeu = dgvBearbeiten.Rows(i).Cells(2).Value
+            If faktoren.Mandant_Nummer_Alt = dgvBearbeiten.Rows(i).Cells(1).Value Then
+                faktoren.Mandant_Nummer_Neu = dgvBearbeiten.Rows(i).Cells(2).Value
                 Exit For
             End If
 
         Next i
 
-        faktoren.WjBeginn = thirdPartyProvidersImport.ListeMandantenAlle(index).WjBeginn
-        faktoren.WjEnde = thirdPartyProvidersImport.ListeMandantenAlle(index).WjEnde
-        faktoren.NameMandant = thirdPartyProvidersImport.ListeMandantenAlle(index).Name1
+        faktoren.Wj_Beginn = thirdPartyProvidersImport.ListeMandantenAlle(index).WjBeginn
+        faktoren.Wj_Ende = thirdPartyProvidersImport.ListeMandantenAlle(index).WjEnde
+        faktoren.Mandant_Name = thirdPartyProvidersImport.ListeMandantenAlle(index).Name1
         faktoren.OpVerwaltung = 0
 
         'Extras
         'ALT
         faktoren.PeriodeVon = 1
         faktoren.PeriodeBis = 14
-        faktoren.Aufbereitung = CbxAufbereitung.SelectedIndex
-        faktoren.PathImport = thirdPartyProvidersImport.ListeMandantenAlle(index).PathOriginalFibu
-        faktoren.PathExportKonvertierung = TsTxtExportPath.Text
+        faktoren.Aufbereitung_Buchungssatz = CbxAufbereitung.SelectedIndex
+        faktoren.Path_Import = thirdPartyProvidersImport.ListeMandantenAlle(index).PathOriginalFibu
+        faktoren.Path_Export_Konvertierung = TsTxtExportPath.Text
         faktoren.PathAddisonDaten = parameterImport.PathAddisonDaten
 
         If EndeAutomatik = 0 Then
@@ -500,46 +504,46 @@ Public Class Form1
 
         'Einstellungen werden ausgelesen
 
-        faktoren.ChkMandant = ChkFibu.Checked
-        faktoren.ChkSachkonten = ChkFibu.Checked
-        faktoren.ChkDebitoren = ChkFibu.Checked
-        faktoren.ChkKreditoren = ChkFibu.Checked
-        faktoren.ChkBuchungen = ChkFibu.Checked
+        faktoren.Chk_Mandant = ChkFibu.Checked
+        faktoren.Chk_Sachkonten = ChkFibu.Checked
+        faktoren.Chk_Debitoren = ChkFibu.Checked
+        faktoren.Chk_Kreditoren = ChkFibu.Checked
+        faktoren.Chk_Buchungen = ChkFibu.Checked
 
         ' A full bookkeeping run always includes balance lists. The check box handlers keep
         ' exactly one of ChkFibu and ChkSaldenlisten checked, so the Else branch is the
         ' balance-lists-only case.
         If ChkFibu.Checked Then
-            faktoren.ChkSaldenlisten = ChkFibu.Checked
+            faktoren.Chk_Saldenlisten = ChkFibu.Checked
         Else
-            faktoren.ChkSaldenlisten = ChkSaldenlisten.Checked
+            faktoren.Chk_Saldenlisten = ChkSaldenlisten.Checked
         End If
 
-        faktoren.ChkOpListen = ChkFibu.Checked
+        faktoren.Chk_OpListen = ChkFibu.Checked
 
 
-        faktoren.ChkAnlag = ChkAnlag.Checked
+        faktoren.Chk_Anlagenbuchhaltung = ChkAnlag.Checked
 
         'Feld SKR TAbelle
-        faktoren.SkrAlt = thirdPartyProvidersImport.ListeMandantenAlle(index).SKR * 1
-        faktoren.AltLaengeSachkonten = thirdPartyProvidersImport.ListeMandantenAlle(index).LaengeSachkonten
+        faktoren.Skr_Alt = thirdPartyProvidersImport.ListeMandantenAlle(index).SKR * 1
+        faktoren.Alt_Skr_Laenge_Sachkonten = thirdPartyProvidersImport.ListeMandantenAlle(index).LaengeSachkonten
         ' Personal accounts are one digit longer than general ledger accounts, e.g. 4 gives 5.
-        faktoren.AltLaengePersonenkonten = faktoren.AltLaengeSachkonten + 1
+        faktoren.Alt_Skr_Laenge_Personenkonten = faktoren.Alt_Skr_Laenge_Sachkonten + 1
 
         'Multiplikator bei SV Konten und FIS
-        If faktoren.AltLaengeSachkonten = 4 Then
+        If faktoren.Alt_Skr_Laenge_Sachkonten = 4 Then
             tmpMult = 1
-        ElseIf faktoren.AltLaengeSachkonten = 5 Then
+        ElseIf faktoren.Alt_Skr_Laenge_Sachkonten = 5 Then
             tmpMult = 10
-        ElseIf faktoren.AltLaengeSachkonten = 6 Then
+        ElseIf faktoren.Alt_Skr_Laenge_Sachkonten = 6 Then
             tmpMult = 100
-        ElseIf faktoren.AltLaengeSachkonten = 7 Then
+        ElseIf faktoren.Alt_Skr_Laenge_Sachkonten = 7 Then
             tmpMult = 1000
-        ElseIf faktoren.AltLaengeSachkonten = 8 Then
+        ElseIf faktoren.Alt_Skr_Laenge_Sachkonten = 8 Then
             tmpMult = 10000
-        ElseIf faktoren.AltLaengeSachkonten = 9 Then
+        ElseIf faktoren.Alt_Skr_Laenge_Sachkonten = 9 Then
             tmpMult = 100000
-        ElseIf faktoren.AltLaengeSachkonten = 10 Then
+        ElseIf faktoren.Alt_Skr_Laenge_Sachkonten = 10 Then
             tmpMult = 1000000
         End If
 
@@ -549,14 +553,14 @@ Public Class Form1
 
             ' The first table row whose Skr matches wins. With no match, all AltSkr values keep
             ' their defaults.
-            If faktoren.SkrAlt = parameterImport.ListeKontenrahmen(i).Skr Then
+            If faktoren.Skr_Alt = parameterImport.ListeKontenrahmen(i).Skr Then
 
-                faktoren.AltSkrSvSach = parameterImport.ListeKontenrahmen(i).AltSvSachkonten1 * tmpMult
-                faktoren.AltSkrSvDeb = parameterImport.ListeKontenrahmen(i).AltSvDebitoren * tmpMult
-                faktoren.AltSkrSvKred = parameterImport.ListeKontenrahmen(i).AltSvKreditoren * tmpMult
-                faktoren.AltSkrSvSach2 = parameterImport.ListeKontenrahmen(i).AltSvSachkonten2 * tmpMult
-                faktoren.AltSkrSvDeb2 = parameterImport.ListeKontenrahmen(i).AltSvDebitoren2 * tmpMult
-                faktoren.AltSkrSvKred2 = parameterImport.ListeKontenrahmen(i).AltSvKreditoren2 * tmpMult
+                faktoren.Alt_Skr_Sv_Sach = parameterImport.ListeKontenrahmen(i).AltSvSachkonten1 * tmpMult
+                faktoren.Alt_Skr_Sv_Deb = parameterImport.ListeKontenrahmen(i).AltSvDebitoren * tmpMult
+                faktoren.Alt_Skr_Sv_Kred = parameterImport.ListeKontenrahmen(i).AltSvKreditoren * tmpMult
+                faktoren.Alt_Skr_Sv_Sach2 = parameterImport.ListeKontenrahmen(i).AltSvSachkonten2 * tmpMult
+                faktoren.Alt_Skr_Sv_Deb2 = parameterImport.ListeKontenrahmen(i).AltSvDebitoren2 * tmpMult
+                faktoren.Alt_Skr_Sv_Kred2 = parameterImport.ListeKontenrahmen(i).AltSvKreditoren2 * tmpMult
 
                 Exit For
             End If
@@ -565,45 +569,46 @@ Public Class Form1
 
         'Neuer SKR:
 
-        faktoren.SkrNeu = thirdPartyProvidersImport.ListeMandantenAlle(index).SKR * 1
-        faktoren.NeuLaengeSachkonten = thirdPartyProvidersImport.ListeMandantenAlle(index).LaengeSachkonten
-        faktoren.NeuLaengePersonenkonten = faktoren.NeuLaengeSachkonten + 1
+        faktoren.Skr_Neu = thirdPartyProvidersImport.ListeMandantenAlle(index).SKR * 1
+        faktoren.Skr_TdConv = faktoren.Skr_Neu
+        faktoren.Neu_Skr_Laenge_Sachkonten = thirdPartyProvidersImport.ListeMandantenAlle(index).LaengeSachkonten
+        faktoren.Neu_Skr_Laenge_Personenkonten = faktoren.Neu_Skr_Laenge_Sachkonten + 1
 
         'Neu Kontenrahmen Daten aus Kontenrahmentabelle
         For i = 0 To parameterImport.ListeKontenrahmen.Count - 1
 
-            If faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).Skr Then
-                faktoren.NeuSkrSvSach = parameterImport.ListeKontenrahmen(i).SvSachkonten * tmpMult
-                faktoren.NeuSkrSvDeb = parameterImport.ListeKontenrahmen(i).SvDebitoren * tmpMult
-                faktoren.NeuSkrSvKred = parameterImport.ListeKontenrahmen(i).SvKreditoren * tmpMult
-                faktoren.NeuSkrVerrechnungsKonto = parameterImport.ListeKontenrahmen(i).Verrechnungskonto * tmpMult
-                faktoren.NeuVonSachkonten = parameterImport.ListeKontenrahmen(i).SachktoVon * tmpMult
-                faktoren.NeuBisSachkonten = parameterImport.ListeKontenrahmen(i).SachktoBis * tmpMult
-                faktoren.NeuVonDebitoren = parameterImport.ListeKontenrahmen(i).DebitorVon * tmpMult
-                faktoren.NeuBisDebitoren = parameterImport.ListeKontenrahmen(i).DebitorBis * tmpMult
-                faktoren.NeuVonKreditoren = parameterImport.ListeKontenrahmen(i).KreditorVon * tmpMult
-                faktoren.NeuBisKreditoren = parameterImport.ListeKontenrahmen(i).KreditorBis * tmpMult
+            If faktoren.Skr_Neu = parameterImport.ListeKontenrahmen(i).Skr Then
+                faktoren.Neu_Skr_Sv_Sach = parameterImport.ListeKontenrahmen(i).SvSachkonten * tmpMult
+                faktoren.Neu_Skr_Sv_Deb = parameterImport.ListeKontenrahmen(i).SvDebitoren * tmpMult
+                faktoren.Neu_Skr_Sv_Kred = parameterImport.ListeKontenrahmen(i).SvKreditoren * tmpMult
+                faktoren.Neu_Skr_VerrechnungsKonto = parameterImport.ListeKontenrahmen(i).Verrechnungskonto * tmpMult
+                faktoren.Neu_Skr_Von_Sachkonten = parameterImport.ListeKontenrahmen(i).SachktoVon * tmpMult
+                faktoren.Neu_Skr_Bis_Sachkonten = parameterImport.ListeKontenrahmen(i).SachktoBis * tmpMult
+                faktoren.Neu_Skr_Von_Debitoren = parameterImport.ListeKontenrahmen(i).DebitorVon * tmpMult
+                faktoren.Neu_Skr_Bis_Debitoren = parameterImport.ListeKontenrahmen(i).DebitorBis * tmpMult
+                faktoren.Neu_Skr_Von_Kreditoren = parameterImport.ListeKontenrahmen(i).KreditorVon * tmpMult
+                faktoren.Neu_Skr_Bis_Kreditoren = parameterImport.ListeKontenrahmen(i).KreditorBis * tmpMult
 
-                faktoren.NeuSkrVerrechnungOpDebitoren = parameterImport.ListeKontenrahmen(i).OpDebitoren * tmpMult
-                faktoren.NeuSkrVerrechnungOpKreditoren = parameterImport.ListeKontenrahmen(i).OpKreditoren * tmpMult
-                faktoren.NeuSkrVerrechnungOpSachkonten = parameterImport.ListeKontenrahmen(i).OpSachkonten * tmpMult
+                faktoren.Neu_Skr_Verrechnung_Op_Debitoren = parameterImport.ListeKontenrahmen(i).OpDebitoren * tmpMult
+                faktoren.Neu_Skr_Verrechnung_Op_Kreditoren = parameterImport.ListeKontenrahmen(i).OpKreditoren * tmpMult
+                faktoren.Neu_Skr_Verrechnung_Op_Sachkonten = parameterImport.ListeKontenrahmen(i).OpSachkonten * tmpMult
 
-                faktoren.NeuSkrDiffSachkonten = parameterImport.ListeKontenrahmen(i).DifferenzenSachkonto * tmpMult
-                faktoren.NeuSkrDiffDebitoren = parameterImport.ListeKontenrahmen(i).DifferenzenDebitorenkonto * tmpMult
-                faktoren.NeuSkrDiffKreditoren = parameterImport.ListeKontenrahmen(i).DifferenzenKreditorenkonto * tmpMult
+                faktoren.Neu_Skr_Differenz_Sachkonten = parameterImport.ListeKontenrahmen(i).DifferenzenSachkonto * tmpMult
+                faktoren.Neu_Skr_Differenz_Debitoren = parameterImport.ListeKontenrahmen(i).DifferenzenDebitorenkonto * tmpMult
+                faktoren.Neu_Skr_Differenz_Kreditoren = parameterImport.ListeKontenrahmen(i).DifferenzenKreditorenkonto * tmpMult
 
-                If faktoren.NeuLaengeSachkonten = 5 Then
-                    faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).SkrLaenge5
-                ElseIf faktoren.NeuLaengeSachkonten = 6 Then
-                    faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).SkrLaenge6
-                ElseIf faktoren.NeuLaengeSachkonten = 7 Then
-                    faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).SkrLaenge7
-                ElseIf faktoren.NeuLaengeSachkonten = 8 Then
-                    faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).SkrLaenge8
-                ElseIf faktoren.NeuLaengeSachkonten = 9 Then
-                    faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).SkrLaenge9
-                ElseIf faktoren.NeuLaengeSachkonten = 10 Then
-                    faktoren.SkrNeu = parameterImport.ListeKontenrahmen(i).SkrLaenge10
+                If faktoren.Neu_Skr_Laenge_Sachkonten = 5 Then
+                    faktoren.Skr_TdConv = parameterImport.ListeKontenrahmen(i).SkrLaenge5
+                ElseIf faktoren.Neu_Skr_Laenge_Sachkonten = 6 Then
+                    faktoren.Skr_TdConv = parameterImport.ListeKontenrahmen(i).SkrLaenge6
+                ElseIf faktoren.Neu_Skr_Laenge_Sachkonten = 7 Then
+                    faktoren.Skr_TdConv = parameterImport.ListeKontenrahmen(i).SkrLaenge7
+                ElseIf faktoren.Neu_Skr_Laenge_Sachkonten = 8 Then
+                    faktoren.Skr_TdConv = parameterImport.ListeKontenrahmen(i).SkrLaenge8
+                ElseIf faktoren.Neu_Skr_Laenge_Sachkonten = 9 Then
+                    faktoren.Skr_TdConv = parameterImport.ListeKontenrahmen(i).SkrLaenge9
+                ElseIf faktoren.Neu_Skr_Laenge_Sachkonten = 10 Then
+                    faktoren.Skr_TdConv = parameterImport.ListeKontenrahmen(i).SkrLaenge10
                 End If
 
                 Exit For
@@ -611,18 +616,18 @@ Public Class Form1
             End If
         Next i
 
-        faktoren.MultiplikatorSachkonten = 1
-        faktoren.MultiplikatorPersonenkonten = 1
+        faktoren.Multiplikator_Sachkonten = 1
+        faktoren.Multiplikator_Personenkonten = 1
 
 
-        faktoren.FreieFelderUebernehmen = CbxFreieFelderJN.SelectedIndex
+        faktoren.FreieFelderUebernehmen = (CbxFreieFelderJN.SelectedIndex = 0)
         ' The index is passed on as is: 0 copies documents, 1 moves them.
         faktoren.DokumenteBewegen = cbxDokumenteBewegen.SelectedIndex
 
-        faktoren.SkipGrundBuchungen = parameterImport.SkipBuchungen
-        faktoren.SkipGrundSusaSachkonten = parameterImport.SkipSaldenlisteSachkonten
+        faktoren.SkipKonten_Buchungen = parameterImport.SkipBuchungen
+        faktoren.SkipKonten_SusaSachkonten = parameterImport.SkipSaldenlisteSachkonten
 
-        faktoren.SkipkontenStandard = False
+        faktoren.SkipKonten_Standard = False
 
 
     End Sub
@@ -679,7 +684,7 @@ Public Class Form1
 
     Private Sub ImportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ImportToolStripMenuItem.Click
         Try
-            Process.Start("explorer.exe", parameterImport.PathImport)
+            Process.Start("explorer.exe", parameterImport.ArchivKonverter_PathImport)
         Catch ex As Exception
             MessageBox.Show("Ordner Importe nicht gefunden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -687,7 +692,7 @@ Public Class Form1
     End Sub
     Private Sub ExportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportToolStripMenuItem.Click
         Try
-            Process.Start("explorer.exe", parameterImport.PathExportKonvertierung)
+            Process.Start("explorer.exe", parameterImport.ArchivKonverter_PathExport)
         Catch ex As Exception
             MessageBox.Show("Ordner Exporte nicht gefunden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -726,7 +731,7 @@ Public Class Form1
 
     Private Sub FolderImportToolStripButton_Click(sender As Object, e As EventArgs) Handles FolderImportToolStripButton.Click
         Try
-            Process.Start("explorer.exe", parameterImport.PathImport)
+            Process.Start("explorer.exe", parameterImport.ArchivKonverter_PathImport)
         Catch ex As Exception
             MessageBox.Show("Ordner Importe nicht gefunden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -735,7 +740,7 @@ Public Class Form1
     Private Sub FolderExportToolStripButton_Click(sender As Object, e As EventArgs) Handles FolderExportToolStripButton.Click
 
         Try
-            Process.Start("explorer.exe", parameterImport.PathExportKonvertierung)
+            Process.Start("explorer.exe", parameterImport.ArchivKonverter_PathExport)
         Catch ex As Exception
             MessageBox.Show("Ordner Exporte nicht gefunden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -752,7 +757,7 @@ Public Class Form1
 
         If Not Directory.Exists(TsTxtImportPath.Text) Then
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Importpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            TsTxtImportPath.Text = parameterImport.PathImport
+            TsTxtImportPath.Text = parameterImport.ArchivKonverter_PathImport
             TsTxtImportPath.TextBox.[Select]()
             TsTxtImportPath.SelectAll()
         End If
@@ -765,7 +770,7 @@ Public Class Form1
 
         If Not Directory.Exists(TsTxtExportPath.Text) Then
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Exportpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            TsTxtExportPath.Text = parameterImport.PathExportKonvertierung
+            TsTxtExportPath.Text = parameterImport.ArchivKonverter_PathExport
             TsTxtExportPath.TextBox.[Select]()
             TsTxtExportPath.SelectAll()
         End If

@@ -1322,7 +1322,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 }
 
-                if (!string.IsNullOrEmpty(Pfad_Sachkontovz_txt))
+                if (!string.IsNullOrEmpty(Pfad_Debitorvz_txt))
                 {
                     //Direkt mit den Daten füllen
 
@@ -1366,7 +1366,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
 
-            if (!string.IsNullOrEmpty(Pfad_Sachkontovz_txt)) //SaldenlisteDebitoren
+            if (!string.IsNullOrEmpty(Pfad_Debitorvz_txt)) //SaldenlisteDebitoren
             {
                 //Direkt mit den Daten füllen
 

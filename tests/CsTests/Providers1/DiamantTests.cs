@@ -15,7 +15,9 @@ public class DiamantTests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        Assert.True(false, string.Join("\n", System.Linq.Enumerable.Select(b, x => string.Join(";", x))));
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        EnthaeltBuchung(b, "1200", "Saldovortrag 2", "1000", "9000");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }

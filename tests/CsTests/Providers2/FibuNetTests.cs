@@ -22,4 +22,14 @@ public class FibuNetTests : Providers2Lauf
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }
+
+    /// <summary>A client without customers exports no debitorvz.txt; its ledger balances are still read.</summary>
+    [Fact]
+    public void FibuNet_OhneDebitorenSaldenliste()
+    {
+        Lauf("Fibu.Net", Daten("FibuNetOhneDebitoren"));
+
+        EnthaeltBuchung(Buchungen(), "1000", "K1", "119", "8400");
+        EnthaeltSaldo("1000", "119");
+    }
 }

@@ -1,4 +1,3 @@
-using System.Linq;
 using Xunit;
 
 /// <summary>Microsoft Dynamics BTR (UTF-8, no header rows): 02_Sachkonto, 04_Debitor, 06_Kreditor, 03_Sachposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
@@ -7,19 +6,20 @@ public class MicrosoftDynamicsBTRTests : Providers3Lauf
     [Fact]
     public void MicrosoftDynamicsBTR_NachAddison()
     {
-        var tpi = Lauf("MicrosoftDynamicsBTR", Daten("MicrosoftDynamicsBTR"));
+        Lauf("MicrosoftDynamicsBTR", Daten("MicrosoftDynamicsBTR"));
 
         Assert.Equal("BTR Muster GmbH", mandant.Name1);
         string[] import = Ausgabe("Addisonimport.csv");
-        Assert.True(false, "DBG\n" + string.Join("\n", import) + "\n" + string.Join("\n", tpi.ListeSaldenSachkonten.Select(s => s.KONTO + " " + s.EndSaldo)));
         Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
         Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
         EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
-        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "10001");
         EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
         EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        Assert.Equal(4, b.Length);
         EnthaeltSaldo("1200", "1119");
+        EnthaeltSaldo("8400", "-119");
     }
 }

@@ -1,0 +1,20 @@
+using Xunit;
+
+/// <summary>eGECKO: sachkonto, personenkonto, fibukontierung and kontoblattgeschaeftsjahr .csv (index.xml names the columns and gives the fiscal year of FibuKontierung.csv); person accounts get the prefix digit of the form.</summary>
+public class EgeckoTests : ProviderLauf
+{
+    [Fact]
+    public void Egecko_NachAddison()
+    {
+        Lauf("eGECKO", "Egecko");
+
+        Assert.Equal("eGECKO Maschinenbau GmbH", mandant.Name1);
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";110001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";770001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        Assert.True(false, string.Join("\n", System.Linq.Enumerable.Select(b, x => string.Join(";", x))));
+    }
+}

@@ -1,0 +1,25 @@
+using Xunit;
+
+/// <summary>Microsoft Dynamics CHE (UTF-8, no header rows): fibukonto, debitor, kreditor, fibuposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
+public class MicrosoftDynamicsCHETests : Providers3Lauf
+{
+    [Fact]
+    public void MicrosoftDynamicsCHE_NachAddison()
+    {
+        Lauf("MicrosoftDynamicsCHE", Daten("MicrosoftDynamicsCHE"));
+
+        Assert.Equal("CHE Muster AG", mandant.Name1);
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "10001");
+        EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        Assert.Equal(4, b.Length);
+        EnthaeltSaldo("1200", "1119");
+        EnthaeltSaldo("8400", "-119");
+    }
+}
