@@ -603,7 +603,10 @@ public class Buchung
                 // first one.
                 if (!System.IO.File.Exists(System.IO.Path.Combine(text, fileName)))
                 {
-                    FileSystem.CopyFile(System.IO.Path.Combine(text2, fileName), System.IO.Path.Combine(text, fileName), overwrite: true);
+                    if (faktoren.DokumenteBewegen == 1)
+                        FileSystem.MoveFile(System.IO.Path.Combine(text2, fileName), System.IO.Path.Combine(text, fileName), overwrite: true);
+                    else
+                        FileSystem.CopyFile(System.IO.Path.Combine(text2, fileName), System.IO.Path.Combine(text, fileName), overwrite: true);
                 }
             }
             catch (Exception)

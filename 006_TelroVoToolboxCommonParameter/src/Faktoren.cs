@@ -87,6 +87,10 @@ public class Faktoren
     public int Dokumente_Filesystem { get; set; }
     public int Dokumente_SBA { get; set; }
     public bool Dokumente_Aufbereiten { get; set; }
+    /// <summary>
+    /// 0 copies the original receipts into the export, 1 moves them.
+    /// </summary>
+    public int DokumenteBewegen { get; set; }
     public bool Fixierung { get; set; }
     public bool FreieFelderUebernehmen { get; set; }
     public string Ff1 { get; set; } = String.Empty;

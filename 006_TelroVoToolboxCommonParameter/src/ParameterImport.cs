@@ -47,6 +47,10 @@ namespace TelroVo.Toolbox.Common.Parameter
         // Einstellungen und Lizenz aus <Arbeitsverzeichnis>\Config (Einstellungen*.ini, Lizenz.tko)
         public List<string> ListeEinstellungen = new List<string>();
         public int Dokumentenablage { get; set; }
+        public int Aufbereitung { get; set; }
+        public int DokumenteBewegen { get; set; }
+        public bool SkipBuchungen { get; set; }
+        public bool SkipSaldenlisteSachkonten { get; set; }
         public bool PruefMandantImport { get; set; }
         public bool PruefMandantExport { get; set; }
         public string LizenzKundenNummer { get; set; } = string.Empty;
@@ -64,6 +68,11 @@ namespace TelroVo.Toolbox.Common.Parameter
         /// later reads go through Convert.ToString, which turns null into an empty string.
         /// </summary>
         private object PathInstallation = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\ADDISON\\Setup\\Destinations", "ZMIS", "");
+
+        /// <summary>
+        /// The data folder of the host that SetUmgebung found (empty when none was found).
+        /// </summary>
+        public string PathAddisonDaten => Convert.ToString(PathInstallation);
 
         public ParameterImport()
         {
@@ -132,6 +141,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     {
 
                         case "archivkonverter.exe":
+                        case "archivdvdkonverter.exe":
                             PathExportStandard = Path.Combine(Convert.ToString(PathInstallation), "Daten", "DesktopToolbox", "ArchivKonverter");
                             break;
                         case "datenkonverter.exe":
@@ -324,6 +334,16 @@ namespace TelroVo.Toolbox.Common.Parameter
             {
                 Dokumentenablage = Convert.ToInt32(ListeEinstellungen[4]);
             }
+            if (ListeEinstellungen.Count > 5)
+            {
+                Aufbereitung = Convert.ToInt32(ListeEinstellungen[1]);
+                DokumenteBewegen = Convert.ToInt32(ListeEinstellungen[5]);
+            }
+            if (ListeEinstellungen.Count > 11)
+            {
+                SkipBuchungen = Convert.ToBoolean(ListeEinstellungen[10]);
+                SkipSaldenlisteSachkonten = Convert.ToBoolean(ListeEinstellungen[11]);
+            }
             if (ListeEinstellungen.Count > 15)
             {
                 PruefMandantImport = Convert.ToBoolean(ListeEinstellungen[14]);
@@ -351,6 +371,7 @@ namespace TelroVo.Toolbox.Common.Parameter
             {
 
                 case "archivkonverter.exe":
+                case "archivdvdkonverter.exe":
                     PathExportStandard = Path.Combine(Convert.ToString(PathInstallation), "Daten", "DesktopToolbox", "ArchivKonverter");
                     break;
                 case "datenkonverter.exe":

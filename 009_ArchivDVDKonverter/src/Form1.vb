@@ -326,8 +326,24 @@ Public Class Form1
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Loads the account redirection of the client-year into kontenrahmen: the file named in its
+    ''' row of the editable list (Path_Umleitung, a file name in Config\KrUmleitung or a full path),
+    ''' else the standard table of its old and new chart.
+    ''' </summary>
     Private Sub KrUmleitungEinlesen(index As Integer)
+        Dim archiv As ArchivDVD = thirdPartyProvidersImport.ListeMandantenAlleBearbeiten(index)
 
+        If String.IsNullOrEmpty(archiv.Path_Umleitung) Then
+            kontenrahmen.Get_KrUmleitung(parameterImport, archiv.Skr_Alt, archiv.Skr_Neu_Basis,
+                                         archiv.Laenge_Sachkonten_Alt, archiv.Laenge_Sachkonten_Neu,
+                                         "", "", False)
+        Else
+            Dim datei As String = Path.Combine(Directory.GetCurrentDirectory(), "Config", "KrUmleitung", archiv.Path_Umleitung)
+            kontenrahmen.Get_KrUmleitung(parameterImport, archiv.Skr_Alt, archiv.Skr_Neu_Basis,
+                                         archiv.Laenge_Sachkonten_Alt, archiv.Laenge_Sachkonten_Neu,
+                                         Path.GetDirectoryName(datei), Path.GetFileName(datei), True)
+        End If
     End Sub
 
     Private Sub Aufbereiten()
@@ -618,6 +634,7 @@ Public Class Form1
 
         faktoren.Multiplikator_Sachkonten = 1
         faktoren.Multiplikator_Personenkonten = 1
+        faktoren.Multiplikator_Personenkonten_VorPraefix = faktoren.Multiplikator_Personenkonten
 
 
         faktoren.FreieFelderUebernehmen = (CbxFreieFelderJN.SelectedIndex = 0)

@@ -46,6 +46,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             AgendaImport agendaImport = new AgendaImport();
             StatusBarValues statusBar = StatusBar();
             agendaImport.FaktorenImportieren(new List<Faktoren>() { faktoren });
+            KontenUebergeben(kontenrahmen_Alt, agendaImport.krUmleitungImport, agendaImport.skipKontenImport);
 
             if (faktoren.Chk_Debitoren) { agendaImport.DebitorenEinlesen(statusBar); }
             if (faktoren.Chk_Kreditoren) { agendaImport.KreditorenEinlesen(statusBar); }

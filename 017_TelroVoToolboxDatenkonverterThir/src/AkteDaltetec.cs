@@ -40,6 +40,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             AkteDALTETECImport akteImport = new AkteDALTETECImport();
             akteImport.FaktorenImportieren(new List<Faktoren>() { faktoren });
+            KontenUebergeben(kontenrahmen_Alt, akteImport.krUmleitungImport, akteImport.skipKontenImport);
             akteImport.OrdnerAuslesen(StatusBar());
 
             ListenUebernehmen(thirdPartyProvidersImport, akteImport.ListeStammSachkonten, akteImport.ListeStammUnterkonten,

@@ -30,6 +30,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             BeosImport beosImport = new BeosImport();
             beosImport.FaktorenImportieren(new List<Faktoren>() { faktoren });
+            KontenUebergeben(kontenrahmen_Alt, beosImport.krUmleitungImport, beosImport.skipKontenImport);
             beosImport.OrdnerAuslesen(StatusBar());
 
             ListenUebernehmen(thirdPartyProvidersImport, beosImport.ListeStammSachkonten, beosImport.ListeStammUnterkonten,

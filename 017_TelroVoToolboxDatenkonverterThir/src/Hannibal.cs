@@ -34,6 +34,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             HannibalImport hannibalImport = new HannibalImport();
             hannibalImport.FaktorenImportieren(new List<Faktoren>() { faktoren });
+            KontenUebergeben(kontenrahmen_Alt, hannibalImport.krUmleitungImport, hannibalImport.skipKontenImport);
             hannibalImport.OrdnerAuslesen(StatusBar());
 
             ListenUebernehmen(thirdPartyProvidersImport, hannibalImport.ListeStammSachkonten, hannibalImport.ListeStammUnterkonten,

@@ -266,14 +266,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
 
                 // With one booking file, the year is its name without "Buchungen" and ".txt", so
-                // "Buchungen2020.txt" gives "2020". Replace is case-sensitive, so
-                // "buchungen2020.txt" leaves a non-numeric rest and Jahr is cleared. With no
+                // "Buchungen2020.txt" and "buchungen2020.txt" give "2020". A non-numeric rest
+                // clears Jahr. With no
                 // booking file, indexing [0] throws, the empty catch swallows it and Jahr keeps
                 // the record's default.
                 try
                 {
                     FremdanbieterInfosFile = new FileInfo(Directory.EnumerateFiles(PathZeitraum, "buchungen*.txt".ToLower(), SearchOption.AllDirectories).ToList()[0]);
-                    Mandantenstammdaten.Jahr = FremdanbieterInfosFile.Name.Replace("Buchungen", string.Empty).Replace(".txt", string.Empty);
+                    Mandantenstammdaten.Jahr = FremdanbieterInfosFile.Name.ToLower().Replace("buchungen", string.Empty).Replace(".txt", string.Empty);
                     if (!long.TryParse(Mandantenstammdaten.Jahr, out long LongVersuch))
                     {
                         Mandantenstammdaten.Jahr = string.Empty;

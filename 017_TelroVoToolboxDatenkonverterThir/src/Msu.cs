@@ -417,12 +417,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 try
                 {
-                    // Year from the journal name: the replacements are case-sensitive, so
-                    // Journal2021.txt yields "2021", whereas a name whose remainder is not an
+                    // Year from the journal name: Journal2021.txt and journal2021.txt yield
+                    // "2021", whereas a name whose remainder is not an
                     // integer leaves Jahr empty. Any exception, such as index 0 failing when no
                     // journal exists, is swallowed and Jahr stays as it was.
                     fileinfo = new FileInfo((new List<string>(Directory.EnumerateFiles(PathZeitraum, "journal*.txt".ToLower(), SearchOption.AllDirectories))[0]));
-                    mand.Jahr = fileinfo.Name.Replace("Journal", string.Empty).Replace(".txt", string.Empty);
+                    mand.Jahr = fileinfo.Name.ToLower().Replace("journal", string.Empty).Replace(".txt", string.Empty);
                     long result_jahr;
                     if (!long.TryParse(mand.Jahr, out result_jahr))
                     {

@@ -1723,6 +1723,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // The year movement is debit minus credit, rounded to cents, so 1000.5 minus
                     // 400.25 gives 600.25.
                     salden.JahrBewegung = Math.Round((salden.JvkzSoll - salden.JvkZHaben), 2);
+                    salden.EndSaldo = Math.Round((salden.SaldoJahrSoll - salden.SaldoJahrHaben), 2);
 
                     // The type comes from the old number times Multiplikator_Sachkonten, not from
                     // the mapped KONTO. Below the first debitor number it is a Sachkonto; above

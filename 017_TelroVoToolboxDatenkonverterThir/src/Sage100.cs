@@ -33,6 +33,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             Sage100Import sage100Import = new Sage100Import();
             sage100Import.FaktorenImportieren(new List<Faktoren>() { faktoren });
+            KontenUebergeben(kontenrahmen_Alt, sage100Import.krUmleitungImport, sage100Import.skipKontenImport);
             sage100Import.OrdnerAuslesen(StatusBar());
 
             ListenUebernehmen(thirdPartyProvidersImport, sage100Import.ListeStammSachkonten, sage100Import.ListeStammUnterkonten,

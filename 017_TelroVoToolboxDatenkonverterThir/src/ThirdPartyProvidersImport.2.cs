@@ -797,6 +797,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "unit4coda"
 
                 case "unit4coda":
+                case "Unit4Coda":
 
                     Unit4Coda unit4Coda = new Unit4Coda();
                     unit4Coda.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);

@@ -121,6 +121,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
         /// <summary>
+        /// The importers redirect and skip accounts through their own KrUmleitungImport and
+        /// SkipKontenImport; they get the redirects and skip accounts loaded into the old chart.
+        /// </summary>
+        protected static void KontenUebergeben(Kontenrahmen kontenrahmen_Alt, KrUmleitungImport krUmleitungImport, SkipKontenImport skipKontenImport)
+        {
+            krUmleitungImport.dictUmleitung = new Dictionary<string, string>(kontenrahmen_Alt.dictKrUmleitung);
+            skipKontenImport.ListeSkipkonten = kontenrahmen_Alt.dictSkipkonten.Keys.ToList();
+        }
+
+        /// <summary>
         /// Appends an importer's result lists to the lists that Dateien_Erstellen_NEU writes.
         /// </summary>
         protected static void ListenUebernehmen(ThirdPartyProvidersImport thirdPartyProvidersImport, List<Sachkonto> sachkonten, List<Unterkonto> unterkonten,

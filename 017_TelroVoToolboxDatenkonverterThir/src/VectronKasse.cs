@@ -584,7 +584,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         // The latest first-of-month also has the largest year, so month and year
                         // below describe the same month.
-                        mandant.WjEndeMonat = Convert.ToString((dateTimes.Max(d => d).Month));
+                        mandant.WjEndeMonat = dateTimes.Max(d => d).Month.ToString("00");
                         mandant.WjEndeJahr = Convert.ToString((dateTimes.Max(d => d.Year)));
                         // The last day comes from DaysInMonth. A latest month of 2 in a leap year
                         // gives 29, and month 4 gives 30.
@@ -593,7 +593,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Convert.ToInt32(mandant.WjEndeMonat)).ToString();
 
 
-                        // Parts are joined without zero padding, so month 3 gives "31.3." followed
+                        // The month is zero padded, so month 3 gives "31.03." followed
                         // by the year.
                         mandant.WjEnde = mandant.WjEndeTag + "." +
                             mandant.WjEndeMonat + "." +

@@ -15,6 +15,9 @@ public class EgeckoTests : ProviderLauf
         Assert.Contains(import, z => z.Contains(";110001;") && z.Contains("Kunde Müller"));
         Assert.Contains(import, z => z.Contains(";770001;") && z.Contains("Lieferant Beispiel"));
         string[][] b = Buchungen();
-        Assert.True(false, string.Join("\n", System.Linq.Enumerable.Select(b, x => string.Join(";", x))));
+        EnthaeltBuchung(b, "110001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
+        EnthaeltBuchung(b, "770001", "ER7", "-50", "1590");
+        EnthaeltBuchung(b, "1200", "", "1000", "9000");
     }
 }

@@ -34,7 +34,7 @@ public abstract class ProviderLauf : IDisposable
         try { Directory.Delete(Arbeit, true); } catch (IOException) { }
     }
 
-    protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel, int laengeSach = 4, int laengePersonen = 5)
+    protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel)
     {
         string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers1", beispiel);
         foreach (string datei in Directory.GetFiles(quelle, "*", SearchOption.AllDirectories))
@@ -49,7 +49,8 @@ public abstract class ProviderLauf : IDisposable
         {
             tpi.MandantenDaten(uiName, Import, faktoren);
             mandant = tpi.ListeStammMandanten.Single();
-            // A provider that the list holds only under Statics.IsVorabstand gives no flags: no prefix, no open items.
+            // The form applies the chosen provider's flags; one that the list holds only under
+            // Statics.IsVorabstand gives none here (no prefix, no open items).
             IThirdPartyProvider provider = tpi.SetControls(uiName);
 
             faktoren.ProviderName = uiName;
@@ -61,8 +62,8 @@ public abstract class ProviderLauf : IDisposable
             faktoren.Mandant_Name = mandant.Name1;
             faktoren.Wj_Beginn = string.IsNullOrEmpty(mandant.WjBeginn) ? "01.01.2024" : mandant.WjBeginn;
             faktoren.Wj_Ende = string.IsNullOrEmpty(mandant.WjEnde) ? "31.12.2024" : mandant.WjEnde;
-            faktoren.Alt_Skr_Laenge_Sachkonten = laengeSach;
-            faktoren.Alt_Skr_Laenge_Personenkonten = laengePersonen;
+            faktoren.Alt_Skr_Laenge_Sachkonten = 4;
+            faktoren.Alt_Skr_Laenge_Personenkonten = 5;
             faktoren.Neu_Skr_Laenge_Sachkonten = 4;
             faktoren.Neu_Skr_Laenge_Personenkonten = 5;
             faktoren.Multiplikator_Sachkonten = 1;

@@ -36,10 +36,19 @@ namespace CsTests.Saldenabgleich
 
         public void Dispose()
         {
-            Registry.SetValue(Schluessel, "ZMISDATA", _altZmisdata ?? "");
-            Registry.SetValue(Schluessel, "WACDATEN", _altWacdaten ?? "");
+            Zuruecksetzen("ZMISDATA", _altZmisdata);
+            Zuruecksetzen("WACDATEN", _altWacdaten);
             Environment.SetEnvironmentVariable("ADDISON_DATEN", _altDaten);
             try { Directory.Delete(Pfad, true); } catch (IOException) { }
+        }
+
+        private static void Zuruecksetzen(string name, object alt)
+        {
+            if (alt != null)
+                Registry.SetValue(Schluessel, name, alt);
+            else
+                using (var key = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", true))
+                    key?.DeleteValue(name, false);
         }
     }
 

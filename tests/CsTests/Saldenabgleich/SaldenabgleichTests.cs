@@ -50,6 +50,7 @@ namespace CsTests.Saldenabgleich
                         Ablauf.Feld<Button>(dlg, "Btn_Uebernehmen").PerformClick();
                         return true;
                     });
+                ablauf.Schritt(() => Ablauf.Dialog<FormMandantSearch>() == null);
                 Klick(form, "bar_Btn_Search_Mandant");
                 Assert.Null(ablauf.Fehler);
             }
@@ -81,6 +82,7 @@ namespace CsTests.Saldenabgleich
                     oeffnen().PerformClick();
                     return true;
                 });
+                ablauf.Schritt(() => Ablauf.Dialog("DialogForm") == null);
                 Klick(form, "bar_Btn_Open_File");
                 Assert.Null(ablauf.Fehler);
             }
@@ -114,6 +116,38 @@ namespace CsTests.Saldenabgleich
                 Assert.Equal(new object[] { "01.01.2024 - 31.12.2024", "01.01.2023 - 31.12.2023" }, Ablauf.Feld<DevExpress.XtraEditors.Repository.RepositoryItemComboBox>(form, "repositoryItemComboBox_Jahr").Items);
                 Assert.Equal("01.01.2024 - 31.12.2024", Eingabe(form, "bar_Cbx_Jahr").EditValue);
                 Assert.True(Aktiv(form, "bar_Cbx_Jahr") && Aktiv(form, "bar_Btn_Open_File") && Aktiv(form, "bar_Btn_New"));
+                form.Close();
+            }
+        }
+
+        /// <summary>A double-click on a client's row takes that client, as Übernehmen does.</summary>
+        [Fact]
+        public void DoppelklickAufEinenMandanten()
+        {
+            using (var ordner = new Arbeitsordner())
+            using (var meldungen = new Meldungen())
+            using (var ablauf = new Ablauf())
+            {
+                var form = Starten();
+                ablauf.Schritt(() =>
+                {
+                    var dlg = Ablauf.Dialog<FormMandantSearch>();
+                    if (dlg == null)
+                        return false;
+                    var dgv = Ablauf.Alle(dlg).OfType<DataGridView>().Single();
+                    dgv.CurrentCell = dgv.Rows[1].Cells[1];
+                    var zelle = dgv.GetCellDisplayRectangle(1, 1, false);
+                    typeof(DataGridView).GetMethod("OnMouseDoubleClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
+                        .Invoke(dgv, new object[] { new MouseEventArgs(MouseButtons.Left, 2, zelle.X + 5, zelle.Y + 5, 0) });
+                    return true;
+                });
+                ablauf.Schritt(() => Ablauf.Dialog<FormMandantSearch>() == null);
+                Klick(form, "bar_Btn_Search_Mandant");
+
+                Assert.Null(ablauf.Fehler);
+                Assert.Empty(meldungen.Texte);
+                Assert.Equal("1002 |  Muster KG", Eingabe(form, "bar_Txt_Mandant").EditValue);
+                Assert.Equal("01.01.2024 - 31.12.2024", Eingabe(form, "bar_Cbx_Jahr").EditValue);
                 form.Close();
             }
         }

@@ -33,4 +33,24 @@ Public Class HannibalImportTests
             Assert.Equal({"01.01.2024", "1200", "1000", "9000"}, {2, 4, 9, 12}.Select(Function(i) buchungen(2)(i)))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The chart change and skip accounts the form loads into the old chart reach the importer:
+    ''' with KrWechselAktiv the redirect 4400 -> 8400 applies, postings on skip account 1200 are
+    ''' left out.
+    ''' </summary>
+    <Fact>
+    Public Sub Hannibal_Kontenumleitung_und_Skipkonten()
+        Using u As New VbImportUmwandlung("Hannibal"), m As New Meldungen
+            Dim faktoren As New Faktoren() With {.KrWechselAktiv = True}
+            Dim kontenrahmen As New Kontenrahmen()
+            kontenrahmen.dictKrUmleitung.Add("4400", "8400")
+            kontenrahmen.dictSkipkonten.Add("1200", 0)
+            u.Umwandeln("Hannibal", faktoren, kontenrahmen)
+            Assert.Empty(m.Texte)
+
+            Dim buchungen = u.Addisonimport(faktoren.Mandant_Nummer_Neu).Where(Function(z) z(0) = "B" AndAlso z(1) = "99999").ToArray()
+            Assert.Equal({"10000", "8400"}, buchungen.Select(Function(z) z(4)))
+        End Using
+    End Sub
 End Class

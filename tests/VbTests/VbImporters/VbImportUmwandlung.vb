@@ -32,7 +32,7 @@ Public Class VbImportUmwandlung
     ''' ledger and five-digit person accounts, no chart change, fiscal year 2024 unless the client
     ''' entry brings its own.
     ''' </summary>
-    Public Function Umwandeln(providerName As String, faktoren As Faktoren) As ThirdPartyProvidersImport
+    Public Function Umwandeln(providerName As String, faktoren As Faktoren, Optional kontenrahmen As Kontenrahmen = Nothing) As ThirdPartyProvidersImport
         Dim tpi As New ThirdPartyProvidersImport()
         tpi.MandantenDaten(providerName, Import, faktoren)
         Dim mandant As Mandantenstamm = tpi.ListeStammMandanten.Single()
@@ -80,7 +80,7 @@ Public Class VbImportUmwandlung
         faktoren.Chk_Saldenlisten = True
         faktoren.Chk_OpListen = True
 
-        Dim kontenrahmen As New Kontenrahmen()
+        If kontenrahmen Is Nothing Then kontenrahmen = New Kontenrahmen()
         tpi.Ordnerauslesen(faktoren, kontenrahmen, kontenrahmen)
         tpi.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
         Return tpi

@@ -265,7 +265,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     } // while OP
 
                     // Each account's COM object is released before moving on to the next one.
-                    Marshal.ReleaseComObject(objRwDebitorenKonto);
+                    if (Marshal.IsComObject(objRwDebitorenKonto)) Marshal.ReleaseComObject(objRwDebitorenKonto);
                     objRwDebitorenKonto = objRwDebitoren.GetNext;
 
                 } // while objRwDebitorenKonto

@@ -296,7 +296,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                     // Each account COM object is released before the next one is fetched, so
                     // references do not pile up over long account lists.
-                    Marshal.ReleaseComObject(objFibuKonto);
+                    if (Marshal.IsComObject(objFibuKonto)) Marshal.ReleaseComObject(objFibuKonto);
                     objFibuKonto = colKreditoren.GetNext;
                 }
             }

@@ -138,7 +138,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // Every skipped account must still be released and the cursor advanced
                             // before continue, otherwise the loop would test the same account
                             // forever.
-                            Marshal.ReleaseComObject(rwFibuKonto); rwFibuKonto = rwDebitorkonten.GetNext;
+                            if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto); rwFibuKonto = rwDebitorkonten.GetNext;
                             continue;
                         }
                     }
@@ -151,7 +151,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         // delivered, so "10000" and " 10000" count as different accounts.
                         if (steuerung.dictSkipkonten.ContainsKey(rwFibuKonto.m_KontoNr))
                         {
-                            Marshal.ReleaseComObject(rwFibuKonto); rwFibuKonto = rwDebitorkonten.GetNext;
+                            if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto); rwFibuKonto = rwDebitorkonten.GetNext;
                             continue;
                         }
                     }
@@ -160,7 +160,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // The ledger sheet object from the previous account is released before a fresh
                     // one is created, so each account starts with no loaded entries; the first
                     // release hits the instance created before the loop.
-                    Marshal.ReleaseComObject(RwKontenblatt);
+                    if (Marshal.IsComObject(RwKontenblatt)) Marshal.ReleaseComObject(RwKontenblatt);
                     RwKontenblatt = new RwKontenblatt();
 
                     RwBuchungskreisTool = new RwBuchungskreisTool();
@@ -194,7 +194,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                     // The current account is released only after all its entries have been read;
                     // GetNext returns null after the last account, which ends the loop.
-                    Marshal.ReleaseComObject(rwFibuKonto); rwFibuKonto = rwDebitorkonten.GetNext;
+                    if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto); rwFibuKonto = rwDebitorkonten.GetNext;
                 }
                 #endregion
             }
@@ -260,7 +260,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // From "dd.MM.yyyy" the part after the first dot is taken, e.g. "15.03.2023" gives
             // "03.2023".
             AddKontenDebitoren.Periode = strBuchungsdatum.Substring(3, 7);
-            AddKontenDebitoren.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
+            AddKontenDebitoren.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.ErfassungsDatum.Year > 1753))
             {
@@ -312,7 +312,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             AddKontenDebitoren.BELEGLINK = rwKontenblatt.m_BelegLink;
             AddKontenDebitoren.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             AddKontenDebitoren.UktoKONTO = rwKontenblatt.m_FilialNr;
-            AddKontenDebitoren.HERKUNFT = rwKontenblatt.m_Herkunft;
+            AddKontenDebitoren.HERKUNFT = rwKontenblatt.Herkunft;
             if (!string.IsNullOrEmpty(AddKontenDebitoren.HERKUNFT))
             {
                 // Only the part before the first semicolon is kept, e.g. "2;abc" becomes "2", so

@@ -122,7 +122,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // Every account object taken from GetFirst or GetNext is released
                             // before moving on, on the skip paths as well. Otherwise each skipped
                             // account would hold its COM reference until the run ends.
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                             rwFibuKonto = rwKreditorkonten.GetNext;
                             continue;
                         }
@@ -134,7 +134,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         // the dictionary key.
                         if (steuerung.dictSkipkonten.ContainsKey(rwFibuKonto.m_KontoNr))
                         {
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                             rwFibuKonto = rwKreditorkonten.GetNext;
                             continue;
                         }
@@ -175,7 +175,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         tesRow++;
                     }
 
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                     rwFibuKonto = rwKreditorkonten.GetNext;
                 }
             }
@@ -248,7 +248,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Characters 3 to 9 of "dd.MM.yyyy" are "MM.yyyy". A booking date of day 15, month 3
             // gives "03.yyyy".
             addKontenKreditoren.Periode = periode.Substring(3, 7);
-            addKontenKreditoren.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
+            addKontenKreditoren.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
 
             if (addKontenKreditoren.ErfassungsDatum.Year <= 1753)
             {
@@ -302,7 +302,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenKreditoren.BELEGLINK = rwKontenblatt.m_BelegLink;
             addKontenKreditoren.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenKreditoren.UktoKONTO = rwKontenblatt.m_FilialNr;
-            addKontenKreditoren.HERKUNFT = rwKontenblatt.m_Herkunft;
+            addKontenKreditoren.HERKUNFT = rwKontenblatt.Herkunft;
 
             // Only the part before the first semicolon is kept. It is the code that the switch
             // below maps.

@@ -184,7 +184,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     {
                         if (Convert.ToInt64(rwFibuKonto.m_KontoNr) < faktoren.KontenblattVonSachkonten || Convert.ToInt64(rwFibuKonto.m_KontoNr) > faktoren.KontenblattBisSachkonten)
                         {
-                            Marshal.ReleaseComObject(rwFibuKonto);
+                            if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto);
                             rwFibuKonto = rwSachkonten.GetNext;
                             continue;
                         }
@@ -196,7 +196,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     {
                         if(steuerung.dictSkipkonten.ContainsKey(rwFibuKonto.m_KontoNr))
                         {
-                            Marshal.ReleaseComObject(rwFibuKonto);
+                            if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto);
                             rwFibuKonto = rwSachkonten.GetNext;
                             continue;
                         }
@@ -205,8 +205,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // The sheet and booking-circle objects from the previous account are released
                     // and created new. Each account then starts with fresh state and no COM
                     // reference is kept past its use.
-                    Marshal.ReleaseComObject(rwKontenblatt);
-                    Marshal.ReleaseComObject(rwBuchungskreisTool);
+                    if (Marshal.IsComObject(rwKontenblatt)) Marshal.ReleaseComObject(rwKontenblatt);
+                    if (Marshal.IsComObject(rwBuchungskreisTool)) Marshal.ReleaseComObject(rwBuchungskreisTool);
 
                     rwKontenblatt = new RwKontenblatt();
                     rwBuchungskreisTool = new RwBuchungskreisTool();
@@ -275,7 +275,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                                         // Each distribution entry is released before the next one
                                         // is fetched, so only one is held at a time.
-                                        Marshal.ReleaseComObject(rwKostVerteilung);
+                                        if (Marshal.IsComObject(rwKostVerteilung)) Marshal.ReleaseComObject(rwKostVerteilung);
                                         rwKostVerteilung = rwKontenblatt.GetKostverteilungKreis1(KreisIndex);
                                     }
                                 }
@@ -304,7 +304,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                                         KreisIndex++;
 
-                                        Marshal.ReleaseComObject(rwKostVerteilung);
+                                        if (Marshal.IsComObject(rwKostVerteilung)) Marshal.ReleaseComObject(rwKostVerteilung);
                                         rwKostVerteilung = rwKontenblatt.GetKostverteilungKreis2(KreisIndex);
                                     }
                                 }
@@ -327,9 +327,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // The booking-circle tool, the account and the sheet are released before
                     // moving on. The next pass of the loop releases the sheet and tool again, so
                     // these objects must stay valid for a second release call.
-                    Marshal.ReleaseComObject(rwBuchungskreisTool);
-                    Marshal.ReleaseComObject(rwFibuKonto);
-                    Marshal.ReleaseComObject(rwKontenblatt);
+                    if (Marshal.IsComObject(rwBuchungskreisTool)) Marshal.ReleaseComObject(rwBuchungskreisTool);
+                    if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto);
+                    if (Marshal.IsComObject(rwKontenblatt)) Marshal.ReleaseComObject(rwKontenblatt);
 
                     rwFibuKonto = rwSachkonten.GetNext;
                 }
@@ -399,7 +399,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (faktoren.Opt_FF_Yes)
             {
-                rwBuchung = rwKontenblatt.GetBuchung;
+                rwBuchung = rwKontenblatt.GetBuchung();
                 for (Int32 index1 = 1; index1 <= 20; index1++)
                 {
                     // A free field that is null keeps its previous value, which is an empty string
@@ -449,7 +449,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 // already.
                 if (rwBuchung == null)
                 {
-                    rwBuchung = rwKontenblatt.GetBuchung;
+                    rwBuchung = rwKontenblatt.GetBuchung();
                 }
                 addKonten.m_BuchungsId = rwBuchung.m_BuchungsId;
             }
@@ -458,7 +458,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // created.
             if (rwBuchung != null)
             {
-                Marshal.ReleaseComObject(rwBuchung);
+                if (Marshal.IsComObject(rwBuchung)) Marshal.ReleaseComObject(rwBuchung);
             }
         }
 
@@ -520,7 +520,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // "03.2024".
             addKontenSachkonten.Periode = BuchungsDatum.Substring(3, 7);
 
-            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
+            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
                 addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
@@ -580,7 +580,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenSachkonten.UktoKONTO = rwKontenblatt.m_FilialNr;
 
-            addKontenSachkonten.HERKUNFT = rwKontenblatt.m_Herkunft;
+            addKontenSachkonten.HERKUNFT = rwKontenblatt.Herkunft;
 
             // Only the part before the first semicolon is kept. For example, "2;xyz" becomes "2",
             // which maps to "Import". Null becomes an empty string and maps to "Unbekannt".
@@ -745,7 +745,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             string BuchungsDatum = rwKontenblatt.m_BuchungsDatum.ToString("dd.MM.yyyy");
             addKontenSachkonten.Periode = BuchungsDatum.Substring(3, 7);
 
-            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
+            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
                 addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
@@ -801,7 +801,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenSachkonten.UktoKONTO = rwKontenblatt.m_FilialNr;
 
-            addKontenSachkonten.HERKUNFT = rwKontenblatt.m_Herkunft;
+            addKontenSachkonten.HERKUNFT = rwKontenblatt.Herkunft;
 
             if (!string.IsNullOrEmpty(addKontenSachkonten.HERKUNFT))
             {
@@ -958,7 +958,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             string BuchungsDatum = rwKontenblatt.m_BuchungsDatum.ToString("dd.MM.yyyy");
             addKontenSachkonten.Periode = BuchungsDatum.Substring(3, 7);
 
-            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
+            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
                 addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
@@ -1014,7 +1014,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenSachkonten.UktoKONTO = rwKontenblatt.m_FilialNr;
 
-            addKontenSachkonten.HERKUNFT = rwKontenblatt.m_Herkunft;
+            addKontenSachkonten.HERKUNFT = rwKontenblatt.Herkunft;
 
             if (!string.IsNullOrEmpty(addKontenSachkonten.HERKUNFT))
             {

@@ -206,7 +206,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     }
                     // Released before moving on, so each account's COM object is freed once it has
                     // been read.
-                    Marshal.ReleaseComObject(konto);
+                    if (Marshal.IsComObject(konto)) Marshal.ReleaseComObject(konto);
                     konto = kreditorkonten.GetNext;
                 }
             }

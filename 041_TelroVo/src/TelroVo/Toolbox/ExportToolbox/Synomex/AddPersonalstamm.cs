@@ -44,7 +44,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             AddProject addProject;
             IAddMandant iAddMandant;
             Personal objectPersonalTemplate = new Personal();
-            PersonalVersion objectPersonalVersionTemplate = new PersonalVersion();
+            IPersonalVersion objectPersonalVersionTemplate = new IPersonalVersion();
             Addison.Connect.ALohn.Lohn objectLohn = new Addison.Connect.ALohn.Lohn();
 
             // The current time in the current culture's format, with colons and spaces turned into
@@ -76,7 +76,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     {
                         #region Read Data
                         objectPersonalTemplate = new Personal();
-                        objectPersonalVersionTemplate = new PersonalVersion();
+                        objectPersonalVersionTemplate = new IPersonalVersion();
 
                         AddPersonalstamm dataItemTemplate = new AddPersonalstamm();
 

@@ -775,13 +775,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // collection is walked.
                     if (rwgpObject != null)
                     {
-                        Marshal.ReleaseComObject(rwgpObject);
+                        if (Marshal.IsComObject(rwgpObject)) Marshal.ReleaseComObject(rwgpObject);
                     }
                     if (personenKontoObject != null)
                     {
-                        Marshal.ReleaseComObject(personenKontoObject);
+                        if (Marshal.IsComObject(personenKontoObject)) Marshal.ReleaseComObject(personenKontoObject);
                     }
-                    Marshal.ReleaseComObject(rwDebitorObject);
+                    if (Marshal.IsComObject(rwDebitorObject)) Marshal.ReleaseComObject(rwDebitorObject);
                     // GetNext is called on the collection after the current account is released,
                     // so it does not depend on that released object.
                     rwDebitorObject = rwDebitorkontenObject.GetNext;

@@ -265,7 +265,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
               }
               // Each account's COM object is released before the next one is fetched, so
               // references do not pile up over a long account list.
-              System.Runtime.InteropServices.Marshal.ReleaseComObject(fibukonto);
+              if (System.Runtime.InteropServices.Marshal.IsComObject(fibukonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(fibukonto);
               fibukonto = debitorkonten.GetNext;
             }
           //Export ALLE

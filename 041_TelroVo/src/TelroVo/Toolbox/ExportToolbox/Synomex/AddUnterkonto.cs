@@ -169,13 +169,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                             // Each COM row object is released before moving on to the next one, so
                             // that references do not pile up over large charts of accounts.
-                            Marshal.ReleaseComObject(rwUnterkonto);
+                            if (Marshal.IsComObject(rwUnterkonto)) Marshal.ReleaseComObject(rwUnterkonto);
 
                             rwUnterkonto = rwFibuKonto.GetNextUnterkonto;
                         }
 
                     }
-                    Marshal.ReleaseComObject(rwFibuKonto);
+                    if (Marshal.IsComObject(rwFibuKonto)) Marshal.ReleaseComObject(rwFibuKonto);
                     rwFibuKonto = rwSachkonten.GetNext;
                 }
             }

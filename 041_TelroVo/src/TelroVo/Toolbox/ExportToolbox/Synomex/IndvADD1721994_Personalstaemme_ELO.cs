@@ -23,19 +23,19 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             // The client is looked up by the number in faktoren. Without a payroll project, the
             // empty result list is returned.
-            AddMandant addMandant = addBOManager[faktoren.MandantNummer];
+            IAddMandant addMandant = addBOManager[faktoren.MandantNummer];
             DateTime exportdatum = DateTime.Now;
 
             if (addMandant.GetLohnProject != null)
             {
                 // The payroll COM object is created by its CLSID. The cast fails when that class
                 // is not registered on this machine.
-                Lohn lohn = (Lohn)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("9746D4AD-1460-11D3-B159-0000F63E0F3E")));
+                Lohn lohn = new Lohn();
                 try
                 {
                     lohn.AttachMandantenNr(addMandant.m_MandantenNr);
                     
-                    IDynamicCollection dynamicCollection = lohn.Personal;
+                    IEnumerable<IPersonal> dynamicCollection = lohn.Personal;
                     foreach (Personal personal in dynamicCollection)
                     {
                         result2.Add(abrufenMitarbeiter(personal, addMandant, exportdatum));
@@ -79,12 +79,12 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             return result1;
         }
 
-        private IndvADD1721994_Personalstamm_ELO abrufenMitarbeiter(Personal personal, AddMandant addMandant, DateTime exportdatum)
+        private IndvADD1721994_Personalstamm_ELO abrufenMitarbeiter(Personal personal, IAddMandant addMandant, DateTime exportdatum)
         {
-            PersonalVersion personalVersion = (PersonalVersion)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("7F806A43-30CA-4C18-895B-8C68F2114546")));
+            IPersonalVersion personalVersion = new IPersonalVersion();
             // The instance created above is replaced at once by the version the indexer returns
             // for DateTime.MinValue. All fields below are read from that version.
-            personalVersion = personal[DateTime.MinValue];
+            personalVersion = personal[DateTime.MinValue, 0];
 
             IndvADD1721994_Personalstamm_ELO result1 = new IndvADD1721994_Personalstamm_ELO();
             result1.Mandant = addMandant.m_MandantenNr.ToString();

@@ -35,7 +35,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         {
             //Belegerstellungsdatum der auszugebenen Datensätze
             DateTime exportdatum = DateTime.Now;
-            AddMandant mandant;
+            IAddMandant mandant;
 
             //Auslesen des über den DestinationManager gewählten Ausgabeorts der Datensätze (data - Pfad des entsprechenden ZMIS)
             AddDestinationManager datapathZMIS = new AddDestinationManager();
@@ -343,7 +343,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// written for Sachkonten, Debitoren and Kreditoren, split by the first and last account
         /// number of each list.
         /// </summary>
-        private void schreibenBuchungen(Faktoren faktoren, List<IndvADD2513575_Choice_Buchung> buchungen, string dateiname, RwFibuWJ wj = null, AddMandant mandant = null)
+        private void schreibenBuchungen(Faktoren faktoren, List<IndvADD2513575_Choice_Buchung> buchungen, string dateiname, RwFibuWJ wj = null, IAddMandant mandant = null)
         {
             List<string> CSVListe = new List<string>();
 
@@ -613,7 +613,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// <param name="customerSettings"></param>
         /// <param name="exportdatum"></param>
         /// <returns></returns>
-        private List<IndvADD2513575_Choice_Buchung> AbrufenBuchungen(AddMandant mandant, Faktoren faktoren, List<IndvADD2513575_Choice_Personenkontenstamm> listePersonenkonten, Parameter parameter, Steuerung steuerung, List<IndvADD2513575_Choice_CustomerSettings> customerSettings, DateTime exportdatum)
+        private List<IndvADD2513575_Choice_Buchung> AbrufenBuchungen(IAddMandant mandant, Faktoren faktoren, List<IndvADD2513575_Choice_Personenkontenstamm> listePersonenkonten, Parameter parameter, Steuerung steuerung, List<IndvADD2513575_Choice_CustomerSettings> customerSettings, DateTime exportdatum)
         {
             //Objekt zur Ausgabe
             List<IndvADD2513575_Choice_Buchung> buchungsBelege = new List<IndvADD2513575_Choice_Buchung>();
@@ -759,7 +759,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// Reads all debtor or creditor accounts of the fiscal year containing JahrVon. An unknown
         /// kontenart or a missing year gives an empty list.
         /// </summary>
-        private List<IndvADD2513575_Choice_Personenkontenstamm> AbrufenPersonenkonten(Faktoren faktoren, string kontenart, AddMandant mandant, DateTime exportdatum)
+        private List<IndvADD2513575_Choice_Personenkontenstamm> AbrufenPersonenkonten(Faktoren faktoren, string kontenart, IAddMandant mandant, DateTime exportdatum)
         {
             List<IndvADD2513575_Choice_Personenkontenstamm> konten = new List<IndvADD2513575_Choice_Personenkontenstamm>();
 
@@ -837,7 +837,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// range, for the accounts of one kind between von and bis. Returns an empty list if there
         /// is no fiscal year, no account or no item.
         /// </summary>
-        private List<IndvADD2513575_Choice_OffenePosten> AbrufOffenePosten(AddMandant mandant, string von, string bis,
+        private List<IndvADD2513575_Choice_OffenePosten> AbrufOffenePosten(IAddMandant mandant, string von, string bis,
              string kontenart, bool ausgeziffert, Faktoren faktoren, DateTime exportdatum)
         {
             List<IndvADD2513575_Choice_OffenePosten> osOffene = new List<IndvADD2513575_Choice_OffenePosten>();
@@ -857,7 +857,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     if (konten.Count > 0)
                     {
                         //Sälltliche offene Posten der entsprechenden Konten auslesen
-                        IRwOPSuche okList = wj.CreateOPSuche;
+                        RwOPSuche okList = wj.CreateOPSuche;
                         // 0 searches the open area, 1 the settled area of the item search.
                         if (!(ausgeziffert))
                         {
@@ -898,7 +898,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                     {
                                         // Items outside the range are released right away. The
                                         // kept ones stay referenced in the list.
-                                        Marshal.ReleaseComObject(auszifferung);
+                                        if (Marshal.IsComObject(auszifferung)) Marshal.ReleaseComObject(auszifferung);
                                     }
                                 }
                             }
@@ -908,7 +908,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 List<RwOP> opListe = new List<RwOP>();
                                 // Groups by account so that only items of accounts in the
                                 // requested range are kept.
-                                var list = opAusgeziffert.GroupBy(x => x.m_Konto);
+                                var list = opAusgeziffert.GroupBy(x => x.Konto);
 
                                 foreach (var opKunde in list)
                                 {
@@ -945,7 +945,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// ausgeziffert set, every item must have an entry in the dictionary built below, or the
         /// lookup at 868 throws.
         /// </summary>
-        private List<IndvADD2513575_Choice_OffenePosten> konvertierenOffenePosten(List<RwOP> oposAuswertung, AddMandant mandant, List<RwFibuKonto> konten, DateTime exportdatum, bool ausgeziffert)
+        private List<IndvADD2513575_Choice_OffenePosten> konvertierenOffenePosten(List<RwOP> oposAuswertung, IAddMandant mandant, List<RwFibuKonto> konten, DateTime exportdatum, bool ausgeziffert)
         {
             List<IndvADD2513575_Choice_OffenePosten> posten = new List<IndvADD2513575_Choice_OffenePosten>();
             Dictionary<string, DateTime> dictHighestBelegdatum = null;
@@ -954,7 +954,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 dictHighestBelegdatum = ErstellenHighestAuszifferungsdatum(oposAuswertung);
             }
 
-            var opKonto = oposAuswertung.GroupBy(x => x.m_Konto);
+            var opKonto = oposAuswertung.GroupBy(x => x.Konto);
 
             foreach (var konto in opKonto)
             {
@@ -966,7 +966,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 {
                     IndvADD2513575_Choice_OffenePosten oposList = new IndvADD2513575_Choice_OffenePosten();
                     oposList.Mandant = mandant.m_MandantenNr.ToString();
-                    oposList.Konto = op.m_Konto;
+                    oposList.Konto = op.Konto;
                     oposList.Belegdatum = op.m_BelegDatum.ToShortDateString();
                     oposList.BelegNr1 = op.m_BelegNr;
                     oposList.BelegNr2 = op.m_BelegNr2;
@@ -1086,7 +1086,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             }
                         }
                         // The posting COM object is released once its fields are copied.
-                        Marshal.ReleaseComObject(buchung);
+                        if (Marshal.IsComObject(buchung)) Marshal.ReleaseComObject(buchung);
                     }
                     if (konto2 != null)
                     {

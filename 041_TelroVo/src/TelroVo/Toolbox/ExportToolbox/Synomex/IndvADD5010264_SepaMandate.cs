@@ -52,8 +52,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         {
 
             List<IDataItem> mrSammlung = new List<IDataItem>();
-            AddMandant addisonMandant;
-            IRwFibuWJ wfjAktiv;
+            IAddMandant addisonMandant;
+            RwFibuWJ wfjAktiv;
 
 
 
@@ -118,10 +118,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     }
 
 
-                    IRwDebitorkonten addFibuDebitorkonten = wfjAktiv.m_Debitorkonten;
+                    RwDebitorkonten addFibuDebitorkonten = wfjAktiv.m_Debitorkonten;
                     // Positions the cursor at 10000000 and then steps once, so the account found
                     // at that position is skipped and reading starts with the next one.
-                    IRwFibuKonto addFibuKonto = addFibuDebitorkonten.get_SearchAndPosKonto("10000000");
+                    RwFibuKonto addFibuKonto = addFibuDebitorkonten.get_SearchAndPosKonto("10000000");
                     addFibuKonto = addFibuDebitorkonten.GetNext;
 
                     i = 0;
@@ -130,7 +130,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     while (addFibuKonto != null)
                     {
                         i++;
-                        IRwPersKontoData persKontoData = addFibuKonto.m_pPersonenKontoData;
+                        RwPersKontoData persKontoData = addFibuKonto.m_pPersonenKontoData;
                         try
                         {
                             if (persKontoData != null)

@@ -86,6 +86,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// </summary>
         public Dictionary<string, int> dictSkipkonten = new Dictionary<string, int>();
         public Dictionary<int, string> dictPfadangaben = new Dictionary<int, string>();
+        public List<Helpers.Exceptions> Exceptions = new List<Helpers.Exceptions>();
 
 
         /// <summary>

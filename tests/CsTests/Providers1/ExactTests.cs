@@ -1,0 +1,24 @@
+using Xunit;
+
+/// <summary>Exact Online (UTF-8, amounts in en-US form): balancesglaccounts / balancesaccountsreceivable / balancesaccountspayable give accounts and balances, fintransactions the postings; index.xml gives the fiscal year of GLAccounts.csv.</summary>
+public class ExactTests : ProviderLauf
+{
+    [Fact]
+    public void Exact_NachAddison()
+    {
+        Lauf("Exact Online", "Exact");
+
+        Assert.Equal("Exact Online Demo B.V.", mandant.Name1);
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        string[] import = Ausgabe("Addisonimport.csv");
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";10001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";70001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
+        EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
+        EnthaeltSaldo("1200", "1119");
+        EnthaeltSaldo("8400", "-119");
+    }
+}
