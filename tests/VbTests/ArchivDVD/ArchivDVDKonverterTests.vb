@@ -114,17 +114,117 @@ Public Class ArchivDVDKonverterTests
             Next
             Meldungen.Feld(Of Button)(f, "BtnAktion").PerformClick()
             Application.DoEvents()
-            File.WriteAllLines("/tmp/009_meld.txt", Fehler(m))
             Assert.Equal(New String() {}, Fehler(m))
         End Using
 
         Dim zeilen = File.ReadAllLines(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
-        File.WriteAllLines("/tmp/009_out.txt", Directory.GetFiles(Export, "*", SearchOption.AllDirectories).Concat(zeilen))
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;5100;") AndAlso z.Contains(";1200;") AndAlso z.Contains(";8400;"))
         Assert.Contains(zeilen, Function(z) z.StartsWith("K;5100;") AndAlso z.Contains(";1200;""Bank"""))
         Assert.True(File.Exists(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Saldenliste.csv")))
         zeilen = File.ReadAllLines(Path.Combine(Export, "1000", "200", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;5200;") AndAlso z.Contains(";4930;"))
+    End Sub
+
+    <Fact>
+    Public Sub Konvertieren_MitKontenrahmenwechselUndNachAkte()
+        ' The client's own redirect table, named in its row of the list, lies in Config\KrUmleitung.
+        Directory.CreateDirectory(Path.Combine(Config, "KrUmleitung"))
+        File.WriteAllLines(Path.Combine(Config, "KrUmleitung", "umleitung100.csv"), {"1200;1800", "1400;1410", "8400;4400"}, Encoding.Default)
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Analysieren(f)
+            Dim bearbeiten = Meldungen.Feld(Of DataGridView)(f, "dgvBearbeiten")
+            For Each zeile As DataGridViewRow In bearbeiten.Rows
+                If CLng(zeile.Cells(1).Value) = 100 Then zeile.Cells("Path_Umleitung").Value = "umleitung100.csv"
+            Next
+            Meldungen.Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedIndex = 1
+            Assert.False(Meldungen.Feld(Of ComboBox)(f, "CbxDokumentenAblage").Enabled)
+            Meldungen.Feld(Of Button)(f, "BtnAktion").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+
+        Dim mta = Directory.GetFiles(Path.Combine(Export, "1000", "100", "Fibu", "01012024"), "Buchung_Meta_*.mta").Single()
+        Dim text = File.ReadAllText(mta, Encoding.GetEncoding("ISO-8859-15"))
+        ' The redirect applies to client 100 only.
+        Assert.Contains("1800", text)
+        Assert.DoesNotContain("1200", text)
+        Assert.Contains("4930", File.ReadAllText(Directory.GetFiles(Path.Combine(Export, "1000", "200", "Fibu", "01012024"), "Buchung_Meta_*.mta").Single(), Encoding.GetEncoding("ISO-8859-15")))
+        Assert.False(File.Exists(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Addisonimport.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub Einstellungen_LadenUndSpeichern()
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"),
+                           {"[Einstellungen]", "0", "0", "0", "1", "1", "0", "0", "", "[Skipkonten]", "True", "True", "", "[Pruefen]", "False", "False"}, Encoding.Default)
+
+        Using m As New Meldungen, a As New ArchivDVDKonverter.AdministrationForm
+            a.Show()
+            Application.DoEvents()
+            Assert.Empty(m.Texte)
+            Assert.Equal("Steuerberatung", Meldungen.Feld(Of TextBox)(a, "TxtName2").Text)
+            Assert.Equal("SBA", Meldungen.Feld(Of ComboBox)(a, "CbxDokumentenAblage").SelectedItem)
+            Assert.Equal("Verschieben", Meldungen.Feld(Of ComboBox)(a, "cbxDokumenteBewegen").SelectedItem)
+            Assert.True(Meldungen.Feld(Of CheckBox)(a, "ChkSkipSusaSach").Checked)
+            Assert.Equal(14, Meldungen.Feld(Of DataGridView)(a, "DgvSkr").Rows.Count)
+            ' Without Config\Administration.ini the licence holder stays locked.
+            Assert.False(Meldungen.Feld(Of GroupBox)(a, "GroupBoxLizenz").Enabled)
+
+            Meldungen.Feld(Of ComboBox)(a, "cbxDokumenteBewegen").SelectedIndex = 0
+            Meldungen.Feld(Of CheckBox)(a, "ChkSkipSusaSach").Checked = False
+            Meldungen.Feld(Of TextBox)(a, "TxtName2").Text = "Steuerkanzlei Süd"
+            Meldungen.Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
+            Assert.Contains(m.Texte, Function(t) t.Contains("Neustart"))
+        End Using
+
+        Assert.Equal({"[Einstellungen]", "0", "0", "0", "1", "0", "0", "0", "", "[Skipkonten]", "True", "False", "", "[Pruefen]", "False", "False"},
+                     File.ReadAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), Encoding.Default))
+        ' The licence file is only written in admin mode.
+        Assert.Equal(B64("Steuerberatung"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
+
+        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
+        Using m As New Meldungen, a As New ArchivDVDKonverter.AdministrationForm
+            a.Show()
+            Application.DoEvents()
+            Assert.True(Meldungen.Feld(Of GroupBox)(a, "GroupBoxLizenz").Enabled)
+            Meldungen.Feld(Of TextBox)(a, "TxtName2").Text = "Steuerkanzlei Süd"
+            Meldungen.Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
+        End Using
+        Assert.Equal(B64("Steuerkanzlei Süd"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
+
+        ' The main form takes its defaults from the saved settings.
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Equal(1, Meldungen.Feld(Of ComboBox)(f, "CbxDokumentenAblage").SelectedIndex)
+            Assert.Equal(0, Meldungen.Feld(Of ComboBox)(f, "cbxDokumenteBewegen").SelectedIndex)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Beenden_SpeichertPfade_Info()
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Text = Archiv
+            Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtExportPath").Text = Export
+
+            Meldungen.Feld(Of ToolStripMenuItem)(f, "InfoÜberToolStripMenuItem").PerformClick()
+            Application.DoEvents()
+            Dim info = Application.OpenForms.Cast(Of Form).Single(Function(x) x.GetType().Name = "AboutForm")
+            Assert.Equal("4711", Meldungen.Feld(Of TextBox)(info, "TxtKundenNummer").Text)
+            Assert.Equal("12345 Berlin", Meldungen.Feld(Of TextBox)(info, "TxtPlzOrt").Text)
+            info.Close()
+
+            Meldungen.Feld(Of ToolStripMenuItem)(f, "BeendenToolStripMenuItem").PerformClick()
+            Application.DoEvents()
+            Assert.True(f.IsDisposed)
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Assert.Equal({Archiv, Export}, File.ReadAllLines(Path.Combine(Dokumente, "PfadangabenArchivDVDKonverter.ini"), Encoding.Default))
     End Sub
 
 End Class
