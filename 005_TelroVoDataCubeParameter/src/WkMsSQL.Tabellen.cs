@@ -31,9 +31,12 @@ namespace TelroVo.DataCube.Parameter
                 {
                     if (command.ExecuteScalar() != DBNull.Value) { return false; }
                 }
-                using (SqlCommand command = new SqlCommand(Properties.Resources._001_Datacube_CreateTables_WithDB, conn))
+                foreach (string batch in System.Text.RegularExpressions.Regex.Split(Properties.Resources._001_Datacube_CreateTables_WithDB, @"^\s*GO\s*$", System.Text.RegularExpressions.RegexOptions.Multiline))
                 {
-                    command.ExecuteNonQuery();
+                    using (SqlCommand command = new SqlCommand(batch, conn))
+                    {
+                        command.ExecuteNonQuery();
+                    }
                 }
             }
             return true;

@@ -1809,7 +1809,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     StammFirmendaten1 = "parameter.csv";
                     Buchungsdatei = "clx_job";
 
-                    ListFiles = Directory.EnumerateFiles(PathImport, "*.txt", SearchOption.AllDirectories).ToList();
+                    ListFiles = Directory.EnumerateFiles(PathImport, "*.*", SearchOption.AllDirectories).ToList();
 
                     foreach (string currentFile in ListFiles)
                     {

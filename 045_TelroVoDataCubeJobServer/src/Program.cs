@@ -2,6 +2,7 @@ using System;
 using System.Data.SqlClient;
 using TelroVo.DataCube.DALTETEC;
 using TelroVo.DataCube.Parameter;
+using Addison.Connect.AFibu;
 using TelroVo.DataCube.ZalvoVo;
 
 namespace TelroVo.DataCube.JobServer
@@ -110,38 +111,15 @@ namespace TelroVo.DataCube.JobServer
 
             if (Statics.Datacube_Lizenz_Fibu)
             {
-                if (faktoren.Chk_Auto_Sachkonten) gallaNex.Get_Sachkonten(faktoren);
-                if (faktoren.Chk_Auto_Unterkonten) gallaNex.Get_Unterkonten(faktoren);
-                if (faktoren.Chk_Auto_Debitoren) gallaNex.Get_Debitoren(faktoren);
-                if (faktoren.Chk_Auto_Kreditoren) gallaNex.Get_Kreditoren(faktoren);
-                if (faktoren.Chk_Auto_SslZkd)
-                {
-                    gallaNex.Get_Steuerschluessel(faktoren);
-                    gallaNex.Get_Zahlungskonditionen(faktoren);
-                }
-                if (faktoren.Chk_Auto_Kblatt_Sachkonten) gallaNex.Get_Konten_Sachkonten(faktoren);
-                if (faktoren.Chk_Auto_Kblatt_Debitoren) gallaNex.Get_Konten_Debitoren(faktoren);
-                if (faktoren.Chk_Auto_Kblatt_Kreditoren) gallaNex.Get_Konten_Kreditoren(faktoren);
-                if (faktoren.Chk_Auto_Salden_Sachkonten) gallaNex.Get_SaldenlisteSachkonten(faktoren);
-                if (faktoren.Chk_Auto_Salden_Debitoren) gallaNex.Get_SaldenlisteDebitoren(faktoren);
-                if (faktoren.Chk_Auto_Salden_Kreditoren) gallaNex.Get_SaldenlisteKreditoren(faktoren);
-                if (faktoren.Chk_Auto_Op_Debitoren) gallaNex.Get_Op_Debitoren(faktoren);
-                if (faktoren.Chk_Auto_Op_Kreditoren) gallaNex.Get_Op_Kreditoren(faktoren);
-                if (faktoren.Chk_Auto_Ausgez_Debitoren) gallaNex.Get_Ausgezifferte_Debitoren(faktoren);
-                if (faktoren.Chk_Auto_Ausgez_Kreditoren) gallaNex.Get_Ausgezifferte_Kreditoren(faktoren);
                 if (faktoren.Chk_Auto_Kost1) gallaNex.Get_Kost1_Stamm(faktoren);
-                if (faktoren.Chk_Kost1_Bewegungen)
-                {
-                    gallaNex.Get_Kost1_Bewegung(faktoren);
-                    gallaNex.Get_Kost1_Plan(faktoren);
-                }
                 if (faktoren.Chk_Auto_Kost2) gallaNex.Get_Kost2_Stamm(faktoren);
-                if (faktoren.Chk_Kost2_Bewegungen)
+                // the accounting parts per fiscal year: JahrVon/JahrBis name the year the loaders read
+                foreach (RwFibuWJ wirtschaftsjahr in gallaNex.Liste_Wirtschaftsjahre.ToArray())
                 {
-                    gallaNex.Get_Kost2_Bewegung(faktoren);
-                    gallaNex.Get_Kost2_Plan(faktoren);
+                    faktoren.JahrVon = wirtschaftsjahr.m_Beginn;
+                    faktoren.JahrBis = wirtschaftsjahr.m_Ende;
+                    Wirtschaftsjahr_Laden(gallaNex, faktoren);
                 }
-                if (faktoren.Chk_BilanzGuv) gallaNex.Get_Report_Bilanz(faktoren);
             }
 
             if (Statics.Datacube_Lizenz_Lohn)
@@ -153,6 +131,41 @@ namespace TelroVo.DataCube.JobServer
                 if (faktoren.Chk_Lohn_Lohnkonten) gallaNex.Get_Lohn_Lohnkonten(faktoren);
                 if (faktoren.Chk_Lohn_LohnStatus) gallaNex.Get_Lohn_LohnStatus(faktoren);
             }
+        }
+
+        /// <summary>The accounting parts the profile checks, for the fiscal year JahrVon - JahrBis.</summary>
+        private static void Wirtschaftsjahr_Laden(GallaNex gallaNex, Faktoren faktoren)
+        {
+            if (faktoren.Chk_Auto_Sachkonten) gallaNex.Get_Sachkonten(faktoren);
+            if (faktoren.Chk_Auto_Unterkonten) gallaNex.Get_Unterkonten(faktoren);
+            if (faktoren.Chk_Auto_Debitoren) gallaNex.Get_Debitoren(faktoren);
+            if (faktoren.Chk_Auto_Kreditoren) gallaNex.Get_Kreditoren(faktoren);
+            if (faktoren.Chk_Auto_SslZkd)
+            {
+                gallaNex.Get_Steuerschluessel(faktoren);
+                gallaNex.Get_Zahlungskonditionen(faktoren);
+            }
+            if (faktoren.Chk_Auto_Kblatt_Sachkonten) gallaNex.Get_Konten_Sachkonten(faktoren);
+            if (faktoren.Chk_Auto_Kblatt_Debitoren) gallaNex.Get_Konten_Debitoren(faktoren);
+            if (faktoren.Chk_Auto_Kblatt_Kreditoren) gallaNex.Get_Konten_Kreditoren(faktoren);
+            if (faktoren.Chk_Auto_Salden_Sachkonten) gallaNex.Get_SaldenlisteSachkonten(faktoren);
+            if (faktoren.Chk_Auto_Salden_Debitoren) gallaNex.Get_SaldenlisteDebitoren(faktoren);
+            if (faktoren.Chk_Auto_Salden_Kreditoren) gallaNex.Get_SaldenlisteKreditoren(faktoren);
+            if (faktoren.Chk_Auto_Op_Debitoren) gallaNex.Get_Op_Debitoren(faktoren);
+            if (faktoren.Chk_Auto_Op_Kreditoren) gallaNex.Get_Op_Kreditoren(faktoren);
+            if (faktoren.Chk_Auto_Ausgez_Debitoren) gallaNex.Get_Ausgezifferte_Debitoren(faktoren);
+            if (faktoren.Chk_Auto_Ausgez_Kreditoren) gallaNex.Get_Ausgezifferte_Kreditoren(faktoren);
+            if (faktoren.Chk_Kost1_Bewegungen)
+            {
+                gallaNex.Get_Kost1_Bewegung(faktoren);
+                gallaNex.Get_Kost1_Plan(faktoren);
+            }
+            if (faktoren.Chk_Kost2_Bewegungen)
+            {
+                gallaNex.Get_Kost2_Bewegung(faktoren);
+                gallaNex.Get_Kost2_Plan(faktoren);
+            }
+            if (faktoren.Chk_BilanzGuv) gallaNex.Get_Report_Bilanz(faktoren);
         }
     }
 }

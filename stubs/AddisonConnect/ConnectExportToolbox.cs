@@ -70,6 +70,47 @@ namespace Addison.Connect.AFibu
         /// <summary>Share i of the current posting's Kost2 split; the data file holds none.</summary>
         public static RwKostVerteilung GetKostverteilungKreis2(this RwKontenblatt kontenblatt, int index) => null;
 
+        /// <summary>The posting circles the account sheet includes, taken from the tool.</summary>
+        public static void SetBuchungskreisTool(this RwKontenblatt kontenblatt, RwBuchungskreisTool tool) => kontenblatt.SetBuchungskreis(tool.m_Buchungskreis);
+
+        /// <summary>
+        /// Member i (from 0) of the clearing ring of a cleared item: the cleared items of the same
+        /// account with the same clearing date, the item itself included; null past the last.
+        /// </summary>
+        public static RwOP GetRingOPAt(this RwOP op, int index)
+        {
+            if (!op.Ausgeziffert) return null;
+            List<RwOP> ring = AddFibuProjectImp.Wirtschaftsjahre.Values.SelectMany(l => l)
+                .Where(wj => wj.OffenePosten.Contains(op))
+                .SelectMany(wj => wj.OffenePosten)
+                .Where(o => o.Ausgeziffert && o.Konto == op.Konto && o.m_Auszifferungsdatum == op.m_Auszifferungsdatum)
+                .ToList();
+            return index >= 0 && index < ring.Count ? ring[index] : null;
+        }
+
+        /// <summary>SEPA mandate reference i of the account; the data file holds none.</summary>
+        public static string get_m_SEPAMandatReferenz_Basislastschrift(this RwPersKontoData daten, int nummer) => string.Empty;
+        public static string get_m_SEPAMandatReferenz_Firmenlastschrift(this RwPersKontoData daten, int nummer) => string.Empty;
+
+        /// <summary>Collective payables account i of the fiscal year ("" past the last).</summary>
+        public static string get_m_VerdichtVerbindlichkeiten(this RwFibuWJ wj, int index)
+        {
+            WirtschaftsjahrDaten daten = Daten(wj);
+            return daten == null || index < 0 || index >= daten.VerdichtVerbindlichkeiten.Count ? string.Empty : daten.VerdichtVerbindlichkeiten[index].ToString(System.Globalization.CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>The data-file fiscal year behind a fiscal year object of the stand-in.</summary>
+        internal static WirtschaftsjahrDaten Daten(RwFibuWJ wj)
+        {
+            foreach (KeyValuePair<int, List<RwFibuWJ>> je in AddFibuProjectImp.Wirtschaftsjahre)
+            {
+                int i = je.Value.IndexOf(wj);
+                MandantDaten mandant = i < 0 ? null : AddisonDaten.Mandant(je.Key);
+                if (mandant?.Fibu != null && i < mandant.Fibu.Wirtschaftsjahre.Count) return mandant.Fibu.Wirtschaftsjahre[i];
+            }
+            return null;
+        }
+
         private static BuchungDaten Buchung(RwKontenblatt kontenblatt)
         {
             return (AddisonDaten.Laden().Mandanten ?? new List<MandantDaten>())

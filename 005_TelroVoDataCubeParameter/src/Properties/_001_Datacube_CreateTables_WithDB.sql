@@ -1,6 +1,7 @@
 -- DataCube base schema (the cube before the 2025-01 and 2025-07 updates): the tables the loaders write.
 -- WkMsSQL.Anlegen_Datenbank runs it on a database without StammMandant; Update_2025_01_NEU then adds the
 -- Kost*/Lohn*/BilanzGuv/WkBBS tables and keys, Update_2025_07 turns the DATETIME date columns into DATE.
+-- Batches are separated by GO lines.
 CREATE TABLE AusgeziffertePostenDebitoren (
     OrgIdName VARCHAR(255),
     MandantId VARCHAR(255),
@@ -1213,3 +1214,8 @@ CREATE TABLE Protocol (
     Start DATETIME,
     Ende DATETIME
 );
+GO
+-- the protocol procedures of this shape; Update_2025_01_NEU drops them
+CREATE PROCEDURE GetProtocoll AS SELECT OrgIdName, Tabelle, Anzahl, Start, Ende FROM Protocol ORDER BY Start
+GO
+CREATE PROCEDURE OrgIdName_Protocoll @OrgIdName VARCHAR(255) AS SELECT Tabelle, Anzahl, Start, Ende FROM Protocol WHERE OrgIdName = @OrgIdName ORDER BY Start

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 

@@ -34,7 +34,7 @@ public abstract class ProviderLauf : IDisposable
         try { Directory.Delete(Arbeit, true); } catch (IOException) { }
     }
 
-    protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel)
+    protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel, int laengeSach = 4, int laengePersonen = 5)
     {
         string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers1", beispiel);
         foreach (string datei in Directory.GetFiles(quelle, "*", SearchOption.AllDirectories))
@@ -62,8 +62,8 @@ public abstract class ProviderLauf : IDisposable
             faktoren.Mandant_Name = mandant.Name1;
             faktoren.Wj_Beginn = string.IsNullOrEmpty(mandant.WjBeginn) ? "01.01.2024" : mandant.WjBeginn;
             faktoren.Wj_Ende = string.IsNullOrEmpty(mandant.WjEnde) ? "31.12.2024" : mandant.WjEnde;
-            faktoren.Alt_Skr_Laenge_Sachkonten = 4;
-            faktoren.Alt_Skr_Laenge_Personenkonten = 5;
+            faktoren.Alt_Skr_Laenge_Sachkonten = laengeSach;
+            faktoren.Alt_Skr_Laenge_Personenkonten = laengePersonen;
             faktoren.Neu_Skr_Laenge_Sachkonten = 4;
             faktoren.Neu_Skr_Laenge_Personenkonten = 5;
             faktoren.Multiplikator_Sachkonten = 1;

@@ -696,7 +696,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             RwKostVerteilung kost = kontenblatt.GetKostverteilungKreis1(0);
                             if (kost == null)
                             {
-                                buchungsBelege.Add(new IndvADD2513575_Choice_Buchung(kontenblatt, kontenblatt.m_Betrag, kontenblatt.m_Kost1, kontenblatt.m_Menge, mandant.m_MandantenNr, 1, customerSettings, wj, listePersonenkonten, exportdatum));
+                                buchungsBelege.Add(new IndvADD2513575_Choice_Buchung(kontenblatt, Convert.ToDecimal(kontenblatt.m_Betrag), kontenblatt.m_Kost1, kontenblatt.m_Menge, mandant.m_MandantenNr, 1, customerSettings, wj, listePersonenkonten, exportdatum));
                             }
                             else
                             {

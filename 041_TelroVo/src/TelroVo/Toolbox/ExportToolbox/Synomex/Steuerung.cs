@@ -474,21 +474,26 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             List<IDataItem> sepamandate = indvADD5010264_SepaMandate.GetPersonalstaemme(this, this.addBOManager, faktoren, parameter);
             return sepamandate;
         }
+#if INDV_IMMOPAC
+        // IndvADD2220402_Immopac and IndvADD2741427_ChromeRiver are not in the repository (only their item types are); nothing calls these two.
         public void Get_Indv_2220402_Immopac(Faktoren faktoren, Parameter parameter)
         {
             IndvADD2220402_Immopac indvADD2220402_Immopac = new IndvADD2220402_Immopac();
             indvADD2220402_Immopac.Get_Immopac_Auswertungen(this, this.addBOManager, faktoren, parameter);
         }
+#endif
         public void Get_Indv_2513575_Choice(Faktoren faktoren, Parameter parameter)
         {
             IndvADD2513575_Choice indvADD2513575_Choice = new IndvADD2513575_Choice();
             indvADD2513575_Choice.Get_Choice_Auswertungen(this, this.addBOManager, faktoren, parameter);
         }
+#if INDV_CHROMERIVER
         public void Get_Indv_2741427_ChromeRiver(Faktoren faktoren, Parameter parameter)
         {
             IndvADD2741427_ChromeRiver indvADD2741427_ChromeRiver = new IndvADD2741427_ChromeRiver();
             indvADD2741427_ChromeRiver.Get_ChromeRiver_Auswertungen(this, this.addBOManager, faktoren, parameter);
         }
+#endif
 
     }
 }
