@@ -1833,7 +1833,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     Saldenliste = "kontensummen.csv";
                     IndexXmlDatei = "index.xml";
 
-                    ListFiles = Directory.EnumerateFiles(PathImport, "*.csv", SearchOption.AllDirectories).ToList();
+                    ListFiles = Directory.EnumerateFiles(PathImport, "*.*", SearchOption.AllDirectories).ToList();
 
                     foreach (string currentFile in ListFiles)
                     {

@@ -389,7 +389,7 @@ Public Class Form1
             FaktorenErmitteln(i, endeAutomatik)
 
             'Ordnerstuktur einlesen
-            thirdPartyProvidersImport.MandantenDaten("Torderel", faktoren.Path_Import, faktoren)
+            thirdPartyProvidersImport.MandantenDaten(faktoren.ProviderName, faktoren.Path_Import, faktoren)
             thirdPartyProvidersImport.Ordnerauslesen(faktoren, kontenrahmen, kontenrahmen)
             Me.Cursor = Cursors.WaitCursor
             Application.DoEvents()
@@ -473,6 +473,7 @@ Public Class Form1
                 faktoren.Dokumente_Docuware = 0
                 faktoren.Dokumente_Filesystem = 0
         End Select
+        faktoren.Dokumente_Aufbereiten = (parameterImport.ArchivKonverter_BelegeAufbereiten = 1)
 
         Select Case kontenrahmen.dictKrUmleitung.Count
             Case 0
@@ -483,7 +484,7 @@ Public Class Form1
 
 
         'Daten aus Tabelle holen
-        faktoren.ProviderName = "Torderel"
+        faktoren.ProviderName = thirdPartyProvidersImport.ListeMandantenAlle(index).Provider
         faktoren.Beraternummer = thirdPartyProvidersImport.ListeMandantenAlle(index).Beraternummer
         faktoren.Mandant_Nummer_Alt = thirdPartyProvidersImport.ListeMandantenAlle(index).Mandantennummer
 

@@ -668,6 +668,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "parity"
                 case "parity":
                 case "Parity":
+                case "Parity Software":
 
                     Parity parity = new Parity();
 

@@ -21,6 +21,7 @@ namespace Addison.Connect.AFibu
     {
         private readonly RwKontenblatt _zeile;
         public RwBuchung(RwKontenblatt zeile) { _zeile = zeile; }
+        internal RwKontenblatt Zeile => _zeile;
         public string m_BuchungsId => _zeile.m_BuchungsId;
         public string this[int nummer] => _zeile.get_m_FreiesFeld(nummer);
     }

@@ -21,8 +21,14 @@ namespace CsTests.DataCubeLauf
 
         public DataCubeLaufFixture()
         {
-            SqlServerStandIn.Execute("", "IF DB_ID('" + Db + "') IS NOT NULL DROP DATABASE [" + Db + "]");
-            SqlServerStandIn.Execute("", "CREATE DATABASE [" + Db + "]");
+            // an empty database: the tables and procedures of an earlier run go
+            SqlServerStandIn.Execute("", "IF DB_ID('" + Db + "') IS NULL CREATE DATABASE [" + Db + "]");
+            // referenced tables go in a later pass, after the tables that refer to them
+            for (int durchgang = 0; durchgang < 5; durchgang++)
+                foreach (object[] t in Zeilen("SELECT name FROM sys.tables"))
+                    try { SqlServerStandIn.Execute(Db, "DROP TABLE [" + t[0] + "]"); } catch (SqlException) { }
+            foreach (string p in new[] { "View_BilanzGuv", "GetProtocoll", "OrgIdName_Protocoll" })
+                try { SqlServerStandIn.Execute(Db, "DROP PROCEDURE [" + p + "]"); } catch (SqlException) { }
             Environment.SetEnvironmentVariable("ADDISON_DATEN", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "DataCubeLauf", "AddisonDaten.json"));
             // the start: profile, sign-in, schema, loads of the checked parts
             Assert.Equal(0, TelroVo.DataCube.JobServer.Program.Main(new[] { ProfilSchreiben(new Faktoren { Chk_Auto_Mandant = true }) }));
@@ -65,17 +71,152 @@ namespace CsTests.DataCubeLauf
 
     public class DataCubeLaufTests : IClassFixture<DataCubeLaufFixture>
     {
+        private static List<object[]> Zeilen(string sql) => DataCubeLaufFixture.Zeilen(sql);
+
+        /// <summary>Signs in behind the start's licence check and selects client 1000, fiscal year 2024.</summary>
+        private static GallaNex Anmelden(out Faktoren faktoren)
+        {
+            faktoren = new Faktoren();
+            DataCubeLaufFixture.ProfilSchreiben(faktoren);
+            faktoren.Lohn_JuengstesJahr = 2024;
+            GallaNex gallaNex = new GallaNex();
+            gallaNex.DatenbankVerbinden(faktoren);
+            faktoren.MandantNummer = 1000;
+            gallaNex.WirtschaftsJahreMandant(faktoren);
+            faktoren.JahrVon = new DateTime(2024, 1, 1);
+            faktoren.JahrBis = new DateTime(2024, 12, 31);
+            return gallaNex;
+        }
+
         [Fact]
         public void Start_laedt_Mandantenstamm_und_Wirtschaftsjahre()
         {
-            var mandanten = DataCubeLaufFixture.Zeilen("SELECT Mandant, Name1, KURZBEZ, Ort, Steuernummer, FinanzamtNr FROM StammMandant ORDER BY Mandant");
+            var mandanten = Zeilen("SELECT Mandant, Name1, KURZBEZ, Ort, IsAktiv FROM StammMandant ORDER BY Mandant");
             Assert.Equal(2, mandanten.Count);
             Assert.Equal(1000L, Convert.ToInt64(mandanten[0][0]));
             Assert.Equal("Muster GmbH", Convert.ToString(mandanten[0][1]).Trim());
             Assert.Equal("Berlin", mandanten[0][3]);
-            var jahre = DataCubeLaufFixture.Zeilen("SELECT Mandant, WirtschaftsjahrAnfang, WirtschaftsjahrEnde FROM Wirtschaftsjahre ORDER BY WirtschaftsjahrAnfang");
+            Assert.Equal("Inaktiv", mandanten[1][4]);
+            var jahre = Zeilen("SELECT Mandant, WjId, WirtschaftsjahrAnfang, WirtschaftsjahrEnde FROM Wirtschaftsjahre ORDER BY WirtschaftsjahrAnfang");
             Assert.Equal(2, jahre.Count);
-            Assert.Equal(new DateTime(2024, 12, 31), Convert.ToDateTime(jahre[1][2]));
+            Assert.Equal(new DateTime(2024, 12, 31), Convert.ToDateTime(jahre[1][3]));
+            // the host licenses nothing, so the start loaded no accounting data
+            Assert.Empty(Zeilen("SELECT KONTO FROM StammSachkonten WHERE MandantId LIKE '%_2000'"));
+        }
+
+        [Fact]
+        public void Start_legt_den_Cube_in_der_alten_Form_an_und_aktualisiert_ihn()
+        {
+            // 2025-01: the payroll, cost and balance tables, the new keys and columns; the old procedures are gone
+            foreach (string tabelle in new[] { "LohnKrankenkassen", "LohnKonten", "Kost1Bewegung", "Kost2Plan", "BilanzGuv", "WkBBS" })
+                Assert.NotEmpty(Zeilen("SELECT 1 FROM sys.tables WHERE name = '" + tabelle + "'"));
+            Assert.NotEmpty(Zeilen("SELECT 1 FROM sys.columns WHERE object_id = OBJECT_ID('StammPersonal') AND name = 'DlsId'"));
+            Assert.NotEmpty(Zeilen("SELECT 1 FROM sys.columns WHERE object_id = OBJECT_ID('Protocol') AND name = 'LohnStatus'"));
+            Assert.Throws<SqlException>(() => SqlServerStandIn.Execute(DataCubeLaufFixture.Db, "DROP PROCEDURE [GetProtocoll]"));
+            // 2025-07: the DATETIME date columns are DATE now
+            foreach (string spalte in new[] { "StammPersonal.GebDatum", "KontenblattSachkonten.BELEGDATUM", "OffenePostenDebitoren.NETTODATUM", "StammMandant.MandatBeginnAm", "KanzLeistungen.LeDatum" })
+            {
+                string[] t = spalte.Split('.');
+                var typ = Zeilen("SELECT ty.name FROM sys.columns c JOIN sys.types ty ON c.user_type_id = ty.user_type_id WHERE c.object_id = OBJECT_ID('" + t[0] + "') AND c.name = '" + t[1] + "'");
+                Assert.Equal("date", Convert.ToString(typ[0][0]), true);
+            }
+            // a second start finds the cube current and leaves it as it is
+            Assert.Equal(0, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren()) }));
+            Assert.Equal(2, Zeilen("SELECT 1 FROM StammMandant").Count);
+        }
+
+        [Fact]
+        public void Kontenstammdaten_Sachkonten_Debitoren_Kreditoren()
+        {
+            GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            gallaNex.Get_Sachkonten(faktoren);
+            gallaNex.Get_Unterkonten(faktoren);
+            gallaNex.Get_Debitoren(faktoren);
+            gallaNex.Get_Kreditoren(faktoren);
+            gallaNex.Get_Steuerschluessel(faktoren);
+            gallaNex.Get_Zahlungskonditionen(faktoren);
+
+            var sach = Zeilen("SELECT KONTO, BEZEICHNUNG, Konto_KurzBez, WjId FROM StammSachkonten ORDER BY KONTO");
+            Assert.Equal(2, sach.Count);
+            Assert.Equal("Erlöse 19 % USt", sach[1][1]);
+            Assert.Equal("1200 - Bank", sach[0][2]);
+            Assert.EndsWith("_1000_01.01.2024-31.12.2024", Convert.ToString(sach[0][3]));
+            var deb = Zeilen("SELECT KONTO, KURZBEZ, ORT, IBAN1 FROM StammDebitoren");
+            Assert.Single(deb);
+            Assert.Equal("Hamburg", deb[0][2]);
+            Assert.Equal("DE02120300000000202051", deb[0][3]);
+            Assert.Equal("Lieferant B AG", Zeilen("SELECT BEZEICHNUNG FROM StammKreditoren")[0][0]);
+        }
+
+        [Fact]
+        public void Kontenblaetter_Salden_offene_und_ausgezifferte_Posten()
+        {
+            GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            gallaNex.Get_Konten_Sachkonten(faktoren);
+            gallaNex.Get_Konten_Debitoren(faktoren);
+            gallaNex.Get_SaldenlisteSachkonten(faktoren);
+            gallaNex.Get_SaldenlisteDebitoren(faktoren);
+            gallaNex.Get_Op_Debitoren(faktoren);
+            gallaNex.Get_Op_Kreditoren(faktoren);
+            gallaNex.Get_Ausgezifferte_Debitoren(faktoren);
+            gallaNex.Get_Ausgezifferte_Kreditoren(faktoren);
+
+            // the sheet of 8400 holds both postings from the counter side, amounts negated
+            var blatt = Zeilen("SELECT KONTO, GEGENKONTO, BETRAG, BELEGDATUM FROM KontenblattSachkonten ORDER BY KONTO, BELEGDATUM");
+            Assert.Equal(3, blatt.Count);
+            Assert.Equal(-238.0, Convert.ToDouble(blatt[2][2]), 3);
+            Assert.Equal("10000", Convert.ToString(blatt[2][1]));
+            Assert.Single(Zeilen("SELECT 1 FROM KontenblattDebitoren WHERE KONTO = '10000'"));
+            // opening balance 1000, debit 119 in period 1, credit 50 in period 2
+            var saldo = Zeilen("SELECT EBSaldo, JVKZSoll, JVKZHaben, EndSaldo, Soll01, Haben02 FROM SaldenSachkonten WHERE KONTO = '1200'");
+            Assert.Equal(new[] { 1000.0, 119.0, 50.0, 1069.0, 119.0, 50.0 }, Array.ConvertAll(saldo[0], Convert.ToDouble));
+            var op = Zeilen("SELECT KONTO, BELEGNUMMER1, BETRAG, NETTODATUM FROM OffenePostenDebitoren");
+            Assert.Single(op);
+            Assert.Equal(new DateTime(2024, 3, 1), Convert.ToDateTime(op[0][3]));
+            Assert.Empty(Zeilen("SELECT 1 FROM OffenePostenKreditoren"));
+            Assert.Empty(Zeilen("SELECT 1 FROM AusgeziffertePostenDebitoren"));
+            var ausgeziffert = Zeilen("SELECT KONTO, BELEGNUMMER1, BETRAG, Auszifferungsdatum FROM AusgeziffertePostenKreditoren");
+            Assert.Equal("E7", ausgeziffert[0][1]);
+            Assert.Equal(new DateTime(2024, 1, 31), Convert.ToDateTime(ausgeziffert[0][3]));
+        }
+
+        [Fact]
+        public void Kostenrechnung_Kostenstellen_und_Kostentraeger()
+        {
+            GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            gallaNex.Get_Kost1_Stamm(faktoren);
+            gallaNex.Get_Kost2_Stamm(faktoren);
+
+            Assert.Equal("Verwaltung", Convert.ToString(Zeilen("SELECT Bezeichnung FROM StammKost1 WHERE Mandant = 1000")[0][0]).Trim());
+            Assert.Equal("Projekt X", Convert.ToString(Zeilen("SELECT Bezeichnung FROM StammKost2 WHERE Mandant = 1000")[0][0]).Trim());
+            Assert.Equal("Ja", Zeilen("SELECT Has_Kost1 FROM StammMandant WHERE Mandant = 1000")[0][0]);
+        }
+
+        [Fact]
+        public void Lohn_Personalstamm_Lohnkonten_und_Status()
+        {
+            GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            gallaNex.Get_Lohn_Personalstamm(faktoren);
+            gallaNex.Get_Lohn_Lohnkonten(faktoren);
+            gallaNex.Get_Lohn_LohnStatus(faktoren);
+
+            var personal = Zeilen("SELECT PersNummer, GebDatum, Ort FROM StammPersonal WHERE Mandant = 1000");
+            Assert.Single(personal);
+            Assert.Equal(new DateTime(1980, 5, 17), Convert.ToDateTime(personal[0][1]));
+            Assert.Equal(12, Zeilen("SELECT 1 FROM LohnKonten WHERE Mandant = 1000").Count);
+            Assert.Equal(12, Zeilen("SELECT 1 FROM LohnStatus WHERE Mandant = 1000").Count);
+        }
+
+        [Fact]
+        public void Bilanzbericht_je_Konto()
+        {
+            GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            gallaNex.Get_Report_Bilanz(faktoren);
+
+            var bilanz = Zeilen("SELECT Konto, ReportValue FROM BilanzGuv ORDER BY Konto");
+            Assert.Equal(2, bilanz.Count);
+            Assert.Equal(1069.0, Convert.ToDouble(bilanz[0][1]), 3);
+            Assert.Equal(-100.0, Convert.ToDouble(bilanz[1][1]), 3);
         }
     }
 }

@@ -5,7 +5,8 @@ Imports ArchivAdminForm = TelroVo.Toolbox.ArchivDVDKonverter.Administration.Form
 ''' <summary>
 ''' 002: the Archiv-DVD administration form loads Lizenz.tko, EinstellungenArchivDVDKonverter.ini
 ''' (Base64 lines) and skr.ini from &lt;cwd&gt;\Config and PfadangabenArchivDVDKonverter.ini from
-''' Documents\DesktopToolbox, and Speichern writes them back.
+''' Documents\DesktopToolbox, and Speichern writes them back. No Config\Administration.ini: the
+''' admin parts stay locked.
 ''' </summary>
 Public Class ArchivDvdAdministrationTests
     Implements IDisposable
@@ -41,11 +42,10 @@ Public Class ArchivDvdAdministrationTests
         Next
         werte(15) = "6" : werte(16) = "10001" : werte(17) = "01.01.2024" : werte(18) = "31.12.2024"
         File.WriteAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), werte.Select(AddressOf B64))
-        File.WriteAllLines(Path.Combine(Config, "skr.ini"), {
+        Dim skr = {
             "Skr;FordLL;VerbLL;SvSach;SvDeb;SvKred;Verrechkto;DiffSachkto;DiffDebkto;DiffKredkto;AltSvSach1;AltSvDeb1;AltSvKred1;SachktoVon;SachktoBis;DebitorVon;DebitorBis;KreditorVon;KreditorBis;OpDebitoren;OpKreditoren;OpSachkonten;AltSvSach2;AltSvDeb2;AltSvKred2;Sachkto 4;Sachkto 5;Sachkto 6;Sachkto 7;Sachkto 8;Sachkto 9;Sachkto 10",
-            "4;1200;3300;9000;9008;9009;1460;9990;9991;9992;9000;9008;9009;0001;9999;10000;69999;70000;99999;1210;3310;1590;9001;9002;9003;1;10;100;1000;10000;100000;1000000"}.Select(AddressOf B64))
-        ' Admin mode: skr.ini is only written when this file is present (its content is not read).
-        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
+            "4;1200;3300;9000;9008;9009;1460;9990;9991;9992;9000;9008;9009;0001;9999;10000;69999;70000;99999;1210;3310;1590;9001;9002;9003;1;10;100;1000;10000;100000;1000000"}.Select(AddressOf B64).ToArray()
+        File.WriteAllLines(Path.Combine(Config, "skr.ini"), skr)
         File.WriteAllLines(PfadDatei, {Path.Combine(Arbeit, "DVD"), Path.Combine(Arbeit, "Export")}, Encoding.Default)
 
         Using m As New Meldungen, f As New ArchivAdminForm
@@ -57,28 +57,26 @@ Public Class ArchivDvdAdministrationTests
             Assert.Equal(6, Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex)
             Assert.Equal(Path.Combine(Arbeit, "DVD"), Meldungen.Feld(Of TextBox)(f, "TxtPathImport").Text)
             Assert.Equal(1, Meldungen.Feld(Of DataGridView)(f, "DgvSkr").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+            ' Without Config\Administration.ini: licence holder, paths and SKR locked, no helper page.
+            Assert.False(Meldungen.Feld(Of GroupBox)(f, "GroupBoxLizenz").Enabled)
+            Assert.False(Meldungen.Feld(Of TextBox)(f, "TxtPathExport").Enabled)
+            Assert.True(Meldungen.Feld(Of DataGridView)(f, "DgvSkr").ReadOnly)
+            Assert.DoesNotContain(Meldungen.Feld(Of TabPage)(f, "TabPageHilfs"), Meldungen.Feld(Of TabControl)(f, "TabControl1").TabPages.Cast(Of TabPage))
 
-            Meldungen.Feld(Of TextBox)(f, "TxtStrasse").Text = "Königsallee 5"
-            Meldungen.Feld(Of TextBox)(f, "TxtMandant").Text = "20002"
-            Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex = 0
-            Meldungen.Feld(Of TextBox)(f, "TxtPathExport").Text = Path.Combine(Arbeit, "Ausgabe")
+            Meldungen.Feld(Of ComboBox)(f, "CbxDokumentenAblage").SelectedIndex = 1
             Meldungen.Feld(Of ToolStripButton)(f, "SpeichernToolStripButton").PerformClick()
 
             Assert.Contains(m.Texte, Function(t) t.Contains("Neustart"))
         End Using
 
-        Dim lizenz = File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"), Encoding.Default)
-        Assert.Equal("Königsallee 5", Klar(lizenz(3)))
+        Assert.Equal("Hauptstr. 1", Klar(File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"), Encoding.Default)(3)))
         Dim einstellungen = File.ReadAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), Encoding.Default).Select(AddressOf Klar).ToArray()
         Assert.Equal(49, einstellungen.Length)
         Assert.Equal("1", einstellungen(13))
-        Assert.Equal("0", einstellungen(15))
-        Assert.Equal("20002", einstellungen(16))
-        Assert.Equal("01.01.2024", einstellungen(17))
-        Dim skr = File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default)
-        Assert.StartsWith("Skr;FordLL;VerbLL", skr(0))
-        Assert.StartsWith("4;1200;3300;9000", skr(1))
-        Assert.Equal({Path.Combine(Arbeit, "DVD"), Path.Combine(Arbeit, "Ausgabe")}, File.ReadAllLines(PfadDatei, Encoding.Default))
+        Assert.Equal({"6", "10001", "01.01.2024", "1"}, {einstellungen(15), einstellungen(16), einstellungen(17), einstellungen(43)})
+        ' skr.ini is only written in admin mode.
+        Assert.Equal(skr, File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default))
+        Assert.Equal({Path.Combine(Arbeit, "DVD"), Path.Combine(Arbeit, "Export")}, File.ReadAllLines(PfadDatei, Encoding.Default))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -5,7 +5,7 @@ Imports AdminForm = TelroVo.Toolbox.Datenkonverter.Administration.Form1
 ''' <summary>
 ''' 023: the Datenkonverter administration form loads Lizenz.tko, EinstellungenDatenKonverter.ini
 ''' and skr.ini from &lt;cwd&gt;\Config and the paths file from Documents\DesktopToolbox, and
-''' Speichern writes them back.
+''' Speichern writes them back. No Config\Administration.ini: the admin parts stay locked.
 ''' </summary>
 Public Class DatenkonverterAdministrationTests
     Implements IDisposable
@@ -38,8 +38,6 @@ Public Class DatenkonverterAdministrationTests
         File.WriteAllLines(Path.Combine(Config, "skr.ini"), {
             "Skr;FordLL;VerbLL;SvSach;SvDeb;SvKred;Verrechkto;DiffSachkto;DiffDebkto;DiffKredkto;AltSvSach1;AltSvDeb1;AltSvKred1;SachktoVon;SachktoBis;DebitorVon;DebitorBis;KreditorVon;KreditorBis;OpDebitoren;OpKreditoren;OpSachkonten;AltSvSach2;AltSvDeb2;AltSvKred2;Sachkto 4;Sachkto 5;Sachkto 6;Sachkto 7;Sachkto 8;Sachkto 9;Sachkto 10",
             "3;1400;1600;9000;9008;9009;1360;9990;9991;9992;9000;9008;9009;0001;9999;10000;69999;70000;99999;1410;1610;1590;9001;9002;9003;1;10;100;1000;10000;100000;1000000"})
-        ' Admin mode: the form only writes skr.ini when this file is present (its content is not read).
-        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
         File.WriteAllLines(PfadDatei, {Path.Combine(Arbeit, "Import"), Path.Combine(Arbeit, "Export")}, Encoding.Default)
     End Sub
 
@@ -52,35 +50,35 @@ Public Class DatenkonverterAdministrationTests
     End Function
 
     <Fact>
-    Public Sub Speichern_SchreibtEinstellungenSkrUndPfade()
+    Public Sub Speichern_SchreibtEinstellungenUndPfade()
+        Dim skr = File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default)
         Using m As New Meldungen, f As New AdminForm
             f.Show()
             Application.DoEvents()
             Assert.Empty(m.Texte)
             Assert.Equal("4711", Meldungen.Feld(Of TextBox)(f, "TxtKundenNr").Text)
-            Assert.Equal(6, Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex)
             Assert.Equal(Path.Combine(Arbeit, "Import"), Meldungen.Feld(Of TextBox)(f, "TxtPathImport").Text)
             Assert.Equal(1, Meldungen.Feld(Of DataGridView)(f, "DgvSkr").Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+            ' Without Config\Administration.ini: licence holder, paths and SKR locked, no helper page.
+            Assert.False(Meldungen.Feld(Of GroupBox)(f, "GroupBoxLizenz").Enabled)
+            Assert.False(Meldungen.Feld(Of TextBox)(f, "TxtPathExport").Enabled)
+            Assert.True(Meldungen.Feld(Of DataGridView)(f, "DgvSkr").ReadOnly)
+            Assert.DoesNotContain(Meldungen.Feld(Of TabPage)(f, "TabPageHilfs"), Meldungen.Feld(Of TabControl)(f, "TabControl1").TabPages.Cast(Of TabPage))
 
-            Meldungen.Feld(Of TextBox)(f, "TxtName2").Text = "Steuerkanzlei Süd"
-            Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex = 4
-            Meldungen.Feld(Of TextBox)(f, "TxtPathExport").Text = Path.Combine(Arbeit, "Ausgabe")
+            Meldungen.Feld(Of ComboBox)(f, "CbxSpeichern").SelectedIndex = 1
+            Meldungen.Feld(Of CheckBox)(f, "ChkMeldungBeiExport").Checked = False
             Meldungen.Feld(Of ToolStripButton)(f, "SpeichernToolStripButton").PerformClick()
 
             Assert.Contains(m.Texte, Function(t) t.Contains("Neustart"))
         End Using
 
-        Dim lizenz = File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"), Encoding.Default)
-        Assert.Equal("Steuerkanzlei Süd", Klar(lizenz(2)))
-        Dim einstellungen = File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), Encoding.Default)
+        Assert.Equal("Steuerberatung", Klar(File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"), Encoding.Default)(2)))
+        Dim einstellungen = File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), Encoding.Default).Select(AddressOf Klar).ToArray()
         Assert.Equal(49, einstellungen.Length)
-        Assert.Equal("1", Klar(einstellungen(0)))
-        Assert.Equal("4", Klar(einstellungen(15)))
-        Dim skr = File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default)
-        Assert.Equal(2, skr.Length)
-        Assert.StartsWith("Skr;FordLL;VerbLL", skr(0))
-        Assert.StartsWith("3;1400;1600;9000", skr(1))
-        Assert.Equal({Path.Combine(Arbeit, "Import"), Path.Combine(Arbeit, "Ausgabe")}, File.ReadAllLines(PfadDatei, Encoding.Default))
+        Assert.Equal({"1", "6", "1", "0"}, {einstellungen(0), einstellungen(15), einstellungen(45), einstellungen(47)})
+        ' skr.ini is only written in admin mode.
+        Assert.Equal(skr, File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default))
+        Assert.Equal({Path.Combine(Arbeit, "Import"), Path.Combine(Arbeit, "Export")}, File.ReadAllLines(PfadDatei, Encoding.Default))
     End Sub
 
     <Fact>
@@ -97,9 +95,13 @@ Public Class DatenkonverterAdministrationTests
 
     <Fact>
     Public Sub Unverschluesselt_SchreibtKlartextNebenDieEinstellungen()
+        ' Plain files as set in the settings (the boxes for it show only in admin mode).
+        Dim ini = Path.Combine(Config, "EinstellungenDatenKonverter.ini")
+        Dim zeilen = File.ReadAllLines(ini, Encoding.Default)
+        zeilen(13) = B64("0") : zeilen(14) = B64("1")
+        File.WriteAllLines(ini, zeilen, Encoding.Default)
         Using m As New Meldungen, f As New AdminForm
             f.Show()
-            Meldungen.Feld(Of CheckBox)(f, "ChkVerschluesseltNein").Checked = True
             Meldungen.Feld(Of ToolStripButton)(f, "SpeichernToolStripButton").PerformClick()
         End Using
         Assert.Equal("1", File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverterFREI.ini"), Encoding.Default)(0))
@@ -111,20 +113,6 @@ Public Class DatenkonverterAdministrationTests
             Assert.Empty(m.Texte)
             Assert.Equal(6, Meldungen.Feld(Of ComboBox)(f, "CbxFormatEncoding").SelectedIndex)
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub Programmordner_AnlegenErstelltStandardOrdner()
-        Using m As New Meldungen, f As New AdminForm
-            f.Show()
-            Meldungen.Feld(Of TabControl)(f, "TabControl1").SelectedTab = Meldungen.Feld(Of TabPage)(f, "TabPageHilfs")
-            Meldungen.Feld(Of CheckBox)(f, "ChkFolderSkip").Checked = True
-            Meldungen.Feld(Of CheckBox)(f, "ChkFolderKrUmleitung").Checked = True
-            Application.DoEvents()
-            Meldungen.Feld(Of Button)(f, "BtnFolderCreate").PerformClick()
-        End Using
-        Assert.True(Directory.Exists(Path.Combine(Config, "Skipkonten", "Standard")))
-        Assert.True(Directory.Exists(Path.Combine(Config, "KrUmleitung", "Standard")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

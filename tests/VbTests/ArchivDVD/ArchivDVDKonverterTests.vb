@@ -3,8 +3,9 @@ Imports System.Windows.Forms
 Imports HauptForm = ArchivDVDKonverter.Form1
 
 ''' <summary>
-''' 009: the Archiv-DVD-Konverter main form (Form1) run as a user does on a small Torderel archive
-''' DVD (two clients, one year each: mandantendaten.csv, index.xml, Sachkonten, Buchungen, MVZ):
+''' 009: the Archiv-DVD-Konverter main form (Form1) run as a user does on a small archive DVD: two
+''' Torderel clients (one year each: mandantendaten.csv, index.xml, Sachkonten, Buchungen, MVZ,
+''' a receipt) and one Eurodata client (stammdaten.csv, susa, journal):
 ''' Analyse, new client numbers and Konvertieren into ADDISON files (and AKTE), the settings form,
 ''' Exit and About. The chart table skr.ini lies beside the program
 ''' (Application.StartupPath\DesktopToolbox\Config).
@@ -88,15 +89,15 @@ Public Class ArchivDVDKonverterTests
             Assert.Equal(New String() {}, Fehler(m))
 
             Dim liste = Meldungen.Feld(Of DataGridView)(f, "dgvMandantenListe")
-            Assert.Equal(2, liste.Rows.Count)
-            Assert.Equal({"Muster GmbH", "Beispiel KG"}, liste.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name1").Value)).OrderByDescending(Function(n) n).ToArray())
+            Assert.Equal(3, liste.Rows.Count)
+            Assert.Equal({"Beispiel KG", "Eurodata Bäckerei GmbH", "Muster GmbH"}, liste.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name1").Value)).OrderBy(Function(n) n).ToArray())
 
             Dim bearbeiten = Meldungen.Feld(Of DataGridView)(f, "dgvBearbeiten")
-            Assert.Equal(2, bearbeiten.Rows.Count)
-            Assert.Equal({100L, 200L}, bearbeiten.Rows.Cast(Of DataGridViewRow).Select(Function(r) CLng(r.Cells(1).Value)).OrderBy(Function(n) n).ToArray())
+            Assert.Equal(3, bearbeiten.Rows.Count)
+            Assert.Equal({100L, 200L, 1001L}, bearbeiten.Rows.Cast(Of DataGridViewRow).Select(Function(r) CLng(r.Cells(1).Value)).OrderBy(Function(n) n).ToArray())
             ' The new client number is the input column.
             Assert.Equal(Drawing.Color.LightYellow, bearbeiten.Columns(2).DefaultCellStyle.BackColor)
-            Assert.Equal("2", Meldungen.Feld(Of Label)(f, "LblStatJahre").Text)
+            Assert.Equal("3", Meldungen.Feld(Of Label)(f, "LblStatJahre").Text)
             Assert.True(Meldungen.Feld(Of Button)(f, "BtnAktion").Enabled)
             Assert.False(Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Enabled)
         End Using
@@ -121,8 +122,15 @@ Public Class ArchivDVDKonverterTests
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;5100;") AndAlso z.Contains(";1200;") AndAlso z.Contains(";8400;"))
         Assert.Contains(zeilen, Function(z) z.StartsWith("K;5100;") AndAlso z.Contains(";1200;""Bank"""))
         Assert.True(File.Exists(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Saldenliste.csv")))
+        ' The receipt is linked and copied; the archive keeps it.
+        Assert.Contains(zeilen, Function(z) z.StartsWith("B;5100;") AndAlso z.Contains(";Beleg_1.pdf;"))
+        Assert.True(File.Exists(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Beleg_1.pdf")))
+        Assert.True(File.Exists(Path.Combine(Archiv, "1000_100", "2024", "Belege", "Beleg_1.pdf")))
         zeilen = File.ReadAllLines(Path.Combine(Export, "1000", "200", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;5200;") AndAlso z.Contains(";4930;"))
+        ' The Eurodata client is read by its own provider and written under its new number.
+        zeilen = File.ReadAllLines(Path.Combine(Export, "6001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Contains(zeilen, Function(z) z.StartsWith("B;6001;") AndAlso z.Contains(";8400;"))
     End Sub
 
     <Fact>
@@ -152,6 +160,24 @@ Public Class ArchivDVDKonverterTests
         Assert.DoesNotContain("1200", text)
         Assert.Contains("4930", File.ReadAllText(Directory.GetFiles(Path.Combine(Export, "1000", "200", "Fibu", "01012024"), "Buchung_Meta_*.mta").Single(), Encoding.GetEncoding("ISO-8859-15")))
         Assert.False(File.Exists(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Addisonimport.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub Konvertieren_BelegeVerschieben()
+        ' Saved setting "Dokumente bewegen" = Verschieben (line 5).
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"),
+                           {"[Einstellungen]", "0", "0", "0", "0", "1", "0", "0", "", "[Skipkonten]", "True", "False", "", "[Pruefen]", "False", "False"}, Encoding.Default)
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Equal("Verschieben", Meldungen.Feld(Of ComboBox)(f, "cbxDokumenteBewegen").SelectedItem)
+            Analysieren(f)
+            Meldungen.Feld(Of Button)(f, "BtnAktion").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Assert.True(File.Exists(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Beleg_1.pdf")))
+        Assert.False(File.Exists(Path.Combine(Archiv, "1000_100", "2024", "Belege", "Beleg_1.pdf")))
     End Sub
 
     <Fact>
@@ -225,6 +251,35 @@ Public Class ArchivDVDKonverterTests
             Assert.Equal(New String() {}, Fehler(m))
         End Using
         Assert.Equal({Archiv, Export}, File.ReadAllLines(Path.Combine(Dokumente, "PfadangabenArchivDVDKonverter.ini"), Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub Umgebung_AkteWaehltAkteAusgabe()
+        ' -Env:akte: the AKTE data folder from the registry (WACDATEN) gives the output format AKTE.
+        Const schluessel As String = "HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations"
+        Dim alt = Microsoft.Win32.Registry.GetValue(schluessel, "WACDATEN", Nothing)
+        Dim akte = Path.Combine(Arbeit, "Akte")
+        Directory.CreateDirectory(akte)
+        Microsoft.Win32.Registry.SetValue(schluessel, "WACDATEN", akte)
+        Try
+            Using m As New Meldungen, f As New HauptForm With {.Umgebung = "akte"}
+                f.Show()
+                Application.DoEvents()
+                Assert.Equal(New String() {}, Fehler(m))
+                Assert.Empty(m.Texte.Where(Function(t) t.Contains("Ausgabeverzeichnis")))
+                Assert.Equal("AKTE - DALTETEC", Meldungen.Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedItem)
+                Assert.False(Meldungen.Feld(Of ComboBox)(f, "CbxDokumentenAblage").Enabled)
+                Assert.Equal(Path.Combine(akte, "Daten", "DesktopToolbox", "ArchivKonverter"), Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtExportPath").Text)
+            End Using
+        Finally
+            If alt IsNot Nothing Then
+                Microsoft.Win32.Registry.SetValue(schluessel, "WACDATEN", alt)
+            Else
+                Using key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", True)
+                    key?.DeleteValue("WACDATEN", False)
+                End Using
+            End If
+        End Try
     End Sub
 
 End Class

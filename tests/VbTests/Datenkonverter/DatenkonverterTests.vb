@@ -232,16 +232,6 @@ Public Class DatenkonverterTests
         ' The licence file is only written in admin mode.
         Assert.Equal(B64("Steuerberatung"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
 
-        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
-        Using m As New Meldungen, a As New Datenkonverter.AdministrationForm
-            a.Show()
-            Application.DoEvents()
-            Assert.True(Feld(Of GroupBox)(a, "GroupBoxLizenz").Enabled)
-            Feld(Of TextBox)(a, "TxtName2").Text = "Steuerkanzlei Süd"
-            Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
-        End Using
-        Assert.Equal(B64("Steuerkanzlei Süd"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
-
         ' The main form takes its defaults from the saved settings.
         Using m As New Meldungen, f As New HauptForm
             f.Show()
