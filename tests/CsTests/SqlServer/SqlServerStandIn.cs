@@ -45,7 +45,7 @@ namespace CsTests.SqlServer
 
         public void Dispose()
         {
-            if (_started != null && !_started.HasExited) _started.Kill();
+            if (_started != null && !_started.HasExited) { _started.Kill(); _started.WaitForExit(); }
         }
     }
 }
