@@ -198,6 +198,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 LohnFelderKopie.Kopiere(version, zeile);
                 zeile.Mandant = faktoren.MandantNummer;
                 zeile.PersNummer = personal.Nummer;
+                zeile.OrgId = faktoren.OrgId;
                 zeile.OrgIdName = faktoren.OrgIdName;
                 zeile.MandantId = $"{faktoren.OrgIdName}_{faktoren.MandantNummer}";
                 zeile.PersId = string.Format("{0}_{1}_{2}", faktoren.OrgIdName, faktoren.MandantNummer, personal.Nummer);
@@ -240,6 +241,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         zeile.Mandant = faktoren.MandantNummer;
                         zeile.PersNummer = personal.Nummer;
                         zeile.AbrMonat = new DateTime(jahr, monat, 1);
+                        zeile.OrgId = faktoren.OrgId;
                         zeile.OrgIdName = faktoren.OrgIdName;
                         zeile.MandantId = $"{faktoren.OrgIdName}_{faktoren.MandantNummer}";
                         zeile.PersId = string.Format("{0}_{1}_{2}", faktoren.OrgIdName, faktoren.MandantNummer, personal.Nummer);

@@ -5,7 +5,8 @@ Imports HauptForm = ArchivDVDKonverter.Form1
 ''' <summary>
 ''' 009: the Archiv-DVD-Konverter main form (Form1) run as a user does on a small archive DVD: two
 ''' Torderel clients (one year each: mandantendaten.csv, index.xml, Sachkonten, Buchungen, MVZ,
-''' a receipt) and one Eurodata client (stammdaten.csv, susa, journal):
+''' a receipt), one Eurodata client (stammdaten.csv, susa, journal) and one Agenda client (agc_man,
+''' AGF_* files):
 ''' Analyse, new client numbers and Konvertieren into ADDISON files (and AKTE), the settings form,
 ''' Exit and About. The chart table skr.ini lies beside the program
 ''' (Application.StartupPath\DesktopToolbox\Config).
@@ -89,15 +90,15 @@ Public Class ArchivDVDKonverterTests
             Assert.Equal(New String() {}, Fehler(m))
 
             Dim liste = Meldungen.Feld(Of DataGridView)(f, "dgvMandantenListe")
-            Assert.Equal(3, liste.Rows.Count)
-            Assert.Equal({"Beispiel KG", "Eurodata Bäckerei GmbH", "Muster GmbH"}, liste.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name1").Value)).OrderBy(Function(n) n).ToArray())
+            Assert.Equal(4, liste.Rows.Count)
+            Assert.Equal({"Agenda Handel GmbH", "Beispiel KG", "Eurodata Bäckerei GmbH", "Muster GmbH"}, liste.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name1").Value)).OrderBy(Function(n) n).ToArray())
 
             Dim bearbeiten = Meldungen.Feld(Of DataGridView)(f, "dgvBearbeiten")
-            Assert.Equal(3, bearbeiten.Rows.Count)
-            Assert.Equal({100L, 200L, 1001L}, bearbeiten.Rows.Cast(Of DataGridViewRow).Select(Function(r) CLng(r.Cells(1).Value)).OrderBy(Function(n) n).ToArray())
+            Assert.Equal(4, bearbeiten.Rows.Count)
+            Assert.Equal({100L, 200L, 1001L, 3003L}, bearbeiten.Rows.Cast(Of DataGridViewRow).Select(Function(r) CLng(r.Cells(1).Value)).OrderBy(Function(n) n).ToArray())
             ' The new client number is the input column.
             Assert.Equal(Drawing.Color.LightYellow, bearbeiten.Columns(2).DefaultCellStyle.BackColor)
-            Assert.Equal("3", Meldungen.Feld(Of Label)(f, "LblStatJahre").Text)
+            Assert.Equal("4", Meldungen.Feld(Of Label)(f, "LblStatJahre").Text)
             Assert.True(Meldungen.Feld(Of Button)(f, "BtnAktion").Enabled)
             Assert.False(Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Enabled)
         End Using
@@ -128,9 +129,12 @@ Public Class ArchivDVDKonverterTests
         Assert.True(File.Exists(Path.Combine(Archiv, "1000_100", "2024", "Belege", "Beleg_1.pdf")))
         zeilen = File.ReadAllLines(Path.Combine(Export, "1000", "200", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;5200;") AndAlso z.Contains(";4930;"))
-        ' The Eurodata client is read by its own provider and written under its new number.
+        ' The Eurodata and Agenda clients are read by their own providers and written under their
+        ' new numbers.
         zeilen = File.ReadAllLines(Path.Combine(Export, "6001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;6001;") AndAlso z.Contains(";8400;"))
+        zeilen = File.ReadAllLines(Path.Combine(Export, "8003", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Contains(zeilen, Function(z) z.StartsWith("B;8003;") AndAlso z.Contains(";10000;"))
     End Sub
 
     <Fact>
