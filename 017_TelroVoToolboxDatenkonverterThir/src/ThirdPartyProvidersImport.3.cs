@@ -2906,6 +2906,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					break;
 				}
 				case "sapr3":
+				case "sap r/3":
 				case "saperp6ec":
 				{
 					if (gruppe.Count() == 1)

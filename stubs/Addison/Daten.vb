@@ -89,6 +89,38 @@ Namespace Addison.Stub
         Public Property Kreditoren As New List(Of KontoDaten)
         Public Property Buchungen As New List(Of BuchungDaten)
         Public Property OffenePosten As New List(Of OPDaten)
+        Public Property Steuerschluessel As New List(Of SteuerschluesselDaten)
+        Public Property Zahlungskonditionen As New List(Of ZahlungskonditionDaten)
+    End Class
+
+    ''' <summary>A tax key of the fiscal year.</summary>
+    Public Class SteuerschluesselDaten
+        Public Property Nummer As Integer
+        Public Property Bezeichnung As String
+        Public Property SteuerartText As String
+        Public Property ProzentSatz As Double
+        Public Property RechenformelBrutto As Integer
+        Public Property AusbuchungsKonto As String
+        Public Property ErwerbsteuerKonto As String
+        Public Property NichtFaelligeUStKonto As String
+        Public Property SkontoKonto As String
+        Public Property SteuerKonto As String
+        Public Property UStVAKezi As Integer
+        Public Property UStJEKezi As Integer
+    End Class
+
+    ''' <summary>A payment term of the fiscal year.</summary>
+    Public Class ZahlungskonditionDaten
+        Public Property Nummer As Integer
+        Public Property Bezeichnung As String
+        Public Property NettoTage As Integer
+        Public Property SkontoProzent1 As Double
+        Public Property SkontoProzent2 As Double
+        Public Property SkontoProzent3 As Double
+        Public Property SkontoTage1 As Integer
+        Public Property SkontoTage2 As Integer
+        Public Property SkontoTage3 As Integer
+        Public Property SkontoBeiFixNetto As Integer
     End Class
 
     ''' <summary>Opening balance and debit/credit per period 1..14 of one booking circle.</summary>
@@ -250,10 +282,39 @@ Namespace Addison.Stub
         Public Property Startdatum As Date?
         Public Property Leitkostenstelle As Integer
         Public Property Bereich As String
+        ''' <summary>Plan values of the cost centre per cost type and month.</summary>
+        Public Property Plan As New List(Of KostPlanDaten)
+    End Class
+
+    Public Class KostPlanDaten
+        Public Property Kostenart As Integer
+        ''' <summary>First day of the planned month.</summary>
+        Public Property Monat As Date
+        Public Property Betrag As Double
     End Class
 
     Public Class LohnDaten
         Public Property Personal As New List(Of PersonalDaten)
+        Public Property Lohnarten As New List(Of LohnartDaten)
+        ''' <summary>The fields of each health insurer by name ("Betriebsnummer", ...).</summary>
+        Public Property Krankenkassen As New List(Of Dictionary(Of String, JsonElement))
+    End Class
+
+    ''' <summary>A wage type: number, text, plan flag, posting and the Abruf* recall flags.</summary>
+    Public Class LohnartDaten
+        Public Property Nummer As Integer
+        Public Property Bezeichnung As String
+        Public Property Plan As Integer
+        Public Property Kostenart As Integer
+        Public Property Sachkonto As Integer
+        Public Property AbrufBetrag As Integer
+        Public Property AbrufKostenart As Integer
+        Public Property AbrufKostenstelle As Integer
+        Public Property AbrufKostentraeger As Integer
+        Public Property AbrufLohnsatz As Integer
+        Public Property AbrufProzent As Integer
+        Public Property AbrufStunden As Integer
+        Public Property AbrufTage As Integer
     End Class
 
     Public Class PersonalDaten

@@ -34,12 +34,21 @@ namespace Addison.Connect
                 AddBOManager.Mandanten.Clear();
                 AddFibuProjectImp.Wirtschaftsjahre.Clear();
                 Lohn.PersonalJeMandant.Clear();
+                Lohn.LohnartenJeMandant.Clear();
+                Lohn.KrankenkassenJeMandant.Clear();
                 AddControllingProject.KostkreiseJeMandant.Clear();
                 foreach (MandantDaten m in daten.Mandanten ?? new List<MandantDaten>())
                 {
                     AddBOManager.Mandanten.Add(Mandant(m));
                     if (m.Fibu != null) AddFibuProjectImp.Wirtschaftsjahre[m.Nummer] = m.Fibu.Wirtschaftsjahre.Select(Wirtschaftsjahr).ToList();
                     if (m.Lohn != null) Lohn.PersonalJeMandant[m.Nummer] = m.Lohn.Personal.Select(Personal).ToList();
+                    if (m.Lohn != null) Lohn.LohnartenJeMandant[m.Nummer] = m.Lohn.Lohnarten.Select(l => new ILohnart
+                    {
+                        Nummer = l.Nummer, Bezeichnung = l.Bezeichnung ?? string.Empty, Plan = l.Plan, Kostenart = l.Kostenart, Sachkonto = l.Sachkonto,
+                        AbrufBetrag = l.AbrufBetrag, AbrufKostenart = l.AbrufKostenart, AbrufKostenstelle = l.AbrufKostenstelle, AbrufKostentraeger = l.AbrufKostentraeger,
+                        AbrufLohnsatz = l.AbrufLohnsatz, AbrufProzent = l.AbrufProzent, AbrufStunden = l.AbrufStunden, AbrufTage = l.AbrufTage
+                    }).ToList();
+                    if (m.Lohn != null) Lohn.KrankenkassenJeMandant[m.Nummer] = m.Lohn.Krankenkassen.Select(Krankenkasse).ToList();
                     AddControllingProject.KostkreiseJeMandant[m.Nummer] = new List<AddKostkreis> { Kostkreis(m.Kostenstellen), Kostkreis(m.Kostentraeger) };
                 }
             }
@@ -93,6 +102,19 @@ namespace Addison.Connect
                 if (b.Gegenkonto != null && konten.TryGetValue(b.Gegenkonto, out RwFibuKonto gegen)) gegen.Buchungen.Add(Buchung(b, b.Gegenkonto, b.Konto, -b.Betrag));
             }
             wj.OffenePosten.AddRange(w.OffenePosten.Select(OffenerPosten));
+            wj.Steuerschluessel.AddRange(w.Steuerschluessel.Select(t => new RwSteuerSl
+            {
+                m_Nummer = t.Nummer, m_Bezeichnung = t.Bezeichnung ?? string.Empty, m_SteuerartText = t.SteuerartText ?? string.Empty,
+                m_ProzentSatz = t.ProzentSatz, m_RechenformelBrutto = t.RechenformelBrutto, m_AusbuchungsKonto = t.AusbuchungsKonto ?? string.Empty,
+                m_ErwerbsteuerKonto = t.ErwerbsteuerKonto ?? string.Empty, m_NichtFaelligeUStKonto = t.NichtFaelligeUStKonto ?? string.Empty,
+                m_SkontoKonto = t.SkontoKonto ?? string.Empty, m_SteuerKonto = t.SteuerKonto ?? string.Empty, m_UStVAKezi = t.UStVAKezi, m_UStJEKezi = t.UStJEKezi
+            }));
+            wj.Zahlungskonditionen.AddRange(w.Zahlungskonditionen.Select(z => new RwZahlungsSl
+            {
+                m_Nummer = z.Nummer, m_Bezeichnung = z.Bezeichnung ?? string.Empty, m_NettoTage = z.NettoTage,
+                m_SkontoProzent1 = z.SkontoProzent1, m_SkontoProzent2 = z.SkontoProzent2, m_SkontoProzent3 = z.SkontoProzent3,
+                m_SkontoTage1 = z.SkontoTage1, m_SkontoTage2 = z.SkontoTage2, m_SkontoTage3 = z.SkontoTage3, m_SkontoBeiFixNetto = z.SkontoBeiFixNetto
+            }));
             return wj;
         }
 
@@ -208,6 +230,13 @@ namespace Addison.Connect
                 personal.Versionen.Add(version);
             }
             return personal;
+        }
+
+        private static IKrankenkasse Krankenkasse(Dictionary<string, JsonElement> felder)
+        {
+            IKrankenkasse kasse = new IKrankenkasse();
+            foreach (KeyValuePair<string, JsonElement> feld in felder) kasse.Felder[feld.Key] = Wert(feld.Value);
+            return kasse;
         }
 
         /// <summary>Numbers as double, "yyyy-MM-dd" texts as dates, other texts as they are.</summary>

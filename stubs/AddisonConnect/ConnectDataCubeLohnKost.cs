@@ -175,17 +175,50 @@ namespace Addison.Connect.AKost
     /// </summary>
     public class KostBuchungsExport : IKostBuchungsExport
     {
-        /// <summary>Export lines per client, cost circle and format, header line first.</summary>
-        public static Dictionary<Tuple<int, int, string>, List<string>> Exporte { get; } = new Dictionary<Tuple<int, int, string>, List<string>>();
+        private static readonly System.Globalization.CultureInfo De = System.Globalization.CultureInfo.GetCultureInfo("de-DE");
 
         public int Vormonate { get; set; }
 
+        /// <summary>
+        /// Format8: the postings of the fiscal year of "bis" (up to that day) that carry a cost
+        /// centre (circle 1: Kost1, 2: Kost2), the FIBU account as cost type. Format3: the plan
+        /// values of each cost centre in that year, with the actual postings of the month.
+        /// </summary>
         public void DoExport(int mandantenNr, int kostkreis, DateTime bis, string datei, string format)
         {
-            List<string> zeilen;
-            if (!Exporte.TryGetValue(Tuple.Create(mandantenNr, kostkreis, format), out zeilen))
+            List<string> zeilen = new List<string>();
+            Addison.Connect.ConnectDaten.Aktualisieren();
+            Addison.Stub.MandantDaten mandant = Addison.Stub.AddisonDaten.Mandant(mandantenNr);
+            Addison.Stub.WirtschaftsjahrDaten jahr = mandant?.Fibu?.Wirtschaftsjahre.FirstOrDefault(w => w.Beginn <= bis && bis <= w.Ende);
+            if (jahr != null)
             {
-                zeilen = new List<string>();
+                List<Addison.Stub.KostenstelleDaten> stellen = (kostkreis == 2 ? mandant.Kostentraeger : mandant.Kostenstellen) ?? new List<Addison.Stub.KostenstelleDaten>();
+                string Kost(Addison.Stub.BuchungDaten b) => kostkreis == 2 ? b.Kost2 : b.Kost1;
+                string KontoName(string konto) => jahr.Sachkonten.FirstOrDefault(k => k.KontoNr == konto)?.Name ?? string.Empty;
+                string StelleName(string nr) => stellen.FirstOrDefault(k => k.Nummer.ToString() == nr)?.Bezeichnung ?? string.Empty;
+                List<Addison.Stub.BuchungDaten> buchungen = jahr.Buchungen.Where(b => !string.IsNullOrEmpty(Kost(b)) && Addison.Stub.AddisonDaten.Datum(b.BuchungsDatum) <= bis).ToList();
+                if (format == "Format3")
+                {
+                    zeilen.Add("Kostenstelle;KStBez;Kostenart;KoABez;DatumBuch;Betrag;PlanBetrag");
+                    foreach (Addison.Stub.KostenstelleDaten stelle in stellen)
+                    {
+                        foreach (Addison.Stub.KostPlanDaten plan in stelle.Plan.Where(p => jahr.Beginn <= p.Monat && p.Monat <= jahr.Ende))
+                        {
+                            double ist = buchungen.Where(b => Kost(b) == stelle.Nummer.ToString() && b.Konto == plan.Kostenart.ToString()
+                                && Addison.Stub.AddisonDaten.Datum(b.BuchungsDatum).Year == plan.Monat.Year && Addison.Stub.AddisonDaten.Datum(b.BuchungsDatum).Month == plan.Monat.Month).Sum(b => b.Betrag);
+                            zeilen.Add(string.Join(";", stelle.Nummer, stelle.Bezeichnung, plan.Kostenart, KontoName(plan.Kostenart.ToString()), plan.Monat.ToString("yyyy.MM"), ist.ToString("0.00", De), plan.Betrag.ToString("0.00", De)));
+                        }
+                    }
+                }
+                else
+                {
+                    zeilen.Add("Kostenstelle;KStBez;Kostenart;KoABez;DatumBuch;DatumBeleg;BelegNummer;BelegNummer2;FremdktoKA;FremdkontoBez;Text;Betrag");
+                    foreach (Addison.Stub.BuchungDaten b in buchungen)
+                    {
+                        zeilen.Add(string.Join(";", Kost(b), StelleName(Kost(b)), b.Konto, KontoName(b.Konto), Addison.Stub.AddisonDaten.Datum(b.BuchungsDatum).ToString("dd.MM.yy", De),
+                            Addison.Stub.AddisonDaten.Datum(b.BelegDatum).ToString("dd.MM.yyyy", De), b.BelegNr, b.BelegNr2, b.Konto, KontoName(b.Konto), b.Buchungstext, b.Betrag.ToString("0.00", De)));
+                    }
+                }
             }
             File.WriteAllLines(datei, zeilen, Encoding.GetEncoding(1252));
         }

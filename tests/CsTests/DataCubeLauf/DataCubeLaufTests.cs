@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.IO;
+using System.Linq;
 using System.Text.Json;
 using CsTests.SqlServer;
 using TelroVo.DataCube.Parameter;
@@ -137,8 +138,8 @@ namespace CsTests.DataCubeLauf
             gallaNex.Get_Zahlungskonditionen(faktoren);
 
             var sach = Zeilen("SELECT KONTO, BEZEICHNUNG, Konto_KurzBez, WjId FROM StammSachkonten ORDER BY KONTO");
-            Assert.Equal(2, sach.Count);
-            Assert.Equal("Erlöse 19 % USt", sach[1][1]);
+            Assert.Equal(3, sach.Count);
+            Assert.Equal("Erlöse 19 % USt", sach[2][1]);
             Assert.Equal("1200 - Bank", sach[0][2]);
             Assert.EndsWith("_1000_01.01.2024-31.12.2024", Convert.ToString(sach[0][3]));
             var deb = Zeilen("SELECT KONTO, KURZBEZ, ORT, IBAN1 FROM StammDebitoren");
@@ -146,6 +147,12 @@ namespace CsTests.DataCubeLauf
             Assert.Equal("Hamburg", deb[0][2]);
             Assert.Equal("DE02120300000000202051", deb[0][3]);
             Assert.Equal("Lieferant B AG", Zeilen("SELECT BEZEICHNUNG FROM StammKreditoren")[0][0]);
+            var steuer = Zeilen("SELECT Nummer, Nr_Bezeichnung, Prozentsatz, KontoSteuer, UStVAKezi FROM SteuerSL");
+            Assert.Equal("9 - USt 19 %", steuer[0][1]);
+            Assert.Equal(19.0, Convert.ToDouble(steuer[0][2]), 3);
+            Assert.Equal("3806", Convert.ToString(steuer[0][3]));
+            var zahlung = Zeilen("SELECT Nummer, NettoTage, SkontoProzent1, SkontoTage1 FROM Zahlungskonditionen");
+            Assert.Equal(new[] { 1.0, 30.0, 2.0, 14.0 }, Array.ConvertAll(zahlung[0], Convert.ToDouble));
         }
 
         [Fact]
@@ -163,9 +170,10 @@ namespace CsTests.DataCubeLauf
 
             // the sheet of 8400 holds both postings from the counter side, amounts negated
             var blatt = Zeilen("SELECT KONTO, GEGENKONTO, BETRAG, BELEGDATUM FROM KontenblattSachkonten ORDER BY KONTO, BELEGDATUM");
-            Assert.Equal(3, blatt.Count);
-            Assert.Equal(-238.0, Convert.ToDouble(blatt[2][2]), 3);
-            Assert.Equal("10000", Convert.ToString(blatt[2][1]));
+            Assert.Equal(5, blatt.Count);
+            Assert.Equal(-40.0, Convert.ToDouble(blatt[1][2]), 3);
+            Assert.Equal(-238.0, Convert.ToDouble(blatt[4][2]), 3);
+            Assert.Equal("10000", Convert.ToString(blatt[4][1]));
             Assert.Single(Zeilen("SELECT 1 FROM KontenblattDebitoren WHERE KONTO = '10000'"));
             // opening balance 1000, debit 119 in period 1, credit 50 in period 2
             var saldo = Zeilen("SELECT EBSaldo, JVKZSoll, JVKZHaben, EndSaldo, Soll01, Haben02 FROM SaldenSachkonten WHERE KONTO = '1200'");
@@ -181,11 +189,26 @@ namespace CsTests.DataCubeLauf
         }
 
         [Fact]
-        public void Kostenrechnung_Kostenstellen_und_Kostentraeger()
+        public void Kostenrechnung_Stamm_Bewegungen_und_Plan()
         {
             GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            faktoren.Path_AddisonData = Path.Combine(Path.GetTempPath(), "DataCubeKost" + Guid.NewGuid().ToString("N"));
             gallaNex.Get_Kost1_Stamm(faktoren);
             gallaNex.Get_Kost2_Stamm(faktoren);
+            gallaNex.Get_Kost1_Bewegung(faktoren);
+            gallaNex.Get_Kost1_Plan(faktoren);
+            gallaNex.Get_Kost2_Bewegung(faktoren);
+            Directory.Delete(faktoren.Path_AddisonData, true);
+
+            // the cost posting of 05.03.2024 on 4930 with cost centre 100 and cost unit 500
+            var bewegung = Zeilen("SELECT KstNr, Kostenart, KontoBezeichnung, BELEGNR, BETRAG, PeriodeDatum FROM Kost1Bewegung");
+            Assert.Single(bewegung);
+            Assert.Equal(new object[] { "100", "4930", "Bürobedarf", "K3", "40" }, Array.ConvertAll(bewegung[0].Take(5).ToArray(), v => Convert.ToString(v, System.Globalization.CultureInfo.InvariantCulture)));
+            Assert.Equal(new DateTime(2024, 3, 1), Convert.ToDateTime(bewegung[0][5]));
+            Assert.Equal(500L, Convert.ToInt64(Zeilen("SELECT KstNr FROM Kost2Bewegung")[0][0]));
+            // plan 50 against 40 actual in March
+            var plan = Zeilen("SELECT KstNr, Kostenart, BETRAG_Ist, BETRAG_Plan FROM Kost1Plan");
+            Assert.Equal(new[] { 100.0, 4930.0, 40.0, 50.0 }, Array.ConvertAll(plan[0], Convert.ToDouble));
 
             Assert.Equal("Verwaltung", Convert.ToString(Zeilen("SELECT Bezeichnung FROM StammKost1 WHERE Mandant = 1000")[0][0]).Trim());
             Assert.Equal("Projekt X", Convert.ToString(Zeilen("SELECT Bezeichnung FROM StammKost2 WHERE Mandant = 1000")[0][0]).Trim());
@@ -199,12 +222,19 @@ namespace CsTests.DataCubeLauf
             gallaNex.Get_Lohn_Personalstamm(faktoren);
             gallaNex.Get_Lohn_Lohnkonten(faktoren);
             gallaNex.Get_Lohn_LohnStatus(faktoren);
+            gallaNex.Get_Lohn_LohnArten(faktoren);
+            gallaNex.Get_Lohn_KrankenKassen(faktoren);
 
             var personal = Zeilen("SELECT PersNummer, GebDatum, Ort FROM StammPersonal WHERE Mandant = 1000");
             Assert.Single(personal);
             Assert.Equal(new DateTime(1980, 5, 17), Convert.ToDateTime(personal[0][1]));
             Assert.Equal(12, Zeilen("SELECT 1 FROM LohnKonten WHERE Mandant = 1000").Count);
             Assert.Equal(12, Zeilen("SELECT 1 FROM LohnStatus WHERE Mandant = 1000").Count);
+            var lohnart = Zeilen("SELECT Nummer, Nr_Bezeichnung, Sachkonto, AbrufBetrag FROM LohnLohnarten");
+            Assert.Equal("100 - Gehalt", lohnart[0][1]);
+            Assert.Equal(4120L, Convert.ToInt64(lohnart[0][2]));
+            var kasse = Zeilen("SELECT Betriebsnummer, Name1, Ort FROM LohnKrankenkassen");
+            Assert.Equal(new object[] { "01234567", "AOK Test", "Berlin" }, Array.ConvertAll(kasse[0], Convert.ToString));
         }
 
         [Fact]
@@ -214,9 +244,9 @@ namespace CsTests.DataCubeLauf
             gallaNex.Get_Report_Bilanz(faktoren);
 
             var bilanz = Zeilen("SELECT Konto, ReportValue FROM BilanzGuv ORDER BY Konto");
-            Assert.Equal(2, bilanz.Count);
+            Assert.Equal(3, bilanz.Count);
             Assert.Equal(1069.0, Convert.ToDouble(bilanz[0][1]), 3);
-            Assert.Equal(-100.0, Convert.ToDouble(bilanz[1][1]), 3);
+            Assert.Equal(-100.0, Convert.ToDouble(bilanz[2][1]), 3);
         }
     }
 }

@@ -5,8 +5,9 @@ Imports HauptForm = ArchivDVDKonverter.Form1
 ''' <summary>
 ''' 009: the Archiv-DVD-Konverter main form (Form1) run as a user does on a small archive DVD: two
 ''' Torderel clients (one year each: mandantendaten.csv, index.xml, Sachkonten, Buchungen, MVZ,
-''' a receipt), one Eurodata client (stammdaten.csv, susa, journal) and one Agenda client (agc_man,
-''' AGF_* files):
+''' a receipt), one Eurodata client (stammdaten.csv, susa, journal), one Agenda client (agc_man,
+''' AGF_* files) and one Simba client (client list at the top; index.xml naming its *.ASC files, as
+''' on the DVD; kontenplan.asc):
 ''' Analyse, new client numbers and Konvertieren into ADDISON files (and AKTE), the settings form,
 ''' Exit and About. The chart table skr.ini lies beside the program
 ''' (Application.StartupPath\DesktopToolbox\Config).
@@ -35,7 +36,7 @@ Public Class ArchivDVDKonverterTests
         Directory.CreateDirectory(Config)
         Directory.SetCurrentDirectory(Arbeit)
 
-        Directory.CreateDirectory(Path.Combine(ProgrammConfig, "KrUmleitung", "Standard"))
+        Directory.CreateDirectory(ProgrammConfig)
         File.Copy(Path.Combine(daten, "skr.ini"), Path.Combine(ProgrammConfig, "skr.ini"), True)
 
         Directory.CreateDirectory(Dokumente)
@@ -90,15 +91,15 @@ Public Class ArchivDVDKonverterTests
             Assert.Equal(New String() {}, Fehler(m))
 
             Dim liste = Meldungen.Feld(Of DataGridView)(f, "dgvMandantenListe")
-            Assert.Equal(4, liste.Rows.Count)
-            Assert.Equal({"Agenda Handel GmbH", "Beispiel KG", "Eurodata Bäckerei GmbH", "Muster GmbH"}, liste.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name1").Value)).OrderBy(Function(n) n).ToArray())
+            Assert.Equal(5, liste.Rows.Count)
+            Assert.Equal({"Agenda Handel GmbH", "Beispiel KG", "Eurodata Bäckerei GmbH", "Muster GmbH", "Simba Muster GmbH"}, liste.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Name1").Value)).OrderBy(Function(n) n).ToArray())
 
             Dim bearbeiten = Meldungen.Feld(Of DataGridView)(f, "dgvBearbeiten")
-            Assert.Equal(4, bearbeiten.Rows.Count)
-            Assert.Equal({100L, 200L, 1001L, 3003L}, bearbeiten.Rows.Cast(Of DataGridViewRow).Select(Function(r) CLng(r.Cells(1).Value)).OrderBy(Function(n) n).ToArray())
+            Assert.Equal(5, bearbeiten.Rows.Count)
+            Assert.Equal({42L, 100L, 200L, 1001L, 3003L}, bearbeiten.Rows.Cast(Of DataGridViewRow).Select(Function(r) CLng(r.Cells(1).Value)).OrderBy(Function(n) n).ToArray())
             ' The new client number is the input column.
             Assert.Equal(Drawing.Color.LightYellow, bearbeiten.Columns(2).DefaultCellStyle.BackColor)
-            Assert.Equal("4", Meldungen.Feld(Of Label)(f, "LblStatJahre").Text)
+            Assert.Equal("5", Meldungen.Feld(Of Label)(f, "LblStatJahre").Text)
             Assert.True(Meldungen.Feld(Of Button)(f, "BtnAktion").Enabled)
             Assert.False(Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Enabled)
         End Using
@@ -129,12 +130,14 @@ Public Class ArchivDVDKonverterTests
         Assert.True(File.Exists(Path.Combine(Archiv, "1000_100", "2024", "Belege", "Beleg_1.pdf")))
         zeilen = File.ReadAllLines(Path.Combine(Export, "1000", "200", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;5200;") AndAlso z.Contains(";4930;"))
-        ' The Eurodata and Agenda clients are read by their own providers and written under their
-        ' new numbers.
+        ' The Eurodata, Agenda and Simba clients are read by their own providers and written under
+        ' their new numbers.
         zeilen = File.ReadAllLines(Path.Combine(Export, "6001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;6001;") AndAlso z.Contains(";8400;"))
         zeilen = File.ReadAllLines(Path.Combine(Export, "8003", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Contains(zeilen, Function(z) z.StartsWith("B;8003;") AndAlso z.Contains(";10000;"))
+        zeilen = File.ReadAllLines(Path.Combine(Export, "5042", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Contains(zeilen, Function(z) z.StartsWith("B;5042;") AndAlso z.Contains(";10001;"))
     End Sub
 
     <Fact>

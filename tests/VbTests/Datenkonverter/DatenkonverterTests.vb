@@ -9,7 +9,8 @@ Imports HauptForm = Datenkonverter.Form1
 ''' AutoFinder, convert it (Aufbereiten) into ADDISON files with and without a change of the chart
 ''' of accounts, the settings form, New, Exit and About. The chart table skr.ini and the standard
 ''' redirect table lie beside the program (Application.StartupPath\DesktopToolbox\Config). Also:
-''' AKTE output, saving by hand and the client template.
+''' AKTE output, saving by hand, the client template, an
+''' Agenda export of two years converted year by year, and Extras, Saldenabgleich manuell.
 ''' </summary>
 Public Class DatenkonverterTests
     Implements IDisposable
@@ -89,7 +90,11 @@ Public Class DatenkonverterTests
     ''' leaves open ("unbekannt"); any other message is a fault.
     ''' </summary>
     Private Shared Function Fehler(m As Meldungen) As String()
-        Return m.Texte.Where(Function(t) Not t.Contains("Ausgabeverzeichnis") AndAlso Not t.Contains("Ermittlung der .exe") AndAlso Not t.StartsWith("Versteuerung")).ToArray()
+        Return Fehler(m.Texte)
+    End Function
+
+    Private Shared Function Fehler(texte As List(Of String)) As String()
+        Return texte.Where(Function(t) Not t.Contains("Ausgabeverzeichnis") AndAlso Not t.Contains("Ermittlung der .exe") AndAlso Not t.StartsWith("Versteuerung")).ToArray()
     End Function
 
     ''' <summary>
@@ -341,5 +346,107 @@ Public Class DatenkonverterTests
             Assert.True(File.Exists(Path.Combine(fibu, "Addisonimport.csv")))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Like Meldungen, but answers the question whether to convert all years of an export with
+    ''' Yes (closing a box gives neither Yes nor No).
+    ''' </summary>
+    Private NotInheritable Class AlleJahreJa
+        Implements IDisposable
+
+        Public ReadOnly Texte As New List(Of String)
+        Private ReadOnly Uhr As New Timer With {.Interval = 200}
+        Private Shared ReadOnly BoxTyp As Type = GetType(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic)
+
+        Public Sub New()
+            AddHandler Uhr.Tick, AddressOf Antworten
+            Uhr.Start()
+        End Sub
+
+        Private Sub Antworten(sender As Object, e As EventArgs)
+            For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType() Is BoxTyp).ToList()
+                Dim text = CStr(BoxTyp.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
+                Texte.Add(text)
+                If text.Contains("alle Jahre auf einmal") Then f.DialogResult = DialogResult.Yes Else f.Close()
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Uhr.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' An Agenda export holding two fiscal years (one folder each with its agc_man.csv): Einlesen
+    ''' finds both, and after Yes to "alle Jahre auf einmal konvertieren" each year is converted
+    ''' from its own folder into its own year folder.
+    ''' </summary>
+    <Fact>
+    Public Sub Einlesen_MehrereJahre_AlleKonvertiert()
+        Dim agenda = Path.Combine(Arbeit, "Agenda")
+        For Each jahr In {"2023", "2024"}
+            Directory.CreateDirectory(Path.Combine(agenda, jahr))
+            For Each datei In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Datenkonverter", "Agenda", jahr))
+                File.Copy(datei, Path.Combine(agenda, jahr, Path.GetFileName(datei)))
+            Next
+        Next
+        Using m As New AlleJahreJa, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Feld(Of ToolStripTextBox)(f, "tsTxtImportPath").Text = agenda
+            Feld(Of ToolStripTextBox)(f, "tsTxtExportPath").Text = Export
+            Feld(Of ComboBox)(f, "CbxThirdPartyProvider").SelectedItem = "Agenda"
+            Feld(Of ToolStripButton)(f, "tsBtnQuickImport").PerformClick()
+            Application.DoEvents()
+            Assert.Contains(m.Texte, Function(t) t.Contains("Es wurden 2 Jahre ermittelt"))
+            Assert.Equal(New String() {}, Fehler(m.Texte).Where(Function(t) Not t.Contains("Jahre ermittelt")).ToArray())
+        End Using
+        For Each jahr In {"2023", "2024"}
+            Dim zeilen = File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "0101" & jahr, "Addisonimport.csv"), Encoding.Default)
+            Dim betrag = If(jahr = "2023", "238", "119")
+            Assert.Contains(zeilen, Function(z) z.StartsWith("B;1001;01.03." & jahr & ";0;10000;;RE1;1;15.03." & jahr & ";" & betrag & ";"))
+            ' Each year holds only its own postings.
+            Assert.Equal(2, zeilen.Count(Function(z) z.StartsWith("B;1001;")))
+            Assert.DoesNotContain(zeilen, Function(z) z.StartsWith("B;1001;") AndAlso Not z.Contains("." & jahr & ";"))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Extras, Saldenabgleich manuell starts the reconciliation exe from the current folder; without
+    ''' -Key: it waits at its notice and is ended here.
+    ''' </summary>
+    <Fact>
+    Public Sub SaldenabgleichManuell_StartetDasProgramm()
+        Dim exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TelroVo.Toolbox.Saldenabgleich.exe")
+        Dim gestartet As Integer = 0
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory)
+            Feld(Of ToolStripMenuItem)(f, "SaldenabgleichManuellToolStripMenuItem").PerformClick()
+            Dim bis = Date.Now.AddSeconds(20)
+            Do While gestartet = 0 AndAlso Date.Now < bis
+                Threading.Thread.Sleep(200)
+                Application.DoEvents()
+                gestartet = Prozess(exe)
+            Loop
+            Assert.Empty(Fehler(m))
+        End Using
+        Assert.NotEqual(0, gestartet)
+        Process.GetProcessById(gestartet).Kill()
+    End Sub
+
+    ''' <summary>Id of the process whose command line names exe (Linux /proc), else 0.</summary>
+    Private Shared Function Prozess(exe As String) As Integer
+        For Each d In Directory.GetDirectories("/proc")
+            Dim id As Integer
+            If Not Integer.TryParse(Path.GetFileName(d), id) Then Continue For
+            Try
+                If File.ReadAllText(Path.Combine(d, "cmdline")).Replace(vbNullChar, " ").Contains(exe) Then Return id
+            Catch ex As Exception
+            End Try
+        Next
+        Return 0
+    End Function
 
 End Class
