@@ -20,9 +20,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             using (StreamReader sr = new StreamReader(pathDebitoren, System.Text.Encoding.UTF8))
             {
                 string line = sr.ReadLine();
-                // The first line is read before this check, so the loop ends as soon as the line
-                // just read was the last one in the file.
-                while (!(sr.EndOfStream == true))
+                while (line != null)
                 {
                     if (string.IsNullOrEmpty(line))
                     {
@@ -360,7 +358,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             using (StreamReader sr = new StreamReader(pathKreditoren, System.Text.Encoding.UTF8))
             {
                 string line = sr.ReadLine();
-                while (!(sr.EndOfStream == true))
+                while (line != null)
                 {
                     if (string.IsNullOrEmpty(line))
                     {

@@ -322,6 +322,22 @@ Namespace Addison.Stub
         ''' <summary>"Nachname, Vorname".</summary>
         Public Property Name As String
         Public Property Versionen As New List(Of PersonalVersionDaten)
+        Public Property Bewegungen As New List(Of LohnbewegungDaten)
+    End Class
+
+    ''' <summary>A payroll movement of one month; Felder are read by name ("Lohnartnr", "Lohntext", ...).</summary>
+    Public Class LohnbewegungDaten
+        Public Property Monat As Date
+        Public Property Betrag As Double
+        Public Property Tage As Double
+        Public Property Stunden As Double
+        Public Property Prozentsatz As Double
+        Public Property Lohnsatz As Double
+        Public Property Kostenstelle As Integer
+        Public Property Kostentraeger As Integer
+        Public Property Tag As Integer
+        Public Property Version As Integer
+        Public Property Felder As New Dictionary(Of String, JsonElement)(StringComparer.OrdinalIgnoreCase)
     End Class
 
     ''' <summary>

@@ -229,6 +229,18 @@ namespace Addison.Connect
                 foreach (KeyValuePair<string, JsonElement> feld in v.Felder) version.Felder[feld.Key] = Wert(feld.Value);
                 personal.Versionen.Add(version);
             }
+            foreach (LohnbewegungDaten b in p.Bewegungen)
+            {
+                Lohnbewegung bewegung = new Lohnbewegung
+                {
+                    Monat = new DateTime(b.Monat.Year, b.Monat.Month, 1), Betrag = b.Betrag, Tage = b.Tage, Stunden = b.Stunden, Prozentsatz = b.Prozentsatz,
+                    Lohnsatz = b.Lohnsatz, Kostenstelle = (uint)b.Kostenstelle, Kostentraeger = (uint)b.Kostentraeger, Tag = b.Tag, Version = b.Version
+                };
+                // whole numbers as int, as the host hands out its number fields
+                foreach (KeyValuePair<string, JsonElement> feld in b.Felder)
+                    bewegung.Felder[feld.Key] = feld.Value.ValueKind == JsonValueKind.Number && feld.Value.TryGetInt32(out int ganz) ? ganz : Wert(feld.Value);
+                personal.Bewegungen.Add(bewegung);
+            }
             return personal;
         }
 

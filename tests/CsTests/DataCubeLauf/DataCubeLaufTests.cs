@@ -216,7 +216,7 @@ namespace CsTests.DataCubeLauf
         }
 
         [Fact]
-        public void Lohn_Personalstamm_Lohnkonten_und_Status()
+        public void Lohn_Personal_Konten_Status_Lohnarten_Kassen_Bewegungen()
         {
             GallaNex gallaNex = Anmelden(out Faktoren faktoren);
             gallaNex.Get_Lohn_Personalstamm(faktoren);
@@ -224,6 +224,7 @@ namespace CsTests.DataCubeLauf
             gallaNex.Get_Lohn_LohnStatus(faktoren);
             gallaNex.Get_Lohn_LohnArten(faktoren);
             gallaNex.Get_Lohn_KrankenKassen(faktoren);
+            gallaNex.Get_Lohn_Bewegungen(faktoren);
 
             var personal = Zeilen("SELECT PersNummer, GebDatum, Ort FROM StammPersonal WHERE Mandant = 1000");
             Assert.Single(personal);
@@ -235,6 +236,9 @@ namespace CsTests.DataCubeLauf
             Assert.Equal(4120L, Convert.ToInt64(lohnart[0][2]));
             var kasse = Zeilen("SELECT Betriebsnummer, Name1, Ort FROM LohnKrankenkassen");
             Assert.Equal(new object[] { "01234567", "AOK Test", "Berlin" }, Array.ConvertAll(kasse[0], Convert.ToString));
+            var bewegung = Zeilen("SELECT LohnartenNummer, Nr_Bezeichnung, Herkunft_Bezeichnung, Betrag, Kostenstelle FROM LohnBewegungen WHERE Mandant = 1000");
+            Assert.Single(bewegung);
+            Assert.Equal(new object[] { "100", "100 - Gehalt", "persLA", "3000", "100" }, Array.ConvertAll(bewegung[0], v => Convert.ToString(v, System.Globalization.CultureInfo.InvariantCulture)));
         }
 
         [Fact]

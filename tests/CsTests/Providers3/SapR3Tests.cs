@@ -1,16 +1,25 @@
-using System.Linq;
 using Xunit;
 
-/// <summary>SAP R/3 (TAB, eight header lines per file): TXW_GLACC, TXW_CUST, TXW_VENDOR, TXW_BBACC (balances per period and company code), TXW_FI_POS (document lines; customer or supplier columns put the line on the person account with its prefix, the lines of one document are joined).</summary>
+/// <summary>SAP R/3 (UTF-8, TAB, eight header lines per file): TXW_GLACC (accounts that the trial balance names), TXW_CUST, TXW_VENDOR (numbers get the prefix 1/7), TXW_BBACC (balances per period and company code), TXW_FI_POS (document lines; a customer or supplier column puts the line on the person account, the lines of one document are joined).</summary>
 public class SapR3Tests : Providers3Lauf
 {
     [Fact]
     public void SapR3_NachAddison()
     {
-        var tpi = Lauf("SAP R/3", Daten("SapR3"));
+        Lauf("SAP R/3", Daten("SapR3"));
 
         Assert.Equal("SAP Muster AG", mandant.Name1);
         string[] import = Ausgabe("Addisonimport.csv");
-        Assert.True(false, "DBG\n" + string.Join("\n", import) + "\n" + string.Join("\n", Ausgabe("Saldenliste.csv")) + "\nHINW " + string.Join(",", TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Select(x => x.AltKonto + ":" + x.KONTO)) + " P " + string.Join(",", TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders.ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Select(x => x.AltKonto + ":" + x.KONTO)) + " S " + tpi.ListeSaldenSachkonten.Count + " D " + string.Join(",", tpi.ListeStammDebitoren.Select(x => x.KONTO)) + " K " + string.Join(",", tpi.ListeStammKreditoren.Select(x => x.KONTO)));
+        Assert.Contains(import, z => z.Contains(";8400;") && z.Contains("Erlöse 19%"));
+        Assert.Contains(import, z => z.Contains(";110001;") && z.Contains("Kunde Müller"));
+        Assert.Contains(import, z => z.Contains(";770001;") && z.Contains("Lieferant Beispiel"));
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "2800", "SV_2800", "1000", "9000");
+        EnthaeltBuchung(b, "8400", "100000001", "-119", "110001");
+        EnthaeltBuchung(b, "2800", "100000002", "119", "110001");
+        EnthaeltBuchung(b, "4930", "100000003", "50", "770001");
+        Assert.Equal(7, b.Length);
+        EnthaeltSaldo("2800", "1119");
+        EnthaeltSaldo("8400", "-119");
     }
 }

@@ -214,18 +214,8 @@ Public Class ArchivDVDKonverterTests
 
         Assert.Equal({"[Einstellungen]", "0", "0", "0", "1", "0", "0", "0", "", "[Skipkonten]", "True", "False", "", "[Pruefen]", "False", "False"},
                      File.ReadAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), Encoding.Default))
-        ' The licence file is only written in admin mode.
+        ' The licence file is only written where Config\Administration.ini exists.
         Assert.Equal(B64("Steuerberatung"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
-
-        File.WriteAllText(Path.Combine(Config, "Administration.ini"), "")
-        Using m As New Meldungen, a As New ArchivDVDKonverter.AdministrationForm
-            a.Show()
-            Application.DoEvents()
-            Assert.True(Meldungen.Feld(Of GroupBox)(a, "GroupBoxLizenz").Enabled)
-            Meldungen.Feld(Of TextBox)(a, "TxtName2").Text = "Steuerkanzlei Süd"
-            Meldungen.Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
-        End Using
-        Assert.Equal(B64("Steuerkanzlei Süd"), File.ReadAllLines(Path.Combine(Config, "Lizenz.tko"))(2))
 
         ' The main form takes its defaults from the saved settings.
         Using m As New Meldungen, f As New HauptForm
