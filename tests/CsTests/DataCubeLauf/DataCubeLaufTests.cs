@@ -32,8 +32,12 @@ namespace CsTests.DataCubeLauf
                 try { SqlServerStandIn.Execute(Db, "DROP PROCEDURE [" + p + "]"); } catch (SqlException) { }
             Environment.SetEnvironmentVariable("ADDISON_DATEN", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "DataCubeLauf", "AddisonDaten.json"));
             // the start: profile, sign-in, schema, loads of the checked parts
-            Assert.Equal(0, TelroVo.DataCube.JobServer.Program.Main(new[] { ProfilSchreiben(new Faktoren { Chk_Auto_Mandant = true }) }));
+            Assert.Equal(0, TelroVo.DataCube.JobServer.Program.Main(new[] { ProfilSchreiben(new Faktoren { Chk_Auto_Mandant = true, Chk_Auto_Sachkonten = true, Chk_Auto_Personal = true }) }));
+            ZeilenLizenziertNachStart = Zeilen("SELECT 1 FROM StammSachkonten").Count + Zeilen("SELECT 1 FROM StammPersonal").Count;
         }
+
+        /// <summary>Rows of the licensed parts (accounts, staff) the start wrote.</summary>
+        internal int ZeilenLizenziertNachStart { get; }
 
         /// <summary>Writes the master file and a profile with protected credentials; returns its path.</summary>
         internal static string ProfilSchreiben(Faktoren faktoren)
@@ -72,6 +76,10 @@ namespace CsTests.DataCubeLauf
 
     public class DataCubeLaufTests : IClassFixture<DataCubeLaufFixture>
     {
+        private readonly DataCubeLaufFixture _lauf;
+
+        public DataCubeLaufTests(DataCubeLaufFixture lauf) { _lauf = lauf; }
+
         private static List<object[]> Zeilen(string sql) => DataCubeLaufFixture.Zeilen(sql);
 
         /// <summary>Signs in behind the start's licence check and selects client 1000, fiscal year 2024.</summary>
@@ -101,8 +109,8 @@ namespace CsTests.DataCubeLauf
             var jahre = Zeilen("SELECT Mandant, WjId, WirtschaftsjahrAnfang, WirtschaftsjahrEnde FROM Wirtschaftsjahre ORDER BY WirtschaftsjahrAnfang");
             Assert.Equal(2, jahre.Count);
             Assert.Equal(new DateTime(2024, 12, 31), Convert.ToDateTime(jahre[1][3]));
-            // the host licenses nothing, so the start loaded no accounting data
-            Assert.Empty(Zeilen("SELECT KONTO FROM StammSachkonten WHERE MandantId LIKE '%_2000'"));
+            // the host licenses nothing, so the start loaded no accounts and no staff although the profile checks them
+            Assert.Equal(0, _lauf.ZeilenLizenziertNachStart);
         }
 
         [Fact]
