@@ -10,7 +10,7 @@ using Addison.Connect.ABasic;
 namespace Addison.Connect.AFibu
 {
     /// <summary>Fibu project of one client: its fiscal years.</summary>
-    public class AddFibuProjectImp
+    public partial class AddFibuProjectImp
     {
         /// <summary>Fiscal years by client number.</summary>
         public static Dictionary<int, List<RwFibuWJ>> Wirtschaftsjahre { get; } = new Dictionary<int, List<RwFibuWJ>>();
@@ -33,7 +33,7 @@ namespace Addison.Connect.AFibu
     }
 
     /// <summary>One fiscal year with its accounts, open items, tax keys and payment terms.</summary>
-    public class RwFibuWJ
+    public partial class RwFibuWJ
     {
         public DateTime m_Beginn { get; set; }
         public DateTime m_Ende { get; set; }
@@ -56,7 +56,7 @@ namespace Addison.Connect.AFibu
     }
 
     /// <summary>Walks a list the COM way: GetFirst, then GetNext until null.</summary>
-    public class RwKontenListe<T> where T : class
+    public partial class RwKontenListe<T> where T : class
     {
         private readonly List<T> _liste;
         private int _pos = -1;
@@ -99,7 +99,7 @@ namespace Addison.Connect.AFibu
     }
 
     /// <summary>One account (general ledger, customer or supplier) of a fiscal year.</summary>
-    public class RwFibuKonto
+    public partial class RwFibuKonto
     {
         public string m_KontoNr { get; set; } = string.Empty;
         public string m_Name { get; set; } = string.Empty;
@@ -317,7 +317,7 @@ namespace Addison.Connect.AFibu
     }
 
     /// <summary>Open-item search of a fiscal year; the indexer gives hit i or null.</summary>
-    public class RwOPSuche
+    public partial class RwOPSuche
     {
         private readonly List<RwOP> _alle;
         private List<RwOP> _treffer = new List<RwOP>();
@@ -343,7 +343,7 @@ namespace Addison.Connect.AFibu
     }
 
     /// <summary>One open or cleared item.</summary>
-    public class RwOP
+    public partial class RwOP
     {
         public string Konto { get; set; } = string.Empty;
         public bool Ausgeziffert { get; set; }

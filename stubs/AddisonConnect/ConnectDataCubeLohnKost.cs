@@ -43,14 +43,14 @@ namespace Addison.Connect.ALohn
         public dynamic this[string feld] => Felder.TryGetValue(feld, out object wert) ? wert : null;
     }
 
-    public interface IPersonal
+    public partial interface IPersonal
     {
         long Nummer { get; }
         IPersonalVersion this[DateTime stichtag, int art] { get; }
     }
 
     /// <summary>One employee with the versions of the master data and the movements per month.</summary>
-    public class Personal : IPersonal
+    public partial class Personal : IPersonal
     {
         public long Nummer { get; set; }
         public List<IPersonalVersion> Versionen { get; } = new List<IPersonalVersion>();

@@ -1,11 +1,6 @@
 // Stand-in for the ADDISON host's Addison.Connect.* COM types: the properties the ExportToolbox
 // (041 Synomex) reads beyond what the DataCube part (ConnectDataCube*.cs) declares. Values come
 // from the ADDISON stand-in's data file through the fiscal year / item they belong to.
-// These members extend the DataCube part's classes, which must be declared partial for them:
-// AddFibuProjectImp, RwFibuWJ, RwKontenListe<T>, RwFibuKonto, RwOPSuche, RwOP (ConnectDataCubeAFibu.cs),
-// IPersonal, Personal (ConnectDataCubeLohnKost.cs). Until then ADDISON_CONNECT_PARTIAL stays undefined
-// and this file compiles to nothing.
-#if ADDISON_CONNECT_PARTIAL
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -120,4 +115,3 @@ namespace Addison.Connect.ALohn
             .FirstOrDefault() ?? string.Empty;
     }
 }
-#endif

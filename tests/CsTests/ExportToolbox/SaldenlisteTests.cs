@@ -1,6 +1,3 @@
-// Runs once the ADDISON_CONNECT_PARTIAL members of the host stand-in are enabled
-// (stubs/AddisonConnect/ConnectExportToolboxTypen.cs) and 041/042 are referenced by CsTests.
-#if ADDISON_CONNECT_PARTIAL
 using System;
 using System.IO;
 using System.Linq;
@@ -49,4 +46,3 @@ namespace CsTests.ExportToolbox
         }
     }
 }
-#endif
