@@ -1134,7 +1134,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             // The four tax and date positions depend on the provider and, for these three
             // providers, on Aufbereitung_Buchungssatz. Empty positions keep the count of fields
             // the same as in the posting rows.
-            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse")
+            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem")
             {
                 if (faktoren.Aufbereitung_Buchungssatz == 0 || faktoren.Aufbereitung_Buchungssatz == 1)
                 {
@@ -1312,7 +1312,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             Dateikopf.Append("UKONTO_GKONTO" + Dlm);
             Dateikopf.Append("BUCHUNGSTEXT" + Dlm);
             Dateikopf.Append("BUCHUNGSSL" + Dlm);
-            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse")
+            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem")
             {
                 if (faktoren.Aufbereitung_Buchungssatz == 0 || faktoren.Aufbereitung_Buchungssatz == 1)
                 {

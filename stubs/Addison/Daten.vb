@@ -64,6 +64,13 @@ Namespace Addison.Stub
         Public Property Lohn As LohnDaten
         Public Property Kostenstellen As New List(Of KostenstelleDaten)
         Public Property Kostentraeger As New List(Of KostenstelleDaten)
+        ''' <summary>The controlling's alternative plans (plan variants).</summary>
+        Public Property Alternativplaene As New List(Of AlternativplanDaten)
+    End Class
+
+    Public Class AlternativplanDaten
+        Public Property Nummer As Integer
+        Public Property Bezeichnung As String
     End Class
 
     Public Class FibuDaten

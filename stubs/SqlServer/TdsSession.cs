@@ -1,5 +1,6 @@
 // Stand-in for Microsoft SQL Server: one client connection. Answers PRELOGIN (no encryption,
-// no MARS), LOGIN7 (the Initial Catalog becomes the PostgreSQL database of that name), SQL
+// no MARS), LOGIN7 (the Initial Catalog becomes the PostgreSQL database of that name, opened with
+// the login's user and password, so PostgreSQL checks them), SQL
 // batches, RPC sp_executesql, transaction requests and SqlBulkCopy's bulk load, and runs every
 // statement on PostgreSQL.
 using System;
@@ -26,6 +27,7 @@ namespace SqlServerStandIn
         private long _txId;
         private string _database = "master";
         private string _bulkTable;
+        private string _user, _password;
 
         public TdsSession(TcpClient client, string pgBase)
         {
@@ -141,6 +143,9 @@ namespace SqlServerStandIn
             int requested = BitConverter.ToInt32(m, 8);
             string Field(int at) { int off = BitConverter.ToUInt16(m, at), len = BitConverter.ToUInt16(m, at + 2); return Encoding.Unicode.GetString(m, off, len * 2); }
             string user = Field(40), db = Field(68);
+            // TDS scrambles the password: each byte nibble-swapped and XORed with 0xA5
+            byte[] pw = m.Skip(BitConverter.ToUInt16(m, 44)).Take(BitConverter.ToUInt16(m, 46) * 2).Select(c => (byte)(((c ^ 0xA5) << 4 | (c ^ 0xA5) >> 4) & 0xFF)).ToArray();
+            _user = user; _password = Encoding.Unicode.GetString(pw);
             if (string.IsNullOrEmpty(db)) db = "master";
             try
             {
@@ -150,10 +155,13 @@ namespace SqlServerStandIn
             {
                 Send(w =>
                 {
-                    Tds.Error(w, 4060, 11, "Cannot open database \"" + db + "\" requested by the login. The login failed. (" + ex.Message + ")");
+                    // PostgreSQL refused the user or password (SQLSTATE class 28): SQL Server names no database then
+                    if (!(ex is PostgresException pe && pe.SqlState.StartsWith("28")))
+                        Tds.Error(w, 4060, 11, "Cannot open database \"" + db + "\" requested by the login. The login failed. (" + ex.Message + ")");
                     Tds.Error(w, 18456, 14, "Login failed for user '" + user + "'.");
                     Tds.Done(w, 0xFD, 0x02, 0, 0);
                 });
+                _client.Client.Shutdown(SocketShutdown.Both); // SQL Server closes a failed login
                 return;
             }
             int size = requested >= 512 && requested <= 32767 ? requested : 4096;
@@ -174,7 +182,7 @@ namespace SqlServerStandIn
 
         private void Connect(string db)
         {
-            var b = new NpgsqlConnectionStringBuilder(_pgBase);
+            var b = new NpgsqlConnectionStringBuilder(_pgBase) { Username = _user, Password = _password };
             if (!db.Equals("master", StringComparison.OrdinalIgnoreCase)) b.Database = db.ToLowerInvariant();
             var pg = new NpgsqlConnection(b.ConnectionString);
             pg.Open();

@@ -29,7 +29,7 @@ namespace CsTests.DataCube
             {
                 OrgId = "ORG", OrgIdName = "Kanzlei Test",
                 SqlServer = Profile.Base64Encode("127.0.0.1," + SqlServerStandIn.Port), SqlDbo = Profile.Base64Encode(Db),
-                SqlUser = Profile.Base64Encode("sa"), SqlPassword = Profile.Base64Encode("standin"),
+                SqlUser = Profile.Base64Encode("toolbox"), SqlPassword = Profile.Base64Encode("toolbox"),
                 Path_AddisonData = datenordner, Path_DaltetecLohn_Data = datenordner
             };
         }

@@ -16,21 +16,18 @@ namespace CsTests.DataCubeLauf
         public DataCubeAnmeldungTests(SqlServerStandIn standIn) { }
 
         [Fact]
-        public void SqlLogin_scheitert_an_einer_fehlenden_Datenbank_und_meldet_dann_an()
+        public void SqlLogin_scheitert_einmal_am_falschen_Passwort_und_meldet_dann_an()
         {
-            // (the stand-in does not check passwords, so the failed attempt names a database that does not exist)
-            using (var falsch = new FormSqlLogin("127.0.0.1," + SqlServerStandIn.Port, "GibtEsNicht" + Guid.NewGuid().ToString("N")))
-            {
-                falsch.Controls.Find("txtBenutzer", true)[0].Text = "sa";
-                falsch.Controls.Find("txtPasswort", true)[0].Text = "standin";
-                Assert.False(falsch.TestConnection());
-                Assert.False(falsch.IsSysAdmin());
-                Assert.Null(falsch.GetVerifiedConnection());
-            }
             using (var form = new FormSqlLogin("127.0.0.1," + SqlServerStandIn.Port, "master"))
             {
-                form.Controls.Find("txtBenutzer", true)[0].Text = "sa";
-                form.Controls.Find("txtPasswort", true)[0].Text = "standin";
+                form.Controls.Find("txtBenutzer", true)[0].Text = "toolbox";
+                form.Controls.Find("txtPasswort", true)[0].Text = "falsch";
+                Assert.False(form.TestConnection());
+                Assert.False(form.IsSysAdmin());
+                Assert.Null(form.GetVerifiedConnection());
+
+                form.Controls.Find("txtPasswort", true)[0].Text = "toolbox";
+                Assert.True(form.TestConnection());
                 Assert.True(form.IsSysAdmin());
                 using (SqlConnection verbindung = form.GetVerifiedConnection())
                 {

@@ -48,8 +48,8 @@ namespace CsTests.DataCubeLauf
             faktoren.AddisonPassword = Profile.Base64Encode("geheim");
             faktoren.SqlServer = Profile.Base64Encode("127.0.0.1," + SqlServerStandIn.Port);
             faktoren.SqlDbo = Profile.Base64Encode(Db);
-            faktoren.SqlUser = Profile.Base64Encode("sa");
-            faktoren.SqlPassword = Profile.Base64Encode("standin");
+            faktoren.SqlUser = Profile.Base64Encode("toolbox");
+            faktoren.SqlPassword = Profile.Base64Encode("toolbox");
             File.WriteAllText(Path.Combine(ordner, "DorrinexDataCube.json"), "{\"Master\":\"lauf.json\"}");
             string profil = Path.Combine(ordner, "lauf.json");
             File.WriteAllText(profil, JsonSerializer.Serialize(faktoren));
@@ -259,6 +259,51 @@ namespace CsTests.DataCubeLauf
             Assert.Equal(3, bilanz.Count);
             Assert.Equal(1069.0, Convert.ToDouble(bilanz[0][1]), 3);
             Assert.Equal(-100.0, Convert.ToDouble(bilanz[2][1]), 3);
+        }
+
+        [Fact]
+        public void Controlling_Kostkreise_Kostenstellen_Kostenarten_Alternativplaene()
+        {
+            GallaNex gallaNex = Anmelden(out Faktoren faktoren);
+            foreach (string anweisung in ControllingSchemaDefinition.BuildCreateStatements())
+                SqlServerStandIn.Execute(DataCubeLaufFixture.Db, anweisung);
+            // the host's INI switch [DataCube] Controlling=1 in AddisonDebug.ini of its ZMIS folder, read through Addison.Configuration.dll
+            const string schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations";
+            string zmis = Path.Combine(Path.GetTempPath(), "DataCubeControlling" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(zmis);
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Addison.Configuration.dll"), Path.Combine(zmis, "Addison.Configuration.dll"));
+            File.WriteAllText(Path.Combine(zmis, "AddisonDebug.ini"), "[DataCube]\r\nControlling=1\r\n");
+            object altZmis = Microsoft.Win32.Registry.GetValue(schluessel, "ZMIS", null);
+            Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", zmis);
+            try
+            {
+                var run = gallaNex.Controlling_BeginRun();
+                var mandant = gallaNex.Controlling_PrepareMandant(faktoren, run, System.Threading.CancellationToken.None);
+                Assert.NotNull(mandant);
+                gallaNex.Controlling_RunWorkerPool(run, new[] { mandant }, System.Threading.CancellationToken.None, 2);
+                gallaNex.Controlling_FlushRun(run);
+            }
+            finally
+            {
+                if (altZmis != null) Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", altZmis);
+                else using (var key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", true)) key?.DeleteValue("ZMIS", false);
+                Directory.Delete(zmis, true);
+            }
+
+            // circle 1 = cost centres, 2 = cost units; both last posted in March 2024
+            var kreise = Zeilen("SELECT Mandant, Kostkreis, Bezeichnung, AbgerechnetMonat FROM ControllingKostkreise ORDER BY Kostkreis");
+            Assert.Equal(new object[] { "1000", "1", "Kostenstellen", "2024-03" }, Array.ConvertAll(kreise[0], Convert.ToString));
+            Assert.Equal(new object[] { "1000", "2", "Kostenträger", "2024-03" }, Array.ConvertAll(kreise[1], Convert.ToString));
+            var stellen = Zeilen("SELECT Nummer, Bezeichnung, Typ FROM ControllingKostenstellen ORDER BY Nummer");
+            Assert.Equal(new object[] { "100", "Verwaltung", "Kostenstelle" }, Array.ConvertAll(stellen[0], Convert.ToString));
+            Assert.Equal(new object[] { "500", "Projekt X", "Kostenträger" }, Array.ConvertAll(stellen[1], Convert.ToString));
+            var arten = Zeilen("SELECT Nummer, Bezeichnung FROM ControllingKostenarten");
+            Assert.Equal(new object[] { "4930", "Bürobedarf" }, Array.ConvertAll(Assert.Single(arten), Convert.ToString));
+            // IST, PLAN, Planfortschreibung, plan variant 5 (sort 8, the IPS of Plan), then the four forecast states
+            var plaene = Zeilen("SELECT Nummer, Bezeichnung, SortReihenfolge, IPS, Alternativplan FROM ControllingAlternativplaene ORDER BY SortReihenfolge");
+            Assert.Equal(new[] { 1L, 2L, 3L, 8L, 34L, 35L, 36L, 37L }, plaene.Select(z => Convert.ToInt64(z[2])).ToArray());
+            Assert.Equal(new object[] { "5", "Budget knapp", "8", "2", "5" }, Array.ConvertAll(plaene[3], Convert.ToString));
+            Assert.Equal(new[] { 1L, 2L, 3L, 2L, 4L, 5L, 6L, 7L }, plaene.Select(z => Convert.ToInt64(z[3])).ToArray());
         }
     }
 }

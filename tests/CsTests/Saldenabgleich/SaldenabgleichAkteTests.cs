@@ -56,7 +56,7 @@ INSERT INTO dbo.Einstellungen VALUES (N'InfoSetupTyp', N'1');");
             using (var ordner = new Arbeitsordner())
             using (var meldungen = new Meldungen())
             {
-                var verbindung = Convert.ToBase64String(Encoding.UTF8.GetBytes("127.0.0.1," + SqlServerStandIn.Port + "|" + Db + "|sa|standin"));
+                var verbindung = Convert.ToBase64String(Encoding.UTF8.GetBytes("127.0.0.1," + SqlServerStandIn.Port + "|" + Db + "|toolbox|toolbox"));
                 var form = Starten("akte", verbindung);
                 MandantWaehlen(form, "gibt es nicht", "Beispiel");
 

@@ -51,7 +51,7 @@ INSERT INTO dbo.Einstellungen VALUES (N'InfoSetupTyp', N'1'), (N'Anderes', N'4')
         }
 
         private static SaldenAkteDALTETEC Akte() =>
-            new SaldenAkteDALTETEC(Convert.ToBase64String(Encoding.UTF8.GetBytes("127.0.0.1," + SqlServerStandIn.Port + "|" + Db + "|sa|standin")));
+            new SaldenAkteDALTETEC(Convert.ToBase64String(Encoding.UTF8.GetBytes("127.0.0.1," + SqlServerStandIn.Port + "|" + Db + "|toolbox|toolbox")));
 
         /// <summary>044 shows a modal message box on any failure: run it with a time limit.</summary>
         private static T Within<T>(Func<T> f)

@@ -21,7 +21,7 @@ namespace CsTests.SqlServer
         private static Faktoren Faktoren() => new Faktoren
         {
             SqlServer = Profile.Base64Encode("127.0.0.1," + SqlServerStandIn.Port), SqlDbo = Profile.Base64Encode(Db),
-            SqlUser = Profile.Base64Encode("sa"), SqlPassword = Profile.Base64Encode("standin")
+            SqlUser = Profile.Base64Encode("toolbox"), SqlPassword = Profile.Base64Encode("toolbox")
         };
 
         [Fact]

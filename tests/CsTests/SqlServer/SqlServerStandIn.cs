@@ -14,14 +14,18 @@ namespace CsTests.SqlServer
     public sealed class SqlServerStandIn : IDisposable
     {
         public static readonly int Port = int.TryParse(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), out int p) ? p : 14330;
-        private readonly Process _started;
+        private static Process _started; // one for the whole run: test classes run in parallel and share it
 
         public SqlServerStandIn()
         {
-            if (Listening()) return;
-            string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer", "SqlServerStandIn.exe");
-            _started = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" -Port:" + Port) { UseShellExecute = false });
-            for (int i = 0; i < 100 && !Listening(); i++) Thread.Sleep(100);
+            lock (typeof(SqlServerStandIn))
+            {
+                if (Listening()) return;
+                string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer", "SqlServerStandIn.exe");
+                _started = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" -Port:" + Port) { UseShellExecute = false });
+                for (int i = 0; i < 100 && !Listening(); i++) Thread.Sleep(100);
+                AppDomain.CurrentDomain.ProcessExit += (s, e) => { if (!_started.HasExited) _started.Kill(); };
+            }
         }
 
         private static bool Listening()
@@ -31,7 +35,7 @@ namespace CsTests.SqlServer
         }
 
         public static string ConnectionString(string catalog) =>
-            "Data Source=127.0.0.1," + Port + ";User ID=sa;Password=standin;Initial Catalog=" + catalog;
+            "Data Source=127.0.0.1," + Port + ";User ID=toolbox;Password=toolbox;Initial Catalog=" + catalog;
 
         /// <summary>Runs T-SQL through SqlClient (test set-up).</summary>
         public static void Execute(string catalog, string sql)
@@ -43,9 +47,6 @@ namespace CsTests.SqlServer
             }
         }
 
-        public void Dispose()
-        {
-            if (_started != null && !_started.HasExited) { _started.Kill(); _started.WaitForExit(); }
-        }
+        public void Dispose() { }
     }
 }
