@@ -383,8 +383,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         AddProject addProject = addMandant.GetFibuProject;
                         if (addProject != null)
                         {
-                            // These instances are created by class id and cast to the interop
-                            // types. The lookup below replaces each of them with the object
+                            // These instances are created here. The lookup below replaces each of them with the object
                             // returned by the suite.
                             RwSachkonten rwSachkonten = new RwSachkonten();
                             RwFibuKonto fibuKonto = new RwFibuKonto();

@@ -187,16 +187,20 @@ namespace Addison.Connect.AFibu
         public string m_Steuerschluessel { get; set; } = string.Empty;
         public string m_Kontierungshilfe { get; set; } = string.Empty;
         public int m_Zahlungskondition { get; set; }
-        public string[] Telefon { get; } = new string[4];
-        public string[] Bankname { get; } = new string[4];
-        public string[] IBAN { get; } = new string[4];
-        public string[] SWIFT { get; } = new string[4];
-        public int[] Sortierschluessel { get; } = new int[4];
+        public string[] Telefon { get; } = new string[7];
+        public string[] Bankname { get; } = new string[7];
+        public string[] IBAN { get; } = new string[7];
+        public string[] SWIFT { get; } = new string[7];
+        public int[] Sortierschluessel { get; } = new int[7];
 
         public string get_m_Telefon(int i) => Telefon[i] ?? string.Empty;
         public string get_m_Bankname(int i) => Bankname[i] ?? string.Empty;
         public string get_m_IBAN(int i) => IBAN[i] ?? string.Empty;
         public string get_m_SWIFT(int i) => SWIFT[i] ?? string.Empty;
+        public RwIndexiert<string> m_Telefon => new RwIndexiert<string>(get_m_Telefon);
+        public RwIndexiert<string> m_Bankname => new RwIndexiert<string>(get_m_Bankname);
+        public RwIndexiert<string> m_IBAN => new RwIndexiert<string>(get_m_IBAN);
+        public RwIndexiert<string> m_SWIFT => new RwIndexiert<string>(get_m_SWIFT);
         /// <summary>Sort key 1..3.</summary>
         public int this[int i] => Sortierschluessel[i];
     }
@@ -227,7 +231,7 @@ namespace Addison.Connect.AFibu
     /// Account sheet: LoadBuchungen selects the postings of one account and period range; the
     /// indexer positions on posting i and answers 0 while there is one, 1 after the last.
     /// </summary>
-    public class RwKontenblatt
+    public partial class RwKontenblatt
     {
         private List<RwKontenblatt> _geladen = new List<RwKontenblatt>();
         private RwKontenblatt _aktuell;
@@ -277,7 +281,7 @@ namespace Addison.Connect.AFibu
         public string m_Kost2 { get => A.kost2; set => kost2 = value; }
         public decimal m_Menge { get => A.menge; set => menge = value; }
         public DateTime m_BuchungsDatum { get => A.buchungsDatum; set => buchungsDatum = value; }
-        public DateTime Erfassungsdatum { get => A.erfassungsdatum; set => erfassungsdatum = value; }
+        public DateTime m_Erfassungsdatum { get => A.erfassungsdatum; set => erfassungsdatum = value; }
         public string m_ErfasstVon { get => A.erfasstVon; set => erfasstVon = value; }
         public DateTime m_GeaendertAm { get => A.geaendertAm; set => geaendertAm = value; }
         public string m_GeaendertVon { get => A.geaendertVon; set => geaendertVon = value; }
@@ -295,7 +299,7 @@ namespace Addison.Connect.AFibu
         public string m_BelegLink { get => A.belegLink; set => belegLink = value; }
         public int m_IsAbgestimmt { get => A.abgestimmt; set => abgestimmt = value; }
         public string m_FilialNr { get => A.filialNr; set => filialNr = value; }
-        public string Herkunft { get => A.herkunft; set => herkunft = value; }
+        public string m_Herkunft { get => A.herkunft; set => herkunft = value; }
 
         public string BuchungsId { get => A.buchungsId; set => buchungsId = value; }
         public string[] FreieFelder { get => A.freieFelder; }
@@ -330,7 +334,7 @@ namespace Addison.Connect.AFibu
 
         public void SearchBelegNr(string kontoNr, string belegNr)
         {
-            _treffer = _alle.Where(op => op.Konto == kontoNr && op.Ausgeziffert == (m_AusgezifferterBereich != 0) && (belegNr == "*" || op.m_BelegNr == belegNr)).ToList();
+            _treffer = _alle.Where(op => op.m_Konto == kontoNr && op.Ausgeziffert == (m_AusgezifferterBereich != 0) && (belegNr == "*" || op.m_BelegNr == belegNr)).ToList();
         }
 
         public void SearchBelegNrAndDatum(string kontoNr, string belegNr, DateTime von, DateTime bis)
@@ -345,7 +349,7 @@ namespace Addison.Connect.AFibu
     /// <summary>One open or cleared item.</summary>
     public partial class RwOP
     {
-        public string Konto { get; set; } = string.Empty;
+        public string m_Konto { get; set; } = string.Empty;
         public bool Ausgeziffert { get; set; }
         public DateTime m_Auszifferungsdatum { get; set; }
         public string m_BelegNr { get; set; } = string.Empty;

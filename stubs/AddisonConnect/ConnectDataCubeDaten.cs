@@ -168,7 +168,7 @@ namespace Addison.Connect
                 m_FreiesFeld3 = AddisonDaten.Wert(pk.FreieFelder, 2) ?? string.Empty, m_FreiesFeld4 = AddisonDaten.Wert(pk.FreieFelder, 3) ?? string.Empty,
                 m_FreiesFeld5 = AddisonDaten.Wert(pk.FreieFelder, 4) ?? string.Empty
             };
-            for (int i = 1; i <= 3; i++)
+            for (int i = 1; i <= 6; i++)
             {
                 daten.Telefon[i] = AddisonDaten.Wert(pk.Telefon, i - 1);
                 daten.Bankname[i] = AddisonDaten.Wert(pk.Bankname, i - 1);
@@ -190,7 +190,7 @@ namespace Addison.Connect
                 m_BuchungsDatum = buchungsDatum, m_BelegNr = b.BelegNr ?? string.Empty, m_BelegNr2 = b.BelegNr2 ?? string.Empty,
                 m_Steuerschluessel = b.Steuerschluessel ?? string.Empty, m_Betrag = betrag, m_Buchungstext = b.Buchungstext ?? string.Empty,
                 m_Kost1 = b.Kost1 ?? string.Empty, m_Kost2 = b.Kost2 ?? string.Empty, m_Menge = (decimal)b.Menge,
-                Erfassungsdatum = AddisonDaten.Datum(b.Erfassungsdatum), m_ErfasstVon = b.ErfasstVon ?? string.Empty,
+                m_Erfassungsdatum = AddisonDaten.Datum(b.Erfassungsdatum), m_ErfasstVon = b.ErfasstVon ?? string.Empty,
                 m_GeaendertAm = AddisonDaten.Datum(b.GeaendertAm), m_GeaendertVon = b.GeaendertVon ?? string.Empty,
                 m_13bFallart = b.Fallart13b.ToString(CultureInfo.InvariantCulture), m_JournalSeite = b.JournalSeite,
                 m_KostLeistungsDatum = AddisonDaten.Datum(b.KostLeistungsDatum), m_WaehrungID = b.WaehrungID.ToString(CultureInfo.InvariantCulture),
@@ -207,7 +207,7 @@ namespace Addison.Connect
         {
             RwOP op = new RwOP
             {
-                Konto = o.Konto ?? string.Empty, Ausgeziffert = o.Auszifferungsdatum != null, m_Auszifferungsdatum = AddisonDaten.Datum(o.Auszifferungsdatum),
+                m_Konto = o.Konto ?? string.Empty, Ausgeziffert = o.Auszifferungsdatum != null, m_Auszifferungsdatum = AddisonDaten.Datum(o.Auszifferungsdatum),
                 m_BelegNr = o.BelegNr ?? string.Empty, m_BelegNr2 = o.BelegNr2 ?? string.Empty, m_BelegDatum = AddisonDaten.Datum(o.BelegDatum),
                 m_NettoFaelligkeit = AddisonDaten.Datum(o.NettoFaelligkeit), m_Buchungstext = o.Buchungstext ?? string.Empty,
                 m_Gegenkonto = o.Gegenkonto ?? string.Empty, m_Kost1 = o.Kost1 ?? string.Empty, m_Kost2 = o.Kost2 ?? string.Empty,

@@ -27,6 +27,19 @@ namespace Addison.Connect.AFibu
     }
 
     /// <summary>
+    /// A COM parameterised property as the ExportToolbox reads it, X[i] or X[i, j]: C# reaches a
+    /// non-COM one only through an object with an indexer.
+    /// </summary>
+    public class RwIndexiert<T>
+    {
+        private readonly Func<int, int, T> _lesen;
+        public RwIndexiert(Func<int, T> lesen) { _lesen = (i, j) => lesen(i); }
+        public RwIndexiert(Func<int, int, T> lesen) { _lesen = lesen; }
+        public T this[int i] => _lesen(i, 0);
+        public T this[int i, int j] => _lesen(i, j);
+    }
+
+    /// <summary>
     /// The host members the ExportToolbox calls as methods (COM parameterised properties come to
     /// C# as get_X methods) that the DataCube part of the stand-in does not declare.
     /// </summary>
@@ -58,9 +71,6 @@ namespace Addison.Connect.AFibu
             return null;
         }
 
-        /// <summary>The posting behind the current row of the account sheet.</summary>
-        public static RwBuchung GetBuchung(this RwKontenblatt kontenblatt) => new RwBuchung(kontenblatt);
-
         /// <summary>Share i (from 0) of the current posting's Kost1 split, null past the last.</summary>
         public static RwKostVerteilung GetKostverteilungKreis1(this RwKontenblatt kontenblatt, int index)
         {
@@ -84,7 +94,7 @@ namespace Addison.Connect.AFibu
             List<RwOP> ring = AddFibuProjectImp.Wirtschaftsjahre.Values.SelectMany(l => l)
                 .Where(wj => wj.OffenePosten.Contains(op))
                 .SelectMany(wj => wj.OffenePosten)
-                .Where(o => o.Ausgeziffert && o.Konto == op.Konto && o.m_Auszifferungsdatum == op.m_Auszifferungsdatum)
+                .Where(o => o.Ausgeziffert && o.m_Konto == op.m_Konto && o.m_Auszifferungsdatum == op.m_Auszifferungsdatum)
                 .ToList();
             return index >= 0 && index < ring.Count ? ring[index] : null;
         }

@@ -13,6 +13,7 @@ namespace Addison.Connect.AFibu
     {
         /// <summary>The newest fiscal year of the client, or null.</summary>
         public RwFibuWJ GetLastWJ => Liste.OrderBy(wj => wj.m_Beginn).LastOrDefault();
+        public RwIndexiert<RwFibuWJ> SearchFibuWJ => new RwIndexiert<RwFibuWJ>(get_SearchFibuWJ);
     }
 
     public partial class RwFibuWJ
@@ -53,6 +54,15 @@ namespace Addison.Connect.AFibu
         /// <summary>1 when the account is a customer / supplier account of its fiscal year.</summary>
         public int IsDebitor => AddFibuProjectImp.Wirtschaftsjahre.Values.SelectMany(l => l).Any(wj => wj.Debitoren.Contains(this)) ? 1 : 0;
         public int IsKreditor => AddFibuProjectImp.Wirtschaftsjahre.Values.SelectMany(l => l).Any(wj => wj.Kreditoren.Contains(this)) ? 1 : 0;
+        public RwIndexiert<double> m_AB => new RwIndexiert<double>(get_m_AB);
+        public RwIndexiert<double> m_SaldoSoll => new RwIndexiert<double>(get_m_SaldoSoll);
+        public RwIndexiert<double> m_SaldoHaben => new RwIndexiert<double>(get_m_SaldoHaben);
+    }
+
+    public partial class RwKontenblatt
+    {
+        /// <summary>The posting behind the current row of the account sheet.</summary>
+        public RwBuchung GetBuchung => new RwBuchung(this);
     }
 
     public partial class RwOPSuche

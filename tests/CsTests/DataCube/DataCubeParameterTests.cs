@@ -16,7 +16,6 @@ namespace CsTests.DataCube
             Assert.StartsWith("DPAPI:", gespeichert);
             Assert.DoesNotContain("Pa$$", gespeichert);
             Assert.Equal("Pa$$wört;1", Profile.Base64Decode(gespeichert));
-            Assert.Equal("Pa$$wört;1", gespeichert.Base64Decode());
         }
 
         [Fact]

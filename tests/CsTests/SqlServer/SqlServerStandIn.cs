@@ -14,17 +14,18 @@ namespace CsTests.SqlServer
     public sealed class SqlServerStandIn : IDisposable
     {
         public static readonly int Port = int.TryParse(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT"), out int p) ? p : 14330;
-        private static Process _started; // one for the whole run: test classes run in parallel and share it
+        private static Process _started; // shared by parallel test classes; the last stops it and drops its pooled connections
+        private static int _users;
 
         public SqlServerStandIn()
         {
             lock (typeof(SqlServerStandIn))
             {
+                _users++;
                 if (Listening()) return;
                 string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServer", "SqlServerStandIn.exe");
                 _started = Process.Start(new ProcessStartInfo("mono", "\"" + exe + "\" -Port:" + Port) { UseShellExecute = false });
                 for (int i = 0; i < 100 && !Listening(); i++) Thread.Sleep(100);
-                AppDomain.CurrentDomain.ProcessExit += (s, e) => { if (!_started.HasExited) _started.Kill(); };
             }
         }
 
@@ -47,6 +48,10 @@ namespace CsTests.SqlServer
             }
         }
 
-        public void Dispose() { }
+        public void Dispose()
+        {
+            lock (typeof(SqlServerStandIn))
+                if (--_users == 0 && _started != null && !_started.HasExited) { _started.Kill(); _started.WaitForExit(); SqlConnection.ClearAllPools(); }
+        }
     }
 }

@@ -260,7 +260,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // From "dd.MM.yyyy" the part after the first dot is taken, e.g. "15.03.2023" gives
             // "03.2023".
             AddKontenDebitoren.Periode = strBuchungsdatum.Substring(3, 7);
-            AddKontenDebitoren.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
+            AddKontenDebitoren.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.ErfassungsDatum.Year > 1753))
             {
@@ -312,7 +312,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             AddKontenDebitoren.BELEGLINK = rwKontenblatt.m_BelegLink;
             AddKontenDebitoren.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             AddKontenDebitoren.UktoKONTO = rwKontenblatt.m_FilialNr;
-            AddKontenDebitoren.HERKUNFT = rwKontenblatt.Herkunft;
+            AddKontenDebitoren.HERKUNFT = rwKontenblatt.m_Herkunft;
             if (!string.IsNullOrEmpty(AddKontenDebitoren.HERKUNFT))
             {
                 // Only the part before the first semicolon is kept, e.g. "2;abc" becomes "2", so

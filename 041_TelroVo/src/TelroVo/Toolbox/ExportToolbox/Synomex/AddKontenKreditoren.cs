@@ -248,7 +248,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Characters 3 to 9 of "dd.MM.yyyy" are "MM.yyyy". A booking date of day 15, month 3
             // gives "03.yyyy".
             addKontenKreditoren.Periode = periode.Substring(3, 7);
-            addKontenKreditoren.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
+            addKontenKreditoren.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
 
             if (addKontenKreditoren.ErfassungsDatum.Year <= 1753)
             {
@@ -302,7 +302,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenKreditoren.BELEGLINK = rwKontenblatt.m_BelegLink;
             addKontenKreditoren.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenKreditoren.UktoKONTO = rwKontenblatt.m_FilialNr;
-            addKontenKreditoren.HERKUNFT = rwKontenblatt.Herkunft;
+            addKontenKreditoren.HERKUNFT = rwKontenblatt.m_Herkunft;
 
             // Only the part before the first semicolon is kept. It is the code that the switch
             // below maps.

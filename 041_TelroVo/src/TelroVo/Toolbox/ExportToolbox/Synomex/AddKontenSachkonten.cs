@@ -399,7 +399,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (faktoren.Opt_FF_Yes)
             {
-                rwBuchung = rwKontenblatt.GetBuchung();
+                rwBuchung = rwKontenblatt.GetBuchung;
                 for (Int32 index1 = 1; index1 <= 20; index1++)
                 {
                     // A free field that is null keeps its previous value, which is an empty string
@@ -449,7 +449,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 // already.
                 if (rwBuchung == null)
                 {
-                    rwBuchung = rwKontenblatt.GetBuchung();
+                    rwBuchung = rwKontenblatt.GetBuchung;
                 }
                 addKonten.m_BuchungsId = rwBuchung.m_BuchungsId;
             }
@@ -520,7 +520,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // "03.2024".
             addKontenSachkonten.Periode = BuchungsDatum.Substring(3, 7);
 
-            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
+            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
                 addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
@@ -580,7 +580,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenSachkonten.UktoKONTO = rwKontenblatt.m_FilialNr;
 
-            addKontenSachkonten.HERKUNFT = rwKontenblatt.Herkunft;
+            addKontenSachkonten.HERKUNFT = rwKontenblatt.m_Herkunft;
 
             // Only the part before the first semicolon is kept. For example, "2;xyz" becomes "2",
             // which maps to "Import". Null becomes an empty string and maps to "Unbekannt".
@@ -745,7 +745,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             string BuchungsDatum = rwKontenblatt.m_BuchungsDatum.ToString("dd.MM.yyyy");
             addKontenSachkonten.Periode = BuchungsDatum.Substring(3, 7);
 
-            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
+            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
                 addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
@@ -801,7 +801,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenSachkonten.UktoKONTO = rwKontenblatt.m_FilialNr;
 
-            addKontenSachkonten.HERKUNFT = rwKontenblatt.Herkunft;
+            addKontenSachkonten.HERKUNFT = rwKontenblatt.m_Herkunft;
 
             if (!string.IsNullOrEmpty(addKontenSachkonten.HERKUNFT))
             {
@@ -958,7 +958,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             string BuchungsDatum = rwKontenblatt.m_BuchungsDatum.ToString("dd.MM.yyyy");
             addKontenSachkonten.Periode = BuchungsDatum.Substring(3, 7);
 
-            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
+            addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
                 addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
@@ -1014,7 +1014,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
             addKontenSachkonten.UktoKONTO = rwKontenblatt.m_FilialNr;
 
-            addKontenSachkonten.HERKUNFT = rwKontenblatt.Herkunft;
+            addKontenSachkonten.HERKUNFT = rwKontenblatt.m_Herkunft;
 
             if (!string.IsNullOrEmpty(addKontenSachkonten.HERKUNFT))
             {

@@ -402,7 +402,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 projekt.AttachMandantenNr(faktoren.MandantNummer);
                 // The fiscal year is chosen by the month and year of JahrVon. JahrBis is only used
                 // in the folder name and in the output columns.
-                rwFibuWj = projekt.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
+                rwFibuWj = projekt.SearchFibuWJ[faktoren.JahrVon.Month, faktoren.JahrVon.Year];
                 rwKreditorkonten = rwFibuWj.m_Kreditorkonten;
                 // Walks the creditor accounts with GetFirst and GetNext until null. A null first
                 // account means no records.
@@ -563,8 +563,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 kreditor.ANSPRECHPARTNER = rwPersKontoData.m_Ansprechpartner.Replace(";", faktoren.ReplaceCharStammdaten);
                                 kreditor.STRASSE = rwPersKontoData.m_Strasse.Replace(";", faktoren.ReplaceCharStammdaten);
                                 kreditor.ORT = rwPersKontoData.m_Ort.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.TELEFON1 = rwPersKontoData.get_m_Telefon(1).Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.TELEFON2 = rwPersKontoData.get_m_Telefon(2).Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.TELEFON1 = rwPersKontoData.m_Telefon[1].Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.TELEFON2 = rwPersKontoData.m_Telefon[2].Replace(";", faktoren.ReplaceCharStammdaten);
                                 kreditor.MOBIL = rwPersKontoData.m_Autotelefon.Replace(";", faktoren.ReplaceCharStammdaten);
                                 kreditor.TELEFAX = rwPersKontoData.m_Fax.Replace(";", faktoren.ReplaceCharStammdaten);
                                 kreditor.DFUE = rwPersKontoData.m_DFUE.Replace(";", faktoren.ReplaceCharStammdaten);
@@ -747,8 +747,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 kreditor.ANSPRECHPARTNER = rwPersKontoData.m_Ansprechpartner;
                                 kreditor.STRASSE = rwPersKontoData.m_Strasse;
                                 kreditor.ORT = rwPersKontoData.m_Ort;
-                                kreditor.TELEFON1 = rwPersKontoData.get_m_Telefon(1);
-                                kreditor.TELEFON2 = rwPersKontoData.get_m_Telefon(2);
+                                kreditor.TELEFON1 = rwPersKontoData.m_Telefon[1];
+                                kreditor.TELEFON2 = rwPersKontoData.m_Telefon[2];
                                 kreditor.MOBIL = rwPersKontoData.m_Autotelefon;
                                 kreditor.TELEFAX = rwPersKontoData.m_Fax;
                                 kreditor.DFUE = rwPersKontoData.m_DFUE;
@@ -807,15 +807,15 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         if (rwPersKontoData != null)
                         {
                             kreditor.PLZ = rwPersKontoData.m_PLZ;
-                            kreditor.BANKNAME1 = rwPersKontoData.get_m_Bankname(1);
-                            kreditor.IBAN1 = rwPersKontoData.get_m_IBAN(1);
-                            kreditor.SWIFT1 = rwPersKontoData.get_m_SWIFT(1);
-                            kreditor.BANKNAME2 = rwPersKontoData.get_m_Bankname(2);
-                            kreditor.IBAN2 = rwPersKontoData.get_m_IBAN(2);
-                            kreditor.SWIFT2 = rwPersKontoData.get_m_SWIFT(2);
-                            kreditor.BANKNAME3 = rwPersKontoData.get_m_Bankname(3);
-                            kreditor.IBAN3 = rwPersKontoData.get_m_IBAN(3);
-                            kreditor.SWIFT3 = rwPersKontoData.get_m_SWIFT(3);
+                            kreditor.BANKNAME1 = rwPersKontoData.m_Bankname[1];
+                            kreditor.IBAN1 = rwPersKontoData.m_IBAN[1];
+                            kreditor.SWIFT1 = rwPersKontoData.m_SWIFT[1];
+                            kreditor.BANKNAME2 = rwPersKontoData.m_Bankname[2];
+                            kreditor.IBAN2 = rwPersKontoData.m_IBAN[2];
+                            kreditor.SWIFT2 = rwPersKontoData.m_SWIFT[2];
+                            kreditor.BANKNAME3 = rwPersKontoData.m_Bankname[3];
+                            kreditor.IBAN3 = rwPersKontoData.m_IBAN[3];
+                            kreditor.SWIFT3 = rwPersKontoData.m_SWIFT[3];
                             kreditor.VERDICHTKONTO = rwPersKontoData.m_VerdichtungsKontp;
                             kreditor.ZAHLUNGSART = rwPersKontoData.m_Zahlungsart;
                             kreditor.MAHNKONTO = rwPersKontoData.m_KontoMahnen;

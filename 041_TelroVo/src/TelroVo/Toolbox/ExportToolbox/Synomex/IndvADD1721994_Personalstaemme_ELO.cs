@@ -28,8 +28,6 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (addMandant.GetLohnProject != null)
             {
-                // The payroll COM object is created by its CLSID. The cast fails when that class
-                // is not registered on this machine.
                 Lohn lohn = new Lohn();
                 try
                 {

@@ -908,7 +908,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 List<RwOP> opListe = new List<RwOP>();
                                 // Groups by account so that only items of accounts in the
                                 // requested range are kept.
-                                var list = opAusgeziffert.GroupBy(x => x.Konto);
+                                var list = opAusgeziffert.GroupBy(x => x.m_Konto);
 
                                 foreach (var opKunde in list)
                                 {
@@ -954,7 +954,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 dictHighestBelegdatum = ErstellenHighestAuszifferungsdatum(oposAuswertung);
             }
 
-            var opKonto = oposAuswertung.GroupBy(x => x.Konto);
+            var opKonto = oposAuswertung.GroupBy(x => x.m_Konto);
 
             foreach (var konto in opKonto)
             {
@@ -966,7 +966,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 {
                     IndvADD2513575_Choice_OffenePosten oposList = new IndvADD2513575_Choice_OffenePosten();
                     oposList.Mandant = mandant.m_MandantenNr.ToString();
-                    oposList.Konto = op.Konto;
+                    oposList.Konto = op.m_Konto;
                     oposList.Belegdatum = op.m_BelegDatum.ToShortDateString();
                     oposList.BelegNr1 = op.m_BelegNr;
                     oposList.BelegNr2 = op.m_BelegNr2;

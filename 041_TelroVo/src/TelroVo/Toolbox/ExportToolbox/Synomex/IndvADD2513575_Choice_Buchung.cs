@@ -15,7 +15,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// </summary>
         public IndvADD2513575_Choice_Buchung(RwKontenblatt rwKontenblatt, decimal betrag, string kostenstelle, decimal menge, int mandantenNr, int kostkreis, List<IndvADD2513575_Choice_CustomerSettings> settings, RwFibuWJ wj, List<IndvADD2513575_Choice_Personenkontenstamm> listePersonenkonten, DateTime exportdatum)
         {
-            RwBuchung BU = rwKontenblatt.GetBuchung();
+            RwBuchung BU = rwKontenblatt.GetBuchung;
             MANDANT = mandantenNr;
             // Convert.ToInt64 throws on a non-numeric account string, so the whole row fails
             // rather than exporting a blank account.
@@ -35,7 +35,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             BELEGNR2 = rwKontenblatt.m_BelegNr2.Trim();
             BUCHUNGSDATUM = rwKontenblatt.m_BuchungsDatum;
             Periode = rwKontenblatt.m_Buchungsmonat.ToString();
-            ErfassungsDatum = rwKontenblatt.Erfassungsdatum;
+            ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             ErfasstVon = rwKontenblatt.m_ErfasstVon;
             AenderungsDatum = rwKontenblatt.m_GeaendertAm;
             GeaendertVon = rwKontenblatt.m_GeaendertVon;

@@ -42,8 +42,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 // The phone, bank name, IBAN and SWIFT arrays are read from index 1 upward, so
                 // slot 0 is never exported. Bank slots 1 to 6 map to columns Bank1 to Bank6 in
                 // that order.
-                this.TELEFON1 = Stamm.get_m_Telefon(1);
-                this.TELEFON2 = Stamm.get_m_Telefon(2);
+                this.TELEFON1 = Stamm.m_Telefon[1];
+                this.TELEFON2 = Stamm.m_Telefon[2];
                 this.MOBIL = Stamm.m_Autotelefon;
                 this.TELEFAX = Stamm.m_Fax;
                 this.DFUE = Stamm.m_DFUE;
@@ -57,24 +57,24 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 // and would otherwise split the exported row.
                 this.BUCHUNGSTEXT = this.BUCHUNGSTEXT = Stamm.m_BuchungstextVorschlag.Replace("\r\n", "");
                 this.PLZ = Stamm.m_PLZ;
-                this.BANKNAME1 = Stamm.get_m_Bankname(1);
-                this.IBAN1 = Stamm.get_m_IBAN(1);
-                this.SWIFT1 = Stamm.get_m_SWIFT(1);
-                this.BANKNAME2 = Stamm.get_m_Bankname(2);
-                this.IBAN2 = Stamm.get_m_IBAN(2);
-                this.SWIFT2 = Stamm.get_m_SWIFT(2);
-                this.BANKNAME3 = Stamm.get_m_Bankname(3);
-                this.IBAN3 = Stamm.get_m_IBAN(3);
-                this.SWIFT3 = Stamm.get_m_SWIFT(3);
-                this.BANKNAME4 = Stamm.get_m_Bankname(4);
-                this.IBAN4 = Stamm.get_m_IBAN(4);
-                this.SWIFT4 = Stamm.get_m_SWIFT(4);
-                this.BANKNAME5 = Stamm.get_m_Bankname(5);
-                this.IBAN5 = Stamm.get_m_IBAN(5);
-                this.SWIFT5 = Stamm.get_m_SWIFT(5);
-                this.BANKNAME6 = Stamm.get_m_Bankname(6);
-                this.IBAN6 = Stamm.get_m_IBAN(6);
-                this.SWIFT6 = Stamm.get_m_SWIFT(6);
+                this.BANKNAME1 = Stamm.m_Bankname[1];
+                this.IBAN1 = Stamm.m_IBAN[1];
+                this.SWIFT1 = Stamm.m_SWIFT[1];
+                this.BANKNAME2 = Stamm.m_Bankname[2];
+                this.IBAN2 = Stamm.m_IBAN[2];
+                this.SWIFT2 = Stamm.m_SWIFT[2];
+                this.BANKNAME3 = Stamm.m_Bankname[3];
+                this.IBAN3 = Stamm.m_IBAN[3];
+                this.SWIFT3 = Stamm.m_SWIFT[3];
+                this.BANKNAME4 = Stamm.m_Bankname[4];
+                this.IBAN4 = Stamm.m_IBAN[4];
+                this.SWIFT4 = Stamm.m_SWIFT[4];
+                this.BANKNAME5 = Stamm.m_Bankname[5];
+                this.IBAN5 = Stamm.m_IBAN[5];
+                this.SWIFT5 = Stamm.m_SWIFT[5];
+                this.BANKNAME6 = Stamm.m_Bankname[6];
+                this.IBAN6 = Stamm.m_IBAN[6];
+                this.SWIFT6 = Stamm.m_SWIFT[6];
                 this.VERDICHTKONTO = Stamm.m_VerdichtungsKontp;
                 this.ZAHLUNGSART = Stamm.m_Zahlungsart;
 

@@ -81,7 +81,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     addProject1.AttachMandantenNr(faktoren.MandantNummer);
                     // The fiscal year is looked up by the month and year of JahrVon, so any date
                     // inside the wanted year's starting month selects it.
-                    rwFibuWJ = addProject1.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
+                    rwFibuWJ = addProject1.SearchFibuWJ[faktoren.JahrVon.Month, faktoren.JahrVon.Year];
 
                     // Years up to 1899 are skipped; the fiscal year lookup has already run by this
                     // point.
