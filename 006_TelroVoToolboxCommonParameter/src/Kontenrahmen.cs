@@ -1796,6 +1796,21 @@ namespace TelroVo.Toolbox.Common.Parameter
         }
         #endregion
 
+        #region GetMultiplikatorErweiterungPersonenKontenPraefix
+        /// <summary>
+        /// For "Ziffer voranstellen": the prefixed digit is already one of the added digits, so
+        /// the factor is that of Get_Multiplikator_Erweiterung_PersonenKonten for one digit less.
+        /// </summary>
+        public long GetMultiplikatorErweiterungPersonenKontenPraefix(ParameterImport parameterImport,
+                                                                      int RowX,
+                                                                      int Skr,
+                                                                      int Neu_Laenge_Personen,
+                                                                      int Neu_Laenge_Sachkonten)
+        {
+            return Get_Multiplikator_Erweiterung_PersonenKonten(parameterImport, RowX, Skr, Neu_Laenge_Personen - 1, Neu_Laenge_Sachkonten);
+        }
+        #endregion
+
         #region Get_SSL
         public SortedDictionary<double, double> Dict_SSL = new SortedDictionary<double, double>();
         public SortedDictionary<string, string> Dict_SSL_Fehlende = new SortedDictionary<string, string>();

@@ -344,7 +344,7 @@ Partial Public Class Form1
         ' prefixing is checked, the new Personenkonten and Sachkonten lengths differ, and the
         ' checkbox still reads "Ziffer voranstellen". The text is compared literally.
         If ChkPraefixJN.Checked = True And (CbxSkrNeuLaengePersonenkonten.SelectedIndex - CbxSkrNeuLaengeSachkonten.SelectedIndex) <> 0 And ChkPraefixJN.Text = "Ziffer voranstellen" Then
-            multiplikatorNeuerSkrPersonenkonten = neuerSkr.Get_Multiplikator_Erweiterung_PersonenKonten(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), CbxSkrNeuLaengePersonenkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
+            multiplikatorNeuerSkrPersonenkonten = neuerSkr.GetMultiplikatorErweiterungPersonenKontenPraefix(parameterImport, gefunden, Val(CStr(CbxSkrNeu.SelectedItem)), CbxSkrNeuLaengePersonenkonten.SelectedIndex, CbxSkrAltLaengePersonenkonten.SelectedIndex)
         End If
         txtMultiplikatorSachkonten.Text = CStr(multiplikatorNeuerSkrSachkonten)
         txtMultiplikatorPersonen.Text = CStr(multiplikatorNeuerSkrPersonenkonten)

@@ -649,9 +649,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                         }
                     }
-                    // Field 16 is the offset account. It reuses the sachkonto and unterkonto
-                    // objects of the account, so when both are general ledger accounts the same
-                    // object is added twice, with the offset values overwriting the first.
+                    // Field 16 is the offset account. It gets objects of its own, so an account
+                    // and an offset account that are both general ledger accounts are both kept.
+                    sachkonto = new Sachkonto();
+                    unterkonto = new Unterkonto();
+                    personenkonto = new Personenkonto();
                     var Test2 = item[16].Replace("\"", "");
                     if (Convert.ToInt64(Test2) * faktoren.Multiplikator_Sachkonten < faktoren.Neu_Skr_Von_Debitoren)
                     {

@@ -131,7 +131,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
         /// <summary>
-        /// Appends an importer's result lists to the lists that Dateien_Erstellen_NEU writes.
+        /// Appends an importer's result lists to the lists that Dateien_Erstellen_NEU writes. The
+        /// importers wrap the posting text in quotes, which the ADDISON output adds itself, so
+        /// the text is handed over without them.
         /// </summary>
         protected static void ListenUebernehmen(ThirdPartyProvidersImport thirdPartyProvidersImport, List<Sachkonto> sachkonten, List<Unterkonto> unterkonten,
             List<Personenkonto> debitoren, List<Personenkonto> kreditoren, List<Buchung> buchungen,
@@ -141,6 +143,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             thirdPartyProvidersImport.ListeStammUnterkonten.AddRange(unterkonten);
             thirdPartyProvidersImport.ListeStammDebitoren.AddRange(debitoren);
             thirdPartyProvidersImport.ListeStammKreditoren.AddRange(kreditoren);
+            buchungen.ForEach(b => b.BUCHUNGSTEXT = b.BUCHUNGSTEXT?.Trim('"'));
             thirdPartyProvidersImport.ListeBuchung.AddRange(buchungen);
             thirdPartyProvidersImport.ListeSaldenDebitoren.AddRange(saldenDebitoren);
             thirdPartyProvidersImport.ListeSaldenKreditoren.AddRange(saldenKreditoren);

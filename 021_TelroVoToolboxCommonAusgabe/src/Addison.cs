@@ -646,10 +646,10 @@ namespace TelroVo.Toolbox.Common.Ausgabe
                     // Takes characters 4 to 7 of the parent folder name as the year, e.g.
                     // "01012023" gives 2023. Names that do not parse are skipped. Names shorter
                     // than 8 characters throw, which lands in the catch below.
-                    bool pass = int.TryParse(dt.ToString().Substring(4, 4), out Wirtschaftsjahr);
+                    bool pass = int.TryParse(dt.Name.Substring(4, 4), out Wirtschaftsjahr);
                     if (pass)
                     {
-                        Wirtschaftsjahr = Convert.ToInt32(dt.ToString().Substring(4, 4));
+                        Wirtschaftsjahr = Convert.ToInt32(dt.Name.Substring(4, 4));
                         Dateiname = Wirtschaftsjahr.ToString() + ";" + item;
                         Dateinamen.Add(Dateiname);
                     }

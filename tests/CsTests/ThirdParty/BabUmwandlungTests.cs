@@ -128,6 +128,47 @@ public class BabUmwandlungTests : IDisposable
         Assert.Equal(4, tpi.ListeSaldenSachkonten.Count);
     }
 
+    /// <summary>
+    /// A posting between two general ledger accounts (4650 against 1000) gives an account record
+    /// for each; the statistics count five general ledger accounts.
+    /// </summary>
+    [Fact]
+    public void Bab_BuchungZwischenZweiSachkonten()
+    {
+        File.AppendAllText(Path.Combine(Import, "fib_prisum.unl"),
+            "1|1001|0|6|0|2024|0|10.06.2024|0|KA3||4650|Kfz-Kosten|30,00|S|Tanken|1000|Kasse|0,00||0||0|0||0||0||0|||||N||30,00|0\r\n", Encoding.GetEncoding(1252));
+        var faktoren = new Faktoren();
+        using (var m = new Meldungen())
+        {
+            Einlesen("addison", faktoren);
+            Assert.Empty(m.Texte);
+        }
+
+        string[] import = File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.GetEncoding(1252));
+        Assert.Contains("K;1001;01.01.2024;4650;\"Kfz-Kosten\";\"Kfz-Kosten\"", import);
+        Assert.Contains("K;1001;01.01.2024;1000;\"Kasse\";\"Kasse\"", import);
+        Assert.Equal(5, faktoren.Anzahl_Sachkonten);
+    }
+
+    /// <summary>
+    /// tdconv.cfg is written in the client's folder beside Fibu and takes the fiscal year from
+    /// the name of the year folder (01012024) that holds dtb_wirtschaftsjahr.txt.
+    /// </summary>
+    [Fact]
+    public void Bab_NachAddison_TdconvCfg()
+    {
+        using (var m = new Meldungen())
+        {
+            Einlesen("addison", new Faktoren());
+            Assert.Empty(m.Texte);
+        }
+
+        string datei = Path.Combine(Export, "1001", "tdconv.cfg");
+        Assert.True(File.Exists(datei), string.Join(", ", Directory.GetFiles(Export, "*", SearchOption.AllDirectories)));
+        string[] wirtschaftsjahr = File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "01012024", "dtb_wirtschaftsjahr.txt"), Encoding.GetEncoding(1252));
+        Assert.Equal(wirtschaftsjahr, File.ReadAllLines(datei, Encoding.GetEncoding(1252)).Where(z => z.StartsWith("1 WJ ")));
+    }
+
     [Fact]
     public void Bab_NachAkte_MtaDatei()
     {

@@ -98,12 +98,12 @@ Public Class DatenkonverterTests
     End Function
 
     ''' <summary>
-    ''' Chooses BAB and reads the export with Einlesen.
+    ''' Chooses BAB (or the provider given) and reads the export (or the folder given) with Einlesen.
     ''' </summary>
-    Private Sub Einlesen(f As HauptForm)
-        Feld(Of ToolStripTextBox)(f, "tsTxtImportPath").Text = Import
+    Private Sub Einlesen(f As HauptForm, Optional anbieter As String = "BAB", Optional ordner As String = Nothing)
+        Feld(Of ToolStripTextBox)(f, "tsTxtImportPath").Text = If(ordner, Import)
         Feld(Of ToolStripTextBox)(f, "tsTxtExportPath").Text = Export
-        Feld(Of ComboBox)(f, "CbxThirdPartyProvider").SelectedItem = "BAB"
+        Feld(Of ComboBox)(f, "CbxThirdPartyProvider").SelectedItem = anbieter
         Feld(Of ToolStripButton)(f, "tsBtnQuickImport").PerformClick()
         Application.DoEvents()
     End Sub
@@ -409,6 +409,60 @@ Public Class DatenkonverterTests
             Assert.Equal(2, zeilen.Count(Function(z) z.StartsWith("B;1001;")))
             Assert.DoesNotContain(zeilen, Function(z) z.StartsWith("B;1001;") AndAlso Not z.Contains("." & jahr & ";"))
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Copies a folder of TestData into the work folder.
+    ''' </summary>
+    Private Function Kopie(ParamArray teile As String()) As String
+        Dim ziel = Path.Combine(Arbeit, teile.Last())
+        Directory.CreateDirectory(ziel)
+        For Each datei In Directory.GetFiles(Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "TestData"}.Concat(teile).ToArray()))
+            File.Copy(datei, Path.Combine(ziel, Path.GetFileName(datei)))
+        Next
+        Return ziel
+    End Function
+
+    ''' <summary>
+    ''' An Agenda export (read by the older VB importer) converted to ADDISON: the posting text
+    ''' stands in one pair of quotes, as with every other provider.
+    ''' </summary>
+    <Fact>
+    Public Sub Aufbereiten_Agenda_BuchungstextEinmalInAnfuehrungszeichen()
+        Dim agenda = Kopie("Datenkonverter", "Agenda", "2024")
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f, "Agenda", agenda)
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Dim zeilen = File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Equal("""Rechnung 1""", zeilen.Single(Function(z) z.StartsWith("B;1001;01.03.2024;0;10000;")).Split(";"c)(14))
+    End Sub
+
+    ''' <summary>
+    ''' "Ziffer voranstellen" on a Navision export: checking it makes the new person accounts one
+    ''' digit longer, and that digit is the prefix, so debtor 10001 becomes 110001 and creditor
+    ''' 70001 becomes 770001 without a further factor.
+    ''' </summary>
+    <Fact>
+    Public Sub Aufbereiten_Navision_ZifferVoranstellen()
+        Dim navision = Kopie("Providers3", "MicrosoftDynamicsDE")
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f, "Navision", navision)
+            Feld(Of CheckBox)(f, "ChkPraefixJN").Checked = True
+            Assert.Equal("Ziffer voranstellen", Feld(Of CheckBox)(f, "ChkPraefixJN").Text)
+            Assert.Equal({"5", "6"}, {"CbxSkrAltLaengePersonenkonten", "CbxSkrNeuLaengePersonenkonten"}.Select(Function(n) Feld(Of ComboBox)(f, n).SelectedItem))
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Dim zeilen = File.ReadAllLines(Path.Combine(Export, "99999", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Equal({"1200", "1400", "1600", "4930", "8400", "110001", "770001"}, zeilen.Where(Function(z) z.StartsWith("K;99999;")).Select(Function(z) z.Split(";"c)(3)))
     End Sub
 
     ''' <summary>

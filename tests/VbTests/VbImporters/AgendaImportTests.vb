@@ -28,7 +28,7 @@ Public Class AgendaImportTests
             ' Receipt date, receipt number 2 and text come from the AGF_KBU row with the same key.
             Dim buchungen = import.Where(Function(z) z(0) = "B" AndAlso z(1) = "1001").ToDictionary(Function(z) z(4))
             Assert.Equal({"01.03.2024", "RE1", "1", "15.03.2024", "119", "1360", "4"}, {2, 6, 7, 8, 9, 12, 15}.Select(Function(i) buchungen("10000")(i)))
-            Assert.Contains("Rechnung 1", buchungen("10000")(14))
+            Assert.Equal("""Rechnung 1""", buchungen("10000")(14))
             Assert.Equal({"01.01.2024", "1000", "9000", "7"}, {2, 9, 12, 15}.Select(Function(i) buchungen("1200")(i)))
 
             Dim salden = File.ReadAllLines(Path.Combine(u.Export, "1001", "Fibu", "01012024", "Saldenliste.csv"), System.Text.Encoding.GetEncoding(1252))

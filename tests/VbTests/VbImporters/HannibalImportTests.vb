@@ -27,7 +27,7 @@ Public Class HannibalImportTests
             ' Single postings go against the old balance carry-forward account, "H" turns the sign.
             Assert.Equal({"15.03.2024", "10000", "RE1", "119", "9000", "100"}, {2, 4, 6, 9, 12, 22}.Select(Function(i) buchungen(0)(i)))
             Assert.Equal({"4400", "-119", "9000"}, {4, 9, 12}.Select(Function(i) buchungen(1)(i)))
-            Assert.Contains("Erlös Rechnung 1", buchungen(1)(14))
+            Assert.Equal("""Erlös Rechnung 1""", buchungen(1)(14))
             ' An empty first field is an opening balance row: sign and amount from columns 8/9,
             ' counter-account from column 6.
             Assert.Equal({"01.01.2024", "1200", "1000", "9000"}, {2, 4, 9, 12}.Select(Function(i) buchungen(2)(i)))
