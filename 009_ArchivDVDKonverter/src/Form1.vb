@@ -171,7 +171,8 @@ Public Class Form1
     ''' <summary>
     ''' Writes two lines, import path then export path, to an ini file in Documents\DesktopToolbox.
     ''' The file is overwritten each time and encoded in the system ANSI code page. A failed write
-    ''' is caught and does not stop closing.
+    ''' is caught and does not stop closing. The paths also go, with the other Archiv settings, to
+    ''' konverter.json there, which ParameterEinlesen reads on the next start.
     ''' </summary>
     Private Sub Beenden()
         Dim pfadameinder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox")
@@ -196,6 +197,11 @@ Public Class Form1
                 sw.Close()
 
             End Using
+            SaveJson.ArchivKonverter_Einstellungen_Speichern(pathImport, pathExport,
+                                                             parameterImport.ArchivKonverter_BelegeAufbereiten,
+                                                             parameterImport.ArchivKonverter_BuKrTorderel,
+                                                             parameterImport,
+                                                             parameterImport.ArchivKonverter_AkteIndivpfad)
         Catch ex As Exception
 
         End Try
@@ -274,8 +280,11 @@ Public Class Form1
                     .Columns(1).Width = 80
                     .Columns(1).ReadOnly = True
                     .Columns(2).Width = 90
-                    ' Column 2 is the only editable column, and the yellow background marks it as
-                    ' the input field for the new client number.
+                    ' Column 2 takes the new client number, and the yellow background marks it as
+                    ' the input field. Path_Umleitung takes the client's redirect file. Under Mono
+                    ' every column of a bound list starts read-only.
+                    .Columns(2).ReadOnly = False
+                    .Columns("Path_Umleitung").ReadOnly = False
                     .Columns(2).DefaultCellStyle.BackColor = System.Drawing.Color.LightYellow
 
                     .Columns(3).Width = 200

@@ -141,6 +141,27 @@ Public Class ArchivDVDKonverterTests
     End Sub
 
     <Fact>
+    Public Sub Konvertieren_EingegebeneMandantennummer()
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Analysieren(f)
+            ' The user types the new number of client 100 into its yellow cell.
+            Dim bearbeiten = Meldungen.Feld(Of DataGridView)(f, "dgvBearbeiten")
+            bearbeiten.CurrentCell = bearbeiten.Rows.Cast(Of DataGridViewRow).Single(Function(r) CLng(r.Cells(1).Value) = 100).Cells(2)
+            Assert.True(bearbeiten.BeginEdit(True))
+            bearbeiten.EditingControl.Text = "7100"
+            Assert.True(bearbeiten.EndEdit())
+            Meldungen.Feld(Of Button)(f, "BtnAktion").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Dim zeilen = File.ReadAllLines(Path.Combine(Export, "1000", "100", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        ' Below the header every posting carries the typed number.
+        Assert.Equal({"MANDANT", "7100"}, zeilen.Where(Function(z) z.StartsWith("B;")).Select(Function(z) z.Split(";"c)(1)).Distinct().ToArray())
+    End Sub
+
+    <Fact>
     Public Sub Konvertieren_MitKontenrahmenwechselUndNachAkte()
         ' The client's own redirect table, named in its row of the list, lies in Config\KrUmleitung.
         Directory.CreateDirectory(Path.Combine(Config, "KrUmleitung"))
@@ -248,6 +269,25 @@ Public Class ArchivDVDKonverterTests
             Assert.Equal(New String() {}, Fehler(m))
         End Using
         Assert.Equal({Archiv, Export}, File.ReadAllLines(Path.Combine(Dokumente, "PfadangabenArchivDVDKonverter.ini"), Encoding.Default))
+    End Sub
+
+    <Fact>
+    Public Sub Beenden_NeuerStartZeigtPfade()
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Text = Archiv
+            Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtExportPath").Text = Export
+            Meldungen.Feld(Of ToolStripMenuItem)(f, "BeendenToolStripMenuItem").PerformClick()
+            Application.DoEvents()
+        End Using
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Assert.Equal(Archiv, Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Text)
+            Assert.Equal(Export, Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtExportPath").Text)
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
     End Sub
 
     <Fact>
