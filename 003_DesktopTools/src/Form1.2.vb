@@ -821,6 +821,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub CbxMandantNr_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CbxMandantNr.SelectedIndexChanged
 
+        If CbxMandantNr.SelectedIndex = -1 Then Exit Sub
         Dim array() As String
         LblMandantNr.Text = CStr(CbxMandantNr.SelectedItem)
         ' An item without "|" has no array(1), and the name assignment throws. A name that itself

@@ -439,6 +439,7 @@ Partial Public Class Form1
         CmbWj.Text = Nothing
         CbxPeriode.Text = Nothing
         CbxMandantNr.Text = ""
+        CbxMandantNr.SelectedIndex = -1
         CbxIndWj.Items.Clear()
         CbxIndWj.Text = Nothing
         CbxIndPeriodeVon.Text = Nothing

@@ -390,11 +390,12 @@ Partial Public Class Form1
 
                 ' The table is cleared before the file is read, so a failed read leaves an empty
                 ' or partial list.
+                ' Mono's grid misses rows added to its table after a clear, so it is unbound meanwhile.
+                DgvMandantenExport.DataSource = Nothing
                 DtlMandantenAutomatik.Rows.Clear()
 
                 Try
-                    Using Reader As StreamReader = FileIO.FileSystem.OpenTextFileReader(System.IO.Path.Combine(_OpenFileDialog.InitialDirectory,
-                                                                                                                    TxtMandantLoadFile.Text), System.Text.Encoding.Default)
+                    Using Reader As StreamReader = FileIO.FileSystem.OpenTextFileReader(_OpenFileDialog.FileName, System.Text.Encoding.Default)
                         While Reader.Peek <> -1
                             _CurrentLine = Reader.ReadLine()
                             Mandantendaten.Add(_CurrentLine)

@@ -144,6 +144,44 @@ Public Class DesktopToolsAdministrationTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Presses knopf and answers the file dialog it opens (Mono's DialogForm, in Config) with the
+    ''' file name, typed into its name box and confirmed with its accept button.
+    ''' </summary>
+    Private Shared Sub DateiWaehlen(knopf As Button, name As String)
+        Using uhr As New Timer With {.Interval = 200}
+            AddHandler uhr.Tick, Sub()
+                                     Dim dlg = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "DialogForm")
+                                     If dlg Is Nothing Then Return
+                                     uhr.Stop()
+                                     Alle(dlg).OfType(Of ComboBox).First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = name
+                                     CType(dlg.AcceptButton, Button).PerformClick()
+                                 End Sub
+            uhr.Start()
+            knopf.PerformClick()
+        End Using
+    End Sub
+
+    Private Shared Function Alle(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(k) {k}.Concat(Alle(k)))
+    End Function
+
+    ''' <summary>Mandanten speichern writes the client list to a group file; Laden reads it back.</summary>
+    <Fact>
+    Public Sub Mandanten_SpeichernUndLaden()
+        Using m As New Meldungen, f As New AdminForm
+            f.Show()
+            Meldungen.Feld(Of TabControl)(f, "TabControl1").SelectedTab = Meldungen.Feld(Of TabPage)(f, "TabPageMandantenAutomatik")
+            Application.DoEvents()
+            DateiWaehlen(Meldungen.Feld(Of Button)(f, "BtnMandantSaveFile"), "MandGruppeB.ini")
+            f.DtlMandantenAutomatik.Rows.Add(3000L)
+            DateiWaehlen(Meldungen.Feld(Of Button)(f, "BtnMandantLoadFile"), "MandGruppeB.ini")
+            Assert.Empty(m.Texte)
+            Dim liste = Meldungen.Feld(Of DataGridView)(f, "DgvMandantenExport").Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow)
+            Assert.Equal({"1000", "2000"}, liste.Select(Function(r) CStr(r.Cells(0).Value)))
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.SetCurrentDirectory(AltesVerzeichnis)
         If PfadDateiAlt IsNot Nothing Then File.WriteAllBytes(PfadDatei, PfadDateiAlt) Else File.Delete(PfadDatei)

@@ -206,6 +206,24 @@ Public Class DesktopToolsExportTests
         End Using
     End Sub
 
+    ''' <summary>After Neu the same client again: its fiscal years are listed and it exports.</summary>
+    <Fact>
+    Public Sub Neu_DerselbeMandantWieder()
+        Using m As New Meldungen, f As New ExportForm
+            f.Show()
+            Application.DoEvents()
+            MandantWaehlen(f)
+            C(Of ToolStripButton)(f, "NeuToolStripButton").PerformClick()
+            MandantWaehlen(f)
+            Assert.Equal({"01.01.2024 - 31.12.2024", "01.01.2023 - 31.12.2023"}, C(Of ComboBox)(f, "CmbWj").Items.Cast(Of String))
+            Ankreuzen(f, "ChkBoxSachkonten", "ChkExportCsv")
+            C(Of Button)(f, "BtnAktionen").PerformClick()
+            Assert.Equal({"Daten wurden bereitgestellt."}, m.Texte)
+        End Using
+        Assert.Equal({"1000_Stamm_Sachkonten.csv"}, Directory.GetFiles(Jahr).Select(AddressOf Path.GetFileName))
+        Assert.Equal({"1200", "8400"}, Lesen("1000_Stamm_Sachkonten.csv").Skip(1).Select(Function(z) z.Split(";"c)(1)))
+    End Sub
+
     ''' <summary>Extras, Einstellungen starts the administration exe from the current folder.</summary>
     <Fact>
     Public Sub Einstellungen_StartetDieAdministration()
