@@ -290,8 +290,7 @@ namespace DevExpress.XtraGrid.Views.Grid
                         }
                         else
                         {
-                            cell.Value = Convert.ToString(value, CultureInfo.CurrentCulture);
-                            cell.DataType = XLDataType.Text;
+                            cell.SetValue(Convert.ToString(value, CultureInfo.CurrentCulture));
                         }
                     }
                     r++;

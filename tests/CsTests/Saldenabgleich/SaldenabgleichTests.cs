@@ -214,6 +214,44 @@ namespace CsTests.Saldenabgleich
             }
         }
 
+        /// <summary>The ADDISON grids show each account's year debit and credit summed over its booking circles (1200: circles 0 and 1).</summary>
+        [Fact]
+        public void AddisonZeigtJahrSollUndHabenUeberAlleBuchungskreise()
+        {
+            using (var ordner = new Arbeitsordner())
+            using (var meldungen = new Meldungen())
+            {
+                var form = Starten();
+                MandantWaehlen(form, "Beispiel");
+                SaldenlisteOeffnen(form, ordner.Pfad);
+
+                Assert.Equal(new[] { "1200;Bank;1.000,00;570,00;20,00;1.550,00", "4400;Erlöse 19%;0,00;0,00;2.000,00;-2.000,00", "8400;Erlöse 7%;0,00;0,00;300,00;-300,00",
+                    "0480;BGA;0,00;0,00;0,00;0,00", "10000;Kunde A;100,00;250,00;200,00;150,00", "70000;Lieferant B;-50,00;0,00;100,00;-150,00" }, Zeilen(form, "gridControl_WK_Alle"));
+                form.Close();
+            }
+        }
+
+        /// <summary>An account number with a leading zero stays text in the saved workbook.</summary>
+        [Fact]
+        public void GespeicherteMappeBehaeltFuehrendeNullen()
+        {
+            using (var ordner = new Arbeitsordner())
+            using (var meldungen = new Meldungen())
+            {
+                var unterordner = Directory.CreateDirectory(Path.Combine(ordner.Pfad, "null")).FullName;
+                File.WriteAllText(Path.Combine(unterordner, "Saldenliste.csv"), "KONTO;BEZEICHNUNG;AB;Saldo\r\n0420;\"Kasse\";0;5\r\n", Encoding.GetEncoding(1252));
+                var form = Starten();
+                MandantWaehlen(form, "Beispiel");
+                SaldenlisteOeffnen(form, unterordner);
+
+                Klick(form, "bar_Btn_Save");
+
+                using (var mappe = new XLWorkbook(Path.Combine(unterordner, "Saldenabgleich_M1001_01.01.2024_31.12.2024_Fehlt_in_WK.xlsx")))
+                    Assert.Equal(new object[] { "0420", "Kasse", 0.0, 5.0 }, mappe.Worksheets.Single().Row(2).Cells(1, 4).Select(c => c.Value));
+                form.Close();
+            }
+        }
+
         [Fact]
         public void NeuSetztDieMaskeZurueck()
         {

@@ -118,7 +118,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     Addison_Saldo addison_saldo = new Addison_Saldo();
 
                     // With a single row the object is reused as is; with several rows, opening and
-                    // closing balances are summed across booking circles.
+                    // closing balances and the year's debit and credit are summed across booking circles.
                     if (Konto.Count() == 1)
                     {
                         addison_saldo = Konto.First();
@@ -145,6 +145,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                             // the later exact comparison, e.g. 0.1 + 0.2 stays 0.3.
                             debit = Math.Round(debit + k.EbSaldo, 2);
                             credit = Math.Round(credit + k.EndSaldo, 2);
+                            addison_saldo.JvkzSoll = Math.Round(addison_saldo.JvkzSoll + k.JvkzSoll, 2);
+                            addison_saldo.JvkZHaben = Math.Round(addison_saldo.JvkZHaben + k.JvkZHaben, 2);
                         }
 
                         addison_saldo.EbSaldo = debit;
@@ -273,6 +275,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                         {
                             debit = Math.Round(debit + k.EbSaldo, 2);
                             credit = Math.Round(credit + k.EndSaldo, 2);
+                            addison_saldo.JvkzSoll = Math.Round(addison_saldo.JvkzSoll + k.JvkzSoll, 2);
+                            addison_saldo.JvkZHaben = Math.Round(addison_saldo.JvkZHaben + k.JvkZHaben, 2);
                         }
 
                         addison_saldo.EbSaldo = debit;
@@ -398,6 +402,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                         {
                             debit = Math.Round(debit + k.EbSaldo, 2);
                             credit = Math.Round(credit + k.EndSaldo, 2);
+                            addison_saldo.JvkzSoll = Math.Round(addison_saldo.JvkzSoll + k.JvkzSoll, 2);
+                            addison_saldo.JvkZHaben = Math.Round(addison_saldo.JvkZHaben + k.JvkZHaben, 2);
                         }
 
                         addison_saldo.EbSaldo = debit;
