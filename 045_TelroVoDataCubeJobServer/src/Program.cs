@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.Data.SqlClient;
+using System.Threading;
 using TelroVo.DataCube.DALTETEC;
 using TelroVo.DataCube.Parameter;
 using Addison.Connect.AFibu;
 using TelroVo.DataCube.ZalvoVo;
+using TelroVo.DataCube.ZalvoVo.Controlling;
 
 namespace TelroVo.DataCube.JobServer
 {
@@ -28,8 +31,23 @@ namespace TelroVo.DataCube.JobServer
 
             GallaNex gallaNex = new GallaNex();
             gallaNex.DatenbankVerbinden(faktoren);
+            // a refused sign-in leaves OrgId empty (GallaNex logs only exceptions)
+            if (string.IsNullOrEmpty(gallaNex.OrgId))
+            {
+                ErrorLogger.Log("DataCube: Anmeldung an ADDISON fehlgeschlagen.");
+                return 1;
+            }
 
-            Datenbank_Aktualisieren(faktoren);
+            try
+            {
+                Datenbank_Aktualisieren(faktoren);
+            }
+            catch (SqlException ex)
+            {
+                ErrorLogger.Log("DataCube: Fehler SQL-Datenbank", ex);
+                gallaNex.DatenbankTrennen();
+                return 1;
+            }
 
             foreach (int mandant in gallaNex.List_Mandanten_Alle)
             {
@@ -37,6 +55,7 @@ namespace TelroVo.DataCube.JobServer
                 gallaNex.WirtschaftsJahreMandant(faktoren);
                 Mandant_Laden(gallaNex, faktoren);
             }
+            if (faktoren.Projekt_Controlling && Statics.Datacube_Lizenz_Controlling) Controlling_Laden(gallaNex, faktoren);
 
             if (faktoren.Chk_Auto_Kanzlei && Statics.Datacube_Lizenz_Kanzlei)
             {
@@ -105,6 +124,12 @@ namespace TelroVo.DataCube.JobServer
         {
             if (faktoren.Chk_Auto_Mandant)
             {
+                // the client row reads the chart of accounts of the client's newest fiscal year (the first listed)
+                if (gallaNex.Liste_Wirtschaftsjahre.Count > 0)
+                {
+                    faktoren.JahrVon = gallaNex.Liste_Wirtschaftsjahre[0].m_Beginn;
+                    faktoren.JahrBis = gallaNex.Liste_Wirtschaftsjahre[0].m_Ende;
+                }
                 gallaNex.Get_Mandantenstamm(faktoren);
                 gallaNex.Get_Wirtschaftsjahre(faktoren);
             }
@@ -131,6 +156,26 @@ namespace TelroVo.DataCube.JobServer
                 if (faktoren.Chk_Lohn_Lohnkonten) gallaNex.Get_Lohn_Lohnkonten(faktoren);
                 if (faktoren.Chk_Lohn_LohnStatus) gallaNex.Get_Lohn_LohnStatus(faktoren);
             }
+        }
+
+        /// <summary>
+        /// The controlling export of all clients in GallaNex's four stages: the run, each client
+        /// prepared in turn (with its own parameters, which the stages keep), the worker pool, the
+        /// flush. A cube whose controlling tables are missing or outdated is logged and skipped.
+        /// </summary>
+        public static void Controlling_Laden(GallaNex gallaNex, Faktoren faktoren)
+        {
+            if (ControllingSchemaValidator.TryFindeSchemaProblem(faktoren, out string meldung))
+            {
+                ErrorLogger.Log(meldung);
+                return;
+            }
+            ControllingWerte.ControllingExportRun run = gallaNex.Controlling_BeginRun();
+            List<ControllingWerte.MandantRunContext> contexts = new List<ControllingWerte.MandantRunContext>();
+            foreach (int mandant in gallaNex.List_Mandanten_Alle)
+                contexts.Add(gallaNex.Controlling_PrepareMandant(new Faktoren(faktoren) { MandantNummer = mandant }, run, CancellationToken.None));
+            gallaNex.Controlling_RunWorkerPool(run, contexts, CancellationToken.None, Environment.ProcessorCount);
+            gallaNex.Controlling_FlushRun(run);
         }
 
         /// <summary>The accounting parts the profile checks, for the fiscal year JahrVon - JahrBis.</summary>

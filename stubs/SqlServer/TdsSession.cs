@@ -182,7 +182,7 @@ namespace SqlServerStandIn
 
         private void Connect(string db)
         {
-            var b = new NpgsqlConnectionStringBuilder(_pgBase) { Username = _user, Password = _password };
+            var b = new NpgsqlConnectionStringBuilder(_pgBase) { Username = _user, Password = _password, Pooling = false }; // the PostgreSQL connection ends with the session
             if (!db.Equals("master", StringComparison.OrdinalIgnoreCase)) b.Database = db.ToLowerInvariant();
             var pg = new NpgsqlConnection(b.ConnectionString);
             pg.Open();

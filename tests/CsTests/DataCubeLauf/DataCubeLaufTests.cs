@@ -40,16 +40,16 @@ namespace CsTests.DataCubeLauf
         internal int ZeilenLizenziertNachStart { get; }
 
         /// <summary>Writes the master file and a profile with protected credentials; returns its path.</summary>
-        internal static string ProfilSchreiben(Faktoren faktoren)
+        internal static string ProfilSchreiben(Faktoren faktoren, string addisonPasswort = "geheim", string sqlPasswort = "toolbox")
         {
             string ordner = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DORRINEX", "DorrinexDataCube");
             Directory.CreateDirectory(ordner);
             faktoren.AddisonUser = Profile.Base64Encode("ADMIN");
-            faktoren.AddisonPassword = Profile.Base64Encode("geheim");
+            faktoren.AddisonPassword = Profile.Base64Encode(addisonPasswort);
             faktoren.SqlServer = Profile.Base64Encode("127.0.0.1," + SqlServerStandIn.Port);
             faktoren.SqlDbo = Profile.Base64Encode(Db);
             faktoren.SqlUser = Profile.Base64Encode("toolbox");
-            faktoren.SqlPassword = Profile.Base64Encode("toolbox");
+            faktoren.SqlPassword = Profile.Base64Encode(sqlPasswort);
             File.WriteAllText(Path.Combine(ordner, "DorrinexDataCube.json"), "{\"Master\":\"lauf.json\"}");
             string profil = Path.Combine(ordner, "lauf.json");
             File.WriteAllText(profil, JsonSerializer.Serialize(faktoren));
@@ -111,6 +111,28 @@ namespace CsTests.DataCubeLauf
             Assert.Equal(new DateTime(2024, 12, 31), Convert.ToDateTime(jahre[1][3]));
             // the host licenses nothing, so the start loaded no accounts and no staff although the profile checks them
             Assert.Equal(0, _lauf.ZeilenLizenziertNachStart);
+        }
+
+        [Fact]
+        public void Start_liest_den_Mandantenstamm_im_eigenen_Wirtschaftsjahr()
+        {
+            // client 1000 keeps chart 4 in 2023 and chart 3 in its newest year 2024
+            var mandant = Zeilen("SELECT Kontenrahmen, Hauswaehrung, Versteuerung, Has_Finanzbuchhaltung FROM StammMandant WHERE Mandant = 1000");
+            Assert.Equal(new object[] { "3", "EUR", "Soll oder Frei", "Ja" }, mandant[0]);
+        }
+
+        [Fact]
+        public void Start_endet_bei_falscher_Anmeldung_mit_Protokollzeile()
+        {
+            Directory.CreateDirectory(Statics.Path_Logfile);
+            string protokoll = Path.Combine(Statics.Path_Logfile, "logfileDataCube_" + DateTime.Now.ToString("yyyyMM") + ".txt");
+            // the newest entry comes first: "date time: [caller] text"
+            string Eintrag() { string z = File.ReadLines(protokoll).First(); return z.Substring(z.IndexOf("] ") + 2); }
+
+            Assert.Equal(1, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren(), addisonPasswort: "falsch") }));
+            Assert.Equal("DataCube: Anmeldung an ADDISON fehlgeschlagen.", Eintrag());
+            Assert.Equal(1, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren(), sqlPasswort: "falsch") }));
+            Assert.Equal("DataCube: Fehler SQL-Datenbank - Login failed for user 'toolbox'.", Eintrag());
         }
 
         [Fact]
@@ -277,11 +299,8 @@ namespace CsTests.DataCubeLauf
             Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", zmis);
             try
             {
-                var run = gallaNex.Controlling_BeginRun();
-                var mandant = gallaNex.Controlling_PrepareMandant(faktoren, run, System.Threading.CancellationToken.None);
-                Assert.NotNull(mandant);
-                gallaNex.Controlling_RunWorkerPool(run, new[] { mandant }, System.Threading.CancellationToken.None, 2);
-                gallaNex.Controlling_FlushRun(run);
+                // the run's controlling stages, just behind its gate (profile and host licence)
+                TelroVo.DataCube.JobServer.Program.Controlling_Laden(gallaNex, faktoren);
             }
             finally
             {
@@ -290,17 +309,18 @@ namespace CsTests.DataCubeLauf
                 Directory.Delete(zmis, true);
             }
 
-            // circle 1 = cost centres, 2 = cost units; both last posted in March 2024
-            var kreise = Zeilen("SELECT Mandant, Kostkreis, Bezeichnung, AbgerechnetMonat FROM ControllingKostkreise ORDER BY Kostkreis");
+            // circle 1 = cost centres, 2 = cost units; both last posted in March 2024; client 2000 has its own, unposted
+            var kreise = Zeilen("SELECT Mandant, Kostkreis, Bezeichnung, AbgerechnetMonat FROM ControllingKostkreise ORDER BY Mandant, Kostkreis");
             Assert.Equal(new object[] { "1000", "1", "Kostenstellen", "2024-03" }, Array.ConvertAll(kreise[0], Convert.ToString));
             Assert.Equal(new object[] { "1000", "2", "Kostenträger", "2024-03" }, Array.ConvertAll(kreise[1], Convert.ToString));
+            Assert.Equal(new object[] { "2000", "1", "Kostenstellen", "" }, Array.ConvertAll(kreise[2], Convert.ToString));
             var stellen = Zeilen("SELECT Nummer, Bezeichnung, Typ FROM ControllingKostenstellen ORDER BY Nummer");
             Assert.Equal(new object[] { "100", "Verwaltung", "Kostenstelle" }, Array.ConvertAll(stellen[0], Convert.ToString));
             Assert.Equal(new object[] { "500", "Projekt X", "Kostenträger" }, Array.ConvertAll(stellen[1], Convert.ToString));
             var arten = Zeilen("SELECT Nummer, Bezeichnung FROM ControllingKostenarten");
             Assert.Equal(new object[] { "4930", "Bürobedarf" }, Array.ConvertAll(Assert.Single(arten), Convert.ToString));
             // IST, PLAN, Planfortschreibung, plan variant 5 (sort 8, the IPS of Plan), then the four forecast states
-            var plaene = Zeilen("SELECT Nummer, Bezeichnung, SortReihenfolge, IPS, Alternativplan FROM ControllingAlternativplaene ORDER BY SortReihenfolge");
+            var plaene = Zeilen("SELECT Nummer, Bezeichnung, SortReihenfolge, IPS, Alternativplan FROM ControllingAlternativplaene WHERE Mandant = 1000 ORDER BY SortReihenfolge");
             Assert.Equal(new[] { 1L, 2L, 3L, 8L, 34L, 35L, 36L, 37L }, plaene.Select(z => Convert.ToInt64(z[2])).ToArray());
             Assert.Equal(new object[] { "5", "Budget knapp", "8", "2", "5" }, Array.ConvertAll(plaene[3], Convert.ToString));
             Assert.Equal(new[] { 1L, 2L, 3L, 2L, 4L, 5L, 6L, 7L }, plaene.Select(z => Convert.ToInt64(z[3])).ToArray());
