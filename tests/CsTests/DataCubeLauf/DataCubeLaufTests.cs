@@ -129,10 +129,14 @@ namespace CsTests.DataCubeLauf
             // the newest entry comes first: "date time: [caller] text"
             string Eintrag() { string z = File.ReadLines(protokoll).First(); return z.Substring(z.IndexOf("] ") + 2); }
 
-            Assert.Equal(1, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren(), addisonPasswort: "falsch") }));
-            Assert.Equal("DataCube: Anmeldung an ADDISON fehlgeschlagen.", Eintrag());
-            Assert.Equal(1, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren(), sqlPasswort: "falsch") }));
-            Assert.Equal("DataCube: Fehler SQL-Datenbank - Login failed for user 'toolbox'.", Eintrag());
+            try
+            {
+                Assert.Equal(1, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren(), addisonPasswort: "falsch") }));
+                Assert.Equal("DataCube: Anmeldung an ADDISON fehlgeschlagen.", Eintrag());
+                Assert.Equal(1, TelroVo.DataCube.JobServer.Program.Main(new[] { DataCubeLaufFixture.ProfilSchreiben(new Faktoren(), sqlPasswort: "falsch") }));
+                Assert.Equal("DataCube: Fehler SQL-Datenbank - Login failed for user 'toolbox'.", Eintrag());
+            }
+            finally { Directory.Delete(Statics.Path_Logfile, true); } // ErrorLogger writes only where the folder exists
         }
 
         [Fact]
