@@ -87,7 +87,8 @@ namespace TelroVo.DataCube.JobServer
 
         /// <summary>
         /// Creates the cube in an empty database and runs the updates it still lacks: 2025-01 until
-        /// LohnKrankenkassen exists, 2025-07 until StammPersonal.GebDatum is a DATE.
+        /// LohnKrankenkassen exists, 2025-07 until StammPersonal.GebDatum is a DATE; then the controlling
+        /// tables where their shape differs.
         /// </summary>
         public static void Datenbank_Aktualisieren(Faktoren faktoren)
         {
@@ -117,6 +118,18 @@ namespace TelroVo.DataCube.JobServer
 
             if (!sqlDatabases.Dbo_Update_2025_1_LohnKrankenkassen) wkMsSQL.Update_2025_01_NEU(dbo, server, user, password, true);
             if (!sqlDatabases.Dbo_Update_2025_7) wkMsSQL.Update_2025_07(true, user, password);
+
+            // as "Aktualisieren" does (ControllingSchemaValidator's message): controlling tables of
+            // another shape, or none, are built anew
+            if (ControllingSchemaValidator.TryFindeSchemaProblem(faktoren, out _))
+            {
+                using (SqlConnection conn = new SqlConnection(Sql_Helper.BuildConnectionString(server, dbo, user, password)))
+                {
+                    conn.Open();
+                    foreach (string anweisung in ControllingSchemaDefinition.BuildCreateStatements())
+                        using (SqlCommand command = new SqlCommand(anweisung, conn)) command.ExecuteNonQuery();
+                }
+            }
         }
 
         /// <summary>The Get_* of each part the profile checks, for the current client.</summary>

@@ -291,8 +291,7 @@ namespace CsTests.DataCubeLauf
         public void Controlling_Kostkreise_Kostenstellen_Kostenarten_Alternativplaene()
         {
             GallaNex gallaNex = Anmelden(out Faktoren faktoren);
-            foreach (string anweisung in ControllingSchemaDefinition.BuildCreateStatements())
-                SqlServerStandIn.Execute(DataCubeLaufFixture.Db, anweisung);
+            // the start's Datenbank_Aktualisieren built the controlling tables
             // the host's INI switch [DataCube] Controlling=1 in AddisonDebug.ini of its ZMIS folder, read through Addison.Configuration.dll
             const string schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations";
             string zmis = Path.Combine(Path.GetTempPath(), "DataCubeControlling" + Guid.NewGuid().ToString("N"));
