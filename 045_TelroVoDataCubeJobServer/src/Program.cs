@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
 using System.Data.SqlClient;
+using System.Threading;
 using TelroVo.DataCube.DALTETEC;
 using TelroVo.DataCube.Parameter;
 using Addison.Connect.AFibu;
 using TelroVo.DataCube.ZalvoVo;
+using TelroVo.DataCube.ZalvoVo.Controlling;
 
 namespace TelroVo.DataCube.JobServer
 {
@@ -28,8 +31,23 @@ namespace TelroVo.DataCube.JobServer
 
             GallaNex gallaNex = new GallaNex();
             gallaNex.DatenbankVerbinden(faktoren);
+            // a refused sign-in leaves OrgId empty (GallaNex logs only exceptions)
+            if (string.IsNullOrEmpty(gallaNex.OrgId))
+            {
+                ErrorLogger.Log("DataCube: Anmeldung an ADDISON fehlgeschlagen.");
+                return 1;
+            }
 
-            Datenbank_Aktualisieren(faktoren);
+            try
+            {
+                Datenbank_Aktualisieren(faktoren);
+            }
+            catch (SqlException ex)
+            {
+                ErrorLogger.Log("DataCube: Fehler SQL-Datenbank", ex);
+                gallaNex.DatenbankTrennen();
+                return 1;
+            }
 
             foreach (int mandant in gallaNex.List_Mandanten_Alle)
             {
@@ -37,6 +55,7 @@ namespace TelroVo.DataCube.JobServer
                 gallaNex.WirtschaftsJahreMandant(faktoren);
                 Mandant_Laden(gallaNex, faktoren);
             }
+            if (faktoren.Projekt_Controlling && Statics.Datacube_Lizenz_Controlling) Controlling_Laden(gallaNex, faktoren);
 
             if (faktoren.Chk_Auto_Kanzlei && Statics.Datacube_Lizenz_Kanzlei)
             {
@@ -68,7 +87,8 @@ namespace TelroVo.DataCube.JobServer
 
         /// <summary>
         /// Creates the cube in an empty database and runs the updates it still lacks: 2025-01 until
-        /// LohnKrankenkassen exists, 2025-07 until StammPersonal.GebDatum is a DATE.
+        /// LohnKrankenkassen exists, 2025-07 until StammPersonal.GebDatum is a DATE; then the controlling
+        /// tables where their shape differs.
         /// </summary>
         public static void Datenbank_Aktualisieren(Faktoren faktoren)
         {
@@ -98,6 +118,18 @@ namespace TelroVo.DataCube.JobServer
 
             if (!sqlDatabases.Dbo_Update_2025_1_LohnKrankenkassen) wkMsSQL.Update_2025_01_NEU(dbo, server, user, password, true);
             if (!sqlDatabases.Dbo_Update_2025_7) wkMsSQL.Update_2025_07(true, user, password);
+
+            // as "Aktualisieren" does (ControllingSchemaValidator's message): controlling tables of
+            // another shape, or none, are built anew
+            if (ControllingSchemaValidator.TryFindeSchemaProblem(faktoren, out _))
+            {
+                using (SqlConnection conn = new SqlConnection(Sql_Helper.BuildConnectionString(server, dbo, user, password)))
+                {
+                    conn.Open();
+                    foreach (string anweisung in ControllingSchemaDefinition.BuildCreateStatements())
+                        using (SqlCommand command = new SqlCommand(anweisung, conn)) command.ExecuteNonQuery();
+                }
+            }
         }
 
         /// <summary>The Get_* of each part the profile checks, for the current client.</summary>
@@ -105,6 +137,12 @@ namespace TelroVo.DataCube.JobServer
         {
             if (faktoren.Chk_Auto_Mandant)
             {
+                // the client row reads the chart of accounts of the client's newest fiscal year (the first listed)
+                if (gallaNex.Liste_Wirtschaftsjahre.Count > 0)
+                {
+                    faktoren.JahrVon = gallaNex.Liste_Wirtschaftsjahre[0].m_Beginn;
+                    faktoren.JahrBis = gallaNex.Liste_Wirtschaftsjahre[0].m_Ende;
+                }
                 gallaNex.Get_Mandantenstamm(faktoren);
                 gallaNex.Get_Wirtschaftsjahre(faktoren);
             }
@@ -131,6 +169,26 @@ namespace TelroVo.DataCube.JobServer
                 if (faktoren.Chk_Lohn_Lohnkonten) gallaNex.Get_Lohn_Lohnkonten(faktoren);
                 if (faktoren.Chk_Lohn_LohnStatus) gallaNex.Get_Lohn_LohnStatus(faktoren);
             }
+        }
+
+        /// <summary>
+        /// The controlling export of all clients in GallaNex's four stages: the run, each client
+        /// prepared in turn (with its own parameters, which the stages keep), the worker pool, the
+        /// flush. A cube whose controlling tables are missing or outdated is logged and skipped.
+        /// </summary>
+        public static void Controlling_Laden(GallaNex gallaNex, Faktoren faktoren)
+        {
+            if (ControllingSchemaValidator.TryFindeSchemaProblem(faktoren, out string meldung))
+            {
+                ErrorLogger.Log(meldung);
+                return;
+            }
+            ControllingWerte.ControllingExportRun run = gallaNex.Controlling_BeginRun();
+            List<ControllingWerte.MandantRunContext> contexts = new List<ControllingWerte.MandantRunContext>();
+            foreach (int mandant in gallaNex.List_Mandanten_Alle)
+                contexts.Add(gallaNex.Controlling_PrepareMandant(new Faktoren(faktoren) { MandantNummer = mandant }, run, CancellationToken.None));
+            gallaNex.Controlling_RunWorkerPool(run, contexts, CancellationToken.None, Environment.ProcessorCount);
+            gallaNex.Controlling_FlushRun(run);
         }
 
         /// <summary>The accounting parts the profile checks, for the fiscal year JahrVon - JahrBis.</summary>
