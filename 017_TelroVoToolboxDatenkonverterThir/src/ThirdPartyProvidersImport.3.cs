@@ -611,6 +611,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					break;
 				}
 				case "eurodata":
+				case "edrewe-bwa":
+				case "microdat rodat":
 				{
 					// These are reset per voucher because the default branch sets kontoModus only
 					// when a personal line is found.
@@ -1880,8 +1882,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 				case "microsoftdynamics365":
 				case "microsoftdynamicsche":
+				case "microsoftdynamicsli":
 				case "microsoftdynamicsus":
 				case "microsoftdynamicsde":
+				case "navision":
 				{
 					switch (gruppe.Count())
 					{

@@ -466,6 +466,28 @@ Public Class DatenkonverterTests
     End Sub
 
     ''' <summary>
+    ''' A Navision export chosen by the name "Navision" keeps the postings of sachposten.txt, as
+    ''' under its other name MicrosoftDynamicsDE (fields: account, voucher, voucher date, amount,
+    ''' contra account, text).
+    ''' </summary>
+    <Fact>
+    Public Sub Aufbereiten_Navision_BuchungenAusSachposten()
+        Dim navision = Kopie("Providers3", "MicrosoftDynamicsDE")
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f, "Navision", navision)
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+        End Using
+        Dim zeilen = File.ReadAllLines(Path.Combine(Export, "99999", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
+        Assert.Equal({"1200;EB1;01.01.2024;1000;9000;""Eröffnung""", "8400;RE1;15.03.2024;-119;10001;""Rechnung 1""",
+                      "1200;BA1;20.03.2024;119;10001;""Zahlung RE1""", "4930;ER7;22.03.2024;50;70001;""Papier"""},
+                     zeilen.Where(Function(z) z.StartsWith("B;99999;")).Select(Function(z) String.Join(";", z.Split(";"c).Where(Function(x, i) {4, 6, 8, 9, 12, 14}.Contains(i)))))
+    End Sub
+
+    ''' <summary>
     ''' Extras, Saldenabgleich manuell starts the reconciliation exe from the current folder; without
     ''' -Key: it waits at its notice and is ended here.
     ''' </summary>
