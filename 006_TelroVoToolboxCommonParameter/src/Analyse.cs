@@ -765,6 +765,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     break;
 
                 case "Diamant":
+                case "Candis":
                     Buchungsdatei = "buchungen_ohne_kore.csv";
                     StammKontenplan = "kontenstamm.csv";
                     Saldenliste = "salden.csv";
@@ -2461,6 +2462,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     break;
 
                 case "Vectron Kassensystem":
+                case "bluepos":
                     StammFirmendaten1 = "cashpointclosing.csv";
                     Buchungsdatei = "transactions_vat.csv";
                     StammSachkonten = "cashregister.csv";

@@ -490,6 +490,7 @@ public class Faktoren
             case "gsd":
             case "agenda":
             case "egecko":
+            case "eGECKO":
             case "netsuite":
             {
                 Ff1 = "SSL %";
@@ -600,6 +601,7 @@ public class Faktoren
             }
             // Ff1Name - Ff2Name - Ff3Name - Ff4Name              Einnahmen-Überschuss-Rechnung
             case "Diamant":
+            case "Candis":
             {
                 Ff1 = "Ggkto Alt";
                 Ff2 = "Ggkto Neu";
@@ -610,6 +612,8 @@ public class Faktoren
             }
             // Ff1Name - Ff2Name - Ff3Name - Ff4Name              Kassenbuch
             case "Eurodata":
+            case "edRewe-bwa":
+            case "Microdat Rodat":
             {
                 Ff1 = "SSL %";
                 Ff2 = "SSL";
@@ -668,6 +672,7 @@ public class Faktoren
             }
             case "microsoftdynamics":
             case "Navision":
+            case "MicrosoftDynamicsDE":
             case "Microsoft Dynamics":
             case "Business Central":
             {
@@ -701,6 +706,7 @@ public class Faktoren
             case "sage100":
             case "sageofficeline":
             case "Sage - Classic Line":
+            case "Sage - New Classic":
             case "sageclassicline":
             case "Sage - Office Line":
             {

@@ -1959,7 +1959,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                 Dict_SSL.Add(6751, 95);
                 Dict_SSL.Add(6752, 92);
             }
-            else if (faktoren.ProviderName.ToLower().Equals("vectronkasse") || faktoren.ProviderName.Equals("Vectron Kassensystem"))
+            else if (faktoren.ProviderName.ToLower().Equals("vectronkasse") || faktoren.ProviderName.Equals("Vectron Kassensystem") || faktoren.ProviderName.Equals("bluepos"))
             {
                 Dict_SSL.Add(1, 3);
                 Dict_SSL.Add(2, 2);

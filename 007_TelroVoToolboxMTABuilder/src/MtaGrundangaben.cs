@@ -183,7 +183,7 @@ namespace TelroVo.Toolbox.MTABuilder
       double Betrag = 0;
 
       // Case-insensitive provider comparison; a null provider throws.
-      if (provider.ToLower().Equals("vectronkasse") || provider.Equals("Vectron Kassensystem"))
+      if (provider.ToLower().Equals("vectronkasse") || provider.Equals("Vectron Kassensystem") || provider.Equals("bluepos"))
         plStSchlAutomatik = "1";
 
       bool HabenSatz;

@@ -94,6 +94,7 @@ Partial Public Class Form1
             CbxSkrNeuLaengePersonenkonten.SelectedIndex = CbxSkrNeuLaengePersonenkonten.SelectedIndex
         ElseIf CbxThirdPartyProvider.SelectedItem = "eGECKO" _
             Or CbxThirdPartyProvider.SelectedItem = "Navision" _
+            Or CbxThirdPartyProvider.SelectedItem = "MicrosoftDynamicsDE" _
             Or CbxThirdPartyProvider.SelectedItem = "Microsoft Dynamics" _
             Or CbxThirdPartyProvider.SelectedItem = "pds" _
             Or CbxThirdPartyProvider.SelectedItem = "Sage - Classic Line" _

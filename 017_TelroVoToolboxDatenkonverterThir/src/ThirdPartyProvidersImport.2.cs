@@ -302,6 +302,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "diamant"
                 case "diamant":
                 case "Diamant":
+                case "Candis":
 
                     Diamant diamant = new Diamant();
                     diamant.DatenEinlesen(this, faktoren, kontenrahmen_Alt, kontenrahmen_Neu);
@@ -830,6 +831,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 #region case "vectronkasse"
                 case "vectronkasse":
                 case "Vectron Kassensystem":
+                case "bluepos":
 
                     VectronKasse vectronKasse = new VectronKasse();
 

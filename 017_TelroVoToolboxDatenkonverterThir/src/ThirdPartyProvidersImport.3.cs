@@ -36,6 +36,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				case "addison":
 				case "aktesbs":
 				case "diamant":
+				case "candis":
 				case "syskaeurofibu":
 				{
 					int anzahl = gruppe.Count();

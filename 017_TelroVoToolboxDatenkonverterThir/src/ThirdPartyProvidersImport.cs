@@ -396,6 +396,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tpp = new DbFibu();
                     break;
                 case "Diamant":
+                case "Candis":
                     tpp = new Diamant();
                     break;
                 case "ecaros":
@@ -555,6 +556,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tpp = new Varial();
                     break;
                 case "Vectron Kassensystem":
+                case "bluepos":
                     tpp = new VectronKasse();
                     break;
                 case "Orgamax":

@@ -1114,6 +1114,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             // stay empty, so the columns after them keep their places.
             if (faktoren.ProviderName.ToLower() == "torderel"
                     || faktoren.ProviderName.ToLower() == "egecko"
+                    || faktoren.ProviderName.ToLower() == "pds"
                     || faktoren.ProviderName.ToLower() == "sage100"
                     || faktoren.ProviderName.ToLower() == "sageofficeline"
                     || faktoren.ProviderName.ToLower() == "sageclassicline"
@@ -1134,7 +1135,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             // The four tax and date positions depend on the provider and, for these three
             // providers, on Aufbereitung_Buchungssatz. Empty positions keep the count of fields
             // the same as in the posting rows.
-            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem")
+            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem" || faktoren.ProviderName == "bluepos")
             {
                 if (faktoren.Aufbereitung_Buchungssatz == 0 || faktoren.Aufbereitung_Buchungssatz == 1)
                 {
@@ -1295,6 +1296,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             // file modes declare the same columns.
             if (faktoren.ProviderName.ToLower() == "torderel"
                     || faktoren.ProviderName.ToLower() == "egecko"
+                    || faktoren.ProviderName.ToLower() == "pds"
                     || faktoren.ProviderName.ToLower() == "sage100"
                     || faktoren.ProviderName.ToLower() == "sageofficeline"
                     || faktoren.ProviderName.ToLower() == "sageclassicline"
@@ -1312,7 +1314,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             Dateikopf.Append("UKONTO_GKONTO" + Dlm);
             Dateikopf.Append("BUCHUNGSTEXT" + Dlm);
             Dateikopf.Append("BUCHUNGSSL" + Dlm);
-            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem")
+            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem" || faktoren.ProviderName == "bluepos")
             {
                 if (faktoren.Aufbereitung_Buchungssatz == 0 || faktoren.Aufbereitung_Buchungssatz == 1)
                 {

@@ -412,13 +412,16 @@ Public Class DatenkonverterTests
     End Sub
 
     ''' <summary>
-    ''' Copies a folder of TestData into the work folder.
+    ''' Copies a folder of TestData, with its subfolders, into the work folder.
     ''' </summary>
     Private Function Kopie(ParamArray teile As String()) As String
         Dim ziel = Path.Combine(Arbeit, teile.Last())
         Directory.CreateDirectory(ziel)
-        For Each datei In Directory.GetFiles(Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "TestData"}.Concat(teile).ToArray()))
-            File.Copy(datei, Path.Combine(ziel, Path.GetFileName(datei)))
+        Dim quelle = Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "TestData"}.Concat(teile).ToArray())
+        For Each datei In Directory.GetFiles(quelle, "*", SearchOption.AllDirectories)
+            Dim kopieDatei = Path.Combine(ziel, datei.Substring(quelle.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(kopieDatei))
+            File.Copy(datei, kopieDatei)
         Next
         Return ziel
     End Function
@@ -466,26 +469,43 @@ Public Class DatenkonverterTests
     End Sub
 
     ''' <summary>
-    ''' A Navision export chosen by the name "Navision" keeps the postings of sachposten.txt, as
-    ''' under its other name MicrosoftDynamicsDE (fields: account, voucher, voucher date, amount,
-    ''' contra account, text).
+    ''' A provider chosen by another of the names it offers (Form1 hands the chosen name on as
+    ''' faktoren.ProviderName) is read, converted and shown as under its first name: the same
+    ''' Addisonimport.csv and the same names of the free fields.
     ''' </summary>
-    <Fact>
-    Public Sub Aufbereiten_Navision_BuchungenAusSachposten()
-        Dim navision = Kopie("Providers3", "MicrosoftDynamicsDE")
+    <Theory>
+    <InlineData("MicrosoftDynamicsDE", "Navision", True, "Providers3", "MicrosoftDynamicsDE")>
+    <InlineData("Diamant", "Candis", False, "Providers1", "Diamant")>
+    <InlineData("Vectron Kassensystem", "bluepos", False, "Providers4", "VectronKasse")>
+    <InlineData("Eurodata", "edRewe-bwa", False, "Providers1", "Eurodata")>
+    <InlineData("eGECKO", "pds", False, "Providers1", "Egecko")>
+    Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, praefix As Boolean, bereich As String, ordner As String)
+        Assert.Equal(Aufbereiten(erster, praefix, bereich, ordner), Aufbereiten(anderer, praefix, bereich, ordner))
+    End Sub
+
+    ''' <summary>
+    ''' Reads and converts a copy of TestData\bereich\ordner with the provider name given, "Ziffer
+    ''' voranstellen" ticked if asked; returns Addisonimport.csv and the names of the free fields.
+    ''' </summary>
+    Private Function Aufbereiten(anbieter As String, praefix As Boolean, bereich As String, ordner As String) As String()
+        Dim daten = Kopie(bereich, ordner)
+        Dim felder As String()
         Using m As New Meldungen, f As New HauptForm
             f.Show()
             Application.DoEvents()
-            Einlesen(f, "Navision", navision)
+            Einlesen(f, anbieter, daten)
+            If praefix Then Feld(Of CheckBox)(f, "ChkPraefixJN").Checked = True
             Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
             Application.DoEvents()
             Assert.Equal(New String() {}, Fehler(m))
+            felder = {"LblFF1", "LblFF2", "LblFF3", "LblFF4", "LblFF5"}.Select(Function(n) Feld(Of Label)(f, n).Text).ToArray()
         End Using
-        Dim zeilen = File.ReadAllLines(Path.Combine(Export, "99999", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
-        Assert.Equal({"1200;EB1;01.01.2024;1000;9000;""Eröffnung""", "8400;RE1;15.03.2024;-119;10001;""Rechnung 1""",
-                      "1200;BA1;20.03.2024;119;10001;""Zahlung RE1""", "4930;ER7;22.03.2024;50;70001;""Papier"""},
-                     zeilen.Where(Function(z) z.StartsWith("B;99999;")).Select(Function(z) String.Join(";", z.Split(";"c).Where(Function(x, i) {4, 6, 8, 9, 12, 14}.Contains(i)))))
-    End Sub
+        Dim zeilen = File.ReadAllLines(Directory.GetFiles(Export, "Addisonimport.csv", SearchOption.AllDirectories).Single(), Encoding.Default)
+        Directory.Delete(daten, True)
+        Directory.Delete(Export, True)
+        Directory.CreateDirectory(Export)
+        Return zeilen.Concat(felder).ToArray()
+    End Function
 
     ''' <summary>
     ''' Extras, Saldenabgleich manuell starts the reconciliation exe from the current folder; without
