@@ -1296,7 +1296,6 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             // file modes declare the same columns.
             if (faktoren.ProviderName.ToLower() == "torderel"
                     || faktoren.ProviderName.ToLower() == "egecko"
-                    || faktoren.ProviderName.ToLower() == "pds"
                     || faktoren.ProviderName.ToLower() == "sage100"
                     || faktoren.ProviderName.ToLower() == "sageofficeline"
                     || faktoren.ProviderName.ToLower() == "sageclassicline"
@@ -1314,7 +1313,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             Dateikopf.Append("UKONTO_GKONTO" + Dlm);
             Dateikopf.Append("BUCHUNGSTEXT" + Dlm);
             Dateikopf.Append("BUCHUNGSSL" + Dlm);
-            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem" || faktoren.ProviderName == "bluepos")
+            if (faktoren.ProviderName.ToLower() == "torderel" || faktoren.ProviderName.ToLower() == "sage100" || faktoren.ProviderName.ToLower() == "vectronkasse" || faktoren.ProviderName == "Vectron Kassensystem")
             {
                 if (faktoren.Aufbereitung_Buchungssatz == 0 || faktoren.Aufbereitung_Buchungssatz == 1)
                 {

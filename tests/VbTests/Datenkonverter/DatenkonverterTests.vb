@@ -471,40 +471,45 @@ Public Class DatenkonverterTests
     ''' <summary>
     ''' A provider chosen by another of the names it offers (Form1 hands the chosen name on as
     ''' faktoren.ProviderName) is read, converted and shown as under its first name: the same
-    ''' Addisonimport.csv and the same names of the free fields.
+    ''' Addisonimport.csv, or AKTE's posting file, and the same names of the free fields.
     ''' </summary>
     <Theory>
-    <InlineData("MicrosoftDynamicsDE", "Navision", True, "Providers3", "MicrosoftDynamicsDE")>
-    <InlineData("Diamant", "Candis", False, "Providers1", "Diamant")>
-    <InlineData("Vectron Kassensystem", "bluepos", False, "Providers4", "VectronKasse")>
-    <InlineData("Eurodata", "edRewe-bwa", False, "Providers1", "Eurodata")>
-    <InlineData("eGECKO", "pds", False, "Providers1", "Egecko")>
-    Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, praefix As Boolean, bereich As String, ordner As String)
-        Assert.Equal(Aufbereiten(erster, praefix, bereich, ordner), Aufbereiten(anderer, praefix, bereich, ordner))
+    <InlineData("MicrosoftDynamicsDE", "Navision", "Providers3", "MicrosoftDynamicsDE", True, 0)>
+    <InlineData("Diamant", "Candis", "Providers1", "Diamant", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 1)>
+    <InlineData("Eurodata", "edRewe-bwa", "Providers1", "Eurodata", False, 0)>
+    <InlineData("eGECKO", "pds", "Providers1", "Egecko", False, 0)>
+    Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer)
+        Assert.Equal(Aufbereiten(erster, bereich, ordner, praefix, ausgabe), Aufbereiten(anderer, bereich, ordner, praefix, ausgabe))
     End Sub
 
     ''' <summary>
-    ''' Reads and converts a copy of TestData\bereich\ordner with the provider name given, "Ziffer
-    ''' voranstellen" ticked if asked; returns Addisonimport.csv and the names of the free fields.
+    ''' Reads a copy of TestData\bereich\ordner with the provider name given, chooses SKR 03 (the
+    ''' Diamant, eGECKO and Vectron exports name no chart), ticks "Ziffer voranstellen" if asked
+    ''' and converts to ADDISON (ausgabe 0) or AKTE (1); returns the lines of Addisonimport.csv or
+    ''' of the AKTE posting file (without its creation time) and the names of the free fields.
     ''' </summary>
-    Private Function Aufbereiten(anbieter As String, praefix As Boolean, bereich As String, ordner As String) As String()
+    Private Function Aufbereiten(anbieter As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer) As String()
         Dim daten = Kopie(bereich, ordner)
         Dim felder As String()
         Using m As New Meldungen, f As New HauptForm
             f.Show()
             Application.DoEvents()
             Einlesen(f, anbieter, daten)
+            Feld(Of ComboBox)(f, "CbxSkrAlt").SelectedItem = "3"
             If praefix Then Feld(Of CheckBox)(f, "ChkPraefixJN").Checked = True
+            Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedIndex = ausgabe
             Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
             Application.DoEvents()
             Assert.Equal(New String() {}, Fehler(m))
             felder = {"LblFF1", "LblFF2", "LblFF3", "LblFF4", "LblFF5"}.Select(Function(n) Feld(Of Label)(f, n).Text).ToArray()
         End Using
-        Dim zeilen = File.ReadAllLines(Directory.GetFiles(Export, "Addisonimport.csv", SearchOption.AllDirectories).Single(), Encoding.Default)
+        Dim zeilen = File.ReadAllLines(Directory.GetFiles(Export, If(ausgabe = 0, "Addisonimport.csv", "Buchung_Meta_*.mta"), SearchOption.AllDirectories).Single(), Encoding.Default)
         Directory.Delete(daten, True)
         Directory.Delete(Export, True)
         Directory.CreateDirectory(Export)
-        Return zeilen.Concat(felder).ToArray()
+        Return zeilen.Where(Function(z) Not z.Trim().StartsWith("Created=")).Concat(felder).ToArray()
     End Function
 
     ''' <summary>
