@@ -480,6 +480,7 @@ Public Class DatenkonverterTests
     <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 1)>
     <InlineData("Eurodata", "edRewe-bwa", "Providers1", "Eurodata", False, 0)>
     <InlineData("eGECKO", "pds", "Providers1", "Egecko", False, 0)>
+    <InlineData("MicrosoftDynamicsCHE", "MicrosoftDynamicsLI", "Providers3", "MicrosoftDynamicsCHE", False, 0)>
     Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer)
         Assert.Equal(Aufbereiten(erster, bereich, ordner, praefix, ausgabe), Aufbereiten(anderer, bereich, ordner, praefix, ausgabe))
     End Sub
