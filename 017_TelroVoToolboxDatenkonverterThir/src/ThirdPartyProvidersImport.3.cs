@@ -36,6 +36,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				case "addison":
 				case "aktesbs":
 				case "diamant":
+				case "candis":
 				case "syskaeurofibu":
 				{
 					int anzahl = gruppe.Count();
@@ -611,6 +612,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					break;
 				}
 				case "eurodata":
+				case "edrewe-bwa":
+				case "microdat rodat":
 				{
 					// These are reset per voucher because the default branch sets kontoModus only
 					// when a personal line is found.
@@ -1880,8 +1883,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 				case "microsoftdynamics365":
 				case "microsoftdynamicsche":
+				case "microsoftdynamicsli":
 				case "microsoftdynamicsus":
 				case "microsoftdynamicsde":
+				case "navision":
 				{
 					switch (gruppe.Count())
 					{

@@ -412,13 +412,16 @@ Public Class DatenkonverterTests
     End Sub
 
     ''' <summary>
-    ''' Copies a folder of TestData into the work folder.
+    ''' Copies a folder of TestData, with its subfolders, into the work folder.
     ''' </summary>
     Private Function Kopie(ParamArray teile As String()) As String
         Dim ziel = Path.Combine(Arbeit, teile.Last())
         Directory.CreateDirectory(ziel)
-        For Each datei In Directory.GetFiles(Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "TestData"}.Concat(teile).ToArray()))
-            File.Copy(datei, Path.Combine(ziel, Path.GetFileName(datei)))
+        Dim quelle = Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "TestData"}.Concat(teile).ToArray())
+        For Each datei In Directory.GetFiles(quelle, "*", SearchOption.AllDirectories)
+            Dim kopieDatei = Path.Combine(ziel, datei.Substring(quelle.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(kopieDatei))
+            File.Copy(datei, kopieDatei)
         Next
         Return ziel
     End Function
@@ -464,6 +467,51 @@ Public Class DatenkonverterTests
         Dim zeilen = File.ReadAllLines(Path.Combine(Export, "99999", "Fibu", "01012024", "Addisonimport.csv"), Encoding.Default)
         Assert.Equal({"1200", "1400", "1600", "4930", "8400", "110001", "770001"}, zeilen.Where(Function(z) z.StartsWith("K;99999;")).Select(Function(z) z.Split(";"c)(3)))
     End Sub
+
+    ''' <summary>
+    ''' A provider chosen by another of the names it offers (Form1 hands the chosen name on as
+    ''' faktoren.ProviderName) is read, converted and shown as under its first name: the same
+    ''' Addisonimport.csv, or AKTE's posting file, and the same names of the free fields.
+    ''' </summary>
+    <Theory>
+    <InlineData("MicrosoftDynamicsDE", "Navision", "Providers3", "MicrosoftDynamicsDE", True, 0)>
+    <InlineData("Diamant", "Candis", "Providers1", "Diamant", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 1)>
+    <InlineData("Eurodata", "edRewe-bwa", "Providers1", "Eurodata", False, 0)>
+    <InlineData("eGECKO", "pds", "Providers1", "Egecko", False, 0)>
+    <InlineData("MicrosoftDynamicsCHE", "MicrosoftDynamicsLI", "Providers3", "MicrosoftDynamicsCHE", False, 0)>
+    Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer)
+        Assert.Equal(Aufbereiten(erster, bereich, ordner, praefix, ausgabe), Aufbereiten(anderer, bereich, ordner, praefix, ausgabe))
+    End Sub
+
+    ''' <summary>
+    ''' Reads a copy of TestData\bereich\ordner with the provider name given, chooses SKR 03 (the
+    ''' Diamant, eGECKO and Vectron exports name no chart), ticks "Ziffer voranstellen" if asked
+    ''' and converts to ADDISON (ausgabe 0) or AKTE (1); returns the lines of Addisonimport.csv or
+    ''' of the AKTE posting file (without its creation time) and the names of the free fields.
+    ''' </summary>
+    Private Function Aufbereiten(anbieter As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer) As String()
+        Dim daten = Kopie(bereich, ordner)
+        Dim felder As String()
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f, anbieter, daten)
+            Feld(Of ComboBox)(f, "CbxSkrAlt").SelectedItem = "3"
+            If praefix Then Feld(Of CheckBox)(f, "ChkPraefixJN").Checked = True
+            Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedIndex = ausgabe
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+            felder = {"LblFF1", "LblFF2", "LblFF3", "LblFF4", "LblFF5"}.Select(Function(n) Feld(Of Label)(f, n).Text).ToArray()
+        End Using
+        Dim zeilen = File.ReadAllLines(Directory.GetFiles(Export, If(ausgabe = 0, "Addisonimport.csv", "Buchung_Meta_*.mta"), SearchOption.AllDirectories).Single(), Encoding.Default)
+        Directory.Delete(daten, True)
+        Directory.Delete(Export, True)
+        Directory.CreateDirectory(Export)
+        Return zeilen.Where(Function(z) Not z.Trim().StartsWith("Created=")).Concat(felder).ToArray()
+    End Function
 
     ''' <summary>
     ''' Extras, Saldenabgleich manuell starts the reconciliation exe from the current folder; without
