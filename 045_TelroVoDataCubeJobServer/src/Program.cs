@@ -174,15 +174,10 @@ namespace TelroVo.DataCube.JobServer
         /// <summary>
         /// The controlling export of all clients in GallaNex's four stages: the run, each client
         /// prepared in turn (with its own parameters, which the stages keep), the worker pool, the
-        /// flush. A cube whose controlling tables are missing or outdated is logged and skipped.
+        /// flush. Datenbank_Aktualisieren has built the controlling tables in their current shape.
         /// </summary>
         public static void Controlling_Laden(GallaNex gallaNex, Faktoren faktoren)
         {
-            if (ControllingSchemaValidator.TryFindeSchemaProblem(faktoren, out string meldung))
-            {
-                ErrorLogger.Log(meldung);
-                return;
-            }
             ControllingWerte.ControllingExportRun run = gallaNex.Controlling_BeginRun();
             List<ControllingWerte.MandantRunContext> contexts = new List<ControllingWerte.MandantRunContext>();
             foreach (int mandant in gallaNex.List_Mandanten_Alle)

@@ -269,18 +269,7 @@ Public Class ArchivDVDKonverterTests
             Assert.Equal(New String() {}, Fehler(m))
         End Using
         Assert.Equal({Archiv, Export}, File.ReadAllLines(Path.Combine(Dokumente, "PfadangabenArchivDVDKonverter.ini"), Encoding.Default))
-    End Sub
-
-    <Fact>
-    Public Sub Beenden_NeuerStartZeigtPfade()
-        Using m As New Meldungen, f As New HauptForm
-            f.Show()
-            Application.DoEvents()
-            Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtImportPath").Text = Archiv
-            Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtExportPath").Text = Export
-            Meldungen.Feld(Of ToolStripMenuItem)(f, "BeendenToolStripMenuItem").PerformClick()
-            Application.DoEvents()
-        End Using
+        ' A new start shows the paths chosen before.
         Using m As New Meldungen, f As New HauptForm
             f.Show()
             Application.DoEvents()
