@@ -727,9 +727,15 @@ public class Faktoren
                 Ff5 = String.Empty;
                 break;
             }
-            // Unlisted providers end with all five labels empty, so no free field is given a name.
+            // A name with no label of its own takes the label of its lower-case form. Unlisted
+            // providers end with all five labels empty, so no free field is given a name.
             default:
             {
+                if (Provider?.ToLowerInvariant() != Provider)
+                {
+                    FreieFelderWerte(Provider.ToLowerInvariant());
+                    break;
+                }
                 Ff1 = String.Empty;
                 Ff2 = String.Empty;
                 Ff3 = String.Empty;

@@ -150,10 +150,10 @@ Partial Public Class Form1
         DgvOpSachkonten.DataSource = thirdPartyProvidersImport.ListeOpSachkonten
 
         ' The free-field page is added to the settings tab control, not to the main page tabs.
-        If faktoren.FreieFelderUebernehmen = 0 Then
+        If faktoren.FreieFelderUebernehmen Then
             TabControlSKR.TabPages.Add(TabPageSkrFF)
             ' This loads Ff1 to Ff5 for the current provider, so it must run before the labels
-            ' read them. The free-field page is added only when FreieFelderUebernehmen is 0.
+            ' read them. The free-field page is added only when the free fields are taken over.
             faktoren.FreieFelderWerte(faktoren.ProviderName)
 
             LblFF1.Text = faktoren.Ff1

@@ -500,6 +500,7 @@ Public Class DatenkonverterTests
             Einlesen(f, anbieter, daten)
             Feld(Of ComboBox)(f, "CbxSkrAlt").SelectedItem = "3"
             If praefix Then Feld(Of CheckBox)(f, "ChkPraefixJN").Checked = True
+            Feld(Of ComboBox)(f, "CbxFreieFelderJN").SelectedIndex = 0
             Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedIndex = ausgabe
             Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
             Application.DoEvents()
@@ -512,6 +513,36 @@ Public Class DatenkonverterTests
         Directory.CreateDirectory(Export)
         Return zeilen.Where(Function(z) Not z.Trim().StartsWith("Created=")).Concat(felder).ToArray()
     End Function
+
+    ''' <summary>
+    ''' "Freie Felder übernehmen" on an Adata export converted to ADDISON: with "Ja" the settings
+    ''' page "Freie Felder" is added with the provider's names of the fields and tdconv.cfg carries
+    ''' them; with "Nein" the page is not added and the free-field lines stay empty.
+    ''' </summary>
+    <Theory>
+    <InlineData(0, "Ggkto Alt", "Ggkto Neu")>
+    <InlineData(1, "", "")>
+    Public Sub Aufbereiten_Adata_FreieFelder(jaNein As Integer, feld1 As String, feld2 As String)
+        Dim adata = Kopie("Providers1", "Adata")
+        Using m As New Meldungen, f As New HauptForm
+            f.Show()
+            Application.DoEvents()
+            Einlesen(f, "Adata", adata)
+            ' The export names neither the chart nor the fiscal year; they are chosen by hand.
+            Feld(Of ComboBox)(f, "CbxSkrAlt").SelectedItem = "3"
+            Feld(Of DateTimePicker)(f, "dtpWjVon").Value = New Date(2024, 1, 1)
+            Feld(Of DateTimePicker)(f, "dtpWjBis").Value = New Date(2024, 12, 31)
+            Feld(Of ComboBox)(f, "CbxFreieFelderJN").SelectedIndex = jaNein
+            Feld(Of Button)(f, "BtnAufbereiten").PerformClick()
+            Application.DoEvents()
+            Assert.Equal(New String() {}, Fehler(m))
+            Dim seite = Feld(Of TabPage)(f, "TabPageSkrFF")
+            Assert.Equal(jaNein = 0, Feld(Of TabControl)(f, "TabControlSKR").TabPages.Contains(seite))
+            If jaNein = 0 Then Assert.Equal({"Freie Felder", feld1, feld2, "", "", ""}, {seite.Text}.Concat({"LblFF1", "LblFF2", "LblFF3", "LblFF4", "LblFF5"}.Select(Function(n) Feld(Of Label)(f, n).Text)))
+        End Using
+        Dim zeilen = File.ReadAllLines(Directory.GetFiles(Export, "tdconv.cfg", SearchOption.AllDirectories).Single(), Encoding.Default)
+        Assert.Equal({"FreiesFeld1=" & feld1, "FreiesFeld2=" & feld2, "FreiesFeld3=", "FreiesFeld4=", "FreiesFeld5="}, zeilen.Where(Function(z) z.StartsWith("FreiesFeld")))
+    End Sub
 
     ''' <summary>
     ''' Extras, Saldenabgleich manuell starts the reconciliation exe from the current folder; without
