@@ -490,7 +490,6 @@ public class Faktoren
             case "gsd":
             case "agenda":
             case "egecko":
-            case "eGECKO":
             case "netsuite":
             {
                 Ff1 = "SSL %";
