@@ -617,8 +617,8 @@ Public Class TorderelImport
 
         Try
             ' Any exception, for example from a short line or a non-numeric number field, ends
-            ' the whole scan with the path-length message. Rows added up to then stay in the
-            ' tables.
+            ' the whole scan with a message; only a too-long path shows the path-length
+            ' message. Rows added up to then stay in the tables.
             For Each Datei In FileIO.FileSystem.GetFiles(PathImport, FileIO.SearchOption.SearchAllSubDirectories, "mandantendaten.csv".ToLower)
 
                 MyFileInfo = FileIO.FileSystem.GetFileInfo(Datei)
@@ -750,8 +750,10 @@ Public Class TorderelImport
                     End While
                 End Using
             Next
-        Catch ex As Exception
+        Catch ex As PathTooLongException
             MessageBox.Show("Die Dateien können nicht geöffnet werden, da der Dateipfad mehr als 260 Zeichen beinhaltet." & vbCrLf & vbCrLf & "Bitte kürzen Sie den Importpfad." & vbCrLf & vbCrLf & PathImport, "Hinweis Windows-Systemmeldung", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Catch ex As Exception
+            MessageBox.Show("Die Mandantendaten können nicht eingelesen werden." & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & PathImport, "Hinweis Mandantendaten einlesen", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
@@ -832,8 +834,8 @@ Public Class TorderelImport
 
 
                 ' Daten(1) fills both names, so they are only ever empty together. Both then
-                ' become "Nachname, Vorname", or ", " when both name parts are empty.
-                If PK.BEZEICHNUNG = "" And PK.KURZBEZ = "" Then
+                ' become "Nachname, Vorname" when at least one name part is present.
+                If PK.BEZEICHNUNG = "" And PK.KURZBEZ = "" AndAlso (PK.Nachname <> "" Or PK.Vorname <> "") Then
                     PK.BEZEICHNUNG = PK.Nachname & ", " & PK.Vorname
                     PK.KURZBEZ = PK.Nachname & ", " & PK.Vorname
                 End If
@@ -911,7 +913,7 @@ Public Class TorderelImport
                 PK.SWIFT5 = Replace(Daten(62), """", "")
                 PK.ABWIN5 = Replace(Daten(63), """", "")
 
-                ' AusgabeMTA sends "D" to KreditorenListe and "K" to Debitorenliste.
+                ' AusgabeMTA sends "D" to Debitorenliste and "K" to KreditorenListe.
                 PK.PersonenArt = Replace(Daten(67), """", "")
                 PK.STEUERNUMMER = Daten(68)
 
@@ -989,8 +991,8 @@ Public Class TorderelImport
                     GegenkontoAlt = CDbl(Daten(4))
                     BU.BU_FREIESFELD1 = CStr(GegenkontoAlt)
                     BU.BUCHUNGSTEXT = """" & Replace(Daten(5), """", "") & """"
-                    BU.TorderelSteuersatz = Replace(Daten(6), "0,00", "")
-                    BU.TorderelEuSteuersatz = Replace(Daten(7), "0,00", "")
+                    BU.TorderelSteuersatz = If(Daten(6) = "0,00", "", Daten(6))
+                    BU.TorderelEuSteuersatz = If(Daten(7) = "0,00", "", Daten(7))
                     BU.BELEGNR = Daten(8)
                     BU.BELEGNR2 = Daten(9)
 
@@ -1005,7 +1007,7 @@ Public Class TorderelImport
                     BU.BetragFW = CDbl(Daten(13))
                     ' Only the text "EUR" is removed; other currency ids stay.
                     BU.WhrngsID_FW = Replace(Daten(14), "EUR", "")
-                    BU.WKURS = Replace(Daten(15), "0,000000", "")
+                    BU.WKURS = If(Daten(15) = "0,000000", "", Daten(15))
                     BU.WAEHRUNGSID = Replace(Daten(16), "EUR", "")
                     BU.Hauswaehrung = Daten(16)
 
@@ -1879,7 +1881,9 @@ Public Class TorderelImport
                 File.WriteAllLines(Path.Combine(PathExportBuchungen, DateiSusal), ListeSaldenAlle.ToArray, Encoding.GetEncoding(1252))
                 File.WriteAllLines(Path.Combine(PathExportBuchungen, DateiMand), ListeMandantendaten.ToArray, Encoding.GetEncoding(1252))
             ElseIf AusgabeFormat = "Akte" Then
-                AusgabeMTA(MandantNeu, WjBeginn, WjEnde, ListeMtaBu, ListeMtaSKto, ListeMtaPerson, PathExportBuchungen)
+                If Not AusgabeMTA(MandantNeu, WjBeginn, WjEnde, ListeMtaBu, ListeMtaSKto, ListeMtaPerson, PathExportBuchungen) Then
+                    Throw New Exception("Die Ausgabe im Format Akte ist fehlgeschlagen.")
+                End If
             End If
 
         Catch ex As Exception
@@ -1942,7 +1946,7 @@ Public Class TorderelImport
         Dim ExportKred As Boolean = False
 
         ' An empty list counts as success.
-        Dim KreditorenListe = ListeMtaPersonen.FindAll(Function(p) Replace(p.PersonenArt.ToUpper, """", "") = "D")
+        Dim KreditorenListe = ListeMtaPersonen.FindAll(Function(p) Replace(p.PersonenArt.ToUpper, """", "") = "K")
         If KreditorenListe.Count > 0 Then
             ExportKred = New BuildMTA(MandData, BuildMTA.DatenArt.Kreditoren, KreditorenListe, Exportpfad).SchreibeBuchungenMta(AppName, MandNrWechsel, LetzterMandant)
         Else
@@ -1951,7 +1955,7 @@ Public Class TorderelImport
 
         Dim ExportDeb As Boolean = False
 
-        Dim Debitorenliste = ListeMtaPerson.FindAll(Function(p) Replace(p.PersonenArt.ToUpper, """", "") = "K")
+        Dim Debitorenliste = ListeMtaPerson.FindAll(Function(p) Replace(p.PersonenArt.ToUpper, """", "") = "D")
         If Debitorenliste.Count > 0 Then
             ExportDeb = New BuildMTA(MandData, BuildMTA.DatenArt.Debitoren, Debitorenliste, Exportpfad).SchreibeBuchungenMta(AppName, MandNrWechsel, LetzterMandant)
         Else

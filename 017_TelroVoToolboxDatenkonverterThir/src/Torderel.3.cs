@@ -416,7 +416,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             item.Torderel_Steuersatz = rows[isteuersatz].Replace(@"""", string.Empty);
                             // A rate of "0,00" is blanked in the free field, while
                             // Torderel_Steuersatz keeps it for the check further down.
-                            item.BU_FREIESFELD2 = item.Torderel_Steuersatz.Replace("0,00", string.Empty);
+                            item.BU_FREIESFELD2 = item.Torderel_Steuersatz == "0,00" ? string.Empty : item.Torderel_Steuersatz;
                         }
 
                         // 36
