@@ -14,10 +14,10 @@ Partial Public Class Form1
         If Umgebung.Equals("Addison") Then
             ' The WOW6432Node key is the 32-bit registry view on 64-bit Windows. Registry.GetValue
             ' returns the "" default when the value name is absent and Nothing when the key itself
-            ' does not exist.
-            PathInstallation = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")
+            ' does not exist; the If turns both into "".
+            PathInstallation = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
         ElseIf Umgebung.Equals("Akte") Then
-            PathInstallation = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "WACDATEN", "")
+            PathInstallation = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "WACDATEN", ""), "")
 
         End If
 
@@ -336,13 +336,13 @@ Partial Public Class Form1
                 ' aborts everything from here on, so the message checkboxes, Mandant, Wj fields,
                 ' skip options and tax options stay unset.
                 CbxAusgabeformat.SelectedIndex = iAusgabeformat
-                CbxAufbereitung.SelectedIndex = 0
+                CbxAufbereitung.SelectedIndex = iAufbereitung
                 CbxVersteuerungsArt.SelectedIndex = iVersteuerungsart
                 CbxVersteuerungsZeitraum.SelectedIndex = iVersteuerungszeitraum
                 CbxDokumentenAblage.SelectedIndex = iDokumentenablage
                 cbxDokumenteBewegen.SelectedIndex = iDokumentenbewegen
-                CbxOpverwaltung.SelectedIndex = 0
-                CbxSpeichern.SelectedIndex = 0
+                CbxOpverwaltung.SelectedIndex = iOpverwaltung
+                CbxSpeichern.SelectedIndex = iSpeichern
 
 
                 If strMeldungImport = 1 Then
@@ -570,6 +570,7 @@ Partial Public Class Form1
                 Catch ex As Exception
                     ' Runs when reading or decoding throws. The file is then read again as plain
                     ' lines without FromBase64.
+                    listLizenzDaten.Clear()
                     Using TextDatei = FileSystem.OpenTextFileReader(Path.Combine(PathLizenz, sDatei), System.Text.Encoding.Default)
 
                         Do While TextDatei.Peek <> -1
