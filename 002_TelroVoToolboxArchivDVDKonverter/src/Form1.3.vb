@@ -5,15 +5,15 @@ Partial Public Class Form1
 
     Private Sub Versionsnummern()
         Dim Datei1 As IO.FileInfo
-        ' The exe is looked up in the current working directory, which need not be the application
-        ' folder if the program was started from elsewhere.
-        Datei1 = FileIO.FileSystem.GetFileInfo(Path.Combine(Directory.GetCurrentDirectory(), "ArchivDVDKonverter.exe"))
+        ' The exe is looked up in the application folder, independent of the current working
+        ' directory.
+        Datei1 = FileIO.FileSystem.GetFileInfo(Path.Combine(My.Application.Info.DirectoryPath, "ArchivDVDKonverter.exe"))
 
         ' This is the version of this program's own assembly, not that of ArchivDVDKonverter.exe.
         TxtVersion.Text = My.Application.Info.Version.ToString
-        ' Only the date part of the file's LastAccessTime is shown, formatted for the current
+        ' Only the date part of the file's LastWriteTime is shown, formatted for the current
         ' culture.
-        TxtStand.Text = Datei1.LastAccessTime.ToShortDateString
+        TxtStand.Text = Datei1.LastWriteTime.ToShortDateString
 
     End Sub
 
@@ -79,7 +79,7 @@ Partial Public Class Form1
         Dim IstStand As String = TxtStand.Text
 
         'Wenn die Datei schreibgeschützt ist, dann Abfrage auf Überschreiben starten
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, FileNameTko)).IsReadOnly Then
+        If File.Exists(Path.Combine(PathLizenz, FileNameTko)) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, FileNameTko)).IsReadOnly Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiLizenz", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
                 Case Windows.Forms.DialogResult.Yes
                     Datei = Path.Combine(PathLizenz, FileNameTko)
@@ -436,7 +436,7 @@ Partial Public Class Form1
         End If
 
         'Wenn die Datei schreibgeschützt ist, dann Abfrage auf Überschreiben starten
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, FileNameTko)).IsReadOnly Then
+        If File.Exists(Path.Combine(PathLizenz, FileNameTko)) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, FileNameTko)).IsReadOnly Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiEinstellungen", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
                 Case Windows.Forms.DialogResult.Yes
                     Datei = Path.Combine(PathLizenz, FileNameTko)
@@ -581,7 +581,7 @@ Partial Public Class Form1
         End If
 
         'Wenn die Datei schreibgeschützt ist, dann Abfrage auf Überschreiben starten
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, FileNameTko)).IsReadOnly Then
+        If File.Exists(Path.Combine(PathLizenz, FileNameTko)) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, FileNameTko)).IsReadOnly Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis skr.ini", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
                 Case Windows.Forms.DialogResult.Yes
                     Datei = Path.Combine(PathLizenz, FileNameTko)
@@ -650,7 +650,7 @@ Partial Public Class Form1
         Dim IstPathExport As String = TxtPathExport.Text
 
         'Wenn die Datei schreibgeschützt ist, dann Abfrage auf Überschreiben starten
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathToolBoxData, FileNameTko)).IsReadOnly Then
+        If File.Exists(Path.Combine(PathToolBoxData, FileNameTko)) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathToolBoxData, FileNameTko)).IsReadOnly Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiPfadangaben", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
                 Case Windows.Forms.DialogResult.Yes
                     Datei = Path.Combine(PathToolBoxData, FileNameTko)

@@ -72,7 +72,7 @@ Public Class AboutForm
     Private Sub Versionsnummern()
 
         Dim ex42Fi As System.IO.FileInfo
-        ex42Fi = Microsoft.VisualBasic.FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(Directory.GetCurrentDirectory, My.Application.Info.AssemblyName & ".exe"))
+        ex42Fi = Microsoft.VisualBasic.FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe"))
         TxtVersion.Text = My.Application.Info.Version.ToString
         TxtStand.Text = ex42Fi.LastAccessTime.ToShortDateString
     End Sub

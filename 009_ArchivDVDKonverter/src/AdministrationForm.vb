@@ -70,7 +70,7 @@ Public Class AdministrationForm
     End Function
 
     Private Sub Versionsnummern()
-        Dim datafileinfo As System.IO.FileInfo = FileSystem.GetFileInfo(Path.Combine(Directory.GetCurrentDirectory(), "ArchivDVDKonverter.exe"))
+        Dim datafileinfo As System.IO.FileInfo = FileSystem.GetFileInfo(Path.Combine(My.Application.Info.DirectoryPath, "ArchivDVDKonverter.exe"))
 
         TxtVersion.Text = My.Application.Info.Version.ToString
         TxtStand.Text = datafileinfo.LastAccessTime.ToShortDateString
@@ -115,7 +115,7 @@ Public Class AdministrationForm
 
     Private Sub ExportLizenzTko()
         'Lizenz Absichern
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, "Lizenz.tko")).IsReadOnly Then
+        If Exists(Path.Combine(PathLizenz, "Lizenz.tko")) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, "Lizenz.tko")).IsReadOnly Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiLizenz",
                                           MessageBoxButtons.YesNo, MessageBoxIcon.Error)
                 ' Setting Normal clears the read-only flag and every other attribute before the
@@ -146,7 +146,7 @@ Public Class AdministrationForm
 
     Private Sub ExportEinstellungen()
         Dim Dateiname As String = "EinstellungenArchivDVDKonverter.ini"
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, Dateiname)).IsReadOnly Then
+        If Exists(Path.Combine(PathLizenz, Dateiname)) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, Dateiname)).IsReadOnly Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiEinstellungen",
                                           MessageBoxButtons.YesNo, MessageBoxIcon.Error)
                 Case System.Windows.Forms.DialogResult.Yes : SetAttributes(Path.Combine(PathLizenz, Dateiname), FileAttributes.Normal)

@@ -348,15 +348,15 @@ Partial Public Class Form1
         Dim _FilePath As String
 
         'Pfad auslesen zur Datei DesktopTools.exe 
-        _FilePath = System.IO.Path.Combine(Directory.GetCurrentDirectory(), "DesktopTools.exe")
-        ' The path is built from the current working directory, which need not be the folder of
-        ' the running program.
+        _FilePath = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "DesktopTools.exe")
+        ' The path is built from the application folder, independent of the current working
+        ' directory.
         _File = FileIO.FileSystem.GetFileInfo(_FilePath)
 
         _AssmemblyVersion = My.Application.Info.Version.ToString
-        ' The date shown is the file's last access time. For a missing file, FileInfo reports a
+        ' The date shown is the file's last write time. For a missing file, FileInfo reports a
         ' placeholder date in the year 1601 instead of failing.
-        _FileDatestamp = _File.LastAccessTime.ToShortDateString
+        _FileDatestamp = _File.LastWriteTime.ToShortDateString
 
         'in Textbox anzeigen
         TxtVersion.Text = _AssmemblyVersion
