@@ -527,11 +527,11 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' This runs on LostFocus, not TextChanged. Eight characters are expanded to the dotted form,
-    ''' so 01042024 becomes 01.04.2024. Any other length is kept as typed.
+    ''' This runs on LostFocus, not TextChanged. Eight digits are expanded to the dotted form,
+    ''' so 01042024 becomes 01.04.2024. Any other input is kept as typed.
     ''' </summary>
     Private Sub TxtAusgeziffertDatumVon_TextChanged(sender As Object, e As System.EventArgs) Handles TxtAusgeziffertDatumVon.LostFocus
-        If Len(TxtAusgeziffertDatumVon.Text) = 8 Then
+        If Len(TxtAusgeziffertDatumVon.Text) = 8 AndAlso Not TxtAusgeziffertDatumVon.Text.Contains(".") Then
             Dim Tag = TxtAusgeziffertDatumVon.Text.Substring(0, 2)
             Dim Monat = TxtAusgeziffertDatumVon.Text.Substring(2, 2)
             Dim Jahr = TxtAusgeziffertDatumVon.Text.Substring(4, 4)
@@ -554,7 +554,7 @@ Partial Public Class Form1
     ''' LostFocus.
     ''' </summary>
     Private Sub TxtAusgeziffertDatumBis_TextChanged(sender As Object, e As System.EventArgs) Handles TxtAusgeziffertDatumBis.LostFocus
-        If Len(TxtAusgeziffertDatumBis.Text) = 8 Then
+        If Len(TxtAusgeziffertDatumBis.Text) = 8 AndAlso Not TxtAusgeziffertDatumBis.Text.Contains(".") Then
             Dim Tag = TxtAusgeziffertDatumBis.Text.Substring(0, 2)
             Dim Monat = TxtAusgeziffertDatumBis.Text.Substring(2, 2)
             Dim Jahr = TxtAusgeziffertDatumBis.Text.Substring(4, 4)
