@@ -16,7 +16,7 @@ Partial Public Class Form1
     ''' Registry.GetValue returns the given default "" when the value is missing under an existing
     ''' key. That makes Form1_Load fall back to the ZMIS value.
     ''' </summary>
-    Dim PathZmis As Object = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMISDATA", "")
+    Dim PathZmis As Object = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMISDATA", ""), "")
     ''' <summary>
     ''' The export base is &lt;ZMISDATA&gt;\Daten\DesktopToolbox\Exporttoolbox, as long as ZMISDATA
     ''' is set.
@@ -42,7 +42,7 @@ Partial Public Class Form1
         ' empty ZMISDATA value. It has to be rebuilt after the ZMIS fallback. This path gets an
         ' extra "0" folder that the ZMISDATA path does not have.
         If String.IsNullOrEmpty(PathZmis) Then
-            PathZmis = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")
+            PathZmis = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
             PathExportStandard = System.IO.Path.Combine(PathZmis, "Daten", "DesktopToolbox", "Exporttoolbox", "0")
         End If
 
