@@ -197,7 +197,7 @@ Public Class HannibalImport
             Catch ex As Exception
                 ' OK skips only this row; Cancel leaves before the sort below, so the lists
                 ' keep read order.
-                Dim action As DialogResult = MessageBox.Show("Fehler bei Konto: " & CSVInputPersonen(0) & vbCrLf & ex.Message, "Hinweis Personenkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim action As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(CSVInputPersonen IsNot Nothing AndAlso CSVInputPersonen.Length > 0, CSVInputPersonen(0), "") & vbCrLf & ex.Message, "Hinweis Personenkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If action = DialogResult.OK Then
                 ElseIf action = DialogResult.Cancel Then
                     Exit Sub
@@ -290,7 +290,7 @@ Public Class HannibalImport
                 End If
 
             Catch ex As Exception
-                Dim action As DialogResult = MessageBox.Show("Fehler bei Konto: " & CSVInputSachkonten(0) & vbCrLf & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim action As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(CSVInputSachkonten IsNot Nothing AndAlso CSVInputSachkonten.Length > 0, CSVInputSachkonten(0), "") & vbCrLf & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If action = DialogResult.OK Then
                 ElseIf action = DialogResult.Cancel Then
                     Exit Sub
@@ -589,7 +589,7 @@ nextRecord:
             Catch ex As Exception
                 ' OK moves on to the next row; Cancel drops the remaining rows of this file
                 ' but keeps the postings already added.
-                Dim action As DialogResult = MessageBox.Show("Fehler bei lfd. Buchungsnummer: " & CSVInputOriginalBuchungen(2) & vbCrLf & ex.Message,
+                Dim action As DialogResult = MessageBox.Show("Fehler bei lfd. Buchungsnummer: " & If(CSVInputOriginalBuchungen IsNot Nothing AndAlso CSVInputOriginalBuchungen.Length > 2, CSVInputOriginalBuchungen(2), "") & vbCrLf & ex.Message,
                     "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If action = DialogResult.OK Then
                 ElseIf action = DialogResult.Cancel Then

@@ -1359,7 +1359,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     ' Cancel leaves the method before the sort below, so the list keeps file
@@ -1474,7 +1474,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
@@ -1585,7 +1585,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
@@ -1898,7 +1898,7 @@ Public Class SageNewClassicImport
                 End If
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(5) & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 5, CurrentRow(5), "") & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     ' Cancel ends this file only; OrdnerAuslesen goes on with the next file.
@@ -2023,7 +2023,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Op-Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Op-Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit For
@@ -2133,7 +2133,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Op-Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Op-Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit For
@@ -2286,7 +2286,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
@@ -2434,7 +2434,7 @@ Public Class SageNewClassicImport
 
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Saldenliste Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Saldenliste Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
@@ -2576,7 +2576,7 @@ Public Class SageNewClassicImport
                 End If
             Catch ex As Exception
                 Dim Dialogresult As DialogResult
-                Dialogresult = MessageBox.Show("Fehler bei Konto: " & CurrentRow(0) & vbNewLine & ex.Message, "Hinweis Saldenliste Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dialogresult = MessageBox.Show("Fehler bei Konto: " & If(CurrentRow IsNot Nothing, CurrentRow(0), "") & vbNewLine & ex.Message, "Hinweis Saldenliste Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Dialogresult = Windows.Forms.DialogResult.OK Then
                 ElseIf Dialogresult = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub

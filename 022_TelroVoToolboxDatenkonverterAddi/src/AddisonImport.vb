@@ -386,7 +386,7 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                         Windows.Forms.MessageBox.Show("Fehlende Kontenart bei Konto: " & csvRow(0), "Hinweis Kontenstamm", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                 End Select
             Catch ex As Exception
-                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Konto: " & csvRow(0) & vbCrLf & ex.Message, "Hinweis Kontenstamm", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
+                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Konto: " & If(csvRow IsNot Nothing, csvRow(0), "") & vbCrLf & ex.Message, "Hinweis Kontenstamm", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
                 Select Case dr
                     Case System.Windows.Forms.DialogResult.OK
                         ' Continue
@@ -880,7 +880,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
 
 
             Catch ex As Exception
-                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Buchung: " & csvRow(0) & vbCrLf & ex.Message, "Hinweis Buchungen", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
+                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Buchung: " & If(csvRow IsNot Nothing, csvRow(0), "") & vbCrLf & ex.Message, "Hinweis Buchungen", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
                 Select Case dr
                     Case System.Windows.Forms.DialogResult.OK
                         ' Continue
@@ -1342,7 +1342,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 End If
 
             Catch ex As Exception
-                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Buchung: " & csvRow(0) & vbCrLf & ex.Message, "Hinweis Buchungen", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
+                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Buchung: " & If(csvRow IsNot Nothing, csvRow(0), "") & vbCrLf & ex.Message, "Hinweis Buchungen", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
                 Select Case dr
                     Case System.Windows.Forms.DialogResult.OK
                         ' Continue
@@ -1755,7 +1755,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 End If
 
             Catch ex As Exception
-                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Konto: " & csvRow(0) & vbCrLf & ex.Message, "Hinweis Saldenlisten", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
+                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Konto: " & If(csvRow IsNot Nothing, csvRow(0), "") & vbCrLf & ex.Message, "Hinweis Saldenlisten", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
                 Select Case dr
                     Case System.Windows.Forms.DialogResult.OK
                         ' Continue
@@ -1941,7 +1941,7 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 ' three split lists, is what DateienErstellen passes on.
                 ListeOffenePosten.Add(OffenesPostenDaten)
             Catch ex As Exception
-                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Konto: " & csvRow(0) & vbCrLf & ex.Message, "Hinweis Op-Liste", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
+                Dim dr As System.Windows.Forms.DialogResult = Windows.Forms.MessageBox.Show("Fehler bei Konto: " & If(csvRow IsNot Nothing, csvRow(0), "") & vbCrLf & ex.Message, "Hinweis Op-Liste", Windows.Forms.MessageBoxButtons.OKCancel, Windows.Forms.MessageBoxIcon.Error)
                 Select Case dr
                     Case System.Windows.Forms.DialogResult.OK
                         ' Continue

@@ -285,7 +285,7 @@ Public Class AkteDALTETECImport
                 ' OK skips this row. Cancel leaves the method, so none of the sorting below
                 ' runs for this list.
                 Dim Meldung As DialogResult
-                Meldung = MessageBox.Show("Fehler bei Konto: " & CsvZeileSplit(5) & vbNewLine & ex.Message,
+                Meldung = MessageBox.Show("Fehler bei Konto: " & If(CsvZeileSplit IsNot Nothing AndAlso CsvZeileSplit.Length > 5, CsvZeileSplit(5), "") & vbNewLine & ex.Message,
                                           "Hinweis Kontenstamm",
                                           MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Meldung = DialogResult.OK Then
@@ -566,7 +566,7 @@ Public Class AkteDALTETECImport
                 ListeOffenePosten.Add(stammOffenerPosten)
             Catch ex As Exception
                 Dim Meldung As DialogResult
-                Meldung = MessageBox.Show("Fehler bei Konto: " & CsvZeileSplit(2) & vbNewLine & ex.Message,
+                Meldung = MessageBox.Show("Fehler bei Konto: " & If(CsvZeileSplit IsNot Nothing AndAlso CsvZeileSplit.Length > 2, CsvZeileSplit(2), "") & vbNewLine & ex.Message,
                                           "Hinweis Offene Posten",
                                           MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Meldung = DialogResult.OK Then

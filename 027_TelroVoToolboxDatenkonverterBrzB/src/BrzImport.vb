@@ -297,7 +297,7 @@ Public Class BrzImport
                 If Unterkonto.SATZARTUKTO = "UK" Then ListeStammUnterkonten.Add(Unterkonto)
                 ListeStammSachkonten.Add(Sachkonto)
             Catch ex As Exception
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + CurrentRow(1) + vbNewLine + ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 1, CurrentRow(1), "") + vbNewLine + ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If result = DialogResult.Cancel Then
@@ -373,7 +373,7 @@ Public Class BrzImport
 
                 ListeStammDebitoren.Add(Debitor)
             Catch ex As Exception
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + CurrentRow(1) + vbNewLine + ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 1, CurrentRow(1), "") + vbNewLine + ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If result = DialogResult.Cancel Then
@@ -443,7 +443,7 @@ Public Class BrzImport
 
                 ListeStammKreditoren.Add(Kreditor)
             Catch ex As Exception
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + CurrentRow(1) + vbNewLine + ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 1, CurrentRow(1), "") + vbNewLine + ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If result = DialogResult.Cancel Then
@@ -589,7 +589,7 @@ Public Class BrzImport
                 If Convert.ToInt32(Buchung.WjMonat) * 1 >= faktoren.PeriodeVon And Convert.ToInt32(Buchung.WjMonat) * 1 <= faktoren.PeriodeBis Then ListeBuchung.Add(Buchung)
 
             Catch ex As Exception
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Buchung: " + CurrentRow(2) + vbNewLine + ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Buchung: " + If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 2, CurrentRow(2), "") + vbNewLine + ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If result = DialogResult.Cancel Then
@@ -703,7 +703,7 @@ Public Class BrzImport
                 Saldo.JahrBewegung = Round(Saldo.JvkzSoll + Saldo.JvkZHaben, 2)
                 ListeSaldenSachkonten.Add(Saldo)
             Catch ex As Exception
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + CurrentRow(2) + vbNewLine + ex.Message, "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 2, CurrentRow(2), "") + vbNewLine + ex.Message, "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If result = DialogResult.Cancel Then
@@ -810,7 +810,7 @@ Public Class BrzImport
                 End If
 
             Catch ex As Exception
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + CurrentRow(2) + vbNewLine + ex.Message, "Hinweis Saldenliste Personenkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " + If(CurrentRow IsNot Nothing AndAlso CurrentRow.Length > 2, CurrentRow(2), "") + vbNewLine + ex.Message, "Hinweis Saldenliste Personenkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If result = DialogResult.Cancel Then

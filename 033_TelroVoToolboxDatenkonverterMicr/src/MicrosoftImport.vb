@@ -300,9 +300,8 @@ Public Class MicrosoftImport
 
                 ' OK carries on with the next line. Cancel leaves the method, which also skips the
                 ' sorting below. When fields is Nothing (a blank line makes ReadFields return
-                ' Nothing) or empty, fields(0) in this message throws again, and OrdnerAuslesen
-                ' then abandons the rest of this file.
-                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & Chr(13) & Chr(10) & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                ' Nothing) or empty, the message names no account.
+                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields IsNot Nothing AndAlso fields.Length > 0, fields(0), "") & Chr(13) & Chr(10) & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If msgResult = DialogResult.OK Then
                 ElseIf msgResult = DialogResult.Cancel Then
                     Exit Sub
@@ -431,7 +430,7 @@ Public Class MicrosoftImport
 
             Catch ex As Exception
 
-                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & Chr(13) & Chr(10) & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields IsNot Nothing AndAlso fields.Length > 0, fields(0), "") & Chr(13) & Chr(10) & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If msgResult = DialogResult.OK Then
                 ElseIf msgResult = DialogResult.Cancel Then
                     Exit Sub
@@ -710,7 +709,7 @@ Public Class MicrosoftImport
 
             Catch ex As Exception
 
-                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & Chr(13) & Chr(10) & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields IsNot Nothing AndAlso fields.Length > 0, fields(0), "") & Chr(13) & Chr(10) & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If msgResult = DialogResult.OK Then
                 ElseIf msgResult = DialogResult.Cancel Then
                     Exit Sub
@@ -891,7 +890,7 @@ Public Class MicrosoftImport
 
             Catch ex As Exception
 
-                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & Chr(13) & Chr(10) & ex.Message, "Hinweis Buchungen Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields IsNot Nothing AndAlso fields.Length > 0, fields(0), "") & Chr(13) & Chr(10) & ex.Message, "Hinweis Buchungen Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If msgResult = DialogResult.OK Then
                 ElseIf msgResult = DialogResult.Cancel Then
                     Exit For
@@ -1076,7 +1075,7 @@ Public Class MicrosoftImport
 
             Catch ex As Exception
 
-                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & Chr(13) & Chr(10) & ex.Message, "Hinweis Buchungen Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields IsNot Nothing AndAlso fields.Length > 0, fields(0), "") & Chr(13) & Chr(10) & ex.Message, "Hinweis Buchungen Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If msgResult = DialogResult.OK Then
                 ElseIf msgResult = DialogResult.Cancel Then
                     Exit For
@@ -1360,7 +1359,7 @@ Public Class MicrosoftImport
             Catch ex As Exception
 
                 ' The message names the booking number because column 0 holds it in every layout.
-                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Buchungssatznummer: " & fields(0) & Chr(13) & Chr(10) & ex.Message, "Hinweis Buchungen Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim msgResult As DialogResult = MessageBox.Show("Fehler bei Buchungssatznummer: " & If(fields IsNot Nothing AndAlso fields.Length > 0, fields(0), "") & Chr(13) & Chr(10) & ex.Message, "Hinweis Buchungen Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If msgResult = DialogResult.OK Then
                 ElseIf msgResult = DialogResult.Cancel Then
                     Exit For
