@@ -74,7 +74,7 @@ Public Class AboutForm
         Dim ex42Fi As System.IO.FileInfo
         ex42Fi = Microsoft.VisualBasic.FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe"))
         TxtVersion.Text = My.Application.Info.Version.ToString
-        TxtStand.Text = ex42Fi.LastAccessTime.ToShortDateString
+        TxtStand.Text = ex42Fi.LastWriteTime.ToShortDateString
     End Sub
 
 End Class
