@@ -73,7 +73,7 @@ Public Class AdministrationForm
         Dim datafileinfo As System.IO.FileInfo = FileSystem.GetFileInfo(Path.Combine(My.Application.Info.DirectoryPath, "ArchivDVDKonverter.exe"))
 
         TxtVersion.Text = My.Application.Info.Version.ToString
-        TxtStand.Text = datafileinfo.LastAccessTime.ToShortDateString
+        TxtStand.Text = datafileinfo.LastWriteTime.ToShortDateString
     End Sub
 
     Private Sub LizenzTkoImport()
