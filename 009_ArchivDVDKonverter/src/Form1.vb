@@ -122,9 +122,9 @@ Public Class Form1
         End If
 
         'Einstellungen Kombofelder Setzen
+        Me.CbxDokumentenAblage.SelectedIndex = parameterImport.Dokumentenablage
         Me.CbxAusgabeformat.SelectedIndex = parameterImport.Ausgabeformat
         Me.CbxAufbereitung.SelectedIndex = parameterImport.Aufbereitung
-        Me.CbxDokumentenAblage.SelectedIndex = parameterImport.Dokumentenablage
         Me.cbxDokumenteBewegen.SelectedIndex = parameterImport.DokumenteBewegen
 
         ' Pfadangaben einlesen
