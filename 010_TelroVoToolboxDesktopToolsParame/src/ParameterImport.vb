@@ -33,7 +33,7 @@ Public Class ParameterImport
     Private PathLizenz As String = System.IO.Path.Combine(Directory.GetCurrentDirectory, "Config")
     Private ToolboxData As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
     Private PathToolBoxData = System.IO.Path.Combine(ToolboxData, "DesktopToolbox")
-    Private PathZmis = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")
+    Private PathZmis = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
     Private PathExportStandard As String = System.IO.Path.Combine(PathZmis, "Daten", "DesktopToolbox", "Exporttoolbox", MandantDefault)
     Private PathStandardSkipdateien As String = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", MandantDefault)
     Private PathSkipImport As String
@@ -272,8 +272,8 @@ Public Class ParameterImport
         End If
 
         If String.IsNullOrEmpty(PathZmis) Then
-            PathZmis = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")
-            PathExportStandard = System.IO.Path.Combine(PathZmis, "Daten", "DesktopToolbox", "Exporttoolbox")
+            PathZmis = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
+            PathExportStandard = System.IO.Path.Combine(PathZmis, "Daten", "DesktopToolbox", "Exporttoolbox", MandantDefault)
         End If
 
         If File.Exists(System.IO.Path.Combine(PathToolBoxData, Dateiname)) Then

@@ -180,7 +180,7 @@ Public Class DesktopToolsExportTests
         End Using
 
         Assert.Equal({"1000_Saldenliste_Sachkonten.csv", "1000_Stamm_Sachkonten.csv"}, Directory.GetFiles(Jahr).Select(AddressOf Path.GetFileName).OrderBy(Function(x) x))
-        Dim standard = Path.Combine(Arbeit, "Daten", "DesktopToolbox", "Exporttoolbox", "01.07.2024 - 30.06.2025")
+        Dim standard = Path.Combine(Arbeit, "Daten", "DesktopToolbox", "Exporttoolbox", "0", "01.07.2024 - 30.06.2025")
         Assert.Equal({"2000_Saldenliste_Sachkonten.csv", "2000_Stamm_Sachkonten.csv"}, Directory.GetFiles(standard).Select(AddressOf Path.GetFileName).OrderBy(Function(x) x))
         Assert.StartsWith("2000;1800;""Bank 2"";5;1;0;6;", File.ReadAllLines(Path.Combine(standard, "2000_Saldenliste_Sachkonten.csv"))(1))
     End Sub
