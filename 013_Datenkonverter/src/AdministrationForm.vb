@@ -232,7 +232,7 @@ Public Class AdministrationForm
         Dim fi As IO.FileInfo = My.Computer.FileSystem.
         GetFileInfo(IO.Path.Combine(PathLizenz, "Lizenz.tko"))
 
-        If fi.IsReadOnly Then
+        If fi.Exists AndAlso fi.IsReadOnly Then
             Dim result As DialogResult = MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?",
                                                          "Hinweis DateiLizenz", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
             Select Case result
@@ -271,7 +271,7 @@ Public Class AdministrationForm
         Dim fi As IO.FileInfo = My.Computer.FileSystem.
         GetFileInfo(IO.Path.Combine(PathLizenz, "EinstellungenDatenKonverter.ini"))
 
-        If fi.IsReadOnly Then
+        If fi.Exists AndAlso fi.IsReadOnly Then
             Dim result As DialogResult = MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?",
                                                          "Hinweis DateiEinstellungen", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
             Select Case result
