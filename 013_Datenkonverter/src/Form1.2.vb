@@ -261,7 +261,7 @@ Partial Public Class Form1
 
             DgvMandant.DataSource = thirdPartyProvidersImport.ListeStammMandanten
         Else
-            MsgBox("Fehler bei " & thirdPartyProvidersImport.ListeStammMandanten.ToString, CInt("AnalyseMandantenstammThirdPartyProviderAutofinder"))
+            MsgBox("Fehler bei " & provider.NameDerKlasse, MsgBoxStyle.OkOnly, "AnalyseMandantenstammThirdPartyProviderAutofinder")
         End If
 
         ' Yellow marks settings still awaiting a source value. Each label returns to the default
