@@ -29,8 +29,8 @@ Partial Public Class Form1
 
         ' From here on any runtime error skips only the failing statement and execution continues
         ' with the next one. A column index missing from a grid therefore leaves that grid partly
-        ' formatted instead of ending the method, and later steps such as writing files and
-        ' Statistik still run. The check above runs before this line, so its message box and exit
+        ' formatted instead of ending the method. Preparation and file writing use the handler at
+        ' the end of this method instead. The check above runs before this line, so its message box and exit
         ' are ordinary control flow.
         On Error Resume Next
 
@@ -131,7 +131,9 @@ Partial Public Class Form1
 
         ' This fills the lists bound below, so it must stay before the DataSource assignments and
         ' before Abbruchwert is read.
+        On Error GoTo Fehler
         AufbereitenThirdPartyProvider()
+        On Error Resume Next
 
         ' The grids show whatever the lists hold after AufbereitenThirdPartyProvider. The fixed
         ' column indices used below assume the column layout these lists produce. If a grid has
@@ -749,6 +751,7 @@ Partial Public Class Form1
 
             ' Files are written only when index 0 is selected and preparation was not aborted.
             ' They are written after all grids are formatted and before Statistik.
+            On Error GoTo Fehler
             If CbxSpeichern.SelectedIndex = 0 Then
 
                 thirdPartyProvidersImport.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen)
@@ -762,6 +765,10 @@ Partial Public Class Form1
             ' statistics.
             NeuerImport()
         End If
+        Exit Sub
+
+Fehler:
+        MessageBox.Show(Err.Description, "Aufbereiten", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 
 #End Region
