@@ -487,15 +487,16 @@ Partial Public Class Form1
 
     Private Sub tsBtnOpenExport_Click(sender As Object, e As EventArgs) Handles tsBtnOpenExport.Click
 
-        Dim dialog As New FolderBrowserDialog
-        ' The dialog opens at the current export path, and the box changes only on OK.
-        dialog.SelectedPath = tsTxtExportPath.Text
-        dialog.Description = "Verzeichnis Export auswählen"
-        dialog.ShowNewFolderButton = True
-        Dim result As DialogResult = dialog.ShowDialog()
-        If result = DialogResult.OK Then
-            tsTxtExportPath.Text = dialog.SelectedPath
-        End If
+        Using dialog As New FolderBrowserDialog
+            ' The dialog opens at the current export path, and the box changes only on OK.
+            dialog.SelectedPath = tsTxtExportPath.Text
+            dialog.Description = "Verzeichnis Export auswählen"
+            dialog.ShowNewFolderButton = True
+            Dim result As DialogResult = dialog.ShowDialog()
+            If result = DialogResult.OK Then
+                tsTxtExportPath.Text = dialog.SelectedPath
+            End If
+        End Using
 
     End Sub
 
