@@ -503,7 +503,7 @@ Partial Public Class Form1
     Private Sub tsBtnHelp_Click(sender As Object, e As EventArgs) Handles tsBtnHelp.Click
         Try
             ' Windows paths ignore case, so Config and config name the same folder.
-            System.Diagnostics.Process.Start(Path.Combine(Directory.GetCurrentDirectory, "Config", "desktoptools_gdpdukonverter.pdf"))
+            System.Diagnostics.Process.Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Config", "desktoptools_gdpdukonverter.pdf"))
         Catch ex As Exception
             MessageBox.Show("Dokumentation nicht vorhanden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try

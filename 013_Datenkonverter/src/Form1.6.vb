@@ -65,10 +65,9 @@ Partial Public Class Form1
 
     Private Sub HilfeToolStripMenuItem_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles HilfeToolStripMenuItem.Click
         Try
-            ' The path is resolved from the current working directory, not the executable's
-            ' folder. Starting the program from another directory therefore ends in the error
-            ' message.
-            Dim pdf As String = Path.Combine(System.IO.Directory.GetCurrentDirectory(), "Config", "desktoptools_gdpdukonverter.pdf")
+            ' The path is resolved from the executable's folder, not the current working
+            ' directory.
+            Dim pdf As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Config", "desktoptools_gdpdukonverter.pdf")
             Process.Start(pdf)
         Catch ex As Exception
             ' Any failure is reported as missing documentation, including a missing PDF viewer
@@ -108,10 +107,10 @@ Partial Public Class Form1
                 TxtPraefixKreditoren.Text = "7"
                 TxtPraefixDebitoren.Enabled = True
                 TxtPraefixKreditoren.Enabled = True
-                ' Each check adds one to the current personal-account length index to make room
-                ' for the prefix digit. Both SKR groups are locked so the lengths cannot be
-                ' changed while the prefix is active.
-                CbxSkrNeuLaengePersonenkonten.SelectedIndex = CbxSkrNeuLaengePersonenkonten.SelectedIndex + 1
+                ' Each check adds one to the current personal-account length index, up to the
+                ' last entry, to make room for the prefix digit. Both SKR groups are locked so the
+                ' lengths cannot be changed while the prefix is active.
+                CbxSkrNeuLaengePersonenkonten.SelectedIndex = Math.Min(CbxSkrNeuLaengePersonenkonten.SelectedIndex + 1, CbxSkrNeuLaengePersonenkonten.Items.Count - 1)
                 GrpSkrAlt.Enabled = False
                 GrpSkrNeu.Enabled = False
             ElseIf Not ChkPraefixJN.Checked Then
