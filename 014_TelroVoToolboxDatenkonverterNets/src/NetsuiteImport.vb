@@ -393,6 +393,7 @@ Public Class NetsuiteImport
                     Else
 
                         'Daten auslesen
+                        MandantStamm.Mandantennummer = splitZeile(0)
                         MandantStamm.Jahr = LTrim(Replace(splitZeile(7), "FY", ""))
                         MandantStamm.Kurzbezeichnung = splitZeile(2)
                         MandantStamm.Strasse = splitZeile(3)
@@ -1165,7 +1166,7 @@ Public Class NetsuiteImport
 
             Catch ex As Exception
 
-                If String.IsNullOrEmpty(splitZeile(3)) Then
+                If splitZeile.Length < 4 OrElse String.IsNullOrEmpty(splitZeile(3)) Then
 
                     'nichts machen - weiterlesen
                     Continue For
@@ -1354,7 +1355,7 @@ Public Class NetsuiteImport
 
                 End If
             Catch ex As Exception
-                If String.IsNullOrEmpty(splitZeile(3)) Then
+                If splitZeile.Length < 4 OrElse String.IsNullOrEmpty(splitZeile(3)) Then
 
                     'nichts machen - weiterlesen
                     Continue For
