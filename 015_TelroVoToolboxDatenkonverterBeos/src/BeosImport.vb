@@ -101,7 +101,7 @@ Public Class BeosImport
                             ListeSachKonten = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             SachkontenEinlesen(ListeSachKonten)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
 
                     End If
@@ -116,7 +116,7 @@ Public Class BeosImport
                             ListeDebitoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             DebitorenEinlesen(ListeDebitoren)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
 
                     End If
@@ -132,7 +132,7 @@ Public Class BeosImport
                         Catch ex As Exception
                             ' As for debtors, any exception from KreditorenEinlesen lands
                             ' here, and the rows read before it stay in the list.
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
             End Select
@@ -154,7 +154,7 @@ Public Class BeosImport
                             ListeOriginalBuchungen = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             BuchungenEinlesen(ListeOriginalBuchungen)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
 
                     End If
@@ -168,7 +168,7 @@ Public Class BeosImport
                             ListeOriginalBuchungen = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             BuchungenEinlesen(ListeOriginalBuchungen)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafsko.txt")
@@ -181,7 +181,7 @@ Public Class BeosImport
                             ListeOriginalBuchungen = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             BuchungenEinlesen(ListeOriginalBuchungen)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
                 ' The balance lists set no status label, so the label keeps the text from the
@@ -193,7 +193,7 @@ Public Class BeosImport
                             ListeOriginalSaldenSachkonten = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             SaldenlisteSachkontenEinlesen(ListeOriginalSaldenSachkonten)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafdsu.txt")
@@ -203,7 +203,7 @@ Public Class BeosImport
                             ListeOriginalSaldenDebitoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             SaldenlisteDebitorenEinlesen(ListeOriginalSaldenDebitoren)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Saldenliste Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Saldenliste Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafksu.txt")
@@ -213,7 +213,7 @@ Public Class BeosImport
                             ListeOriginalSaldenKreditoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             SaldenlisteKreditorenEinlesen(ListeOriginalSaldenKreditoren)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Saldenliste Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Saldenliste Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafdop.txt")
@@ -226,7 +226,7 @@ Public Class BeosImport
                             ListeOpDebitoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             OpDebitorenEinlesen(ListeOpDebitoren)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Op-Liste Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Op-Liste Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
                 Case Datei.Name.ToLower.Contains("c_ideafkop.txt")
@@ -239,7 +239,7 @@ Public Class BeosImport
                             ListeOpKreditoren = IO.File.ReadAllLines(pathDatei, System.Text.Encoding.Default).ToList
                             OpKreditorenEinlesen(ListeOpKreditoren)
                         Catch ex As Exception
-                            MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Op-Liste Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show(If(TypeOf ex Is IO.IOException, "Datei im Zugriff. Bitte schließen", ex.Message), "Hinweis Op-Liste Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End Try
                     End If
             End Select
@@ -332,7 +332,7 @@ Public Class BeosImport
 
                 ListeStammDebitoren.Add(StammDebitor)
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -431,7 +431,7 @@ Public Class BeosImport
 
                 ListeStammKreditoren.Add(StammKreditor)
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -530,7 +530,7 @@ Public Class BeosImport
                     ListeStammUnterkonten.Add(StammUnterkonten)
                 End If
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -686,7 +686,7 @@ Public Class BeosImport
                 End If
 
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -841,7 +841,7 @@ Public Class BeosImport
                 ListeAddOpDebitoren.Add(AddOp)
 
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis offene Posten Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis offene Posten Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -978,7 +978,7 @@ Public Class BeosImport
                 ListeAddOpKreditoren.Add(AddOp)
 
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis offene Posten Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis offene Posten Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -1083,7 +1083,7 @@ Public Class BeosImport
 
                 ListeSaldenSachkonten.Add(Saldo)
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Saldenliste Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -1187,7 +1187,7 @@ Public Class BeosImport
 
                 ListeSaldenDebitoren.Add(Saldo)
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Saldenliste Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Saldenliste Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
@@ -1288,7 +1288,7 @@ Public Class BeosImport
 
                 ListeSaldenKreditoren.Add(Saldo)
             Catch ex As Exception
-                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & xlszeile(0) & vbNewLine & ex.Message, "Hinweis Saldenliste Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim result As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(xlszeile IsNot Nothing, xlszeile(0), "") & vbNewLine & ex.Message, "Hinweis Saldenliste Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.OK Then
                 Else
                     If (result = DialogResult.Cancel) Then
