@@ -81,14 +81,16 @@ Public Class GsdImport
                             StrOriginalSachkonten = FileInfoImport.ToString
                             Try
                                 ' Encoding.Default is the system ANSI code page on .NET Framework.
-                                ' Any exception escaping the reader method lands in this Catch and
-                                ' is shown as a locked file. This includes a line that fails both
-                                ' parse attempts or a failed sort. The rest of that file is then
-                                ' not read.
+                                ' Any exception escaping the reader method lands in these Catches;
+                                ' only an IOException is shown as a locked file, any other, such as a
+                                ' line that fails both parse attempts or a failed sort, with its own
+                                ' message. The rest of that file is then not read.
                                 ListeOriginalSachkonten = IO.File.ReadAllLines(StrOriginalSachkonten, System.Text.Encoding.Default).ToList
                                 SachkontenEinlesen(ListeOriginalSachkonten)
-                            Catch ex As Exception
+                            Catch ex As IO.IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Catch ex As Exception
+                                MessageBox.Show("Fehler beim Import: " & ex.Message, "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If
                     End If
@@ -110,8 +112,10 @@ Public Class GsdImport
                             Try
                                 ListeOriginalDebitoren = IO.File.ReadAllLines(StrOriginalDebitoren, System.Text.Encoding.Default).ToList
                                 DebitorenEinlesen(ListeOriginalDebitoren)
-                            Catch ex As Exception
+                            Catch ex As IO.IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Catch ex As Exception
+                                MessageBox.Show("Fehler beim Import: " & ex.Message, "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If
                     End If
@@ -133,8 +137,10 @@ Public Class GsdImport
                             Try
                                 ListeOriginalKreditoren = IO.File.ReadAllLines(StrOriginalKreditoren, System.Text.Encoding.Default).ToList
                                 KreditorenEinlesen(ListeOriginalKreditoren)
-                            Catch ex As Exception
+                            Catch ex As IO.IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Catch ex As Exception
+                                MessageBox.Show("Fehler beim Import: " & ex.Message, "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If
                     End If
@@ -159,8 +165,10 @@ Public Class GsdImport
                             Try
                                 ListeOriginalBuchungen = IO.File.ReadAllLines(StrOriginalBuchungen, System.Text.Encoding.Default).ToList
                                 BuchungenKonvertieren(ListeOriginalBuchungen)
-                            Catch ex As Exception
+                            Catch ex As IO.IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Buchungen", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Catch ex As Exception
+                                MessageBox.Show("Fehler beim Import: " & ex.Message, "Hinweis Import Buchungen", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If
                     End If
@@ -225,6 +233,9 @@ Public Class GsdImport
                 StringReader.Dispose()
                 StringReader = Nothing
             End Try
+            If Fields Is Nothing Then
+                Continue For
+            End If
             Try
                 StammSachkonto.SATZART = "K"
                 StammSachkonto.BUCHUNGSDATUMTAG = importFaktoren.Wj_Beginn
@@ -326,6 +337,9 @@ Public Class GsdImport
                 StringReader.Dispose()
                 StringReader = Nothing
             End Try
+            If Fields Is Nothing Then
+                Continue For
+            End If
             Try
                 StammDebitoren.SATZART = "K"
                 StammDebitoren.BUCHUNGSDATUMTAG = importFaktoren.Wj_Beginn
@@ -373,7 +387,7 @@ Public Class GsdImport
 
         Next
         ' This sort has no Catch here. A non-numeric KONTO throws out to OrdnerAuslesen and is
-        ' shown there as a locked file.
+        ' shown there with its own message.
         ListeStammDebitoren = ListeStammDebitoren.OrderBy(Function(Konto) Convert.ToInt64(Konto.KONTO)).ToList()
     End Sub
 
@@ -421,6 +435,9 @@ Public Class GsdImport
                 StringReader.Dispose()
                 StringReader = Nothing
             End Try
+            If Fields Is Nothing Then
+                Continue For
+            End If
             Try
                 StammKreditoren.SATZART = "K"
                 StammKreditoren.BUCHUNGSDATUMTAG = importFaktoren.Wj_Beginn
@@ -520,6 +537,9 @@ Public Class GsdImport
                 StringReader.Dispose()
                 StringReader = Nothing
             End Try
+            If Fields Is Nothing Then
+                Continue For
+            End If
             Try
                 StammBuchungen.SATZART = "B"
                 StammBuchungen.MANDANT = importFaktoren.Mandant_Nummer_Neu
