@@ -72,7 +72,7 @@ Public Class Ausgabe
 
         ' Erzeuge die Dateien des Addison Im- und Export.
         Dim subfolder As String = Replace(faktoren.Wj_Beginn, ".", "")
-        ' ExportPath_Anl is set only in the Else branch below and stays empty otherwise.
+        ' ExportPath_Anl is set in both branches below, as the ANL folder of the client folder.
         Dim ExportPath As String = ""
         Dim ExportPath2 As String = ""
         Dim ExportPath_Anl As String = ""
@@ -86,6 +86,7 @@ Public Class Ausgabe
             ' other providers use the new client number.
             ExportPath = Path.Combine(New String() {faktoren.Path_Export_Konvertierung, faktoren.Beraternummer, faktoren.Mandant_Nummer_Alt, "Fibu", subfolder})
             ExportPath2 = Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Beraternummer, faktoren.Mandant_Nummer_Alt) ' 24091
+            ExportPath_Anl = Path.Combine(ExportPath2, "ANL", subfolder)
 
         Else
             ExportPath = Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Mandant_Nummer_Neu, "Fibu", subfolder)
@@ -292,7 +293,7 @@ Public Class Ausgabe
                         ListeStammDebitoren.Count > 0 Or _
                         ListeStammKreditoren.Count > 0 Or _
                         ListeStammSachkonten.Count > 0 Or _
-                        ListeInventarStamm.Count > 1 Then
+                        ListeInventarStamm.Count > 0 Then
 
 
                         Using objStreamWriter As StreamWriter = New StreamWriter((Path.Combine(ExportPath, "Mandantendaten2.txt")), False, System.Text.Encoding.Default)
@@ -557,6 +558,13 @@ Public Class Ausgabe
                 End If
                 'Ende 24091
 
+                BuchungenAnzahlBelegkinks = 0
+                For Each Buchung_ As Buchung In ListeBuchung
+                    If Buchung_.BELEGLINK <> "" Then BuchungenAnzahlBelegkinks += 1 ' Zähler füllen
+                Next
+                For Each Buchung_ As Buchung In ListeBuchung2
+                    If Buchung_.BELEGLINK <> "" Then BuchungenAnzahlBelegkinks += 1 ' Zähler füllen
+                Next
                 faktoren.Anzahl_Belegkinks = BuchungenAnzahlBelegkinks
                 faktoren.Anzahl_SaldenDebitoren = ListeSaldenDebitoren.Count
                 faktoren.Anzahl_SaldenKreditoren = ListeSaldenKreditoren.Count
@@ -567,11 +575,13 @@ Public Class Ausgabe
 
                 End If
 
-                AusgabeBuchungenMTA(sExportMand, DArrayWjBeginn, DArrayWjEnde, _
+                If Not AusgabeBuchungenMTA(sExportMand, DArrayWjBeginn, DArrayWjEnde, _
                                     faktoren, ListeBuchung, ListeStammSachkonten, _
                                     ListeOffenePosten, ListeSaldenDebitoren, ListeSaldenKreditoren, ListeSaldenSachkonten, ListeStammDebitoren, ListeStammKreditoren, _
                                     ListeInventarStamm, ListeInventarentwicklung, ListeInventarbewegung, ListeInvestitionsabzugsbetrag, ListeInvestitionsabzugsbetragInvZuordnung, _
-                                    ExportPath, System.IO.Path.Combine(ExportPath2, "ANL", Replace(DArrayWjBeginn, ".", "")), iDokumenteSBA, ChkAnlag, ChkOpListen, ChkBuchungen, ChkSaldenListen)
+                                    ExportPath, System.IO.Path.Combine(ExportPath2, "ANL", Replace(DArrayWjBeginn, ".", "")), iDokumenteSBA, ChkAnlag, ChkOpListen, ChkBuchungen, ChkSaldenListen) Then
+                    MessageBox.Show("Fehler beim Erstellen des Archivs" & Environment.NewLine & Environment.NewLine & ExportPath, "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
 
                 ' Nur falls alle Dateien kopiert
                 If ListeSaldenDebitoren.Count > 1 Or _
@@ -770,12 +780,12 @@ Public Class Ausgabe
                 ' not appended to.
                 System.IO.File.WriteAllLines(Path.Combine(faktoren.Path_Export_Konvertierung, DateiMandanten), InhalteMandanten.ToArray, System.Text.Encoding.Default)
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Hinweis Ausgabe", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             Try
                 System.IO.File.WriteAllLines(Path.Combine(faktoren.Path_Export_Konvertierung, DateiMandantenCfg), InhalteMandantenCfg.ToArray, System.Text.Encoding.Default)
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Hinweis Ausgabe", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
         Else
@@ -783,12 +793,12 @@ Public Class Ausgabe
             Try
                 System.IO.File.WriteAllLines(Path.Combine(faktoren.Path_Export_Konvertierung, DateiMandanten), InhalteMandanten.ToArray, System.Text.Encoding.Default)
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Hinweis Ausgabe", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             Try
                 System.IO.File.WriteAllLines(Path.Combine(faktoren.Path_Export_Konvertierung, DateiMandantenCfg), InhalteMandantenCfg.ToArray, System.Text.Encoding.Default)
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Hinweis Ausgabe", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
         End If
