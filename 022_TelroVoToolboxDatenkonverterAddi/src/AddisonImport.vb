@@ -1089,7 +1089,7 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KaldenderJahrMonat = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Month
                         aktBuchung.KaldenderJahrJahr = Date.Parse(aktBuchung.BUCHUNGSDATUMTAG).Year
 
-                        aktBuchung.AltKonto = csvRow(2)
+                        aktBuchung.AltKonto = Replace(csvRow(2), "DIV", "0", 1, -1)
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
@@ -1118,7 +1118,7 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         If AlleGegenTaten.Length = 2 Then
                             uKonto.UnterkontoBuchungErmitteln(AlleGegenTaten(0), AlleGegenTaten(1))
                             aktBuchung.UKONTO_GKONTO = uKonto.UKTO_KONTONR
-                            aktBuchung.KONTO = uKonto.KONTO
+                            aktBuchung.GEGENKONTO = uKonto.KONTO
                         End If
 
                         aktBuchung.BUCHUNGSTEXT = """" & Replace(csvRow(9), """", "", 1, -1) & """"
