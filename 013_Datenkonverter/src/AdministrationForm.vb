@@ -137,9 +137,9 @@ Public Class AdministrationForm
     ''' Dateien-info
     ''' </summary>
     Private Sub Versionsnummern()
-        Dim InfoDatenkonverter As IO.FileInfo = FileIO.FileSystem.GetFileInfo(IO.Path.Combine(IO.Directory.GetCurrentDirectory, "Datenkonverter.exe"))
+        Dim InfoDatenkonverter As IO.FileInfo = FileIO.FileSystem.GetFileInfo(IO.Path.Combine(My.Application.Info.DirectoryPath, "Datenkonverter.exe"))
         TxtVersion.Text = My.Application.Info.Version.ToString
-        ' Shows the file's last write time from the working directory, not the assembly's build
+        ' Shows the file's last write time from the executable's folder, not the assembly's build
         ' time.
         TxtStand.Text = InfoDatenkonverter.LastWriteTime.ToShortDateString
     End Sub

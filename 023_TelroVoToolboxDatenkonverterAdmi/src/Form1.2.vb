@@ -194,9 +194,9 @@ Partial Public Class Form1
     'Anzeige Versionsnummer und Stand
     Private Sub Versionsnummern()
         Dim lf As FileInfo
-        ' The path is built from the current working directory, not the executable's folder, so a
-        ' different working directory reads another file's date.
-        lf = FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(Directory.GetCurrentDirectory, "Datenkonverter.exe"))
+        ' The path is built from the executable's folder, so the working directory does not
+        ' affect which file's date is read.
+        lf = FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Datenkonverter.exe"))
         TxtVersion.Text = My.Application.Info.Version.ToString
         TxtStand.Text = lf.LastWriteTime.ToShortDateString
     End Sub
