@@ -221,7 +221,7 @@ Partial Public Class Form1
 
         ' This check runs before the Try block and looks only at the encoded licence file. The
         ' plain variant below goes to a different file name.
-        If My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, DateiLizenz)).IsReadOnly = True Then
+        If File.Exists(Path.Combine(PathLizenz, DateiLizenz)) AndAlso My.Computer.FileSystem.GetFileInfo(Path.Combine(PathLizenz, DateiLizenz)).IsReadOnly = True Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. " & _
                                     "Wollen Sie die Datei dennoch überschreiben?", _
                                     "Hinweis DateiLizenz", MessageBoxButtons.YesNo, MessageBoxIcon.Error)

@@ -14,7 +14,7 @@ Partial Public Class Form1
     ' Export der SKR
     Private Sub ExportSKR()
         If System.IO.File.Exists(System.IO.Path.Combine(PathLizenz, DateiAdmin)) Then
-            If My.Computer.FileSystem.GetFileInfo(System.IO.Path.Combine(PathLizenz, DateiSKR)).IsReadOnly Then
+            If System.IO.File.Exists(System.IO.Path.Combine(PathLizenz, DateiSKR)) AndAlso My.Computer.FileSystem.GetFileInfo(System.IO.Path.Combine(PathLizenz, DateiSKR)).IsReadOnly Then
                 Dim result As DialogResult
                 ' If the user answers No, neither file is written in this branch.
                 result = MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis skr.ini", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
@@ -104,7 +104,7 @@ Partial Public Class Form1
     Private Sub ExportEinstellungen()
         ' Answering No returns before any field is overwritten and before any file is opened.
         ' Answering Yes clears the attribute so that the writer below can replace the file.
-        If My.Computer.FileSystem.GetFileInfo(System.IO.Path.Combine(PathLizenz, DateiEinstellungen)).IsReadOnly Then
+        If System.IO.File.Exists(System.IO.Path.Combine(PathLizenz, DateiEinstellungen)) AndAlso My.Computer.FileSystem.GetFileInfo(System.IO.Path.Combine(PathLizenz, DateiEinstellungen)).IsReadOnly Then
             Dim result As DialogResult
             result = MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiEinstellungen", MessageBoxButtons.YesNo, MessageBoxIcon.Error)
             If result = DialogResult.Yes Then

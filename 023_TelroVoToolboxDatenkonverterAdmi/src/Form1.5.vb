@@ -10,7 +10,7 @@ Partial Public Class Form1
         PathExport = TxtPathExport.Text
         ' PathImport and PathExport are taken from the text boxes before this check. Answering No
         ' keeps the new values in memory but leaves the file unchanged.
-        If My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(PathToolBoxData, DateiPfadangaben)).IsReadOnly = True Then
+        If File.Exists(IO.Path.Combine(PathToolBoxData, DateiPfadangaben)) AndAlso My.Computer.FileSystem.GetFileInfo(IO.Path.Combine(PathToolBoxData, DateiPfadangaben)).IsReadOnly = True Then
             Select Case MessageBox.Show("Die Datei ist schreibgeschützt. Wollen Sie die Datei dennoch überschreiben?", "Hinweis DateiPfadangaben", MessageBoxButtons.YesNo, MessageBoxIcon.Stop)
                 Case DialogResult.Yes
                     ' Setting Normal clears every attribute, including hidden or system flags, not
