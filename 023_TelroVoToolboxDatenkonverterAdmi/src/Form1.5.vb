@@ -244,14 +244,14 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this runs on LostFocus. Eight characters get dots after positions 2 and 4,
+    ''' Despite its name, this runs on LostFocus. Eight characters without dots get dots after positions 2 and 4,
     ''' so 12345678 becomes 12.34.5678. Other lengths are left as typed.
     ''' </summary>
     Private Sub TxtWjVon_TextChanged(sender As Object, e As EventArgs) Handles TxtWjVon.LostFocus
         Dim laenge As Integer
         laenge = Len(TxtWjVon.Text)
 
-        If laenge = 8 Then
+        If laenge = 8 AndAlso Not TxtWjVon.Text.Contains(".") Then
             Dim tag As String = TxtWjVon.Text.Substring(0, 2)
             Dim monat As String = TxtWjVon.Text.Substring(2, 2)
             Dim jahr As String = TxtWjVon.Text.Substring(4, 4)
@@ -271,7 +271,7 @@ Partial Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Same rules as the start field: runs on LostFocus, dots are inserted for eight characters,
+    ''' Same rules as the start field: runs on LostFocus, dots are inserted for eight characters without dots,
     ''' and anything under 10 characters is rejected.
     ''' </summary>
     Private Sub TxtWjBis_TextChanged(sender As Object, e As EventArgs) Handles TxtWjBis.LostFocus
@@ -279,7 +279,7 @@ Partial Public Class Form1
         Dim laenge As Integer
         laenge = Len(TxtWjBis.Text)
 
-        If laenge = 8 Then
+        If laenge = 8 AndAlso Not TxtWjBis.Text.Contains(".") Then
             Dim tag As String = TxtWjBis.Text.Substring(0, 2)
             Dim monat As String = TxtWjBis.Text.Substring(2, 2)
             Dim jahr As String = TxtWjBis.Text.Substring(4, 4)
