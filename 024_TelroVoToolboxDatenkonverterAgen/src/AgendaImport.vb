@@ -647,7 +647,7 @@ Public Class AgendaImport
                             ValueBuchungen.NETTODATUM = ValueBuchungen.NETTODATUM
                         End If
 
-                        ValueBuchungen.WjMonat = Replace(currentRow(32), "0", "1")
+                        ValueBuchungen.WjMonat = If(Trim(currentRow(32)) = "0", "1", currentRow(32))
                         ValueBuchungen.BUCHUNGSDATUMTAG = ValueBuchungen.BELEGDATUM
 
                         'Gegenkonto
@@ -852,7 +852,7 @@ Public Class AgendaImport
                             Next
                         End With
 
-                        ValueBuchungen.WjMonat = Replace(currentRow(6), "0", "1")
+                        ValueBuchungen.WjMonat = If(Trim(currentRow(6)) = "0", "1", currentRow(6))
                         ValueBuchungen.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(ValueBuchungen.WjMonat)
                         ' DateTime.Parse uses the current culture, and a date it cannot read
                         ' throws. The row is then reported in the message box.
