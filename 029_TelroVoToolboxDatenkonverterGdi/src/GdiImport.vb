@@ -421,7 +421,7 @@ Public Class GdiImport
                 ' OK drops only this row and continues with the next. Cancel leaves the method
                 ' at once and skips the sort below, so the list keeps the rows read so far, in
                 ' file order.
-                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & myFields(0) & vbNewLine & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(myFields IsNot Nothing, myFields(0), "") & vbNewLine & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                 Select Case dlg
                     Case Windows.Forms.DialogResult.OK
@@ -522,7 +522,7 @@ Public Class GdiImport
                     StammKreditoren.KUNDENNUMMER = myFields(43)
                     StammKreditoren.WID_KONTO = Replace(myFields(46), "0", "")
                     StammKreditoren.SWIFT1 = myFields(59)
-                    StammKreditoren.IBAN1 = myFields(93)
+                    If myFields.Count > 93 Then StammKreditoren.IBAN1 = myFields(93)
                 Else
                     StammKreditoren.KURZBEZ = Replace(myFields(1), Chr(34), "")
                     StammKreditoren.BEZEICHNUNG = Replace(myFields(1), Chr(34), "")
@@ -536,7 +536,7 @@ Public Class GdiImport
 
                 ListeStammKreditoren.Add(StammKreditoren)
             Catch ex As Exception
-                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & myFields(0) & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(myFields IsNot Nothing, myFields(0), "") & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
 
                 Select Case dlg
@@ -649,7 +649,7 @@ Public Class GdiImport
                     ListeStammUnterkonten.Add(StammUnterkonten)
                 End If
             Catch ex As Exception
-                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & myFields(1) & vbNewLine & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(myFields IsNot Nothing AndAlso myFields.Length > 1, myFields(1), "") & vbNewLine & ex.Message, "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
 
                 Select Case dlg
@@ -847,6 +847,7 @@ Public Class GdiImport
                 If Not StammUnterkonten Is Nothing Then StammUnterkonten = Nothing
                 StammUnterkonten = New Unterkonto
                 BelArt = Nothing
+                BuKonto = Nothing
                 Dim AddisonKonto As Double
                 Try
                     BuKonto = FileBuchungen.ReadFields
@@ -869,7 +870,7 @@ Public Class GdiImport
 
                         End If
                         'FiBu KontoNummerModifizieren:
-                        Buchungen.KONTO = krUmleitungImport.KonverterKonto(Konto, faktoren.KrWechselAktiv)
+                        Buchungen.KONTO = krUmleitungImport.KonverterKonto(If(BuKontoSplit.Length = 2, CStr(Buchungen.KONTO), Konto), faktoren.KrWechselAktiv)
 
 
                         ' Konto is a string, and multiplying it converts it to Double, so a
@@ -938,13 +939,13 @@ Public Class GdiImport
                         StkontoSatzBeitrag2 = Replace(BuKonto(14), (Chr(34)), "")
 
                         Stkonto1 = Replace(BuKonto(15), (Chr(34)), "")
-                        KonverterGdiSteuer1Konto(Stkonto1)
+                        Stkonto1 = KonverterGdiSteuer1Konto(Stkonto1)
 
                         StkontoVerrechKto1 = Replace(BuKonto(16), (Chr(34)), "")
-                        KonverterGdiSteuer2Konto(StkontoVerrechKto1)
+                        StkontoVerrechKto1 = KonverterGdiSteuer2Konto(StkontoVerrechKto1)
 
                         Stkonto2 = Replace(BuKonto(17), (Chr(34)), "")
-                        KonverterGdiSkontoKonto(Stkonto2)
+                        Stkonto2 = KonverterGdiSkontoKonto(Stkonto2)
 
                         JournalNr = Replace(BuKonto(18), (Chr(34)), "")
                         PosNr = Replace(BuKonto(19), (Chr(34)), "")
@@ -1159,7 +1160,7 @@ Public Class GdiImport
                     ' OK drops only this row. Cancel leaves the method, and Using still
                     ' disposes the parser. Rows already in the tables and in ListeBuchung
                     ' stay.
-                    Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & BuKonto(0) & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                    Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(BuKonto Is Nothing, FileBuchungen.ErrorLine, BuKonto(0)) & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
 
                     Select Case dlg
@@ -1291,9 +1292,9 @@ Public Class GdiImport
                 Buchungen.BELEGNR2 = Replace(myFields(18), (Chr(34)), "")
                 Buchungen.BUCH_USTID = Replace(myFields(19), (Chr(34)), "")
 
-                ' String.Replace swaps each "0" character for "1", so period 0 is filed as
-                ' period 1.
-                Buchungen.WjMonat = Replace(myFields(11), Chr(34), "").Replace(0, 1)
+                ' Period 0 is filed as period 1.
+                Buchungen.WjMonat = Replace(myFields(11), Chr(34), "")
+                If Buchungen.WjMonat = "0" Then Buchungen.WjMonat = "1"
 
 
                 ' Buchungsdatumtag
@@ -1310,7 +1311,7 @@ Public Class GdiImport
                 End If
 
             Catch ex As Exception
-                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Buchung: " & myFields(0) & vbNewLine & ex.Message, "Hinweis Buchungen GDPdU", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Buchung: " & If(myFields IsNot Nothing, myFields(0), "") & vbNewLine & ex.Message, "Hinweis Buchungen GDPdU", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
 
                 Select Case dlg
@@ -1473,7 +1474,7 @@ Public Class GdiImport
                     Salden.JahrBewegung = Math.Round((Salden.JvkzSoll + Salden.JvkZHaben), 2)
 
                 ElseIf myFields.Length = 24 Then
-                    Buchungen.SATZART = "B"
+                    Salden.SATZART = "B"
                     Salden.MANDANT = faktoren.MandantNeu
                     Salden.BUCHUNGSDATUMTAG = faktoren.WjEnde
                     ' Kontonummer aufbereiten
@@ -1549,7 +1550,7 @@ Public Class GdiImport
                     Salden.JahrBewegung = Math.Round((Salden.JvkzSoll + Salden.JvkZHaben), 2)
                 ElseIf myFields.Length = 23 Then
 
-                    Buchungen.SATZART = "B"
+                    Salden.SATZART = "B"
                     Salden.MANDANT = faktoren.MandantNeu
                     Salden.BUCHUNGSDATUMTAG = faktoren.WjEnde
                     ' Kontonummer aufbereiten
@@ -1576,7 +1577,7 @@ Public Class GdiImport
                             StammUnterkonten.UKTO_KONTONR = StammUnterkonten.UKTO_KONTONR * 1
                         End If
 
-                        StammUnterkonten.UKTO_KONTOBEZEICHNUNG = myFields(2)
+                        StammUnterkonten.UKTO_KONTOBEZEICHNUNG = myFields(1)
 
                         Salden.BEZEICHNUNG = Nothing
 
@@ -1632,7 +1633,7 @@ Public Class GdiImport
 
                 ListeSaldenSachkonten.Add(Salden)
             Catch ex As Exception
-                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & myFields(0) & vbNewLine & ex.Message, "Hinweis Saldenlisten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(myFields IsNot Nothing, myFields(0), "") & vbNewLine & ex.Message, "Hinweis Saldenlisten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
 
                 Select Case dlg
@@ -1776,7 +1777,7 @@ Public Class GdiImport
 
 
             Catch ex As Exception
-                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & myFields(0) & vbNewLine & ex.Message, "Hinweis Offene Posten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim dlg As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & If(myFields IsNot Nothing, myFields(0), "") & vbNewLine & ex.Message, "Hinweis Offene Posten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
 
                 Select Case dlg
@@ -1817,6 +1818,7 @@ Public Class GdiImport
             Case 0
                 Stkonto1 = Stkonto1
         End Select
+        Return Stkonto1
     End Function
 
     ''' <summary>
@@ -1838,6 +1840,7 @@ Public Class GdiImport
             Case 0
                 Stkonto2 = Stkonto2
         End Select
+        Return Stkonto2
     End Function
 
 
@@ -1860,6 +1863,7 @@ Public Class GdiImport
             Case 0
                 SktoKonto = SktoKonto
         End Select
+        Return SktoKonto
     End Function
     ''' <summary>
     ''' Hands all lists to Ausgabe, passing ListeOffenePosten with every open item rather than
