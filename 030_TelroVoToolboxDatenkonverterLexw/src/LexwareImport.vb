@@ -293,9 +293,9 @@ Public Class LexwareImport
 
                                 'Pdf files selektieren
                                 For i = 0 To ListePdf.Count - 1
-                                    ' EndsWith matches case exactly: only names ending in
-                                    ' lower-case "pdf" or upper-case "TIF" are collected.
-                                    If ListePdf(i).EndsWith("pdf") Or ListePdf(i).EndsWith("TIF") Then
+                                    ' The comparison ignores case: names ending in "pdf" or
+                                    ' "tif" in any letter case are collected.
+                                    If ListePdf(i).ToLower.EndsWith("pdf") Or ListePdf(i).ToLower.EndsWith("tif") Then
                                         ListeOriginalBelege.Add(ListePdf(i))
                                     End If
                                 Next
@@ -423,6 +423,7 @@ Public Class LexwareImport
             DateinameMandant = Microsoft.VisualBasic.FileIO.FileSystem.GetName(DateinameMandant)
             DirName = fi.DirectoryName
 
+            MandantenRawList.Clear()
             If DateinameMandant.ToLower.Contains("firma") Then
                 MandantenRawList = IO.File.ReadAllLines(IO.Path.Combine(DirName, DateinameMandant), System.Text.Encoding.Default).ToList()
                 ' The rest of the file name, after removing "firma_bp" and ".txt", is used as the
@@ -682,6 +683,7 @@ Public Class LexwareImport
 
             Catch ex As Exception
 
+                If splitStammLine Is Nothing Then Continue For
                 Dim result = MessageBox.Show("Fehler bei Konto: " + splitStammLine(0) + vbCrLf + ex.Message, "Hinweis Kontenstamm", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 ' OK moves on to the next account. Cancel leaves the method at once, so the
                 ' sorting below is skipped and the lists stay in read order.
@@ -890,7 +892,7 @@ Public Class LexwareImport
                 ' Header, total and blank lines have no numeric record number and are skipped
                 ' silently. On a real error, OK moves to the next line and Cancel stops this file;
                 ' postings already read are kept.
-                If String.IsNullOrEmpty(splittedHeader(0)) = True Then
+                If splittedHeader Is Nothing OrElse String.IsNullOrEmpty(splittedHeader(0)) = True Then
                     Continue For
                 Else
                     If IsNumeric(splittedHeader(0)) = False Then
@@ -1342,7 +1344,7 @@ Public Class LexwareImport
                 ' A failure in a tax line lands here after the main posting was already added, so
                 ' that posting stays in ListeBuchung. Lines whose first field is empty or
                 ' non-numeric, such as headers and totals, are skipped without a message.
-                If String.IsNullOrEmpty(splittedHeader(0)) = True Then
+                If splittedHeader Is Nothing OrElse String.IsNullOrEmpty(splittedHeader(0)) = True Then
                     Continue For
                 Else
                     If IsNumeric(splittedHeader(0)) = False Then
@@ -1591,6 +1593,7 @@ Public Class LexwareImport
 
             Catch ex As Exception
 
+                If splittedHeaderSaldo Is Nothing Then Continue For
                 Dim result = MessageBox.Show("Fehler bei Konto: " + splittedHeaderSaldo(0) + vbCrLf + ex.Message, "Hinweis Saldenliste", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                 If (result = DialogResult.OK) Then
