@@ -83,6 +83,7 @@ Public Class LexwarePremiumImport
         ListeSaldenKreditoren.Clear()
         ListeSaldenSachkonten.Clear()
         ListeOffenePosten.Clear()
+        ListeWirtschaftsstamm.Clear()
         Dim PathOriginalKonten As String
         Dim PathOriginalKontenblatt As String
         Dim PathOriginalSalden As String
@@ -329,6 +330,8 @@ Public Class LexwarePremiumImport
                 ' The year part is whatever remains after removing "firma_bp" and ".txt".
                 ' Example: "firma_bp23.txt" gives "23".
                 JahrFile = Replace(fileStammdaten, "firma_bp", "").Replace(".txt", "")
+            Else
+                Continue For
             End If
             ' Starts at 1, so the header line is never read as data.
             For ListenZaehler As Int64 = 1 To ListeMandantendatenImport.Count - 1
@@ -558,6 +561,7 @@ Public Class LexwarePremiumImport
                     ListeStammUnterkonten.Add(objUnterkonto)
                 End If
             Catch ex As Exception
+                If MandantDaten Is Nothing Then Continue For
                 ' OK skips this row and goes on. Cancel leaves the method at once, so the
                 ' numeric sorting below does not run and the lists keep file order.
                 Dim dlgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & MandantDaten(0) & vbNewLine & ex.Message, "Hinweis Kontenstamm", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
@@ -720,7 +724,7 @@ Public Class LexwarePremiumImport
                 ' Rows with an empty or non-numeric first field are skipped silently. Only
                 ' rows with a numeric first field ask the user, and Cancel stops reading the
                 ' rest of this file.
-                If String.IsNullOrEmpty(MandantDaten(0)) Then
+                If MandantDaten Is Nothing OrElse String.IsNullOrEmpty(MandantDaten(0)) Then
                     Continue For
                 ElseIf IsNumeric(MandantDaten(0)) Then
                     Dim dlgResult As DialogResult = MessageBox.Show("Fehler bei Buchungssatznummer: " & MandantDaten(0) & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
@@ -1059,7 +1063,7 @@ Public Class LexwarePremiumImport
                             ListeBuchung.Add(objBuchungsstapel)
                         End If
 
-                        If objBuchungsstapel.BU_FREIESFELD3 <> "" Then
+                        If MandantDaten(13) <> "" Then
                             objBuchungsstapel = Nothing
                             objBuchungsstapel = New Buchung
                             objUnterkonto = Nothing
@@ -1348,7 +1352,7 @@ Public Class LexwarePremiumImport
 
                         End If
 
-                        If objBuchungsstapel.BU_FREIESFELD3 <> "" Then
+                        If MandantDaten(13) <> "" Then
                             objBuchungsstapel = Nothing
                             objBuchungsstapel = New Buchung
                             objUnterkonto = Nothing
@@ -1426,7 +1430,7 @@ Public Class LexwarePremiumImport
             Catch ex As Exception
                 ' Rows with an empty or non-numeric first field are skipped silently. Numbered
                 ' rows ask the user, and Cancel stops reading this file.
-                If String.IsNullOrEmpty(MandantDaten(0)) Then
+                If MandantDaten Is Nothing OrElse String.IsNullOrEmpty(MandantDaten(0)) Then
                     Continue For
                 ElseIf IsNumeric(MandantDaten(0)) Then
                     Dim dlgResult As DialogResult = MessageBox.Show("Fehler bei Buchungssatznummer: " & MandantDaten(0) & vbNewLine & ex.Message, "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
@@ -1615,6 +1619,7 @@ Public Class LexwarePremiumImport
                     ListeSaldenKreditoren.Add(objSaldo)
                 End If
             Catch ex As Exception
+                If MandantDaten Is Nothing Then Continue For
                 ' OK skips this row. Cancel leaves the method at once, so the sorting below
                 ' does not run.
                 Dim dlgResult As DialogResult = MessageBox.Show("Fehler bei Konto: " & MandantDaten(0) & vbNewLine & ex.Message, "Hinweis Saldenliste", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
