@@ -96,6 +96,7 @@ Public Class MesonicImport
         Dim Sreader As IO.StringReader
         Dim Reader As FileIO.TextFieldParser
         Dim Sachkontenfelder() As String
+        Dim CultureSalden As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE")
         ' Starts at 1 because the first line of the balance list is treated as a header. An
         ' empty or header-only file adds nothing, but the sorting below still runs.
         For Posten As Integer = 1 To ListeKonten.Count - 1
@@ -213,18 +214,19 @@ Public Class MesonicImport
                 Saldo.BUCHUNGSDATUMTAG = _faktoren.Wj_Ende
                 Saldo.KONTO = Konto.KONTO
                 Saldo.BEZEICHNUNG = Konto.KURZBEZ
-                ' CDbl uses the current culture, so the dot is swapped for a comma to be read
-                ' as the decimal separator on a German system. "1234.56" becomes 1234.56. A
-                ' value with thousands separators would not convert this way.
-                Saldo.EbSoll = CDbl(Replace(Sachkontenfelder(3), ".", ","))
-                Saldo.EbHaben = CDbl(Replace(Sachkontenfelder(4), ".", ","))
+                ' The dot is swapped for a comma and the value is read with German rules, so
+                ' the comma is the decimal separator independent of the system culture.
+                ' "1234.56" becomes 1234.56. A value with thousands separators would not
+                ' convert this way.
+                Saldo.EbSoll = Convert.ToDouble(Replace(Sachkontenfelder(3), ".", ","), CultureSalden)
+                Saldo.EbHaben = Convert.ToDouble(Replace(Sachkontenfelder(4), ".", ","), CultureSalden)
                 ' Debit minus credit, rounded to cents. EbSoll 100.00 and EbHaben 30.50 give
                 ' 69.50.
                 Saldo.EbSaldo = Math.Round(Saldo.EbSoll - Saldo.EbHaben, 2)
-                Saldo.JvkzSoll = CDbl(Replace(Sachkontenfelder(5), ".", ","))
-                Saldo.JvkZHaben = CDbl(Replace(Sachkontenfelder(6), ".", ","))
-                Saldo.SaldoJahrSoll = CDbl(Replace(Sachkontenfelder(7), ".", ","))
-                Saldo.SaldoJahrHaben = CDbl(Replace(Sachkontenfelder(8), ".", ","))
+                Saldo.JvkzSoll = Convert.ToDouble(Replace(Sachkontenfelder(5), ".", ","), CultureSalden)
+                Saldo.JvkZHaben = Convert.ToDouble(Replace(Sachkontenfelder(6), ".", ","), CultureSalden)
+                Saldo.SaldoJahrSoll = Convert.ToDouble(Replace(Sachkontenfelder(7), ".", ","), CultureSalden)
+                Saldo.SaldoJahrHaben = Convert.ToDouble(Replace(Sachkontenfelder(8), ".", ","), CultureSalden)
                 Saldo.BuKr = "0"
                 Saldo.EndSaldo = Math.Round(Saldo.SaldoJahrSoll - Saldo.SaldoJahrHaben, 2)
                 ' The movement for the year is the closing balance minus the opening balance.
@@ -269,7 +271,7 @@ Public Class MesonicImport
                 ' OK skips this row and continues. Cancel leaves the method at once, so the
                 ' sorting below is skipped for this file.
                 Dim ErgebnisAbfrage As DialogResult
-                ErgebnisAbfrage = MessageBox.Show("Fehler bei Konto: " & Sachkontenfelder(0) & Chr(13) & Chr(10) & ex.Message,
+                ErgebnisAbfrage = MessageBox.Show("Fehler bei Konto: " & If(Sachkontenfelder IsNot Nothing, Sachkontenfelder(0), "") & Chr(13) & Chr(10) & ex.Message,
                                                   "Hinweis Kontenstamm", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                 If (ErgebnisAbfrage = System.Windows.Forms.DialogResult.OK) Then
@@ -460,7 +462,7 @@ Public Class MesonicImport
                 ' OK skips this posting. Cancel stops reading this file, and postings already
                 ' added stay in the list.
                 Dim ErgebnisAbfrage As DialogResult
-                ErgebnisAbfrage = MessageBox.Show("Fehler bei Konto: " & Buchungsfelder(0) & Chr(13) & Chr(10) & ex.Message,
+                ErgebnisAbfrage = MessageBox.Show("Fehler bei Konto: " & If(Buchungsfelder IsNot Nothing, Buchungsfelder(0), "") & Chr(13) & Chr(10) & ex.Message,
                                                   "Hinweis Buchungen", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                 If (ErgebnisAbfrage = System.Windows.Forms.DialogResult.OK) Then
