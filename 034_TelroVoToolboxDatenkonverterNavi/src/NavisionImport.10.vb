@@ -114,7 +114,7 @@ Partial Public Class NavisionImport
             If ListeFelder(7).Contains("'") Then
               _Buchung.BETRAG = Convert.ToString(Convert.ToDouble(Replace(ListeFelder(7), "'", ""), CultureUS))
             Else
-              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(7))
+              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(7), CultureUS)
             End If
             _Buchung.BU_FREIESFELD1 = Replace(ListeFelder(14), Chr(34), "")
             ' The counter account is the same cleaned field that is stored in BU_FREIESFELD1.
@@ -165,7 +165,7 @@ Partial Public Class NavisionImport
             If ListeFelder(8).Contains("'") Then
               _Buchung.BETRAG = Convert.ToString(Convert.ToDouble(Replace(ListeFelder(8), "'", ""), CultureUS))
             Else
-              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(8))
+              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(8), CultureUS)
             End If
             _Buchung.BU_FREIESFELD1 = Replace(ListeFelder(15), Chr(34), "")
             _Buchung.AltGegenkonto = _Buchung.BU_FREIESFELD1
@@ -306,7 +306,7 @@ Partial Public Class NavisionImport
             If ListeFelder(7).Contains("'") Then
               _Buchung.BETRAG = Convert.ToString(Convert.ToDouble(Replace(ListeFelder(7), "'", ""), CultureUS))
             Else
-              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(7))
+              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(7), CultureUS)
             End If
             _Buchung.BU_FREIESFELD1 = Replace(ListeFelder(14), Chr(34), "")
             _Buchung.AltGegenkonto = _Buchung.BU_FREIESFELD1
@@ -353,7 +353,7 @@ Partial Public Class NavisionImport
             If ListeFelder(8).Contains("'") Then
               _Buchung.BETRAG = Convert.ToString(Convert.ToDouble(Replace(ListeFelder(8), "'", ""), CultureUS))
             Else
-              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(8))
+              _Buchung.BETRAG = Convert.ToDouble(ListeFelder(8), CultureUS)
             End If
             _Buchung.BU_FREIESFELD1 = Replace(ListeFelder(15), Chr(34), "")
             _Buchung.AltGegenkonto = _Buchung.BU_FREIESFELD1
