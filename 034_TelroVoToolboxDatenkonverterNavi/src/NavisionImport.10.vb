@@ -59,6 +59,7 @@ Partial Public Class NavisionImport
         Stringreader.Dispose()
         Stringreader = Nothing
       End Try
+      If ListeFelder Is Nothing Then Continue For
       Try
         _Buchung.SATZART = "B"
         _Buchung.MANDANT = faktoren.Mandant_Nummer_Neu
@@ -268,6 +269,7 @@ Partial Public Class NavisionImport
         Stringreader.Dispose()
         Stringreader = Nothing
       End Try
+      If ListeFelder Is Nothing Then Continue For
 
       Try
         _Buchung.MANDANT = faktoren.Mandant_Nummer_Neu

@@ -51,6 +51,7 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
             End Try
 
+            If fields Is Nothing Then Continue For
             Try
                 ' Client and record type are set before the layout switch, so they are filled in
                 ' for every column count.

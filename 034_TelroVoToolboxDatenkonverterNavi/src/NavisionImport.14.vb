@@ -72,6 +72,7 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             End Try
+            If ausgelesenerDatensatz Is Nothing Then Continue For
 
             Try
                 temp_Buchung.SATZART = "B"
@@ -276,6 +277,7 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             End Try
+            If ausgelesenerDatensatz Is Nothing Then Continue For
 
             Try
                 temp_Buchung.SATZART = "B"

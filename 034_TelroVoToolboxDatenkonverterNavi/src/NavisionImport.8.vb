@@ -108,6 +108,7 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             End Try
+            If ArrBuchung Is Nothing Then Continue For
 
 
             Try
