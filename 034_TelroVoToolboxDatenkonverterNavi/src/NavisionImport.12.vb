@@ -220,7 +220,7 @@ Partial Public Class NavisionImport
             Catch ex As Exception
                 ' Any failure while mapping a line lands here. Because the Add calls come last, OK
                 ' skips the line without a partial entry. Cancel ends the import without sorting.
-                Dim MsgDialog1 As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & vbCrLf & fields.Length & vbCrLf & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim MsgDialog1 As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields Is Nothing, "", fields(0)) & vbCrLf & If(fields Is Nothing, 0, fields.Length) & vbCrLf & ex.Message, "Hinweis Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If MsgDialog1 = Windows.Forms.DialogResult.OK Then
                 ElseIf MsgDialog1 = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
@@ -311,7 +311,7 @@ Partial Public Class NavisionImport
                     Case 22
                         ' Lines whose first field is not numeric, such as a header, are skipped
                         ' silently with no dialog.
-                        If IsNumeric(Replace(fields(0), """", "")) Then
+                        If IsNumeric(Replace(Replace(fields(0), """", ""), "KT", "")) Then
                             KreditorenStammKorrektur = Replace(fields(0), """", "")
                             If KreditorenStammKorrektur.Contains("KT") Then
                                 KreditorenStammKorrektur = Replace(KreditorenStammKorrektur, "KT", "")
@@ -393,7 +393,7 @@ Partial Public Class NavisionImport
                 End If
 
             Catch ex As Exception
-                Dim MsgDialog1 As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & vbCrLf & fields.Length & vbCrLf & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Dim MsgDialog1 As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(fields Is Nothing, "", fields(0)) & vbCrLf & If(fields Is Nothing, 0, fields.Length) & vbCrLf & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If MsgDialog1 = Windows.Forms.DialogResult.OK Then
                 ElseIf MsgDialog1 = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
