@@ -93,9 +93,12 @@ Partial Public Class NavisionImport
                         If Not IsNumeric(Replace(SachWork(0), """", "")) Then Continue For
                         Verzweigung = Replace(SachWork(0), """", "")
                         Try
-                            ' Normalises the number text, so "0400" becomes "400". If conversion
-                            ' fails, the quote-stripped text is kept.
-                            Verzweigung = CStr(Convert.ToDouble(Verzweigung))
+                            ' Normalises the part before the dot, so "0400" becomes "400" and the
+                            ' sub-account keeps all its digits. If conversion fails, the
+                            ' quote-stripped text is kept.
+                            Dim Kontoteile = Split(Verzweigung, ".")
+                            Kontoteile(0) = CStr(Convert.ToDouble(Kontoteile(0)))
+                            Verzweigung = Join(Kontoteile, ".")
                         Catch ex As Exception
                             Verzweigung = Verzweigung
                         End Try
@@ -152,6 +155,7 @@ Partial Public Class NavisionImport
                         ElseIf (dgfsfrfr = DialogResult.Cancel) Then
                             Exit Sub
                         End If
+                        Continue For
                 End Select
                 ListeStammSachkonten.Add(SachkontoStamm)
                 ' A sub-account is only added when UnterkontoSachkontoErmitteln set SATZARTUKTO to
@@ -162,6 +166,7 @@ Partial Public Class NavisionImport
 
                 ListeSaldenSachkonten.Add(SaldoSachkonto)
             Catch ex As Exception
+                If SachWork Is Nothing Then Continue For
                 Dim dgfsfrfr As DialogResult = MessageBox.Show(
                     "Fehler bei Konto: " & SachWork(0) & vbNewLine &
                     SachWork.Length & vbNewLine &
@@ -349,6 +354,7 @@ Partial Public Class NavisionImport
                         ListeBuchung.Add(BuchungDebitoren53)
                 End Select
             Catch ex As Exception
+                If BuchungKreditoren Is Nothing Then Continue For
                 Dim dgfsfrfr As DialogResult = MessageBox.Show(
                 "Fehler bei Konto: " & BuchungKreditoren(0) & vbNewLine &
                 BuchungKreditoren.Length & vbNewLine &
