@@ -505,7 +505,7 @@ Partial Public Class NavisionImport
 
                 End If
 
-                temp_Inventarstamm.FibuKonto = Convert.ToUInt64(krUmleitungImport.KonverterKonto(Convert.ToString(KontonummerNew), faktoren.KrWechselAktiv))
+                temp_Inventarstamm.FibuKonto = Convert.ToUInt64(Convert.ToString(krUmleitungImport.KonverterKonto(Convert.ToString(KontonummerNew), faktoren.KrWechselAktiv)).Split("."c)(0))
 
                 Dim test = temp_Inventarstamm.FibuKonto.ToString.Split("."c)
 
@@ -695,7 +695,7 @@ Partial Public Class NavisionImport
                 ' Field 2 must hold an unsigned integer account number. Anything else throws
                 ' into the handler below and ends the import.
                 KontonummerOld = Convert.ToUInt64(ausgelesenerDatensatzNavision(2).Replace(Chr(34), ""))
-                temp_InventarBewegung.KontoNrNeu = Convert.ToUInt64(krUmleitungImport.KonverterKonto(Convert.ToString(KontonummerOld), faktoren.KrWechselAktiv))
+                temp_InventarBewegung.KontoNrNeu = Convert.ToUInt64(Convert.ToString(krUmleitungImport.KonverterKonto(Convert.ToString(KontonummerOld), faktoren.KrWechselAktiv)).Split("."c)(0))
 
 
                 Dim test = temp_InventarBewegung.KontoNrNeu.ToString.Split("."c)

@@ -63,7 +63,7 @@ Partial Public Class NavisionImport
                 quellKonto = Convert.ToUInt64(line(2).Replace(Chr(34), ""))    'alt konto
                 ' The source account is redirected through the account conversion before the
                 ' number is extended.
-                Bewegung.KontoNrNeu = Convert.ToUInt64(krUmleitungImport.KonverterKonto(Convert.ToString(quellKonto), faktoren.KrWechselAktiv)) 'KR korrigieren
+                Bewegung.KontoNrNeu = Convert.ToUInt64(krUmleitungImport.KonverterKonto(Convert.ToString(quellKonto), faktoren.KrWechselAktiv).Split("."c)(0)) 'KR korrigieren
                 Dim einzelkonten As String() = Bewegung.KontoNrNeu.ToString.Split(".")
                 If einzelkonten.Length > 1 Then Bewegung.KontoNrNeu = Convert.ToUInt64(einzelkonten(0))
                 Bewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(Bewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten)
