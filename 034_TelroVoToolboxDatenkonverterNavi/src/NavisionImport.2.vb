@@ -91,7 +91,7 @@ Partial Public Class NavisionImport
                                     ' current file's lines.
                                     l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     DebitorenEinlesen(l_Personenkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -103,7 +103,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     KreditorenEinlesen(l_Personenkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -115,7 +115,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Sachkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     SachkontenEinlesen(l_Sachkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -131,7 +131,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesen(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -143,7 +143,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesen(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -157,7 +157,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesen(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -169,7 +169,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesen(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -183,7 +183,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenSachkontenEinlesen(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -205,7 +205,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     DebitorenEinlesenSwiss(l_Personenkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -217,7 +217,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     KreditorenEinlesenSwiss(l_Personenkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -231,7 +231,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Sachkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     SachkontenEinlesenSwiss(l_Sachkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -245,7 +245,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesenSwiss(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -257,7 +257,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesenSwiss(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -271,7 +271,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesenSwiss(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -283,7 +283,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesenSwiss(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -295,7 +295,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenSachkontenEinlesenSwiss(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -316,7 +316,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     DebitorenEinlesenUSA(l_Personenkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -328,7 +328,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     KreditorenEinlesenUSA(l_Personenkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -340,7 +340,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Sachkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     SachkontenEinlesenUSA(l_Sachkonto)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -352,7 +352,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesenUSA(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -364,7 +364,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesenUSA(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -376,7 +376,7 @@ Partial Public Class NavisionImport
                                 Try
                                     l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                     BuchungenSachkontenEinlesenUSA(l_Buchung)
-                                Catch ex As Exception
+                                Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End Try
                             End If
@@ -397,8 +397,8 @@ Partial Public Class NavisionImport
                             diesDas = Datei.ToString
                             Try
                                 ' afa.txt is taken unfiltered, one entry per line.
-                                l_Anz = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
-                            Catch ex As Exception
+                                l_Anz.AddRange(File.ReadAllLines(diesDas, Encoding.UTF8))
+                            Catch ex As IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Anlag Afa", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If
@@ -413,17 +413,16 @@ Partial Public Class NavisionImport
                             Try
                                 anlage = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
                                 For h = 0 To anlage.Count - 1
-                                    ' Lines are split on ";", and ElementAt(5) needs at least
-                                    ' six fields. A shorter line throws, which lands in the
-                                    ' Catch below. Lines already added stay in l_Anlag and the
-                                    ' rest of the file is skipped. The "AFA" test is
-                                    ' case-sensitive, and any line whose sixth field contains
-                                    ' it is left out.
-                                    If Not Split(anlage(h), ";").ElementAt(5).Contains("AFA") Then
+                                    ' Lines are split on ";". A line with fewer than six
+                                    ' fields, such as a blank line, is left out. The "AFA" test
+                                    ' is case-sensitive, and any line whose sixth field
+                                    ' contains it is left out.
+                                    Dim anlageFelder = Split(anlage(h), ";")
+                                    If anlageFelder.Length > 5 AndAlso Not anlageFelder(5).Contains("AFA") Then
                                         l_Anlag.Add(anlage(h))
                                     End If
                                 Next
-                            Catch ex As Exception
+                            Catch ex As IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Anlag Posten", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If
