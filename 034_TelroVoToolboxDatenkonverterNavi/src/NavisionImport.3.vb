@@ -77,6 +77,9 @@ Partial Public Class NavisionImport
 
             End Try
 
+            If delimStrings Is Nothing Then
+                Continue For
+            End If
             Try
                 Stammdaten.SATZART = "K"
 
@@ -289,6 +292,7 @@ Partial Public Class NavisionImport
                         Else
                             Saldendaten.JvkZHaben = (delimStrings(11) * -1)
                         End If
+                        Saldendaten.JahrBewegung = Math.Round(Saldendaten.JvkzSoll + Saldendaten.JvkZHaben, 2)
 
                     ' Two-field lines carry only the account and one balance, which goes into
                     ' JahrBewegung with quotes removed and its sign unchanged; no name or
