@@ -480,7 +480,7 @@ Partial Public Class NavisionImport
 
             Catch ex As Exception
                 Dim Ergebnis As DialogResult
-                Ergebnis = MessageBox.Show("Fehler bei Konto: " & KundenArray(0) & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
+                Ergebnis = MessageBox.Show("Fehler bei Konto: " & If(KundenArray Is Nothing, ListeKreditoren(i), KundenArray(0)) & vbNewLine & ex.Message, "Hinweis Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If Ergebnis = Windows.Forms.DialogResult.OK Then
                 ElseIf Ergebnis = Windows.Forms.DialogResult.Cancel Then
                     Exit Sub
