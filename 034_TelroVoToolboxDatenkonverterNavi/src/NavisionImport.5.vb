@@ -68,6 +68,9 @@ Partial Public Class NavisionImport
                 ' Lines with an empty or starred name, or with total or heading markers in
                 ' fields 2 to 4, are skipped. A line with fewer than five fields throws here
                 ' and is reported by the handler at the end of the loop.
+                If sachkontenspalten Is Nothing Then
+                    Continue For
+                End If
                 If sachkontenspalten(1) = "" Then
                     Continue For
                 End If
@@ -107,11 +110,13 @@ Partial Public Class NavisionImport
                 ' column positions for name, account type and amounts.
                 Select Case sachkontenspalten.Length
                     Case 14
-                        ' The number goes through Double so leading zeros drop out: "0480"
+                        ' The part before the dot goes through Double so leading zeros drop out: "0480"
                         ' becomes "480". Text that does not parse is kept as it is.
                         Kontonr = Replace(sachkontenspalten(0), Chr(34), "")
                         Try
-                            Kontonr = CStr(Convert.ToDouble(Kontonr))
+                            Dim Kontoteile = Split(Kontonr, ".")
+                            Kontoteile(0) = CStr(Convert.ToDouble(Kontoteile(0)))
+                            Kontonr = Join(Kontoteile, ".")
                         Catch ex As Exception
                             Kontonr = Kontonr
                         End Try
@@ -151,7 +156,9 @@ Partial Public Class NavisionImport
                         If IsNumeric(Replace(sachkontenspalten(0), Chr(34), "")) Then
                             Kontonr = Replace(sachkontenspalten(0), Chr(34), "")
                             Try
-                                Kontonr = CStr(Convert.ToDouble(Kontonr))
+                                Dim Kontoteile = Split(Kontonr, ".")
+                                Kontoteile(0) = CStr(Convert.ToDouble(Kontoteile(0)))
+                                Kontonr = Join(Kontoteile, ".")
                             Catch ex As Exception
                                 Kontonr = Kontonr
                             End Try
@@ -205,7 +212,9 @@ Partial Public Class NavisionImport
                     Case 10
                         Kontonr = Replace(sachkontenspalten(0), Chr(34), "")
                         Try
-                            Kontonr = CStr(Convert.ToDouble(Kontonr))
+                            Dim Kontoteile = Split(Kontonr, ".")
+                            Kontoteile(0) = CStr(Convert.ToDouble(Kontoteile(0)))
+                            Kontonr = Join(Kontoteile, ".")
                         Catch ex As Exception
                             Kontonr = Kontonr
                         End Try
@@ -254,7 +263,9 @@ Partial Public Class NavisionImport
                         End If
                         Kontonr = Replace(Kontonr, Chr(34), "")
                         Try
-                            Kontonr = CStr(Convert.ToDouble(Kontonr))
+                            Dim Kontoteile = Split(Kontonr, ".")
+                            Kontoteile(0) = CStr(Convert.ToDouble(Kontoteile(0)))
+                            Kontonr = Join(Kontoteile, ".")
                         Catch ex As Exception
                             Kontonr = Kontonr
                         End Try
@@ -297,7 +308,9 @@ Partial Public Class NavisionImport
                         If IsNumeric(Replace(sachkontenspalten(0), Chr(34), "")) Then
                             Kontonr = Replace(sachkontenspalten(0), Chr(34), "")
                             Try
-                                Kontonr = CStr(Convert.ToDouble(Kontonr))
+                                Dim Kontoteile = Split(Kontonr, ".")
+                                Kontoteile(0) = CStr(Convert.ToDouble(Kontoteile(0)))
+                                Kontonr = Join(Kontoteile, ".")
                             Catch ex As Exception
                                 Kontonr = Kontonr
                             End Try
@@ -344,6 +357,7 @@ Partial Public Class NavisionImport
                         ' does not run.
                         Dim Ergebnis As DialogResult = MessageBox.Show("Fehler bei Konto: " & sachkontenspalten(0) & Chr(13) & Chr(10) & "Datensatzlänge der Sachkonten falsch: " & CStr(sachkontenspalten.Length), "Hinweis Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                         If Ergebnis = DialogResult.OK Then
+                            Continue For
                         Else
                             If Ergebnis = DialogResult.Cancel Then
                                 Exit Sub
