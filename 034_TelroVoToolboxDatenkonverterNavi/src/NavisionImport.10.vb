@@ -48,6 +48,8 @@ Partial Public Class NavisionImport
         Stringreader.Dispose()
         Stringreader = Nothing
       Catch ex As Exception
+        If fieldParser IsNot Nothing Then fieldParser.Dispose()
+        If Stringreader IsNot Nothing Then Stringreader.Dispose()
         Stringreader = New StringReader(ListeBuchungenDebitoren(i))
         fieldParser = New FileIO.TextFieldParser(Stringreader)
         fieldParser.Delimiters = New String() {";"}
@@ -182,10 +184,11 @@ Partial Public Class NavisionImport
             End If
             _Buchung.BELEGDATUM = ListeFelder(19)
           Case Else
-            ' OK continues past the Select with this line. Cancel ends the whole loop and keeps
-            ' the bookings already added.
+            ' OK goes on with the next line. Cancel ends the whole loop and keeps the bookings
+            ' already added.
             Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & ListeFelder(0) & vbNewLine & "Datensatzlänge: " & ListeFelder.Length, "Hinweis Buchungen Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
             If result = DialogResult.OK Then
+              Continue For
 
             ElseIf result = DialogResult.Cancel Then
               Exit For
@@ -258,6 +261,8 @@ Partial Public Class NavisionImport
         Stringreader.Dispose()
         Stringreader = Nothing
       Catch ex As Exception
+        If fieldParser IsNot Nothing Then fieldParser.Dispose()
+        If Stringreader IsNot Nothing Then Stringreader.Dispose()
         Stringreader = New StringReader(ListeBuchungenKreditoren(i))
         fieldParser = New FileIO.TextFieldParser(Stringreader)
         fieldParser.Delimiters = New String() {";"}
@@ -373,6 +378,7 @@ Partial Public Class NavisionImport
           Case Else
             Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & ListeFelder(0) & vbNewLine & "Datensatzlänge: " & ListeFelder.Length, "Hinweis Buchungen Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
             If result = DialogResult.OK Then
+              Continue For
 
             ElseIf result = DialogResult.Cancel Then
               Exit For

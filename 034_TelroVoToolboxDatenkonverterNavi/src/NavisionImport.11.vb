@@ -39,6 +39,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New IO.StringReader(ListeBuchungenSach.Item(buchung_index))
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -343,11 +345,11 @@ Partial Public Class NavisionImport
                         buchung.Herkunftskz = Replace(fields(19), Chr(34), "")
 
                     Case Else
-                        ' A line with an unknown column count is shown to the user. OK goes on.
-                        ' Cancel ends the whole import at this line.
+                        ' A line with an unknown column count is shown to the user. OK goes on
+                        ' with the next line. Cancel ends the whole import at this line.
                         Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & fields(0) & vbCrLf & "Datensatzlänge: " & fields.Length, "Hinweis Buchungen Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                         If result = DialogResult.OK Then
-                            'nix
+                            Continue For
                         ElseIf result = DialogResult.Cancel Then
                             Exit Sub
                         End If

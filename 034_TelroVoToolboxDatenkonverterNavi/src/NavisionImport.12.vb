@@ -53,6 +53,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(ListeDebitoren.Item(p))
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -289,6 +291,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(ListeKreditoren.Item(p))
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}

@@ -57,6 +57,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(ListeSachkonten(i))
                 fieldParser = New TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -233,6 +235,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(ListeBuchungenDebitoren(i))
                 fieldParser = New TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}

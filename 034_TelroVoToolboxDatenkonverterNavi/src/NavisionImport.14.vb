@@ -57,6 +57,8 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
 
                 Stringreader = New StringReader(ListeBuchungenKreditoren(i))
                 fieldParser = New TextFieldParser(Stringreader)
@@ -159,6 +161,7 @@ Partial Public Class NavisionImport
                                                     "Hinweis Buchungen Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                             Case DialogResult.OK
+                                Continue For
                             Case DialogResult.Cancel
                                 Exit For
 
@@ -262,6 +265,8 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
 
                 Stringreader = New StringReader(ListeBuchungenSach(i))
                 fieldParser = New TextFieldParser(Stringreader)
@@ -382,6 +387,7 @@ Partial Public Class NavisionImport
                                                     "Hinweis Buchungen Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                             Case DialogResult.OK
+                                Continue For
                             Case DialogResult.Cancel
                                 Exit For
 

@@ -53,6 +53,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If Me.fieldParser IsNot Nothing Then Me.fieldParser.Dispose()
+                If Me.Stringreader IsNot Nothing Then Me.Stringreader.Dispose()
                 Me.Stringreader = New StringReader(ListeSachkonten(i))
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}

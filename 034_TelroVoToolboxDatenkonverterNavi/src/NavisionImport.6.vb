@@ -45,6 +45,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch e As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New IO.StringReader(ListeBuchungenDebitoren.Item(i1))
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -323,6 +325,7 @@ Partial Public Class NavisionImport
                     Case Else
                         Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & Spalte(0) & vbCrLf & "Datensatzlänge: " & Spalte.Length, "Hinweis Buchungen Debitoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                         If result = DialogResult.OK Then
+                            Continue For
                         ElseIf result = DialogResult.Cancel Then
                             Exit Sub
                         End If

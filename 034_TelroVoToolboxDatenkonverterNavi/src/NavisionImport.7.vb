@@ -44,6 +44,8 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(ListeBuchungenKreditoren(i))
                 fieldParser = New TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -264,13 +266,14 @@ Partial Public Class NavisionImport
                         buchung.BELEGDATUM = datenliste(12)
 
                     Case Else
-                        ' OK continues with the current line, Cancel ends the whole import.
+                        ' OK goes on with the next line, Cancel ends the whole import.
                         ' Bookings already added stay in ListeBuchung.
                         Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & datenliste(0) & vbCrLf &
                         "Datensatzlänge: " & datenliste.Length, "Hinweis Buchungen Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                         If result = DialogResult.Cancel Then
                             Exit Sub
                         End If
+                        Continue For
 
                 End Select
 

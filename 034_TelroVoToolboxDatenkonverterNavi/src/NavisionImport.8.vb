@@ -90,6 +90,8 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
 
                 ' Second attempt for the same line, with HasFieldsEnclosedInQuotes off. An
                 ' exception here is not inside the outer Try of the loop, so it leaves this
@@ -862,11 +864,12 @@ Partial Public Class NavisionImport
                             End If
                         End If
 
-                    ' The field count matches no layout. OK carries on with the statements after
-                    ' the Select for this line. Cancel ends the whole import, and bookings already
-                    ' added to ListeBuchung stay there.
+                    ' The field count matches no layout. OK goes on with the next line. Cancel
+                    ' ends the whole import, and bookings already added to ListeBuchung stay
+                    ' there.
                     Case Else
                         If (MessageBox.Show("Fehler bei Konto: " & ArrBuchung(0) & vbCrLf & "Datensatzlänge: " & ArrBuchung.Length, "Hinweis Buchungen Sachkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error) = vbOK) Then
+                            Continue For
                         Else
                             Exit Sub
                         End If

@@ -59,6 +59,8 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(filereader)
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -179,6 +181,8 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(filereader)
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
@@ -302,6 +306,8 @@ Partial Public Class NavisionImport
                 Stringreader = Nothing
 
             Catch ex As Exception
+                If fieldParser IsNot Nothing Then fieldParser.Dispose()
+                If Stringreader IsNot Nothing Then Stringreader.Dispose()
                 Stringreader = New StringReader(filereader)
                 fieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(Stringreader)
                 fieldParser.Delimiters = New String() {";"}
