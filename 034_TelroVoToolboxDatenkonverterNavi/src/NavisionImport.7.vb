@@ -305,7 +305,7 @@ Partial Public Class NavisionImport
             Catch ex As Exception
                 ' Parse, date and conversion errors from this line land here. OK moves on to the
                 ' next line, and Cancel stops the import while keeping bookings already added.
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & datenliste(0) & vbCrLf &
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(datenliste IsNot Nothing AndAlso datenliste.Length > 0, datenliste(0), "") & vbCrLf &
                 ex.Message, "Hinweis Buchungen Kreditoren", MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
                 If result = DialogResult.Cancel Then
                     Exit Sub
