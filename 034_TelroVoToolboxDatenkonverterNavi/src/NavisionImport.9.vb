@@ -72,6 +72,7 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             End Try
+            If FelderDebitoren Is Nothing Then Continue For
 
             Try
                 Debitorsatz.SATZART = "K"
@@ -194,6 +195,7 @@ Partial Public Class NavisionImport
                 Stringreader.Dispose()
                 Stringreader = Nothing
             End Try
+            If FelderKreditoren Is Nothing Then Continue For
 
             Try
 
@@ -325,6 +327,10 @@ Partial Public Class NavisionImport
                 ' Field 1 must be non-empty and free of "*". Totals, headings and GuV rows are
                 ' recognised by fields 2 and 3. A line with fewer than four fields throws here and
                 ' is reported by the outer Catch.
+                If FelderSachkonto Is Nothing Then
+                    Continue For
+                End If
+
                 If Not FelderSachkonto(1) = "" Then
                     'nothing happens
                 Else
@@ -378,8 +384,11 @@ Partial Public Class NavisionImport
                             Try
                                 ' Normalises the number through Double, so "0400" becomes "400".
                                 ' This uses the current culture. If the conversion throws, the
-                                ' quote-stripped text is kept as it is.
-                                SkKonto = CStr(Convert.ToDouble(SkKonto))
+                                ' quote-stripped text is kept as it is. Dotted numbers are kept
+                                ' as they are, so the sub-account keeps all its digits.
+                                If Not SkKonto.Contains(".") Then
+                                    SkKonto = CStr(Convert.ToDouble(SkKonto))
+                                End If
                             Catch exc As Exception
                                 SkKonto = SkKonto
                             End Try
@@ -412,12 +421,11 @@ Partial Public Class NavisionImport
 
                             ' Amounts with apostrophe thousands separators, such as "1'234.50",
                             ' are parsed with en-US after removing the apostrophes, giving 1234.5.
-                            ' Amounts without an apostrophe go through CDbl, which uses the
-                            ' current culture instead.
+                            ' Amounts without an apostrophe are parsed with en-US as they are.
                             If FelderSachkonto(6).Contains("'") Then
                                 SaldoSachkonto.JahrBewegung = Convert.ToString(Convert.ToDouble(Replace(FelderSachkonto(6), "'", ""), CultureUS))
                             Else
-                                SaldoSachkonto.JahrBewegung = CDbl(FelderSachkonto(6))
+                                SaldoSachkonto.JahrBewegung = Convert.ToDouble(FelderSachkonto(6), CultureUS)
                             End If
 
                             ' A zero year movement skips the whole account. No master record,
@@ -434,7 +442,7 @@ Partial Public Class NavisionImport
                         Dim ausgabe As Windows.Forms.DialogResult = MessageBox.Show("Fehler bei Konto: " & FelderSachkonto(0) & vbNewLine & "Datensatzlänge: " & FelderSachkonto.Length, "Hinweis Sachkonten", System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Error)
 
                         If ausgabe = Windows.Forms.DialogResult.OK Then
-                            'nothing happens
+                            Continue For
                         ElseIf ausgabe = Windows.Forms.DialogResult.Cancel Then
                             Exit Sub
                         End If
