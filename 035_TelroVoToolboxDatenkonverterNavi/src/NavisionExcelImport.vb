@@ -59,6 +59,13 @@ Public Class NavisionExcelImport
         DtlSaldenlisteSach.Rows.Clear()
         DtlSaldenlisteDebitoren.Rows.Clear()
         DtlSaldenlisteKreditoren.Rows.Clear()
+        ListeStammDebitoren.Clear()
+        ListeStammKreditoren.Clear()
+        ListeStammSachkonten.Clear()
+        ListeStammUnterkonten.Clear()
+        ListeAddison.Clear()
+        ListeSusaSachkonten.Clear()
+        ListeSusaPersonen.Clear()
 
         ' Every .csv file below PathImport, subfolders included, is examined. Its type comes from
         ' the file name alone, and files matching no pattern are ignored.
@@ -509,6 +516,10 @@ Public Class NavisionExcelImport
                 ' text in ARRAY umwandeln
                 SplitArray = Split(ListeSaldenSachkonten.Item(index), ";", ,
                             CompareMethod.Binary)
+
+                If SplitArray.Length <> 20 AndAlso SplitArray.Length <> 19 AndAlso SplitArray.Length <> 12 Then
+                    Continue For
+                End If
 
                 ' The three ledger balance layouts are told apart only by their field count (20,
                 ' 19 or 12). A semicolon inside a quoted text field raises the count, and the row
@@ -1063,7 +1074,7 @@ Public Class NavisionExcelImport
 
                     ' Salden Debitoren Export erzeugen
                     DtlSaldenlisteDebitoren.Rows.Add(buchSatz.SATZART, buchSatz.MANDANT, buchSatz.BUCHUNGSDATUMTAG, konto,
-                        buchSatz.KONTO, sachKto.KURZBEZ, soll, sollSaldo, habenSaldo,
+                        buchSatz.KONTO, sachKto.KURZBEZ, soll, saldo1Wert, haben, sollSaldo, habenSaldo,
                         saldo, buchSatz.GEGENKONTO, svKonto, buchSatz.BELEGNR, buchSatz.BUCHUNGSTEXT)
 
                 End If
@@ -1307,7 +1318,7 @@ Public Class NavisionExcelImport
 
                     ' Salden Kreditoren Export erzeugen
                     DtlSaldenlisteKreditoren.Rows.Add(buchSatz.SATZART, buchSatz.MANDANT, buchSatz.BUCHUNGSDATUMTAG, konto,
-                        buchSatz.KONTO, sachKto.KURZBEZ, soll, sollSaldo, habenSaldo,
+                        buchSatz.KONTO, sachKto.KURZBEZ, soll, saldo1Wert, haben, sollSaldo, habenSaldo,
                         saldo, buchSatz.GEGENKONTO, svKonto, buchSatz.BELEGNR, buchSatz.BUCHUNGSTEXT)
 
                 End If
@@ -1462,20 +1473,20 @@ Public Class NavisionExcelImport
             Microsoft.VisualBasic.FileIO.FileSystem.CreateDirectory(zielPfad)
         End If
 
-        ' A list is written only when it holds more than one line. A list with a single entry
+        ' A list is written only when it holds at least one line. An empty list
         ' gives no file, and a file of that name from an earlier run is then left untouched.
-        If ListeAddison.Count > 1 Then
+        If ListeAddison.Count > 0 Then
             ' WriteAllLines replaces an existing file of the same name. Code page 1252 is the
             ' Windows Western European code page, so characters outside it cannot be represented
             ' in the output.
             IO.File.WriteAllLines(IO.Path.Combine(zielPfad, dataName_Addisonimport), ListeAddison.ToArray(), Encoding.GetEncoding(1252))
         End If
 
-        If ListeSusaSachkonten.Count > 1 Then
+        If ListeSusaSachkonten.Count > 0 Then
             IO.File.WriteAllLines(IO.Path.Combine(zielPfad, dataName_SusaSachkonten), ListeSusaSachkonten.ToArray(), Encoding.GetEncoding(1252))
         End If
 
-        If ListeSusaPersonen.Count > 1 Then
+        If ListeSusaPersonen.Count > 0 Then
             IO.File.WriteAllLines(IO.Path.Combine(zielPfad, dataName_SusaPersonen), ListeSusaPersonen.ToArray(), Encoding.GetEncoding(1252))
         End If
 
