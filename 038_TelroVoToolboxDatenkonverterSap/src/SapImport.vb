@@ -288,7 +288,7 @@ Public Class SapImport
 
             Catch ex As Exception
 
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & itemRowSplitted(2) & vbCrLf & ex.Message, "Hinweis Kreditoren",
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(itemRowSplitted.Length > 2, itemRowSplitted(2), "") & vbCrLf & ex.Message, "Hinweis Kreditoren",
                                                    MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                 If result = DialogResult.OK Then
@@ -371,7 +371,7 @@ Public Class SapImport
 
             Catch ex As Exception
 
-                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & itemRowSplitted(1) & vbCrLf & ex.Message, "Hinweis Sachkonten",
+                Dim result As DialogResult = MessageBox.Show("Fehler bei Konto: " & If(itemRowSplitted.Length > 1, itemRowSplitted(1), "") & vbCrLf & ex.Message, "Hinweis Sachkonten",
                                                    MessageBoxButtons.OKCancel, MessageBoxIcon.Error)
 
                 If result = DialogResult.OK Then
