@@ -27,8 +27,8 @@ Partial Public Class AdexportAuslesen
             mdt = mgr.Item(CInt(MandantenNummer))
             If IsNothing(mdt) = False Then
                 If IsNothing(mdt.GetFibuProject) = False Then
-                    ' Any exception ends the whole list. It is swallowed, and the lines already
-                    ' added remain.
+                    ' Any exception ends the whole list with a message naming the account last
+                    ' assigned to KONTO. The lines already added remain.
                     Try
                         ' This header has 40 fields: 7 totals, 14 debit and credit pairs, and 5
                         ' free fields. The row built below has the same 40 fields in the same
@@ -127,7 +127,7 @@ Partial Public Class AdexportAuslesen
 Abfrage:                    fibukonto = stapel.GetNext
                         End While
                     Catch ex As Exception
-
+                        MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & CStr(mandantendaten.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                 End If
             End If
@@ -165,12 +165,12 @@ Abfrage:                    fibukonto = stapel.GetNext
                     objAFWJ = objAFP.SearchFibuWJ(Month(wertedlm(0)), Year(wertedlm(0)))
                     stapel = objAFWJ.m_Sachkonten
                     fibukonto = stapel.GetFirst
-                    ' From here to the end of the method, any runtime error is passed over and
-                    ' execution continues with the next statement.
-                    On Error Resume Next
+                    ' From here to the end of the method, any runtime error ends the list with a
+                    ' message naming the account. The lines already added remain.
+                    On Error GoTo Fehler
                     ' The header is written only when the first account exists and has a non-empty
                     ' number. An account list with no accounts leaves the list empty.
-                    If CBool(IsNothing(fibukonto) = False And CBool(Len(fibukonto.m_KontoNr))) Then
+                    If CBool(IsNothing(fibukonto) = False AndAlso CBool(Len(fibukonto.m_KontoNr))) Then
                         ' This header has 37 fields. The rows written by KontenblattNormal and
                         ' Kost1Verteilung must give the same fields in this order.
                         ListeKontenblattSachkonten.Add("Mandant" + Dlm + "Konto" + Dlm + "BK" + Dlm + "B-SL" + Dlm + "Belegdatum" + Dlm + "BelegNr.1" + Dlm + "SSL" + Dlm + "Ggkto" + Dlm + "Betrag" + Dlm + "Buchungstext" + Dlm + "Kost1" + Dlm + "Kost2" + Dlm + "Menge" + Dlm + "BelegNr.2" + Dlm + "BuchungsMonat" + Dlm + "Angelegt am" + Dlm + "Angelegt von" + Dlm + "Geändert am" + Dlm + "Geändert von" + Dlm + "13bFallArt" + Dlm + "BuchJahr" + Dlm + "BuchMonat" + Dlm + "Journalseite" + Dlm + "KostLeistDat" + Dlm + "Waehrung" + Dlm + "W-Kuerzel" + Dlm + "Kurs" + Dlm + "TransaktBetrag" + Dlm + "VerstZeitRaum" + Dlm + "Leistungsdatum" + Dlm + "Beleglink" + Dlm + "FF1" + Dlm + "FF2" + Dlm + "FF3" + Dlm + "FF4" + Dlm + "FF5" + Dlm + "BuchID")
@@ -230,6 +230,9 @@ Abfrage:                fibukonto = stapel.GetNext
                 End If
             End If
         End If
+        Exit Sub
+Fehler:
+        MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & If(fibukonto Is Nothing, "", CStr(fibukonto.m_KontoNr)), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 #End Region
 
@@ -264,11 +267,11 @@ Abfrage:                fibukonto = stapel.GetNext
                     objAFWJ = objAFP.SearchFibuWJ(Month(wertedlm(0)), Year(wertedlm(0)))
                     stapel = objAFWJ.m_Debitorkonten
                     fibukonto = stapel.GetFirst
-                    On Error Resume Next
+                    On Error GoTo Fehler
                     ' The header is written only when the first account exists and has a non-empty
                     ' number. The 37 fields must match the rows written by
                     ' KontenblattNormalDebitoren.
-                    If CBool(IsNothing(fibukonto) = False And CBool(Len(fibukonto.m_KontoNr))) Then
+                    If CBool(IsNothing(fibukonto) = False AndAlso CBool(Len(fibukonto.m_KontoNr))) Then
                         ListeKontenblattDebitoren.Add("Mandant" + Dlm + "Konto" + Dlm + "BK" + Dlm + "B-SL" + Dlm + "Belegdatum" + Dlm + "BelegNr.1" + Dlm + "SSL" + Dlm + "Ggkto" + Dlm + "Betrag" + Dlm + "Buchungstext" + Dlm + "Kost1" + Dlm + "Kost2" + Dlm + "Menge" + Dlm + "BelegNr.2" + Dlm + "BuchungsMonat" + Dlm + "Angelegt am" + Dlm + "Angelegt von" + Dlm + "Geändert am" + Dlm + "Geändert von" + Dlm + "13bFallArt" + Dlm + "BuchJahr" + Dlm + "BuchMonat" + Dlm + "Journalseite" + Dlm + "KostLeistDat" + Dlm + "Waehrung" + Dlm + "W-Kuerzel" + Dlm + "Kurs" + Dlm + "TransaktBetrag" + Dlm + "VerstZeitRaum" + Dlm + "Leistungsdatum" + Dlm + "Beleglink" + Dlm + "FF1" + Dlm + "FF2" + Dlm + "FF3" + Dlm + "FF4" + Dlm + "FF5" + Dlm + "BuchID")
                     End If
                     While IsNothing(fibukonto) <> True
@@ -301,6 +304,9 @@ Abfrage:                fibukonto = stapel.GetNext
                 End If
             End If
         End If
+        Exit Sub
+Fehler:
+        MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & If(fibukonto Is Nothing, "", CStr(fibukonto.m_KontoNr)), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 #End Region
 End Class

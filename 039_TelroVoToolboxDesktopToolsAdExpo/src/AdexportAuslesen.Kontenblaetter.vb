@@ -35,8 +35,8 @@ Partial Public Class AdexportAuslesen
                     objAFWJ = objAFP.SearchFibuWJ(Month(wertedlm(0)), Year(wertedlm(0)))
                     stapel = objAFWJ.m_Kreditorkonten
                     fibukonto = stapel.GetFirst
-                    On Error Resume Next
-                    If CBool(IsNothing(fibukonto) = False And CBool(Len(fibukonto.m_KontoNr))) Then
+                    On Error GoTo Fehler
+                    If CBool(IsNothing(fibukonto) = False AndAlso CBool(Len(fibukonto.m_KontoNr))) Then
                         ListeKontenblattKreditoren.Add("Mandant" + Dlm + "Konto" + Dlm + "BK" + Dlm + "B-SL" + Dlm + "Belegdatum" + Dlm + "BelegNr.1" + Dlm + "SSL" + Dlm + "Ggkto" + Dlm + "Betrag" + Dlm + "Buchungstext" + Dlm + "Kost1" + Dlm + "Kost2" + Dlm + "Menge" + Dlm + "BelegNr.2" + Dlm + "BuchungsMonat" + Dlm + "Angelegt am" + Dlm + "Angelegt von" + Dlm + "Geändert am" + Dlm + "Geändert von" + Dlm + "13bFallArt" + Dlm + "BuchJahr" + Dlm + "BuchMonat" + Dlm + "Journalseite" + Dlm + "KostLeistDat" + Dlm + "Waehrung" + Dlm + "W-Kuerzel" + Dlm + "Kurs" + Dlm + "TransaktBetrag" + Dlm + "VerstZeitRaum" + Dlm + "Leistungsdatum" + Dlm + "Beleglink" + Dlm + "FF1" + Dlm + "FF2" + Dlm + "FF3" + Dlm + "FF4" + Dlm + "FF5" + Dlm + "BuchID")
                     End If
                     While IsNothing(fibukonto) <> True
@@ -65,6 +65,9 @@ Abfrage:                fibukonto = stapel.GetNext
                 End If
             End If
         End If
+        Exit Sub
+Fehler:
+        MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & If(fibukonto Is Nothing, "", CStr(fibukonto.m_KontoNr)), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 #End Region
 
