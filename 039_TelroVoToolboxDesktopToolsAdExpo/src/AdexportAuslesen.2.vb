@@ -3,7 +3,7 @@ Partial Public Class AdexportAuslesen
     ''' <summary>
     ''' Clears the list, then adds a header and one row per sub-account. Nothing at all is added
     ''' when MandantenNummer is not above zero or the client or its project is missing. Any
-    ''' exception ends the read silently and keeps the rows added so far.
+    ''' exception ends the read with a message and keeps the rows added so far.
     ''' </summary>
     Public Sub StammdatenUnterkonten(statusBar As Parameter.StatusBarValues)
         Dim Sachkonten As New Parameter.Sachkonten
@@ -100,6 +100,7 @@ naechstesKonto:
                             objRwFibuKonto = objRwSachkonten.GetNext
                         End While
                     Catch ex As Exception
+                        MessageBox.Show("Fehler bei Konto: " & CStr(Sachkonten.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
 
                 End If
