@@ -41,6 +41,8 @@ Partial Public Class AdexportAuslesen
 
 					Do While Not IsNothing(_fibukonto)
 
+						Try
+
 						If SkipStammdaten Then
 
 							Dim DtlSkipRows As DataTable = Me.ParameterUsed.DtlSkipDebitoren
@@ -197,6 +199,12 @@ Partial Public Class AdexportAuslesen
 						DebitorenDaten.KONTIERHILFE = _fibukonto.m_pPersonenKontoData.m_Kontierungshilfe
 
 						ListeDebitoren.Add(MandantenNummer & Dlm & DebitorenDaten.KONTO & Dlm & DebitorenDaten.KURZBEZ & Dlm & DebitorenDaten.BEZEICHNUNG & Dlm & DebitorenDaten.BEZEICHNUNG2 & Dlm & DebitorenDaten.BEZEICHNUNG3 & Dlm & DebitorenDaten.STRASSE & Dlm & DebitorenDaten.PLZ & Dlm & DebitorenDaten.ORT & Dlm & DebitorenDaten.LAND & Dlm & DebitorenDaten.ANSPRECHPARTNER & Dlm & DebitorenDaten.ANREDE & Dlm & DebitorenDaten.BRIEFANREDE & Dlm & DebitorenDaten.GRUSSFORMEL & Dlm & DebitorenDaten.PLZPOSTFACH & Dlm & DebitorenDaten.POSTFACH & Dlm & DebitorenDaten.PLZ_GROSS & Dlm & DebitorenDaten.BRANCHE & Dlm & DebitorenDaten.TELEFON1 & Dlm & DebitorenDaten.TELEFON2 & Dlm & DebitorenDaten.MOBIL & Dlm & DebitorenDaten.TELEFAX & Dlm & DebitorenDaten.DFUE & Dlm & DebitorenDaten.EMAIL & Dlm & DebitorenDaten.WEBADRESSE & Dlm & DebitorenDaten.USTID & Dlm & DebitorenDaten.BANKNAME1 & Dlm & DebitorenDaten.IBAN1 & Dlm & DebitorenDaten.SWIFT1 & Dlm & DebitorenDaten.BANKNAME2 & Dlm & DebitorenDaten.IBAN2 & Dlm & DebitorenDaten.SWIFT2 & Dlm & DebitorenDaten.BANKNAME3 & Dlm & DebitorenDaten.IBAN3 & Dlm & DebitorenDaten.SWIFT3 & Dlm & DebitorenDaten.BANKNAME4 & Dlm & DebitorenDaten.IBAN4 & Dlm & DebitorenDaten.SWIFT4 & Dlm & DebitorenDaten.BANKNAME5 & Dlm & DebitorenDaten.IBAN5 & Dlm & DebitorenDaten.SWIFT5 & Dlm & DebitorenDaten.BANKNAME6 & Dlm & DebitorenDaten.IBAN6 & Dlm & DebitorenDaten.SWIFT6 & Dlm & DebitorenDaten.VERDICHTKONTO & Dlm & DebitorenDaten.KONTIERHILFE & Dlm & DebitorenDaten.STEUERSL & Dlm & DebitorenDaten.BUCHUNGSTEXT & Dlm & DebitorenDaten.STEUERNUMMER & Dlm & DebitorenDaten.ZAHLUNGSART & Dlm & DebitorenDaten.MAHNKONTO & Dlm & DebitorenDaten.MISCHKONTO & Dlm & DebitorenDaten.DIVERSES & Dlm & DebitorenDaten.SPRACHSCHLUESSEL & Dlm & DebitorenDaten.KUNDENNUMMER & Dlm & DebitorenDaten.KREDITLIMIT & Dlm & DebitorenDaten.VERSICHERUNGSNR & Dlm & DebitorenDaten.VERSICHERUNG & Dlm & DebitorenDaten.KREDITLIMITVERSICHERT & Dlm & DebitorenDaten.SORTSL1 & Dlm & DebitorenDaten.SORTSL2 & Dlm & DebitorenDaten.SORTSL3 & Dlm & DebitorenDaten.KOST1EiNGABE & Dlm & DebitorenDaten.KOST2EINGABE & Dlm & DebitorenDaten.VERBANDSNR & Dlm & DebitorenDaten.VERBAND & Dlm & DebitorenDaten.MITGLIEDSNR & Dlm & DebitorenDaten.GESPERRT & Dlm & DebitorenDaten.HINWEIS & Dlm & DebitorenDaten.FREIESFELD1 & Dlm & DebitorenDaten.FREIESFELD2 & Dlm & DebitorenDaten.FREIESFELD3 & Dlm & DebitorenDaten.FREIESFELD4 & Dlm & DebitorenDaten.FREIESFELD5)
+
+						Catch ex As Exception
+
+							MessageBox.Show("Fehler bei Konto: Mandant: " & MandantenNummer & " - " & DebitorenDaten.KONTO, "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
+
+						End Try
 
 						_fibukonto = Debitorkonten.GetNext
 

@@ -132,6 +132,7 @@ Partial Public Class AdexportAuslesen
 
                     ' The loop ends when GetNext returns Nothing after the last account.
                     While Not IsNothing(objScan)
+                        Try
                         ' ParameterUsed is read only when skipping is switched on.
                         If SkipStammdaten = True Then
                             Dim devtlt As DataTable
@@ -164,7 +165,7 @@ Partial Public Class AdexportAuslesen
                             Try
                                 ' Only the Name2 and Name3 reads are guarded; if GetGP fails here,
                                 ' the placeholder "AutoAnlage-Exporter" is written, while a
-                                ' failure in a later GetGP read goes to the outer Catch.
+                                ' failure in a later GetGP read goes to the account's Catch.
                                 DtlKreditoren.BEZEICHNUNG2 = Replace("""" & objScan.GetGP.m_Name2 & """", ";", ReplaceCharKurzBez)
                             Catch ex As Exception
                                 DtlKreditoren.BEZEICHNUNG2 = "AutoAnlage-Exporter"
@@ -393,13 +394,19 @@ Partial Public Class AdexportAuslesen
                                 & DtlKreditoren.FREIESFELD3 & Dlm _
                                 & DtlKreditoren.FREIESFELD4 & Dlm _
                                 & DtlKreditoren.FREIESFELD5)
+                        Catch ex As Exception
+                            ' A failing account is reported and left out; the loop goes on with
+                            ' the next one.
+                            MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & CStr(DtlKreditoren.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        End Try
 laberlabersk:
                         objScan = objKtoStamm.GetNext
                     End While
 
                 Catch ex As Exception
-                    ' A single failure ends the whole loop; rows already added stay in
-                    ' ListeKreditoren, and the message names the account last assigned to KONTO.
+                    ' A failure outside a single account's read ends the whole loop; rows already
+                    ' added stay in ListeKreditoren, and the message names the account last
+                    ' assigned to KONTO.
                     MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & CStr(DtlKreditoren.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
 
