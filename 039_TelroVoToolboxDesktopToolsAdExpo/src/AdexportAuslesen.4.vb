@@ -121,6 +121,7 @@ Partial Public Class AdexportAuslesen
                                 & "Kost1Pflicht" & Dlm _
                                 & "Kost2Pflicht" & Dlm _
                                 & "VerbandNr" & Dlm _
+                                & "Verband" & Dlm _
                                 & "MitgliedsNr" & Dlm _
                                 & "Gesperrt" & Dlm _
                                 & "Hinweis" & Dlm _
