@@ -31,7 +31,7 @@ Partial Public Class AdexportAuslesen
 			 addisonbasics.AddBOManager)(CType(MandantenNummer, Integer))
 		If IsNothing(oItem) = True Then Exit Sub
 
-		' Any failure inside this block ends the export quietly. The list keeps the header and
+		' Any failure inside this block ends the export with a message. The list keeps the header and
 		' whatever rows were added before the error.
 		Try
 			ACP = New AddControllingProject
@@ -50,7 +50,7 @@ Partial Public Class AdexportAuslesen
 			For i As Integer = 0 To ACP_KST.Count - 1
 				Dim iNummer As Long
 				Dim sBeze, sKurzBeze, sVerantwortlicher, sBereich, sLeitKst As String
-				Dim sStart As Date
+				Dim sStart As String
 				ACP_KSTItem = ACP_KST(i)
 				iNummer = ACP_KSTItem.Nummer
 				' Text fields are wrapped in double quotes so a delimiter inside the text does not
@@ -68,6 +68,7 @@ Partial Public Class AdexportAuslesen
 							 sVerantwortlicher)
 			Next
 		Catch ex As Exception
+			System.Windows.Forms.MessageBox.Show("Fehler bei Kostenstellen: " & ex.Message)
 		End Try
 	End Sub
 
@@ -103,7 +104,7 @@ Partial Public Class AdexportAuslesen
 			For i As Integer = 0 To ACP_KST.Count - 1
 				Dim iNummer As Long
 				Dim sBeze, sKurzBeze, sVerantwortlicher, sBereich, sLeitKst As String
-				Dim sStart As Date
+				Dim sStart As String
 				ACP_KSTItem = ACP_KST(i)
 				iNummer = ACP_KSTItem.Nummer
 				sBeze = "" & """" & ACP_KSTItem.Bezeichnung & """" & ""
@@ -119,6 +120,7 @@ Partial Public Class AdexportAuslesen
 							 sVerantwortlicher)
 			Next
 		Catch ex As Exception
+			System.Windows.Forms.MessageBox.Show("Fehler bei Kostenträger: " & ex.Message)
 		End Try
 	End Sub
 
@@ -184,12 +186,11 @@ Partial Public Class AdexportAuslesen
 				For Each ePersonal In APL_Project.Personal
 					APL_Personal = CType(ePersonal, AddisonLohn.IPersonal)(Date.MinValue, 0)
 					sUsedNumberPerformance = ePersonal.Nummer
-					' Name is expected as "surname, first name". A name without a comma makes
-					' sTemp(1) throw, and the inner Catch then ends the loop with the rows
-					' collected so far.
+					' Name is expected as "surname, first name". A name without a comma is
+					' exported with an empty first name.
 					sTemp = Split(ePersonal.Name, ",")
 					PersonalStammdaten.Name = sTemp(0)
-					PersonalStammdaten.Vorname = LTrim(sTemp(1))
+					PersonalStammdaten.Vorname = If(sTemp.Length > 1, LTrim(sTemp(1)), "")
 					' Maps code 1 to "m" and code 2 to "w". Any other value passes through
 					' unchanged.
 					PersonalStammdaten.Geschlecht = Replace(APL_Personal.Item("Geschlecht"), 1, "m").Replace(2, "w")
@@ -231,8 +232,10 @@ Partial Public Class AdexportAuslesen
 								 dateampel)
 				Next
 			Catch ex As Exception
+				System.Windows.Forms.MessageBox.Show("Fehler bei Personal-Nr.: " & CStr(sUsedNumberPerformance) & " " & ex.Message)
 			End Try
 		Catch ex As Exception
+			System.Windows.Forms.MessageBox.Show("Fehler Personalstamm: " & ex.Message)
 		End Try
 	End Sub
 #End Region
