@@ -65,7 +65,7 @@ Partial Public Class AdexportAuslesen
                         End If
 
                         ' Periode must convert to a number that is a valid period index. If it
-                        ' does not, the exception is swallowed by the Catch below and the list
+                        ' does not, the Catch below shows a message and the list
                         ' keeps only the header and the rows already added.
                         myDebitoren.AB = Convert.ToDouble(oKonto.m_AB(CInt(Me.Periode)))
                         myDebitoren.SOLL = Convert.ToDouble(oKonto.m_SaldoSoll(CInt(Me.Periode)))
@@ -127,6 +127,7 @@ weiter:
                         oKonto = oFiBuDocList.GetNext
                     End While
                 Catch ex As Exception
+                    MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & CStr(myDebitoren.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End Try
 
             End If
