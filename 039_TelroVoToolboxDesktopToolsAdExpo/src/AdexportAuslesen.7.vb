@@ -62,7 +62,7 @@ Partial Public Class AdexportAuslesen
            buchung.WaehrungKuerzel = kontenblatt.m_WaehrungKuerzel
            buchung.WKURS = kontenblatt.m_Kurs
            ' Only the transaction amount is formatted; BETRAG is written as returned.
-           buchung.TransaktionsBetrag = Format((kontenblatt.m_TransaktionsBetrag), "#,##0,00")
+           buchung.TransaktionsBetrag = Format((kontenblatt.m_TransaktionsBetrag), "#,##0.00")
            buchung.VORANMELDUNGSZEITRAUM = kontenblatt.m_VersteuerungsZeitraum.ToString("dd.MM.yyyy")
            buchung.VORANMELDUNGSZEITRAUM = Replace(buchung.VORANMELDUNGSZEITRAUM, "30.12.1899", "")
            buchung.LEISTUNGSDATUM = kontenblatt.m_LeistungsDatum.ToString("dd.MM.yyyy")
@@ -120,8 +120,9 @@ Partial Public Class AdexportAuslesen
 				' A client without a Fibu project produces an empty list.
 				If Not IsNothing(mand.GetFibuProject) Then
 
-					' Any exception ends the whole read. Lines added until then stay in the
-					' list, and the status label after the block is still reset.
+					' Any exception ends the whole read with a message naming the account last
+					' assigned to KONTO. Lines added until then stay in the list, and the status
+					' label after the block is still reset.
 					Try
                            ListeOpDebitoren.Add("Mandant" & Dlm & "Konto" & Dlm & "Kurzbezeichnung" & Dlm & "Belegdatum" & Dlm & "BelegNr.1" & Dlm & "BelegNr.2" & Dlm & "Fälligkeit" & Dlm & "Ggkto" & Dlm & "Betrag" & Dlm & "Text" & Dlm & "Kost1" & Dlm & "Kost2" & Dlm & "Mahnstufe" & Dlm & "Mahndatum 1" & Dlm & "Mahndatum 2" & Dlm & "Mahndatum 3" & Dlm & "Mahnstatus" & Dlm & "Mahnsperre" & Dlm & "Steuerart" & Dlm & "Steuer%" & Dlm & "WID" & Dlm & "Kurs" & Dlm & "Zahlstatus" & Dlm & "Zahlungsart" & Dlm & "Vermerk" & Dlm & "BuchID")
 
@@ -256,6 +257,7 @@ SkipDebitor:
 							debitor = debitoren.GetNext
 						End While
 					Catch ex As Exception
+						MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & CStr(op.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
 					End Try
 				End If
 			End If
@@ -432,6 +434,7 @@ SkipKreditor:
                            End While
 
                        Catch ex As Exception
+                           MessageBox.Show("Fehler bei Konto: Mandant: " & CStr(MandantenNummer) & " - " & CStr(op.KONTO), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
                        End Try
 
                    End If

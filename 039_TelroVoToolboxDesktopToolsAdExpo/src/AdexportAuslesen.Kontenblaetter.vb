@@ -129,7 +129,7 @@ Fehler:
         buchung.WAEHRUNGSID = kontenblatt.m_WaehrungID
         buchung.WaehrungKuerzel = kontenblatt.m_WaehrungKuerzel
         buchung.WKURS = kontenblatt.m_Kurs
-        buchung.TransaktionsBetrag = Format((kontenblatt.m_TransaktionsBetrag), "#,##0,00")
+        buchung.TransaktionsBetrag = Format((kontenblatt.m_TransaktionsBetrag), "#,##0.00")
         buchung.VORANMELDUNGSZEITRAUM = Replace(kontenblatt.m_VersteuerungsZeitraum.ToString("dd.MM.yyyy"), "30.12.1899", "")
         buchung.LEISTUNGSDATUM = Replace(kontenblatt.m_LeistungsDatum.ToString("dd.MM.yyyy"), "30.12.1899", "")
         buchung.BELEGLINK = kontenblatt.m_BelegLink
