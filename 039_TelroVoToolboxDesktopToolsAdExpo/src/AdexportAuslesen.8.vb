@@ -84,11 +84,11 @@ Partial Public Class AdexportAuslesen
                                 DatumZuference = Convert.ToDateTime("30" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Beginn), 4))
                             End If
                         Case 2
-                            DatumZuference = Convert.ToDateTime("28" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
+                            DatumZuference = Convert.ToDateTime(CStr(DateTime.DaysInMonth(CInt(Right(CStr(wj.m_Ende), 4)), 2)) & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
                             If wj.IsInWJ(DatumZuference) = 1 Then
-                                DatumZuference = Convert.ToDateTime("28" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
+                                DatumZuference = Convert.ToDateTime(CStr(DateTime.DaysInMonth(CInt(Right(CStr(wj.m_Ende), 4)), 2)) & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
                             Else
-                                DatumZuference = Convert.ToDateTime("28" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Beginn), 4))
+                                DatumZuference = Convert.ToDateTime(CStr(DateTime.DaysInMonth(CInt(Right(CStr(wj.m_Beginn), 4)), 2)) & "." & PeriodeWJ & "." & Right(CStr(wj.m_Beginn), 4))
                             End If
                         Case Else
                             DatumZuference = wj.m_Ende
@@ -196,11 +196,11 @@ nexteFibuKonto:
                                     datumZuference = Convert.ToDateTime("30" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Beginn), 4))
                                 End If
                             Case 2
-                                datumZuference = Convert.ToDateTime("28" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
+                                datumZuference = Convert.ToDateTime(CStr(DateTime.DaysInMonth(CInt(Right(CStr(wj.m_Ende), 4)), 2)) & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
                                 If wj.IsInWJ(datumZuference) = 1 Then
-                                    datumZuference = Convert.ToDateTime("28" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
+                                    datumZuference = Convert.ToDateTime(CStr(DateTime.DaysInMonth(CInt(Right(CStr(wj.m_Ende), 4)), 2)) & "." & PeriodeWJ & "." & Right(CStr(wj.m_Ende), 4))
                                 Else
-                                    datumZuference = Convert.ToDateTime("28" & "." & PeriodeWJ & "." & Right(CStr(wj.m_Beginn), 4))
+                                    datumZuference = Convert.ToDateTime(CStr(DateTime.DaysInMonth(CInt(Right(CStr(wj.m_Beginn), 4)), 2)) & "." & PeriodeWJ & "." & Right(CStr(wj.m_Beginn), 4))
                                 End If
                             Case Else
                                 datumZuference = wj.m_Ende
