@@ -220,7 +220,7 @@ Partial Public Class AdexportAuslesen
 			Dim Mandant As addisonbasics.AddMandant = AddBoManager.Item(_MandantenNummer)
 
 			If Not IsNothing(Mandant) Then
-				' Any other failure drops the whole record without a message, so the list
+				' Any other failure drops the whole record and shows a message, so the list
 				' stays empty.
 				Try
 					addmandantenstamm.MandantNummer = Mandant.m_MandantenNr
@@ -313,6 +313,7 @@ Partial Public Class AdexportAuslesen
 					End If
 					ListeMandantenstamm.Add(addmandantenstamm)
 				Catch ex As Exception
+					MessageBox.Show("Fehler bei Mandant: " + CStr(_MandantenNummer), "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
 				End Try
 			End If
 
