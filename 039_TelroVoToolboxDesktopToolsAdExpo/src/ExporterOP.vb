@@ -468,10 +468,10 @@ Public Class ExporterOP
             End If
 
         Catch ex As Exception
-            ' The exception is shown and then swallowed, so the caller still gets an object.
-            ' Fields assigned before the failing line keep their values. All later fields stay
-            ' Nothing and export as empty columns.
+            ' The exception is shown and then passed on to the caller, so no partly filled
+            ' object is returned.
             MsgBox(ex.Message, , "OP-Konstruktor")
+            Throw
         End Try
 
     End Sub
