@@ -30,9 +30,9 @@ Partial Public Class Form1
            Path.Combine(ToolboxData, "DesktopToolbox")
 
     ''' <summary>
-    ''' The 32-bit registry view is read. If the ZMIS value is missing, the default "" is returned.
+    ''' The 32-bit registry view is read. If the ZMIS value or its key is missing, "" is used.
     ''' </summary>
-    Public ReadOnly PathZmis As [Object] = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")
+    Public ReadOnly PathZmis As [Object] = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
 
     Public MandantDefault As Long = 0
 
