@@ -95,7 +95,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
 
         public void SetUmgebung(string env)
         {
-            _Umgebung = env;
+            _Umgebung = env?.ToLower();
             // An empty environment falls back to the default one.
             if (string.IsNullOrEmpty(_Umgebung))
                 _Umgebung = "addison";
@@ -913,7 +913,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
 
         private void bar_Btn_Search_Mandant_ItemClick(object sender, DevExpress.XtraBars.ItemClickEventArgs e)
         {
-            FormMandantSearch fms = new(_Mandantenauswahl_Search);
+            using FormMandantSearch fms = new(_Mandantenauswahl_Search);
 
             fms.ShowDialog();
 
@@ -972,7 +972,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
             string filepath = Path.Combine(Application.StartupPath, "desktoptoolbox", "Config", "desktoptools_saldenabgleich.pdf");
             try
             {
-                System.Diagnostics.Process.Start(filepath);
+                System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo(filepath) { UseShellExecute = true });
             }
             catch (Exception)
             {
