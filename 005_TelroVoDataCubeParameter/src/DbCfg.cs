@@ -69,7 +69,7 @@ namespace TelroVo.DataCube.Parameter
             var pathZmis = Registry.GetValue(
                         "HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\ADDISON\\Setup\\Destinations",
                         "ZMIS",
-                        string.Empty).ToString();
+                        string.Empty)?.ToString() ?? string.Empty;
 
             string dbIni = string.Empty;
 
@@ -347,6 +347,7 @@ namespace TelroVo.DataCube.Parameter
                         serverpath = adm["serverpath"].Trim().Replace("\\\\", "\\");
                         accesspath = adm["accesspath"].Trim().Replace("\\\\", "\\");
                         datapath = adm["datapath"].Trim().Replace("\\\\", "\\");
+                        DbCfg.AccessPath = accesspath;
                         DbCfg.Path_Addison_Daten = datapath;
                         DbCfg.DataPath = datapath;
                         DbCfg.ServerPath = serverpath;

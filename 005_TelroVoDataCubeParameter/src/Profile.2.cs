@@ -77,9 +77,8 @@ namespace TelroVo.DataCube.Parameter
         {
             try
             {
-                // The registry result is discarded; if the value is missing, ToString throws and
-                // the whole method ends in the outer catch before any folder is created.
-                Registry.GetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "").ToString();
+                // The registry result is discarded.
+                Registry.GetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")?.ToString();
                 string AddisonConfigFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ADDISON", "AddisonDataCube");
                 //erster Teil des Pfades
                 string PowerBi_Data = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Datacube");
@@ -225,9 +224,7 @@ namespace TelroVo.DataCube.Parameter
         /// <returns></returns>
         public Faktoren Profil_Load(Faktoren faktoren)
         {
-            // Throws outside any try if the ZMIS registry value is absent, since ToString is
-            // called on the null result.
-            string configFile = Path.Combine(Registry.GetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "").ToString(), "Daten");
+            string configFile = Path.Combine(Registry.GetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")?.ToString() ?? string.Empty, "Daten");
             string PathApp = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ADDISON", "AddisonDataCube");
 
             // If the master file does not exist, the faktoren passed in is returned unchanged.

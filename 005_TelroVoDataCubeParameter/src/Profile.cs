@@ -73,7 +73,7 @@ namespace TelroVo.DataCube.Parameter
         {
             try
             {
-                string APP_Key_AppDir = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\DORRINEX\\Setup\\Destinations", "ZMIS", "").ToString();
+                string APP_Key_AppDir = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\DORRINEX\\Setup\\Destinations", "ZMIS", "")?.ToString() ?? string.Empty;
                 string Path_Profilordner = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DORRINEX", "DorrinexDataCube");
                 string Path_Dorrinex_Daten = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Datacube");
 
@@ -206,7 +206,7 @@ namespace TelroVo.DataCube.Parameter
         /// <returns></returns>
         public Faktoren Profil_Load(Faktoren faktoren)
         {
-            string APP_Key_AppDir = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\DORRINEX\\Setup\\Destinations", "ZMIS", "").ToString();
+            string APP_Key_AppDir = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\DORRINEX\\Setup\\Destinations", "ZMIS", "")?.ToString() ?? string.Empty;
             string Path_Dorrinex_Daten = Path.Combine(APP_Key_AppDir, "Daten");
             string Path_Profilordner = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DORRINEX", "DorrinexDataCube");
 
