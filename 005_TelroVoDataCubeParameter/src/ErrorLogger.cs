@@ -7,8 +7,7 @@ namespace TelroVo.DataCube.Parameter
     public static class ErrorLogger
     {
         private static readonly string LogDirectory = Statics.Path_Logfile;
-        private static readonly string LogFileName = $"logfileDataCube_{DateTime.Now:yyyyMM}.txt";
-        private static readonly string LogFilePath = Path.Combine(LogDirectory, LogFileName);
+        private static string LogFilePath => Path.Combine(LogDirectory, $"logfileDataCube_{DateTime.Now:yyyyMM}.txt");
 
         public static void Log(string message, Exception ex = null, [CallerMemberName] string memberName = "", [CallerFilePath] string filePath = "", [CallerLineNumber] int lineNumber = 0)
         {
@@ -22,9 +21,10 @@ namespace TelroVo.DataCube.Parameter
             {
                 if (Directory.Exists(LogDirectory))
                 {
-                    string existingContent = File.Exists(LogFilePath) ? File.ReadAllText(LogFilePath) : string.Empty;
+                    string logFilePath = LogFilePath;
+                    string existingContent = File.Exists(logFilePath) ? File.ReadAllText(logFilePath) : string.Empty;
                     string newContent = entry + existingContent;
-                    File.WriteAllText(LogFilePath, newContent);
+                    File.WriteAllText(logFilePath, newContent);
                 }
             }
             catch (Exception)
