@@ -138,6 +138,7 @@ namespace TelroVo.DataCube.Parameter {
                     txtBenutzer.Select();
                     txtBenutzer.SelectAll();
                     Btn_Ok.Enabled = false;
+                    AcceptButton = Btn_ConnectionTest;
                     Application.DoEvents();
                 }
             } else {
