@@ -148,6 +148,7 @@ namespace TelroVo.DataCube.Parameter
                     txtBenutzer.Select();
                     txtBenutzer.SelectAll();
                     Btn_Ok.Enabled = false;
+                    AcceptButton = Btn_ConnectionTest;
                     Application.DoEvents();
                 }
             }
