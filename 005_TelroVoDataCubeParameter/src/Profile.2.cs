@@ -7,6 +7,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Text.Json;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 
 namespace TelroVo.DataCube.Parameter
@@ -238,8 +239,8 @@ namespace TelroVo.DataCube.Parameter
                     Application.DoEvents();
 
                     // The master file is read as ASCII, so non-ASCII characters arrive escaped;
-                    // only the two escapes replaced below are turned back into letters, and both
-                    // become the capital Ü.
+                    // the two escapes replaced below both become the capital Ü, and any other
+                    // escapes are turned back into characters afterwards.
                     string ProfileToLoad = File.ReadAllText(files.FirstOrDefault(), Encoding.ASCII);
                     Application.DoEvents();
                     // The master file is not parsed as JSON: the profile file name is taken as
@@ -253,6 +254,7 @@ namespace TelroVo.DataCube.Parameter
                         .Replace("\r", "")
                         .Replace("\n", "")
                         .TrimStart();
+                    zeile = Regex.Unescape(zeile);
 
                     //2. die angegebene Datei einlesen
                     string File_Json = File.ReadAllText(Path.Combine(PathApp, zeile), Encoding.Default);
