@@ -61,19 +61,20 @@ namespace TelroVo.DataCube.Parameter
                                             if (line4.Trim().ToLower().StartsWith("zmisdata="))
                                                 if (!string.IsNullOrEmpty(ini_Abschnitt))
                                                 {
-                                                    zmisDataPath = line4.Substring("zmisdata=".ToLower().Length).Trim();
+                                                    zmisDataPath = line4.Trim().Substring("zmisdata=".ToLower().Length).Trim();
                                                 }
                                         }
                                         // The whole file is scanned again for each section, but
                                         // keys take effect only after the section header sets
-                                        // ToMainSection, since the entry is added only when that
-                                        // is set.
+                                        // ToMainSection; lines above it are skipped.
                                         foreach (var line2 in All_Paths_ToMain_Ini)
                                         {
                                             if (line2.Equals(ini_Abschnitt))
                                             {
                                                 listToMain_1.ToMainSection = ini_Abschnitt;
                                             }
+                                            if (listToMain_1.ToMainSection == null)
+                                                continue;
 
                                             if (line2.ToLower().StartsWith("datapath="))
                                             {
@@ -143,6 +144,10 @@ namespace TelroVo.DataCube.Parameter
                                                 }
                                             }
 
+                                        }
+                                        if (listToMain_1.ToMainSection != null && !Statics.List_ToMain.Contains(listToMain_1))
+                                        {
+                                            Statics.List_ToMain.Add(listToMain_1);
                                         }
                                     }
                                 }
