@@ -38,6 +38,14 @@ namespace TelroVo.DataCube.Parameter
             // caller before any step runs or any prompt appears.
             if (sqlOpen.ToString() == "Closed") sqlConn.Open();
 
+            // Each later step's connection is built from the stored fields; the one before it,
+            // which a helper may have left open, is disposed first.
+            SqlConnection NeueVerbindung()
+            {
+                sqlConn.Dispose();
+                return new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+            }
+
             if (automatic)
             {
                 Anlegen_Tabellen("WkBBS", sqlConn);
@@ -104,7 +112,7 @@ namespace TelroVo.DataCube.Parameter
                     // was disposed there and cannot be opened again, so a new one is built from
                     // the stored fields. The Protocol step below reuses this one while it is still
                     // open.
-                    sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                    sqlConn = NeueVerbindung();
 
                     sqlOpen = sqlConn.State;
                     if (sqlOpen.ToString() == "Closed") sqlConn.Open();
@@ -127,46 +135,46 @@ namespace TelroVo.DataCube.Parameter
                 // one. A helper that disposes its argument, as
                 // Vorbereitung_New_PrimaryKey_2025_01_StammPersonal does, therefore cannot break
                 // the next step.
-                sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                sqlConn = NeueVerbindung();
                 // Foreign keys for BilanzGuv are set before its checks are switched off. BilanzGuv
                 // was created at the start, so it exists by now.
                 ForeignKeys_Set("BilanzGuv", sqlConn);
-                sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                sqlConn = NeueVerbindung();
                 ForeignKeys_NOCHECK("BilanzGuv", sqlConn);
                 // LohnBewegungen and LohnKonten are created only here, after the BilanzGuv keys.
                 // Their NOCHECK calls must stay after this creation.
-                Anlegen_Tabellen("LohnBewegungen", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                Anlegen_Tabellen("LohnKonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
+                Anlegen_Tabellen("LohnBewegungen", sqlConn = NeueVerbindung());
+                Anlegen_Tabellen("LohnKonten", sqlConn = NeueVerbindung());
                 // Checks are switched off table by table, each with its own connection. A failure
                 // on one table does not stop the rest of the list.
-                ForeignKeys_NOCHECK("LohnBewegungen", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("LohnKonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("Kost1Bewegung", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("Kost2Bewegung", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("Kost1Plan", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("Kost2Plan", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammKost1", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammKost2", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("LohnStatus", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammPersonal", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("OffenePostenDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("OffenePostenKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("AusgeziffertePostenDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("AusgeziffertePostenKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammSachkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammUnterkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("StammKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("KontenblattDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("KontenblattKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("KontenblattSachkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("SaldenSachkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("SaldenDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("SaldenKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("FreieFelderMandant", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                ForeignKeys_NOCHECK("Wirtschaftsjahre", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
+                ForeignKeys_NOCHECK("LohnBewegungen", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("LohnKonten", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("Kost1Bewegung", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("Kost2Bewegung", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("Kost1Plan", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("Kost2Plan", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammKost1", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammKost2", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("LohnStatus", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammPersonal", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("OffenePostenDebitoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("OffenePostenKreditoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("AusgeziffertePostenDebitoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("AusgeziffertePostenKreditoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammSachkonten", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammUnterkonten", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammDebitoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("StammKreditoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("KontenblattDebitoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("KontenblattKreditoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("KontenblattSachkonten", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("SaldenSachkonten", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("SaldenDebitoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("SaldenKreditoren", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("FreieFelderMandant", sqlConn = NeueVerbindung());
+                ForeignKeys_NOCHECK("Wirtschaftsjahre", sqlConn = NeueVerbindung());
 
-                sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                sqlConn = NeueVerbindung();
                 // StringBuilder.ToString never returns null, so the check only skips an empty
                 // batch. The using below disposes the connection, so each following step builds
                 // its own.
@@ -179,7 +187,7 @@ namespace TelroVo.DataCube.Parameter
 
                 // The index batch runs after the BilanzGuv view, on a new connection, because the
                 // previous one was disposed by its using block.
-                sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                sqlConn = NeueVerbindung();
                 sql = Create_NonClusteredIndex_MissingIndex_2025_01().ToString();
                 if (!string.IsNullOrEmpty(sql))
                 {
@@ -187,7 +195,7 @@ namespace TelroVo.DataCube.Parameter
                     catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Update_NonClusteredIndex_MissingIndex_2025_01"); }
                 }
 
-                sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                sqlConn = NeueVerbindung();
                 // Each procedure is dropped in its own batch and connection, so a failure on the
                 // first does not keep the second from running.
                 sql = Delete_StoredProcedure("GetProtocoll").ToString();
@@ -197,7 +205,7 @@ namespace TelroVo.DataCube.Parameter
                     catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Remove Stored Procedures"); }
                 }
 
-                sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                sqlConn = NeueVerbindung();
                 sql = Delete_StoredProcedure("OrgIdName_Protocoll").ToString();
                 if (!string.IsNullOrEmpty(sql))
                 {
@@ -280,7 +288,7 @@ namespace TelroVo.DataCube.Parameter
 
                             // Same reason as in the automatic branch: the previous connection was
                             // disposed by the preparation step.
-                            sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                            sqlConn = NeueVerbindung();
 
                             sqlOpen = sqlConn.State;
                             if (sqlOpen.ToString() == "Closed") sqlConn.Open();
@@ -301,40 +309,40 @@ namespace TelroVo.DataCube.Parameter
 
                         // Each helper below gets a fresh connection, mirroring the automatic
                         // branch.
-                        sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                        sqlConn = NeueVerbindung();
                         ForeignKeys_Set("BilanzGuv", sqlConn);
-                        sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                        sqlConn = NeueVerbindung();
                         ForeignKeys_NOCHECK("BilanzGuv", sqlConn);
-                        Anlegen_Tabellen("LohnBewegungen", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        Anlegen_Tabellen("LohnKonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("LohnBewegungen", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("LohnKonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("Kost1Bewegung", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("Kost2Bewegung", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("Kost1Plan", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("Kost2Plan", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammKost1", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammKost2", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("LohnStatus", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammPersonal", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("OffenePostenDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("OffenePostenKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("AusgeziffertePostenDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("AusgeziffertePostenKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammSachkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammUnterkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("StammKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("KontenblattDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("KontenblattKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("KontenblattSachkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("SaldenSachkonten", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("SaldenDebitoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("SaldenKreditoren", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("FreieFelderMandant", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
-                        ForeignKeys_NOCHECK("Wirtschaftsjahre", sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password)));
+                        Anlegen_Tabellen("LohnBewegungen", sqlConn = NeueVerbindung());
+                        Anlegen_Tabellen("LohnKonten", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("LohnBewegungen", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("LohnKonten", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("Kost1Bewegung", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("Kost2Bewegung", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("Kost1Plan", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("Kost2Plan", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammKost1", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammKost2", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("LohnStatus", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammPersonal", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("OffenePostenDebitoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("OffenePostenKreditoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("AusgeziffertePostenDebitoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("AusgeziffertePostenKreditoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammSachkonten", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammUnterkonten", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammDebitoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("StammKreditoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("KontenblattDebitoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("KontenblattKreditoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("KontenblattSachkonten", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("SaldenSachkonten", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("SaldenDebitoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("SaldenKreditoren", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("FreieFelderMandant", sqlConn = NeueVerbindung());
+                        ForeignKeys_NOCHECK("Wirtschaftsjahre", sqlConn = NeueVerbindung());
 
-                        sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                        sqlConn = NeueVerbindung();
                         sql = Create_StoredProcedure_View_BilanzGuv().ToString();
                         if (!string.IsNullOrEmpty(sql))
                         {
@@ -342,7 +350,7 @@ namespace TelroVo.DataCube.Parameter
                             catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Create_StoredProcedure_View_BilanzGuv"); }
                         }
 
-                        sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                        sqlConn = NeueVerbindung();
                         sql = Create_NonClusteredIndex_MissingIndex_2025_01().ToString();
                         if (!string.IsNullOrEmpty(sql))
                         {
@@ -350,7 +358,7 @@ namespace TelroVo.DataCube.Parameter
                             catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Update_NonClusteredIndex_MissingIndex_2025_01"); }
                         }
 
-                        sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                        sqlConn = NeueVerbindung();
                         sql = Delete_StoredProcedure("GetProtocoll").ToString();
                         if (!string.IsNullOrEmpty(sql))
                         {
@@ -358,7 +366,7 @@ namespace TelroVo.DataCube.Parameter
                             catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Remove Stored Procedures"); }
                         }
 
-                        sqlConn = new SqlConnection(Sql_Helper.BuildConnectionString(this.server, database, this.user, this.password));
+                        sqlConn = NeueVerbindung();
                         sql = Delete_StoredProcedure("OrgIdName_Protocoll").ToString();
                         if (!string.IsNullOrEmpty(sql))
                         {
@@ -385,6 +393,7 @@ namespace TelroVo.DataCube.Parameter
                 }
             }
             // True only after the automatic run or a Yes answer.
+            sqlConn.Dispose();
             return sts;
         }
 
