@@ -235,9 +235,9 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
-                            // Commands keep the SqlCommand default timeout of 30 seconds. An
-                            // UPDATE on a large table that runs longer throws, and the step is
-                            // rolled back like any other error.
+                            // Commands run without a timeout, so an UPDATE on a large table may
+                            // take as long as it needs; errors still roll back the step.
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -283,6 +283,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -323,6 +324,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -363,6 +365,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -538,6 +541,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -576,6 +580,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -614,6 +619,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -652,6 +658,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -690,6 +697,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -728,6 +736,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -766,6 +775,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -804,6 +814,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -841,6 +852,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -878,6 +890,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -916,6 +929,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new System.Data.SqlClient.SqlCommand(sqlText, conn, tran))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }

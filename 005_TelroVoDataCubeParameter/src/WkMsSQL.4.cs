@@ -328,6 +328,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -369,6 +370,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -405,6 +407,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -441,6 +444,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -477,6 +481,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -513,6 +518,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -549,6 +555,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -585,6 +592,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -620,6 +628,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -655,6 +664,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -691,6 +701,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -723,6 +734,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -759,6 +771,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -795,6 +808,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
@@ -831,6 +845,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(befehl, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }

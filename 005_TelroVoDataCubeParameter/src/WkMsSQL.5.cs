@@ -54,6 +54,7 @@ namespace TelroVo.DataCube.Parameter
                             // sp_rename reports an informational warning about renaming objects.
                             // That warning does not raise an exception, so it does not trigger the
                             // rollback.
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -105,6 +106,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -145,6 +147,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -183,6 +186,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -222,6 +226,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -266,6 +271,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -306,6 +312,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -349,6 +356,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -389,6 +397,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -431,6 +440,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -471,6 +481,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -510,6 +521,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -549,6 +561,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -587,6 +600,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -627,6 +641,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }
@@ -669,6 +684,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (var cmd = new SqlCommand(sql, conn, transaction))
                         {
+                            cmd.CommandTimeout = 0;
                             cmd.ExecuteNonQuery();
                         }
                     }

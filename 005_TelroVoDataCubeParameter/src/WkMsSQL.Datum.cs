@@ -85,6 +85,7 @@ namespace TelroVo.DataCube.Parameter
                     {
                         using (SqlCommand command = new SqlCommand(sqlCommand, connection, transaction))
                         {
+                            command.CommandTimeout = 0;
                             command.ExecuteNonQuery();
                         }
                     }
