@@ -387,10 +387,10 @@ namespace TelroVo.Toolbox.Common.Parameter
                         if (finfo.Name.ToLower().Contains(Buchungsdatei)) { Treffer_Buchungsdatei = true; }
                         if (finfo.Name.ToLower().Contains(Saldenliste)) { Treffer_Saldenliste = true; }
                         if (finfo.Name.ToLower().Contains(IndexXmlDatei)) { Treffer_IndexXmlDatei = true; }
-                        // These two use Equals against bare stems with no extension, so only a
-                        // file named exactly "wirtschaftsgut" or "bewegungen" counts.
-                        if (finfo.Name.ToLower().Equals(Inventarstamm)) { Treffer_Inventarstamm = true; }
-                        if (finfo.Name.ToLower().Equals(AnlagenEntwicklung)) { Treffer_AnlagenEntwicklung = true; }
+                        // These two match on the stem as a name fragment, so a file such as
+                        // "wirtschaftsgut.csv" or "bewegungen.csv" counts.
+                        if (finfo.Name.ToLower().Contains(Inventarstamm)) { Treffer_Inventarstamm = true; }
+                        if (finfo.Name.ToLower().Contains(AnlagenEntwicklung)) { Treffer_AnlagenEntwicklung = true; }
                     }
 
                     // The list of missing files covers only the booking and balance parts, even
