@@ -426,9 +426,16 @@ public class Buchung
                     GEGENKONTO = Convert.ToString(((!faktoren.KrWechselAktiv) ? (BuGegenKonto * faktoren.Multiplikator_Sachkonten) : BuGegenKonto));
                 }
             }
-            else if (Convert.ToString(Convert.ToInt64(AltGegenKonto)).Length > faktoren.Alt_Skr_Laenge_Sachkonten)
+            else if (long.TryParse(AltGegenKonto, out var _))
             {
-                GEGENKONTO = Convert.ToString((faktoren.KrWechselAktiv ? (BuGegenKonto * faktoren.Multiplikator_Personenkonten) : (BuGegenKonto * faktoren.Multiplikator_Personenkonten)));
+                if (Convert.ToString(Convert.ToInt64(AltGegenKonto)).Length > faktoren.Alt_Skr_Laenge_Sachkonten)
+                {
+                    GEGENKONTO = Convert.ToString((faktoren.KrWechselAktiv ? (BuGegenKonto * faktoren.Multiplikator_Personenkonten) : (BuGegenKonto * faktoren.Multiplikator_Personenkonten)));
+                }
+            }
+            else
+            {
+                GEGENKONTO = BuGegenKonto.ToString();
             }
         }
     }
