@@ -200,6 +200,7 @@ public class Faktoren
         Alt_Skr_Sv_Kred = existingfaktoren.Alt_Skr_Sv_Kred;
         Alt_Skr_Sv_Kred2 = existingfaktoren.Alt_Skr_Sv_Kred2;
         Anzahl_Buchungskreise_Alt = existingfaktoren.Anzahl_Buchungskreise_Alt;
+        Anzahl_Buchungskreise_Neu = existingfaktoren.Anzahl_Buchungskreise_Neu;
         Anzahl_Monate = existingfaktoren.Anzahl_Monate;
         Anzahl_Buchungen = existingfaktoren.Anzahl_Buchungen;
         Anzahl_Buchungen_PeriodeFehler = existingfaktoren.Anzahl_Buchungen_PeriodeFehler;
