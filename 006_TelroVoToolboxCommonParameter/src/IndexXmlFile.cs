@@ -84,10 +84,11 @@ namespace TelroVo.Toolbox.Common.Parameter
                     break;
             }
 
-            // Only ListeMandantenIndex is cleared per call. DateiNamen and ListDataSupplier are
-            // only appended to, so a second call on the same instance adds to the entries of the
-            // first.
+            // ListeMandantenIndex, DateiNamen and ListDataSupplier are cleared per call, so a
+            // second call on the same instance starts from empty lists.
             this.ListeMandantenIndex.Clear();
+            this.DateiNamen.Clear();
+            this.ListDataSupplier.Clear();
             // The search covers every subdirectory, so an export holding several years or clients
             // returns several index files. The order is whatever Directory.GetFiles returns, and
             // that order decides which file is analysed below.
@@ -157,8 +158,9 @@ namespace TelroVo.Toolbox.Common.Parameter
             }
             catch (Exception ex)
             {
-                // Every other program swallows the exception here and keeps the XmlAbbruchIndex it
-                // had when the failure happened.
+                // For every other program the export is rejected when an index file was found
+                // but could not be analysed. SAP R/3 and Mesonic without an index file stay
+                // accepted, as allowed above.
                 if (SoftwareKonvertiert == "Varial")
                 {
                     // Varial may have no index file. The client fields then fall back to empty
@@ -169,6 +171,10 @@ namespace TelroVo.Toolbox.Common.Parameter
                     // "FBEXPFIR" or "firma.csv" anywhere in the path.
                     DateiNamen = Directory.EnumerateFiles(PathImport, "*.*", SearchOption.AllDirectories).ToList();
                     MandantenInformationenXML(analysedatei, PathImport, SoftwareKonvertiert);
+                }
+                else if (ListeMandantenIndex.Count > 0)
+                {
+                    XmlAbbruchIndex = 1;
                 }
             }
 
