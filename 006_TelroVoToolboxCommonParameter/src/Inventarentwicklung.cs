@@ -21,6 +21,11 @@ namespace TelroVo.Toolbox.Common.Parameter
         public string InventarEntwicklung = "";
         string Dlm = ";";
 
+        private string Quote(object value)
+        {
+            return "\"" + Convert.ToString(value).Replace("\"", "\"\"") + "\"";
+        }
+
         public int Buchungskreis { get; set; }
 
         public long FibuKonto { get; set; }
@@ -168,7 +173,7 @@ namespace TelroVo.Toolbox.Common.Parameter
             InventarEntwicklung = InventarEntwicklung + Buchungskreis + Dlm;
             InventarEntwicklung = InventarEntwicklung + FibuKonto + Dlm;
             InventarEntwicklung = InventarEntwicklung + Inventarnummer + Dlm;
-            InventarEntwicklung = InventarEntwicklung + Bezeichnung + Dlm;
+            InventarEntwicklung = InventarEntwicklung + Quote(Bezeichnung) + Dlm;
             InventarEntwicklung = InventarEntwicklung + Afa_Art + Dlm;
             InventarEntwicklung = InventarEntwicklung + GesNd + Dlm;
             InventarEntwicklung = InventarEntwicklung + Afa_Prozent + Dlm;
@@ -256,8 +261,8 @@ namespace TelroVo.Toolbox.Common.Parameter
             strZeile = strZeile + faktoren.Beraternummer + ";"
                                             + faktoren.Mandant_Nummer_Neu + ";"
                                             + DateTime.Parse(faktoren.Wj_Beginn).Year + ";"
-                                            + faktoren.Mandant_Name + ";"
-                                            + faktoren.Mandant_Name + ";;;;;;;;;;;;;;;;;;"
+                                            + Quote(faktoren.Mandant_Name) + ";"
+                                            + Quote(faktoren.Mandant_Name) + ";;;;;;;;;;;;;;;;;;"
                                             + faktoren.Skr_Neu + ";"
                                             + faktoren.Versteuerung_Art + ";"
                                             + faktoren.Versteuerung_Zeitraum + ";"

@@ -181,8 +181,8 @@ public class Wirtschaftsgut
     public string InvestID { get; set; }
 
     /// <summary>
-    /// Field separator for the header and the data line. Values are not quoted or escaped, so a
-    /// semicolon inside a value moves every later column.
+    /// Field separator for the header and the data line. Only the description is quoted, as it
+    /// may hold a semicolon; other values are written as they are.
     /// </summary>
     private string Dlm = ";";
 
@@ -348,7 +348,7 @@ public class Wirtschaftsgut
         this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + this.NutzungsdauerMonate + this.Dlm;
         this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + this.GlAfaBetrag + this.Dlm;
         this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + this.HerArt + this.Dlm;
-        this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + this.InventarBezeichnung + this.Dlm;
+        this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + "\"" + (this.InventarBezeichnung ?? "").Replace("\"", "\"\"") + "\"" + this.Dlm;
         this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + this.Inventarnummer + this.Dlm;
         this.AusgabeWirtschaftsgut = this.AusgabeWirtschaftsgut + this.JaAbMenge + this.Dlm;
         // FibuKonto holds whatever NEU_KontoNummernErweiternKonto set last, or 0 if that method
