@@ -302,7 +302,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                                                 break;
 
                                         }
-                                        DateiStandard = "KR03KR581.csv";
+                                        DateiStandard = "KR04KR581.csv";
                                         break;
                                     }
                                 case (int)ZALBETIA_Data.enSkrList.TORDEREL_Privat:
@@ -457,8 +457,10 @@ namespace TelroVo.Toolbox.Common.Parameter
                             }
                             this.FileLoadedGDPdU = dateiPath;
                         }
-                        catch (Exception)
+                        catch (Exception ex)
                         {
+                            MessageBox.Show(
+                                "Fehlerhaftes Trennzeichen oder Datei nicht lesbar: " + Environment.NewLine + ex + Environment.NewLine + Path.Combine(PathImportGDPdU, dateiPath) + Environment.NewLine + Environment.NewLine + "Bitte prüfen Sie die Umleitungsdatei", "Hinweis Umleitungsdatei", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         }
                     }
                     else if (File.Exists(Path.Combine(PathStandardUmleitung, DateiStandard)))
