@@ -19,10 +19,10 @@ namespace TelroVo.Toolbox.Common.Parameter
         /// </summary>
         public void BelegeAufteilen(List<string> listKopierBelege, Buchung buchung, Faktoren faktoren, string pathExportBelege)
         {
-            if (listKopierBelege.First().ToLower().Contains("pdf"))
+            if (Path.GetFileName(listKopierBelege.First()).ToLower().Contains("pdf"))
                 return;
-            // The first file is opened before the PDF check on its file name below. A PDF that
-            // only the name check would catch therefore reaches the Bitmap constructor first.
+            // The check above already tests the file name, so the name check below never
+            // returns.
             var Image = new System.Drawing.Bitmap(listKopierBelege.First());
             var imgFirst = new Bitmap(Image);
 
@@ -32,8 +32,9 @@ namespace TelroVo.Toolbox.Common.Parameter
 
             var neuerBelegLink = buchung.SuchstringBelegLink + "_M_0001.tif";
 
-            // BELEGLINK is set before the save is attempted. It stays changed even when the save
-            // fails or the target file already exists.
+            // BELEGLINK is set before the save is attempted. It is reset when the save fails and
+            // stays changed when the target file already exists.
+            var alterBelegLink = buchung.BELEGLINK;
             buchung.BELEGLINK = neuerBelegLink;
 
 
@@ -79,20 +80,26 @@ namespace TelroVo.Toolbox.Common.Parameter
             }
             catch (Exception)
             {
-                // If the first frame fails to save, nothing is appended and the bitmaps are not
-                // disposed on this path.
-                return;
+                // If the first frame fails to save, nothing is appended, the bitmaps are
+                // disposed and the error is passed on.
+                buchung.BELEGLINK = alterBelegLink;
+                imgFirst.Dispose();
+                Image.Dispose();
+                throw;
             }
 
+            try
+            {
             for (int i = 1; i < listKopierBelege.Count; i++)
             {
-                if (!listKopierBelege[i].ToLower().Contains("pdf"))
+                if (!Path.GetFileName(listKopierBelege[i]).ToLower().Contains("pdf"))
                 {
                     // Save the second and subsequent frames
-                    var img = new Bitmap(listKopierBelege[i]);
+                    Bitmap img = null;
 
                     try
                     {
+                        img = new Bitmap(listKopierBelege[i]);
                         // FrameDimensionPage is needed so that SaveAdd appends the image as a new
                         // page.
                         myEncoderParameters.Param[0] = new EncoderParameter(myEncoder, (long)EncoderValue.FrameDimensionPage);
@@ -101,24 +108,32 @@ namespace TelroVo.Toolbox.Common.Parameter
                         else
                             img.SetResolution(600, 300);
 
-                        // A failing page is silently skipped and the remaining pages are still
-                        // appended.
+                        // A failing or unreadable page is silently skipped and the remaining
+                        // pages are still appended.
                         imgFirst.SaveAdd(img, myEncoderParameters);
                         // This Flush parameter is overwritten by FrameDimensionPage on the next
-                        // page. After the last page it is never passed to a SaveAdd call.
+                        // page. After the last page a Flush is passed to SaveAdd below the loop.
                         myEncoderParameters.Param[0] = new EncoderParameter(myEncoder, (long)EncoderValue.Flush);
                     }
                     catch (Exception)
                     {
                     }
 
-                    img.Dispose();
+                    img?.Dispose();
                 }
             }
 
+            // Where the platform cannot append frames (Mono), the flush fails like the pages
+            // above and the single-page file stands.
+            myEncoderParameters.Param[0] = new EncoderParameter(myEncoder, (long)EncoderValue.Flush);
+            try { imgFirst.SaveAdd(myEncoderParameters); } catch (NotImplementedException) { }
+            }
+            finally
+            {
             Image.Dispose();
 
             imgFirst.Dispose();
+            }
 
 
         }
