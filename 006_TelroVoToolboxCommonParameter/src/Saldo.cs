@@ -150,7 +150,7 @@ namespace TelroVo.Toolbox.Common.Parameter
             mystring.Append(value: "MVZSoll2" + ";");
             mystring.Append(value: "MVZHaben2" + ";");
             mystring.Append(value: "MVZSoll3" + ";");
-            mystring.Append(value: "MVZHaben4" + ";");
+            mystring.Append(value: "MVZHaben3" + ";");
             mystring.Append(value: "MVZSoll4" + ";");
             mystring.Append(value: "MVZHaben4" + ";");
             mystring.Append(value: "MVZSoll5" + ";");
@@ -198,7 +198,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                    $"MVZHaben5{delimiter}" + $"MVZSoll6{delimiter}" + $"MVZHaben6{delimiter}" +
                    $"MVZSoll7{delimiter}" + $"MVZHaben7{delimiter}" + $"MVZSoll8{delimiter}" +
                    $"MVZHaben8{delimiter}" + $"MVZSoll9{delimiter}" + $"MVZHaben9{delimiter}" +
-                   $"MVZSoll110{delimiter}" + $"MVZHaben10{delimiter}" + $"MVZSoll11{delimiter}" +
+                   $"MVZSoll10{delimiter}" + $"MVZHaben10{delimiter}" + $"MVZSoll11{delimiter}" +
                    $"MVZHaben11{delimiter}" + $"MVZSoll12{delimiter}" + $"MVZHaben12{delimiter}" +
                    $"MVZSoll13{delimiter}" + $"MVZHaben13{delimiter}" + $"MVZSoll14{delimiter}" +
                    $"MVZHaben14{delimiter}" + $"MVZSoll15{delimiter}" + $"MVZHaben15{delimiter}";
@@ -435,10 +435,12 @@ namespace TelroVo.Toolbox.Common.Parameter
             GdpduKonverter_PathExport = existSaveJson.GdpduKonverter_PathExport;
             GdpduKonverter_Pruefen = existSaveJson.GdpduKonverter_Pruefen;
             GdpduKonverter_Speichern = existSaveJson.GdpduKonverter_Speichern;
+            GdpduKonverter_AkteIndivpfad = existSaveJson.GdpduKonverter_AkteIndivpfad;
             ArchivKonverter_BuKrTorderel = existSaveJson.ArchivKonverter_BuKrTorderel;
             ArchivKonverter_BelegeAufbereiten = existSaveJson.ArchivKonverter_BelegeAufbereiten;
             ArchivKonverter_PathImport = existSaveJson.ArchivKonverter_PathImport;
             ArchivKonverter_PathExport = existSaveJson.ArchivKonverter_PathExport;
+            ArchivKonverter_AkteIndivpfad = existSaveJson.ArchivKonverter_AkteIndivpfad;
         }
 
         /// <summary>
