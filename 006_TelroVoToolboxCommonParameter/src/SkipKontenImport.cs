@@ -134,7 +134,7 @@ namespace TelroVo.Toolbox.Common.Parameter
                     catch (Exception ex)
                     {
                         MessageBox.Show("Datei nicht gefunden: " + ex.Message + Environment.NewLine + Environment.NewLine + Path.Combine(PathImportGDPdU , DateiStandard) + Environment.NewLine + Environment.NewLine + "Bitte wenden Sie sich an den TelroVo Support", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        this.FileLoadedStandard = "";
+                        this.FileLoadedGdpdu = "";
                     }
                 }
                 else
