@@ -225,10 +225,11 @@ namespace TelroVo.DataCube.Parameter
             }
             catch (Exception ex)
             {
-                // Errors are only shown, not rethrown; the output file is closed but may be
-                // incomplete.
+                // Errors are shown, the output file is closed, and the error is passed on to the
+                // caller.
                 MessageBox.Show(ex.Message, "PrepareData");
                 writer.Close();
+                throw;
             }
         }
     }

@@ -231,6 +231,7 @@ public class TextPreparation
             // closed, not deleted.
             MessageBox.Show(ex.Message, "PrepareData");
             streamWriter.Close();
+            throw;
         }
     }
 }
