@@ -270,12 +270,12 @@ namespace TelroVo.Toolbox.MTABuilder
                                                      "im Verzeichnis '" + System.IO.Path.Combine(_AusgabeRoot, this._BeraterNr, this._Mandant.MandNr) + "'";
                                         break;
                                     case "DVD-Konverter":
-                                        // Contains is a substring test, so a client number that is
-                                        // part of one already listed, e.g. "12" inside "123", is
-                                        // not added.
+                                        // Each listed client number is compared whole, so a number
+                                        // that is part of one already listed, e.g. "12" inside "123",
+                                        // is still added.
                                         if (_MandListeFehlerhaft.Length > 0)
                                         {
-                                            if (!_MandListeFehlerhaft.Contains(this._Mandant.MandNr))
+                                            if (Array.IndexOf(_MandListeFehlerhaft.Split(new[] { ", " }, StringSplitOptions.None), this._Mandant.MandNr) < 0)
                                             {
                                                 _MandListeFehlerhaft = _MandListeFehlerhaft + ", " + this._Mandant.MandNr;
                                             }
