@@ -21,10 +21,10 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
         }
 
         /// <summary>
-        /// The mapped code is converted with Convert.ToInt16, so a replacement that is not numeric
-        /// or lies outside -32768..32767 throws instead of returning a value.
+        /// The mapped code is parsed as an integer; a replacement that is not numeric returns the
+        /// original code.
         /// </summary>
-        public int iErsetzeBK(int iBkOriginal) => Convert.ToInt16(this.ErsetzeBk(iBkOriginal.ToString()));
+        public int iErsetzeBK(int iBkOriginal) => int.TryParse(this.ErsetzeBk(iBkOriginal.ToString()), out var iBkZiel) ? iBkZiel : iBkOriginal;
 
         /// <summary>
         /// Returns the first matching target for an exact, case-sensitive match; empty, null or
@@ -46,13 +46,12 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
         }
 
         /// <summary>
-        /// With no client number the bare file name "BKAllgemein.csv" is used, which resolves
-        /// against the working directory rather than the config folder.
+        /// With no client number the file "BKAllgemein.csv" from the config folder is used.
         /// </summary>
         private bool CsvEinlesen(string MandNr)
         {
             var pfad = Path.Combine(Application.StartupPath, "DesktopToolbox", "Config", "BkUmleitung");
-            var datei = "BKAllgemein.csv";
+            var datei = Path.Combine(pfad, "BKAllgemein.csv");
             if (!string.IsNullOrEmpty(MandNr))
             {
                 datei = Path.Combine(pfad, "BK_" + MandNr + ".csv");
@@ -66,9 +65,9 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
 
             try
             {
-                // The reader is not disposed here, so the file handle stays open until the reader
-                // is collected.
-                var datenleser = new StreamReader(File.OpenRead(datei), System.Text.Encoding.GetEncoding("windows-1252"));
+                // The reader is disposed when the block ends, which releases the file handle.
+                using (var datenleser = new StreamReader(File.OpenRead(datei), System.Text.Encoding.GetEncoding("windows-1252")))
+                {
                 
                 datenleser.ReadLine(); //Erste Zeile wird nicht ausgewertet, da diese die Titelzeile ist
                 while (!datenleser.EndOfStream)
@@ -86,6 +85,7 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
                 }
 
                 return true;
+                }
             }
             catch (Exception ex)
             {
