@@ -101,7 +101,7 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
 
         /// <summary>
         /// Reads all export files from AnbVerzeichnis into the lists and writes the log. It returns
-        /// Fehler for missing required files or missing mandatory fields, Leer when all four
+        /// Fehler for missing required files, missing mandatory fields or a failed file, Leer when all four
         /// required files are absent, and OK otherwise.
         /// </summary>
         public Lesestatus AnbDatenEinlesen(string AnbVerzeichnis, string Ausgabepfad, string ProgrammName, string BeraterNr, string MandantNr, string Wirtschaftsjahr, int MandantWechsel, bool Ende)
@@ -169,12 +169,17 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
                         logger.SchreibeFooter();
                     }
                     logger.Close();
+                    return Lesestatus.Fehler;
                 }
                 from1 = Lesestatus.Fehler;
             }
             else if (InputFilesLog.Count == 4)
             {
                 from1 = Lesestatus.Leer;
+            }
+            else if (rc == false)
+            {
+                from1 = Lesestatus.Fehler;
             }
 
             //DVD-Konverter-LOG-Abschluss nur beim letzten Mandanten am Schluss ausgeben.
@@ -267,11 +272,12 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
                 return false;
             }
 
+            TextFieldParser val = null;
             try
             {
                 // Encoding.Default is the system's ANSI code page, so the export has to be written
                 // in that code page for umlauts to come through.
-                TextFieldParser val = new TextFieldParser(Datei, System.Text.Encoding.Default);
+                val = new TextFieldParser(Datei, System.Text.Encoding.Default);
                 val.SetDelimiters(new string[1]
                 {
                     ";"
@@ -334,6 +340,13 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
             {
                 MessageBox.Show("Fehler beim Einlesen der Datei " + Path.GetFileName(Datei) + ": " + val2.Message);
                 return false;
+            }
+            finally
+            {
+                if (val != null)
+                {
+                    val.Close();
+                }
             }
         }
 
@@ -745,7 +758,7 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
 
         /// <summary>
         /// Returns the cleaned value at Index. When the row is shorter than Index, the
-        /// IndexOutOfRangeException is caught and an empty string is returned; for a mandatory
+        /// IndexOutOfRangeException is caught and an empty string ("0" for a numeric column) is returned; for a mandatory
         /// column, the label is also appended to Fehlertext, separated by ", ".
         /// </summary>
         private string WerteAusListe(string[] Values, int Index, bool Numerisch = false, bool Pflichtfeld = false, string Spalte = "")
@@ -762,7 +775,7 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
                     // "psBezeichnung(Spalte 30), plNr(Spalte 31)".
                     Fehlertext = Fehlertext + (Fehlertext.Length > 0 ? ", " : "") + Spalte;
                 }
-                return "";
+                return Numerisch ? "0" : "";
             }
         }
 
