@@ -68,9 +68,10 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
                 return false;
             }
 
+            System.IO.FileStream fsr = null;
             try
             {
-                System.IO.FileStream fsr = System.IO.File.OpenRead(csvFile);
+                fsr = System.IO.File.OpenRead(csvFile);
                 // The CSV is read as Windows-1252, so it must be saved in that code page or
                 // umlauts are misread.
                 System.IO.StreamReader sr = new System.IO.StreamReader(fsr, Encoding.GetEncoding("windows-1252"));
@@ -100,6 +101,11 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
             {
                 MessageBox.Show("Fehler beim Einlesen der Datei " + System.IO.Path.GetFileName(csvFile) + ": " + Ex.Message);
                 return false;
+            }
+            finally
+            {
+                if (fsr != null)
+                    fsr.Dispose();
             }
         }
     }
