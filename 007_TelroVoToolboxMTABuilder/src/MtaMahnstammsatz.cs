@@ -56,7 +56,7 @@ namespace TelroVo.Toolbox.MTABuilder
             Info += Static.AusgabeZeile(psBezeichnung, "psBezeichnung", Einzug, true, true);
             Info += Static.AusgabeZeile(psStandardFormular, "psStandardFormular", Einzug, true, true);
             Info += Static.AusgabeZeile(pbyStandard, "pbyStandard", Einzug, false, true);
-            Info += Static.AusgabeZeile(piAutobuchMG, "(piAutobuchMG", Einzug, true, true);
+            Info += Static.AusgabeZeile(piAutobuchMG, "piAutobuchMG", Einzug, true, true);
             Info += Static.AusgabeZeile(pcBetragsgrenzeMG, "pcBetragsgrenzeMG", Einzug, true, true);
             Info += Static.AusgabeZeile(pdKontoInlandMG, "pdKontoInlandMG", Einzug, true, true);
             Info += Static.AusgabeZeile(pdKontoAuslandMG, "pdKontoAuslandMG", Einzug, true, true);
