@@ -129,7 +129,7 @@ namespace TelroVo.Toolbox.MTABuilder
                     SchreibeMtaObjekt(buildMtaBuchung, Einzug);
                     Neu = false;
                 }
-                DateTime buchzeitraum = GetBuchungszeitraum(wjbeginn, wjende, wjende.Month);
+                DateTime buchzeitraum = GetBuchungszeitraum(wjbeginn, wjende, getMonthsBetweenDates(wjbeginn, wjende) + 1);
                 MtaFibBuchung mtaFibBuchung = new MtaFibBuchung();
                 mtaFibBuchung.sGetMtaFibBuchung(buildMtaBuchung, BuchungenNachJahresende, ListeSachkonten, buchzeitraum, DokSBA, Einzug + 2);
                 if (Monatsweise)
