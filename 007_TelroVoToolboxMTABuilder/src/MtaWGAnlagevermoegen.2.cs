@@ -22,6 +22,7 @@ namespace TelroVo.Toolbox.MTABuilder
         /// </summary>
         public MtaWGAnlagevermoegen(string lMandantNr, string wjBeginn, string wjEnde, bool bBuchungskreis)
         {
+            PlMandantNr = lMandantNr;
             // The cutoff date is the financial-year end string exactly as passed in, not the
             // parsed date.
             PdtStichtag = wjEnde;

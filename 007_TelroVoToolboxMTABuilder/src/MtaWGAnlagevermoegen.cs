@@ -18,6 +18,7 @@ namespace TelroVo.Toolbox.MTABuilder
         /// </summary>
         public MtaWGAnlagevermoegen(string lMandantNr, string wjBeginn, string wjEnde, bool bBuchungskreis)
         {
+            PlMandantNr = lMandantNr;
             PdtStichtag = wjEnde;
             pbBuchungskreis = bBuchungskreis ? "Wahr" : "Falsch";
             WjBeginn = Convert.ToDateTime(wjBeginn);
