@@ -129,9 +129,8 @@ namespace TelroVo.Toolbox.MTABuilder
                     if (listInvZuordnung.Count > 0)
                     {
                         var IABZuordnung = listInvZuordnung.First();
-                        // Matches IAB.InvestID against the assignment's WgID and FlagStatus
-                        // against the assignment's InvestID, as the fields stand.
-                        var listIab = listinvestitionsabzugsbetrag.FindAll(x => x.BereichsId == IABZuordnung.BereichsId & x.InvestID == IABZuordnung.WgID & x.FlagStatus == IABZuordnung.InvestID);
+                        // Matches the deduction on booking circle and on the assignment's InvestID.
+                        var listIab = listinvestitionsabzugsbetrag.FindAll(x => x.BereichsId == IABZuordnung.BereichsId & x.InvestID == IABZuordnung.InvestID);
                         if (listIab.Count > 0)
                         {
                             Investitionsabzugsbetrag IAB = listIab.First();

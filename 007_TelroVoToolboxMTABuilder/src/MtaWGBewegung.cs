@@ -123,7 +123,7 @@ namespace TelroVo.Toolbox.MTABuilder
                     if (listIABInvZuordnung.Count > 0)
                     {
                         InvestitionsabzugsbetragInvZuordnung IABZuordnung = listIABInvZuordnung.First();
-                        List<Investitionsabzugsbetrag> listIAB = listinvestitionsabzugsbetrag.FindAll(x => x.BereichsId == IABZuordnung.BereichsId & x.InvestID == IABZuordnung.WgID & x.FlagStatus == IABZuordnung.InvestID);
+                        List<Investitionsabzugsbetrag> listIAB = listinvestitionsabzugsbetrag.FindAll(x => x.BereichsId == IABZuordnung.BereichsId & x.InvestID == IABZuordnung.InvestID);
 
                         if (listIAB.Count > 0)
                         {
