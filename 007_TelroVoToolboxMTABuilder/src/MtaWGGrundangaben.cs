@@ -126,9 +126,8 @@ namespace TelroVo.Toolbox.MTABuilder
                 int Jahre = Convert.ToInt16(inventarStamm.NutzungsdauerMonate) / 12;
                 double dJahre = Convert.ToDouble(inventarStamm.NutzungsdauerMonate) / 12;
                 plNDJahre = Jahre.ToString();
-                // The remainder comes from double arithmetic and is formatted with ToString, so an
-                // inexact fraction can print with decimals instead of a whole number.
-                plNDMonate = ((dJahre - Jahre) * 12).ToString();
+                // The remainder comes from integer arithmetic, so it always prints as a whole number.
+                plNDMonate = (Convert.ToInt16(inventarStamm.NutzungsdauerMonate) % 12).ToString();
             }
             else {
                 plNDJahre = "0"; 
