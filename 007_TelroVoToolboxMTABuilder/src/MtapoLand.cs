@@ -23,7 +23,7 @@ namespace TelroVo.Toolbox.MTABuilder
             string x = this.SammleInhalt(Einzug);
             if (x.Length > 0)
             {
-                this.SchreibeMta(buildMtaAusgabe, x, Einzug, true);
+                this.SchreibeMta(buildMtaAusgabe, x, Einzug, Komplett);
             }
         }
         private string SammleInhalt(int Einzug)
