@@ -41,7 +41,7 @@ namespace TelroVo.Toolbox.MTABuilder
             Info += Static.AusgabeZeile(pbyZahlungsrythmus, "pbyZahlungsrythmus", Einzug, true, true);
             Info += Static.AusgabeZeile(pdtAusstellungsdatum, "pdtAusstellungsdatum", Einzug, true, true);
             Info += Static.AusgabeZeile(pdtLetzteVerwendung, "pdtLetzteVerwendung", Einzug, true, true);
-            Info += Static.AusgabeZeile(pbUmdeutungsmandat, "bUmdeutungsmandat", Einzug, true, true);
+            Info += Static.AusgabeZeile(pbUmdeutungsmandat, "pbUmdeutungsmandat", Einzug, true, true);
 
             return Info;
         }
