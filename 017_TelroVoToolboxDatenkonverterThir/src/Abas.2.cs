@@ -87,12 +87,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool Praefix_Chk_Voranstellen_Enabled { get {return true; } }
 
         /// <summary>
-        /// Prefix for customer accounts. Buchungen_R puts the same digit in front itself.
+        /// Prefix for customer accounts. Buchungen_R puts the configured prefix in front itself.
         /// </summary>
         public int Praefix_Txt_Debitoren_Value { get { return 1; } }
 
         /// <summary>
-        /// Prefix for supplier accounts. Buchungen_R puts the same digit in front itself.
+        /// Prefix for supplier accounts. Buchungen_R puts the configured prefix in front itself.
         /// </summary>
         public int Praefix_Txt_Kreditoren_Value { get { return 7; } }
 
@@ -549,11 +549,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // options is selected.
                     if (faktoren.Chk_Sachkonten || faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
                     {
-                        path_Sachkonten = file.FullName;
+                        if (faktoren.Chk_Sachkonten)
+                            path_Sachkonten = file.FullName;
 
-                        path_Debitoren = file.FullName;
+                        if (faktoren.Chk_Debitoren)
+                            path_Debitoren = file.FullName;
 
-                        path_Kreditoren = file.FullName;
+                        if (faktoren.Chk_Kreditoren)
+                            path_Kreditoren = file.FullName;
                     }
                 }
 
@@ -1103,16 +1106,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     BU.AltKonto = lines[32].Replace("\"", "");
 
                     //Präfix voranstellen bei Personenkonten!
-                    if (BU.TypKonto.ToLower() == "lieferant")
+                    if (faktoren.Praefix_Personen_Voranstellen && BU.TypKonto.ToLower() == "lieferant")
                     {
-                        // The prefixes here are fixed at 7 for suppliers and 1 for customers,
-                        // whatever the prefix setting is. They equal Praefix_Txt_Kreditoren_Value
-                        // and Praefix_Txt_Debitoren_Value.
-                        BU.AltKonto = "7" + BU.AltKonto;
+                        // The prefixes here follow the prefix setting, the same way as in the
+                        // master data and the balance lists.
+                        BU.AltKonto = faktoren.Praefix_Kreditor + BU.AltKonto;
                     }
-                    else if (BU.TypKonto.ToLower() == "kunde")
+                    else if (faktoren.Praefix_Personen_Voranstellen && BU.TypKonto.ToLower() == "kunde")
                     {
-                        BU.AltKonto = "1" + BU.AltKonto;
+                        BU.AltKonto = faktoren.Praefix_Debitor + BU.AltKonto;
                     }
 
                     double number;

@@ -86,8 +86,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
     public bool Praefix_Chk_Ersetzen_Enabled { get { return false; } }
     public bool Praefix_Chk_Voranstellen_Enabled { get { return true; } }
     /// <summary>
-    /// Prefix digits for customer and supplier numbers. Buchungen_R puts the same digits 1 and 7 in
-    /// front by account type, without reading these properties.
+    /// Prefix digits for customer and supplier numbers. Buchungen_R puts the configured prefix in
+    /// front by account type.
     /// </summary>
     public int Praefix_Txt_Debitoren_Value { get { return 1; } }
     public int Praefix_Txt_Kreditoren_Value { get { return 7; } }
@@ -1071,15 +1071,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
           buchung.TypKonto = item[31].Replace("\"", "");
 
           buchung.AltKonto = item[32].Replace("\"", "");
-          // Example: supplier 12345 becomes "712345" and customer 00042 becomes "100042". Ledger
-          // numbers get no prefix. This happens whatever Praefix_Personen_Voranstellen says.
-          if (buchung.TypKonto.ToLower() == "lieferant")
+          // Example: with prefixes 7 and 1, supplier 12345 becomes "712345" and customer 00042
+          // becomes "100042". Ledger numbers get no prefix. The prefix setting applies as in the
+          // master data and the balance lists.
+          if (faktoren.Praefix_Personen_Voranstellen && buchung.TypKonto.ToLower() == "lieferant")
           {
-            buchung.AltKonto = "7" + buchung.AltKonto;
+            buchung.AltKonto = faktoren.Praefix_Kreditor + buchung.AltKonto;
           } //-> Um Konvertierungstechnisch den Lieferanten an oberste Kontoart-Stelle anzuheften
-          else if (buchung.TypKonto.ToLower() == "kunde")
+          else if (faktoren.Praefix_Personen_Voranstellen && buchung.TypKonto.ToLower() == "kunde")
           {
-            buchung.AltKonto = "1" + buchung.AltKonto;
+            buchung.AltKonto = faktoren.Praefix_Debitor + buchung.AltKonto;
           } //-> Um Konvertierungstechnisch den Kunden an oberste Kontoart-Stelle anzuheften
 
           double test;
