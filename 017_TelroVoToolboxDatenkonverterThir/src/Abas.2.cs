@@ -1369,8 +1369,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             inputLines.Clear();
 
-            // This sort is not guarded, so a non-numeric KONTO throws out of this method.
-            thirdPartyProvidersImport.ListeSaldenSachkonten = thirdPartyProvidersImport.ListeSaldenSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            // A non-numeric KONTO makes the sort fail, and the list keeps file order.
+            try
+            {
+                thirdPartyProvidersImport.ListeSaldenSachkonten = thirdPartyProvidersImport.ListeSaldenSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            }
+            catch (Exception) { }
         }
         #endregion
 

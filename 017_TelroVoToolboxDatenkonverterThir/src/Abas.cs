@@ -495,12 +495,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         string name = file.Name.ToLower();
         if (name.Equals("kontenstamm_h.csv"))
         {
-          if (faktoren.Chk_Sachkonten || faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
-          {
+          if (faktoren.Chk_Sachkonten)
             path_Sachkonten = file.FullName;
+          if (faktoren.Chk_Debitoren)
             path_Debitoren = file.FullName;
+          if (faktoren.Chk_Kreditoren)
             path_Kreditoren = file.FullName;
-          }
         }
         else if (name.Equals("buchungen_r.csv"))
         {
@@ -1339,11 +1339,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
           else { return; }
         }
       }
-      // The sort that follows has no try block. A non-numeric KONTO therefore throws out of this
-      // method to the caller of DatenEinlesen.
+      // A non-numeric KONTO makes the sort that follows fail, and the list keeps file order.
       lines.Clear();
       //# Sortieren
-      thirdPartyProvidersImport.ListeSaldenSachkonten = thirdPartyProvidersImport.ListeSaldenSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+      try
+      {
+        thirdPartyProvidersImport.ListeSaldenSachkonten = thirdPartyProvidersImport.ListeSaldenSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+      }
+      catch (Exception) { }
     }
     #endregion
 

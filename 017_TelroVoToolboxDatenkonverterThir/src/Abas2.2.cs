@@ -525,17 +525,17 @@ mandantenstamm.Add(m);
             if (filename.Equals("kontenstamm_h.csv"))
             {
                 // One account master file serves customers, suppliers and general-ledger accounts.
-                // The three readers filter it by record type, so all three paths are set even if
-                // only one area is checked.
-                if (faktoren.Chk_Sachkonten || faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
-                {
-                    // Sachkonten
+                // The three readers filter it by record type, so each path is set only when its
+                // area is checked.
+                // Sachkonten
+                if (faktoren.Chk_Sachkonten)
                     Kontenstamm = fileinfo.FullName;
-                    // Debitoren
+                // Debitoren
+                if (faktoren.Chk_Debitoren)
                     Debitoren = fileinfo.FullName;
-                    // Kreditoren
+                // Kreditoren
+                if (faktoren.Chk_Kreditoren)
                     Kreditoren = fileinfo.FullName;
-                }
             }
             else if (filename.Equals("buchungen_r.csv"))
             {

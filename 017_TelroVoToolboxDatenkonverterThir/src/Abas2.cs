@@ -722,15 +722,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 if (dateiName.Equals("kontenstamm_h.csv"))
                 {
                     // kontenstamm_h.csv holds debtors, creditors and general ledger accounts in
-                    // one file, so all three readers get the same path. It is taken as soon as any
-                    // one of the three options is set. The readers then run whichever options are
-                    // ticked, because each one only keeps its own row kind.
-                    if (faktoren.Chk_Sachkonten || faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
-                    {
+                    // one file. Each reader keeps only its own row kind and gets the path only
+                    // when its option is ticked.
+                    if (faktoren.Chk_Sachkonten)
                         path_Sachkontenstamm = info.FullName;
+                    if (faktoren.Chk_Debitoren)
                         path_Debitoren       = info.FullName;
+                    if (faktoren.Chk_Kreditoren)
                         path_Kreditoren      = info.FullName;
-                    }
                 }
                 else if (dateiName.Equals("buchungen_r.csv"))
                 {
