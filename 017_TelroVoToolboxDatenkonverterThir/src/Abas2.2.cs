@@ -447,8 +447,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
         // Converting each value to Int64 and back drops leading zeros and whitespace. A
-        // non-numeric value throws into the empty catch, and the lengths keep their state from
-        // before.
+        // non-numeric value throws into the catch, which shows the error, and the lengths keep
+        // their state from before.
         if (!string.IsNullOrEmpty(m.LaengePersonenkonten))
         {
             m.Laenge_Debitoren_Min = Convert.ToString(Convert.ToInt64(m.Laenge_Debitoren_Min));
@@ -465,8 +465,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         kontenstamm.Clear();
         lines.Clear();
     }
-    catch (Exception)
+    catch (Exception ex)
     {
+        MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Warning);
     }
 
     #endregion

@@ -657,14 +657,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
 
-                    // Frees the file content. Any exception in this block is swallowed, so the
-                    // method continues to the saved-client lookup either way.
+                    // Frees the file content. Any exception in this block is only shown to the
+                    // user, so the method continues to the saved-client lookup either way.
                     Laenge_Personenkonten.Clear();
                     Konten_Stamm.Clear();
                     konten_Stamm_Daten.Clear();
                 }
                 catch (Exception ex)
                 {
+                    System.Windows.Forms.MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 }
 
 
