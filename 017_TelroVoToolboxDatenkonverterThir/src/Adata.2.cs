@@ -343,9 +343,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // Going through Int64 strips leading zeros. For example, "000123" becomes
                     // "123", which matches the keys built in Personenkonten.
-                    KontonummerMandant = Convert.ToInt64(Item[2].Replace("\"", "")).ToString();
+                    if (!long.TryParse(Item[2].Replace("\"", ""), out long konto) || !long.TryParse(Item[13].Replace("\"", ""), out long verdichtung))
+                        continue;
 
-                    KontonummerAlt = Convert.ToInt64(Item[13].Replace("\"", "")).ToString();
+                    KontonummerMandant = konto.ToString();
+
+                    KontonummerAlt = verdichtung.ToString();
                 }
 
 

@@ -368,8 +368,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				string text2 = "0";
 				if (item[1].Replace("\"", "") != "Sachkonto")
 				{
-					text = Convert.ToInt64(item[2].Replace("\"", "")).ToString();
-					text2 = Convert.ToInt64(item[13].Replace("\"", "")).ToString();
+					if (!long.TryParse(item[2].Replace("\"", ""), out long konto) || !long.TryParse(item[13].Replace("\"", ""), out long verdichtung))
+					{
+						continue;
+					}
+					text = konto.ToString();
+					text2 = verdichtung.ToString();
 				}
 				if (Convert.ToInt64(text2) == 0L)
 				{
