@@ -494,8 +494,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             mandant_Stamm.PathOriginalFibu = fi.DirectoryName;
                             mandant_Stamm.Provider = this.NameDerKlasse.Split('.').Last();
                         }
-                        catch (Exception)
+                        catch (Exception _ex)
                         {
+                            MessageBox.Show(_ex.Message, "Hinweis Wirtschaftsjahr", MessageBoxButtons.OK, MessageBoxIcon.Information);
                         }
 
 
@@ -1093,13 +1094,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             kontenrahmen_Alt.dictSkipkonten = new SortedDictionary<string, int>();
             kontenrahmen_Alt.dictSkipkonten.Clear();
 
-            // Unlike the posting readers, this loop never increments myZeile, so error dialogs
-            // show line 0.
+            // Like the posting readers, this loop counts lines in myZeile for the error
+            // dialogs.
             var originalKonten = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int myZeile = 0;
             foreach (var zeile in originalKonten)
             {
+                myZeile++;
                 int pos = 0;
                 Sachkonto sach1 = new Sachkonto();
                 Unterkonto uh1 = new Unterkonto();
@@ -3260,10 +3262,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
             originalOps.Clear();
 
-            // Sorted by account, then voucher date. An empty or invalid BELEGDATUM throws here.
-            thirdPartyProvidersImport.ListeOpDebitoren = thirdPartyProvidersImport.ListeOpDebitoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => Convert.ToDateTime(datum.BELEGDATUM)).ToList(); //TfS14150
-            thirdPartyProvidersImport.ListeOpKreditoren = thirdPartyProvidersImport.ListeOpKreditoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => Convert.ToDateTime(datum.BELEGDATUM)).ToList();
-            thirdPartyProvidersImport.ListeOpSachkonten = thirdPartyProvidersImport.ListeOpSachkonten.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => Convert.ToDateTime(datum.BELEGDATUM)).ToList();
+            // Sorted by account, then voucher date. An empty or invalid BELEGDATUM sorts first.
+            thirdPartyProvidersImport.ListeOpDebitoren = thirdPartyProvidersImport.ListeOpDebitoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => BelegdatumSortierwert(datum.BELEGDATUM)).ToList(); //TfS14150
+            thirdPartyProvidersImport.ListeOpKreditoren = thirdPartyProvidersImport.ListeOpKreditoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => BelegdatumSortierwert(datum.BELEGDATUM)).ToList();
+            thirdPartyProvidersImport.ListeOpSachkonten = thirdPartyProvidersImport.ListeOpSachkonten.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => BelegdatumSortierwert(datum.BELEGDATUM)).ToList();
+        }
+
+        private static DateTime BelegdatumSortierwert(string belegdatum)
+        {
+            DateTime datum;
+            DateTime.TryParse(belegdatum, out datum);
+            return datum;
         }
 
         /// <summary>
@@ -3299,9 +3308,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                     case 2:
                         {
-                            // buchung is a fresh object at this point, so this test reads its
-                            // default GEGENKONTO and not the group's data.
-                            if (Convert.ToInt64(buchung.GEGENKONTO) > 0)
+                            // The first line is kept when it carries a contra account.
+                            if (Convert.ToInt64(belegIndexPositionen.First().GEGENKONTO) > 0)
                             {
                                 buchung = belegIndexPositionen.First();
                             }
@@ -3521,8 +3529,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Column 0 holds the ledger account of the asset, column 2 its ID. Slashes are
                     // stripped from the ID.
                     long _lonkHilf = Convert.ToInt64(zeiles[0]);
-                    inv1.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv));
-                    string[] vU = inv1.FibuKonto.ToString().Split('.');
+                    string[] vU = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv).Split('.');
+                    inv1.FibuKonto = Convert.ToInt64(vU[0]);
                     if (vU.Length > 1)
                     {
                         inv1.FibuKonto = Convert.ToInt64(vU[0]);
@@ -3762,8 +3770,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     inv1.Buchungskreis = 0;
                     long _lonkHilf = Convert.ToInt64(zeiles[0]);
-                    inv1.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv));
-                    string[] vU = inv1.FibuKonto.ToString().Split('.');
+                    string[] vU = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv).Split('.');
+                    inv1.FibuKonto = Convert.ToInt64(vU[0]);
                     if (vU.Length > 1)
                     {
                         inv1.FibuKonto = Convert.ToInt64(vU[0]);
@@ -3886,9 +3894,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     inv1.Buchungskreis = 0;
                     long _lonkHilf = Convert.ToInt64(zeiles[0]);
-                    inv1.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv));
                     string[] vU;
-                    vU = inv1.FibuKonto.ToString().Split('.');
+                    vU = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv).Split('.');
+                    inv1.FibuKonto = Convert.ToInt64(vU[0]);
                     if (vU.Length > 1)
                     {
                         inv1.FibuKonto = Convert.ToInt64(vU[0]);
@@ -4007,9 +4015,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     wg.Buchungskreis = 0;
                     long _lonkHilf = Convert.ToInt64(zeiles[0]);
-                    wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv));
                     string[] vU;
-                    vU = wg.FibuKonto.ToString().Split('.');
+                    vU = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv).Split('.');
+                    wg.FibuKonto = Convert.ToInt64(vU[0]);
                     if (vU.Length > 1)
                     {
                         wg.FibuKonto = Convert.ToInt64(vU[0]);
@@ -4148,9 +4156,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     wg.Buchungskreis = 0;
                     long _lonkHilf = Convert.ToInt64(zeiles[0]);
-                    wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv));
                     string[] vU;
-                    vU = wg.FibuKonto.ToString().Split('.');
+                    vU = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(_lonkHilf), faktoren.KrWechselAktiv).Split('.');
+                    wg.FibuKonto = Convert.ToInt64(vU[0]);
                     if (vU.Length > 1)
                     {
                         wg.FibuKonto = Convert.ToInt64(vU[0]);

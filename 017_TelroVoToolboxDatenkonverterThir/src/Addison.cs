@@ -433,10 +433,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                        
 
-                        // This block shares one silent catch. If it fails, for example because the
-                        // folder name is shorter than eight characters or holds no digits, the
-                        // dates stay unset, and Result, PathOriginalFibu and Provider are not
-                        // assigned here.
+                        // If this block fails, for example because the folder name is shorter than
+                        // eight characters or holds no digits, the error is shown, the dates stay
+                        // unset, and Result, PathOriginalFibu and Provider are not assigned here.
                         try
                         {
                             fileinfo = new FileInfo(pfad);
@@ -474,7 +473,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             mandstamm.PathOriginalFibu = fileinfo.DirectoryName;
                             mandstamm.Provider = NameDerKlasse.Split('.').Last();
                         }
-                        catch { }
+                        catch (Exception ex)
+                        {
+                            MessageBox.Show(ex.Message, "Hinweis Wirtschaftsjahr", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                        }
 
                         // Everything from here to the length detection shares one silent catch. A
                         // konto.csv row with fewer than three columns, a matched account number
@@ -3474,10 +3476,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             data.Clear();
             // Sorted by numeric account, then by document date. An empty or unparsable BELEGDATUM
-            // throws here, and this method does not catch it.
-            thirdPartyProvidersImport.ListeOpDebitoren = thirdPartyProvidersImport.ListeOpDebitoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => Convert.ToDateTime(datum.BELEGDATUM)).ToList();
-            thirdPartyProvidersImport.ListeOpKreditoren = thirdPartyProvidersImport.ListeOpKreditoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => Convert.ToDateTime(datum.BELEGDATUM)).ToList();
-            thirdPartyProvidersImport.ListeOpSachkonten = thirdPartyProvidersImport.ListeOpSachkonten.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => Convert.ToDateTime(datum.BELEGDATUM)).ToList();
+            // sorts first.
+            thirdPartyProvidersImport.ListeOpDebitoren = thirdPartyProvidersImport.ListeOpDebitoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => BelegdatumSortierwert(datum.BELEGDATUM)).ToList();
+            thirdPartyProvidersImport.ListeOpKreditoren = thirdPartyProvidersImport.ListeOpKreditoren.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => BelegdatumSortierwert(datum.BELEGDATUM)).ToList();
+            thirdPartyProvidersImport.ListeOpSachkonten = thirdPartyProvidersImport.ListeOpSachkonten.OrderBy(konto => Convert.ToInt64(konto.KONTO)).ThenBy(datum => BelegdatumSortierwert(datum.BELEGDATUM)).ToList();
+        }
+
+        private static DateTime BelegdatumSortierwert(string belegdatum)
+        {
+            DateTime datum;
+            DateTime.TryParse(belegdatum, out datum);
+            return datum;
         }
 
         /// <summary>
@@ -3719,8 +3728,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Column 0 holds the asset account, which must be an integer. It is mapped
                     // through the old chart and extended to the target length.
                     long retainedKonto = Convert.ToInt64(fields[0]);
-                    anlage.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv));
-                    string[] split = anlage.FibuKonto.ToString().Split('.');
+                    string[] split = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv).Split('.');
+                    anlage.FibuKonto = Convert.ToInt64(split[0]);
                     if (split.Length > 1)
                     {
                         anlage.FibuKonto = Convert.ToInt64(split[0]);
@@ -3978,8 +3987,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     anlage.Buchungskreis = 0;
 
                     long retainedKonto = Convert.ToInt64(fields[0]);
-                    anlage.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv));
-                    string[] split = anlage.FibuKonto.ToString().Split('.');
+                    string[] split = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv).Split('.');
+                    anlage.FibuKonto = Convert.ToInt64(split[0]);
                     if (split.Length > 1)
                     {
                         anlage.FibuKonto = Convert.ToInt64(split[0]);
@@ -4089,8 +4098,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     anlage.Buchungskreis = 0;
 
                     long retainedKonto = Convert.ToInt64(fields[0]);
-                    anlage.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv));
-                    string[] split = anlage.FibuKonto.ToString().Split('.');
+                    string[] split = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv).Split('.');
+                    anlage.FibuKonto = Convert.ToInt64(split[0]);
                     if (split.Length > 1)
                     {
                         anlage.FibuKonto = Convert.ToInt64(split[0]);
@@ -4200,8 +4209,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     anlage.Buchungskreis = 0;
 
                     long retainedKonto = Convert.ToInt64(fields[0]);
-                    anlage.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv));
-                    string[] split = anlage.FibuKonto.ToString().Split('.');
+                    string[] split = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv).Split('.');
+                    anlage.FibuKonto = Convert.ToInt64(split[0]);
                     if (split.Length > 1)
                     {
                         anlage.FibuKonto = Convert.ToInt64(split[0]);
@@ -4328,8 +4337,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     anlage.Buchungskreis = 0;
 
                     long retainedKonto = Convert.ToInt64(fields[0]);
-                    anlage.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv));
-                    string[] split = anlage.FibuKonto.ToString().Split('.');
+                    string[] split = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(retainedKonto), faktoren.KrWechselAktiv).Split('.');
+                    anlage.FibuKonto = Convert.ToInt64(split[0]);
                     if (split.Length > 1)
                     {
                         anlage.FibuKonto = Convert.ToInt64(split[0]);
