@@ -1663,11 +1663,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             using (StreamReader objReader = new StreamReader(path, encoding))
             {
                 string anlageberater = objReader.ReadLine();
-                // Reading stops at the first empty line, not only at end of file. Every continue
-                // must read the next line first, or the loop would repeat the same line.
-                while (!string.IsNullOrEmpty(anlageberater))
+                // Reading stops at end of file; empty lines are skipped. Every continue must
+                // read the next line first, or the loop would repeat the same line.
+                while (anlageberater != null)
                 {
                     z2++;
+                    if (anlageberater.Length == 0)
+                    {
+                        anlageberater = objReader.ReadLine();
+                        continue;
+                    }
                     Buchung buchung = new Buchung();
                     Unterkonto uh = new Unterkonto();
                     string[] zeile2;

@@ -1089,6 +1089,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int counterKonten = 0;
             foreach (string[] ZeileInhalt in data)
             {
+                counterKonten++;
                 int spalte = 0;
                 Sachkonto sachkonto = new Sachkonto();
                 Unterkonto unterkonto = new Unterkonto();
@@ -1709,13 +1710,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             using (StreamReader SR = new StreamReader(path, encoding))
             {
                 string line = SR.ReadLine();
-                // The loop ends at the end of the file or at the first empty line, so lines after
-                // an empty line are never read. Every path that leaves an iteration early must
-                // read the next line first; otherwise the same line would be processed again
-                // forever.
-                while (!String.IsNullOrEmpty(line))
+                // The loop ends at the end of the file; empty lines are skipped. Every path that
+                // leaves an iteration early must read the next line first; otherwise the same
+                // line would be processed again forever.
+                while (line != null)
                 {
                     counter++;
+                    if (line.Length == 0)
+                    {
+                        line = SR.ReadLine();
+                        continue;
+                    }
                     Buchung Buchungssatz = new Buchung();
                     Unterkonto unterkonto = new Unterkonto();
 
@@ -3514,7 +3519,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         break;
                     // Pair: only one of the two lines is added.
                     case 2:
-                        if (Convert.ToInt64(Buchungssatz.GEGENKONTO) > 0)
+                        if (Convert.ToInt64(item.First().GEGENKONTO) > 0)
                             Buchungssatz = item.First();
                         else
                             Buchungssatz = item.Last();
