@@ -1070,6 +1070,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             ExistierenderWert.EbSaldo = ExistierenderWert.EbSaldo + SaldoWerte.EbSaldo;
                             ExistierenderWert.JvkzSoll = ExistierenderWert.JvkzSoll + SaldoWerte.JvkzSoll;
                             ExistierenderWert.JvkZHaben = ExistierenderWert.JvkZHaben + SaldoWerte.JvkZHaben;
+                            ExistierenderWert.JahrBewegung = ExistierenderWert.JahrBewegung + SaldoWerte.JahrBewegung;
                             ExistierenderWert.EndSaldo = ExistierenderWert.EndSaldo + SaldoWerte.EndSaldo;
                             ExistierenderWert.Soll01 = ExistierenderWert.Soll01 + SaldoWerte.Soll01;
                             ExistierenderWert.Soll02 = ExistierenderWert.Soll02 + SaldoWerte.Soll02;

@@ -1181,6 +1181,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 saldo.EbSaldo += _Saldo.EbSaldo;
                                 saldo.JvkzSoll += _Saldo.JvkzSoll;
                                 saldo.JvkZHaben += _Saldo.JvkZHaben;
+                                saldo.JahrBewegung += _Saldo.JahrBewegung;
 
                                 saldo.EndSaldo += _Saldo.EndSaldo;
 
