@@ -680,13 +680,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         sachkonto.Sachkonto_Nummern_Erweitern(sachkonto, faktoren);
                         // Duplicates are detected by target account number, and the first row
-                        // wins. Sub-accounts are added without such a check.
+                        // wins. Sub-accounts likewise by main and sub account number.
                         if (thirdPartyProvidersImport.ListeStammSachkonten.Find(y => y.KONTO == sachkonto.KONTO) == null)
                         {
                             thirdPartyProvidersImport.ListeStammSachkonten.Add(sachkonto);
                         }
 
-                        if (unterkonto.SATZARTUKTO == "UK")
+                        if (unterkonto.SATZARTUKTO == "UK" && thirdPartyProvidersImport.ListeStammUnterkonten.Find(y => y.KONTO == unterkonto.KONTO && y.UKTO_KONTONR == unterkonto.UKTO_KONTONR) == null)
                         {
                             thirdPartyProvidersImport.ListeStammUnterkonten.Add(unterkonto);
                         }

@@ -645,9 +645,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                          // check, so the check compares extended numbers.
                          stammSachkonto.Sachkonto_Nummern_Erweitern(stammSachkonto, faktoren);
                         if (thirdPartyProvidersImport.ListeStammSachkonten.Find(y => y.KONTO == stammSachkonto.KONTO) == null) thirdPartyProvidersImport.ListeStammSachkonten.Add(stammSachkonto);
-                        // Sub accounts are appended whenever the record type is "UK", with no
-                        // duplicate check.
-                        if (stammUnterKonto.SATZARTUKTO == "UK") thirdPartyProvidersImport.ListeStammUnterkonten.Add(stammUnterKonto);
+                        // Sub accounts are appended when the record type is "UK", keeping only
+                        // the first record per main and sub account number.
+                        if (stammUnterKonto.SATZARTUKTO == "UK" && thirdPartyProvidersImport.ListeStammUnterkonten.Find(y => y.KONTO == stammUnterKonto.KONTO && y.UKTO_KONTONR == stammUnterKonto.UKTO_KONTONR) == null) thirdPartyProvidersImport.ListeStammUnterkonten.Add(stammUnterKonto);
                     }
                     else if (stammSachkonto.TypKonto == "d")
                     {
@@ -1074,6 +1074,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             foreach (var item in kontenkreisList)
             {
+                kontenkreisCount++;
                 var saldo = new Saldo();
                 var unterkonto = new Unterkonto();
 
@@ -1264,6 +1265,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             foreach (var item in kontenkreisList)
             {
+                kontenkreisCount++;
                 var saldo = new Saldo();
 
                 try
