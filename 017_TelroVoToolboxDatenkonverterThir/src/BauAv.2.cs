@@ -1275,7 +1275,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int n = 0;
             // Grouped once up front so that each journal row only has to look up its split lines
             // by number.
-            var groupEbuchungen = listEbuchungen.GroupBy(b => b.SortNumber).ToList();
+            var groupEbuchungen = (listEbuchungen = listEbuchungen ?? new List<Buchung>()).GroupBy(b => b.SortNumber).ToList();
             foreach (var item in listDatinhalt.Skip(1))
             {
                 n++;
