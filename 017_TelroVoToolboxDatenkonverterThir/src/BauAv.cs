@@ -1541,7 +1541,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             // Groups the ebuch lines once by SortNumber. The lookup further down searches these
             // groups linearly for each journal row.
-            var grp = listEbuchungen.GroupBy(b => b.SortNumber).ToList();
+            var grp = (listEbuchungen ?? new List<Buchung>()).GroupBy(b => b.SortNumber).ToList();
 
             foreach (var value in prepareData.Skip(1))
             {
@@ -1751,7 +1751,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             prepareData.Clear();
             // Empties the shared ebuch list once the journal is done, so a later journal pass sees
             // only lines from a new Buchungen_Ebuch call.
-            listEbuchungen.Clear();
+            listEbuchungen?.Clear();
             #endregion
         }
 
