@@ -2346,8 +2346,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     }
 
-                    // KONTO must be numeric here, or Convert.ToInt64 throws.
-                    saldodaten.NEU_KontoNummernErweiternKonto(Convert.ToInt64(saldodaten.KONTO), saldodaten.AltKonto, faktoren);
+                    // A KONTO that is not numeric gets no balance.
+                    long kontoNummer;
+                    if (!long.TryParse(saldodaten.KONTO, out kontoNummer))
+                    {
+                        continue;
+                    }
+                    saldodaten.NEU_KontoNummernErweiternKonto(kontoNummer, saldodaten.AltKonto, faktoren);
 
                     foreach (var itemaw in sltListe)
                     {
@@ -2486,7 +2491,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         thirdPartyProvidersImport.ListeSaldenSachkonten.Add(saldodaten);
                     }
                     //Debitoren (10000-69999)
-                    else if (Convert.ToInt64(saldodaten.AltKonto) * faktoren.Multiplikator_Sachkonten >= faktoren.Neu_Skr_Von_Debitoren & Convert.ToInt64(saldodaten.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Debitoren)
+                    else if (Convert.ToInt64(saldodaten.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren & Convert.ToInt64(saldodaten.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
                     {
                         saldodaten.TypKonto = "d";
 

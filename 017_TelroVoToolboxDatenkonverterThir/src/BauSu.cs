@@ -2305,8 +2305,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
                     // Extends the mapped number to the target length, using the old number and the
-                    // factors.
-                    saldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(saldo.KONTO), saldo.AltKonto, faktoren);
+                    // factors. A KONTO that is not numeric gets no balance.
+                    long kontoNummer;
+                    if (!long.TryParse(saldo.KONTO, out kontoNummer))
+                    {
+                        continue;
+                    }
+                    saldo.NEU_KontoNummernErweiternKonto(kontoNummer, saldo.AltKonto, faktoren);
 
                     // Full scan of all rows for this account, as in Buchungen_Saldenliste.
                     foreach (var item in list_lines)
