@@ -584,6 +584,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
             catch (Exception)
             {
+                    item.Mandantennummer = string.Empty;
+                    item.Result = false;
+                    mandanten.Add(item);
+                    return mandanten;
                 }
 
             }
@@ -753,8 +757,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     catch (Exception x)
                     {
 
-                        // A missing or unreadable index.xml only shows a message. The dictionaries
-                        // stay empty, and the later readers then find no columns.
+                        // A missing or unreadable index.xml shows a message. All dictionaries are
+                        // emptied, so DatenEinlesen stops the conversion.
+                        thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Saldenliste.Clear();
                         MessageBox.Show(x.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen."  + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     }
                 }
@@ -812,6 +819,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
             DatenfelderErmitteln("index.xml", thirdPartyProvidersImport, faktoren);
+            if (thirdPartyProvidersImport.Dict_Sachkonten.Count == 0 && thirdPartyProvidersImport.Dict_Buchungen.Count == 0 && thirdPartyProvidersImport.Dict_Saldenliste.Count == 0)
+            {
+                return;
+            }
 
             //Skipkonten
             if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey("9000"))

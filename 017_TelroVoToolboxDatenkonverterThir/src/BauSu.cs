@@ -386,8 +386,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
 
                 // Any exception in this block, such as a short row or a non-numeric account
-                // number, is caught below without a message. Control then continues with the
-                // correction-file step, keeping whatever was set before the failure.
+                // number, is caught below without a message. The record is then returned as not
+                // valid with an empty client number, and the correction file is not applied.
                 try
                 {
                     List<string> list_strKonto_File = new List<string>();
@@ -576,7 +576,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
-
+                    mandantenstamm.Mandantennummer = string.Empty;
+                    mandantenstamm.Result = false;
+                    list_Mandantenstamm.Add(mandantenstamm);
+                    return list_Mandantenstamm;
                 }
 
 
@@ -757,8 +760,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     catch (Exception ex)
                     {
                         // A missing, malformed or structurally unexpected index.xml ends the
-                        // method with an error dialog. Maps already filled up to that point stay
-                        // as they are, and the caller carries on.
+                        // method with an error dialog. All maps are emptied, so the caller stops
+                        // the conversion.
+                        thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Saldenliste.Clear();
                         MessageBox.Show(ex.Message + System.Environment.NewLine + System.Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + System.Environment.NewLine + System.Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         return;
                     }
@@ -814,6 +820,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             //Indexabhängige Felder werden ermittelt
             DatenfelderErmitteln("index.xml", thirdPartyProvidersImport, faktoren);
+            if (thirdPartyProvidersImport.Dict_Sachkonten.Count == 0 && thirdPartyProvidersImport.Dict_Buchungen.Count == 0 && thirdPartyProvidersImport.Dict_Saldenliste.Count == 0)
+            {
+                return;
+            }
 
 
 
@@ -2466,10 +2476,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         saldo.TypKonto = "s";
                         thirdPartyProvidersImport.ListeSaldenSachkonten.Add(saldo);
                     }
-                    else if (Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Sachkonten >= faktoren.Neu_Skr_Von_Debitoren & Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Debitoren)
+                    else if (Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren & Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
                     {
-                        // Within the debtor range, using the same scaled old number, the account
-                        // gets type "d".
+                        // Within the debtor range, with the old number scaled by the person
+                        // multiplier, the account gets type "d".
                         saldo.TypKonto = "d";
                         thirdPartyProvidersImport.ListeSaldenDebitoren.Add(saldo);
                     }
