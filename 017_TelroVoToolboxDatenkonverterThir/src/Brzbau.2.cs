@@ -1441,20 +1441,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 thirdPartyProvidersImport.ListeBuchung.Add(bu);
                             }
 
-                            //saldolisten
-                            sa.TypKonto = line[4].Replace("\"", "");
-                            // An empty booking area keeps the default of Saldo.
-                            if (!string.IsNullOrEmpty(line[3].Replace("\"", "")))
-                                sa.BuKr = Convert.ToInt32(line[3].Replace("\"", ""));
-
-                            if (sa.TypKonto == "D")
-                            {
-                                thirdPartyProvidersImport.ListeSaldenDebitoren.Add(sa);
-                            }
-                            else
-                            {
-                                thirdPartyProvidersImport.ListeSaldenKreditoren.Add(sa);
-                            }
                         }
                 }
                 catch (Exception exception)

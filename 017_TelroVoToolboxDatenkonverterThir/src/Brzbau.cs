@@ -1643,8 +1643,7 @@ System.Text.Encoding.GetEncoding(1252);
     private void Buchungen_SaldenlistePersonen(List<string> listeOriginalSaldenlistePersonenkonten, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
       // Same three-posting build as the general-account version, but for the person-account list,
-      // with its own columns and mapping; each kept row also appends its Saldo to the customer or
-      // supplier balance list.
+      // with its own columns and mapping. The balance lists are filled by SaldenlistePersonen.
       for (int i = 0; i < listeOriginalSaldenlistePersonenkonten.Count - 1; i++)
       {
         var Saldo = new Saldo();
@@ -1866,31 +1865,6 @@ System.Text.Encoding.GetEncoding(1252);
                 thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
               }
               #endregion
-
-              // Column 4 decides between customer and supplier; the Saldo carries only the totals,
-              // type and company code, no account number.
-              Saldo.TypKonto = LinesArray[4].Replace("\"", "");
-
-              #region Bukr
-
-              // An empty company code leaves BuKr at its default; a non-numeric one throws and
-              // goes to the catch.
-              if (!string.IsNullOrEmpty(LinesArray[3].Replace("\"", "")))
-              {
-                Saldo.BuKr = Convert.ToInt32(LinesArray[3].Replace("\"", ""));
-              }
-              #endregion
-
-              // Any type other than "D" counts as supplier; these are the same lists
-              // SaldenlistePersonen appends to and sorts afterwards.
-              if (Saldo.TypKonto == "D")
-              {
-                thirdPartyProvidersImport.ListeSaldenDebitoren.Add(Saldo);
-              }
-              else
-              {
-                thirdPartyProvidersImport.ListeSaldenKreditoren.Add(Saldo);
-              }
             }
           }
         }
