@@ -409,16 +409,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         string fileinfoname = fileinfo.Name.ToLower();
                         _fileinfofullname = fileinfo.FullName;
 
-                        if (_fileinfofullname.Contains("Firmenstamm.csv"))
+                        if (fileinfoname.Contains("firmenstamm.csv"))
                         {
                             Inhalt_Firmenstamm = File.ReadAllLines(_fileinfofullname, encoding).ToList();
 
-                            // The last line of the file is never read, because the loop stops at
-                            // Count - 1. Only lines 0 and 1 are used, and line 1 overwrites what
-                            // line 0 set.
-                            for (int Path_i = 0; Path_i < Inhalt_Firmenstamm.Count - 1; Path_i++)
+                            // Only lines 0 and 1 are used, and line 1 overwrites what line 0 set.
+                            // An empty line, such as the one that ends the export, is passed over.
+                            for (int Path_i = 0; Path_i < Inhalt_Firmenstamm.Count; Path_i++)
                             {
-                                if (Path_i <= 1)
+                                if (Path_i <= 1 && !string.IsNullOrWhiteSpace(Inhalt_Firmenstamm[Path_i]))
                                 {
                                     string[] spFileValue = Inhalt_Firmenstamm[Path_i].Split(new char[] { ';' });
 

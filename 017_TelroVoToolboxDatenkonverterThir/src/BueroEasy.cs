@@ -425,10 +425,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             csv_lines = File.ReadAllLines(path, encoding: encoding).ToList();
 
-                            for (int i = 0; i < csv_lines.Count - 1; i++)
+                            for (int i = 0; i < csv_lines.Count; i++)
                             {
 
-                                if (i <= 1)
+                                // An empty line, such as the one that ends the export, is passed over.
+                                if (i <= 1 && !string.IsNullOrWhiteSpace(csv_lines[i]))
                                 {
                                     // The master file is semicolon-separated with quoted fields;
                                     // every value is taken by column index with its quotes
