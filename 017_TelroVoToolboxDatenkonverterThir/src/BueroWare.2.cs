@@ -1385,10 +1385,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         buchung.BU_FREIESFELD3 = pathPerm[n].Replace("\"", "");
 
-                        if (buchung.BU_FREIESFELD3.StartsWith("0"))
+                        if (buchung.BU_FREIESFELD3.StartsWith("0") && Double.TryParse(buchung.BU_FREIESFELD3, out Double ustBetrag) && ustBetrag == 0)
                         {
-                            // Same treatment as the rate: an amount starting with "0" loses all
-                            // zeros and commas, so "0,95" becomes "95".
+                            // A zero amount such as "0,00" loses all zeros and commas and so
+                            // becomes empty. Other amounts, such as "0,95", stay as they are.
                             buchung.BU_FREIESFELD3 = buchung.BU_FREIESFELD3.Replace("0", string.Empty).Replace(",", string.Empty);
                         }
 
