@@ -245,7 +245,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 Konto_Bank = Zeilen_Kontenplan[i].Split(';').ElementAt(Position_Kállzsvfnwfriffdsfklffddhl).Replace("\"", String.Empty);
                                 // The account number is the part before "/", parsed as Int64 so
                                 // leading zeros go away: "00001200/x" gives "1200". A non-numeric
-                                // value throws and ends detection through the empty catch below.
+                                // value throws, and the catch below returns the client as failed.
                                 Konto_Bank = Convert.ToString(Convert.ToInt64((Konto_Bank.Split('/').ElementAt(0))));
                                 break;
                             }
@@ -411,7 +411,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
-
+                    mandantenstamm.Mandantennummer = String.Empty;
+                    mandantenstamm.Result = false;
+                    MandantenstammOk.Add(mandantenstamm);
+                    return MandantenstammOk;
                 }
 
             }
@@ -1455,7 +1458,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // KONTO must be numeric here. Ermitteln_Konto returned it via ToString,
                         // and a non-numeric value throws into the row error handler.
-                        if (Convert.ToInt64(buchung.KONTO) < faktoren.Neu_Skr_Bis_Sachkonten)
+                        if (Convert.ToInt64(buchung.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
                         {
                             buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                         }

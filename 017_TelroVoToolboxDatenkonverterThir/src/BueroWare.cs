@@ -560,9 +560,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // given lower-case text. If nothing matches, that variable stays
                             // empty. Column 0 is cut at the first slash and passed through Int64,
                             // which drops leading zeros, so 01200/x yields 1200. A row with fewer
-                            // than four columns or a non-numeric number throws, and the rest of
-                            // this block, including the person-account length detection, is
-                            // skipped.
+                            // than four columns or a non-numeric number throws, and the client is
+                            // returned as failed.
                             if (lines[i].Split(';').ElementAt(3).Replace("\"", string.Empty).ToLower() == "s" 
                                 && lines[i].Split(';').ElementAt(count_Sachkonten).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
@@ -742,6 +741,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
+                    mandantenstamm.Mandantennummer = string.Empty;
+                    mandantenstamm.Result = false;
+                    liste.Add(mandantenstamm);
+                    return (liste);
                     
                 }
             }
@@ -1841,7 +1844,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         buchung.BU_FREIESFELD3 = lineString[iPosition].Replace("\"", "");
 
-                        if (buchung.BU_FREIESFELD3.StartsWith("0"))
+                        if (buchung.BU_FREIESFELD3.StartsWith("0") && buchung.BU_FREIESFELD3.Replace("0", String.Empty).Replace(",", string.Empty).Length == 0)
                         {
                             buchung.BU_FREIESFELD3 = buchung.BU_FREIESFELD3.Replace("0", String.Empty).Replace(",", string.Empty);
                         }
@@ -1899,12 +1902,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (buchung.BUCHUNGSSL == "7")
                     {
                         // Opening balances get their counter account from KONTO's range. Numbers
-                        // strictly below Neu_Skr_Bis_Sachkonten get Neu_Skr_Sv_Sach, numbers
+                        // up to and including Neu_Skr_Bis_Sachkonten get Neu_Skr_Sv_Sach, numbers
                         // inside the inclusive Debitoren range get Neu_Skr_Sv_Deb, and everything
                         // else gets Neu_Skr_Sv_Kred. With Bis_Sachkonten 9999 and Debitoren 10000
                         // to 69999, for example, 1200 gets Sv_Sach, 12000 Sv_Deb and 70000
                         // Sv_Kred. A non-numeric KONTO throws and goes to ErrorResult.
-                        if (Convert.ToInt64(buchung.KONTO) < faktoren.Neu_Skr_Bis_Sachkonten)
+                        if (Convert.ToInt64(buchung.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
                         {
                             buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                         }
