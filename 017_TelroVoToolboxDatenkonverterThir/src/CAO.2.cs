@@ -855,6 +855,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     string zt_tag = System.DateTime.Parse(datum_jahr_monat).Day.ToString();
                     if (zt_tag.Length == 1) { zt_tag = "0" + zt_tag; }
                     buchung.BELEGDATUM              = zt_tag + "." + zt_monat + "." + zt_jahr;
+                    buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(buchung.BELEGDATUM), faktoren);
                     buchung.BELEGNR                 = Row[20].Replace("\"", "");
                     buchung.WjMonat                 = System.DateTime.Parse(buchung.BELEGDATUM).Month;
                     buchung.BUCHUNGSDATUMTAG        = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();   //Da die Debitoren im Wirtschaftsjahr (z.B. von Februar bis Januar 2017) angegeben sind, muss der Stichtag auf 31.01.2017 (WjMonatsEnde) zurückgesetzt werden.

@@ -865,6 +865,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     string Tag = DateTime.Parse(BelegDatum).Day.ToString();
                     if (Tag.Length == 1) { Tag = "0" + Tag; }
                     Buchung.BELEGDATUM = Tag + "." + Monat + "." + Jahr;
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
                     Buchung.BELEGNR = Items[20].Replace("\"", "");
                     Buchung.WjMonat = DateTime.Parse(Buchung.BELEGDATUM).Month;
                     Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
