@@ -246,6 +246,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 catch (Exception ex)
                 {
                     MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+
+                    mandant.Result = false;
                 }
                 //  ^^^^ Kundendaten ermitteln ^^^^^
             }
@@ -294,6 +296,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     Kontenstamm(full_FilePath, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
                 }
+            }
+            else if (faktoren.Chk_Buchungen && !String.IsNullOrEmpty(full_FilePath))
+            {
+                SammelkontenErmitteln(full_FilePath, kontenrahmen_Alt, thirdPartyProvidersImport);
             }
 
             if (faktoren.Chk_Buchungen)
@@ -393,6 +399,28 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (thirdPartyProvidersImport.Dict_Buchungen.Count == 0)
             {
                 MessageBox.Show("Es konnten keine Buchungsinformationen aus der index.xml ausgelesen werden. Bitte erstellen Sie eine GDPdU Ausgabe nur für die Finanzbuchhaltung.", "Fehler in den Daten", MessageBoxButtons.OK, MessageBoxIcon.Error);
+            }
+        }
+        /// <summary>
+        /// Builds only the skip accounts from the collective accounts of the personal accounts,
+        /// for when postings are read without master data.
+        /// </summary>
+        private void SammelkontenErmitteln(String path, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        {
+            kontenrahmen_Alt.dictSkipkonten.Clear();
+
+            Int32 kontoIndex, sammelIndex;
+            if (!thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out kontoIndex) || !thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out sammelIndex) || !thirdPartyProvidersImport.Dict_Buchungen.ContainsKey("Sammelkonten-Bezeichnung"))
+                return;
+
+            foreach (String[] MyCSV_Feld in Faktoren.PrepareData(path, new String[] { ";" }, encoding))
+            {
+                if (MyCSV_Feld.Length <= Math.Max(kontoIndex, sammelIndex) || MyCSV_Feld[kontoIndex].Replace("\"", "").Length != 5)
+                    continue;
+
+                String sammelkonto = MyCSV_Feld[sammelIndex].Replace("\"", "");
+                if (!String.IsNullOrEmpty(sammelkonto) && !kontenrahmen_Alt.dictSkipkonten.ContainsKey(sammelkonto))
+                    kontenrahmen_Alt.dictSkipkonten.Add(sammelkonto, 0);
             }
         }
         private void Kontenstamm(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)

@@ -259,9 +259,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
-                    // Load or parse errors are only shown to the user. The record is still
-                    // returned with whatever fields were set before the failure.
+                    // Load or parse errors are shown to the user, and the record is returned as
+                    // failed.
                     int num = (int)MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                    mandantenstamm.Result = false;
                 }
             }
 
@@ -306,6 +307,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 if (!string.IsNullOrEmpty(path))
                     Kontenstamm(path, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+            }
+            else if (faktoren.Chk_Buchungen && !string.IsNullOrEmpty(path))
+            {
+                SammelkontenErmitteln(path, kontenrahmen_Alt, thirdPartyProvidersImport);
             }
 
             if (faktoren.Chk_Buchungen)
@@ -405,6 +410,29 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (thirdPartyProvidersImport.Dict_Buchungen.Count != 0)
                 return;
             int num1 = (int)MessageBox.Show("Es konnten keine Buchungsinformationen aus der index.xml ausgelesen werden. Bitte erstellen Sie eine GDPdU Ausgabe nur für die Finanzbuchhaltung.", "Fehler in den Daten", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+        }
+
+        /// <summary>
+        /// Builds only the skip accounts from the collective accounts of the personal accounts,
+        /// for when postings are read without master data.
+        /// </summary>
+        private void SammelkontenErmitteln(string path, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        {
+            kontenrahmen_Alt.dictSkipkonten.Clear();
+
+            int kontoIndex, sammelIndex;
+            if (!thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out kontoIndex) || !thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out sammelIndex) || !thirdPartyProvidersImport.Dict_Buchungen.ContainsKey("Sammelkonten-Bezeichnung"))
+                return;
+
+            foreach (string[] strArray in Faktoren.PrepareData(path, new string[] { ";" }, encoding))
+            {
+                if (strArray.Length <= Math.Max(kontoIndex, sammelIndex) || strArray[kontoIndex].Replace("\"", "").Length != 5)
+                    continue;
+
+                string sammelkonto = strArray[sammelIndex].Replace("\"", "");
+                if (!string.IsNullOrEmpty(sammelkonto) && !kontenrahmen_Alt.dictSkipkonten.ContainsKey(sammelkonto))
+                    kontenrahmen_Alt.dictSkipkonten.Add(sammelkonto, 0);
+            }
         }
 
         /// <summary>
