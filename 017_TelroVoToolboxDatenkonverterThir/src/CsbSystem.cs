@@ -787,7 +787,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // An integer period has "00" replaced by "1", so "00" gives
                                     // month 1 and "12" stays 12. A non-integer value falls back to
                                     // month 1.
-                                    if (int.TryParse(strArray[index], out int _))
+                                    if (int.TryParse(str5, out int _))
                                     {
                                         buchung.WjMonat = Convert.ToInt32(strArray[index].Replace("\"", string.Empty).Replace("00", "1"));
                                     }
