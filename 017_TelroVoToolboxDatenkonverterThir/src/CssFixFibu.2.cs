@@ -365,8 +365,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							// description starts with the given prefix, then stops. Converting
 							// through Int64 removes leading zeros, so "0001200" becomes "1200". If
 							// no row matches, the value stays empty. A non-numeric number throws
-							// an exception, which the outer catch swallows, and SkrParameter is
-							// then never reached.
+							// an exception, which the outer catch turns into a failed record, and
+							// SkrParameter is then never reached.
 							string bezeichung = file[i].Split('\t').ElementAt(konto).Replace("\"", string.Empty).ToLower();
 							if (bezeichung.StartsWith("bank"))
 							{
@@ -504,7 +504,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					listSkr.Clear();
 					file.Clear();
 				}
-				catch (Exception) { }
+				catch (Exception)
+				{
+					Mandant_Stamm.Mandantennummer = string.Empty;
+					Mandant_Stamm.Result = false;
+					MandantenstammListe.Add(Mandant_Stamm);
+					return MandantenstammListe;
+				}
 				List<string> configFileName = new List<string>() { "dtb_mandant2.csv" };
 				List<string> config1FileName = (from c in Directory.EnumerateFiles(PathZeitraum, configFileName[0], SearchOption.AllDirectories) select c).ToList();
 				// Stored client settings are applied only when a dtb_mandant2.csv exists. They are
@@ -1255,18 +1261,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			// Sollte es einen Scheitern geben aufgrund der Namenskonvention, muss die KR-Relevante und torderel-spezifische Konten noch aufgehoben werden.
 			if (faktoren.Skr_Alt == "3" || faktoren.Skr_Alt == "4")
 			{
-				// The factor grows with the old account length, from 1 for 4 digits up to 7 for 10
-				// digits. Any other length keeps 1. Example: length 6 gives 3, so 27000, 27021,
-				// 27024 and 27027 are added as skip accounts. The ContainsKey checks keep a second
-				// run from adding duplicate keys.
-				int value = 1;
+				// The factor grows with the old account length, from 1 for 4 digits up to 1000000
+				// for 10 digits. Any other length keeps 1. Example: length 6 gives 100, so 900000,
+				// 900700, 900800 and 900900 are added as skip accounts. The ContainsKey checks keep
+				// a second run from adding duplicate keys.
+				long value = 1;
 				if (faktoren.Alt_Skr_Laenge_Sachkonten == 4) { value = 1; }
-				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 5) { value = 2; }
-				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 6) { value = 3; }
-				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 7) { value = 4; }
-				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 8) { value = 5; }
-				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 9) { value = 6; }
-				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 10) { value = 7; }
+				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 5) { value = 10; }
+				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 6) { value = 100; }
+				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 7) { value = 1000; }
+				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 8) { value = 10000; }
+				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 9) { value = 100000; }
+				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 10) { value = 1000000; }
 				// These entries go into the old chart's skip list that SkipKonto_Check reads in
 				// the posting readers. This is why the account master must be read before the
 				// postings.

@@ -523,8 +523,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						// with quotes removed and lowercased, starts with a fixed prefix; the
 						// header line is scanned too. The number goes through Int64, so "0001200"
 						// becomes "1200". A number Int64 can't read, or a line with fewer than
-						// three columns, throws into the empty catch further down. That skips the
-						// rest of this block, including the person-length detection.
+						// three columns, throws into the catch further down, which returns the
+						// record as failed.
 						files_Sachkonten_zeilen = System.IO.File.ReadAllLines(files_Sachkonten[0], encoding).ToList();
 						for (int i = 0; i < files_Sachkonten_zeilen.Count; i++)
 						{
@@ -690,6 +690,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				}
 				catch (Exception)
 				{
+					Mandantenstamm.Mandantennummer = String.Empty;
+					Mandantenstamm.Result = false;
+					ListeMandantenstamm.Add(Mandantenstamm);
+					return ListeMandantenstamm;
 				}
 
 				List<String> CsvFilesDataSetup;
