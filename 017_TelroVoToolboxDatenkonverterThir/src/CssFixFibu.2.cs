@@ -808,9 +808,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 					catch (Exception ex)
 					{
-						// An unreadable index.xml shows this error. Any dictionaries filled before
-						// the error are kept, and DatenEinlesen still calls the readers
-						// afterwards.
+						// An unreadable index.xml shows this error. All dictionaries are then
+						// emptied, so the readers DatenEinlesen runs skip every row.
+						thirdPartyProvidersImport.Dict_Debitoren.Clear();
+						thirdPartyProvidersImport.Dict_Kreditoren.Clear();
+						thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen_Debitoren.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.Clear();
+						thirdPartyProvidersImport.Dict_Offeneposten_Debitoren.Clear();
+						thirdPartyProvidersImport.Dict_Offeneposten_Kreditoren.Clear();
 						MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine +
 										"Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine +
 										"Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);

@@ -804,7 +804,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		/// tab-separated rows, which is how the readers find fields by name. Without
 		/// sachbuchungen.txt the dictionaries stay empty and no message appears. Without index.xml,
 		/// or when loading fails, a message is shown; the method still returns normally with empty
-		/// or partly filled dictionaries.
+		/// dictionaries.
 		/// </summary>
 		void DatenfelderErmitteln(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
 		{
@@ -1079,9 +1079,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 					catch (Exception e)
 					{
-						// Shown for any failure while loading the file or walking its tables. The
-						// method then returns, and DatenEinlesen still runs the readers with
-						// whatever was mapped before the failure.
+						// Shown for any failure while loading the file or walking its tables. All
+						// dictionaries are then emptied, so the readers DatenEinlesen runs skip
+						// every row.
+						thirdPartyProvidersImport.Dict_Debitoren.Clear();
+						thirdPartyProvidersImport.Dict_Kreditoren.Clear();
+						thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen_Debitoren.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.Clear();
+						thirdPartyProvidersImport.Dict_Offeneposten_Debitoren.Clear();
+						thirdPartyProvidersImport.Dict_Offeneposten_Kreditoren.Clear();
 						MessageBox.Show(e.Message 
 							+ System.Environment.NewLine 
 							+ System.Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." 
@@ -1578,39 +1586,39 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			// scaled by a multiplier taken from the old ledger account length.
 			if (faktoren.Skr_Alt == "3" || faktoren.Skr_Alt == "4")
 			{
-				int anzahl_Multiplikator = 1; // für 4-stelliges Konto ist der Multiplikator = 1 , etc..
-				// Lengths 4 to 10 give multipliers 1 to 7. Any other length keeps 1.
+				long anzahl_Multiplikator = 1; // für 4-stelliges Konto ist der Multiplikator = 1 , etc..
+				// Lengths 4 to 10 give multipliers 1 to 1000000. Any other length keeps 1.
 				if (faktoren.Alt_Skr_Laenge_Sachkonten == 4)
 				{
 					anzahl_Multiplikator = 1;
 				}
 				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 5)
 				{
-					anzahl_Multiplikator = 2;
+					anzahl_Multiplikator = 10;
 				}
 				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 6)
 				{
-					anzahl_Multiplikator = 3;
+					anzahl_Multiplikator = 100;
 				}
 				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 7)
 				{
-					anzahl_Multiplikator = 4;
+					anzahl_Multiplikator = 1000;
 				}
 				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 8)
 				{
-					anzahl_Multiplikator = 5;
+					anzahl_Multiplikator = 10000;
 				}
 				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 9)
 				{
-					anzahl_Multiplikator = 6;
+					anzahl_Multiplikator = 100000;
 				}
 				else if (faktoren.Alt_Skr_Laenge_Sachkonten == 10)
 				{
-					anzahl_Multiplikator = 7;
+					anzahl_Multiplikator = 1000000;
 				}
 
 				// Each product is added with value 0 unless already present. For length 5 the keys
-				// are 9000×2 = 18000, 18014, 18016 and 18018. The ContainsKey guard keeps Add from
+				// are 9000×10 = 90000, 90070, 90080 and 90090. The ContainsKey guard keeps Add from
 				// throwing when a key already exists.
 				if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey((9000 * anzahl_Multiplikator).ToString())) kontenrahmen_Alt.dictSkipkonten.Add((9000 * anzahl_Multiplikator).ToString(), 0);
 				if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey((9007 * anzahl_Multiplikator).ToString())) kontenrahmen_Alt.dictSkipkonten.Add((9007 * anzahl_Multiplikator).ToString(), 0);
