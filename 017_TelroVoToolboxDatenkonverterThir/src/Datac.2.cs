@@ -602,8 +602,8 @@ private void DatenfelderErmitteln (ThirdPartyProvidersImport thirdPartyProviders
     }
 
 /// <summary>
-/// Builds DictAdressen from adressen.csv, keyed by the old account number as delivered, without
-/// numeric normalisation. This differs from the keys the debtor and creditor imports look up.
+/// Builds DictAdressen from adressen.csv, keyed by the old account number, normalised numerically
+/// in the same way as the keys the debtor and creditor imports look up.
 /// </summary>
 private void Adressen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
@@ -649,6 +649,10 @@ private void Adressen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_
 
              if(DictAdressenIndexXml.TryGetValue("ORT",out index))
                 { personenkonto.ORT=fields[index].Replace("\"",""); }
+
+            double araDouble;
+            if(Double.TryParse(personenkonto.AltKonto,out araDouble))
+                {personenkonto.AltKonto=araDouble.ToString(); }
 
             // The personal account imports read STRASSE, PLZ, ORT and LAND from this dictionary.
             DictAdressen.Add(personenkonto.AltKonto, personenkonto);
@@ -826,9 +830,9 @@ private void Kreditoren(string path, Faktoren faktoren, Kontenrahmen kontenrahme
 
                         if(Convert.ToInt64(personenkonto.KONTO)<faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(personenkonto.KONTO)>faktoren.Neu_Skr_Bis_Kreditoren)
                         {
-                             // Uses the debtor label in the out-of-range message even though this
-                             // range check is for creditors.
-                             if(personenkonto.Error_Multiplizieren("Debitoren")==DialogResult.OK)
+                             // Uses the creditor label in the out-of-range message, as this range
+                             // check is for creditors.
+                             if(personenkonto.Error_Multiplizieren("Kreditoren")==DialogResult.OK)
                                 {
                                 ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(personenkonto);
                                 continue;

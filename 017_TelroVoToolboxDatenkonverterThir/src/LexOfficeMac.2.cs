@@ -894,7 +894,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // The same range rule applies here, using the creditor bounds.
                                 if (Convert.ToInt64(Liste.KONTO) < faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(Liste.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
                                 {
-                                    if (Liste.Error_Multiplizieren("Debitoren") == DialogResult.OK)
+                                    if (Liste.Error_Multiplizieren("Kreditoren") == DialogResult.OK)
                                     {
                                         ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(Liste);
                                         continue;

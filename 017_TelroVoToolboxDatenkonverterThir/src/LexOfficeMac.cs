@@ -866,7 +866,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // is abandoned.
                             if (Convert.ToInt64(stamm_Kk.KONTO) < faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(stamm_Kk.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
                             {
-                                if (stamm_Kk.Error_Multiplizieren("Debitoren").ToString() == "OK") { ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(stamm_Kk); continue; }
+                                if (stamm_Kk.Error_Multiplizieren("Kreditoren").ToString() == "OK") { ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(stamm_Kk); continue; }
                                 else return;
                             }
                         }

@@ -1112,9 +1112,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Convert.ToInt64(personenKonten.KONTO) < faktoren.Neu_Skr_Von_Kreditoren ||
                                 Convert.ToInt64(personenKonten.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
                             {
-                                // The range message is raised with the "Debitoren" label even for
-                                // suppliers.
-                                if (personenKonten.Error_Multiplizieren("Debitoren") == System.Windows.Forms.DialogResult.OK)
+                                if (personenKonten.Error_Multiplizieren("Kreditoren") == System.Windows.Forms.DialogResult.OK)
                                 {
                                     ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(personenKonten);
                                     continue;

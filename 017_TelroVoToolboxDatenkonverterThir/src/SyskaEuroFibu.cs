@@ -1174,7 +1174,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (Convert.ToInt64(personenkonto.KONTO) < faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(personenkonto.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
                         {
-                            if (personenkonto.Error_Multiplizieren("Debitoren") == DialogResult.OK)
+                            if (personenkonto.Error_Multiplizieren("Kreditoren") == DialogResult.OK)
                             {
                                 ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(personenkonto);
                                 continue;
