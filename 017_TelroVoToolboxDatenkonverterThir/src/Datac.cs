@@ -785,6 +785,11 @@ public class Datac : IThirdPartyProvider
                 if (DictAdressenIndexXml.TryGetValue("KONTO", out int num))
                 {
                     personenkonto.AltKonto = array[num].Replace("\"", "");
+
+                    if (double.TryParse(personenkonto.AltKonto, out double result))
+                    {
+                        personenkonto.AltKonto = result.ToString();
+                    }
                 }
                 else
                 {
@@ -818,8 +823,9 @@ public class Datac : IThirdPartyProvider
                 {
                     personenkonto.ORT = array[num].Replace("\"", "");
                 }
-                // The key is the account text as it stands in the file, with quotes removed; a
-                // duplicate key makes Add throw and goes to the error prompt.
+                // The key is the account text with quotes removed, normalised the same way as in
+                // Debitoren and Kreditoren; a duplicate key makes Add throw and goes to the error
+                // prompt.
                 DictAdressen.Add(personenkonto.AltKonto, personenkonto);
             }
             catch (Exception ex)
