@@ -1018,7 +1018,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Linear search for the first accounts.csv row whose column 0, quotes removed,
                     // equals the converted and possibly scaled KONTO; address fields are only set
                     // on a match.
-                    for (int y = 0; y < listeOriginalAdressen.Count - 1; y++)
+                    for (int y = 0; y < listeOriginalAdressen.Count; y++)
                     {
                         if (stamm_Debitoren.KONTO == listeOriginalAdressen[y].Split(';').ElementAt(0).Replace("\"", ""))
                         {
@@ -1161,7 +1161,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // Address lookup on the same accounts.csv rows and columns as for debtors,
                     // matched on the scaled KONTO.
-                    for (int y = 0; y < listeOriginalAdressen.Count - 1; y++)
+                    for (int y = 0; y < listeOriginalAdressen.Count; y++)
                     {
                         if (stamm_Kreditoren.KONTO == listeOriginalAdressen[y].Split(';').ElementAt(0).Replace("\"", ""))
                         {

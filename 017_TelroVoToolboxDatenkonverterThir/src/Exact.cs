@@ -1131,7 +1131,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     stamm_Debitoren.KURZBEZ = debbuchList[2].Replace("\"", "");
 
                     //wenn vorhanden, Adressinfos
-                    for (int adr = 0; adr < listeOriginalAdressen.Count - 1; adr++)
+                    for (int adr = 0; adr < listeOriginalAdressen.Count; adr++)
                     {
                         // The comparison is against the converted and multiplied number as text,
                         // with quotes removed from column 0, so the address file must already use
@@ -1292,7 +1292,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     stamm_Kreditoren.KURZBEZ = krebuchList[2].Replace("\"", "");
 
                     //wenn vorhanden, Adressinfos
-                    for (int adr = 0; adr < listeOriginalAdressen.Count - 1; adr++)
+                    for (int adr = 0; adr < listeOriginalAdressen.Count; adr++)
                     {
                         // The comparison is against the converted and multiplied number, as for
                         // debtors.
