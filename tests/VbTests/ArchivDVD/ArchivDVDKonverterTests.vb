@@ -247,6 +247,24 @@ Public Class ArchivDVDKonverterTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The first save, before Lizenz.tko or the settings file exist, writes the settings without
+    ''' asking about write-protected files.
+    ''' </summary>
+    <Fact>
+    Public Sub Einstellungen_ErstesSpeichern()
+        Using m As New Meldungen, a As New ArchivDVDKonverter.AdministrationForm
+            a.Show()
+            Application.DoEvents()
+            m.Texte.Clear()
+            Meldungen.Feld(Of ComboBox)(a, "CbxDokumentenAblage").SelectedIndex = 1
+            Meldungen.Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
+            Assert.Equal({"Die Änderungen werden erst nach einem Neustart wirksam."}, m.Texte)
+        End Using
+
+        Assert.Equal("1", File.ReadAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"), Encoding.Default)(4))
+    End Sub
+
     <Fact>
     Public Sub Beenden_SpeichertPfade_Info()
         File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
@@ -287,6 +305,9 @@ Public Class ArchivDVDKonverterTests
         Dim akte = Path.Combine(Arbeit, "Akte")
         Directory.CreateDirectory(akte)
         Microsoft.Win32.Registry.SetValue(schluessel, "WACDATEN", akte)
+        ' SBA saved as document storage, which AKTE does not take.
+        File.WriteAllLines(Path.Combine(Config, "EinstellungenArchivDVDKonverter.ini"),
+                           {"[Einstellungen]", "0", "0", "0", "1", "0", "0", "0", "", "[Skipkonten]", "False", "False", "", "[Pruefen]", "False", "False"}, Encoding.Default)
         Try
             Using m As New Meldungen, f As New HauptForm With {.Umgebung = "akte"}
                 f.Show()
@@ -295,6 +316,7 @@ Public Class ArchivDVDKonverterTests
                 Assert.Empty(m.Texte.Where(Function(t) t.Contains("Ausgabeverzeichnis")))
                 Assert.Equal("AKTE - DALTETEC", Meldungen.Feld(Of ComboBox)(f, "CbxAusgabeformat").SelectedItem)
                 Assert.False(Meldungen.Feld(Of ComboBox)(f, "CbxDokumentenAblage").Enabled)
+                Assert.Equal("Filesystem", Meldungen.Feld(Of ComboBox)(f, "CbxDokumentenAblage").SelectedItem)
                 Assert.Equal(Path.Combine(akte, "Daten", "DesktopToolbox", "ArchivKonverter"), Meldungen.Feld(Of ToolStripTextBox)(f, "TsTxtExportPath").Text)
             End Using
         Finally
