@@ -37,7 +37,8 @@ Public Class ArchivDvdAdministrationTests
         File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64))
         ' 49 values; 13 = verschlüsselt speichern, 15 = encoding index, 16-18 = client and fiscal year.
         Dim werte = Enumerable.Repeat("0", 49).ToArray()
-        For Each i In {0, 6, 9, 12, 13, 29, 31, 34, 37}
+        ' 40, 44 and 45 = Aufbereitung, OP-Verwaltung and Speichern (combo indexes).
+        For Each i In {0, 6, 9, 12, 13, 29, 31, 34, 37, 40, 44, 45}
             werte(i) = "1"
         Next
         werte(15) = "6" : werte(16) = "10001" : werte(17) = "01.01.2024" : werte(18) = "31.12.2024"
@@ -74,6 +75,7 @@ Public Class ArchivDvdAdministrationTests
         Assert.Equal(49, einstellungen.Length)
         Assert.Equal("1", einstellungen(13))
         Assert.Equal({"6", "10001", "01.01.2024", "1"}, {einstellungen(15), einstellungen(16), einstellungen(17), einstellungen(43)})
+        Assert.Equal({"1", "1", "1"}, {einstellungen(40), einstellungen(44), einstellungen(45)})
         ' skr.ini is only written in admin mode.
         Assert.Equal(skr, File.ReadAllLines(Path.Combine(Config, "skr.ini"), Encoding.Default))
         Assert.Equal({Path.Combine(Arbeit, "DVD"), Path.Combine(Arbeit, "Export")}, File.ReadAllLines(PfadDatei, Encoding.Default))
