@@ -30,6 +30,8 @@ Public Class AgendaImportTests
             Assert.Equal({"01.03.2024", "RE1", "1", "15.03.2024", "119", "1360", "4"}, {2, 6, 7, 8, 9, 12, 15}.Select(Function(i) buchungen("10000")(i)))
             Assert.Equal("""Rechnung 1""", buchungen("10000")(14))
             Assert.Equal({"01.01.2024", "1000", "9000", "7"}, {2, 9, 12, 15}.Select(Function(i) buchungen("1200")(i)))
+            ' Period 10 is the tenth month of the fiscal year; only period 0 counts as month 1.
+            Assert.Equal({"01.10.2024", "-50"}, {2, 9}.Select(Function(i) buchungen("70000")(i)))
 
             Dim salden = File.ReadAllLines(Path.Combine(u.Export, "1001", "Fibu", "01012024", "Saldenliste.csv"), System.Text.Encoding.GetEncoding(1252))
             Assert.Equal({"1200;"""";1000;1000", "8400;"""";0;-119", "10000;"""";0;119"}, salden.Skip(1))
