@@ -1,0 +1,71 @@
+Imports System.Data
+Imports System.Windows.Forms
+Imports TelroVo.Toolbox.Common.Parameter
+Imports TelroVo.Toolbox.Datenkonverter.Navision
+Imports TelroVo.Toolbox.Datenkonverter.NavisionExcel
+
+''' <summary>
+''' 034 NavisionImport (Navision TXT) and 035 NavisionExcelImport (Navision Excel saves), driven
+''' directly: nothing in the programs calls them yet.
+''' </summary>
+Public Class NavisionImportTests
+    Private ReadOnly Ordner As String = Path.Combine(Path.GetTempPath(), "Navision_" & Guid.NewGuid().ToString("N"))
+
+    Private Function NeueFaktoren() As Faktoren
+        Return New Faktoren With {.Path_Import = Ordner, .Path_Export_Konvertierung = Path.Combine(Ordner, "out"),
+            .Mandant_Nummer_Neu = 1000, .Wj_Beginn = "01.01.2024", .Wj_Ende = "31.12.2024",
+            .Multiplikator_Personenkonten = 1, .Multiplikator_Sachkonten = 1,
+            .Neu_Skr_VerrechnungsKonto = 1360, .Neu_Skr_Sv_Deb = 9008,
+            .Chk_Debitoren = True, .Chk_Sachkonten = True, .Chk_Saldenlisten = True}
+    End Function
+
+    Private Shared Function Status() As StatusBarValues
+        Return New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel())
+    End Function
+
+    ''' <summary>A blank line in debitor.txt is passed over; the customers after it are read.</summary>
+    <Fact>
+    Public Sub Navision_LeerzeileInDebitoren()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllText(Path.Combine(Ordner, "sachposten.txt"), "")
+        File.WriteAllLines(Path.Combine(Ordner, "debitor.txt"), {
+            "10001;Kunde Eins;Eins;;Weg 1;;Berlin;DE;;;;10115;100,00;0,00;",
+            "",
+            "10002;Kunde Zwei;Zwei;;Weg 2;;Hamburg;DE;;;;20095;50,00;0,00;"})
+        Using m As New Meldungen
+            Dim import As New NavisionImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {NeueFaktoren()})
+            import.OrdnerAuslesen(Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal({"10001", "10002"}, import.ListeStammDebitoren.Select(Function(k) k.KONTO))
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
+
+    ''' <summary>
+    ''' Customer balances in the 13-field layout fill all 16 columns of the table, and a list with
+    ''' a single record is written.
+    ''' </summary>
+    <Fact>
+    Public Sub NavisionExcel_DebitorensaldenUndEinzelnesSachkonto()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "deb-sal.csv"), {
+            "Nr.;Name;a;b;c;Soll;d;Jahr-Soll;e;f;Jahr-Haben;Saldo;g",
+            "10001;Kunde Eins;;;;100,00;;100,00;;;0,00;100,00;"})
+        File.WriteAllLines(Path.Combine(Ordner, "stammdatenliste sachkonten.csv"), {
+            "x;Nr.;Name;a;Kontoart",
+            "x;1200;Bank;;Konto"})
+        Using m As New Meldungen
+            Dim import As New NavisionExcelImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {NeueFaktoren()})
+            import.OrdnerAuslesen(Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal(New Object() {"B", "1000", "31.12.2024", "10001", 10001.0, "Kunde Eins", 100.0, 0.0, 0.0, 100.0, 0.0, 100.0,
+                                       1360.0, 9008L, "SV", "Saldovortrag"}, import.DtlSaldenlisteDebitoren.Rows.Cast(Of DataRow).Single().ItemArray)
+
+            import.DateienErstellen()
+            Assert.Equal({"K;1000;01.01.2024;1200;Bank;Bank"}, File.ReadAllLines(Path.Combine(Ordner, "out", "1000", "Fibu", "Addisonimport.csv")))
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
+End Class
