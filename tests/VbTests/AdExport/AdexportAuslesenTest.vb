@@ -47,8 +47,27 @@ Namespace AdExport
             Assert.Equal("15.01.2024", zeilen(0)(4))
 
             Assert.Equal(2, a.ListeKontenblattKreditoren.Count)
-            Assert.Equal({"1000", "70000", "3400", "-300", """Wareneinkauf""", "13"},
-                         a.ListeKontenblattKreditoren(1).Split(";"c).Where(Function(f, i) {0, 1, 7, 8, 9, 36}.Contains(i)).ToArray())
+            Assert.Equal({"1000", "70000", "3400", "-300", """Wareneinkauf""", "-119,50", "13"},
+                         a.ListeKontenblattKreditoren(1).Split(";"c).Where(Function(f, i) {0, 1, 7, 8, 9, 27, 36}.Contains(i)).ToArray())
+        End Sub
+
+        <Fact>
+        Public Sub Kreditorenstamm_Kopf_und_Zeile_haben_gleich_viele_Spalten()
+            Dim a = Auslesen()
+            a.StammdatenKreditoren(Status())
+
+            Assert.Equal(2, a.ListeKreditoren.Count)
+            Assert.Equal(a.ListeKreditoren(0).Split(";"c).Length, a.ListeKreditoren(1).Split(";"c).Length)
+        End Sub
+
+        <Fact>
+        Public Sub Personal_ohne_Komma_im_Namen_haelt_die_Liste_nicht_an()
+            Dim a = Auslesen()
+            a.StammdatenPersonal(Status())
+
+            ' Per.-Nr., Name, Vorname of each employee.
+            Assert.Equal({"1;Meier;", "2;Schulz;Max"},
+                         a.ListePersonalstamm.Skip(1).Select(Function(z) String.Join(";", z.Split(";"c).Skip(1).Take(3))).ToArray())
         End Sub
 
     End Class
