@@ -88,5 +88,30 @@ namespace CsTests.DataCube
             Assert.True(ControllingSchemaDefinition.IstControllingTabelle("controllingkostenarten"));
             Assert.False(ControllingSchemaDefinition.IstControllingTabelle("ControllingBewegungen"));
         }
+
+        [Fact]
+        public void ToMain_liest_jeden_ldb_Abschnitt_mit_seinen_eigenen_Werten()
+        {
+            const string schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations";
+            string zmis = Path.Combine(Path.GetTempPath(), "DataCubeToMain" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(zmis);
+            // an indented zmisdata line; the last section ends the file without a blank line
+            File.WriteAllText(Path.Combine(zmis, "tomain.ini"), "[Allgemein]\r\n  zmisdata=D:\\zmis\r\n\r\n[ldb_StandardDB]\r\nserver=SRV1\r\ndatapath=$(zmisdata)\\Daten\r\n\r\n[ldb_Archiv]\r\ndatapath=E:\\Archiv");
+            object altZmis = Microsoft.Win32.Registry.GetValue(schluessel, "ZMIS", null);
+            Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", zmis);
+            try
+            {
+                Statics.List_ToMain = new System.Collections.Generic.List<ToMain>();
+                new ToMain().Get_ToMain_Ini();
+            }
+            finally
+            {
+                if (altZmis != null) Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", altZmis);
+                else using (var key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", true)) key?.DeleteValue("ZMIS", false);
+                Directory.Delete(zmis, true);
+            }
+            Assert.Equal(new[] { "[ldb_StandardDB]|SRV1|" + Path.Combine(@"D:\zmis", "Daten"), @"[ldb_Archiv]||E:\Archiv" },
+                Statics.List_ToMain.Select(t => t.ToMainSection + "|" + t.Server + "|" + t.DataPath));
+        }
     }
 }
