@@ -108,5 +108,32 @@ public class BuildMtaTests : IDisposable
         Assert.DoesNotContain(zeilen, z => z.Trim() == "psText=Abgang");
     }
 
+    [Fact]
+    public void Buchungen_NachJahresende_AbweichendesWj_LetzterWjMonat()
+    {
+        var juliJuni = new Mandant { MandNr = "10001", WjVon = "2024.07.01", WjBis = "2025.06.30" };
+        var buchungen = new List<Buchung> { new Buchung { KONTO = "1200", GEGENKONTO = "8400", BETRAG = 10, BELEGDATUM = "30.06.2025", WjMonat = 13, BELEGNR = "A-1", BUCHUNGSTEXT = "Abschluss" } };
+
+        Assert.True(Schreibe(() => new BuildMTA(juliJuni, buchungen, new List<Sachkonto>(), Ausgabe, 0)));
+
+        string[] zeilen = File.ReadAllLines(Path.Combine(Ausgabe, "Buchung_Meta_10001_20240701-20250630.mta"), Encoding.GetEncoding("ISO-8859-15"));
+        Assert.Equal(new[] { "pbyMonat=13", "pdtBuchzeitraum=01.06.2025" }, zeilen.Select(z => z.Trim()).Where(z => z.StartsWith("pbyMonat=") || z.StartsWith("pdtBuchzeitraum=")));
+    }
+
+    [Fact]
+    public void Wirtschaftsgut_SonderAfaMitIab_SchreibtIabDatumUndBezeichnung()
+    {
+        faktoren.ProviderName = "bab";
+        var stamm = new List<Wirtschaftsgut> { new Wirtschaftsgut { WgId = "7", Inventarnummer = "INV-7", InventarBezeichnung = "Stapler", FibuKonto = 420, Buchungskreis = 0, AKHKBeginnWj = 5000 } };
+        var bewegungen = new List<InventarBewegung> { new InventarBewegung { WgId = "7", KontoNrNeu = 420, BewegKey = "1", BewegArtNr = "2300", KzIntExt = "E", AhkBetrag = "1000", BewegDatum = "01.04.2024", BuchTxt = "IAB-Hinzurechnung" } };
+        var iab = new List<Investitionsabzugsbetrag> { new Investitionsabzugsbetrag { BereichsId = "0", InvestID = "55", FlagStatus = "1", InvestBez = "IAB Stapler", InvestAnfDat = "01.01.2022" } };
+        var zuordnung = new List<InvestitionsabzugsbetragInvZuordnung> { new InvestitionsabzugsbetragInvZuordnung { BereichsId = "0", WgID = "7", InvestID = "55" } };
+
+        Assert.True(Schreibe(() => new BuildMTA("1", mandant, faktoren, stamm, new List<Inventarentwicklung>(), bewegungen, iab, zuordnung, "", Ausgabe, Ausgabe)));
+
+        string[] zeilen = File.ReadAllLines(Path.Combine(Ausgabe, "Wirtschaftsgut_10001_20240101-20241231.mta"), Encoding.GetEncoding("ISO-8859-15"));
+        Assert.Equal(new[] { "pdtIABDatum=01.01.2022", "psIABBez=IAB Stapler" }, zeilen.Select(z => z.Trim()).Where(z => z.StartsWith("pdtIABDatum=") || z.StartsWith("psIABBez=")));
+    }
+
     public void Dispose() => Directory.Delete(Ausgabe, true);
 }
