@@ -1,6 +1,6 @@
 using Xunit;
 
-/// <summary>Exact Online (UTF-8, amounts in en-US form): balancesglaccounts / balancesaccountsreceivable / balancesaccountspayable give accounts and balances, fintransactions the postings; index.xml gives the fiscal year of GLAccounts.csv.</summary>
+/// <summary>Exact Online (UTF-8, amounts in en-US form): balancesglaccounts / balancesaccountsreceivable / balancesaccountspayable give accounts and balances, fintransactions the postings, accounts.csv the addresses; index.xml gives the fiscal year of GLAccounts.csv.</summary>
 public class ExactTests : ProviderLauf
 {
     [Fact]
@@ -20,5 +20,7 @@ public class ExactTests : ProviderLauf
         EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+        // accounts.csv holds the customer's address in its last (and only) row.
+        Assert.Contains("K;" + faktoren.Mandant_Nummer_Neu + ";01.01.2024;10001;\"Kunde Müller\";\"Kunde Müller\";\"\";\"\";\"Hauptstr. 1\";35390;\"Giessen\";D;;;;;;;;;;;;;;;;;;;;;;;;;;;;;", import);
     }
 }
