@@ -1,6 +1,6 @@
 using Xunit;
 
-/// <summary>BRZ-Bau: firmen, sachkonten, debitoren, kreditoren, buchungen and sachkontenjahresverkehrszahlen .csv without index.xml; each data file ends with an empty line.</summary>
+/// <summary>BRZ-Bau: firmen, sachkonten, debitoren, kreditoren, buchungen and sachkontenjahresverkehrszahlen .csv without index.xml (personenkontenverkehrszahlen.csv only in BrzbauVerrechnungskonto); each data file ends with an empty line.</summary>
 public class BrzbauTests : ProviderLauf
 {
     [Fact]
@@ -20,5 +20,15 @@ public class BrzbauTests : ProviderLauf
         EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    [Fact]
+    public void Brzbau_Verrechnungskonto_SaldoJePersonenkonto()
+    {
+        faktoren.Aufbereitung_Buchungssatz = 1;
+        Lauf("BRZ-Bau", "BrzbauVerrechnungskonto");
+
+        // The customer's balance row gives one balance entry, not a second one without account.
+        Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "1200;\"\";1000;1119", "8400;\"\";0;-119", "10001;\"\";0;119" }, Ausgabe("Saldenliste.csv"));
     }
 }
