@@ -248,6 +248,25 @@ Public Class DatenkonverterTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The first save, before EinstellungenDatenKonverter.ini exists, writes it without asking
+    ''' whether to overwrite a write-protected file.
+    ''' </summary>
+    <Fact>
+    Public Sub Einstellungen_ErstesSpeichern_OhneRueckfrage()
+        File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
+        Using m As New Meldungen, a As New Datenkonverter.AdministrationForm
+            a.Show()
+            Application.DoEvents()
+            m.Texte.Clear()
+            Feld(Of ToolStripButton)(a, "SpeichernToolStripButton").PerformClick()
+            Assert.Equal({"Die Änderungen werden erst nach einem Neustart wirksam."}, m.Texte)
+        End Using
+        ' No setting was chosen, so every list stands at -1.
+        Assert.Equal({"[Einstellungen]", "-1", "-1", "-1", "-1", "-1", "-1", "-1", "", "[Skipkonten]", "False", "False", "", "[Pruefen]", "False", "False"},
+                     File.ReadAllLines(Path.Combine(Config, "EinstellungenDatenKonverter.ini"), Encoding.Default))
+    End Sub
+
     <Fact>
     Public Sub Beenden_SpeichertPfade_Info()
         File.WriteAllLines(Path.Combine(Config, "Lizenz.tko"), {"4711", "Muster GmbH", "Steuerberatung", "Hauptstr. 1", "12345 Berlin"}.Select(AddressOf B64), Encoding.Default)
