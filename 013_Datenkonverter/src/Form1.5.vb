@@ -501,12 +501,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub tsBtnHelp_Click(sender As Object, e As EventArgs) Handles tsBtnHelp.Click
-        Try
-            ' Windows paths ignore case, so Config and config name the same folder.
-            System.Diagnostics.Process.Start(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Config", "desktoptools_gdpdukonverter.pdf"))
-        Catch ex As Exception
-            MessageBox.Show("Dokumentation nicht vorhanden", "Hinweis", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        End Try
+        ' The toolbar button opens the same documentation as the Hilfe menu entry.
+        HilfeToolStripMenuItem_Click_1(sender, e)
 
     End Sub
 
