@@ -232,15 +232,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             catch (Exception) { }
 
                             mandant.WjBeginnTag = "01";
-                            // Fiscal year start and end are read as yyyyMM; the day is fixed to 01
-                            // and 31, so e.g. 202307 and 202406 give 01.07.2023 and 31.06.2024.
+                            // Fiscal year start and end are read as yyyyMM; the start day is fixed
+                            // to 01 and the end day is the last day of the end month, so e.g.
+                            // 202307 and 202406 give 01.07.2023 and 30.06.2024.
                             mandant.WjBeginnMonat = ByteArrayToString[1].Split(';').ElementAt(1).Replace("\"", string.Empty).Substring(4, 2);
                             mandant.WjBeginnJahr = ByteArrayToString[1].Split(';').ElementAt(1).Replace("\"", string.Empty).Substring(0, 4);
                             mandant.WjBeginn = mandant.WjBeginnTag + "." + mandant.WjBeginnMonat + "." + mandant.WjBeginnJahr;
                             mandant.Jahr = mandant.WjBeginnJahr;
-                            mandant.WjEndeTag = "31";
                             mandant.WjEndeMonat = ByteArrayToString[2].Split(';').ElementAt(1).Replace("\"", string.Empty).Substring(4, 2);
                             mandant.WjEndeJahr = ByteArrayToString[2].Split(';').ElementAt(1).Replace("\"", string.Empty).Substring(0, 4);
+                            mandant.WjEndeTag = DateTime.DaysInMonth(Convert.ToInt32(mandant.WjEndeJahr), Convert.ToInt32(mandant.WjEndeMonat)).ToString();
                             mandant.WjEnde = mandant.WjEndeTag + "." + mandant.WjEndeMonat + "." + mandant.WjEndeJahr;
                             mandant.Hauswaehrung = ByteArrayToString[18].Split(';').ElementAt(1).Replace("\"", string.Empty);
                             mandant.PathOriginalFibu = file_Mandant.DirectoryName;
@@ -293,7 +294,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             if (list_kontplan_gfcsv[i].Split(';').ElementAt(2).Replace("\"", string.Empty).ToLower().StartsWith("edv"))
                             {
-                                muster_konto_edv = list_kontplan_gfcsv[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
+                                muster_konto_edv = list_kontplan_gfcsv[i].Split(';').ElementAt(0).Replace("\"", string.Empty).Replace("S", string.Empty);
                                 muster_konto_edv = Convert.ToString(Convert.ToInt64(muster_konto_edv)).Substring(0, 4);
                                 break;
                             }
@@ -349,7 +350,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         list_perskont_gfcsv.Clear();
                         personenkonten_longueur.Clear();
                     }
-                } catch (Exception) { }
+                } catch (Exception e)
+                {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                }
 
                 // Prüfung ob der aktuelle Mandant im Stammdatenverzeichnis bereits gespeichert ist?
                 List<string> LIST_mandstam_gespeichert = new List<string>();
