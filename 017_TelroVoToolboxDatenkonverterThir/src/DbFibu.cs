@@ -363,11 +363,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             mandantenstamm.Jahr = mandantenstamm.WjBeginnJahr;
 
-                            // The fiscal-year end day is always "31", whatever month row 2 holds;
+                            // The fiscal-year end day is the last day of the month row 2 holds;
                             // "20231231" gives "31.12.2023".
-                            mandantenstamm.WjEndeTag = "31";
                             mandantenstamm.WjEndeMonat = DatenAusZeitraum[2].Split(new char[] { ';' }).ElementAt(1).Replace("\"", string.Empty).Substring(4, 2);
                             mandantenstamm.WjEndeJahr = DatenAusZeitraum[2].Split(new char[] { ';' }).ElementAt(1).Replace("\"", string.Empty).Substring(0, 4);
+                            mandantenstamm.WjEndeTag = DateTime.DaysInMonth(Convert.ToInt32(mandantenstamm.WjEndeJahr), Convert.ToInt32(mandantenstamm.WjEndeMonat)).ToString();
                             mandantenstamm.WjEnde = mandantenstamm.WjEndeTag + "." + mandantenstamm.WjEndeMonat + "." + mandantenstamm.WjEndeJahr;
 
                             mandantenstamm.Hauswaehrung = DatenAusZeitraum[18].Split(new char[] { ';' }).ElementAt(1).Replace("\"", string.Empty);
@@ -436,11 +436,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         for (int i = 0; i < kontenplan_daten.Count; i++)
                         {
-                            // The EDV account is found the same way but without removing "S", so
-                            // an account number that contains "S" throws and ends the section.
+                            // The EDV account is found the same way.
                             if (kontenplan_daten[i].Split(new char[] { ';' }).ElementAt(2).Replace("\"", string.Empty).ToLower().StartsWith("edv"))
                             {
-                                edv = kontenplan_daten[i].Split(new char[] { ';' }).ElementAt(0).Replace("\"", string.Empty);
+                                edv = kontenplan_daten[i].Split(new char[] { ';' }).ElementAt(0).Replace("\"", string.Empty).Replace("S", string.Empty);
                                 edv = Convert.ToString(Convert.ToInt64(edv)).Substring(0, 4);
                                 break;
                             }
@@ -526,9 +525,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         allKontoLaenge.Clear();
                     }
                 }
-                catch (Exception)
+                catch (Exception a)
                 {
-
+                    MessageBox.Show(a.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 // #####################################################  Zeiträume
 
