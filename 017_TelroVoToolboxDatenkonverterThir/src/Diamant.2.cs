@@ -1415,9 +1415,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                             else
                             {
-                                ral_AktKonto = tempBuchungen.AltKonto;
-                                ral_AktNeuKonto = tempBuchungen.KONTO;
-                                ral_AktUnterkonto = tempBuchungen.UKONTO_KONTO;
                                 // Accounts that resolve to one of the three balance-carryforward
                                 // accounts get no postings. The opening and monthly postings below
                                 // use those accounts as the offsetting side.
@@ -1433,6 +1430,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 {
                                     continue;
                                 }
+                                ral_AktKonto = tempBuchungen.AltKonto;
+                                ral_AktNeuKonto = tempBuchungen.KONTO;
+                                ral_AktUnterkonto = tempBuchungen.UKONTO_KONTO;
                             }
                         }
                         // Period 0 holds the opening balance. Periods 1 to 12 go to their own
@@ -2227,10 +2227,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Closing balance = opening + debits − credits. For example, 1249.50 + 800.00
                     // − 300.00 = 1749.50.
                     saldenlisteTemp.EndSaldo = Math.Round(saldenlisteTemp.EbSaldo + saldenlisteTemp.JvkzSoll - saldenlisteTemp.JvkZHaben, 2);
-                    // The account class is decided by the new number's range. Below
+                    // The account class is decided by the new number's range. Up to and including
                     // Neu_Skr_Bis_Sachkonten means general ledger, inside the debtor range means
                     // debtor, and everything else is treated as creditor.
-                    if (Convert.ToInt64(saldenlisteTemp.KONTO) < faktoren.Neu_Skr_Bis_Sachkonten)
+                    if (Convert.ToInt64(saldenlisteTemp.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
                     {
                         saldenlisteTemp.TypKonto = "S";
                         thirdPartyProvidersImport.ListeSaldenSachkonten.Add(saldenlisteTemp);
@@ -2246,7 +2246,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // running posting number.
                             buchungenTemp.SortNumber = "Saldovortrag " + zaehler;
                             buchungenTemp.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                            buchungenTemp.WjMonat = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Month;
+                            buchungenTemp.WjMonat = 1;
                             buchungenTemp.KaldenderJahrMonat = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Month.ToString();
                             buchungenTemp.KaldenderJahrJahr = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Year.ToString();
                             buchungenTemp.AltKonto = saldenlisteTemp.AltKonto;
@@ -2306,7 +2306,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             buchungenTemp.BUCHUNGSKREIS = 0;
                             buchungenTemp.SortNumber = "Saldovortrag " + zaehler;
                             buchungenTemp.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                            buchungenTemp.WjMonat = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Month;
+                            buchungenTemp.WjMonat = 1;
                             buchungenTemp.KaldenderJahrMonat = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Month.ToString();
                             buchungenTemp.KaldenderJahrJahr = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Year.ToString();
                             // Convert.ToInt64 on AltKonto throws for non-numeric old numbers. The
@@ -2338,7 +2338,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             buchungenTemp.BUCHUNGSKREIS = 0;
                             buchungenTemp.SortNumber = "Saldovortrag " + zaehler;
                             buchungenTemp.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                            buchungenTemp.WjMonat = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Month;
+                            buchungenTemp.WjMonat = 1;
                             buchungenTemp.KaldenderJahrMonat = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Month.ToString();
                             buchungenTemp.KaldenderJahrJahr = DateTime.Parse(buchungenTemp.BUCHUNGSDATUMTAG).Year.ToString();
                             buchungenTemp.AltKonto = Convert.ToInt64(saldenlisteTemp.AltKonto).ToString();
@@ -2468,16 +2468,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         BeschriftungDummy = Dict_Beschriftungen[opTemp.KONTO];
                     }
                     opTemp.KURZBEZ = BeschriftungDummy;
-                    // The class field decides the list. Anything other than "S" or "D", including
-                    // an empty field, is treated as a creditor.
-                    if (opTemp.TypKonto == "S")
+                    // The class field decides the list, in either letter case. Anything other than
+                    // "S" or "D", including an empty field, is treated as a creditor.
+                    if (string.Equals(opTemp.TypKonto, "S", StringComparison.OrdinalIgnoreCase))
                     {
                         opTemp.TypKonto = "S";
                         opTemp.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Sachkonten;
                         thirdPartyProvidersImport.ListeOpSachkonten.Add(opTemp);
                         thirdPartyProvidersImport.ListeOffenePosten.Add(opTemp);
                     }
-                    else if (opTemp.TypKonto == "D")
+                    else if (string.Equals(opTemp.TypKonto, "D", StringComparison.OrdinalIgnoreCase))
                     {
                         opTemp.TypKonto = "D";
                         opTemp.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren;
