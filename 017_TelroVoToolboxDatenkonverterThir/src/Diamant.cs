@@ -1692,10 +1692,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 continue;
                             }
 
-                            strAltKonto = Buchung.AltKonto;
-                            strKonto = Buchung.KONTO;
-                            strUkontoKonto = Buchung.UKONTO_KONTO;
-
                             if (Buchung.KONTO == faktoren.Neu_Skr_Sv_Deb.ToString())
                             {
                                 continue;
@@ -1710,6 +1706,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 continue;
                             }
+
+                            strAltKonto = Buchung.AltKonto;
+                            strKonto = Buchung.KONTO;
+                            strUkontoKonto = Buchung.UKONTO_KONTO;
                         }
 
                         ///
@@ -2720,11 +2720,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     SALD.EndSaldo = Math.Round(SALD.EbSaldo + SALD.JvkzSoll - SALD.JvkZHaben, 2);
                     // Festschreibung E-Bilanz
                     // 7.Ziffer 0-Sachkonten, 1-Debitoren, 2-Kreditoren
-                    if (Convert.ToInt64(SALD.KONTO) < faktoren.Neu_Skr_Bis_Sachkonten)
+                    if (Convert.ToInt64(SALD.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
                     {
-                        // General ledger accounts lie strictly below Neu_Skr_Bis_Sachkonten; a
-                        // number equal to that bound goes on to the debtor test, and anything
-                        // outside the inclusive debtor range is treated as a creditor.
+                        // General ledger accounts lie at or below Neu_Skr_Bis_Sachkonten, and
+                        // anything outside the inclusive debtor range is treated as a creditor.
                         SALD.TypKonto = "S";
                         thirdPartyProvidersImport.ListeSaldenSachkonten.Add(SALD);
                         // The balance line is added before the posting is built, so every continue
@@ -2740,9 +2739,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // "Saldovortrag 13" for an account with thirteen rows.
                                 Buchung.SortNumber = "Saldovortrag" + " " + count;
                                 Buchung.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                                // WjMonat is the calendar month of Wj_Beginn as parsed in the
-                                // current culture, e.g. 7 for a fiscal year starting on 01.07.
-                                Buchung.WjMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month;
+                                // The opening balance falls in fiscal month 1, e.g. also for a
+                                // fiscal year starting on 01.07.
+                                Buchung.WjMonat = 1;
                                 Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
                                 Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
 
@@ -2808,7 +2807,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 Buchung.BUCHUNGSKREIS = 0;
                                 Buchung.SortNumber = "Saldovortrag" + " " + count;
                                 Buchung.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                                Buchung.WjMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month;
+                                Buchung.WjMonat = 1;
                                 Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
                                 Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
 
@@ -2848,7 +2847,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 Buchung.BUCHUNGSKREIS = 0;
                                 Buchung.SortNumber = "Saldovortrag" + " " + count;
                                 Buchung.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                                Buchung.WjMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month;
+                                Buchung.WjMonat = 1;
                                 Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
                                 Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
 
@@ -3014,17 +3013,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     OP.KURZBEZ = strBeschriftung;
 
-                    // The class comparison is exact and case-sensitive: only "S" and "D" are
-                    // recognised, so lowercase letters or a missing Klasse column end up as
-                    // creditor items with the creditor clearing account.
-                    if (OP.TypKonto == "S")
+                    // The class comparison ignores letter case: only s and d are recognised, so
+                    // other letters or a missing Klasse column end up as creditor items with the
+                    // creditor clearing account.
+                    if (string.Equals(OP.TypKonto, "S", StringComparison.OrdinalIgnoreCase))
                     {
                         OP.TypKonto = "S";
                         OP.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Sachkonten;
                         thirdPartyProvidersImport.ListeOpSachkonten.Add(OP);
                         thirdPartyProvidersImport.ListeOffenePosten.Add(OP);
                     }
-                    else if (OP.TypKonto == "D")
+                    else if (string.Equals(OP.TypKonto, "D", StringComparison.OrdinalIgnoreCase))
                     {
                         OP.TypKonto = "D";
                         OP.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren;
