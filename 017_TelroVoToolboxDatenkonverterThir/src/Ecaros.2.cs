@@ -361,8 +361,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     clistDatei.Clear();
                     stringsSachkontenDatei.Clear();
                 }
-                catch (Exception)
-                { }
+                catch (Exception exception)
+                {
+                    MessageBox.Show(exception.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                }
                 #endregion
             }
             // A stored client record, if present, is applied last and can override the values
