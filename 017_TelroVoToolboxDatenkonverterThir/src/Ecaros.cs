@@ -485,7 +485,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					List<int> laengenKreditoren = new List<int>();
 					List<int> laengenPersonen = new List<int>();
 					// This block derives the chart parameters and the account-number lengths. An
-					// exception anywhere inside it is caught below without a message, and the
+					// exception anywhere inside it is caught below and shown, and the
 					// record keeps whatever was set before the failing step.
 					saldenDateien = Directory.EnumerateFiles(PathZeitraum, "monatsverkehrszahlen sachkonten.csv".ToLower(), SearchOption.AllDirectories).ToList();
 					if (saldenDateien.Count > 0)
@@ -660,8 +660,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					saldenDateien.Clear();
 					saldenZeilen.Clear();
 				}
-				catch (Exception)
+				catch (Exception ex)
 				{
+					MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 				}
 			}
 			List<string> gespeicherteMandanten = new List<string>();
