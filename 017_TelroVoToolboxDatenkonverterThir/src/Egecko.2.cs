@@ -146,6 +146,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 listeBuchungen = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             return listeBuchungen;
         }
+
+        private static string KontoOhneFuehrendeNullen(string konto)
+        {
+            long wert;
+            return long.TryParse(konto, out wert) ? wert.ToString() : string.Empty;
+        }
          public List<Mandantenstamm> MandantenstammAusWirtschaftsjahr(string ProviderName, string PathZeitraum, string ErkennungArt, Faktoren faktoren)
         {
             List<Mandantenstamm> LPCGStamm = new List<Mandantenstamm>();
@@ -221,6 +227,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 MS.Ort = Ort;
                                 MS.PathOriginalFibu = fiInfoTxt.DirectoryName;
                                 MS.Provider = NameDerKlasse.Split('.').Last();
+                                break;
                             }
                         }
                         Zeitraum zeitraum = new Zeitraum();
@@ -343,7 +350,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // The round trip through Int64 removes leading zeros, so the
                                 // length reflects the significant digits. Example: "0001200"
                                 // becomes "1200".
-                                LaengeKontenklammer = Convert.ToString(Convert.ToInt64(LaengeKontenklammer));
+                                LaengeKontenklammer = KontoOhneFuehrendeNullen(LaengeKontenklammer);
                                 break;
                             }
                         }
@@ -352,7 +359,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Sachkontenout[i].Split(';').ElementAt(Column2).Replace("\"", "").ToLower().StartsWith("forderungen aus"))
                             {
                                 LaengeForderungen = Sachkontenout[i].Split(';').ElementAt(Column3).Replace("\"", "");
-                                LaengeForderungen = Convert.ToString(Convert.ToInt64(LaengeForderungen));
+                                LaengeForderungen = KontoOhneFuehrendeNullen(LaengeForderungen);
                                 break;
                             }
                         }
@@ -361,7 +368,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Sachkontenout[i].Split(';').ElementAt(Column2).Replace("\"", "").ToLower().StartsWith("geldtransit"))
                             {
                                 LaengeGeldtransit = Sachkontenout[i].Split(';').ElementAt(Column3).Replace("\"", "");
-                                LaengeGeldtransit = Convert.ToString(Convert.ToInt64(LaengeGeldtransit));
+                                LaengeGeldtransit = KontoOhneFuehrendeNullen(LaengeGeldtransit);
                                 break;
                             }
                         }
@@ -370,7 +377,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Sachkontenout[i].Split(';').ElementAt(Column2).Replace("\"", "").ToLower().StartsWith("kasse"))
                             {
                                 LaengeKasse = Sachkontenout[i].Split(';').ElementAt(Column3).Replace("\"", "");
-                                LaengeKasse = Convert.ToString(Convert.ToInt64(LaengeKasse));
+                                LaengeKasse = KontoOhneFuehrendeNullen(LaengeKasse);
                                 break;
                             }
                         }
@@ -379,7 +386,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Sachkontenout[i].Split(';').ElementAt(Column2).Replace("\"", "").ToLower().StartsWith("edv"))
                             {
                                 LaengeEDV = Sachkontenout[i].Split(';').ElementAt(Column3).Replace("\"", "");
-                                LaengeEDV = Convert.ToString(Convert.ToInt64(LaengeEDV));
+                                LaengeEDV = KontoOhneFuehrendeNullen(LaengeEDV);
                                 break;
                             }
                         }
@@ -388,7 +395,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Sachkontenout[i].Split(';').ElementAt(Column2).Replace("\"", "").ToLower().StartsWith("saldenvorträge, sachkonten"))
                             {
                                 LaengeSalden = Sachkontenout[i].Split(';').ElementAt(Column3).Replace("\"", "");
-                                LaengeSalden = Convert.ToString(Convert.ToInt64(LaengeSalden));
+                                LaengeSalden = KontoOhneFuehrendeNullen(LaengeSalden);
                                 break;
                             }
                         }
@@ -397,7 +404,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Sachkontenout[i].Split(';').ElementAt(Column2).Replace("\"", "").ToLower().StartsWith("verbindlichkeiten aus"))
                             {
                                 LaengeVerbindlichkeiten = Sachkontenout[i].Split(';').ElementAt(Column3).Replace("\"", "");
-                                LaengeVerbindlichkeiten = Convert.ToString(Convert.ToInt64(LaengeVerbindlichkeiten));
+                                LaengeVerbindlichkeiten = KontoOhneFuehrendeNullen(LaengeVerbindlichkeiten);
                                 break;
                             }
                         }
@@ -793,9 +800,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // The ",00" suffix that the export appends to numeric house-number fields is
                     // removed.
                     personenkonto.STRASSE = line[15].Replace("\"", "") + " " + line[16].Replace("\"", "").Replace(",00", "") + line[17].Replace("\"", "").Replace(",00", "");
-                    // Country fields exist only in longer rows; a row with 19 to 28 columns still
-                    // fails on index 26 or 28, and that line is lost through the empty catch.
-                    if (line.Length > 18)
+                    // Country fields exist only in longer rows; a row with fewer than 29 columns
+                    // keeps its address without country.
+                    if (line.Length > 28)
                     {
                         personenkonto.LAND = line[26].Replace("\"", "");
                         personenkonto.LandIsoCode = line[28].Replace("\"", "");
@@ -956,9 +963,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (personenkonto.TypKonto == "D")
                     {
                         string VERDICHTKONTO = string.Empty;
-                        if (Dict_Verdichtung.ContainsKey(personenkonto.AltKonto))
+                        if (Dict_Verdichtung.ContainsKey(faktoren.Praefix_Debitor + personenkonto.AltKonto))
                         {
-                            VERDICHTKONTO = Dict_Verdichtung[personenkonto.AltKonto];
+                            VERDICHTKONTO = Dict_Verdichtung[faktoren.Praefix_Debitor + personenkonto.AltKonto];
                         }
                         personenkonto.VERDICHTKONTO = VERDICHTKONTO;
                         // The consolidation account is converted like a ledger account; an empty
@@ -973,9 +980,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     else
                     {
                         string VERDICHTKONTO = string.Empty;
-                        if (Dict_Verdichtung.ContainsKey(personenkonto.AltKonto))
+                        if (Dict_Verdichtung.ContainsKey(faktoren.Praefix_Kreditor + personenkonto.AltKonto))
                         {
-                            VERDICHTKONTO = Dict_Verdichtung[personenkonto.AltKonto];
+                            VERDICHTKONTO = Dict_Verdichtung[faktoren.Praefix_Kreditor + personenkonto.AltKonto];
                         }
                         personenkonto.VERDICHTKONTO = VERDICHTKONTO;
                         personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
@@ -1042,8 +1049,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (KontenART == "D")
                     {
                         // The key gets the same prefix as the person account, so Dict_Verdichtung
-                        // is keyed by prefixed number. Personenkonten looks it up by AltKonto, so
-                        // a match needs the lookup key to be in the same form.
+                        // is keyed by prefixed number. Personenkonten builds its lookup key the
+                        // same way from prefix and AltKonto.
                         buch.KONTO = faktoren.Praefix_Debitor + buch.AltKonto;
                     }
                     else if (KontenART == "K")
@@ -1103,6 +1110,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int counter = 0;
             foreach (var line in listContent)
             {
+                counter++;
                 Buchung buch = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
                 string AltKontoinPersonenkonto = string.Empty;
@@ -1226,7 +1234,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("FibuKontierung.S/H", out I))
                     {
-                        buch.BetragVorzeichen = line[14].Replace("\"", "");
+                        buch.BetragVorzeichen = line[I].Replace("\"", "");
                         if (buch.BetragVorzeichen == "H")
                         {
                             // A Haben amount is stored negative, so BETRAG carries the sign from
@@ -1285,7 +1293,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                    
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Steuerschlüssel.Schlüssel", out I))
                     {
-                        buch.BU_FREIESFELD2 = line[9].Replace("\"", "");
+                        buch.BU_FREIESFELD2 = line[I].Replace("\"", "");
                     }
 
                     thirdPartyProvidersImport.ListeBuchung.Add(buch);
@@ -1352,7 +1360,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buch); continue;
                             }
-                            if (string.IsNullOrEmpty(buch.KONTO)) { continue; }
+                            if (string.IsNullOrEmpty(buch.KONTO) || buch.KONTO == "0") { continue; }
                         }
 
                         if (thirdPartyProvidersImport.Dict_Saldovortraege.TryGetValue("Geschäftsjahr.Beginn-Datum", out I))
