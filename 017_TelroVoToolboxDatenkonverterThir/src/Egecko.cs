@@ -32,7 +32,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
         /// <summary>
         /// Maps the account key built in Verdichtungskonten (prefixed for D and K rows) to column
-        /// 19 of the same FibuKontierung row; Personenkonten reads it by AltKonto. Only the first
+        /// 19 of the same FibuKontierung row; Personenkonten reads it by prefixed AltKonto. Only the first
         /// value stored for a key is kept.
         /// </summary>
         private Dictionary<string, string> Dict_Verdichtung = new Dictionary<string, string>();
@@ -445,6 +445,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             return listeBuchungen;
         }
 
+        private static string KontoOhneFuehrendeNullen(string konto)
+        {
+            long wert;
+            return long.TryParse(konto, out wert) ? wert.ToString() : string.Empty;
+        }
+
         /// <summary>
         /// Returns a list that holds exactly one client record on every exit path. Failure is
         /// signalled by an empty Mandantennummer and/or Result false, not by an exception.
@@ -530,9 +536,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                         for (int i = 0; i < StammDaten.Count; i++)
                         {
-                            // The result list is still empty at this point, so every DataSupplier
-                            // entry passes this check and the last one parsed supplies name and
-                            // location.
+                            // Only the first DataSupplier entry supplies name and location.
                             if (MandantenstammListe.Count == 0)
                             { 
                                 //“<DataSupplier><Name>Kanzlei Mustermann&amp;<Location>München<Comment>”     
@@ -557,7 +561,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // is the short class name from NameDerKlasse.
                                 mandantenstamm.PathOriginalFibu = einzelnesVerzeichnis.DirectoryName;
                                 mandantenstamm.Provider = NameDerKlasse.Split('.').Last();
-
+                                break;
                             }
                         }
 
@@ -653,8 +657,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
 
                 // This pass derives the account-length parameters. Any exception here, such as a
-                // row with too few columns or a non-numeric account, silently ends the pass, which
-                // also skips Personen_Laengen and its Result check.
+                // row with too few columns, silently ends the pass, which also skips
+                // Personen_Laengen and its Result check.
                 try
                 {
 
@@ -691,15 +695,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
                         // Each search stops at the first row whose description, without quotes and
-                        // lower-cased, starts with the keyword. Convert.ToInt64 drops leading
-                        // zeros, so "01200" becomes "1200". A keyword with no match leaves its
-                        // value empty.
+                        // lower-cased, starts with the keyword. Leading zeros are dropped, so
+                        // "01200" becomes "1200". A keyword with no match or a non-numeric
+                        // account leaves its value empty.
                         for (int i = 0; i < listFile.Count; i++)
                         {
                             if ((listFile[i].Split(';').ElementAt(file).Replace("\"", string.Empty).ToLower().StartsWith("bank")))
                             {
                                 FileBankKonto = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                FileBankKonto = Convert.ToString(Convert.ToInt64(FileBankKonto));
+                                FileBankKonto = KontoOhneFuehrendeNullen(FileBankKonto);
                                 break;
                             }
                         }
@@ -709,7 +713,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if ((listFile[i].Split(';').ElementAt(file).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus")))
                             {
                                 Forderungen = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                Forderungen = Convert.ToString(Convert.ToInt64(Forderungen));
+                                Forderungen = KontoOhneFuehrendeNullen(Forderungen);
                                 break;
                             }
                         }
@@ -719,7 +723,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if ((listFile[i].Split(';').ElementAt(file).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit")))
                             {
                                 GeldTransit = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                GeldTransit = Convert.ToString(Convert.ToInt64(GeldTransit));
+                                GeldTransit = KontoOhneFuehrendeNullen(GeldTransit);
                                 break;
                             }
                         }
@@ -729,7 +733,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if ((listFile[i].Split(';').ElementAt(file).Replace("\"", string.Empty).ToLower().StartsWith("kasse")))
                             {
                                 Kasse = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                Kasse = Convert.ToString(Convert.ToInt64(Kasse));
+                                Kasse = KontoOhneFuehrendeNullen(Kasse);
                                 break;
                             }
                         }
@@ -739,7 +743,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if ((listFile[i].Split(';').ElementAt(file).Replace("\"", string.Empty).ToLower().StartsWith("edv")))
                             {
                                 EDV = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                EDV = Convert.ToString(Convert.ToInt64(EDV));
+                                EDV = KontoOhneFuehrendeNullen(EDV);
                                 break;
                             }
                         }
@@ -753,7 +757,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             {
                                 Eroeffnungskonto = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                Eroeffnungskonto = Convert.ToString(Convert.ToInt64(Eroeffnungskonto));
+                                Eroeffnungskonto = KontoOhneFuehrendeNullen(Eroeffnungskonto);
                                 break;
                             }
                         }
@@ -764,7 +768,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if ((listFile[i].Split(';').ElementAt(file).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten aus")))
                             {
                                 Verbindlichk = listFile[i].Split(';').ElementAt(fileBank).Replace("\"", string.Empty);
-                                Verbindlichk = Convert.ToString(Convert.ToInt64(Verbindlichk));
+                                Verbindlichk = KontoOhneFuehrendeNullen(Verbindlichk);
                                 break;
                             }
                         }
@@ -1574,12 +1578,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         string BezKonto = String.Empty;
 
-                        // The Verdichtung account is looked up by AltKonto. When there is no
+                        // The Verdichtung account is looked up by the prefixed AltKonto. When there is no
                         // entry, an empty string still goes through Konverter_Konto_Sachkonten,
                         // and VerdichtungskontoErweitern runs only for a non-empty result.
-                        if (Dict_Verdichtung.ContainsKey(personenkonto.AltKonto))
+                        if (Dict_Verdichtung.ContainsKey(faktoren.Praefix_Debitor + personenkonto.AltKonto))
                         {
-                            BezKonto = Dict_Verdichtung[personenkonto.AltKonto];
+                            BezKonto = Dict_Verdichtung[faktoren.Praefix_Debitor + personenkonto.AltKonto];
                         }
 
                         personenkonto.VERDICHTKONTO = BezKonto;
@@ -1601,9 +1605,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         string BezKonto = String.Empty;
 
-                        if (Dict_Verdichtung.ContainsKey(personenkonto.AltKonto))
+                        if (Dict_Verdichtung.ContainsKey(faktoren.Praefix_Kreditor + personenkonto.AltKonto))
                         {
-                            BezKonto = Dict_Verdichtung[personenkonto.AltKonto];
+                            BezKonto = Dict_Verdichtung[faktoren.Praefix_Kreditor + personenkonto.AltKonto];
                         }
 
                         personenkonto.VERDICHTKONTO = BezKonto;
@@ -1810,6 +1814,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int zähler = 0;
             foreach (String[] Felder in DatenZeilen)
             {
+                zähler++;
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
 
@@ -1981,7 +1986,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("FibuKontierung.S/H", out int_Index))
                     {
-                        buchung.BetragVorzeichen = Felder[14].Replace("\"", string.Empty);
+                        buchung.BetragVorzeichen = Felder[int_Index].Replace("\"", string.Empty);
 
 
                         // "H" negates the amount and stores it in BetragHaben; any other marker
@@ -2058,7 +2063,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                      }
                      if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Steuerschlüssel.Schlüssel", out int_Index))
                      {
-                         buchung.BU_FREIESFELD2 = Felder[9].Replace("\"", string.Empty);
+                         buchung.BU_FREIESFELD2 = Felder[int_Index].Replace("\"", string.Empty);
                      }
 
                     thirdPartyProvidersImport.ListeBuchung.Add(buchung);
@@ -2158,14 +2163,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             buchungSaldovortrag.KONTO = buchungSaldovortrag.Ermitteln_Konto(faktoren, kontenrahmen_Alt, unterkonto).ToString();
                             // Bookings rejected by Ermitteln_Konto are listed in
-                            // Liste_Hinweis_Konten_Buchungen, and an empty result is skipped.
+                            // Liste_Hinweis_Konten_Buchungen, and an empty or zero result is skipped.
                             if (buchungSaldovortrag.Abgelehnt)
                             {
                                 ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchungSaldovortrag);
                                 continue;
                             }
 
-                            if (String.IsNullOrEmpty(buchungSaldovortrag.KONTO))
+                            if (String.IsNullOrEmpty(buchungSaldovortrag.KONTO) || buchungSaldovortrag.KONTO == "0")
                             {
                                 continue;
                             }
