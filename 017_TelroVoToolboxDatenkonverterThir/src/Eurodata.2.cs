@@ -1436,6 +1436,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                                 catch (Exception)
                                 {
+                                    MessageBox.Show("Die Feldbeschreibung des Journals in der index.xml konnte nicht gelesen werden. Buchungen können nicht übernommen werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                 }
 
                             }
@@ -1469,9 +1470,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             // Each item is one balance-list row already split on ';'.
             List<string[]> text = TelroVo.Toolbox.Common.Parameter.Faktoren.PrepareData(path, new[] { ";" }, encoding);
-            int Z = 0;
+            int Z = -1;
             foreach (var item in text)
             {
+                Z++;
                 Sachkonto tempSK = new Sachkonto();
                 Unterkonto tempUK = new Unterkonto();
                 Personenkonto tempPK = new Personenkonto();
@@ -1675,11 +1677,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
 
                             string verdichtungskonto = string.Empty;
-                            // Dict_Verdichtung is keyed by the converted personal account number
-                            // built by Verdichtungskonten.
-                            if (Dict_Verdichtung.ContainsKey(tempPK.KONTO))
+                            // Dict_Verdichtung is keyed by the source personal account number
+                            // found by Verdichtungskonten.
+                            if (Dict_Verdichtung.ContainsKey(tempSK.AltKonto))
                             {
-                                verdichtungskonto = Dict_Verdichtung[tempPK.KONTO];
+                                verdichtungskonto = Dict_Verdichtung[tempSK.AltKonto];
                             }
                             tempPK.VERDICHTKONTO = verdichtungskonto;
                             // The collective account goes through the same chart conversion as
@@ -1740,9 +1742,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
 
                             string verdichtungskonto = string.Empty;
-                            if (Dict_Verdichtung.ContainsKey(tempPK.KONTO))
+                            if (Dict_Verdichtung.ContainsKey(tempSK.AltKonto))
                             {
-                                verdichtungskonto = Dict_Verdichtung[tempPK.KONTO];
+                                verdichtungskonto = Dict_Verdichtung[tempSK.AltKonto];
                             }
                             tempPK.VERDICHTKONTO = verdichtungskonto;
                             tempPK.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(tempPK.VERDICHTKONTO, faktoren.KrWechselAktiv);
@@ -2103,7 +2105,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
-                    k++;
+                    continue;
                 }
 
             }
@@ -2155,9 +2157,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Each row of the balance list becomes up to three bookings: opening balance, debit
             // total and credit total.
             List<string[]> text = TelroVo.Toolbox.Common.Parameter.Faktoren.PrepareData(path, new[] { ";" }, encoding);
-            int Z = 0;
+            int Z = -1;
             foreach (var split in text)
             {
+                Z++;
 
                 Saldo tempSaldo = new Saldo();
                 Buchung tempBuchung = new Buchung();

@@ -1584,6 +1584,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                                 catch (Exception)
                                 {
+                                    MessageBox.Show("Die Feldbeschreibung des Journals in der index.xml konnte nicht gelesen werden. Buchungen können nicht übernommen werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                     continue;
                                 }
                             }
@@ -1626,10 +1627,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // semicolons and decoded with the class encoding.
             List<string[]> tempListeStammSachKonten = TelroVo.Toolbox.Common.Parameter.Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
-            long index = 0;
+            long index = -1;
 
             foreach (string[] Tagmanager in tempListeStammSachKonten)
             {
+                index++;
                 // Fresh objects for every row; only those matching the account's class are stored.
                 Sachkonto sachkonto = new Sachkonto();
                 Unterkonto unterkonto = new Unterkonto();
@@ -2367,7 +2369,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
-                    i++;
                     continue;
                 }
                 #endregion
@@ -2440,10 +2441,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             List<string[]> tempListeStammSachKonten = TelroVo.Toolbox.Common.Parameter.Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
-            long index = 0;
+            long index = -1;
 
             foreach (var Tagmanager in tempListeStammSachKonten)
             {
+                index++;
                 Saldo saldo = new Saldo();
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();

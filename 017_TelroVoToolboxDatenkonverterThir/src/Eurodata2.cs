@@ -1072,7 +1072,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                                 catch (Exception ex)
                                 {
-
+                                    MessageBox.Show("Die Feldbeschreibung des Journals in der index.xml konnte nicht gelesen werden. Buchungen können nicht übernommen werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                 }
                             }
                         }
@@ -1105,9 +1105,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
 
             var fileImport = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
-            var temp_Zeilenanzahl = 0;
+            var temp_Zeilenanzahl = -1;
             foreach (var row in fileImport)
             {
+                temp_Zeilenanzahl++;
                 var tempSachkonto = new Sachkonto();
                 var tempUnterkonto = new Unterkonto();
                 var tempPersonenkonto = new Personenkonto();
