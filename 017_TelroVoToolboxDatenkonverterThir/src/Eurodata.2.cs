@@ -186,8 +186,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 List<string> tempJahre = new List<string>();
 
                 // More than one stammdaten.csv in the period folder counts as several years and
-                // returns a failed entry. With none, no client is read, but the balance-list step
-                // still runs on the last object.
+                // returns a failed entry. With none, no client is read, and the balance-list step
+                // has no entry to work on.
                 tempJahre = Directory.EnumerateFiles(PathZeitraum, "stammdaten.csv".ToLower(), SearchOption.AllDirectories).ToList();
 
                 if (tempJahre.Count > 1)
@@ -366,6 +366,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             string WirtschaftsjahrEndeMonat = MonateXml(xyz[3].Replace(" ", "").Replace(".", string.Empty));
                                             int WirtschaftsjahrEndeTag = DateTime.DaysInMonth(Convert.ToInt32(WirtschaftsjahrEndeJahr), Convert.ToInt32(WirtschaftsjahrEndeMonat));
 
+                                            objMandant = MandantenstammKopieren(objMandant);
                                             objMandant.WjBeginnTag = WirtschaftsjahrBeginnTag.ToString();
                                             objMandant.WjBeginnMonat = WirtschaftsjahrBeginnMonat.ToString();
                                             objMandant.WjBeginnJahr = WirtschaftsjahrBeginnJahr.ToString();
@@ -379,9 +380,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             objMandant.WjEnde = objMandant.WjEndeTag + "." + objMandant.WjEndeMonat + "." + objMandant.WjEndeJahr;
 
 
-                                            // The same object is added once per Media entry, so
-                                            // all entries share the values of the last period
-                                            // read.
+                                            // Each Media entry gets its own copy of the client
+                                            // record, so every entry keeps its own period.
                                             ListeMandant.Add(objMandant);
                                         }
 
@@ -534,6 +534,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             // SkrParameter derives the chart details, including the ledger-account
                             // length, from the sample accounts found above.
+                            foreach (Mandantenstamm eintrag in ListeMandant)
+                            {
+                                objMandant = eintrag;
                             objMandant.SkrParameter(objMandant, KtoAktiv, KtoForderungen, KtoGeldtransit, KtoKasse, KtoSoftware, KtoSaldenvortrag, KtoVerbindlichkeiten);
 
                             double result;
@@ -553,6 +556,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
 
                             }
+                            }
 
                         }
 
@@ -566,6 +570,34 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
             }
             return ListeMandant;
+        }
+
+        /// <summary>
+        /// Returns a new record carrying the client data read from stammdaten.csv, so that each
+        /// period gets its own object.
+        /// </summary>
+        private Mandantenstamm MandantenstammKopieren(Mandantenstamm quelle)
+        {
+            return new Mandantenstamm
+            {
+                Name1 = quelle.Name1,
+                Kurzbezeichnung = quelle.Kurzbezeichnung,
+                Strasse = quelle.Strasse,
+                Plz = quelle.Plz,
+                Ort = quelle.Ort,
+                Beraternummer = quelle.Beraternummer,
+                Mandantennummer = quelle.Mandantennummer,
+                SKR = quelle.SKR,
+                SkrArt = quelle.SkrArt,
+                SteuerNummer = quelle.SteuerNummer,
+                FinanzamtNummer = quelle.FinanzamtNummer,
+                VersteuerungsArt = quelle.VersteuerungsArt,
+                VersteuerungsZeitraum = quelle.VersteuerungsZeitraum,
+                UstID = quelle.UstID,
+                PathOriginalFibu = quelle.PathOriginalFibu,
+                Provider = quelle.Provider,
+                Result = quelle.Result
+            };
         }
 
         /// <summary>
@@ -1281,10 +1313,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
 
                         string Temp = listeTempVerdichtung1[j].Split(';').ElementAt(5).Replace("\"", "");
-                        double Betrag2 = Convert.ToDouble(listeTempVerdichtung1[j].Split(';').ElementAt(6).Replace("\"", ""));
-                        string Soll_Haben2 = listeTempVerdichtung1[j].Split(';').ElementAt(8).Replace("\"", "");
                         try
                         {
+                            double Betrag2 = Convert.ToDouble(listeTempVerdichtung1[j].Split(';').ElementAt(6).Replace("\"", ""));
+                            string Soll_Haben2 = listeTempVerdichtung1[j].Split(';').ElementAt(8).Replace("\"", "");
                             // The counter account is the first other account in the group that has
                             // the same amount and the same debit/credit flag. The carry-forward
                             // accounts for debtors and creditors are excluded, so they are never
@@ -1982,7 +2014,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // booking date.
                             tempBuchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(tempBuchung.BELEGDATUM), faktoren);
                             tempBuchung.BUCHUNGSDATUMTAG = tempBuchung.BELEGDATUM;
-                            tempBuchung.WjMonat = (DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Month);
+                            tempBuchung.WjMonat = (DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Month - Convert.ToDateTime(faktoren.Wj_Beginn).Month + 12) % 12 + 1;
                             tempBuchung.KaldenderJahrJahr = (DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Year).ToString();
                             tempBuchung.KaldenderJahrMonat = (DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Month).ToString();
                         }

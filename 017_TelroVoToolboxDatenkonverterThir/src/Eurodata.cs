@@ -389,9 +389,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 mandantenstamm.Result = true;
 
                                 #region Jahr
-                                // Each index.xml found is read; for every Media element the
-                                // current record gets that period's fiscal-year fields rewritten
-                                // and is added to the list once more.
+                                // Each index.xml found is read; for every Media element a copy
+                                // of the current record gets that period's fiscal-year fields
+                                // and is added to the list.
                                 foreach (string file2 in Directory.EnumerateFiles(mandantenstamm.PathOriginalFibu, "index.xml", System.IO.SearchOption.AllDirectories))
                                 {
                                     fi = new FileInfo(file2);
@@ -444,6 +444,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         // the message; records added before stay in the list.
                                         int DivEndeTag = DateTime.DaysInMonth(Convert.ToInt32(EndeJahr), Convert.ToInt32(EndeMonat));
 
+                                        mandantenstamm = MandantenstammKopieren(mandantenstamm);
                                         mandantenstamm.WjBeginnTag = StartTag.ToString();
                                         mandantenstamm.WjBeginnMonat = StartMonat.ToString();
                                         mandantenstamm.WjBeginnJahr = StartJahr.ToString();
@@ -482,7 +483,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // accounts, using the first susa_0.csv below the folder. Each search takes the
                 // first row whose description (column 1, quotes removed, lower-cased) starts with
                 // the given text and reads the account number from column 0. This block works on
-                // the record the loop above created last, and any error in it is swallowed,
+                // every record the loop above added, and any error in it is swallowed,
                 // leaving the lengths as they were.
                 try
                 {
@@ -619,6 +620,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         #region SKR
                         //SKR-Parameter -Dictionary laden
+                        foreach (Mandantenstamm eintrag in listeMandantenstamm)
+                        {
+                            mandantenstamm = eintrag;
                         mandantenstamm.SkrParameter(mandantenstamm, Bank, FuLuL, Geldtransit, Kasse, AE, SV, Anlagenabgang);
 
                         #region Längen Sachkonten & Personenkonten
@@ -639,6 +643,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                         }
                         #endregion
+                        }
                         SuchDatei.Clear();
                         SuchAll.Clear();
 
@@ -717,6 +722,34 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 tempMonate = "12";
             }
             return tempMonate;
+        }
+
+        /// <summary>
+        /// Returns a new record carrying the client data read from stammdaten.csv, so that each
+        /// period gets its own object.
+        /// </summary>
+        private Mandantenstamm MandantenstammKopieren(Mandantenstamm quelle)
+        {
+            return new Mandantenstamm
+            {
+                Name1 = quelle.Name1,
+                Kurzbezeichnung = quelle.Kurzbezeichnung,
+                Strasse = quelle.Strasse,
+                Plz = quelle.Plz,
+                Ort = quelle.Ort,
+                Beraternummer = quelle.Beraternummer,
+                Mandantennummer = quelle.Mandantennummer,
+                SKR = quelle.SKR,
+                SkrArt = quelle.SkrArt,
+                SteuerNummer = quelle.SteuerNummer,
+                FinanzamtNummer = quelle.FinanzamtNummer,
+                VersteuerungsArt = quelle.VersteuerungsArt,
+                VersteuerungsZeitraum = quelle.VersteuerungsZeitraum,
+                UstID = quelle.UstID,
+                PathOriginalFibu = quelle.PathOriginalFibu,
+                Provider = quelle.Provider,
+                Result = quelle.Result
+            };
         }
 
         /// <summary>
@@ -1442,10 +1475,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     for (int i = 0; i < Buchungssaetze.Count; i++)
                     {
                         string tempKonto = Buchungssaetze[i].Split(';').ElementAt(5).Replace("\"", "");
-                        double tempBetrag = Convert.ToDouble(Buchungssaetze[i].Split(';').ElementAt(6).Replace("\"", ""));
-                        string tempSollhaben = Buchungssaetze[i].Split(';').ElementAt(8).Replace("\"", "");
                         try
                         {
+                            double tempBetrag = Convert.ToDouble(Buchungssaetze[i].Split(';').ElementAt(6).Replace("\"", ""));
+                            string tempSollhaben = Buchungssaetze[i].Split(';').ElementAt(8).Replace("\"", "");
                             if (Convert.ToInt64(tempKonto) != Convert.ToInt64(Konto)
                                 && Betrag == tempBetrag
                                 && !string.IsNullOrEmpty(tempKonto)
@@ -1869,12 +1902,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             personenkonto.BEZEICHNUNG2 = Tagmanager[dummyInt].Replace("\"", "");
                         }
 
-                        // The collective account is looked up by the converted personal number,
+                        // The collective account is looked up by the source personal number,
                         // then mapped into the target chart (an empty value passes through the
                         // converter too) and extended only when non-empty.
                         string tempVerdichtungsKonto = string.Empty;
-                        if (Dict_Verdichtung.ContainsKey(personenkonto.KONTO))
-                            tempVerdichtungsKonto = Dict_Verdichtung[personenkonto.KONTO];
+                        if (Dict_Verdichtung.ContainsKey(Convert.ToInt64(sachkonto.AltKonto).ToString()))
+                            tempVerdichtungsKonto = Dict_Verdichtung[Convert.ToInt64(sachkonto.AltKonto).ToString()];
 
                         personenkonto.VERDICHTKONTO = tempVerdichtungsKonto;
                         
@@ -1939,8 +1972,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
 
                         string tempVerdichtungsKonto = string.Empty;
-                        if (Dict_Verdichtung.ContainsKey(personenkonto.KONTO))
-                            tempVerdichtungsKonto = Dict_Verdichtung[personenkonto.KONTO];
+                        if (Dict_Verdichtung.ContainsKey(Convert.ToInt64(sachkonto.AltKonto).ToString()))
+                            tempVerdichtungsKonto = Dict_Verdichtung[Convert.ToInt64(sachkonto.AltKonto).ToString()];
 
                         personenkonto.VERDICHTKONTO = tempVerdichtungsKonto;
                         personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
@@ -2224,9 +2257,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         buchung_checkKontenplan.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(buchung_checkKontenplan.BELEGDATUM), faktoren);
                         buchung_checkKontenplan.BUCHUNGSDATUMTAG = buchung_checkKontenplan.BELEGDATUM;
 
-                        // WjMonat takes the calendar month of the posting date; calendar year and
-                        // month are stored as text as well.
-                        buchung_checkKontenplan.WjMonat = DateTime.Parse(buchung_checkKontenplan.BUCHUNGSDATUMTAG).Month;
+                        // WjMonat takes the fiscal month of the posting date, counted from the
+                        // fiscal-year start month; calendar year and month are stored as text as
+                        // well.
+                        buchung_checkKontenplan.WjMonat = (DateTime.Parse(buchung_checkKontenplan.BUCHUNGSDATUMTAG).Month - Convert.ToDateTime(faktoren.Wj_Beginn).Month + 12) % 12 + 1;
                         buchung_checkKontenplan.KaldenderJahrJahr = DateTime.Parse(buchung_checkKontenplan.BUCHUNGSDATUMTAG).Year.ToString();
                         buchung_checkKontenplan.KaldenderJahrMonat = DateTime.Parse(buchung_checkKontenplan.BUCHUNGSDATUMTAG).Month.ToString();
                     }

@@ -945,10 +945,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     for (int i2 = 0; i2 < listeVerdichtung.Count; i2++)
                     {
                         var kontoTemp = listeVerdichtung[i2].Split(';').ElementAt(5).Replace("\"", "");
-                        var typTemp = Convert.ToDouble(listeVerdichtung[i2].Split(';').ElementAt(6).Replace("\"", ""));
-                        var typSollHabenTemp = listeVerdichtung[i2].Split(';').ElementAt(8).Replace("\"", "");
                         try
                         {
+                            var typTemp = Convert.ToDouble(listeVerdichtung[i2].Split(';').ElementAt(6).Replace("\"", ""));
+                            var typSollHabenTemp = listeVerdichtung[i2].Split(';').ElementAt(8).Replace("\"", "");
                             // Four conditions must hold together: a different account number, an
                             // exactly equal amount (compared as double), the same debit/credit
                             // mark, and not one of the two carryforward accounts. The first line
@@ -1223,10 +1223,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             tempPersonenkonto.BEZEICHNUNG2 = row[temp].Replace("\"", "");
                         }
                         var tempVerdichtung = string.Empty;
-                        // dictVerdichtung keys are raw journal numbers without leading zeros. A
-                        // lookup with the converted number only matches when the conversion leaves
-                        // the number unchanged.
-                        if (dictVerdichtung.ContainsKey(tempPersonenkonto.KONTO)) { tempVerdichtung = dictVerdichtung[tempPersonenkonto.KONTO]; }
+                        // dictVerdichtung keys are raw journal numbers without leading zeros, so
+                        // the lookup uses the source number in the same form.
+                        if (dictVerdichtung.ContainsKey(tempPersonenkonto.AltKonto.TrimStart('0'))) { tempVerdichtung = dictVerdichtung[tempPersonenkonto.AltKonto.TrimStart('0')]; }
                         tempPersonenkonto.VERDICHTKONTO = tempVerdichtung;
                         // An empty VERDICHTKONTO is still passed through the converter. It is only
                         // extended when the converter returns a non-empty value.
@@ -1259,7 +1258,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             tempPersonenkonto.BEZEICHNUNG2 = row[temp].Replace("\"", "");
                         }
                         var tempVerdichtung = string.Empty;
-                        if (dictVerdichtung.ContainsKey(tempPersonenkonto.KONTO)) { tempVerdichtung = dictVerdichtung[tempPersonenkonto.KONTO]; }
+                        if (dictVerdichtung.ContainsKey(tempPersonenkonto.AltKonto.TrimStart('0'))) { tempVerdichtung = dictVerdichtung[tempPersonenkonto.AltKonto.TrimStart('0')]; }
                         tempPersonenkonto.VERDICHTKONTO = tempVerdichtung;
                         tempPersonenkonto.VERDICHTKONTO = kontenrahmen.KonverterKonto(tempPersonenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
                         if (!(string.IsNullOrEmpty(tempPersonenkonto.VERDICHTKONTO)))
@@ -1443,9 +1442,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         tempBuchung.BELEGDATUM = tempTag + "." + tempMonat + ".20" + tempJahr;
                         tempBuchung.BelegdatumsPruefung(Convert.ToDateTime(tempBuchung.BELEGDATUM), faktoren);
                         tempBuchung.BUCHUNGSDATUMTAG = tempBuchung.BELEGDATUM;
-                        // The period filter below uses the calendar month of the receipt date. For
-                        // example, a receipt dated "15.11.2021" gives WjMonat 11.
-                        tempBuchung.WjMonat = DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Month;
+                        // The period filter below uses the fiscal month of the receipt date,
+                        // counted from the fiscal-year start month. For example, a receipt dated
+                        // "15.11.2021" gives WjMonat 11 for a fiscal year starting in January.
+                        tempBuchung.WjMonat = (DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Month - Convert.ToDateTime(faktoren.WjBeginn).Month + 12) % 12 + 1;
                         tempBuchung.KaldenderJahrJahr = DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Year.ToString();
                         tempBuchung.KaldenderJahrMonat = DateTime.Parse(tempBuchung.BUCHUNGSDATUMTAG).Month.ToString();
                     }
