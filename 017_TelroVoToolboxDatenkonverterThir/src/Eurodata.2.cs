@@ -222,12 +222,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     objMandant.Kurzbezeichnung = split[0].Replace("\"", "");
                                     objMandant.Strasse = split[1].Replace("\"", "");
 
-                                    // "PLZ Ort" is split on spaces, and only the first word after
-                                    // the postcode becomes the town. Example: "12345 Bad Soden"
-                                    // gives "Bad".
+                                    // "PLZ Ort" is split on spaces, and all words after the
+                                    // postcode become the town. Example: "12345 Bad Soden"
+                                    // gives "Bad Soden".
                                     string[] split2 = split[2].Replace("\"", "").Split(' ');
                                     objMandant.Plz = split2[0];
-                                    objMandant.Ort = split2[1];
+                                    objMandant.Ort = string.Join(" ", split2.Skip(1));
 
                                     // Field 4 holds advisor and client number separated by a
                                     // space.
@@ -738,7 +738,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         string[] split2 = split[2].Replace("\"", "").Split(' ');
                         tempStamm.Plz = split2[0];
-                        tempStamm.Ort = split2[1];
+                        tempStamm.Ort = string.Join(" ", split2.Skip(1));
 
                         string[] split4 = split[4].Replace("\"", "").Split(' ');
                         tempStamm.Beraternummer = split4[0];
@@ -2457,13 +2457,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempWG3.InventarBezeichnung = split[2].Replace("\"", "");
 
                     long konto_alt = Convert.ToInt64(split[3].Replace("\"", ""));
-                    tempWG3.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv));
-
-                    string[] kontensplit = tempWG3.FibuKonto.ToString().Split('.');
-                    if (kontensplit.Length > 1)
-                    {
-                        tempWG3.FibuKonto = Convert.ToInt64(kontensplit[0]);
-                    }
+                    string[] kontensplit = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv).Split('.');
+                    tempWG3.FibuKonto = Convert.ToInt64(kontensplit[0]);
 
                     tempWG3.NEU_KontoNummernErweiternKonto(Convert.ToInt64(tempWG3.FibuKonto), faktoren);
 
@@ -2731,15 +2726,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempInvBew.NAfa = tempInvEn.Afa_Zugang;
 
                     long konto_alt = Convert.ToInt64(split[3].Replace("\"", ""));
-                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv));
-
-                    // KontoNrNeu is numeric, so this split only matters if the converted value
-                    // carried a fraction.
-                    string[] kontensplit = tempInvBew.KontoNrNeu.ToString().Split('.');
-                    if (kontensplit.Length > 1)
-                    {
-                        tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
-                    }
+                    string[] kontensplit = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv).Split('.');
+                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
 
                     tempInvBew.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(tempInvBew.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
 
@@ -2864,13 +2852,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempInvBew.NAfa = tempInvEn.Afa_Zugang;
 
                     long konto_alt = Convert.ToInt64(split[3].Replace("\"", ""));
-                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv));
-
-                    string[] kontensplit = tempInvBew.KontoNrNeu.ToString().Split('.');
-                    if (kontensplit.Length > 1)
-                    {
-                        tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
-                    }
+                    string[] kontensplit = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv).Split('.');
+                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
 
                     tempInvBew.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(tempInvBew.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
 
@@ -3013,13 +2996,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempInvBew.NAfa = AfaAbgang + tempInvEn.Afa_BeginnWj;
 
                     long konto_alt = Convert.ToInt64(split[3].Replace("\"", ""));
-                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv));
-
-                    string[] kontensplit = tempInvBew.KontoNrNeu.ToString().Split('.');
-                    if (kontensplit.Length > 1)
-                    {
-                        tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
-                    }
+                    string[] kontensplit = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv).Split('.');
+                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
 
                     tempInvBew.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(tempInvBew.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
 
@@ -3156,13 +3134,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // An asset with no development row still gets a movement here, but with empty
                     // type fields.
                     long konto_alt = Convert.ToInt64(split[3].Replace("\"", ""));
-                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv));
-
-                    string[] kontensplit = tempInvBew.KontoNrNeu.ToString().Split('.');
-                    if (kontensplit.Length > 1)
-                    {
-                        tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
-                    }
+                    string[] kontensplit = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(konto_alt), faktoren.KrWechselAktiv).Split('.');
+                    tempInvBew.KontoNrNeu = Convert.ToInt64(kontensplit[0]);
 
                     tempInvBew.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(tempInvBew.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
                     thirdPartyProvidersImport.ListeInventarBewegung.Add(tempInvBew);

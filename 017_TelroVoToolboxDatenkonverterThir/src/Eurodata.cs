@@ -269,12 +269,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 mandantenstamm.Kurzbezeichnung = tempStamm[0].Replace("\"", "");
                                 mandantenstamm.Strasse = tempStamm[1].Replace("\"", "");
 
-                                // Postcode and town are split at spaces: "12345 Neustadt" gives
-                                // Plz "12345" and Ort "Neustadt". Only the second word becomes
-                                // Ort, and a value without any space throws.
+                                // Postcode and town are split at spaces: "12345 Bad Neustadt"
+                                // gives Plz "12345" and Ort "Bad Neustadt". A value without any
+                                // space gives an empty Ort.
                                 string[] tempPLZOrt = tempStamm[2].Replace("\"", "").Split(' ');
                                 mandantenstamm.Plz = tempPLZOrt[0];
-                                mandantenstamm.Ort = tempPLZOrt[1];
+                                mandantenstamm.Ort = string.Join(" ", tempPLZOrt.Skip(1));
 
                                 #region Mandantennummer
                                 // Adviser and client number share one field separated by a space.
@@ -830,11 +830,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         mandantenstamm.Kurzbezeichnung = tempStamm[0].Replace("\"", "");
                         mandantenstamm.Strasse = tempStamm[1].Replace("\"", "");
 
-                        // Postcode and town are the first two space-separated words; a value
-                        // without a space throws and the catch below reports the client.
+                        // The postcode is the first space-separated word and the town all
+                        // words after it; a value without a space gives an empty town.
                         string[] tempPLZOrt = tempStamm[2].Replace("\"", "").Split(' ');
                         mandantenstamm.Plz = tempPLZOrt[0];
-                        mandantenstamm.Ort = tempPLZOrt[1];
+                        mandantenstamm.Ort = string.Join(" ", tempPLZOrt.Skip(1));
 
                         #region Mandantennummer
                         // Example: "1234 00056" gives adviser "1234" and client "56". A
@@ -2779,14 +2779,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     wirtschaftsgut.Inventarnummer = TempDaten[1].Replace("\"", "");
                     wirtschaftsgut.InventarBezeichnung = TempDaten[2].Replace("\"", "");
                     long TempSachkontoNr = Convert.ToInt64(TempDaten[3].Replace("\"", ""));
-                    // The account is converted into the target chart and must come back numeric,
-                    // or Convert.ToInt64 throws and the asset goes to the error dialog.
-                    wirtschaftsgut.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv));
-                    string[] tempKonto = wirtschaftsgut.FibuKonto.ToString().Split('.');
-                    if (tempKonto.Length > 1)
-                    {
-                        wirtschaftsgut.FibuKonto = Convert.ToInt64(tempKonto[0]);
-                    }
+                    // The account is converted into the target chart; a sub-account after a dot
+                    // is dropped, and the rest must be numeric, or Convert.ToInt64 throws and the
+                    // asset goes to the error dialog.
+                    string[] tempKonto = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv).Split('.');
+                    wirtschaftsgut.FibuKonto = Convert.ToInt64(tempKonto[0]);
 
                     // NEU_KontoNummernErweiternKonto receives the converted account and faktoren.
                     wirtschaftsgut.NEU_KontoNummernErweiternKonto(Convert.ToInt64(wirtschaftsgut.FibuKonto), faktoren);
@@ -3085,12 +3082,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     long TempSachkontoNr = Convert.ToInt64(TempDaten[3].Replace("\"", ""));
                     // The account is converted into the target chart and passed with
                     // KrWechselAktiv and Multiplikator_Sachkonten to KontoNummernErweitern.
-                    inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv));
-                    string[] tempKonto = inventarbewegung.KontoNrNeu.ToString().Split('.');
-                    if (tempKonto.Length > 1)
-                    {
-                        inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
-                    }
+                    string[] tempKonto = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv).Split('.');
+                    inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
                     inventarbewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(inventarbewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten);                  
                     thirdPartyProvidersImport.ListeInventarBewegung.Add(inventarbewegung);
 
@@ -3225,14 +3218,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     inventarbewegung.NAfa = inventarentwicklung.Afa_Zugang;
                     long TempSachkontoNr = Convert.ToInt64(TempDaten[3].Replace("\"", ""));
 
-                    inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv));
+                    string[] tempKonto = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv).Split('.');
+                    inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
                     {
-                        long FibuKonto = inventarbewegung.KontoNrNeu;
-                        string[] tempKonto = FibuKonto.ToString().Split('.');
-                        if (tempKonto.Length > 1)
-                        {
-                            inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
-                        }
                         inventarbewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(inventarbewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
                         // Assets without additions get no movement and are not counted.
                         if (inventarentwicklung.Akhk_Zugang != 0)
@@ -3390,14 +3378,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     inventarbewegung.NAfa = (Afa_Zugang + inventarentwicklung.Afa_BeginnWj); //abgang
 
                     long TempSachkontoNr = Convert.ToInt64(TempDaten[3].Replace("\"", ""));
-                    inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv));
+                    string[] tempKonto = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv).Split('.');
+                    inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
                     {
-                        long FibuKonto = inventarbewegung.KontoNrNeu;
-                        string[] tempKonto = FibuKonto.ToString().Split('.');
-                        if (tempKonto.Length > 1)
-                        {
-                            inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
-                        }
                         inventarbewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(inventarbewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
                         // Only assets with a disposal amount get the movement and are counted.
                         if (inventarentwicklung.Akhk_Abgang != 0)
@@ -3553,14 +3536,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     inventarbewegung.AhkBetrag = inventarbewegung.AhkBetrag;
                     inventarbewegung.NAfa = inventarbewegung.NAfa;
                     long TempSachkontoNr = Convert.ToInt64(TempDaten[3].Replace("\"", ""));
-                    inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv));
+                    string[] tempKonto = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(TempSachkontoNr), faktoren.KrWechselAktiv).Split('.');
+                    inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
                     {
-                        long FibuKonto = inventarbewegung.KontoNrNeu;
-                        string[] tempKonto = FibuKonto.ToString().Split('.');
-                        if (tempKonto.Length > 1)
-                        {
-                            inventarbewegung.KontoNrNeu = Convert.ToInt64(tempKonto[0]);
-                        }
                         inventarbewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(inventarbewegung.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
                         thirdPartyProvidersImport.ListeInventarBewegung.Add(inventarbewegung);
                     }

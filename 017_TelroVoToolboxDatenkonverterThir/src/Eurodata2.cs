@@ -360,12 +360,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 mandant.Kurzbezeichnung = tempRow[0].Replace("\"", "");
                                 mandant.Strasse = tempRow[1].Replace("\"", "");
                                 // Column 2 is split on blanks. The first word becomes the postcode
-                                // and only the second word becomes the town. For example, "12345
-                                // Bad Neustadt" gives Ort = "Bad". A value without a blank throws,
-                                // and the inner catch reports it.
+                                // and all following words, joined by blanks, become the town. For
+                                // example, "12345 Bad Neustadt" gives Ort = "Bad Neustadt". A value
+                                // without a blank gives an empty town.
                                 var strasseUndOrt = tempRow[2].Replace("\"", "").Split(' ');
                                 mandant.Plz = strasseUndOrt[0];
-                                mandant.Ort = strasseUndOrt[1];
+                                mandant.Ort = string.Join(" ", strasseUndOrt.Skip(1));
                                 // Column 4 holds the adviser number and the client number,
                                 // separated by a blank.
                                 var lnp = tempRow[4].Replace("\"", "").Split(' ');
@@ -495,6 +495,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         // gives 30.
                                         var endeTag = DateTime.DaysInMonth(Convert.ToInt32(endeJahr), Convert.ToInt32(endeMonat));
 
+                                        mandant = MandantKopieren(mandant);
                                         mandant.WjBeginnTag = beginnTag.ToString();
                                         mandant.WjBeginnMonat = beginnMonat.ToString();
                                         mandant.WjBeginnJahr = beginnJahr.ToString();
@@ -504,9 +505,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         mandant.WjEndeJahr = endeJahr.ToString();
                                         mandant.WjBeginn = mandant.WjBeginnTag + "." + mandant.WjBeginnMonat + "." + mandant.WjBeginnJahr;
                                         mandant.WjEnde = mandant.WjEndeTag + "." + mandant.WjEndeMonat + "." + mandant.WjEndeJahr;
-                                        // The same Mandantenstamm instance is added once per Media
-                                        // entry. Every entry in the list therefore shows the
-                                        // values of the last Media entry processed.
+                                        // Each Media entry gets its own copy of the client record,
+                                        // so every entry in the list keeps the dates of its own
+                                        // Media entry.
                                         listeMandanten.Add(mandant);
                                     }
                                 }
@@ -529,9 +530,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
 
 
-                // This block adjusts only the `mandant` variable. That is the record created last,
-                // or the initial one when no stammdaten line was read. Earlier records keep their
-                // values. Every failure in this block is ignored without a message.
+                // This block adjusts every record in the list. Every failure in this block is
+                // ignored without a message.
                 try
 
                 {
@@ -575,6 +575,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // matches "1000" and yields chart 3. The cash account takes priority, and
                         // the transit account is only checked when neither cash pattern matches.
                         // If nothing matches, the SKR value from stammdaten stays.
+                        foreach (var eintrag in listeMandanten)
+                        {
+                            mandant = eintrag;
                         if ((skrKassenKonto.Contains("1000")))
                         {
                             mandant.SKR = "3";
@@ -648,6 +651,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             mandant.LaengeSachkonten = "10";
                         }
+                        }
                     }
                     // The lists are cleared only to release their contents. Nothing reads them
                     // afterwards.
@@ -671,6 +675,32 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
             }
             return listeMandanten;
+        }
+        /// <summary>
+        /// Returns a new client record holding the master values of the given one.
+        /// </summary>
+        private static Mandantenstamm MandantKopieren(Mandantenstamm quelle)
+        {
+            return new Mandantenstamm
+            {
+                Name1 = quelle.Name1,
+                Kurzbezeichnung = quelle.Kurzbezeichnung,
+                Strasse = quelle.Strasse,
+                Plz = quelle.Plz,
+                Ort = quelle.Ort,
+                Beraternummer = quelle.Beraternummer,
+                Mandantennummer = quelle.Mandantennummer,
+                SKR = quelle.SKR,
+                SkrArt = quelle.SkrArt,
+                SteuerNummer = quelle.SteuerNummer,
+                FinanzamtNummer = quelle.FinanzamtNummer,
+                VersteuerungsArt = quelle.VersteuerungsArt,
+                VersteuerungsZeitraum = quelle.VersteuerungsZeitraum,
+                UstID = quelle.UstID,
+                PathOriginalFibu = quelle.PathOriginalFibu,
+                Provider = quelle.Provider,
+                Result = quelle.Result
+            };
         }
         /// <summary>
         /// Maps German three-letter month abbreviations (case-insensitive) to two-digit month
@@ -857,7 +887,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 Buchungen(listeVerdichtung, listeOriginalBelege, faktoren, kontenrahmen, thirdPartyProvidersImport);
             }
-            // All three fixed-asset files are read when the option is on. Each of the five steps
+            // Each fixed-asset file that was found is read when the option is on. Each of the five steps
             // then walks the master file again, line by line, and adds its own kind of records to
             // the import lists.
             if (faktoren.ChkAnlag)
@@ -867,9 +897,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 var listeOriginalAnlagenBewegung = new List<string>();
 
 
-                listeOriginalAnlagenInventarStamm = File.ReadAllLines(pathFileAnlagenInventarStamm, encoding).ToList();
-                listeOriginalAnlagenEntwicklung = File.ReadAllLines(pathFileAnlagenEntwicklung, encoding).ToList();
-                listeOriginalAnlagenBewegung = File.ReadAllLines(pathFileAnlagenBewegung, encoding).ToList();
+                if (!string.IsNullOrEmpty(pathFileAnlagenInventarStamm)) listeOriginalAnlagenInventarStamm = File.ReadAllLines(pathFileAnlagenInventarStamm, encoding).ToList();
+                if (!string.IsNullOrEmpty(pathFileAnlagenEntwicklung)) listeOriginalAnlagenEntwicklung = File.ReadAllLines(pathFileAnlagenEntwicklung, encoding).ToList();
+                if (!string.IsNullOrEmpty(pathFileAnlagenBewegung)) listeOriginalAnlagenBewegung = File.ReadAllLines(pathFileAnlagenBewegung, encoding).ToList();
                 // The opening-balance movements (100) are added first. After them come
                 // depreciation (7000), additions (1300), disposals (4100), and the year-end sums
                 // (8000/8100). The same item therefore gets several movement records, in this
@@ -1532,7 +1562,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// Merges the lines of each booking, grouped by SortNumber, into records for ListeBuchung.
         /// With 1 or 2 lines, only the first line is taken, because a pair is treated as two sides
         /// of the same booking. With 3 lines, the line with the largest absolute amount leads. With
-        /// 4 or more lines, the line with the highest account number as text leads.
+        /// 4 or more lines, the line with the highest account number leads.
         /// </summary>
         private void Einzelbuchungen(List<Buchung> buchungsliste, ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
         {
@@ -1610,9 +1640,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             tempListeH.Add(y);
                         }
-                        // This sort compares account numbers as text, not as numbers. For example,
-                        // "70000" comes before "100000", and "9000" comes before "10000".
-                        tempListeH = tempListeH.OrderByDescending(maxBetrag => maxBetrag.KONTO).ToList();
+                        // This sort compares account numbers as numbers. For example,
+                        // "100000" comes before "70000", and "10000" comes before "9000".
+                        tempListeH = tempListeH.OrderByDescending(maxBetrag => Convert.ToUInt64(maxBetrag.KONTO)).ToList();
                         for (int i = 0; i < tempListeH.Count; i++)
                         {
                             if (i == 0)
@@ -1624,13 +1654,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     tempEin = new Buchung(tempListeH[i]);
                                     for (int i2 = 0; i2 < tempListeH.Count; i2++)
                                     {
-                                        // All lines with an account above NeuBisDebitoren are
-                                        // summed into one personal-account line. The last such
+                                        // All lines with the same account type as the leading line
+                                        // are summed into one personal-account line. The last such
                                         // account becomes its number, and the summed lines are
                                         // marked "Skip" so that they are not added again. For
                                         // example, 100 + 50 on creditor accounts gives one line of
                                         // 150.
-                                        if (Convert.ToUInt64(tempListeH[i2].KONTO) > faktoren.NeuBisDebitoren)
+                                        if (tempListeH[i2].TypKonto == tempEin.TypKonto)
                                         {
                                             sumBetrag = Math.Round(sumBetrag + tempListeH[i2].BETRAG, 2);
                                             tempEin.KONTO = tempListeH[i2].KONTO;
@@ -1719,7 +1749,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
-                    i += 1;
+                    continue;
                 }
             }
             if ((belege.EndsWith("pdf") || belege.EndsWith("tif")))
@@ -1843,9 +1873,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempWirtschaftsgut.InventarBezeichnung = parts[2].Replace("\"", "");
 
                     var altFibuKonto = Convert.ToUInt64(parts[3].Replace("\"", ""));
-                    tempWirtschaftsgut.FibuKonto = Convert.ToUInt64(kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv));
-                    var ukTemp = tempWirtschaftsgut.FibuKonto.ToString().Split('.');
-                    if ((ukTemp.Length > 1)) { tempWirtschaftsgut.FibuKonto = Convert.ToUInt64(ukTemp[0]); }
+                    var ukTemp = kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    tempWirtschaftsgut.FibuKonto = Convert.ToUInt64(ukTemp[0]);
                     tempWirtschaftsgut.NEU_KontoNummernErweiternKonto(Convert.ToUInt64(tempWirtschaftsgut.FibuKonto), faktoren);
 
                     tempWirtschaftsgut.AKHKDatum = parts[4].Replace("\"", "");
@@ -2059,9 +2088,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempIvBewegung.AhkBetrag = "";
                     tempIvBewegung.NAfa = tempIvEntwick.Afa_Zugang;
                     var altFibuKonto = Convert.ToUInt64(parts[3].Replace("\"", ""));
-                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv));
-                    var ukTemp = tempIvBewegung.KontoNrNeu.ToString().Split('.');
-                    if ((ukTemp.Length > 1)) { tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]); }
+                    var ukTemp = kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]);
                     // The asset account is extended with the general-ledger multiplier, after the
                     // same conversion as in the master record.
                     tempIvBewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(tempIvBewegung.KontoNrNeu), faktoren.MultiplikatorSachkonten);
@@ -2168,9 +2196,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempIvBewegung.AhkBetrag = tempIvEntwick.Akhk_Zugang.ToString();
                     tempIvBewegung.NAfa = tempIvEntwick.Afa_Zugang;
                     var altFibuKonto = Convert.ToUInt64(parts[3].Replace("\"", ""));
-                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv));
-                    var ukTemp = tempIvBewegung.KontoNrNeu.ToString().Split('.');
-                    if ((ukTemp.Length > 1)) { tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]); }
+                    var ukTemp = kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]);
                     tempIvBewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(tempIvBewegung.KontoNrNeu), faktoren.MultiplikatorSachkonten);
                     if (tempIvEntwick.Akhk_Zugang != 0)
                     {
@@ -2301,9 +2328,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempIvBewegung.AhkBetrag = tempIvEntwick.Akhk_Abgang.ToString();
                     tempIvBewegung.NAfa = tempAfaZugangF + tempIvEntwick.Afa_BeginnWj;
                     var altFibuKonto = Convert.ToUInt64(parts[3].Replace("\"", ""));
-                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv));
-                    var ukTemp = tempIvBewegung.KontoNrNeu.ToString().Split('.');
-                    if ((ukTemp.Length > 1)) { tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]); }
+                    var ukTemp = kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]);
                     tempIvBewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(tempIvBewegung.KontoNrNeu), faktoren.MultiplikatorSachkonten);
                     if (tempIvEntwick.Akhk_Abgang != 0)
                     {
@@ -2432,9 +2458,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     tempIvBewegung.NAfa = tempIvBewegung.NAfa;
 
                     var altFibuKonto = Convert.ToUInt64(parts[3].Replace("\"", ""));
-                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv));
-                    var ukTemp = tempIvBewegung.KontoNrNeu.ToString().Split('.');
-                    if ((ukTemp.Length > 1)) { tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]); }
+                    var ukTemp = kontenrahmen.KonverterKonto(Convert.ToString(altFibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    tempIvBewegung.KontoNrNeu = Convert.ToUInt64(ukTemp[0]);
                     tempIvBewegung.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToUInt64(tempIvBewegung.KontoNrNeu), faktoren.MultiplikatorSachkonten);
 
                     thirdPartyProvidersImport.ListeInventarBewegung.Add(tempIvBewegung);

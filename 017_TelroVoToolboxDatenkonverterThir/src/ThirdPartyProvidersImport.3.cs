@@ -684,9 +684,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						{
 							liste.Add(eintrag);
 						}
-						// This orders by KONTO as a string, not as a number. "9" therefore sorts
-						// before "10000".
-						liste = liste.OrderByDescending((Buchung maxBetrag) => maxBetrag.KONTO).ToList();
+						// This orders by KONTO as a number, so "10000" sorts before "9".
+						liste = liste.OrderByDescending((Buchung maxBetrag) => Convert.ToInt64(maxBetrag.KONTO)).ToList();
 						for (int i = 0; i < liste.Count; i++)
 						{
 							if (i == 0)
@@ -698,12 +697,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 									buchung = new Buchung(liste[i]);
 									for (int j = 0; j < liste.Count; j++)
 									{
-										// All lines above Neu_Skr_Bis_Debitoren are summed into
+										// All lines of the head's account type are summed into
 										// the head line, and each sum is rounded to 2 places. For
 										// example, 10.005 plus 5 gives 15.01. The head's KONTO
 										// becomes the last matching account, and the matched lines
 										// are flagged "Skip".
-										if (Convert.ToInt64(liste[j].KONTO) > faktoren.Neu_Skr_Bis_Debitoren)
+										if (liste[j].TypKonto == buchung.TypKonto)
 										{
 											summe = Math.Round(summe + liste[j].BETRAG, 2);
 											buchung.KONTO = liste[j].KONTO;
