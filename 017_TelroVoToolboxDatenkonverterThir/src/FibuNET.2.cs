@@ -638,6 +638,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Column positions must come from index.xml before any file below is read, because the
             // readers look up fields through these dictionaries.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+            if (indexFehlerhaft)
+            {
+                return;
+            }
 
             #region TORDEREL-Dateien - Parameter 
             if (!string.IsNullOrEmpty(importVonProgramm))
@@ -736,8 +740,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         #endregion
 
         #region fibu einlesen
+        // Set when index.xml is missing or cannot be read; DatenEinlesen then stops before reading any file.
+        private bool indexFehlerhaft;
+
         private void DatenfelderErmitteln(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
         {
+            indexFehlerhaft = false;
             // Every dictionary is replaced, even when index.xml is missing. The later readers then
             // find empty column maps rather than those of a previous run.
             thirdPartyProvidersImport.Dict_Sachkonten = new Dictionary<string, int>();
@@ -906,9 +914,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // A load or parse error is reported, but the method returns normally;
-                        // DatenEinlesen then carries on with whatever maps were filled up to that
-                        // point.
+                        // A load or parse error is reported, and DatenEinlesen stops the
+                        // conversion.
+                        indexFehlerhaft = true;
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine +
                                         "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + System.Environment.NewLine + System.Environment.NewLine +
                                         "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Hand);
@@ -916,8 +924,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 else
                 {
-                    // Without index.xml all column maps stay empty. The user is informed, but the
-                    // import goes on.
+                    // Without index.xml all column maps stay empty. The user is informed, and the
+                    // import stops.
+                    indexFehlerhaft = true;
                     MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 foundImportfile.Clear();

@@ -1226,6 +1226,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Rebuilds the column-name maps from index.xml before any reader runs, so the maps on
             // thirdPartyProvidersImport describe the current export when the readers receive it.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+            if (indexFehlerhaft)
+            {
+                return;
+            }
 
 
 
@@ -1431,6 +1435,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
 
+        // Set when index.xml is missing or cannot be read; DatenEinlesen then stops before reading any file.
+        private bool indexFehlerhaft;
+
         /// <summary>
         /// Builds, for each export file, a map from column name to zero-based column position,
         /// taken from the index.xml that sits next to the journal.
@@ -1438,6 +1445,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         private void DatenfelderErmitteln(
              ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
             {
+            indexFehlerhaft = false;
 
 
             #region Dictionaries für Methodenaufruf
@@ -1787,9 +1795,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     catch (Exception faulure)
                         {
-                            // A load or scan failure shows this message, and the method then
-                            // returns normally. Maps keep whatever entries were added before the
-                            // failure.
+                            // A load or scan failure shows this message, and DatenEinlesen stops
+                            // the conversion.
+                            indexFehlerhaft = true;
                             MessageBox.Show(faulure.Message + System.Environment.NewLine + System.Environment.NewLine +
                                 "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + System.Environment.NewLine + System.Environment.NewLine +
                                 "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Hand);
@@ -1803,6 +1811,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         //Meldung Xml fehlt
 
+                        indexFehlerhaft = true;
                         MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     }
 
