@@ -36,10 +36,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Column 31 holds the summary account and column 1 the account number; a row
                     // with fewer than 32 columns throws and is dropped silently by the empty
                     // catch, as is any other failing row.
-                    if (Liste_Verdichtungskonten[number].Split(';').ElementAt(31) != "0")
+                    if (Liste_Verdichtungskonten[number].Split(';').ElementAt(31).Replace("\"", "") != "0")
                     {
-                        AltKonto = Liste_Verdichtungskonten[number].Split(';').ElementAt(1);
-                        AltVerdichtungsKonto = Liste_Verdichtungskonten[number].Split(';').ElementAt(31);
+                        AltKonto = Liste_Verdichtungskonten[number].Split(';').ElementAt(1).Replace("\"", "");
+                        double KontoClean;
+                        if (double.TryParse(AltKonto, out KontoClean) == true)
+                        {
+                            AltKonto = KontoClean.ToString();
+                        }
+                        AltVerdichtungsKonto = Liste_Verdichtungskonten[number].Split(';').ElementAt(31).Replace("\"", "");
 
                         // Summary accounts longer than the old general-ledger account length are
                         // ignored entirely, so they enter neither Dict_Verdichtung nor
