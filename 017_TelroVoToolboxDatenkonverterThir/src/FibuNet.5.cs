@@ -227,7 +227,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Buchung.KONTO = KONTO;
                             Buchung.UKONTO_KONTO = UKONTO_KONTO;
                             // Neues VIEW-Konto ebenfalls ermitteln.
-                            if (Convert.ToInt64(Buchung.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
+                            long altKontoNummer;
+                            if (!long.TryParse(Buchung.AltKonto, out altKontoNummer))
+                            {
+                                // Non-numeric account numbers of this debtor list are booked
+                                // against the debtor offset account.
+                                Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
+                            }
+                            else if (Convert.ToInt64(Buchung.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
                             {
                                 // General-ledger range is checked first; debtor and creditor
                                 // ranges are only tried for numbers above it.

@@ -599,10 +599,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
                         buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
 
-                        // Convert.ToInt64 throws on a non-numeric old number. At that point the
-                        // balance entry has already been stored, and only the posting is lost,
-                        // through the catch block.
-                        buchung.AltKonto = Convert.ToInt64(saldo.AltKonto).ToString();
+                        // A numeric old number loses its leading zeros; a non-numeric one is
+                        // kept as it is.
+                        buchung.AltKonto = long.TryParse(saldo.AltKonto, out long altKontoNummer) ? altKontoNummer.ToString() : saldo.AltKonto;
                         buchung.KONTO = saldo.KONTO;
 
                         buchung.BETRAG = saldo.EbSaldo;
