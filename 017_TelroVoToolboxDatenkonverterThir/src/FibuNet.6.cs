@@ -235,6 +235,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         var saldo2 = thirdPartyProvidersImport.ListeSaldenSachkonten.Find(y => y.KONTO == saldo.KONTO);
                         if (saldo2 != null)
                         {
+                            saldo2.JahrBewegung += saldo.JahrBewegung;
                             saldo2.EbSoll += saldo.EbSoll;
                             saldo2.EbHaben += saldo.EbHaben;
                             saldo2.EbSaldo += saldo.EbSaldo;
@@ -548,6 +549,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         var saldo2 = thirdPartyProvidersImport.ListeSaldenDebitoren.Find(y => y.KONTO == saldo.KONTO);
                         if (saldo2 != null)
                         {
+                            saldo2.JahrBewegung += saldo.JahrBewegung;
                             saldo2.EbSoll += saldo.EbSoll;
                             saldo2.EbHaben += saldo.EbHaben;
                             saldo2.EbSaldo += saldo.EbSaldo;
