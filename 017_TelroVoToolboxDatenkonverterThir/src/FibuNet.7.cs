@@ -684,10 +684,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         wg.Afa_Art = "8"; wg.Afa_ArtText = "GWG";
                     }
 
-                    // Asset lines without a real acquisition date are skipped here as in the
-                    // master conversion, without a message. The zero-cost skip from the master
-                    // conversion is not applied, so assets without cost still get a depreciation
-                    // movement.
+                    // Asset lines without a real acquisition date, or without cost at both the
+                    // start and the end of the year, are skipped here as in the master
+                    // conversion, without a message.
                     wg.AKHKDatum = fields[10].Replace("\"", "").Replace("00.00.0000", string.Empty);
                     if (string.IsNullOrEmpty(wg.AKHKDatum))
                     {
@@ -696,6 +695,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     wg.AKHKBeginnWj = Convert.ToDouble(fields[21].Replace("\"", ""));
                     wg.AKHKEndeWj = Convert.ToDouble(fields[25].Replace("\"", ""));
+                    if ((wg.AKHKBeginnWj == 0) & (wg.AKHKEndeWj == 0))
+                    {
+                        continue;
+                    }
 
                     wg.Afa_BeginnDatum = fields[11].Replace("\"", "").Replace("00.00.0000", string.Empty);
                     wg.NutzungsdauerMonate = Convert.ToInt32(fields[16].Replace("\"", "")) * 12 + Convert.ToInt32(fields[17].Replace("\"", ""));
