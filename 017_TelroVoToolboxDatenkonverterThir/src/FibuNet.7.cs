@@ -405,17 +405,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     wg.Buchungskreis = 0;
                     // The account is converted to a number both before and after the
-                    // chart-of-accounts conversion. Both the source value and the converted result
-                    // must therefore be numeric.
+                    // chart-of-accounts conversion; a sub-account after a dot in the converted
+                    // result is dropped. Both numbers must therefore be numeric.
                     wg.FibuKonto = Convert.ToInt64(fields[14].Replace("\"", string.Empty));
-                    wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wg.FibuKonto), faktoren.KrWechselAktiv));
-                    // The split on '.' runs on a value that is already an Int64, so its text never
-                    // contains a dot and this branch never changes the account.
-                    var arrSachkonto = wg.FibuKonto.ToString().Split('.');
-                    if (arrSachkonto.Length > 1)
-                    {
-                        wg.FibuKonto = Convert.ToInt64(arrSachkonto[0]);
-                    }
+                    var arrSachkonto = kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wg.FibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    wg.FibuKonto = Convert.ToInt64(arrSachkonto[0]);
                     wg.NEU_KontoNummernErweiternKonto(Convert.ToInt64(wg.FibuKonto), faktoren);
                     // Slashes are removed from the asset ID, which also becomes the inventory
                     // number. Two IDs that differ only by '/' end up identical.
@@ -649,12 +643,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     wg.Buchungskreis = 0;
                     wg.FibuKonto = Convert.ToInt64(fields[14].Replace("\"", string.Empty));
-                    wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wg.FibuKonto), faktoren.KrWechselAktiv));
-                    var arrSachkonto = wg.FibuKonto.ToString().Split('.');
-                    if (arrSachkonto.Length > 1)
-                    {
-                        wg.FibuKonto = Convert.ToInt64(arrSachkonto[0]);
-                    }
+                    var arrSachkonto = kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wg.FibuKonto), faktoren.KrWechselAktiv).Split('.');
+                    wg.FibuKonto = Convert.ToInt64(arrSachkonto[0]);
 
                     wg.NEU_KontoNummernErweiternKonto(Convert.ToInt64(wg.FibuKonto), faktoren);
                     wg.WgId = fields[0].Replace("\"", "").Replace("/", string.Empty);

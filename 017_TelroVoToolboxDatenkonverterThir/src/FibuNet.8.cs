@@ -92,12 +92,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // The account is converted to the target chart before the number extension.
                     // Keep this order, because NEU_KontoNummernErweiternKonto receives the
                     // converted number.
-                    wirtschaftsgut.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wirtschaftsgut.FibuKonto), faktoren.KrWechselAktiv));
-                    String[] fibukonto_mit_alpha = wirtschaftsgut.FibuKonto.ToString().Split('.');
-                    if (fibukonto_mit_alpha.Length > 1)
-                    {
-                        wirtschaftsgut.FibuKonto = Convert.ToInt64(fibukonto_mit_alpha[0]);
-                    }
+                    String[] fibukonto_mit_alpha = Convert.ToString(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wirtschaftsgut.FibuKonto), faktoren.KrWechselAktiv)).Split('.');
+                    wirtschaftsgut.FibuKonto = Convert.ToInt64(fibukonto_mit_alpha[0]);
 
                     wirtschaftsgut.NEU_KontoNummernErweiternKonto(Convert.ToInt64(wirtschaftsgut.FibuKonto), faktoren);
                     // The id drops quotes and slashes and also serves as the inventory number. Two
@@ -266,12 +262,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     wirtschaftsgut.Buchungskreis = 0;
                     wirtschaftsgut.FibuKonto = Convert.ToInt64(fields[14].Replace("\"", String.Empty));
-                    wirtschaftsgut.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wirtschaftsgut.FibuKonto), faktoren.KrWechselAktiv));
-                    String[] fibukonto_mit_alpha = wirtschaftsgut.FibuKonto.ToString().Split('.');
-                    if (fibukonto_mit_alpha.Length > 1)
-                    {
-                        wirtschaftsgut.FibuKonto = Convert.ToInt64(fibukonto_mit_alpha[0]);
-                    }
+                    String[] fibukonto_mit_alpha = Convert.ToString(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wirtschaftsgut.FibuKonto), faktoren.KrWechselAktiv)).Split('.');
+                    wirtschaftsgut.FibuKonto = Convert.ToInt64(fibukonto_mit_alpha[0]);
 
                     wirtschaftsgut.NEU_KontoNummernErweiternKonto(Convert.ToInt64(wirtschaftsgut.FibuKonto), faktoren);
 
@@ -452,12 +444,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     wirtschaftsgut.Buchungskreis = 0;
                     wirtschaftsgut.FibuKonto = Convert.ToInt64(fields[14].Replace("\"", String.Empty));
-                    wirtschaftsgut.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wirtschaftsgut.FibuKonto), faktoren.KrWechselAktiv));
-                    String[] fibukonto_mit_alpha = wirtschaftsgut.FibuKonto.ToString().Split('.');
-                    if (fibukonto_mit_alpha.Length > 1)
-                    {
-                        wirtschaftsgut.FibuKonto = Convert.ToInt64(fibukonto_mit_alpha[0]);
-                    }
+                    String[] fibukonto_mit_alpha = Convert.ToString(kontenrahmen_Alt.Konverter_Konto_Sachkonten(Convert.ToString(wirtschaftsgut.FibuKonto), faktoren.KrWechselAktiv)).Split('.');
+                    wirtschaftsgut.FibuKonto = Convert.ToInt64(fibukonto_mit_alpha[0]);
 
                     wirtschaftsgut.NEU_KontoNummernErweiternKonto(Convert.ToInt64(wirtschaftsgut.FibuKonto), faktoren);
                     wirtschaftsgut.WgId = fields[0].Replace("\"", "").Replace("/", String.Empty);
