@@ -1405,7 +1405,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Only for rows whose account equals the counter account. Rows with document
                     // type "o" are dropped. All other such rows are moved onto the clearing
                     // account, so they do not book against themselves.
-                    if (buchung.KONTO.Equals(buchung.GEGENKONTO)) //Bugfix - betrifft nur kleinen Teil
+                    if (buchung.KONTO.Equals(buchung.BU_FREIESFELD2)) //Bugfix - betrifft nur kleinen Teil
                     {
                         if (str_Belegart.ToLower().Equals("o"))
                         {
