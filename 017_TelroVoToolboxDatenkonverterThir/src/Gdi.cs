@@ -1265,7 +1265,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // When the account equals the counter-account, rows with Belegart "o" in any
                     // case are opening entries and are dropped; all others are moved onto the
                     // clearing account.
-                    if (buchung.KONTO.Equals(buchung.GEGENKONTO))
+                    if (buchung.KONTO.Equals(buchung.BU_FREIESFELD2))
                     {
                         if (belegart.ToLower().Equals("o"))
                         {
