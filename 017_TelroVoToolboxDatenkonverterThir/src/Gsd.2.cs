@@ -298,8 +298,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 Sachkonten_Bank = Datei_Content_Sachkonten[i].Split(';').ElementAt(posKonto).Replace("\"", string.Empty);
                                 // Going through Int64 removes leading zeros, so "01200" gives
-                                // "1200"; a non-numeric number throws and the silent catch below
-                                // skips the whole rest of detection.
+                                // "1200"; a non-numeric number throws and the catch below
+                                // shows it and skips the whole rest of detection.
                                 Sachkonten_Bank = Convert.ToString(Convert.ToInt64(Sachkonten_Bank));
                                 break;
                             }
@@ -471,8 +471,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Dateipfad_Sachkonten_Stamm.Clear();
                     Datei_Content_Sachkonten.Clear();
                 }
-                catch (Exception)
+                catch (Exception e)
                 {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 #endregion
             }
