@@ -875,7 +875,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     Stammdaten.AltKonto = feld[0].Replace("\"", "");
                     double y;
-                    if (double.TryParse(Stammdaten.AltKonto, out y))
+                    if (!Stammdaten.AltKonto.Contains(".") && double.TryParse(Stammdaten.AltKonto, out y))
                     {
                         Stammdaten.AltKonto = y.ToString();
                     }

@@ -469,8 +469,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     csvzeilenAllesKonten.Clear();
                     csvZeilenSachkonten.Clear();
                 }
-                catch (Exception)
+                catch (Exception e)
                 {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
             }
 
@@ -824,7 +825,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     Sachkonten.AltKonto = StammSachkonten[0].Replace("\"", "");
                     double result;
-                    if (double.TryParse(Sachkonten.AltKonto, out result)) { Sachkonten.AltKonto = result.ToString(); }
+                    if (!Sachkonten.AltKonto.Contains(".") && double.TryParse(Sachkonten.AltKonto, out result)) { Sachkonten.AltKonto = result.ToString(); }
                     Sachkonten.KONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(Sachkonten.AltKonto, faktoren.KrWechselAktiv);
 
                     // Same rejection rule as the person accounts, noted in the type-level general
