@@ -293,7 +293,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
         // Finds the key ledger accounts by label and derives the length of the customer and
-        // supplier account numbers. Any exception here is swallowed, so the record keeps whatever
+        // supplier account numbers. Any exception here is shown, and the record keeps whatever
         // was set before the failure.
         try//Sachkontenlänge
         {
@@ -472,9 +472,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
           listOfFiles_S.Clear();
           listOfFiles_K.Clear();
         }
-        catch (Exception)
+        catch (Exception exc2)
         {
-          //Daten nicht vorhanden.
+          MessageBox.Show(exc2.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
         }
       }
 

@@ -584,6 +584,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception e)
                 {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
             }
             // Set only when an earlier step filled the length, marking that length as detected.
