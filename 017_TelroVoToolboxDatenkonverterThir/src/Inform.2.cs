@@ -182,11 +182,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 oMandantenstamm.Name3 = Info[2].Replace("\"", "");
                                 oMandantenstamm.Strasse = Info[3].Replace("\"", "");
                                 // Postcode and town share one field. The part before the first
-                                // space becomes the postcode and the next part becomes the town,
+                                // space becomes the postcode and the rest becomes the town,
                                 // so "12345 Musterstadt" gives "12345" and "Musterstadt".
-                                var infoTemp1 = Info[4].Replace("\"", "").Split(' ');
+                                var infoTemp1 = Info[4].Replace("\"", "").Split(new[] { ' ' }, 2);
                                 oMandantenstamm.Plz = infoTemp1[0];
-                                oMandantenstamm.Ort = infoTemp1[1];
+                                oMandantenstamm.Ort = infoTemp1.Length > 1 ? infoTemp1[1] : string.Empty;
                                 oMandantenstamm.EuLand = Info[5].Replace("\"", "");
                                 oMandantenstamm.Telefon1 = Info[6].Replace("\"", "");
                                 oMandantenstamm.Fax = Info[7].Replace("\"", "");
@@ -494,6 +494,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             string konten = string.Empty;
             string buchungen = string.Empty;
             string saldenliste = string.Empty;
+            Dict_Konten_Einzeln.Clear();
 
             // The first pass only records paths, according to the options chosen. The balance list
             // is the one file read here, so that its account numbers are known before the chart of
@@ -788,11 +789,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (double.TryParse(oSachkonto.AltKonto, out var result)) { oSachkonto.AltKonto = result.ToString(); }
                     }
                     // Only accounts that also appear in the balance list become master data. If
-                    // the balance list was not read in this run, only keys left from earlier runs
-                    // on this instance can match. The key is compared after double.TryParse has
+                    // the balance list gave no account numbers in this run, every account is
+                    // taken over. The key is compared after double.TryParse has
                     // turned "01200" into "1200", which matches how DatenEinlesen built the key
                     // with Convert.ToInt64.
-                    if (Dict_Konten_Einzeln.ContainsKey(oSachkonto.AltKonto))
+                    if (Dict_Konten_Einzeln.Count == 0 || Dict_Konten_Einzeln.ContainsKey(oSachkonto.AltKonto))
                     {
                         oSachkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(oSachkonto.AltKonto, faktoren.KrWechselAktiv);
                         // A converted number that is not numeric is rejected. Without a
@@ -2184,9 +2185,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
         /// <summary>
         /// Account numbers read from the balance list in DatenEinlesen. Konten only takes over an
-        /// account whose number is a key here. Keys are stored without leading zeros, so "00012" is
-        /// stored as "12". The field belongs to the instance and nothing here clears it, so entries
-        /// pile up across calls on the same object.
+        /// account whose number is a key here, unless it is empty. Keys are stored without leading
+        /// zeros, so "00012" is stored as "12". DatenEinlesen clears it at the start of each run,
+        /// so entries never carry over between calls on the same object.
         /// </summary>
         private Dictionary<string, int> Dict_Konten_Einzeln = new Dictionary<string, int>();
         #endregion
