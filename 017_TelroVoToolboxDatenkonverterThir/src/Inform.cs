@@ -91,9 +91,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
         /// <summary>
         /// Set of account numbers found in monatsverkehrszahlen.txt, with leading zeros removed.
-        /// DatenEinlesen fills it and Konten reads it: only accounts listed here become master
-        /// records. The int value is always 0; only the keys matter. Nothing in this class clears
-        /// it, so a second import on the same instance still sees the keys of the first.
+        /// DatenEinlesen clears and fills it and Konten reads it: only accounts listed here become
+        /// master records, unless it is empty. The int value is always 0; only the keys matter.
         /// </summary>
         private Dictionary<string, int> Dict_Konten_Einzeln = new Dictionary<string, int>();
 
@@ -259,11 +258,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 MSD.Name3 = splitDatatStamm[2].Replace("\"", "");
                                 MSD.Strasse = splitDatatStamm[3].Replace("\"", "");
                                 // Column 4 holds postcode and town separated by a space: element 0
-                                // becomes Plz and element 1 becomes Ort. A value without any space
-                                // throws here and ends the firma.txt step.
-                                var splitO = splitDatatStamm[4].Replace("\"", "").Split(' ');
+                                // becomes Plz and the rest becomes Ort. A value without any space
+                                // leaves Ort empty.
+                                var splitO = splitDatatStamm[4].Replace("\"", "").Split(new[] { ' ' }, 2);
                                 MSD.Plz = splitO[0];
-                                MSD.Ort = splitO[1];
+                                MSD.Ort = splitO.Length > 1 ? splitO[1] : string.Empty;
                                 MSD.EuLand = splitDatatStamm[5].Replace("\"", "");
                                 MSD.Telefon1 = splitDatatStamm[6].Replace("\"", "");
                                 MSD.Fax = splitDatatStamm[7].Replace("\"", "");
@@ -677,6 +676,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             String Path_Kontenplan = String.Empty;
             String Path_Buchungen = String.Empty;
             String Path_Saldenliste = String.Empty;
+            Dict_Konten_Einzeln.Clear();
 
             //*--FInden der erwarteten Dateien. IN den Variablen wird der komplette Pfad gespeichert--*
             foreach (var file in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt".ToLower(), System.IO.SearchOption.AllDirectories))
@@ -1065,8 +1065,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     }
 
-                    // Accounts missing from the balance file are skipped without any notice.
-                    if (Dict_Konten_Einzeln.ContainsKey(sachkontenstamm.AltKonto))
+                    // Accounts missing from the balance file are skipped without any notice;
+                    // without account numbers from a balance file every account is taken.
+                    if (Dict_Konten_Einzeln.Count == 0 || Dict_Konten_Einzeln.ContainsKey(sachkontenstamm.AltKonto))
                     {
                         /*-------SachkontenstammKONTO umschreiben und mit Fibu_Neu_Felder belegen-----*/
                         sachkontenstamm.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(sachkontenstamm.AltKonto, faktoren.KrWechselAktiv);
