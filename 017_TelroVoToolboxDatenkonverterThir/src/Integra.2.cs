@@ -871,21 +871,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Both sides compare against the target carry-forward accounts (balance,
                     // debtor, creditor); the first match sets posting key 7 and pins GEGENKONTO to
                     // that account, otherwise key 4 books against the clearing account.
-                    // Convert.ToInt64 throws on a non-numeric KONTO or AltGegenkonto, and the
-                    // catch below then decides whether to skip the row or stop.
-                    if (Convert.ToInt64(buchung.KONTO) == faktoren.Neu_Skr_Sv_Sach || Convert.ToInt64(buchung.AltGegenkonto) == faktoren.Neu_Skr_Sv_Sach)
+                    // Convert.ToInt64 throws on a non-numeric KONTO or mapped counter account
+                    // (BU_FREIESFELD2), and the catch below then decides whether to skip the row
+                    // or stop.
+                    if (Convert.ToInt64(buchung.KONTO) == faktoren.Neu_Skr_Sv_Sach || Convert.ToInt64(buchung.BU_FREIESFELD2) == faktoren.Neu_Skr_Sv_Sach)
                     {
                         buchung.BUCHUNGSSL = "7";
                         buchung.BetragSaldovortrag = buchung.BETRAG;
                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                     }
-                    else if (Convert.ToInt64(buchung.KONTO) == faktoren.Neu_Skr_Sv_Deb || Convert.ToInt64(buchung.AltGegenkonto) == faktoren.Neu_Skr_Sv_Deb)
+                    else if (Convert.ToInt64(buchung.KONTO) == faktoren.Neu_Skr_Sv_Deb || Convert.ToInt64(buchung.BU_FREIESFELD2) == faktoren.Neu_Skr_Sv_Deb)
                     {
                         buchung.BUCHUNGSSL = "7";
                         buchung.BetragSaldovortrag = buchung.BETRAG;
                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
                     }
-                    else if (Convert.ToInt64(buchung.KONTO) == faktoren.Neu_Skr_Sv_Kred || Convert.ToInt64(buchung.AltGegenkonto) == faktoren.Neu_Skr_Sv_Kred)
+                    else if (Convert.ToInt64(buchung.KONTO) == faktoren.Neu_Skr_Sv_Kred || Convert.ToInt64(buchung.BU_FREIESFELD2) == faktoren.Neu_Skr_Sv_Kred)
                     {
                         buchung.BUCHUNGSSL = "7";
                         buchung.BetragSaldovortrag = buchung.BETRAG;

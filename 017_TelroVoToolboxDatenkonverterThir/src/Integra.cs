@@ -941,23 +941,23 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 					b.SortNumber = $"{b.Buchungssatznummer}";
 					// Carry-forward check, tried in the order ledger, debtor, creditor: a
-					// converted account or exported contra number equal to a Neu_Skr_Sv account
+					// converted account or converted contra number equal to a Neu_Skr_Sv account
 					// sets BUCHUNGSSL "7", copies the amount to BetragSaldovortrag and books
 					// against that account; all others get "4" and the clearing account. A
 					// non-numeric number throws here and goes to ErrorResult.
-					if (Convert.ToInt64(b.KONTO) == faktoren.Neu_Skr_Sv_Sach || Convert.ToInt64(b.AltGegenkonto) == faktoren.Neu_Skr_Sv_Sach)
+					if (Convert.ToInt64(b.KONTO) == faktoren.Neu_Skr_Sv_Sach || Convert.ToInt64(b.BU_FREIESFELD2) == faktoren.Neu_Skr_Sv_Sach)
 					{
 						b.BUCHUNGSSL = "7";
 						b.BetragSaldovortrag = b.BETRAG;
 						b.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
 					}
-					else if (Convert.ToInt64(b.KONTO) == faktoren.Neu_Skr_Sv_Deb || Convert.ToInt64(b.AltGegenkonto) == faktoren.Neu_Skr_Sv_Deb)
+					else if (Convert.ToInt64(b.KONTO) == faktoren.Neu_Skr_Sv_Deb || Convert.ToInt64(b.BU_FREIESFELD2) == faktoren.Neu_Skr_Sv_Deb)
 					{
 						b.BUCHUNGSSL = "7";
 						b.BetragSaldovortrag = b.BETRAG;
 						b.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
 					}
-					else if (Convert.ToInt64(b.KONTO) == faktoren.Neu_Skr_Sv_Kred || Convert.ToInt64(b.AltGegenkonto) == faktoren.Neu_Skr_Sv_Kred)
+					else if (Convert.ToInt64(b.KONTO) == faktoren.Neu_Skr_Sv_Kred || Convert.ToInt64(b.BU_FREIESFELD2) == faktoren.Neu_Skr_Sv_Kred)
 					{
 						b.BUCHUNGSSL = "7";
 						b.BetragSaldovortrag = b.BETRAG;
