@@ -332,8 +332,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             // Must run before the readers: it rebuilds the column-name-to-index maps that
-            // Sachkontenstamm and Buchungen use for every field lookup.
+            // Sachkontenstamm and Buchungen use for every field lookup; with both maps empty nothing
+            // is read.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+            if (thirdPartyProvidersImport.Dict_Sachkonten.Count == 0 && thirdPartyProvidersImport.Dict_Buchungen.Count == 0)
+            {
+                return;
+            }
 
             long anzahlStellen = 0;
 
@@ -538,8 +543,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // The message only informs the user; the method returns normally, and with
-                        // empty field maps every row is later skipped.
+                        // Both field maps are cleared, so DatenEinlesen stops without reading any
+                        // rows.
+                        thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine +
                           "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine +
                           "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);

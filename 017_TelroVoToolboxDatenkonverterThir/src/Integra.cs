@@ -405,8 +405,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			}
 
 			// Recreates the column dictionaries that Sachkontenstamm and Buchungen look up;
-			// without a usable index.xml both stay empty and every row of both files is skipped.
+			// without a usable index.xml both stay empty and nothing is read.
 			DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+			if (thirdPartyProvidersImport.Dict_Sachkonten.Count == 0 && thirdPartyProvidersImport.Dict_Buchungen.Count == 0)
+			{
+				return;
+			}
 			#region sv
 			// Scale factor 10^(length-4) that widens four-digit base numbers to the old ledger
 			// length, e.g. length 6 gives 100, so 1210 becomes 121000; a length outside 4 to 15
@@ -626,9 +630,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 					catch (System.Exception e)
 					{
-						// Load or lookup failures end the scan with a message, but the method
-						// still returns normally, so DatenEinlesen goes on with whatever columns
-						// were collected.
+						// Load or lookup failures end the scan with a message and clear both
+						// maps, so DatenEinlesen stops without reading any rows.
+						thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+						thirdPartyProvidersImport.Dict_Buchungen.Clear();
 						System.Windows.Forms.MessageBox.Show($"{e.Message}{Environment.NewLine}{Environment.NewLine}Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.{Environment.NewLine}{Environment.NewLine}Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
 					}
 				}
