@@ -582,9 +582,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             thirdPartyProvidersImport.ListeStammSachkonten.Add(sachkonto);
                             // A sub account is added only when its determination set the record
-                            // type to "UK", and only with the first occurrence of its parent
-                            // account.
-                            if (unterkonto.SATZARTUKTO == "UK") { thirdPartyProvidersImport.ListeStammUnterkonten.Add(unterkonto); }
+                            // type to "UK", and each sub account is added once.
+                            if (unterkonto.SATZARTUKTO == "UK") { thirdPartyProvidersImport.ListeStammUnterkonten.Add(unterkonto); dictBooking[arr_Unterkonto[0] + "." + arr_Unterkonto[1]] = 0; }
                         }
                         else
                         {
@@ -624,6 +623,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             else { thirdPartyProvidersImport.ListeStammKreditoren.Add(personenkonto); }
                         }
                         if (!dictBooking.ContainsKey(sachkonto.KONTO)) { dictBooking.Add(sachkonto.KONTO, 0); }
+                    }
+                    else if (unterkonto.SATZARTUKTO == "UK" && sachkonto.KONTO.Length <= faktoren.Neu_Skr_Laenge_Sachkonten && !dictBooking.ContainsKey(arr_Unterkonto[0] + "." + arr_Unterkonto[1]))
+                    {
+                        thirdPartyProvidersImport.ListeStammUnterkonten.Add(unterkonto);
+                        dictBooking.Add(arr_Unterkonto[0] + "." + arr_Unterkonto[1], 0);
                     }
                 }
                 catch (Exception ex)

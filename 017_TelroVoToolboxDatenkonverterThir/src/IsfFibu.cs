@@ -652,8 +652,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             mo_Konto.BEZEICHNUNG = "";
           }
 
-          // The first row for an account decides its record; later rows with the same number are
-          // ignored.
+          // The first row for an account decides its record; later rows with the same number add
+          // only a general ledger sub-account not seen before.
           if (DebiKreditSachKonten.ContainsKey(mo_Konto.KONTO) == false)
           {
             // This compares string lengths. With a length of 4, '1200' becomes a general ledger
@@ -671,6 +671,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
               if (mo_Unterkonto.SATZARTUKTO == "UK")
               {
                 thirdPartyProvidersImport.ListeStammUnterkonten.Add(mo_Unterkonto);
+                DebiKreditSachKonten[arrayKontonummer[0] + "." + arrayKontonummer[1]] = 0;
               }
             }
             else
@@ -726,6 +727,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
               DebiKreditSachKonten.Add(mo_Konto.KONTO, 0);
             }
+          }
+          else if (mo_Unterkonto.SATZARTUKTO == "UK" && mo_Konto.KONTO.Length <= faktoren.Neu_Skr_Laenge_Sachkonten && !DebiKreditSachKonten.ContainsKey(arrayKontonummer[0] + "." + arrayKontonummer[1]))
+          {
+            thirdPartyProvidersImport.ListeStammUnterkonten.Add(mo_Unterkonto);
+            DebiKreditSachKonten.Add(arrayKontonummer[0] + "." + arrayKontonummer[1], 0);
           }
         }
         catch (Exception ex)
