@@ -447,7 +447,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							if (list_Rows[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
 							{
 								KassenDebitor = list_Rows[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-								KassenDebitor = Convert.ToString(Convert.ToInt64(KassenDebitor));
+								if (long.TryParse(KassenDebitor, out long kassenNr)) { KassenDebitor = Convert.ToString(kassenNr); }
 								break;
 							}
 						}
@@ -460,7 +460,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							if (list_Rows[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("software"))
 							{
 								SoftWare = list_Rows[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-								SoftWare = Convert.ToString(Convert.ToInt64(SoftWare));
+								if (long.TryParse(SoftWare, out long softwareNr)) { SoftWare = Convert.ToString(softwareNr); }
 								break;
 							}
 						}
@@ -1459,6 +1459,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				string line = sr.ReadLine();
 				while (!string.IsNullOrEmpty(line))
 				{
+					zaehler++;
 					Buchung kontoBlattDebitoren = new Buchung();
 					Unterkonto unterkonto = new Unterkonto();
 					string debitorAltkonto = string.Empty;
@@ -1631,6 +1632,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				string line = sr.ReadLine();
 				while (!string.IsNullOrEmpty(line))
 				{
+					zaehler++;
 					Buchung kontoBlattKreditoren = new Buchung();
 					Unterkonto unterkonto = new Unterkonto();
 					string kreditorAltkonto = string.Empty;
@@ -1796,6 +1798,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				string line = sr.ReadLine();
 				while (!string.IsNullOrEmpty(line))
 				{
+					zaehler++;
 					Buchung kontoBlattSachkonten = new Buchung();
 					Unterkonto unterkonto = new Unterkonto();
 					string debitorAltkonto = string.Empty;

@@ -856,8 +856,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 fdksakp_KarteID = ImportedDataCSVHelper_skr4[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
                                 // The Int64 round trip strips leading zeros, so "000123" becomes
-                                // "123". A non-numeric value throws into the silent catch below.
-                                fdksakp_KarteID = Convert.ToString(Convert.ToInt64(fdksakp_KarteID));
+                                // "123". A non-numeric value is kept as read.
+                                if (long.TryParse(fdksakp_KarteID, out long karteNr)) { fdksakp_KarteID = Convert.ToString(karteNr); }
                                 break;
                             }
                         }
@@ -872,7 +872,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (fdksakp_BeraterNrName.ToLower().StartsWith("software"))
                             {
                                 AsciiImportWert = ImportedDataCSVHelper_skr4[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-                                AsciiImportWert = Convert.ToString(Convert.ToInt64(AsciiImportWert));
+                                if (long.TryParse(AsciiImportWert, out long asciiNr)) { AsciiImportWert = Convert.ToString(asciiNr); }
                                 break;
                             }
                         }
@@ -2237,6 +2237,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // the same way as in Verdichtungskonten.
                 while (!String.IsNullOrEmpty(row))
                 {
+                    setCounter++;
                     Buchung Buchung = new Buchung();
                     Unterkonto Unterkonto = new Unterkonto();
 
@@ -2256,8 +2257,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     StringReader reader;
                     TextFieldParser parser;
 
-                    // setCounter stays at its start value in this reader, so ErrorResult gets that
-                    // value for every failing row.
                     try
                     {
                         reader = new StringReader(row);
@@ -2490,6 +2489,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 string row = sr.ReadLine();
                 while (!String.IsNullOrEmpty(row))
                 {
+                    setCounter++;
                     Buchung Buchung = new Buchung();
                     Unterkonto Unterkonto = new Unterkonto();
 
@@ -2719,6 +2719,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 string row = sr.ReadLine();
                 while (!String.IsNullOrEmpty(row))
                 {
+                    setCounter++;
                     Buchung Buchung = new Buchung();
                     Unterkonto Unterkonto = new Unterkonto();
 
