@@ -1370,9 +1370,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 					if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("KONTO_BEZ", out Index))
 					{
-						// The label is read from fixed column 1, even though KONTO_BEZ is looked
-						// up. The index only decides whether a label is taken at all.
-						ir_Sachkonto.BEZEICHNUNG = ir_zeile[1].Replace("\"", "").TrimEnd();
+						ir_Sachkonto.BEZEICHNUNG = ir_zeile[Index].Replace("\"", "").TrimEnd();
 						ir_Sachkonto.BEZEICHNUNG = ir_Sachkonto.BEZEICHNUNG.Replace("”", "ö");
 						ir_Sachkonto.BEZEICHNUNG = ir_Sachkonto.BEZEICHNUNG.Replace("™", "Ö");
 						ir_Sachkonto.BEZEICHNUNG = ir_Sachkonto.BEZEICHNUNG.Replace("á", "ß");
@@ -2009,6 +2007,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							// after the dot is dropped.
 							ir_Saldo.KONTO = short_Konto[0];
 						}
+						if (!long.TryParse(ir_Saldo.KONTO, out long testZahl))
+						{
+							continue;
+						}
 					}
 					else
 					{
@@ -2045,27 +2047,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					{
 						if (ir_zeile[Index].Replace("\"", "").StartsWith("-"))
 						{
-							// The sign is tested on the SO_GJ column found by name, but the value
-							// is read from column 3. The two agree only when the index lists SO_GJ
-							// as the fourth field.
-							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[3].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
+							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[Index].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
 						}
 						else
 						{
-							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[3].Replace("\"", ""), enUS);
+							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[Index].Replace("\"", ""), enUS);
 						}
 					}
 					if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("HA_GJ", out Index))
 					{
 						if (ir_zeile[Index].Replace("\"", "").StartsWith("-"))
 						{
-							// As with SO_GJ: the sign comes from the HA_GJ column, while the value
-							// is read from column 4.
-							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[4].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
+							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[Index].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
 						}
 						else
 						{
-							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[4].Replace("\"", ""), enUS);
+							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[Index].Replace("\"", ""), enUS);
 						}
 					}
 					// bei Kaps2 können allerdings in den Spalten SO_GJ HA_GJ negative Werte stehet
@@ -2200,26 +2197,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					{
 						if (ir_zeile[Index].Replace("\"", "").StartsWith("-"))
 						{
-							// Debtor balances also read the value from fixed column 3, while the
-							// sign comes from the named SO_GJ column.
-							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[3].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
+							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[Index].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
 						}
 						else
 						{
-							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[3].Replace("\"", ""), enUS);
+							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[Index].Replace("\"", ""), enUS);
 						}
 					}
 					if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("HA_GJ", out Index))
 					{
 						if (ir_zeile[Index].Replace("\"", "").StartsWith("-"))
 						{
-							// The value comes from fixed column 4, while the sign comes from the
-							// named HA_GJ column.
-							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[4].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
+							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[Index].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
 						}
 						else
 						{
-							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[4].Replace("\"", ""), enUS);
+							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[Index].Replace("\"", ""), enUS);
 						}
 					}
 					ir_Saldo.JahrBewegung = Math.Round(ir_Saldo.JvkzSoll - ir_Saldo.JvkZHaben, 2);
@@ -2337,24 +2330,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					{
 						if (ir_zeile[Index].Replace("\"", "").StartsWith("-"))
 						{
-							// Creditor balances use the same fixed columns 3 and 4 for the values,
-							// with the sign taken from the named columns.
-							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[3].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
+							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[Index].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
 						}
 						else
 						{
-							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[3].Replace("\"", ""), enUS);
+							ir_Saldo.JvkzSoll = Convert.ToDouble(ir_zeile[Index].Replace("\"", ""), enUS);
 						}
 					}
 					if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("HA_GJ", out Index))
 					{
 						if (ir_zeile[Index].Replace("\"", "").StartsWith("-"))
 						{
-							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[4].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
+							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[Index].Replace("\"", "").Replace("-", string.Empty), enUS) * -1;
 						}
 						else
 						{
-							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[4].Replace("\"", ""), enUS);
+							ir_Saldo.JvkZHaben = Convert.ToDouble(ir_zeile[Index].Replace("\"", ""), enUS);
 						}
 					}
 					ir_Saldo.JahrBewegung = Math.Round(ir_Saldo.JvkzSoll - ir_Saldo.JvkZHaben, 2);

@@ -2103,7 +2103,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // Ledger labels also turn „ into ä, a replacement the person readers do
                         // not apply. KURZBEZ becomes a copy of the cleaned label.
-                        Sachkonto.BEZEICHNUNG = csvarray[1].Replace("\"", "").TrimEnd();
+                        Sachkonto.BEZEICHNUNG = csvarray[value_KONTO_BEZ].Replace("\"", "").TrimEnd();
                         Sachkonto.BEZEICHNUNG = Sachkonto.BEZEICHNUNG.Replace("”", "ö");
                         Sachkonto.BEZEICHNUNG = Sachkonto.BEZEICHNUNG.Replace("™", "Ö");
                         Sachkonto.BEZEICHNUNG = Sachkonto.BEZEICHNUNG.Replace("á", "ß");
@@ -3020,6 +3020,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             Saldo.KONTO = tmp[0];
                         }
+                        long TestZahl;
+                        if (!long.TryParse(Saldo.KONTO, out TestZahl))
+                        {
+                            continue;
+                        }
 
                     }
                     else
@@ -3065,11 +3070,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // value is used as parsed.
                         if (csvarray[value_SO_GJ].Replace("\"", "").StartsWith("-"))
                         {
-                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[3].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
+                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[value_SO_GJ].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
                         }
                         else
                         {
-                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[3].Replace("\"", ""), ci);
+                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[value_SO_GJ].Replace("\"", ""), ci);
                         }
                     }
 
@@ -3078,11 +3083,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // The yearly credit total follows the same sign rule as the debit total.
                         if (csvarray[value_HA_GJ].Replace("\"", "").StartsWith("-"))
                         {
-                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[4].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
+                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[value_HA_GJ].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
                         }
                         else
                         {
-                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[4].Replace("\"", ""), ci);
+                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[value_HA_GJ].Replace("\"", ""), ci);
                         }
                     }
 
@@ -3267,11 +3272,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         if (csvarray[value_SO_GJ].Replace("\"", "").StartsWith("-"))
                         {
-                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[3].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
+                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[value_SO_GJ].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
                         }
                         else
                         {
-                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[3].Replace("\"", ""), ci);
+                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[value_SO_GJ].Replace("\"", ""), ci);
                         }
                     }
 
@@ -3279,11 +3284,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         if (csvarray[value_HA_GJ].Replace("\"", "").StartsWith("-"))
                         {
-                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[4].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
+                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[value_HA_GJ].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
                         }
                         else
                         {
-                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[4].Replace("\"", ""), ci);
+                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[value_HA_GJ].Replace("\"", ""), ci);
                         }
                     }
 
@@ -3433,11 +3438,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         if (csvarray[value_SO_GJ].Replace("\"", "").StartsWith("-"))
                         {
-                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[3].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
+                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[value_SO_GJ].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
                         }
                         else
                         {
-                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[3].Replace("\"", ""), ci);
+                            Saldo.JvkzSoll = Convert.ToDouble(csvarray[value_SO_GJ].Replace("\"", ""), ci);
                         }
                     }
 
@@ -3445,11 +3450,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         if (csvarray[value_HA_GJ].Replace("\"", "").StartsWith("-"))
                         {
-                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[4].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
+                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[value_HA_GJ].Replace("\"", "").Replace("-", string.Empty), ci) * (-1);
                         }
                         else
                         {
-                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[4].Replace("\"", ""), ci);
+                            Saldo.JvkZHaben = Convert.ToDouble(csvarray[value_HA_GJ].Replace("\"", ""), ci);
                         }
                     }
 
