@@ -662,7 +662,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             List<string[]> data = Faktoren.PrepareData(path, new string[] { "\t" }, encoding);
 
-            int inext = 0;
+            int inext = 1;
 
             // The first row is the header and is skipped; columns are read by fixed position, 0
             // for number and 1 for name.
@@ -671,9 +671,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Sachkonto sachkonto = new Sachkonto();
                 Unterkonto unterkonto = new Unterkonto();
 
-                // inext is never advanced, so the row number passed to error reporting is always
-                // 0.
-                int zeile = inext;
+                // inext counts the file rows with the header as row 1, so the row number passed to
+                // error reporting is the line of this row in the file.
+                int zeile = ++inext;
 
                 try
                 {
@@ -778,13 +778,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 			List<string[]> data = Faktoren.PrepareData(path, new string[] { "\t" }, encoding);
 
-            int inext = 0;
+            int inext = 1;
 
             foreach (var item in data.Skip(1))
             {
                 Personenkonto personenkonto = new Personenkonto();
 
-                int zeile = inext;
+                int zeile = ++inext;
 
                 try
                 {
@@ -877,8 +877,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					if (item.Length > 9)
 					{
 						personenkonto.BANKNAME1 = item[9].Replace("\"", "");
-						personenkonto.IBAN1 = item[10].Replace("\"", "");
-						personenkonto.SWIFT1 = item[11].Replace("\"", "");
+						if (item.Length > 10) { personenkonto.IBAN1 = item[10].Replace("\"", ""); }
+						if (item.Length > 11) { personenkonto.SWIFT1 = item[11].Replace("\"", ""); }
 					}
 
 					// Kreditoren & Debitoren
