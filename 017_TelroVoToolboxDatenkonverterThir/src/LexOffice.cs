@@ -460,11 +460,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // imported and later duplicates are ignored silently.
             Dictionary<string, string> keyValuePairs = new Dictionary<string, string>();
             List<string[]> list = Faktoren.PrepareData(path, new[] { "\t" }, encoding);
-            long Index = 0;
+            long Index = 1;
             var List = list.Skip(1);
             foreach (string[] item in List)
             {
                 Sachkonto sachkonto = new Sachkonto();
+                Index++;
                 Unterkonto unterkonto = new Unterkonto();
                 try
                 {
@@ -574,11 +575,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             List<string[]> list = Faktoren.PrepareData(path, new[] { "\t" }, encoding);
 
-            long Index = 0;
+            long Index = 1;
             var List = list.Skip(1);
             foreach (string[] item in List)
             {
                 Personenkonto personenkonto = new Personenkonto();
+                Index++;
                 try
                 {
                     personenkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
@@ -644,13 +646,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     personenkonto.ORT = item[6].Replace("\"", "");
                     personenkonto.LAND = item[7].Replace("\"", "");
                     personenkonto.USTID = item[8].Replace("\"", "");
-                    // Bank name, IBAN and SWIFT are taken from columns 9 to 11, but only when the
-                    // row has more than nine columns.
+                    // Bank name, IBAN and SWIFT are taken from columns 9 to 11, each only when the
+                    // row has that column.
                     if (item.Length > 9)
                     {
                         personenkonto.BANKNAME1 = item[9].Replace("\"", "");
-                        personenkonto.IBAN1 = item[10].Replace("\"", "");
-                        personenkonto.SWIFT1 = item[11].Replace("\"", "");
+                        if (item.Length > 10) { personenkonto.IBAN1 = item[10].Replace("\"", ""); }
+                        if (item.Length > 11) { personenkonto.SWIFT1 = item[11].Replace("\"", ""); }
                     }
 
 
