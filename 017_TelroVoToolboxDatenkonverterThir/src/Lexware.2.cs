@@ -823,9 +823,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             // Journal für Anlagen einlesen              
-            info = new FileInfo(Directory.EnumerateFiles(faktoren.Path_Import, "jour_bp" + DateTime.Parse(faktoren.Wj_Beginn).Year + ".txt".ToLower(), SearchOption.AllDirectories).ToList()[0]);
-            var StepBackToRoot = info.Directory.Parent.FullName.ToString();
-            foreach (var Datei in Directory.EnumerateFiles(StepBackToRoot, "*.txt".ToLower(), SearchOption.AllDirectories))
+            var JournalDateien = Directory.EnumerateFiles(faktoren.Path_Import, "jour_bp" + DateTime.Parse(faktoren.Wj_Beginn).Year + ".txt".ToLower(), SearchOption.AllDirectories).ToList();
+            var AnlagenDateien = new List<string>();
+            if (JournalDateien.Count > 0)
+            {
+                info = new FileInfo(JournalDateien[0]);
+                var StepBackToRoot = info.Directory.Parent.FullName.ToString();
+                AnlagenDateien = Directory.EnumerateFiles(StepBackToRoot, "*.txt".ToLower(), SearchOption.AllDirectories).ToList();
+            }
+            foreach (var Datei in AnlagenDateien)
             {
                 info = new FileInfo(Datei);
                 var Auswahl = info.Name.ToLower();
@@ -964,6 +970,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 var SachKonto = new Sachkonto();
                 var UnterKonto = new Unterkonto();
                 var Debitoren = new Personenkonto();
+                DatensatzNr += 1;
                 try
                 {
                     SachKonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
@@ -1482,32 +1489,33 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Buchung_Bwa.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Buchung_Bwa.KONTO), Buchung_Bwa.AltKonto, faktoren);
 
                         Buchung_Bwa.BETRAG = Convert.ToDouble(ust_a);
-                        // A zero first tax amount ends the current row with continue. The second
-                        // tax posting of that row is then not built.
-                        if (Buchung_Bwa.BETRAG == 0d)
-                            continue;
-
-                        if (string.IsNullOrEmpty(Import[7].Replace("\"", "")))
+                        // A zero first tax amount only skips this tax posting. The second
+                        // tax posting of that row is still built.
+                        if (Buchung_Bwa.BETRAG != 0d)
                         {
-                            Buchung_Bwa.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                        }
-                        else
-                        {
-                            Buchung_Bwa.GEGENKONTO = Convert.ToString(Convert.ToInt64(Import[7].Replace("\"", "")));
-                        }
+                            if (string.IsNullOrEmpty(Import[7].Replace("\"", "")))
+                            {
+                                Buchung_Bwa.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            }
+                            else
+                            {
+                                Buchung_Bwa.GEGENKONTO = Convert.ToString(Convert.ToInt64(Import[7].Replace("\"", "")));
+                            }
 
-                        Buchung_Bwa.AltGegenkonto = "0";
-                        Buchung_Bwa.GEGENKONTO = kontenrahmen_Alt.Konverter_Konto_Buchungen(Buchung_Bwa.GEGENKONTO, faktoren.KrWechselAktiv); // Umstellung entsprechend Faktoren
-                        Buchung_Bwa.NEU_KontoNummernErweiternGegenKonto(Convert.ToInt64(Buchung_Bwa.GEGENKONTO), Buchung_Bwa.AltGegenkonto, faktoren);
-                        var KontoTrenner = Buchung_Bwa.GEGENKONTO.Split('.');
-                        if (KontoTrenner.Length > 1)
-                        {
-                            Unterkonto.UnterkontoBuchungErmitteln(KontoTrenner[0], KontoTrenner[1]);
-                            Buchung_Bwa.UKONTO_GKONTO = Unterkonto.UKTO_KONTONR;
-                            Buchung_Bwa.GEGENKONTO = Unterkonto.KONTO;
-                        }
+                            Buchung_Bwa.AltGegenkonto = "0";
+                            Buchung_Bwa.GEGENKONTO = kontenrahmen_Alt.Konverter_Konto_Buchungen(Buchung_Bwa.GEGENKONTO, faktoren.KrWechselAktiv); // Umstellung entsprechend Faktoren
+                            var KontoTrenner = Buchung_Bwa.GEGENKONTO.Split('.');
+                            if (KontoTrenner.Length > 1)
+                            {
+                                Unterkonto.UnterkontoBuchungErmitteln(KontoTrenner[0], KontoTrenner[1]);
+                                Buchung_Bwa.UKONTO_GKONTO = Unterkonto.UKTO_KONTONR;
+                                Buchung_Bwa.GEGENKONTO = Unterkonto.KONTO;
+                            }
 
-                        thirdPartyProvidersImport.ListeBuchung.Add(Buchung_Bwa);
+                            Buchung_Bwa.NEU_KontoNummernErweiternGegenKonto(Convert.ToInt64(Buchung_Bwa.GEGENKONTO), Buchung_Bwa.AltGegenkonto, faktoren);
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(Buchung_Bwa);
+                        }
                     }
 
                     if (!string.IsNullOrEmpty(bwa_2))
@@ -2012,7 +2020,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 Inventarentwicklung.Buchwert_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[x].Split('\t').ElementAt(9).Replace("\"", ""));
                                 if (Inventarentwicklung.Buchwert_UmbuchungPlus < 0d)
                                 {
-                                    Inventarentwicklung.Buchwert_UmbuchungPlus = Inventarentwicklung.Buchwert_UmbuchungPlus * -1d;
+                                    Inventarentwicklung.Buchwert_UmbuchungMinus = Inventarentwicklung.Buchwert_UmbuchungPlus * -1d;
                                     Inventarentwicklung.Buchwert_UmbuchungPlus = 0d;
                                 }
 
