@@ -397,7 +397,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                 mandantenstamm.Url = Fundstellen[7].Replace("\"", "");
                                                 mandantenstamm.Hauswaehrung = Fundstellen[8].Replace("\"", "").Replace("€", "EUR");
                                                 mandantenstamm.VersteuerungsArt = Fundstellen[9].Replace("\"", "");
-                                                mandantenstamm.VersteuerungsArt = Fundstellen[8].Replace("\"", "");
                                                 if (mandantenstamm.VersteuerungsArt == "Einnahmen-Überschussrechnung")
                                                     mandantenstamm.VersteuerungsArt = "ist";
                                                 else if (mandantenstamm.VersteuerungsArt == "Betriebsvermögensvergleich")
@@ -945,16 +944,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
             }
 
-            // A file named jour_bp plus the year plus .txt must exist below Path_Import, or
-            // indexing the empty result throws. The parent of that file's folder is where the
-            // asset lists are searched, so they may lie beside the journal's folder as well as
-            // inside it.
-            var fileInfo1 = new FileInfo((Directory.EnumerateFiles(faktoren.Path_Import, "jour_bp" + DateTime.Parse(faktoren.Wj_Beginn).Year.ToString() + @".txt".ToLower(), SearchOption.AllDirectories).ToList())[0]);
+            // The parent of the folder of the file named jour_bp plus the year plus .txt is where
+            // the asset lists are searched, so they may lie beside the journal's folder as well as
+            // inside it. Without such a file below Path_Import no asset list is read.
+            var listeJournal = Directory.EnumerateFiles(faktoren.Path_Import, "jour_bp" + DateTime.Parse(faktoren.Wj_Beginn).Year.ToString() + @".txt".ToLower(), SearchOption.AllDirectories).ToList();
+            var listeFiles2 = new List<string>();
 
-            string pfad_Jahr2 = fileInfo1.Directory.Parent.FullName.ToString();
-
-
-            var listeFiles2 = Directory.EnumerateFiles(pfad_Jahr2, "*.txt".ToLower(), SearchOption.AllDirectories);
+            if (listeJournal.Count > 0)
+            {
+                var fileInfo1 = new FileInfo(listeJournal[0]);
+                string pfad_Jahr2 = fileInfo1.Directory.Parent.FullName.ToString();
+                listeFiles2 = Directory.EnumerateFiles(pfad_Jahr2, "*.txt".ToLower(), SearchOption.AllDirectories).ToList();
+            }
 
             foreach (var file in listeFiles2)
             {
@@ -1154,6 +1155,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Sachkonto sachkonto = new Sachkonto();
                 Unterkonto unterkonto = new Unterkonto();
                 Personenkonto personenkonto = new Personenkonto();
+
+                Datenzeile_Buchung = Datenzeile_Buchung + 1;
 
                 try
                 {
@@ -1826,32 +1829,32 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         buchungFW_eur.BETRAG = Convert.ToDouble(kontoEUR);
 
 
-                        // continue leaves the whole row, so an amount of 0 here also prevents the
-                        // second extra posting.
-                        if (buchungFW_eur.BETRAG == 0)
-                            continue;
-
-                        if (FundstellenProBuchung[7].Replace("\"", "") == String.Empty)
-                            buchungFW_eur.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                        else
-                            buchungFW_eur.GEGENKONTO = Convert.ToString(Convert.ToInt64(FundstellenProBuchung[7].Replace("\"", "")));
-
-
-                        buchungFW_eur.AltGegenkonto = "0";
-                        buchungFW_eur.GEGENKONTO = kontenrahmen_Alt.Konverter_Konto_Buchungen(buchungFW_eur.GEGENKONTO, faktoren.KrWechselAktiv);
-                        buchungFW_eur.NEU_KontoNummernErweiternGegenKonto(Convert.ToInt64(buchungFW_eur.GEGENKONTO), buchungFW_eur.AltGegenkonto, faktoren);
-
-                        //Unterkontoteilung erforderlich
-                        string[] fundstelleKtoGkto_FW = buchungFW_eur.GEGENKONTO.Split('.');
-                        if (fundstelleKtoGkto_FW.Length > 1)
+                        // An amount of 0 here skips only this posting; the second extra posting
+                        // is still built.
+                        if (buchungFW_eur.BETRAG != 0)
                         {
-                            unterkonto.UnterkontoBuchungErmitteln(fundstelleKtoGkto_FW[0], fundstelleKtoGkto_FW[1]);
-                            buchungFW_eur.UKONTO_GKONTO = unterkonto.UKTO_KONTONR;
-                            buchungFW_eur.GEGENKONTO = unterkonto.KONTO;
+                            if (FundstellenProBuchung[7].Replace("\"", "") == String.Empty)
+                                buchungFW_eur.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            else
+                                buchungFW_eur.GEGENKONTO = Convert.ToString(Convert.ToInt64(FundstellenProBuchung[7].Replace("\"", "")));
+
+
+                            buchungFW_eur.AltGegenkonto = "0";
+                            buchungFW_eur.GEGENKONTO = kontenrahmen_Alt.Konverter_Konto_Buchungen(buchungFW_eur.GEGENKONTO, faktoren.KrWechselAktiv);
+
+                            //Unterkontoteilung erforderlich
+                            string[] fundstelleKtoGkto_FW = buchungFW_eur.GEGENKONTO.Split('.');
+                            if (fundstelleKtoGkto_FW.Length > 1)
+                            {
+                                unterkonto.UnterkontoBuchungErmitteln(fundstelleKtoGkto_FW[0], fundstelleKtoGkto_FW[1]);
+                                buchungFW_eur.UKONTO_GKONTO = unterkonto.UKTO_KONTONR;
+                                buchungFW_eur.GEGENKONTO = unterkonto.KONTO;
+                            }
+
+                            buchungFW_eur.NEU_KontoNummernErweiternGegenKonto(Convert.ToInt64(buchungFW_eur.GEGENKONTO), buchungFW_eur.AltGegenkonto, faktoren);
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchungFW_eur);
                         }
-
-
-                        thirdPartyProvidersImport.ListeBuchung.Add(buchungFW_eur);
                     }
 
 
@@ -1873,8 +1876,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // -125.5, while the first extra posting keeps the sign of column 12.
                         buchungFW_aud.BETRAG = Convert.ToDouble(kontoAUDEUR) * -1;
 
-                        // As with the first extra posting, continue abandons the rest of the row;
-                        // nothing follows this block, so only this posting is not stored.
+                        // continue abandons the rest of the row; nothing follows this block, so
+                        // only this posting is not stored.
                         if (buchungFW_aud.BETRAG == 0)
                             continue;
 
@@ -2500,7 +2503,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 inventarentwicklung.Buchwert_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(9).Replace("\"", ""));
                                 if (inventarentwicklung.Buchwert_UmbuchungPlus < 0)
                                 {
-                                    inventarentwicklung.Buchwert_UmbuchungPlus = inventarentwicklung.Buchwert_UmbuchungPlus * -1;
+                                    inventarentwicklung.Buchwert_UmbuchungMinus = inventarentwicklung.Buchwert_UmbuchungPlus * -1;
                                     inventarentwicklung.Buchwert_UmbuchungPlus = 0;
                                 }
 
