@@ -930,11 +930,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     INVEW.Akhk_UmbuchungPlus = 0;
                                 }
                                 // The book-value transfer comes from the same column 9. When it is
-                                // negative it ends up as 0, with no minus counterpart kept.
+                                // negative it is kept as a positive UmbuchungMinus and Plus is 0.
                                 INVEW.Buchwert_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[j].Split('\t').ElementAt(9).Replace("\"", ""));
                                 if (INVEW.Buchwert_UmbuchungPlus < 0)
                                 {
-                                    INVEW.Buchwert_UmbuchungPlus = INVEW.Buchwert_UmbuchungPlus * -1;
+                                    INVEW.Buchwert_UmbuchungMinus = INVEW.Buchwert_UmbuchungPlus * -1;
                                     INVEW.Buchwert_UmbuchungPlus = 0;
                                 }
 
@@ -1104,10 +1104,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //SB-EB - compare
                     WG_Partner.Buchungskreis = 0;
-                    // Unlike the master-data pass, these passes split only on '-'. A key of the
-                    // form "account/suffix" fails in Convert.ToInt64 and goes to the error dialog
-                    // here.
-                    string[] bezWG = bez[0].Replace("\"", "").Split('-');
+                    // As in the master-data pass, the key is split on '-', or on '/' when it has no
+                    // '-'.
+                    string[] bezWG = bez[0].Replace("\"", "").Split(bez[0].Contains("-") ? '-' : '/');
                     long WGNr = Convert.ToInt64(bezWG[0].Replace("\"", ""));
 
                     WG_Partner.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(WGNr), faktoren.KrWechselAktiv));
@@ -1338,7 +1337,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //SB-EB - compare
                     WG_Partner.Buchungskreis = 0;
-                    string[] bezWG = bez[0].Replace("\"", "").Split('-');
+                    string[] bezWG = bez[0].Replace("\"", "").Split(bez[0].Contains("-") ? '-' : '/');
                     long WGNr = Convert.ToInt64(bezWG[0].Replace("\"", ""));
 
                     WG_Partner.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(WGNr), faktoren.KrWechselAktiv));
@@ -1567,7 +1566,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //SB-EB - compare
                     WG_Partner.Buchungskreis = 0;
-                    string[] bezWG = bez[0].Replace("\"", "").Split('-');
+                    string[] bezWG = bez[0].Replace("\"", "").Split(bez[0].Contains("-") ? '-' : '/');
                     long WGNr = Convert.ToInt64(bezWG[0].Replace("\"", ""));
 
                     WG_Partner.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(WGNr), faktoren.KrWechselAktiv));
@@ -1831,7 +1830,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //SB-EB - compare
                     WG_Partner.Buchungskreis = 0;
-                    string[] bezWG = bez[0].Replace("\"", "").Split('-');
+                    string[] bezWG = bez[0].Replace("\"", "").Split(bez[0].Contains("-") ? '-' : '/');
                     long WGNr = Convert.ToInt64(bezWG[0].Replace("\"", ""));
 
                     WG_Partner.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(WGNr), faktoren.KrWechselAktiv));
