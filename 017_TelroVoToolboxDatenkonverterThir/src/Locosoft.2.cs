@@ -416,8 +416,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					file_lines_d311.Clear();
 				}
 
-				catch (Exception)
+				catch (Exception Ex)
 				{
+					MessageBox.Show(Ex.Message, "Fehlerhafte Kontendatei", MessageBoxButtons.OK, MessageBoxIcon.Information);
 				}
 				#endregion
 			}
@@ -590,7 +591,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 				thirdPartyProvidersImport.ListeStammSachkonten = sortSachkonten.ToList();
 
-				thirdPartyProvidersImport.ListeStammSachkonten.Distinct().ToList();
+				thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.Distinct().ToList();
 
 				//Unterkonten sortieren
 				var sortUnterkonten = from StammUnterkonten in thirdPartyProvidersImport.ListeStammUnterkonten
