@@ -477,8 +477,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     ListeEbu.Clear();
                     ListeTwoDimension.Clear();
                 }
-                catch (Exception )
-                { }
+                catch (Exception ex)
+                {
+                    MessageBox.Show(ex.Message, "Fehlerhafte Kontendatei", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                }
             }
 
             // Im OPListe werden keine Sachkonten übergeben. Deshalb steht die erststellung der Länge Personenkonten hier erst einmal vor
@@ -682,7 +684,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // ledger accounts are already sorted.
                 var vListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.OrderBy(StammSachkonten => Convert.ToInt64(StammSachkonten.KONTO));
                 thirdPartyProvidersImport.ListeStammSachkonten = vListeStammSachkonten.ToList();
-                thirdPartyProvidersImport.ListeStammSachkonten.Distinct().ToList();
+                thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.Distinct().ToList();
                 var vListeStammUnterkonten = thirdPartyProvidersImport.ListeStammUnterkonten.OrderBy(StammUnterkonten => Convert.ToInt64(StammUnterkonten.KONTO));
                 thirdPartyProvidersImport.ListeStammUnterkonten = vListeStammUnterkonten.ToList();
             }
