@@ -317,9 +317,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 // Only the first line of the first client data file is read. It is expected to
                 // hold the whole client record in one semicolon-separated line.
-                List<string> content = System.IO.File.ReadLines(ProviderMandantenstammAlleJahre.FirstOrDefault()).ToList();
+                List<string> content = ProviderMandantenstammAlleJahre.Count > 0 ? System.IO.File.ReadLines(ProviderMandantenstammAlleJahre.First(), encoding).ToList() : new List<string> { string.Empty };
 
-                File = new FileInfo(ProviderMandantenstammAlleJahre.FirstOrDefault());
+                File = ProviderMandantenstammAlleJahre.Count > 0 ? new FileInfo(ProviderMandantenstammAlleJahre.First()) : null;
 
                 string[] data;
                 // The first attempt honours quoted fields, so a semicolon inside quotes does not
@@ -353,6 +353,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // swallowed here, and the fields assigned up to that point are kept.
                 try
                 {
+                    Mandantenstamm.PathOriginalFibu = File.DirectoryName;
+                    Mandantenstamm.Provider = NameDerKlasse.Split('.').Last();
                     Mandantenstamm.Name1 = data[1];
                     Mandantenstamm.Name2 = data[2];
                     Mandantenstamm.Kurzbezeichnung = data[1];
@@ -384,8 +386,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     Mandantenstamm.UstID = data[10];
                     Mandantenstamm.SteuerNummer = data[11];
-                    Mandantenstamm.PathOriginalFibu = File.DirectoryName;
-                    Mandantenstamm.Provider = NameDerKlasse.Split('.').Last();
                 }
                 catch (Exception ex)
                 {
@@ -427,9 +427,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // The first account whose name starts with "bank" (case-insensitive)
                             // wins; later bank accounts are not considered. A line with fewer than
-                            // three fields throws, and the catch below then skips all remaining
-                            // lookups.
-                            if (SachkontenListe[row].Split(';')[ersteSpalteMitBank].Replace("\"", string.Empty).ToLower().StartsWith("bank") == true)
+                            // three fields is passed over.
+                            if (SachkontenListe[row].Split(';').Length > ersteSpalteMitBank && SachkontenListe[row].Split(';')[ersteSpalteMitBank].Replace("\"", string.Empty).ToLower().StartsWith("bank") == true)
                             {
                                 BankkontoStr = SachkontenListe[row].Split(';')[zweiteSpalteMitBank].Replace("\"", string.Empty);
                                 // The round trip through Int64 strips leading zeros, so "001200"
@@ -443,7 +442,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //Geldtransit
                         for (int row = 0; row < SachkontenListe.Count(); row++)
                         {
-                            if (SachkontenListe[row].Split(';')[ersteSpalteMitBank].Replace("\"", string.Empty).ToLower().StartsWith("geldtransit") == true)
+                            if (SachkontenListe[row].Split(';').Length > ersteSpalteMitBank && SachkontenListe[row].Split(';')[ersteSpalteMitBank].Replace("\"", string.Empty).ToLower().StartsWith("geldtransit") == true)
                             {
                                 GeldtransitkontoStr = SachkontenListe[row].Split(';')[zweiteSpalteMitBank].Replace("\"", string.Empty);
                                 GeldtransitkontoStr = Convert.ToString(Convert.ToInt64(GeldtransitkontoStr));
@@ -454,7 +453,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //Kasse
                         for (int row = 0; row < SachkontenListe.Count(); row++)
                         {
-                            if (SachkontenListe[row].Split(';')[ersteSpalteMitBank].Replace("\"", string.Empty).ToLower().StartsWith("kasse") == true)
+                            if (SachkontenListe[row].Split(';').Length > ersteSpalteMitBank && SachkontenListe[row].Split(';')[ersteSpalteMitBank].Replace("\"", string.Empty).ToLower().StartsWith("kasse") == true)
                             {
                                 KasseStr = SachkontenListe[row].Split(';')[zweiteSpalteMitBank].Replace("\"", string.Empty);
                                 KasseStr = Convert.ToString(Convert.ToInt64(KasseStr));
@@ -491,6 +490,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         lstMandantengesamt = new List<int>();
                         for (int i = 1; i < PersonenkontenListe.Count; i++)
                         {
+
+                            if (PersonenkontenListe[i].Split(';').Length < 2) continue;
 
                             string Kontonummer = PersonenkontenListe[i].Split(';')[1].Replace("\"", string.Empty);
 
@@ -813,16 +814,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //Verdichtung
                     Personenkonto.VERDICHTKONTO = splittedLine[10].Replace("\"", string.Empty).TrimEnd();
-                    // A compression account is converted and extended only the first time it is
-                    // seen, and it is then added to the skip list. Later records with the same
-                    // value keep the unconverted old number, and postings on it are skipped by
-                    // Buchungen.
+                    // A compression account is added to the skip list the first time it is seen,
+                    // so postings on it are skipped by Buchungen. Every compression account is
+                    // then converted and extended.
                     if (kontenrahmen_Alt.dictSkipkonten.ContainsKey(Personenkonto.VERDICHTKONTO) == false)
                     {
                         kontenrahmen_Alt.dictSkipkonten.Add(Personenkonto.VERDICHTKONTO, 0);
-                        Personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
-                        Personenkonto.VerdichtungskontoErweitern(Convert.ToInt64(Personenkonto.VERDICHTKONTO), faktoren);
                     }
+                    Personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
+                    Personenkonto.VerdichtungskontoErweitern(Convert.ToInt64(Personenkonto.VERDICHTKONTO), faktoren);
 
 
 
@@ -875,6 +875,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             foreach (string[] splittedLine in results)
             {
+                zeile++;
                 Sachkonto Sachkonto = new Sachkonto();
                 Unterkonto Unterkonto = new Unterkonto();
                 try
@@ -1063,8 +1064,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     buchung.GKOST1 = buchung.KOST1;
                     buchung.GKOST2 = buchung.KOST2;
 
-                    buchung.BetragSoll = Convert.ToDouble(splittedLine[11]);
-                    buchung.BetragHaben = Convert.ToDouble(splittedLine[12]);
+                    buchung.BetragSoll = Convert.ToDouble(splittedLine[11].Replace("\"", string.Empty), culture);
+                    buchung.BetragHaben = Convert.ToDouble(splittedLine[12].Replace("\"", string.Empty), culture);
 
                     // Net amount is debit minus credit: debit 100.00 and credit 30.00 give 70.00,
                     // and credit only gives a negative amount. Lines netting to 0 are dropped.
@@ -1102,6 +1103,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             long zeile = 0;
             foreach (string[] splittedLine in results)
             {
+                zeile++;
                 Sachkonto Sachkonto = new Sachkonto();
                 Saldo saldo = new Saldo();
                 Unterkonto unterkonto = new Unterkonto();
@@ -1143,11 +1145,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (skipkonto) continue;
 
                     saldo.BEZEICHNUNG = splittedLine[2].Replace("\"", string.Empty).TrimStart();
-                    saldo.EbSoll = Convert.ToDouble(splittedLine[4].Replace("\"", string.Empty));
-                    saldo.EbHaben = Convert.ToDouble(splittedLine[5].Replace("\"", string.Empty));
+                    saldo.EbSoll = Convert.ToDouble(splittedLine[4].Replace("\"", string.Empty), culture);
+                    saldo.EbHaben = Convert.ToDouble(splittedLine[5].Replace("\"", string.Empty), culture);
                     saldo.EbSaldo = Math.Round(saldo.EbSoll - saldo.EbHaben, 2);
-                    saldo.JvkzSoll = Convert.ToDouble(splittedLine[6].Replace("\"", string.Empty));
-                    saldo.JvkZHaben = Convert.ToDouble(splittedLine[7].Replace("\"", string.Empty));
+                    saldo.JvkzSoll = Convert.ToDouble(splittedLine[6].Replace("\"", string.Empty), culture);
+                    saldo.JvkZHaben = Convert.ToDouble(splittedLine[7].Replace("\"", string.Empty), culture);
                     saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2);
                     saldo.SaldoLetzterMonat(saldo.JvkzSoll, saldo.JvkZHaben, faktoren);
                     // End balance = opening balance + debit movements - credit movements. For
