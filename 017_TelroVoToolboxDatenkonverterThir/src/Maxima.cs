@@ -245,8 +245,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 // Only the first line of the client-data file is used; it carries the client
                 // fields by position.
-                list_lines_Head = File.ReadLines(TextFile_Stammdaten_Mandant.FirstOrDefault()).ToList();
-                fileinfo = new FileInfo(TextFile_Stammdaten_Mandant.FirstOrDefault());
+                list_lines_Head = TextFile_Stammdaten_Mandant.Count > 0 ? File.ReadLines(TextFile_Stammdaten_Mandant.First(), encoding).ToList() : new List<string> { string.Empty };
+                fileinfo = TextFile_Stammdaten_Mandant.Count > 0 ? new FileInfo(TextFile_Stammdaten_Mandant.First()) : null;
 
                 String[] SplitLine;
 
@@ -281,9 +281,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // Fields are assigned by position inside one try block with an empty catch. A
                 // short line therefore stops filling at the first missing index and keeps
                 // everything set before it. With only eight fields, for example, Email is set, but
-                // the fiscal year, tax data, source path and provider stay empty.
+                // the fiscal year and tax data stay empty.
                 try
                 {
+                    // Directory of the client-data file, stored on the record as the path of the
+                    // source bookkeeping data.
+                    mandant.PathOriginalFibu = fileinfo.DirectoryName;
+                    mandant.Provider = NameDerKlasse.Split('.').Last();
                     mandant.Name1 = SplitLine[1];
                     mandant.Name2 = SplitLine[2];
                     mandant.Kurzbezeichnung = SplitLine[1];
@@ -314,11 +318,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     mandant.UstID = SplitLine[10];
                     mandant.SteuerNummer = SplitLine[11];
-
-                    // Directory of the client-data file, stored on the record as the path of the
-                    // source bookkeeping data.
-                    mandant.PathOriginalFibu = fileinfo.DirectoryName;
-                    mandant.Provider = NameDerKlasse.Split('.').Last();
                 }
                 catch (Exception){}
 
@@ -351,25 +350,25 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         for (int i = 0; i < file_lines_Mandant.Count; i++)
                         {
-                            string str_Konto = file_lines_Mandant[i].Split(';').ElementAt(n_pos_Konto).Replace("\"", string.Empty);
+                            string str_Konto = (file_lines_Mandant[i].Split(';').ElementAtOrDefault(n_pos_Konto) ?? string.Empty).Replace("\"", string.Empty);
 
                             // Convert.ToInt64 drops leading zeros, so "0001200" becomes "1200". A
-                            // non-numeric number, or a line with fewer than three fields, throws.
-                            // The empty catch then skips SkrParameter and the length flag for the
-                            // whole block.
+                            // line with fewer than three fields is passed over. A non-numeric
+                            // number throws, and the empty catch then skips SkrParameter and the
+                            // length flag for the whole block.
                             if (str_Konto.ToLower().StartsWith("bank")) { bank = file_lines_Mandant[i].Split(';').ElementAt(n_pos_Result).Replace("\"", string.Empty); bank = Convert.ToString(Convert.ToInt64(bank)); break; }
                         }
 
                         for (int i = 0; i < file_lines_Mandant.Count; i++)
                         {
-                            string str_Konto = file_lines_Mandant[i].Split(';').ElementAt(n_pos_Konto).Replace("\"", string.Empty);
+                            string str_Konto = (file_lines_Mandant[i].Split(';').ElementAtOrDefault(n_pos_Konto) ?? string.Empty).Replace("\"", string.Empty);
 
                             if (str_Konto.ToLower().StartsWith("geldtransit")) { geldtransit = file_lines_Mandant[i].Split(';').ElementAt(n_pos_Result).Replace("\"", string.Empty); geldtransit = Convert.ToString(Convert.ToInt64(geldtransit)); break; }
                         }
 
                         for (int i = 0; i < file_lines_Mandant.Count; i++)
                         {
-                            string str_Konto = file_lines_Mandant[i].Split(';').ElementAt(n_pos_Konto).Replace("\"", string.Empty);
+                            string str_Konto = (file_lines_Mandant[i].Split(';').ElementAtOrDefault(n_pos_Konto) ?? string.Empty).Replace("\"", string.Empty);
 
                             if (str_Konto.ToLower().StartsWith("kasse")) { kasse = file_lines_Mandant[i].Split(';').ElementAt(n_pos_Result).Replace("\"", string.Empty); kasse = Convert.ToString(Convert.ToInt64(kasse)); break; }
                         }
@@ -404,6 +403,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         list_Kontensache = new List<int>();
                         for (int i = 1; i < file_lines.Count; i++)
                         {
+                            if (file_lines[i].Split(';').Length < 2) continue;
+
                             string str_Konto = file_lines[i].Split(';').ElementAt(1).Replace("\"", string.Empty);
 
                             double n_Konto;
@@ -661,15 +662,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     newPersonenkonto.VERDICHTKONTO = line[10].Replace("\"", "").TrimEnd();
 
                     // The first time a collective account appears, it is added to the skip
-                    // dictionary so that postings and balances on it are dropped later. In that
-                    // same branch it is converted to the new chart and extended.
+                    // dictionary so that postings and balances on it are dropped later. Every
+                    // collective account is then converted to the new chart and extended.
                     if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(newPersonenkonto.VERDICHTKONTO))
                     {
                         kontenrahmen_Alt.dictSkipkonten.Add(newPersonenkonto.VERDICHTKONTO, 0);
-
-                        newPersonenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(newPersonenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
-                        newPersonenkonto.VerdichtungskontoErweitern(Convert.ToInt64(newPersonenkonto.VERDICHTKONTO), faktoren);
                     }
+
+                    newPersonenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(newPersonenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
+                    newPersonenkonto.VerdichtungskontoErweitern(Convert.ToInt64(newPersonenkonto.VERDICHTKONTO), faktoren);
 
                     newPersonenkonto.IBAN1 = line[13].Replace("\"", "").TrimEnd();
                     newPersonenkonto.SWIFT1 = line[14].Replace("\"", "").TrimEnd();
@@ -860,11 +861,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     buchung.GKOST1 = buchung.KOST1;
                     buchung.GKOST2 = buchung.KOST2;
 
-                    // Columns 11 and 12 are debit and credit, parsed with the current culture. The
+                    // Columns 11 and 12 are debit and credit, parsed with the German culture. The
                     // signed amount is debit minus credit rounded to cents; for example, 0 debit
                     // and 250.5 credit gives -250.5. A net of 0 drops the line.
-                    buchung.BetragSoll = Convert.ToDouble(line[11]);
-                    buchung.BetragHaben = Convert.ToDouble(line[12]);
+                    buchung.BetragSoll = Convert.ToDouble(line[11].Replace("\"", ""), Culture);
+                    buchung.BetragHaben = Convert.ToDouble(line[12].Replace("\"", ""), Culture);
 
                     buchung.BETRAG = Math.Round(buchung.BetragSoll - buchung.BetragHaben, 2);
 
@@ -933,12 +934,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Columns 4 and 5 are opening debit and credit, and columns 6 and 7 the annual
                     // movement. Example: opening 500 and 0 with movement 200 and 50 give EbSaldo
                     // 500, JahrBewegung 150 and EndSaldo 650.
-                    saldo.EbSoll = Convert.ToDouble(line[4].Replace("\"", ""));
-                    saldo.EbHaben = Convert.ToDouble(line[5].Replace("\"", ""));
+                    saldo.EbSoll = Convert.ToDouble(line[4].Replace("\"", ""), Culture);
+                    saldo.EbHaben = Convert.ToDouble(line[5].Replace("\"", ""), Culture);
                     saldo.EbSaldo = Math.Round(saldo.EbSoll - saldo.EbHaben, 2);
 
-                    saldo.JvkzSoll = Convert.ToDouble(line[6].Replace("\"", ""));
-                    saldo.JvkZHaben = Convert.ToDouble(line[7].Replace("\"", ""));
+                    saldo.JvkzSoll = Convert.ToDouble(line[6].Replace("\"", ""), Culture);
+                    saldo.JvkZHaben = Convert.ToDouble(line[7].Replace("\"", ""), Culture);
                     saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2);
 
 
