@@ -52,6 +52,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public int Praefix_Txt_Kreditoren_Value { get { return 0; } }
         public string NameDerKlasse { get { return this.ToString(); } }
 
+        private bool indexFehlerhaft;
+
         /// <summary>
         /// A folder qualifies only when all four files are present. File names are compared
         /// case-insensitively, and folders are ignored.
@@ -673,9 +675,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
             }
 
-            // This must run before any reader. Without index.xml the dictionaries stay empty, no
-            // record matches their column count of zero, and nothing is imported.
+            // This must run before any reader. If index.xml is missing or broken, the import
+            // stops here.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+
+            if (indexFehlerhaft)
+            {
+                return;
+            }
 
             // Stammdaten Pflicht
             if (!string.IsNullOrEmpty(datei_Stammdaten_Sachkonten))
@@ -765,6 +772,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten = new Dictionary<string, int>();
 
+            indexFehlerhaft = false;
             string Index = "index.xml";
 
 
@@ -1084,11 +1092,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     catch (Exception ex)
                     {
                         MessageBox.Show(ex.Message + "\r\n\r\n" + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + "\r\n\r\n" + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        indexFehlerhaft = true;
                     }
                 }
                 else
                 {
                     MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    indexFehlerhaft = true;
                 }
 
                 files2.Clear();
@@ -2038,6 +2048,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen_Saldenliste_Sachkonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            System.Globalization.CultureInfo culture_de = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> resultDataArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int linecounter = 0;
@@ -2123,13 +2134,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Soll", out intio))
                         {
 
-                            // Without a culture, these amounts parse with the current culture,
-                            // unlike the postings, which use de-DE.
-                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Haben", out intio))
                         {
-                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         neu_saldo.EbSaldo = Math.Round(neu_saldo.EbSoll - neu_saldo.EbHaben, 2);
@@ -2181,7 +2190,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Soll", out intio))
                         {
 
-                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         if (neu_saldo.JvkzSoll != 0)
@@ -2213,7 +2222,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Haben", out intio))
                         {
 
-                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         if (neu_saldo.JvkZHaben != 0)
@@ -2264,6 +2273,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen_Saldenliste_Debitoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            System.Globalization.CultureInfo culture_de = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> resultDataArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int linecounter = 0;
@@ -2345,11 +2355,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Soll", out intio))
                         {
 
-                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Haben", out intio))
                         {
-                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         neu_saldo.EbSaldo = Math.Round(neu_saldo.EbSoll - neu_saldo.EbHaben, 2);
@@ -2393,7 +2403,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Soll", out intio))
                         {
-                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         if (neu_saldo.JvkzSoll != 0)
@@ -2423,7 +2433,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Haben", out intio))
                         {
 
-                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         if (neu_saldo.JvkZHaben != 0)
@@ -2472,6 +2482,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen_Saldenliste_Kreditoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            System.Globalization.CultureInfo culture_de = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> resultDataArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int linecounter = 0;
@@ -2553,11 +2564,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Soll", out intio))
                         {
-                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Haben", out intio))
                         {
-                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         neu_saldo.EbSaldo = Math.Round(neu_saldo.EbSoll - neu_saldo.EbHaben, 2);
@@ -2601,7 +2612,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Soll", out intio))
                         {
-                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         if (neu_saldo.JvkzSoll != 0)
@@ -2630,7 +2641,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Haben", out intio))
                         {
-                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         if (neu_saldo.JvkZHaben != 0)
@@ -2679,6 +2690,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Saldenliste_Sachkonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            System.Globalization.CultureInfo culture_de = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> resultDataArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int linecounter = 0;
@@ -2743,12 +2755,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Soll", out intio))
                         {
 
-                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Haben", out intio))
                         {
 
-                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
 
                         }
 
@@ -2757,14 +2769,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Soll", out intio))
                         {
 
-                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
-                            neu_saldo.Soll12 = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
+                            neu_saldo.Soll12 = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Haben", out intio))
                         {
 
-                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
-                            neu_saldo.Haben12 = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
+                            neu_saldo.Haben12 = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         // JahrBewegung holds the net movement of the year. EndSaldo is opening
@@ -2847,6 +2859,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Saldenliste_Debitoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            System.Globalization.CultureInfo culture_de = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> resultDataArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int linecounter = 0;
@@ -2908,12 +2921,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Soll", out intio))
                         {
 
-                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Haben", out intio))
                         {
 
-                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
 
                         }
 
@@ -2922,14 +2935,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Soll", out intio))
                         {
 
-                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
-                            neu_saldo.Soll12 = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
+                            neu_saldo.Soll12 = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Haben", out intio))
                         {
 
-                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
-                            neu_saldo.Haben12 = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
+                            neu_saldo.Haben12 = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         neu_saldo.JahrBewegung = Math.Round(neu_saldo.JvkzSoll - neu_saldo.JvkZHaben, 2);
@@ -2981,6 +2994,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Saldenliste_Kreditoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            System.Globalization.CultureInfo culture_de = System.Globalization.CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> resultDataArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int linecounter = 0;
@@ -3042,12 +3056,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Soll", out intio))
                         {
 
-                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Haben", out intio))
                         {
 
-                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.EbHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
 
                         }
 
@@ -3056,14 +3070,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Soll", out intio))
                         {
 
-                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""));
-                            neu_saldo.Soll12 = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkzSoll = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
+                            neu_saldo.Soll12 = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Haben", out intio))
                         {
 
-                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""));
-                            neu_saldo.Haben12 = Convert.ToDouble(Linie[intio].Replace("\"", ""));
+                            neu_saldo.JvkZHaben = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
+                            neu_saldo.Haben12 = Convert.ToDouble(Linie[intio].Replace("\"", ""), culture_de);
                         }
 
                         neu_saldo.JahrBewegung = Math.Round(neu_saldo.JvkzSoll - neu_saldo.JvkZHaben, 2);
