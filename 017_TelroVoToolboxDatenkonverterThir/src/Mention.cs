@@ -161,6 +161,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public string NameDerKlasse => ToString();
 
+        private bool indexFehlerhaft;
+
         /// <summary>
         /// Returns true only when the file names among the given paths include all four of: the
         /// journal, the ledger master data, the ledger balance list and index.xml. Only the
@@ -759,9 +761,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }//foreach (String file in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt", SearchOption.AllDirectories))
 
             // Must run before every reader. The readers find columns only through the dictionaries
-            // it fills, and an empty dictionary makes every row of its file fail the field-count
-            // test.
+            // it fills. If index.xml is missing or broken, the import stops here.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+
+            if (indexFehlerhaft)
+            {
+                return;
+            }
 
             #region Stammdaten
 
@@ -866,6 +872,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren = new Dictionary<string, int> { };
             thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten = new Dictionary<string, int> { };
 
+            indexFehlerhaft = false;
             String indexxml = "index.xml";
 
             List<string> Dateien0 = new List<string>();
@@ -1254,17 +1261,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }//try
                     catch (Exception ex)
                     {
-                        // A load or parse error lands here after the message. Maps filled before
-                        // the error stay in place, and DatenEinlesen goes on to call the readers
-                        // with them.
+                        // A load or parse error lands here after the message, and DatenEinlesen
+                        // then stops before the readers.
                         MessageBox.Show($"{ex.Message}" + "\r\n\r\n" + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + "\r\n\r\n" + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        indexFehlerhaft = true;
                     }
                 }//if (File.Exists(Path.Combine(di.FullName, indexxml))
                 else
                 {
-                    // Without index.xml beside the journal all maps stay empty, so the readers
-                    // accept no row of a non-empty length.
+                    // Without index.xml beside the journal DatenEinlesen stops before the
+                    // readers.
                     MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    indexFehlerhaft = true;
                 }
                 Dateien0.Clear();
 
@@ -1440,6 +1448,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (String[] test in Datei)
             {
                 #region Definitionen
+                counter++;
                 Personenkonto personenkonto = new Personenkonto();
                 #endregion
 
@@ -1613,6 +1622,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (String[] test in Datei)
             {
                 #region Definitionen
+                counter++;
                 Personenkonto personenkonto = new Personenkonto();
                 #endregion
 
@@ -2329,6 +2339,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen_Saldenliste_Sachkonten(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Datei = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             Int32 counter = 0;
             foreach (String[] test in Datei)
@@ -2410,12 +2421,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //8 = Betrag Eröffnung – Soll
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Soll", out result))
                         {
-                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         //9 = Betrag Eröffnung – Haben
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Haben", out result))
                         {
-                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         // Rounded to cents; an opening balance of exactly zero produces no opening
                         // posting.
@@ -2468,7 +2479,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //11 = Bewegungsbetrag Haben im GJ
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Soll", out result))
                         {
-                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         if (saldo.JvkzSoll != 0)
                         {
@@ -2497,7 +2508,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Haben", out result))
                         {
-                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         if (saldo.JvkZHaben != 0)
                         {
@@ -2555,6 +2566,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen_Saldenliste_Debitoren(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Datei = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             Int32 counter = 0;
             foreach (String[] test in Datei)
@@ -2632,14 +2644,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region SV-Soll
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Soll", out result))  //8 = Betrag Eröffnung – Soll
                         {
-                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
                         #region SV-Haben
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Haben", out result))   //9 = Betrag Eröffnung – Haben
                         {
-                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -2685,7 +2697,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region JVKZ SOLL
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Soll", out result))
                         {
-                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -2717,7 +2729,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region JVKZ HABEN
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Haben", out result))
                         {
-                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -2769,6 +2781,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen_Saldenliste_Kreditoren(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Datei = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             Int32 counter = 0;
             foreach (String[] test in Datei)
@@ -2841,7 +2854,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //8 = Betrag Eröffnung – Soll
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Soll", out result))
                         {
-                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -2849,7 +2862,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //9 = Betrag Eröffnung – Haben
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Haben", out result))
                         {
-                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -2894,7 +2907,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //11 = Bewegungsbetrag Haben im GJ
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Soll", out result))
                         {
-                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         if (saldo.JvkzSoll != 0)
                         {
@@ -2920,7 +2933,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Haben", out result))
                         {
-                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         if (saldo.JvkZHaben != 0)
                         {
@@ -2975,6 +2988,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Saldenliste_Sachkonten(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Datei = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             Int32 counter = 0;
             foreach (String[] test in Datei)
@@ -3045,14 +3059,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region SV-Soll
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Soll", out result))
                         {
-                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
                         #region SV-Haben
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("SV-Haben", out result))
                         {
-                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -3061,18 +3075,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region JVKZ SOLL
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Soll", out result))
                         {
-                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                             // The year's debit total also fills Soll12, and the credit total below
                             // fills Haben12, with the same values.
-                            saldo.Soll12 = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.Soll12 = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
                         #region JVKZ HABEN
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Sachkonten.TryGetValue("Ges-Haben", out result))
                         {
-                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""));
-                            saldo.Haben12 = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
+                            saldo.Haben12 = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -3154,6 +3168,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Saldenliste_Debitoren(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Datei = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             Int32 counter = 0;
             foreach (String[] test in Datei)
@@ -3221,7 +3236,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region SV-Soll
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Soll", out result))
                         {
-                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
 
                         #endregion
@@ -3229,7 +3244,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region SV-Haben
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("SV-Haben", out result))
                         {
-                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -3238,16 +3253,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region JVKZ SOLL
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Soll", out result))
                         {
-                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""));
-                            saldo.Soll12 = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
+                            saldo.Soll12 = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
                         #region JVKZ HABEN
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Debitoren.TryGetValue("Ges-Haben", out result))
                         {
-                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""));
-                            saldo.Haben12 = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
+                            saldo.Haben12 = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -3306,6 +3321,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Saldenliste_Kreditoren(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
             List<string[]> Datei = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
             Int32 counter = 0;
             foreach (String[] test in Datei)
@@ -3370,14 +3386,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region SV-Soll
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Soll", out result))
                         {
-                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
                         #region SV-Haben
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("SV-Haben", out result))
                         {
-                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.EbHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
@@ -3386,16 +3402,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region JVKZ SOLL
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Soll", out result))
                         {
-                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""));
-                            saldo.Soll12 = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkzSoll = Convert.ToDouble(test[result].Replace("\"", ""), ci);
+                            saldo.Soll12 = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
                         #region JVKZ HABEN
                         if (thirdPartyProvidersImport.Dict_Saldenliste_Kreditoren.TryGetValue("Ges-Haben", out result))
                         {
-                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""));
-                            saldo.Haben12 = Convert.ToDouble(test[result].Replace("\"", ""));
+                            saldo.JvkZHaben = Convert.ToDouble(test[result].Replace("\"", ""), ci);
+                            saldo.Haben12 = Convert.ToDouble(test[result].Replace("\"", ""), ci);
                         }
                         #endregion
 
