@@ -481,7 +481,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
             else if (faktoren.Aufbereitung_Buchungssatz == 1)
             {
-                Buchungen_Saldenliste(path_Saldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                if (!string.IsNullOrEmpty(path_Saldenliste)) Buchungen_Saldenliste(path_Saldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
             }
 
 
@@ -601,9 +601,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         saldo.JvkzSoll = Convert.ToDouble(_line[5].Replace("\"", "").Replace(".", ","));
                         saldo.JvkZHaben = Convert.ToDouble(_line[6].Replace("\"", "").Replace(".", ","));
-                        // These two values are passed without the dot-to-comma step, unlike the
-                        // fields set just above.
-                        saldo.SaldoLetzterMonat(Convert.ToDouble(_line[5].Replace("\"", "")), Convert.ToDouble(_line[6].Replace("\"", "")), faktoren);
+                        // These two values go through the same dot-to-comma step as the fields
+                        // set just above.
+                        saldo.SaldoLetzterMonat(Convert.ToDouble(_line[5].Replace("\"", "").Replace(".", ",")), Convert.ToDouble(_line[6].Replace("\"", "").Replace(".", ",")), faktoren);
 
                         saldo.SaldoJahrSoll = Convert.ToDouble(_line[7].Replace("\"", "").Replace(".", ","));
                         saldo.SaldoJahrHaben = Convert.ToDouble(_line[8].Replace("\"", "").Replace(".", ","));
@@ -670,7 +670,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         saldo.JvkzSoll = Convert.ToDouble(_line[5].Replace("\"", "").Replace(".", ","));
                         saldo.JvkZHaben = Convert.ToDouble(_line[6].Replace("\"", "").Replace(".", ","));
-                        saldo.SaldoLetzterMonat(Convert.ToDouble(_line[5].Replace("\"", "")), Convert.ToDouble(_line[6].Replace("\"", "")), faktoren);
+                        saldo.SaldoLetzterMonat(Convert.ToDouble(_line[5].Replace("\"", "").Replace(".", ",")), Convert.ToDouble(_line[6].Replace("\"", "").Replace(".", ",")), faktoren);
 
                         saldo.SaldoJahrSoll = Convert.ToDouble(_line[7].Replace("\"", "").Replace(".", ","));
                         saldo.SaldoJahrHaben = Convert.ToDouble(_line[8].Replace("\"", "").Replace(".", ","));
@@ -730,7 +730,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         saldo.JvkzSoll = Convert.ToDouble(_line[5].Replace("\"", "").Replace(".", ","));
                         saldo.JvkZHaben = Convert.ToDouble(_line[6].Replace("\"", "").Replace(".", ","));
-                        saldo.SaldoLetzterMonat(Convert.ToDouble(_line[5].Replace("\"", "")), Convert.ToDouble(_line[6].Replace("\"", "")), faktoren);
+                        saldo.SaldoLetzterMonat(Convert.ToDouble(_line[5].Replace("\"", "").Replace(".", ",")), Convert.ToDouble(_line[6].Replace("\"", "").Replace(".", ",")), faktoren);
 
                         saldo.SaldoJahrSoll = Convert.ToDouble(_line[7].Replace("\"", "").Replace(".", ","));
                         saldo.SaldoJahrHaben = Convert.ToDouble(_line[8].Replace("\"", "").Replace(".", ","));
@@ -853,13 +853,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     try
                     {
-                        // A failed parse shows a message and leaves the amount at its default. The
-                        // row is still processed.
+                        // A failed parse shows the unreadable value in a message, and the row is
+                        // skipped.
                         buchung.BetragSoll = Convert.ToDouble(_line[6].Replace("\"", ""), ci) * 1;
                     }
                     catch (Exception)
                     {
-                        MessageBox.Show("Fehler Betrag Soll " + buchung.BetragSoll, "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show("Fehler Betrag Soll " + _line[6].Replace("\"", ""), "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        continue;
                     }
                     try
                     {
@@ -867,7 +868,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception)
                     {
-                        MessageBox.Show("Fehler Betrag Haben " + buchung.BetragHaben, "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show("Fehler Betrag Haben " + _line[7].Replace("\"", ""), "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        continue;
                     }
 
 
@@ -911,14 +913,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         buchung.TypKonto = "S";
                     }
 
-                    // Requires a numeric counter account. Otherwise the exception drops the row
-                    // silently.
+                    // Requires a numeric counter account. Otherwise the exception reports the row
+                    // as an error.
                     buchung.KontenblattGegenkonto(Convert.ToInt64(buchung.AltGegenkonto), buchung.BETRAG, faktoren);
 
                     thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                 }
-                catch (Exception)
+                catch (Exception e)
                 {
+                    if (buchung.ErrorResult(e, _x).ToString() == "OK") continue;
+                    else return;
                 }
             }
 

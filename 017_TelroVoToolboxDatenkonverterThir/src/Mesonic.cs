@@ -686,15 +686,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         Buchung.AltGegenkonto = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
                     }
-                    // A failed amount parse shows an error box, and the row then continues with
-                    // whatever value the field already held.
+                    // A failed amount parse shows the unreadable value in an error box, and the
+                    // row is skipped.
                     try
                     {
                         Buchung.BetragSoll = Convert.ToDouble(item[6].Replace("\"", ""), culture) * 1;
                     }
                     catch (Exception)
                     {
-                        MessageBox.Show("Fehler Betrag Soll " + Buchung.BetragSoll.ToString(), "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show("Fehler Betrag Soll " + item[6].Replace("\"", ""), "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        continue;
                     }
                     try
                     {
@@ -702,7 +703,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception)
                     {
-                        MessageBox.Show("Fehler Betrag Haben " + Buchung.BetragHaben.ToString(), "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show("Fehler Betrag Haben " + item[7].Replace("\"", ""), "Kristischer Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        continue;
                     }
                     // BETRAG is signed debit minus credit: a credit of 120.50 with no debit gives
                     // -120.50. Postings that net to zero are dropped.
