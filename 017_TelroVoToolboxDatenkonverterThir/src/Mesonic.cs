@@ -366,7 +366,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // postings and 1 derives postings from the balance list. Any other value imports no
             // postings.
             if (faktoren.Aufbereitung_Buchungssatz == 0) { if (!string.IsNullOrEmpty(Path_Buchung)) { Buchungen(Path_Buchung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); } }
-            else if (faktoren.Aufbereitung_Buchungssatz == 1) { Buchungen_Saldenliste(Path_Sachkonto, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+            else if (faktoren.Aufbereitung_Buchungssatz == 1) { if (!string.IsNullOrEmpty(Path_Sachkonto)) { Buchungen_Saldenliste(Path_Sachkonto, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); } }
         }
         /// <summary>
         /// Reads the balance list row by row after the header. Each row becomes a general ledger,
@@ -471,7 +471,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Saldo.EbSaldo = Math.Round(Saldo.EbSoll - Saldo.EbHaben, 2);
                         Saldo.JvkzSoll = Convert.ToDouble(item[5].Replace("\"", "").Replace(".", ","));
                         Saldo.JvkZHaben = Convert.ToDouble(item[6].Replace("\"", "").Replace(".", ","));
-                        Saldo.SaldoLetzterMonat(Convert.ToDouble(item[5].Replace("\"", "")), Convert.ToDouble(item[6].Replace("\"", "")), faktoren);
+                        Saldo.SaldoLetzterMonat(Convert.ToDouble(item[5].Replace("\"", "").Replace(".", ",")), Convert.ToDouble(item[6].Replace("\"", "").Replace(".", ",")), faktoren);
                         Saldo.SaldoJahrSoll = Convert.ToDouble(item[7].Replace("\"", "").Replace(".", ","));
                         Saldo.SaldoJahrHaben = Convert.ToDouble(item[8].Replace("\"", "").Replace(".", ","));
                         // EndSaldo is year debit minus year credit, and JahrBewegung is the change
@@ -527,7 +527,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Saldo.EbSaldo = Math.Round(Saldo.EbSoll - Saldo.EbHaben, 2);
                         Saldo.JvkzSoll = Convert.ToDouble(item[5].Replace("\"", "").Replace(".", ","));
                         Saldo.JvkZHaben = Convert.ToDouble(item[6].Replace("\"", "").Replace(".", ","));
-                        Saldo.SaldoLetzterMonat(Convert.ToDouble(item[5].Replace("\"", "")), Convert.ToDouble(item[6].Replace("\"", "")), faktoren);
+                        Saldo.SaldoLetzterMonat(Convert.ToDouble(item[5].Replace("\"", "").Replace(".", ",")), Convert.ToDouble(item[6].Replace("\"", "").Replace(".", ",")), faktoren);
                         Saldo.SaldoJahrSoll = Convert.ToDouble(item[7].Replace("\"", "").Replace(".", ","));
                         Saldo.SaldoJahrHaben = Convert.ToDouble(item[8].Replace("\"", "").Replace(".", ","));
                         Saldo.EndSaldo = Math.Round(Saldo.SaldoJahrSoll - Saldo.SaldoJahrHaben, 2);
@@ -572,7 +572,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Saldo.EbSaldo = Math.Round(Saldo.EbSoll - Saldo.EbHaben, 2);
                         Saldo.JvkzSoll = Convert.ToDouble(item[5].Replace("\"", "").Replace(".", ","));
                         Saldo.JvkZHaben = Convert.ToDouble(item[6].Replace("\"", "").Replace(".", ","));
-                        Saldo.SaldoLetzterMonat(Convert.ToDouble(item[5].Replace("\"", "")), Convert.ToDouble(item[6].Replace("\"", "")), faktoren);
+                        Saldo.SaldoLetzterMonat(Convert.ToDouble(item[5].Replace("\"", "").Replace(".", ",")), Convert.ToDouble(item[6].Replace("\"", "").Replace(".", ",")), faktoren);
                         Saldo.SaldoJahrSoll = Convert.ToDouble(item[7].Replace("\"", "").Replace(".", ","));
                         Saldo.SaldoJahrHaben = Convert.ToDouble(item[8].Replace("\"", "").Replace(".", ","));
                         Saldo.EndSaldo = Math.Round(Saldo.SaldoJahrSoll - Saldo.SaldoJahrHaben, 2);
@@ -618,9 +618,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// <summary>
         /// Imports the account-sheet postings, one Buchung per data row. Columns: 0 account, 2
         /// date, 3 voucher number, 4 text, 5 counter account, 6/7 debit/credit, 8 to 10 free
-        /// fields, 12 posting record number. Rows for skipped accounts, rows with a zero amount and
-        /// rows that fail are left out without a note. Rejected accounts go to the static posting
-        /// hint list.
+        /// fields, 12 posting record number. Rows for skipped accounts and rows with a zero amount
+        /// are left out without a note; rows that fail go to ErrorResult. Rejected accounts go to
+        /// the static posting hint list.
         /// </summary>
         private void Buchungen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
@@ -639,8 +639,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
                     // Dashes in the date become dots before Convert.ToDateTime parses it with the
-                    // current culture. An unreadable date throws, and the empty catch drops the
-                    // row.
+                    // current culture. An unreadable date throws, and the row goes to ErrorResult.
                     Buchung.BUCHUNGSDATUMTAG = item[2].Replace("\"", "").Replace("-", ".");
                     // The fiscal-year month is counted from Wj_Beginn, while the two fields below
                     // keep the calendar month and year.
@@ -740,8 +739,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Buchung.KontenblattGegenkonto(Convert.ToInt64(Buchung.AltGegenkonto), Buchung.BETRAG, faktoren);
                     thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    if (Buchung.ErrorResult(ex, i).ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
             TORDEREL_Buchung_List_.Clear();
