@@ -1144,6 +1144,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             var einleseSatz = 0;
             foreach (var col in inTable.Skip(1))
             {
+                einleseSatz++;
                 var debitorenstamm = new Personenkonto();
 
                 try
@@ -1275,6 +1276,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             var einleseSatz = 0;
             foreach (var col in inTable.Skip(1))
             {
+                einleseSatz++;
                 var kreditorenstamm = new Personenkonto();
 
                 try
@@ -2029,6 +2031,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 #pragma warning restore IDE0037 // Sprachstil: Typname kann abgeleitet werden
         }
 
+        private string WgIdNormalisieren(string wert)
+        {
+            long zahl;
+            if (long.TryParse(wert, out zahl))
+            {
+                return zahl.ToString();
+            }
+
+            return wert.Replace(" ", string.Empty);
+        }
+
         // Anlagenbuchhaltung falls verfügbar
         private void AnlagenbuchhaltungStamm(List<string> listeOriginalAnlagenInventarStamm, List<string> listeOriginalAnlagenSpiegel, Faktoren faktoren, Kontenrahmen kontenrahmenAlt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
@@ -2264,9 +2277,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            // The raw number from the inventory file, with leading zeros kept, is
-                            // compared to column 2 of each register line. The first match wins.
-                            if (wg_id == itemB.Split(';').ElementAt(2).Replace("\"", string.Empty))
+                            // The inventory number is compared to column 2 of each register line,
+                            // both without leading zeros. The first match wins.
+                            if (wirtschaftsgut.Inventarnummer == this.WgIdNormalisieren(itemB.Split(';').ElementAt(2).Replace("\"", string.Empty)))
                             {
                                 wirtschaftsgut.AKHKBeginnWj = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(8).Replace("\"", string.Empty), englishCulture), 2);
                                 inventarenwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(11).Replace("\"", string.Empty), englishCulture), 2);
@@ -2568,7 +2581,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (wgId == itemB.Split(';').ElementAt(2).Replace("\"", string.Empty))
+                            if (wirtschaftsgut.Inventarnummer == this.WgIdNormalisieren(itemB.Split(';').ElementAt(2).Replace("\"", string.Empty)))
                             {
                                 wirtschaftsgut.AKHKBeginnWj = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(8).Replace("\"", string.Empty), englishCulture), 2);
                                 inventarenwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(11).Replace("\"", string.Empty), englishCulture), 2);
@@ -2879,7 +2892,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (wgId == itemB.Split(';').ElementAt(2).Replace("\"", string.Empty))
+                            if (wirtschaftsgut.Inventarnummer == this.WgIdNormalisieren(itemB.Split(';').ElementAt(2).Replace("\"", string.Empty)))
                             {
                                 wirtschaftsgut.AKHKBeginnWj = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(8).Replace("\"", string.Empty), englishCulture), 2);
                                 inventarenwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(11).Replace("\"", string.Empty), englishCulture), 2);
@@ -3192,7 +3205,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (wgId == itemB.Split(';').ElementAt(2).Replace("\"", string.Empty))
+                            if (wirtschaftsgut.Inventarnummer == this.WgIdNormalisieren(itemB.Split(';').ElementAt(2).Replace("\"", string.Empty)))
                             {
                                 wirtschaftsgut.AKHKBeginnWj = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(8).Replace("\"", string.Empty), englishCulture), 2);
                                 inventarenwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(11).Replace("\"", string.Empty), englishCulture), 2);
@@ -3270,10 +3283,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     inventarenwicklung.Afa_EndeWj = wirtschaftsgut.NAfaWjEnd;
                     inventarenwicklung.Afa_Art = wirtschaftsgut.Afa_Art;
                     inventarenwicklung.UstObjekt = "1";
-                    // Inventory master and development records are added again here, in addition
-                    // to those added by AnlagenbuchhaltungStamm.
-                    thirdPartyProvidersImport.ListeInventarstamm.Add(wirtschaftsgut);
-                    thirdPartyProvidersImport.ListeInventarEntwicklung.Add(inventarenwicklung);
+                    // Inventory master and development records are only added here when
+                    // AnlagenbuchhaltungStamm has not added them.
+                    if (!thirdPartyProvidersImport.ListeInventarstamm.Any(w => w.Inventarnummer == wirtschaftsgut.Inventarnummer))
+                    {
+                        thirdPartyProvidersImport.ListeInventarstamm.Add(wirtschaftsgut);
+                    }
+
+                    if (!thirdPartyProvidersImport.ListeInventarEntwicklung.Any(e => e.Inventarnummer == inventarenwicklung.Inventarnummer))
+                    {
+                        thirdPartyProvidersImport.ListeInventarEntwicklung.Add(inventarenwicklung);
+                    }
 
                     // Werte für Inventarbewegung-Felder, die mit fixen Werten eingebaut werden
                     inventarBewegung.NAfa = wirtschaftsgut.NAfaWjEnd;
@@ -3493,7 +3513,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (wgId == itemB.Split(';').ElementAt(2).Replace("\"", string.Empty))
+                            if (wirtschaftsgut.Inventarnummer == this.WgIdNormalisieren(itemB.Split(';').ElementAt(2).Replace("\"", string.Empty)))
                             {
                                 wirtschaftsgut.AKHKBeginnWj = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(8).Replace("\"", string.Empty), englishCulture), 2);
                                 inventarenwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(itemB.Split(';').ElementAt(11).Replace("\"", string.Empty), englishCulture), 2);

@@ -2268,11 +2268,21 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 .OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
         }
 
+        private string WgIdNormalisieren(string wert)
+        {
+            if (Int64.TryParse(wert, out Int64 zahl))
+            {
+                return zahl.ToString();
+            }
+
+            return wert.Replace(" ", string.Empty);
+        }
+
         /// <summary>
         /// Builds the asset master record, the development row and the opening movement for each
         /// Stamm row whose inventory number is also in the Spiegel. Field positions in the Stamm
         /// row come from DictAnlStamm. Spiegel values are taken at fixed column indexes from the
-        /// first Spiegel line that has the same raw inventory number.
+        /// first Spiegel line that has the same normalised inventory number.
         /// </summary>
         private void AnlagenbuchhaltungStamm(List<string> listeOriginalAnlagenInventarStamm, List<string> listeOriginalAnlagenSpiegel, Faktoren faktoren
                                             , Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
@@ -2418,9 +2428,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     Anlagenstamm.Buchungskreis = 0;
 
-                    // The normalised number becomes Inventarnummer and WgId. KontenInventarnummer
-                    // keeps the text with only the quotes removed, because the Spiegel lookup
-                    // below compares raw column text.
+                    // The normalised number becomes Inventarnummer, WgId and KontenInventarnummer,
+                    // which the Spiegel lookup below compares with the normalised column 2.
                     if (DictAnlStamm.TryGetValue("Inventarnummer", out position))
                     {
                         if (Int64.TryParse(Values[position].Replace("\"", ""), out Int64 result))
@@ -2432,7 +2441,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Anlagenstamm.Inventarnummer = Values[position].Replace("\"", "").Replace(" ", string.Empty);
                         }
                         Anlagenstamm.WgId = Anlagenstamm.Inventarnummer;
-                        KontenInventarnummer = Values[position].Replace("\"", "");
+                        KontenInventarnummer = Anlagenstamm.Inventarnummer;
                     }
 
                     // Assets missing from the Spiegel are skipped. Stamm 00042 is kept when the
@@ -2538,14 +2547,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     #region nur aus dem InvEntwickl die Summen nehmen um zu überprüfen
                     double NAfaErgebnis = 0;
                     // Scans every Spiegel line, header included, splitting on every semicolon
-                    // without quote handling. The first line whose column 2 equals the raw
+                    // without quote handling. The first line whose normalised column 2 equals the
                     // inventory number supplies the values and ends the scan. A line that fails
                     // shows its column 0 with the error, and the scan goes on.
                     foreach (var line2 in listeOriginalAnlagenSpiegel)
                     {
                         try
                         {
-                            if (KontenInventarnummer == line2.Split(';').ElementAt(2).Replace("\"", ""))
+                            if (KontenInventarnummer == WgIdNormalisieren(line2.Split(';').ElementAt(2).Replace("\"", "")))
                             {
                                 Anlagenstamm.AKHKBeginnWj = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(8).Replace("\"", ""), culture), 2);
                                 // Column 8 goes to AKHKBeginnWj, 11 to Akhk_Zugang, 12 to
@@ -2786,7 +2795,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Anlagenstamm.Inventarnummer = Values[position].Replace("\"", "").Replace(" ", string.Empty);
                         }
                         Anlagenstamm.WgId = Anlagenstamm.Inventarnummer;
-                        KontenInventarnummer = Values[position].Replace("\"", "");
+                        KontenInventarnummer = Anlagenstamm.Inventarnummer;
                     }
 
                     // Uses the DictAnlExist that AnlagenbuchhaltungStamm built.
@@ -2887,7 +2896,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (KontenInventarnummer == line2.Split(';').ElementAt(2).Replace("\"", ""))
+                            if (KontenInventarnummer == WgIdNormalisieren(line2.Split(';').ElementAt(2).Replace("\"", "")))
                             {
                                 Anlagenstamm.AKHKBeginnWj = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(8).Replace("\"", ""), culture), 2);
                                 inventarentwicklung_Zugang.Akhk_Zugang = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(11).Replace("\"", ""), culture), 2);
@@ -3108,7 +3117,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Anlagenstamm.Inventarnummer = Values[position].Replace("\"", "").Replace(" ", string.Empty);
                         }
                         Anlagenstamm.WgId = Anlagenstamm.Inventarnummer;
-                        KontenInventarnummer = Values[position].Replace("\"", "");
+                        KontenInventarnummer = Anlagenstamm.Inventarnummer;
                     }
 
                     // Only inventory numbers found in the Spiegel can produce a disposal.
@@ -3229,7 +3238,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (KontenInventarnummer == line2.Split(';').ElementAt(2).Replace("\"", ""))
+                            if (KontenInventarnummer == WgIdNormalisieren(line2.Split(';').ElementAt(2).Replace("\"", "")))
                             {
                                 Anlagenstamm.AKHKBeginnWj = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(8).Replace("\"", ""), culture), 2);
                                 inventarentwicklung_Zugang.Akhk_Zugang = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(11).Replace("\"", ""), culture), 2);
@@ -3361,8 +3370,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
         /// <summary>
-        /// For each asset found in the Spiegel, adds a further master row and development row to
-        /// the same lists that AnlagenbuchhaltungStamm fills, and adds a year-end depreciation
+        /// For each asset found in the Spiegel, adds the master row and development row that
+        /// AnlagenbuchhaltungStamm has not added, and adds a year-end depreciation
         /// movement. Parsing, filtering and the Spiegel values follow AnlagenbuchhaltungStamm.
         /// </summary>
         private void Anlagenbuchhaltung_Bewegung(List<string> listeOriginalAnlagenInventarStamm, List<string> listeOriginalAnlagenSpiegel, Faktoren faktoren
@@ -3450,7 +3459,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Anlagenstamm.Inventarnummer = Values[position].Replace("\"", "").Replace(" ", string.Empty);
                         }
                         Anlagenstamm.WgId = Anlagenstamm.Inventarnummer;
-                        KontenInventarnummer = Values[position].Replace("\"", "");
+                        KontenInventarnummer = Anlagenstamm.Inventarnummer;
                     }
 
                     // Only assets found in the Spiegel get a depreciation movement.
@@ -3547,7 +3556,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (KontenInventarnummer == line2.Split(';').ElementAt(2).Replace("\"", ""))
+                            if (KontenInventarnummer == WgIdNormalisieren(line2.Split(';').ElementAt(2).Replace("\"", "")))
                             {
                                 Anlagenstamm.AKHKBeginnWj = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(8).Replace("\"", ""), culture), 2);
                                 inventarentwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(11).Replace("\"", ""), culture), 2);
@@ -3627,10 +3636,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     inventarentwicklung.Afa_Art = Anlagenstamm.Afa_Art;
                     inventarentwicklung.UstObjekt = "1"; //(0=nicht 1=normal 3=unter 250€)??
 
-                    // These rows are added in addition to the ones AnlagenbuchhaltungStamm added
+                    // These rows are only added when AnlagenbuchhaltungStamm has not added them
                     // for the same asset.
-                    thirdPartyProvidersImport.ListeInventarstamm.Add(Anlagenstamm);
-                    thirdPartyProvidersImport.ListeInventarEntwicklung.Add(inventarentwicklung);
+                    if (!thirdPartyProvidersImport.ListeInventarstamm.Any(w => w.Inventarnummer == Anlagenstamm.Inventarnummer))
+                    {
+                        thirdPartyProvidersImport.ListeInventarstamm.Add(Anlagenstamm);
+                    }
+                    if (!thirdPartyProvidersImport.ListeInventarEntwicklung.Any(e => e.Inventarnummer == inventarentwicklung.Inventarnummer))
+                    {
+                        thirdPartyProvidersImport.ListeInventarEntwicklung.Add(inventarentwicklung);
+                    }
 
                     // NAfa is set to the year-end total here and replaced further down by this
                     // year's depreciation from column 15, which is the value stored. Bmgl is the
@@ -3770,7 +3785,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Anlagenstamm.Inventarnummer = Values[position].Replace("\"", "").Replace(" ", string.Empty);
                         }
                         Anlagenstamm.WgId = Anlagenstamm.Inventarnummer;
-                        KontenInventarnummer = Values[position].Replace("\"", "");
+                        KontenInventarnummer = Anlagenstamm.Inventarnummer;
                     }
 
                     // Assets missing from the Spiegel get no summary.
@@ -3867,7 +3882,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (KontenInventarnummer == line2.Split(';').ElementAt(2).Replace("\"", ""))
+                            if (KontenInventarnummer == WgIdNormalisieren(line2.Split(';').ElementAt(2).Replace("\"", "")))
                             {
                                 Anlagenstamm.AKHKBeginnWj = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(8).Replace("\"", ""), culture), 2);
                                 inventarentwicklung.Akhk_Zugang = Math.Round(Convert.ToDouble(line2.Split(';').ElementAt(11).Replace("\"", ""), culture), 2);
