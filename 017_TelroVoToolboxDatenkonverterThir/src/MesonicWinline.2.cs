@@ -1943,6 +1943,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // 50 - 30 = 120.
                     saldo.EndSaldo = Math.Round((saldo.EbSaldo + saldo.JvkzSoll) - saldo.JvkZHaben, 2);
 
+                    thirdPartyProvidersImport.ListeSaldenSachkonten.Add(saldo);
+
                     // Preparing für FiBu + Zeitkonto
                     // jedes Datensatz wird für den Bereich KONTO als Sachkonto angesehen. Bedingung ist das max. und min Betrag
                     // für Sach- Personenkonten feststeht.

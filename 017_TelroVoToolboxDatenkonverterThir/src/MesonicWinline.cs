@@ -2187,6 +2187,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     saldo.EndSaldo = Math.Round((saldo.EbSaldo + saldo.JvkzSoll - saldo.JvkZHaben), 2);
 
+                    thirdPartyProvidersImport.ListeSaldenSachkonten.Add(saldo);
+
                     // Only in posting mode 0. In mode 1, Buchungen_Saldenliste has already created
                     // the opening postings.
                     if (saldo.EbSaldo != 0 && faktoren.Aufbereitung_Buchungssatz == 0)
