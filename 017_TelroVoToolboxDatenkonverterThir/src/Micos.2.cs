@@ -381,7 +381,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 skrInfoBank = SK[i].Split(';').ElementAt(SkrInfoSpalte).Replace("\"", "");
                                 // Parsing through Int64 removes leading zeros, for example
                                 // "0001200" becomes "1200". A non-numeric value throws and ends
-                                // the whole key-account detection without any message.
+                                // the whole key-account detection with a notice.
                                 skrInfoBank = Convert.ToString(Convert.ToInt64(skrInfoBank));
                                 break;
                             }
@@ -473,7 +473,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     geffi.Clear();
                     SK.Clear();
                 }
-                catch (Exception) { }
+                catch (Exception e)
+                {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                }
             }
             List<string> geff = new List<string>();
             // A saved dtb_mandant2.csv found anywhere below the period path is passed to
@@ -1014,8 +1017,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Liste füllen            
             List<string[]> ListeArray = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
+            int DataLine = 0;
             foreach (string[] Array in ListeArray)
             {
+                DataLine++;
                 Buchung buchung = new Buchung();
 
                 try
@@ -1074,7 +1079,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Dict_BuchungKopf.Add(buchung.SortNumber, buchung);
                     }
                 }
-                catch (Exception) { }
+                catch (Exception e)
+                {
+                    if (buchung.ErrorResult(e, Convert.ToInt64(DataLine)).ToString().Equals("OK"))
+                    {
+                        continue;
+                    }
+                    else
+                    {
+                        return;
+                    }
+                }
             }
             ListeArray.Clear();
         }
@@ -1244,10 +1259,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                     }
 
-                    // The column index is looked up in the header-file field map
-                    // (Dict_Buchungen_Sachkonten), not in Dict_Buchungen, so it is only right
-                    // while BuchId sits at the same position in both tables.
-                    if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("BuchId", out index))
+                    // The column index is looked up in the postings field map
+                    // (Dict_Buchungen), so BuchId may sit at any position in this table.
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BuchId", out index))
                     {
                         buchung.SortNumber = Array[index].Replace("\"", "");
                     }
@@ -1312,7 +1326,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // Opening-balance rows get posting key 7 and the balance-carried-forward
                     // account of their range: ledger accounts up to Neu_Skr_Bis_Sachkonten,
-                    // customers from Neu_Skr_Von_Debitoren up to but excluding
+                    // customers from Neu_Skr_Von_Debitoren up to and including
                     // Neu_Skr_Bis_Debitoren, and everything else counts as a supplier. All other
                     // rows get key 4 against the clearing account.
                     if (buchung.KennungEB.Equals("ja"))
@@ -1324,7 +1338,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             buchung.BetragSaldovortrag = buchung.BETRAG;
                             buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                         }
-                        else if (Convert.ToInt64(buchung.KONTO) >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(buchung.KONTO) < faktoren.Neu_Skr_Bis_Debitoren)
+                        else if (Convert.ToInt64(buchung.KONTO) >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(buchung.KONTO) <= faktoren.Neu_Skr_Bis_Debitoren)
                         {
                             //Debitoren 7
                             buchung.BUCHUNGSSL = "7";
