@@ -705,7 +705,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // its prefix, here bank, and then stops. The Int64 round trip drops
                             // leading zeros, so 00001200 becomes 1200. A non-numeric number, or a
                             // row with fewer than six fields, throws and ends the whole block in
-                            // the catch at its end.
+                            // the catch at its end, which shows a notice.
                             if (liste_sachkonten[sachkonto].Split(';').ElementAt(split_eins).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
                                 SKRB = liste_sachkonten[sachkonto].Split(';').ElementAt(split_zwei).Replace("\"", string.Empty);
@@ -821,8 +821,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     liste_sachkonten.Clear();
 
                 }
-                catch (Exception)
+                catch (Exception e)
                 {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
 
                 #endregion
@@ -1347,6 +1348,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             foreach (string[] data in datensatz)
             {
+                reihe++;
                 Personenkonto Konto = new TelroVo.Toolbox.Common.Parameter.Personenkonto();
 
                 try
@@ -1561,7 +1563,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         private Dictionary<string, Buchung> Dict_BuchungKopf = new Dictionary<string, Buchung>();
         /// <summary>
         /// Reads the booking header table into Dict_BuchungKopf, taking column positions from
-        /// Dict_Buchungen_Sachkonten. Rows that throw are skipped without any message.
+        /// Dict_Buchungen_Sachkonten. A row that throws is reported with its row number.
         /// </summary>
         private void Buchungen_Kopfzeilen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
@@ -1569,8 +1571,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             List<string[]> datensatz = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
+            int reihe = 0;
+
             foreach (string[] data in datensatz)
             {
+                reihe++;
                 Buchung Buchung = new TelroVo.Toolbox.Common.Parameter.Buchung();
 
                 try
@@ -1635,8 +1640,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     }
                 }
-                catch (Exception)
+                catch (Exception fehler)
                 {
+                    if (Buchung.ErrorResult(fehler, reihe).ToString() == "OK")
+                    {
+                        continue;
+                    }
+                    else
+                    {
+                        return;
+                    }
                 }
             }
 
@@ -1834,7 +1847,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                     }
                    
-                    if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("BuchId", out position))
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BuchId", out position))
                     {
                         Buchung.SortNumber = data[position].Replace("\"", "");
                     }
@@ -1915,9 +1928,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         #region Eröffanungsbilanzbuchung für SaldenVortrag
                         // Opening balances get code 7 and keep their amount as BetragSaldovortrag.
                         // Accounts up to Neu_Skr_Bis_Sachkonten use the ledger carry-forward
-                        // contra account. Accounts from Neu_Skr_Von_Debitoren up to, but
-                        // excluding, Neu_Skr_Bis_Debitoren use the debtor one, and all others the
-                        // creditor one. With bounds of 9999 and 10000 to 70000, account 1200 takes
+                        // contra account. Accounts from Neu_Skr_Von_Debitoren up to and
+                        // including Neu_Skr_Bis_Debitoren use the debtor one, and all others the
+                        // creditor one. With bounds of 9999 and 10000 to 69999, account 1200 takes
                         // the ledger, 10000 the debtor and 70000 the creditor account.
                         if (Convert.ToInt64(Buchung.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
                         {
@@ -1927,7 +1940,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                         }
-                        else if ((Convert.ToInt64(Buchung.KONTO) >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(Buchung.KONTO) < faktoren.Neu_Skr_Bis_Debitoren))
+                        else if ((Convert.ToInt64(Buchung.KONTO) >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(Buchung.KONTO) <= faktoren.Neu_Skr_Bis_Debitoren))
                         {
                             Buchung.BUCHUNGSSL = "7";
 
