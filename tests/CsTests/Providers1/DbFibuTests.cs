@@ -20,4 +20,12 @@ public class DbFibuTests : ProviderLauf
         EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
         EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
     }
+
+    [Fact]
+    public void DbFibu_WirtschaftsjahrBisJuni_EndetAm30()
+    {
+        Lauf("DB-Fibu", "DbFibuWjJuni");
+
+        Assert.Equal("30.06.2024", mandant.WjEnde);
+    }
 }
