@@ -21,4 +21,13 @@ public class DiamantTests : ProviderLauf
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }
+
+    [Fact]
+    public void Diamant_BuchungenAusSalden_OhneBuchungAufSaldovortragskonto()
+    {
+        faktoren.Aufbereitung_Buchungssatz = 1;
+        Lauf("Diamant", "DiamantSaldovortrag");
+
+        Assert.DoesNotContain(Buchungen(), b => b[4] == "9000");
+    }
 }
