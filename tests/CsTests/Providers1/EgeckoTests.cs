@@ -20,4 +20,14 @@ public class EgeckoTests : ProviderLauf
         EnthaeltBuchung(b, "770001", "ER7", "-50", "1590");
         EnthaeltBuchung(b, "1200", "", "1000", "9000");
     }
+
+    [Fact]
+    public void Egecko_SollHabenAusDerSpalteDesIndex()
+    {
+        Lauf("eGECKO", "EgeckoSpalten");
+
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "8400", "RE1", "-119", "1590");
+        EnthaeltBuchung(b, "770001", "ER7", "-50", "1590");
+    }
 }
