@@ -20,4 +20,16 @@ public class EurodataTests : ProviderLauf
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }
+
+    /// <summary>Fiscal year July to June; RE2 is one invoice to a customer split over two revenue accounts.</summary>
+    [Fact]
+    public void Eurodata_SplitrechnungGegenDebitor()
+    {
+        Lauf("Eurodata", "EurodataWjJuli");
+
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE2", "200", "");
+        EnthaeltBuchung(b, "8300", "RE2", "-100", "10001");
+    }
+
 }
