@@ -1,3 +1,4 @@
+using System.Linq;
 using Xunit;
 
 /// <summary>Eurodata: stammdaten.csv (client, advisor and client number) and index.xml (fiscal year in the name of the first table) beside susa_0 (accounts and balances) and journal2_0 (postings) in the export's subfolder.</summary>
@@ -32,4 +33,11 @@ public class EurodataTests : ProviderLauf
         EnthaeltBuchung(b, "8300", "RE2", "-100", "10001");
     }
 
+    [Fact]
+    public void Eurodata_WjMonatAbWirtschaftsjahresbeginn()
+    {
+        var tpi = Lauf("Eurodata", "EurodataWjJuli");
+
+        Assert.Equal(9, tpi.ListeBuchung.First(x => x.BELEGNR == "RE1").WjMonat);
+    }
 }
