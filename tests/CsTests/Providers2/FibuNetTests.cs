@@ -1,3 +1,4 @@
+using System.Linq;
 using Xunit;
 
 /// <summary>Fibu.Net: mandant.txt, fibukonto.txt (accounts and persons), debitor/kreditor.txt, fibujournal.txt, *vz.txt balance lists.</summary>
@@ -31,5 +32,15 @@ public class FibuNetTests : Providers2Lauf
 
         EnthaeltBuchung(Buchungen(), "1000", "K1", "119", "8400");
         EnthaeltSaldo("1000", "119");
+    }
+
+    /// <summary>fibujournal.txt with every field in quotes: the customer still gets its collective account from column 31.</summary>
+    [Fact]
+    public void FibuNet_SammelkontoAusJournalInAnfuehrungszeichen()
+    {
+        Lauf("Fibu.Net", Daten("FibuNetJournalInAnfuehrungszeichen"));
+
+        string[] kunde = Ausgabe("Addisonimport.csv").Single(z => z.StartsWith("K;" + faktoren.Mandant_Nummer_Neu + ";01.01.2024;10001;")).Split(';');
+        Assert.Equal("1400", kunde[16]);
     }
 }
