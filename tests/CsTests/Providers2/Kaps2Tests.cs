@@ -1,3 +1,4 @@
+using System.Linq;
 using Xunit;
 
 /// <summary>AS400-Kaps2 (registered only as Vorabstand, chosen by name): fdgobd (client), fdksakp (accounts), fdksa (ledger account sheets, en-US amounts, yyyyMMdd dates), fdksas (balances, opening balances as postings with key 7).</summary>
@@ -21,5 +22,13 @@ public class Kaps2Tests : Providers2Lauf
         EnthaeltBuchung(b, "1200", "SV", "1000", Vortrag);
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    [Fact]
+    public void Kaps2_Salden_NachSpaltennamen()
+    {
+        var tpi = Lauf("AS400-Kaps2", Daten("Kaps2Spalten"));
+
+        Assert.Equal(1119, tpi.ListeSaldenSachkonten.Single(s => s.KONTO == "1200").EndSaldo);
     }
 }
