@@ -31,4 +31,12 @@ public class Kaps2Tests : Providers2Lauf
 
         Assert.Equal(1119, tpi.ListeSaldenSachkonten.Single(s => s.KONTO == "1200").EndSaldo);
     }
+
+    [Fact]
+    public void Kaps2_Kontobezeichnung_NachSpaltennamen()
+    {
+        var tpi = Lauf("AS400-Kaps2", Daten("Kaps2Spalten"));
+
+        Assert.Equal("Bank", tpi.ListeStammSachkonten.Single(k => k.KONTO == "1200").BEZEICHNUNG);
+    }
 }
