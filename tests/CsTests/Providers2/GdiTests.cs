@@ -22,4 +22,12 @@ public class GdiTests : Providers2Lauf
         EnthaeltBuchung(b, "4930", "ER7", "50", Verrechnung);
         Assert.Equal(5, b.Length);
     }
+
+    [Fact]
+    public void Gdi_Eroeffnungsbuchung_AufSichSelbst_Entfaellt()
+    {
+        var tpi = Lauf("Gdi", Daten("GdiEroeffnung"));
+
+        Assert.DoesNotContain(tpi.ListeBuchung, x => x.BELEGNR == "EB2");
+    }
 }
