@@ -1,3 +1,4 @@
+using System.Linq;
 using Xunit;
 
 /// <summary>GSD: sachkonten-, debitoren-, kreditorenstamm and a booking file named 2*.csv with fixed columns; both lines of a voucher share its number and make one posting.</summary>
@@ -18,5 +19,13 @@ public class GsdTests : Providers2Lauf
         EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
         EnthaeltBuchung(b, "1200", "EB1", "1000", Vortrag);
         Assert.Equal(3, b.Length);
+    }
+
+    [Fact]
+    public void Gsd_Unterkonto_MitEndnull()
+    {
+        var tpi = Lauf("GSD", Daten("GsdUnterkonto"));
+
+        Assert.Equal("10", tpi.ListeStammUnterkonten.Single().UKTO_KONTONR);
     }
 }
