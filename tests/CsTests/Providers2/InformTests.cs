@@ -1,3 +1,4 @@
+using System.Linq;
 using Xunit;
 
 /// <summary>IN-Form (TAB, header rows): firma, kontenplan (accounts that carry balances), kontoblattbuchungen (against the clearing account), monatsverkehrszahlen (balances and opening-balance postings); the fiscal year comes from the Validity of index.xml.</summary>
@@ -23,5 +24,13 @@ public class InformTests : Providers2Lauf
         Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[12] == Vortrag && z[15] == "7");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    [Fact]
+    public void Inform_Konten_LeereSaldenliste()
+    {
+        var tpi = Lauf("IN-Form", Daten("InformLeereSaldenliste"));
+
+        Assert.Equal("Bank", tpi.ListeStammSachkonten.Single(k => k.KONTO == "1200").BEZEICHNUNG);
     }
 }
