@@ -589,6 +589,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 else
                 {
                     Sachkonto Liste = new Sachkonto();
+                    k = k + 1;
                     Unterkonto LI1 = new Unterkonto();
                     int konto;
 
@@ -716,6 +717,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 else
                 {
                     Personenkonto Liste = new Personenkonto();
+                    k = k + 1;
                     try
                     {
                         Liste.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
@@ -856,6 +858,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 else
                 {
                     Personenkonto Liste = new Personenkonto();
+                    k = k + 1;
                     try
                     {
                         Liste.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
@@ -1111,11 +1114,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             Liste.BUCHUNGSTEXT = itemOut[konto].Replace("\"", "");
                         }
-                        if (spalten.TryGetValue("SOLL", out konto))
+                        if (spalten.TryGetValue("SOLL", out konto) && !string.IsNullOrEmpty(itemOut[konto].Replace("\"", "")))
                         {
                             Liste.BetragSoll = Convert.ToDouble(itemOut[konto].Replace("\"", ""));
                         }
-                        if (spalten.TryGetValue("HABEN", out konto))
+                        if (spalten.TryGetValue("HABEN", out konto) && !string.IsNullOrEmpty(itemOut[konto].Replace("\"", "")))
                         {
                             Liste.BetragHaben = Convert.ToDouble(itemOut[konto].Replace("\"", ""));
                         }
@@ -1264,11 +1267,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // input-tax account are filled, only the output-tax posting is written.
                         if (!string.IsNullOrEmpty(Ust_Konto))
                         {
-                            Buchung_Ust(Ust_Betrag, Ust_Konto, Liste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                            if (!string.IsNullOrEmpty(Ust_Betrag)) { Buchung_Ust(Ust_Betrag, Ust_Konto, Liste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
                         }
                         else if (!string.IsNullOrEmpty(Vst_Konto))
                         {
-                            Buchung_Vst(Vst_Betrag, Vst_Konto, Liste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                            if (!string.IsNullOrEmpty(Vst_Betrag)) { Buchung_Vst(Vst_Betrag, Vst_Konto, Liste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
                         }
                     }
                     catch (Exception e)
