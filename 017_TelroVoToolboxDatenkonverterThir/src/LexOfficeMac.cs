@@ -613,6 +613,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 else
                 {
                     Sachkonto stamm_SK = new Sachkonto();
+                    zeile++;
                     Unterkonto stamm_UK = new Unterkonto();
 
                     try
@@ -720,6 +721,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 else
                 {
                     Personenkonto stamm_Dk = new Personenkonto();
+                    zeile++;
 
                     try
                     {
@@ -842,6 +844,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 else
                 {
                     Personenkonto stamm_Kk = new Personenkonto();
+                    zeile++;
 
                     try
                     {
@@ -1052,13 +1055,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             buchung.BUCHUNGSTEXT = inhalt[val].Replace("\"", "");
                         }
-                        // SOLL and HABEN are parsed with the current culture; a value that does
-                        // not parse throws into the row catch.
-                        if (header.TryGetValue("SOLL", out val))
+                        // SOLL and HABEN are parsed with the current culture; an empty value
+                        // leaves that side at 0, and a value that does not parse throws into the
+                        // row catch.
+                        if (header.TryGetValue("SOLL", out val) && !string.IsNullOrEmpty(inhalt[val].Replace("\"", "")))
                         {
                             buchung.BetragSoll = Convert.ToDouble(inhalt[val].Replace("\"", ""));
                         }
-                        if (header.TryGetValue("HABEN", out val))
+                        if (header.TryGetValue("HABEN", out val) && !string.IsNullOrEmpty(inhalt[val].Replace("\"", "")))
                         {
                             buchung.BetragHaben = Convert.ToDouble(inhalt[val].Replace("\"", ""));
                         }
@@ -1184,8 +1188,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                         // At most one tax posting per row: an output tax account wins, and the
                         // input tax account is used only when no output tax account is present.
-                        if      (!string.IsNullOrEmpty(Ust_Konto)) Buchung_Ust(Ust_Betrag, Ust_Konto, buchung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-                        else if (!string.IsNullOrEmpty(Vst_Konto)) Buchung_Vst(Vst_Betrag, Vst_Konto, buchung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                        if      (!string.IsNullOrEmpty(Ust_Konto)) { if (!string.IsNullOrEmpty(Ust_Betrag)) Buchung_Ust(Ust_Betrag, Ust_Konto, buchung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+                        else if (!string.IsNullOrEmpty(Vst_Konto)) { if (!string.IsNullOrEmpty(Vst_Betrag)) Buchung_Vst(Vst_Betrag, Vst_Konto, buchung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
                     }
                     catch (Exception ex)
                     {
