@@ -23,4 +23,12 @@ public class LexOfficeMacTests : Providers2Lauf
         Assert.DoesNotContain(b, z => z[6] == "X1");
         Assert.Contains(b, z => z[4] == "1200" && z[6] == "EB1" && z[9] == "1000" && z[15] == "7");
     }
+
+    [Fact]
+    public void LexOfficeMac_LeereHabenSpalte()
+    {
+        Lauf("Lexware Office Mac", Daten("LexOfficeMacLeereSpalte"));
+
+        EnthaeltBuchung(Buchungen(), "10001", "RE2", "238", "8400");
+    }
 }
