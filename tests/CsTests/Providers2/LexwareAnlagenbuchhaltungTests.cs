@@ -22,4 +22,13 @@ public class LexwareAnlagenbuchhaltungTests : Providers2Lauf
         string[] entwicklung = File.ReadAllLines(Directory.GetFiles(Export, "Inventarentwicklung.csv", SearchOption.AllDirectories).Single(), Encoding.GetEncoding(1252));
         Assert.Contains(entwicklung, z => z.Contains("Laptop") && z.Contains("750"));
     }
+
+    [Fact]
+    public void LexwareAnlagenbuchhaltung_NegativeUmbuchungAlsBuchwertMinus()
+    {
+        faktoren.Chk_Anlagenbuchhaltung = true;
+        var tpi = Lauf("Lexware Anlagenbuchhaltung Pro", Daten("LexwareAnlagenbuchhaltungUmbuchung"));
+
+        Assert.Equal(500d, tpi.ListeInventarEntwicklung.Single(e => e.Inventarnummer == "4201").Buchwert_UmbuchungMinus);
+    }
 }
