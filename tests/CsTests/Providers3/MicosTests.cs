@@ -20,4 +20,14 @@ public class MicosTests : Providers3Lauf
         EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
         Assert.Equal(5, b.Length);
     }
+
+    [Fact]
+    public void Micos_BuchIdNichtInErsterSpalte()
+    {
+        Lauf("Micos", Daten("MicosBuchIdHinten"));
+
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "1590");
+        Assert.Equal(5, b.Length);
+    }
 }
