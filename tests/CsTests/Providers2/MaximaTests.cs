@@ -24,4 +24,12 @@ public class MaximaTests : Providers2Lauf
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
     }
+
+    [Fact]
+    public void Maxima_MandantMitUmlaut()
+    {
+        Lauf("Maxima", Daten("MaximaUmlaut"));
+
+        Assert.Equal("Maxima Müller GmbH", mandant.Name1);
+    }
 }
