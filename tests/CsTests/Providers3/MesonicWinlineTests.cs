@@ -22,4 +22,12 @@ public class MesonicWinlineTests : Providers3Lauf
         EnthaeltBuchung(b, "1200", "SV", "1000", "9000");
         Assert.Equal(7, b.Length);
     }
+
+    [Fact]
+    public void MesonicWinline_SaldenlisteWirdAusgegeben()
+    {
+        Lauf("Mesonic Winline", Daten("MesonicWinline"));
+
+        Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "1200;\"Bank\";1000;1119", "8400;\"Erlöse 19%\";0;-119", "10001;\"Kunde Müller\";0;0", "70001;\"Lieferant Beispiel\";0;-50" }, Ausgabe("Saldenliste.csv"));
+    }
 }
