@@ -543,6 +543,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                                 else
                                 {
+                                    Zeitraum[0] = Zeitraum[0].Replace("-", string.Empty);
+                                    Zeitraum[1] = Zeitraum[1].Replace("-", string.Empty);
                                     mandantenstamm.WjBeginnTag = Zeitraum[0].Substring(6, 2);
                                     mandantenstamm.WjBeginnMonat = Zeitraum[0].Substring(4, 2);
                                     mandantenstamm.WjBeginnJahr = Zeitraum[0].Substring(0, 4);
@@ -2137,9 +2139,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (a[Convert.ToInt32(output)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().Length == 2)
                         {
-                            // Unlike the customer branch, only plain quotes are stripped here, and
-                            // no trailing blanks are trimmed.
-                            personenkonto.LandIsoCode = a[Convert.ToInt32(output)].Replace("\"", "");
+                            personenkonto.LandIsoCode = a[Convert.ToInt32(output)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         }
                     }
 
@@ -3091,14 +3091,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // Customer No
                         if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("Customer No", out output))
                         {
-                            // The customer number is taken without a prefix. KONTO is set only
-                            // when it is numeric.
+                            // The customer number gets the same prefix as in the customer master.
+                            // KONTO is set only when it is numeric.
                             buchung.AltKonto = dataLines[output].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
 
                             if (string.IsNullOrEmpty(buchung.AltKonto))
                             {
                                 current = sr.ReadLine();
                                 continue;
+                            }
+
+                            if (faktoren.Praefix_Personen_Voranstellen)
+                            {
+                                buchung.AltKonto = faktoren.Praefix_Debitor + buchung.AltKonto;
                             }
 
                             if (Double.TryParse(buchung.AltKonto, out double number))
@@ -3372,6 +3377,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 current = sr.ReadLine();
                                 continue;
+                            }
+
+                            if (faktoren.Praefix_Personen_Voranstellen)
+                            {
+                                buchung.AltKonto = faktoren.Praefix_Kreditor + buchung.AltKonto;
                             }
 
                             if (Double.TryParse(buchung.AltKonto, out double number))
