@@ -617,7 +617,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             // The fallback reads fixed positions as yyyyMMdd. For example,
                             // "20150131" gives day "31", month "01" and year "2015", and WjBeginn
-                            // becomes "31.01.2015".
+                            // becomes "31.01.2015". Dashes are removed first, so an ISO value
+                            // such as "2015-01-31T00:00:00" is read the same way.
+                            zeit[0] = zeit[0].Replace("-", string.Empty);
+                            zeit[1] = zeit[1].Replace("-", string.Empty);
                             mandantenstamm.WjBeginnTag = zeit[0].Substring(6, 2);
                             mandantenstamm.WjBeginnMonat = zeit[0].Substring(4, 2);
                             mandantenstamm.WjBeginnJahr = zeit[0].Substring(0, 4);
@@ -2001,7 +2004,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             .Replace("DE", "D").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         if (data[Convert.ToInt32(Dict_Kreditoren_Land)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().Length == 2)
                         {
-                            tblStamm.LandIsoCode = data[Convert.ToInt32(Dict_Kreditoren_Land)].Replace("\"", "");
+                            tblStamm.LandIsoCode = data[Convert.ToInt32(Dict_Kreditoren_Land)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         }
 
                     }
@@ -2887,7 +2890,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
         /// <summary>
         /// Reads custledgerentry.txt row by row and adds one Buchung per non-zero entry straight to
-        /// ListeBuchung. The customer number becomes the account as is, without prefix or mapping.
+        /// ListeBuchung. The customer number becomes the account without mapping, prefixed only
+        /// while faktoren.Praefix_Personen_Voranstellen is true.
         /// An empty contra account falls back to Neu_Skr_VerrechnungsKonto, and every entry gets
         /// BUCHUNGSSL "4".
         /// </summary>
@@ -3020,6 +3024,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 line = reader.ReadLine();
                                 continue;
+                            }
+                            if (faktoren.Praefix_Personen_Voranstellen)
+                            {
+                                bu.AltKonto = faktoren.Praefix_Debitor + bu.AltKonto;
                             }
                             double zaehl;
                             if (double.TryParse(bu.AltKonto, out zaehl))
@@ -3268,6 +3276,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 line = reader.ReadLine();
                                 continue;
+                            }
+                            if (faktoren.Praefix_Personen_Voranstellen)
+                            {
+                                bu.AltKonto = faktoren.Praefix_Kreditor + bu.AltKonto;
                             }
                             double zaehl;
                             if (double.TryParse(bu.AltKonto, out zaehl))
