@@ -527,9 +527,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     List<string> Dateien_SKR = new List<string>();
                     List<string> listDateisachkontenstueck = new List<string>();
 
-                    // fibuposten.txt is searched first; only when it is missing is the ledger
+                    // fibukonto.txt is searched first; only when it is missing is the ledger
                     // account file tried under its other name.
-                    Dateien_SKR = Directory.EnumerateFiles(PathZeitraum, FibuPosten.Replace(" ", string.Empty).ToLower(), SearchOption.AllDirectories).ToList();
+                    Dateien_SKR = Directory.EnumerateFiles(PathZeitraum, "fibukonto.txt", SearchOption.AllDirectories).ToList();
 
                     if (Dateien_SKR.Count == 0)
                     {
@@ -1204,14 +1204,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         b.AltGegenkonto = sa[Pos].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
 
                                         double value;
-                                        // Numeric person numbers are run through double and back
-                                        // so that leading zeros vanish. Example: "00123" becomes
-                                        // "123". Debtor and creditor masters normalise the same
-                                        // way so the keys of Dict_Verdichtung match.
-                                        if (double.TryParse(b.AltGegenkonto, out value))
-                                        {
-                                            b.AltGegenkonto = value.ToString();
-                                        }
 
                                         // The prefix is put in front before the mapping is stored,
                                         // the same order the debtor and creditor masters use for
@@ -1226,6 +1218,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             {
                                                 b.AltGegenkonto = faktoren.Praefix_Kreditor + b.AltGegenkonto;
                                             }
+                                        }
+
+                                        // Numeric person numbers are run through double and back
+                                        // so that leading zeros vanish. Example: "00123" becomes
+                                        // "123". Debtor and creditor masters normalise the same
+                                        // way so the keys of Dict_Verdichtung match.
+                                        if (double.TryParse(b.AltGegenkonto, out value))
+                                        {
+                                            b.AltGegenkonto = value.ToString();
                                         }
                                         b.GEGENKONTO = b.AltGegenkonto;
 
@@ -1842,9 +1843,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         p.LAND = elements[Convert.ToInt32(Pos)].Replace("\"", "").Replace("DE", "D").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         if (elements[Convert.ToInt32(Pos)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().Length == 2)
                         {
-                            // Unlike the debtor branch and the line above, this code keeps
-                            // trailing blanks and typographic quotes.
-                            p.LandIsoCode = elements[Convert.ToInt32(Pos)].Replace("\"", "");
+                            p.LandIsoCode = elements[Convert.ToInt32(Pos)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         }
                     }
 
@@ -2027,10 +2026,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //Konto
                     int Pos;
-                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out Pos))
+                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out Pos) || thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr.", out Pos))
                     {
-                        // The account number column is looked up as "Nr" only; field names in this
-                        // table keep their dots.
+                        // The account number column is looked up as "Nr" or "Nr."; field names in
+                        // this table keep their dots.
                         s.AltKonto = elements[Pos].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().ToString();
 
                         double outValue;
