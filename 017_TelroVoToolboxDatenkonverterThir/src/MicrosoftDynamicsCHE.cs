@@ -433,8 +433,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     List<string> Wj2 = new List<string>();
                     List<string> contents = new List<string>();
 
-                    Wj2 = Directory.EnumerateFiles(PathZeitraum, fibuposten.Replace(" ", "").ToLower(), SearchOption.AllDirectories).ToList();
-                    // Only when no fibuposten.txt exists anywhere below the period folder is the
+                    Wj2 = Directory.EnumerateFiles(PathZeitraum, "fibukonto.txt", SearchOption.AllDirectories).ToList();
+                    // Only when no fibukonto.txt exists anywhere below the period folder is the
                     // second file pattern tried. The first file found is the one scanned.
                     if (Wj2.Count == 0)
                     {
@@ -1328,18 +1328,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     {
                                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Herkunftsnr", out IndexStart))
                                         {
-                                            // Herkunftsnr is normalized before the prefix is
-                                            // added: '010005' becomes '10005', and with debtor
-                                            // prefix 1 it becomes '110005'. This string is the key
-                                            // later matched against the AltKonto of the debtor and
-                                            // creditor records.
+                                            // Herkunftsnr gets the prefix before it is
+                                            // normalized, as in the debtor and creditor readers:
+                                            // debtor prefix 1 with '010005' gives '1010005'. This
+                                            // string is the key later matched against the AltKonto
+                                            // of the debtor and creditor records.
                                             buchung.AltGegenkonto = source[IndexStart].Replace("\"", "").Replace("„", "").Replace("“", "").TrimEnd();
-
-                                            double AsDouble;
-                                            if (Double.TryParse(buchung.AltGegenkonto, out AsDouble))
-                                            {
-                                                buchung.AltGegenkonto = AsDouble.ToString();
-                                            }
 
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                             {
@@ -1351,6 +1345,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                 {
                                                     buchung.AltGegenkonto = faktoren.Praefix_Kreditor + buchung.AltGegenkonto;
                                                 }
+                                            }
+
+                                            double AsDouble;
+                                            if (Double.TryParse(buchung.AltGegenkonto, out AsDouble))
+                                            {
+                                                buchung.AltGegenkonto = AsDouble.ToString();
                                             }
 
                                             buchung.GEGENKONTO = buchung.AltGegenkonto;
@@ -2069,7 +2069,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             if (source[Convert.ToInt32(IndexPerson)].Replace("\"", "").Replace("„", "").Replace("“", "").TrimEnd().Length == 2)
                             {
-                                personenkonto.LandIsoCode = source[Convert.ToInt32(IndexPerson)].Replace("\"", "");
+                                personenkonto.LandIsoCode = source[Convert.ToInt32(IndexPerson)].Replace("\"", "").Replace("„", "").Replace("“", "").TrimEnd();
                             }
 
                         }
@@ -2334,9 +2334,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     #endregion
 
                     #region KONTO
-                    // The lookup key is 'Nr' without a dot. Ledger field names in Dict_Sachkonten
-                    // are stored as written in index.xml.
-                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out IndexSk))
+                    // The lookup key is 'Nr', or 'Nr.' when no 'Nr' exists. Ledger field names in
+                    // Dict_Sachkonten are stored as written in index.xml.
+                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out IndexSk) || thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr.", out IndexSk))
                     {
                         sachkonto.AltKonto = source[IndexSk].Replace("\"", "").Replace("„", "").Replace("“", "").TrimEnd().ToString();
 
