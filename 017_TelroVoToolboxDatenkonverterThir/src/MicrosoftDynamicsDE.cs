@@ -674,11 +674,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                     }
 
-                    // Everything from here to the person-length check runs in one try whose catch
-                    // is empty. Any exception, such as a non-numeric account number or a line with
-                    // too few fields, silently skips the rest of it, including Personen_Laengen
-                    // and the short-length prompt, and processing resumes at the dtb_mandant2.csv
-                    // search.
+                    // Everything from here to the person-length check runs in one try. Any
+                    // exception, such as a non-numeric account number or a line with too few
+                    // fields, shows its message and skips the rest of it, including
+                    // Personen_Laengen and the short-length prompt, and processing resumes at the
+                    // dtb_mandant2.csv search.
                     try
                     {
                         List<string> list4 = new List<string>();
@@ -1227,8 +1227,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         list7.Clear();
 
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        MessageBox.Show(ex.Message, "Hinweis Mandantenstamm Wirtschatfsjahr", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
 
                     List<string> list10 = new List<string>();
@@ -1880,24 +1881,25 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     buchung.BU_FREIESFELD1 = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }); ;
                                     if (string.IsNullOrEmpty(buchung.BU_FREIESFELD1))
                                     {
-                                        // The origin number is the person account. A numeric value
-                                        // is rewritten without leading zeros before the prefix
-                                        // goes in front, for example 12345 with a debtor prefix of
-                                        // 1 becomes 112345; this string is AltGegenkonto, the key
-                                        // later stored in Dict_Verdichtung.
+                                        // The origin number is the person account. The prefix goes
+                                        // in front before a numeric value is rewritten without
+                                        // leading zeros, as in the debtor and creditor readers, for
+                                        // example 012345 with a debtor prefix of 1 becomes 1012345;
+                                        // this string is AltGegenkonto, the key later stored in
+                                        // Dict_Verdichtung.
                                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Herkunftsnr", out iResult))
                                         {
                                             //HERKUNFTSNUMMER
                                             buchung.AltGegenkonto = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
-                                            double result;
-                                            if (double.TryParse(buchung.AltGegenkonto, out result))
-                                                buchung.AltGegenkonto = result.ToString();
-
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                                 if (buchung.Herkunftskz.ToLower().Equals("debitor"))
                                                     buchung.AltGegenkonto = faktoren.Praefix_Debitor + buchung.AltGegenkonto;
                                                 else
                                                     buchung.AltGegenkonto = faktoren.Praefix_Kreditor + buchung.AltGegenkonto;
+
+                                            double result;
+                                            if (double.TryParse(buchung.AltGegenkonto, out result))
+                                                buchung.AltGegenkonto = result.ToString();
 
                                             buchung.GEGENKONTO = buchung.AltGegenkonto;
                                             string ersetzen;
@@ -2454,7 +2456,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         stammsatzTemp.LAND = xx[Convert.ToInt32(o)].Replace("\"", "").Replace("DE", "D").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         if (xx[Convert.ToInt32(o)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).Length == 2)
-                            stammsatzTemp.LandIsoCode = xx[Convert.ToInt32(o)].Replace("\"", "");
+                            stammsatzTemp.LandIsoCode = xx[Convert.ToInt32(o)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                     }
 
                     //TELEFON1
