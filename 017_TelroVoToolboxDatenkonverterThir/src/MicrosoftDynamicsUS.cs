@@ -1236,8 +1236,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         {
                                             // gl_account.txt names keep their dots, so this map
                                             // may hold "Nr." as well as "Nr". The length step in
-                                            // MandantenstammAusWirtschaftsjahr tries both, while
-                                            // Sachkontenstamm looks up only "Nr".
+                                            // MandantenstammAusWirtschaftsjahr and Sachkontenstamm
+                                            // try both.
                                             datenfeld.Feld = item.SelectSingleNode("Name").InnerText;
                                             datenfeld.Description = item.SelectSingleNode("Name").InnerText;
                                         }
@@ -1467,15 +1467,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         {
                                             curBu.AltGegenkonto = fields[_value].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(null);
 
-                                            // A numeric person number goes through double before
-                                            // the prefix is put in front, using the current
+                                            // The prefix is put in front before a numeric person
+                                            // number goes through double, using the current
                                             // culture. With Praefix_Debitor 1, Herkunftsnr "4711"
                                             // becomes "14711".
-                                            if (double.TryParse(curBu.AltGegenkonto, out double ergebnis))
-                                            {
-                                                curBu.AltGegenkonto = ergebnis.ToString();
-                                            }
-
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                             {
                                                 if (curBu.Herkunftskz.ToLower().Equals("debitor"))
@@ -1486,6 +1481,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                 {
                                                     curBu.AltGegenkonto = faktoren.Praefix_Kreditor + curBu.AltGegenkonto;
                                                 }
+                                            }
+
+                                            if (double.TryParse(curBu.AltGegenkonto, out double ergebnis))
+                                            {
+                                                curBu.AltGegenkonto = ergebnis.ToString();
                                             }
 
                                             curBu.GEGENKONTO = curBu.AltGegenkonto;
@@ -2092,7 +2092,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Kreditor_Detail.LAND = fields[Convert.ToInt32(_value)].Replace("\"", "").Replace("DE", "D").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         if (fields[Convert.ToInt32(_value)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).Length == 2)
                         {
-                            Kreditor_Detail.LandIsoCode = fields[Convert.ToInt32(_value)].Replace("\"", "");
+                            Kreditor_Detail.LandIsoCode = fields[Convert.ToInt32(_value)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
                     }
 
@@ -2297,8 +2297,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     sachkonto_Detail.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                     sachkonto_Detail.MANDANT = faktoren.Mandant_Nummer_Neu;
 
-                    // Only a column named exactly "Nr" is used; without it every row is skipped.
-                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int _value))
+                    // The column "Nr" is used, or "Nr." when no "Nr" exists; without either every
+                    // row is skipped.
+                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int _value) || thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr.", out _value))
                     {
                         sachkonto_Detail.AltKonto = fields[_value].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(null).ToString();
 
