@@ -191,7 +191,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // The year comes from the file name, e.g. "Buchungen2023.txt" gives "2023". If
                     // the remainder is not a whole number, Jahr stays empty, and the fiscal-year
                     // dates further down are then not set.
-                    mandantenstamm.Jahr = fi_MandantWj.Name.Replace("Buchungen", string.Empty).Replace(".txt", string.Empty);
+                    mandantenstamm.Jahr = fi_MandantWj.Name.ToLower().Replace("buchungen", string.Empty).Replace(".txt", string.Empty);
 
                     long value;
                     if (!long.TryParse(mandantenstamm.Jahr, out value))
@@ -388,6 +388,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // The first row holds the column headers.
             foreach (string[] spalten in spalten_String.Skip(1))
             {
+                zeilenNr++;
                 Sachkonto sachkonto = new Sachkonto();
                 Unterkonto unterkonto = new Unterkonto();
                 Personenkonto personenkonto = new Personenkonto();
@@ -611,6 +612,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int zeilenNr = 0;
             foreach (string[] spalten in spalten_String.Skip(1))
             {
+                zeilenNr++;
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
 
@@ -747,6 +749,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int zeilenNr = 0;
             foreach (string[] spalten in spalten_String.Skip(1))
             {
+                zeilenNr++;
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
 
@@ -874,6 +877,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             foreach (string[] spalten in spalten_String.Skip(1))
             {
+                zeilenNr++;
 
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
