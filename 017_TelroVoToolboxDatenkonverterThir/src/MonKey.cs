@@ -488,6 +488,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             var rowcount = 0;
             foreach (var item in Midata.Skip(1))
             {
+                rowcount++;
                 // New objects are made for every row, so a row that is skipped or fails leaves
                 // nothing behind in the next one; only the object matching the row's type is
                 // stored.
@@ -741,6 +742,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             var rowcount = 0;
             foreach (var item in Midata.Skip(1))
             {
+                rowcount++;
                 Buchung Buchungsdaten = new Buchung();
                 // Passed to the account lookup below; this method makes no further use of it.
                 Unterkonto stammunterkonto = new Unterkonto();
@@ -873,6 +875,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             var rowcount = 0;
             foreach (var item in Midata.Skip(1))
             {
+                rowcount++;
                 Buchung Buchungsdaten = new Buchung();
                 Unterkonto stammunterkonto = new Unterkonto();
 
@@ -990,6 +993,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             var rowcount = 0;
             foreach (var item in Midata.Skip(1))
             {
+                rowcount++;
                 Buchung Buchungsdaten = new Buchung();
                 Unterkonto stammunterkonto = new Unterkonto();
 
