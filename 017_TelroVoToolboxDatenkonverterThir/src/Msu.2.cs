@@ -6,6 +6,7 @@ using System.Data;
 using TelroVo.Toolbox.Common.Parameter;
 using TelroVo.Toolbox.Common.Ausgabe;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.IO;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
@@ -228,10 +229,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                    where files.ToLower().Contains("journal")
                                    select files).ToList();
                     fibu = new FileInfo(ListJournal[0]);
-                    // The replacement is case-sensitive. "Journal2023.txt" gives "2023", but
-                    // "journal2023.txt" keeps its prefix, fails the number check and ends up with
-                    // an empty year.
-                    mandant.Jahr = fibu.Name.Replace("Journal", string.Empty).Replace(".txt", string.Empty);
+                    // The prefix is removed regardless of case, so "Journal2023.txt" and
+                    // "journal2023.txt" both give "2023".
+                    mandant.Jahr = Regex.Replace(fibu.Name, "journal", string.Empty, RegexOptions.IgnoreCase).Replace(".txt", string.Empty);
 
                     long myLong;
                     if (!long.TryParse(mandant.Jahr, out myLong))
@@ -315,8 +315,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 #region Sachkontenrahmen
                 // One try covers both the chart of accounts and the personal account lengths. Any
-                // exception here, including a short row or a non-numeric account, silently skips
-                // the rest, including the Result check further down.
+                // exception here, including a short row or a non-numeric account, shows its message
+                // and skips the rest, including the Result check further down.
                 try
                 {
                     var Kontenrahmen = new List<string>();
@@ -503,9 +503,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Kontenrahmen.Clear();
                     SplittKontote.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
-
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 #endregion
             }
