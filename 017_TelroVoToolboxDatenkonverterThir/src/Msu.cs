@@ -524,10 +524,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 #region Personenkonten Längen bestimmen
 
-                // Everything up to the person-account check shares one try block with an empty
-                // catch, so an exception in the chart scan, such as an account number that is not
-                // an integer, silently skips the debtor and creditor length steps too, and the
-                // method carries on with the saved-settings step.
+                // Everything up to the person-account check shares one try block, so an exception
+                // in the chart scan, such as an account number that is not an integer, skips the
+                // debtor and creditor length steps too; the message is shown and the method carries
+                // on with the saved-settings step.
                 try
                 {
                     #region Kontenrahmen
@@ -791,8 +791,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     #endregion
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    System.Windows.Forms.MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
                 }
 
 
