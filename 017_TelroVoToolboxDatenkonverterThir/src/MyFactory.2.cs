@@ -294,7 +294,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                             string[] wert2 = LZeitraum[0].Split(';');
                             // Erkennung Datumsformat
-                            string[] formatStrings2 = {"dd/MM/yyyy", "M/d/yyyy h:mm tt",
+                            string[] formatStrings2 = {"dd/MM/yyyy", "dd'/'MM'/'yyyy", "M/d/yyyy h:mm tt",
                           "MM/dd/yyyy hh:mm:ss", "M/d/yyyy h:mm:ss",
                           "M/d/yyyy hh:mm tt","M/d/yyyy hh tt",
                           "M/d/yyyy h:mm", "M/d/yyyy h:mm",
@@ -1365,6 +1365,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     wirtschaftsgut.Afa_BeginnDatum = wirtschaftsgut.AKHKDatum;
                     // The file gives useful life in years. For example, 5 years becomes 60 months.
                     wirtschaftsgut.NutzungsdauerMonate = Convert.ToInt32(csvSplit[4].Replace("\"", "")) * 12;
+                    wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(csvSplit[5].Replace("\"", ""));
                     wirtschaftsgut.AKHKEndeWj = Convert.ToDouble(csvSplit[6].Replace("\"", ""));
                     wirtschaftsgut.NAfaVj = Convert.ToDouble(csvSplit[7].Replace("\"", ""));
                     double Wertberechtigung = Convert.ToDouble(csvSplit[8].Replace("\"", ""));
