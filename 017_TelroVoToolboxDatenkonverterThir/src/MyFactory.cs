@@ -658,7 +658,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // of both dates, so both must be written as two-digit day, separator,
                             // two-digit month, separator, four-digit year. The end date has no
                             // parse check of its own.
-                            string[] dateformats = { "dd/MM/yyyy", "M/d/yyyy h:mm tt", "MM/dd/yyyy hh:mm:ss", "M/d/yyyy h:mm:ss", "M/d/yyyy hh:mm tt", "M/d/yyyy hh tt", "M/d/yyyy h:mm", "M/d/yyyy h:mm", "MM/dd/yyyy hh:mm", "M/dd/yyyy hh:mm" };
+                            string[] dateformats = { "dd/MM/yyyy", "dd'/'MM'/'yyyy", "M/d/yyyy h:mm tt", "MM/dd/yyyy hh:mm:ss", "M/d/yyyy h:mm:ss", "M/d/yyyy hh:mm tt", "M/d/yyyy hh tt", "M/d/yyyy h:mm", "M/d/yyyy h:mm", "MM/dd/yyyy hh:mm", "M/dd/yyyy hh:mm" };
 
                             DateTime result;
                             if (DateTime.TryParseExact(WjTeilBeginnEnde[0], dateformats, new CultureInfo("de-DE"), DateTimeStyles.None, out result))
@@ -2016,15 +2016,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
                     // The acquisition date also serves as depreciation start. Useful life in years
-                    // becomes months, e.g. 5 becomes 60. The seventh, eighth and ninth fields fill
-                    // AKHKEndeWj, NAfaVj and the depreciation amount, converted with the current
-                    // culture.
+                    // becomes months, e.g. 5 becomes 60. The sixth to ninth fields fill
+                    // AKHKBeginnWj, AKHKEndeWj, NAfaVj and the depreciation amount, converted with
+                    // the current culture.
                     wg.AKHKDatum = SplitArray[2].Replace("\"", "");
                     wg.Afa_BeginnDatum = wg.AKHKDatum;
                     //NutzungsDauer_Monate
                     wg.NutzungsdauerMonate = Convert.ToInt32(SplitArray[4].Replace("\"", "")) * 12;
 
                     //AKHK
+                    wg.AKHKBeginnWj = Convert.ToDouble(SplitArray[5].Replace("\"", ""));
                     wg.AKHKEndeWj = Convert.ToDouble(SplitArray[6].Replace("\"", ""));
 
                     //NAFA_VJ
