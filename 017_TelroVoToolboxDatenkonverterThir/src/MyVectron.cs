@@ -472,6 +472,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             // Reset on every import; Buchungssaetze fills it and Kartenumsaetze reads it.
             Dict_Kassen_Konten = new Dictionary<string, long>();
+            DictBelege = new Dictionary<string, Buchung>();
 
             // File names are compared lower-cased and must match exactly, so prefixed exports are
             // not picked up here. If the same name occurs in several folders, the last one
@@ -1008,10 +1009,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             sachkonto = new Sachkonto();
 
-                            // verrechnungsKonto grows by c before each new account. With
-                            // four-digit accounts in chart 3, the first register gets 1360 and the
-                            // second 1361.
-                            verrechnungsKonto += c;
+                            // verrechnungsKonto grows by one before each new account after the
+                            // first. With four-digit accounts in chart 3, the first register gets
+                            // 1360 and the second 1361.
+                            verrechnungsKonto += c > 0 ? 1 : 0;
                             sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                             sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
                             sachkonto.AltKonto = verrechnungsKonto.ToString();
@@ -1487,7 +1488,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 buchung.BELEGNR = lines[valueBuchungen].Replace("\"", "");
                             }
 
-                            if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Z_NR", out valueBuchungen))
+                            if (Dict_KartenUmsatz.TryGetValue("Z_NR", out valueBuchungen))
                             {
                                 buchung.BUCHUNGSTEXT = lines[valueBuchungen].Replace("\"", "").Replace(";", "-");
                             }
