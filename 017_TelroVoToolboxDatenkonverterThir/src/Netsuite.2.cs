@@ -284,8 +284,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (list0b[i].Split('\t').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
                             {
                                 // Every "S" is removed before the Int64 conversion. A value that
-                                // is still not numeric throws, and the empty catch then skips
-                                // SkrParameter entirely.
+                                // is still not numeric throws, and the catch then reports it and
+                                // skips SkrParameter entirely.
                                 KassenKonto = list0b[i].Split('\t').ElementAt(0).Replace("\"", string.Empty).Replace("S", string.Empty);
                                 KassenKonto = Convert.ToString(Convert.ToInt64(KassenKonto));
                                 break;
@@ -307,8 +307,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     list0a.Clear();
                     list0b.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
 
                 try
@@ -428,7 +429,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (var filenamepath in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt", SearchOption.AllDirectories))
             {
                 fileInfo = new FileInfo(filenamepath);
-                string filename = fileInfo.Name;
+                string filename = fileInfo.Name.ToLower();
                 // The checks are name substrings tested in this order. A file is assigned to the
                 // first kind it matches, and only if that kind is enabled in faktoren.
                 if (filename.Contains("receivable_master_data"))
@@ -1296,11 +1297,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     string sWj_BeginnJahr = System.DateTime.Parse(faktoren.Wj_Beginn).Year.ToString();
                     // This is the same year window as in Saldenliste. Rows outside it create no
                     // carry-forward postings.
-                    if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) < Convert.ToInt64(sWj_EndeJahr))
+                    if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) < Convert.ToInt64(sWj_BeginnJahr))
                     {
                       continue;
                     }
-                    else if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) > Convert.ToInt64(sWj_BeginnJahr))
+                    else if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) > Convert.ToInt64(sWj_EndeJahr))
                     {
                       continue;
                     }
@@ -1416,16 +1417,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         saldo.BEZEICHNUNG = ListData[1].Replace("\"", string.Empty);
                         saldo.DatumGebuchtHoechst = ListData[2].Replace("\"", string.Empty);
                         // The year filter keeps a row only if the year of its latest posting date
-                        // is at least the fiscal year's end year and at most its begin year. When
+                        // is at least the fiscal year's begin year and at most its end year. When
                         // begin and end fall in the same calendar year, only rows dated in that
                         // year pass.
                         string sWj_EndeJahr = System.DateTime.Parse(faktoren.Wj_Ende).Year.ToString();
                         string sWj_BeginnJahr = System.DateTime.Parse(faktoren.Wj_Beginn).Year.ToString();
-                        if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) < Convert.ToInt64(sWj_EndeJahr))
+                        if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) < Convert.ToInt64(sWj_BeginnJahr))
                         {
                             continue;
                         }
-                        else if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) > Convert.ToInt64(sWj_BeginnJahr))
+                        else if (Convert.ToInt64(System.DateTime.Parse(saldo.DatumGebuchtHoechst).Year) > Convert.ToInt64(sWj_EndeJahr))
                         {
                             continue;
                         }
