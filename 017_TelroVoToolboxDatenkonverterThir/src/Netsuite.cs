@@ -552,8 +552,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 // Quotes and every capital S are removed, then the value is
                                 // normalised through Int64, so "S01000" becomes "01000" and then
-                                // "1000". A value that is still not an integer throws; the empty
-                                // catch below swallows it, and SkrParameter is then not called.
+                                // "1000". A value that is still not an integer throws; the catch
+                                // below reports it, and SkrParameter is then not called.
                                 _gegenkontoBankkonto = _mandant_txt_Mandant[i].Split('\t').ElementAt(0).Replace("\"", string.Empty).Replace("S", string.Empty);
                                 _gegenkontoBankkonto = Convert.ToString(Convert.ToInt64(_gegenkontoBankkonto));
                                 break;
@@ -581,9 +581,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     _skr_Files.Clear();
                     _mandant_txt_Mandant.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
-
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
 
                 try
@@ -714,9 +714,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (var path in System.IO.Directory.EnumerateFiles(faktoren.Path_Import, "*.txt", System.IO.SearchOption.AllDirectories))
             {
                 _fileInfo = new System.IO.FileInfo(path);
-                // The name is used unchanged despite the variable name, so the Contains tests
-                // below are case-sensitive: "GenLedger.txt" would not match "genledger".
-                string _filenameToLower = _fileInfo.Name;
+                // The name is lower-cased, so the Contains tests below ignore case:
+                // "GenLedger.txt" matches "genledger".
+                string _filenameToLower = _fileInfo.Name.ToLower();
 
                 // The else-if chain assigns each file to at most one category. The master-data
                 // names are tested before the shorter "receivables" and "payables" patterns.
@@ -1574,7 +1574,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
                     // Column 2 holds the latest posting date. A row is kept only when its year is
-                    // not below the end year and not above the begin year of faktoren, so for a
+                    // not below the begin year and not above the end year of faktoren, so for a
                     // fiscal year with begin and end in the same year Y only rows dated in Y
                     // remain.
                     salden.DatumGebuchtHoechst = lineR[2].Replace("\"", "");
@@ -1582,8 +1582,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     var EndeYear = DateTime.Parse(faktoren.Wj_Ende).Year.ToString();
                     var BeginnYear = DateTime.Parse(faktoren.Wj_Beginn).Year.ToString();
 
-                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) < Convert.ToInt64(EndeYear)) { continue; }
-                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) > Convert.ToInt64(BeginnYear)) { continue; }
+                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) < Convert.ToInt64(BeginnYear)) { continue; }
+                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) > Convert.ToInt64(EndeYear)) { continue; }
 
                     // A non-zero debit figure in column 5 becomes a positive posting against the
                     // clearing account.
@@ -1705,11 +1705,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     salden.DatumGebuchtHoechst = lineR[2].Replace("\"", "");
 
                     // Same year filter as in Buchungen_Saldenliste: the latest posting date must
-                    // lie in a year from the end year up to the begin year.
+                    // lie in a year from the begin year up to the end year.
                     var EndeYear = DateTime.Parse(faktoren.Wj_Ende).Year.ToString();
                     var BeginnYear = DateTime.Parse(faktoren.Wj_Beginn).Year.ToString();
-                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) < Convert.ToInt64(EndeYear)) { continue; }
-                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) > Convert.ToInt64(BeginnYear)) { continue; }
+                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) < Convert.ToInt64(BeginnYear)) { continue; }
+                    if (Convert.ToInt64(DateTime.Parse(salden.DatumGebuchtHoechst).Year) > Convert.ToInt64(EndeYear)) { continue; }
 
                     salden.JvkzSoll = Convert.ToDouble(lineR[5].Replace("\"", ""));
                     salden.JvkZHaben = Convert.ToDouble(lineR[6].Replace("\"", ""));
