@@ -276,7 +276,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // Links each Table to its URL and takes the first Validity
                                     // child that has both From and To. Children missing either one
                                     // are skipped.
-                                    if ((nodes_Table.SelectSingleNode("URL").InnerText ?? "") == (urlListe[i] ?? ""))
+                                    if ((nodes_Table.SelectSingleNode("URL").InnerText ?? "") == (urlListe[i] ?? "") && nodes_Table.SelectSingleNode("Validity") != null)
 
                                         foreach (XmlNode kidNode in nodes_Table.SelectSingleNode("Validity").ChildNodes)
                                         {
@@ -810,8 +810,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     PB_Debitoren.VERDICHTKONTO = column[11].Replace("\"", "");
                     //____________________________________________
                     //Verdichtungskonto
-                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(PB_Debitoren.VERDICHTKONTO))
-                        kontenrahmen_Alt.dictSkipkonten.Add(PB_Debitoren.VERDICHTKONTO, 0);
+                    double vk;
+                    string skipKey = double.TryParse(PB_Debitoren.VERDICHTKONTO, out vk) ? vk.ToString() : PB_Debitoren.VERDICHTKONTO;
+                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(skipKey))
+                        kontenrahmen_Alt.dictSkipkonten.Add(skipKey, 0);
 
                     PB_Debitoren.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(PB_Debitoren.VERDICHTKONTO, faktoren.KrWechselAktiv);
                     // Only the main account of a "main.sub" result is kept as the consolidation
@@ -937,8 +939,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     //____________________________________________
                     //Verdichtungskonto
-                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(PB_Kreditoren.VERDICHTKONTO))
-                        kontenrahmen_Alt.dictSkipkonten.Add(PB_Kreditoren.VERDICHTKONTO, 0);
+                    double vk;
+                    string skipKey = double.TryParse(PB_Kreditoren.VERDICHTKONTO, out vk) ? vk.ToString() : PB_Kreditoren.VERDICHTKONTO;
+                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(skipKey))
+                        kontenrahmen_Alt.dictSkipkonten.Add(skipKey, 0);
 
                     PB_Kreditoren.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(PB_Kreditoren.VERDICHTKONTO, faktoren.KrWechselAktiv);
                     string[] Verdichtung_teilen = PB_Kreditoren.VERDICHTKONTO.Split('.');
@@ -1064,10 +1068,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (Buchungssatz.BU_FREIESFELD11 != "")
                     {
                         Buchungssatz.BU_FREIESFELD11 = kontenrahmen_Alt.Konverter_Konto_Buchungen(Buchungssatz.BU_FREIESFELD11, faktoren.KrWechselAktiv);
-                        // The split uses the posting account, not the tax account. A sub-account
-                        // on the posting account replaces the tax account with the sub-account's
-                        // main account.
-                        teilen = Buchungssatz.KONTO.Split('.');
+                        // The split uses the converted tax account. A sub-account on it replaces
+                        // the tax account with the sub-account's main account.
+                        teilen = Buchungssatz.BU_FREIESFELD11.Split('.');
                         if (teilen.Length > 1)
                         {
                             unterkonto.UnterkontoBuchungErmitteln(teilen[0], teilen[1]);
@@ -1147,10 +1150,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Buchung buchungssatz = new Buchung(buchung);
 
             buchungssatz.AltKonto = "0";
+            // The tax account was already converted in Buchungen and is used as it is.
             buchungssatz.KONTO = buchungssatz.BU_FREIESFELD11;
-            // The tax account goes through the posting conversion again, even though Buchungen
-            // already converted it.
-            buchungssatz.KONTO = kontenrahmen_Alt.Konverter_Konto_Buchungen(buchungssatz.KONTO, faktoren.KrWechselAktiv);
             buchungssatz.NEU_KontoNummernErweiternKonto(Convert.ToInt64(buchungssatz.KONTO), buchungssatz.AltKonto, faktoren);
             buchungssatz.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
             buchungssatz.BETRAG = Convert.ToDouble(buchungssatz.BU_FREIESFELD12);
