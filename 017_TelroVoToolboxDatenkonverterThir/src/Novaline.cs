@@ -490,16 +490,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // For each sorted URL, every Table whose URL child text equals it
                             // contributes at most one Zeitraum: the first Validity child that has
-                            // both a From and a To. A Table without a URL or Validity child makes
-                            // SelectSingleNode return null, and the resulting exception ends the
-                            // whole loop through the empty catch, keeping only the periods found
-                            // so far.
+                            // both a From and a To. A Table without a Validity child is passed
+                            // over. A Table without a URL child makes SelectSingleNode return null,
+                            // and the resulting exception ends the whole loop through the empty
+                            // catch, keeping only the periods found so far.
                             for (int i1 = 0; i1 <= resultvalueurl.Count - 1; i1++)
                             {
                                 
                                 foreach (XmlNode nodes in Childnodes)
                                 {
-                                    if ((nodes.SelectSingleNode("URL").InnerText ?? "") == (resultvalueurl[i1] ?? ""))
+                                    if ((nodes.SelectSingleNode("URL").InnerText ?? "") == (resultvalueurl[i1] ?? "") && nodes.SelectSingleNode("Validity") != null)
                                     {
                                         
                                         foreach (XmlNode node in nodes.SelectSingleNode("Validity").ChildNodes)
@@ -1108,11 +1108,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     #endregion
 
-                    // The raw collective account from column 11 has quotes removed but is not
-                    // normalised. It is stored as a skip key with value 0 before conversion, so an
-                    // empty column adds the empty string as a key.
+                    // The collective account from column 11 has quotes removed and, when numeric,
+                    // leading zeros dropped as in the posting reader. It is stored as a skip key
+                    // with value 0 before conversion, so an empty column adds the empty string as
+                    // a key.
                     personenkonto.VERDICHTKONTO = zeile[11].Replace("\"", "");
-                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(personenkonto.VERDICHTKONTO)) kontenrahmen_Alt.dictSkipkonten.Add(personenkonto.VERDICHTKONTO, 0);
+                    double vk;
+                    string skipKey = double.TryParse(personenkonto.VERDICHTKONTO, out vk) ? vk.ToString() : personenkonto.VERDICHTKONTO;
+                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(skipKey)) kontenrahmen_Alt.dictSkipkonten.Add(skipKey, 0);
                     // The collective account is converted as a ledger account. Any dot part is
                     // dropped, and only a non-empty result is extended. A non-numeric result makes
                     // Convert.ToInt64 throw into the row's ErrorResult handling.
@@ -1231,10 +1234,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     #endregion
 
-                    // Column 10 is the supplier's collective account. It is added raw to
-                    // dictSkipkonten so that postings on it are checked by the posting reader.
+                    // Column 10 is the supplier's collective account. It is added to
+                    // dictSkipkonten, without leading zeros when numeric, so that postings on it
+                    // are checked by the posting reader.
                     personenkonto.VERDICHTKONTO = zeile[10].Replace("\"", "");
-                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(personenkonto.VERDICHTKONTO)) kontenrahmen_Alt.dictSkipkonten.Add(personenkonto.VERDICHTKONTO, 0);
+                    double vk;
+                    string skipKey = double.TryParse(personenkonto.VERDICHTKONTO, out vk) ? vk.ToString() : personenkonto.VERDICHTKONTO;
+                    if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(skipKey)) kontenrahmen_Alt.dictSkipkonten.Add(skipKey, 0);
                     personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
                     var gesplittetKonto = personenkonto.VERDICHTKONTO.Split(new[] { '.' });
                     if (gesplittetKonto.Length > 1)
@@ -1364,11 +1370,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (buchung.BU_FREIESFELD11 != "")
                     {
                         buchung.BU_FREIESFELD11 = kontenrahmen_Alt.Konverter_Konto_Buchungen(buchung.BU_FREIESFELD11, faktoren.KrWechselAktiv);
-                        // The sub-account split looks at the booking's own converted KONTO, not at
-                        // the tax account. When KONTO has a dot part, UnterkontoBuchungErmitteln
-                        // is called with its two halves and BU_FREIESFELD11 is replaced by the
-                        // resulting unterkonto.KONTO.
-                        var gesplittetKonto = buchung.KONTO.Split(new[] { '.' });
+                        // The sub-account split looks at the converted tax account. When it has a
+                        // dot part, UnterkontoBuchungErmitteln is called with its two halves and
+                        // BU_FREIESFELD11 is replaced by the resulting unterkonto.KONTO.
+                        var gesplittetKonto = buchung.BU_FREIESFELD11.Split(new[] { '.' });
                         if (gesplittetKonto.Length > 1)
                         {
                             unterkonto.UnterkontoBuchungErmitteln(gesplittetKonto[0], gesplittetKonto[1]);
@@ -1459,9 +1464,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // also what NEU_KontoNummernErweiternKonto receives.
             s.AltKonto = "0";
             s.KONTO = s.BU_FREIESFELD11;
-            // The tax account, already passed through Konverter_Konto_Buchungen once in Buchungen,
-            // goes through it a second time here.
-            s.KONTO = kontenrahmen_Alt.Konverter_Konto_Buchungen(s.KONTO, faktoren.KrWechselAktiv);
+            // The tax account was already passed through Konverter_Konto_Buchungen in Buchungen
+            // and is used as it is.
 
             // A converted tax account that is not an integer string makes Convert.ToInt64 throw,
             // and the copy is then never added.
