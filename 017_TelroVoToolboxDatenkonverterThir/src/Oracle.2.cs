@@ -777,8 +777,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Sachkonto.STRASSE = field[5].Replace("\"", "").Replace(".", string.Empty);
                     Sachkonto.LAND = field[2].Replace("\"", "").Replace("DE", "D").Replace(".", string.Empty);
 
-                    if (field[3].Replace("\"", "").Length == 2)
-                    { Sachkonto.LandIsoCode = field[3].Replace("\"", ""); }
+                    if (field[2].Replace("\"", "").Length == 2)
+                    { Sachkonto.LandIsoCode = field[2].Replace("\"", ""); }
 
                     // Column 8 is used as the summary account and registered in dictSkipkonten as
                     // with customers.
