@@ -611,7 +611,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                                 {
                                     BankKonto = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    BankKonto = Convert.ToString(Convert.ToInt64(BankKonto));
+                                    BankKonto = KontoNormieren(BankKonto);
                                     break;
                                 }
                             }
@@ -621,7 +621,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus lief."))
                                 {
                                     forderungenKontoNr = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    forderungenKontoNr = Convert.ToString(Convert.ToInt64(forderungenKontoNr));
+                                    forderungenKontoNr = KontoNormieren(forderungenKontoNr);
                                     break;
                                 }
                             }
@@ -631,7 +631,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit"))
                                 {
                                     kasseNr = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    kasseNr = Convert.ToString(Convert.ToInt64(kasseNr));
+                                    kasseNr = KontoNormieren(kasseNr);
                                     break;
                                 }
                             }
@@ -641,7 +641,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
                                 {
                                     gvKonto = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    gvKonto = Convert.ToString(Convert.ToInt64(gvKonto));
+                                    gvKonto = KontoNormieren(gvKonto);
                                     break;
                                 }
                             }
@@ -651,7 +651,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("entgelt erworb konz"))
                                 {
                                     edvNr = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    edvNr = Convert.ToString(Convert.ToInt64(edvNr));
+                                    edvNr = KontoNormieren(edvNr);
                                     break;
                                 }
                             }
@@ -661,7 +661,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("edv-software"))
                                 {
                                     edvNr = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    edvNr = Convert.ToString(Convert.ToInt64(edvNr));
+                                    edvNr = KontoNormieren(edvNr);
                                     break;
                                 }
                             }
@@ -671,7 +671,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("saldenvortrag sachkonten"))
                                 {
                                     saldenvortragKonto = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    saldenvortragKonto = Convert.ToString(Convert.ToInt64(saldenvortragKonto));
+                                    saldenvortragKonto = KontoNormieren(saldenvortragKonto);
                                     break;
                                 }
                             }
@@ -681,7 +681,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (rowscsv[i].Split(new char[] { ';' }).ElementAt(indexKey).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten"))
                                 {
                                     verbindlichkeitenKonto = rowscsv[i].Split(new char[] { ';' }).ElementAt(indexNumber).Replace("\"", string.Empty);
-                                    verbindlichkeitenKonto = Convert.ToString(Convert.ToInt64(verbindlichkeitenKonto));
+                                    verbindlichkeitenKonto = KontoNormieren(verbindlichkeitenKonto);
                                     break;
                                 }
                             }
@@ -817,6 +817,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
         private Dictionary<string, string> Dict_Beschriftungen = new Dictionary<string, string>();
 
+        private bool indexFehlerhaft = false;
+
+        private static string KontoNormieren(string konto)
+        {
+            long nummer;
+            return long.TryParse(konto, out nummer) ? nummer.ToString() : string.Empty;
+        }
+
         private Dictionary<string, Personenkonto> Dict_Anschriften = new Dictionary<string, Personenkonto>();
 
         /// <summary>
@@ -935,6 +943,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             #endregion
 
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+            if (indexFehlerhaft)
+            {
+                return;
+            }
 
             #region Aufbereitung
             #region Teil 1 Stammdaten
@@ -1011,6 +1023,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Saldenliste = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Offeneposten = new Dictionary<string, int>();
+            indexFehlerhaft = false;
             #endregion
 
             #region Datenerkennung
@@ -1377,11 +1390,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // The message is shown but the method does not rethrow, so DatenEinlesen
-                        // goes on with whatever column maps were filled before the failure. Any
-                        // map that stayed empty makes the later readers skip every row through
-                        // their TryGetValue checks.
+                        // The message is shown and the failure is flagged, so DatenEinlesen stops
+                        // before any data is read. Any map that stayed empty would make the
+                        // readers skip every row through their TryGetValue checks.
                         MessageBox.Show(ex.Message + "\r\n\r\nKeine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.\r\n\r\nBitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                        indexFehlerhaft = true;
                     }
                 }
                 else
@@ -1400,12 +1413,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         private void Verdichtungskonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt)
         {
             // The skip list is rebuilt from the collective-account file alone. A repeated account
-            // in the third column makes Add throw and ends the loop.
+            // in the third column is kept once.
             kontenrahmen_Alt.dictSkipkonten.Clear();
             var dataEntity = TelroVo.Toolbox.Common.Parameter.Faktoren.PrepareData(path, new string[] { ";" }, encoding).Skip(1);
             foreach (var x in dataEntity)
             {
-                kontenrahmen_Alt.dictSkipkonten.Add(x[2], 0);
+                kontenrahmen_Alt.dictSkipkonten[x[2]] = 0;
             }
         }
 
