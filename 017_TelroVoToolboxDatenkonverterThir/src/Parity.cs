@@ -47,6 +47,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private Dictionary<string, string> Dict_Beschriftungen = new Dictionary<string, string>();
 
+        private bool indexFehlerhaft = false;
+
+        private static string KontoNormieren(string konto)
+        {
+            long nummer;
+            return long.TryParse(konto, out nummer) ? nummer.ToString() : string.Empty;
+        }
+
         /// <summary>
         /// Address rows keyed by their address number (FREIESFELD1), filled by Stamm_Anschriften.
         /// Stamm_Personen copies the matching address onto each person account and clears the map
@@ -711,12 +719,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // The name match is a case-insensitive prefix match after quotes
                                 // are removed. The number then passes through Int64 to drop
                                 // leading zeros, so '000480' becomes '480'. A non-numeric number
-                                // throws, and the outer catch skips the rest of the length
-                                // analysis.
+                                // is passed on as empty, as if the name were not found.
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                                 {
                                     strBank1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strBank1 = Convert.ToString(Convert.ToInt64(strBank1));
+                                    strBank1 = KontoNormieren(strBank1);
                                     break;
                                 }
                             }
@@ -730,7 +737,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus lief."))
                                 {
                                     strDebitoren1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strDebitoren1 = Convert.ToString(Convert.ToInt64(strDebitoren1));
+                                    strDebitoren1 = KontoNormieren(strDebitoren1);
                                     break;
                                 }
                             }
@@ -743,7 +750,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit"))
                                 {
                                     strTransit1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strTransit1 = Convert.ToString(Convert.ToInt64(strTransit1));
+                                    strTransit1 = KontoNormieren(strTransit1);
                                     break;
                                 }
                             }
@@ -755,7 +762,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
                                 {
                                     strKasse1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strKasse1 = Convert.ToString(Convert.ToInt64(strKasse1));
+                                    strKasse1 = KontoNormieren(strKasse1);
                                     break;
                                 }
                             }
@@ -768,7 +775,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("entgelt erworb konz"))
                                 {
                                     strHgb_Eb_Konto1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strHgb_Eb_Konto1 = Convert.ToString(Convert.ToInt64(strHgb_Eb_Konto1));
+                                    strHgb_Eb_Konto1 = KontoNormieren(strHgb_Eb_Konto1);
                                     break;
                                 }
                             }
@@ -779,7 +786,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("edv-software"))
                                 {
                                     strHgb_Eb_Konto1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strHgb_Eb_Konto1 = Convert.ToString(Convert.ToInt64(strHgb_Eb_Konto1));
+                                    strHgb_Eb_Konto1 = KontoNormieren(strHgb_Eb_Konto1);
                                     break;
                                 }
                             }
@@ -793,7 +800,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("saldenvortrag sachkonten"))
                                 {
                                     strSozial1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strSozial1 = Convert.ToString(Convert.ToInt64(strSozial1));
+                                    strSozial1 = KontoNormieren(strSozial1);
                                     break;
                                 }
                             }
@@ -806,7 +813,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (Listsachkontofile[i].Split(new[] { ';' }).ElementAt(FD_KtoNr).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten"))
                                 {
                                     strHgb_Kreditoren1 = Listsachkontofile[i].Split(new[] { ';' }).ElementAt(Stellen).Replace("\"", string.Empty);
-                                    strHgb_Kreditoren1 = Convert.ToString(Convert.ToInt64(strHgb_Kreditoren1));
+                                    strHgb_Kreditoren1 = KontoNormieren(strHgb_Kreditoren1);
                                     break;
                                 }
                             }
@@ -1061,8 +1068,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             // This must run first: it replaces and fills the column maps that the map-based
-            // readers below look up, even when a reader's file is absent.
+            // readers below look up, even when a reader's file is absent. A malformed index.xml,
+            // reported there, ends the import.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+            if (indexFehlerhaft)
+            {
+                return;
+            }
 
             if (!string.IsNullOrEmpty(PathSachkonten_File))
             {
@@ -1145,6 +1157,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Saldenliste = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Offeneposten = new Dictionary<string, int>();
+            indexFehlerhaft = false;
 
             List<string> Pathindex = new List<string>();
             Pathindex = Directory.EnumerateFiles(faktoren.Path_Import, "index.xml".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
@@ -1461,7 +1474,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                         }
                     }
-                    catch (Exception ex) { MessageBox.Show(ex.Message + "\r\n\r\nKeine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.\r\n\r\nBitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error); }
+                    catch (Exception ex) { MessageBox.Show(ex.Message + "\r\n\r\nKeine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.\r\n\r\nBitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error); indexFehlerhaft = true; }
                 }
                 else { MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error); }
                 Pathindex.Clear();
@@ -1472,7 +1485,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// Replaces the skip list with column 2 of every collective-account row after the header.
         /// Accounts listed there are later ignored through SkipKonto_Check in the booking and
         /// balance readers. Values are stored exactly as read, without leading-zero normalisation,
-        /// and a duplicate value makes Dictionary.Add throw out of this method.
+        /// and a duplicate value is stored only once.
         /// </summary>
         private void Verdichtungskonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt)
         {
@@ -1483,7 +1496,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // drops the header.
             foreach (string[] file in Faktoren.PrepareData(path, new[] { ";" }, encoding).Skip(1))
             {
-                kontenrahmen_Alt.dictSkipkonten.Add(file[2], 0);
+                if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(file[2]))
+                {
+                    kontenrahmen_Alt.dictSkipkonten.Add(file[2], 0);
+                }
             }
         }
 
