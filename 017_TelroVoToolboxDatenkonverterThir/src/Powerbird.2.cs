@@ -237,8 +237,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // data file. Only its first line is used.
                             Zeilen = File.ReadAllLines(Path.Combine(fi_1.DirectoryName, archive_name), encoding).ToList();
 
-                            // Every line of the company data file overwrites the same instance and
-                            // adds it again, so the list holds that one object once per line.
+                            // Every line of the company data file overwrites the same instance,
+                            // which is added to the list once.
                             for (int i = 0; i <= csvFile.Count - 1; i++)
                             {
                                 string[] Felder_MandantenStamm = csvFile[i].Split(';');
@@ -274,7 +274,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 mandantenstamm.PathOriginalFibu = fi_1.DirectoryName;
 
                                 mandantenstamm.Provider = NameDerKlasse.Split('.').Last<string>();
-                                ListeMandantenstamm.Add(mandantenstamm);
+                                if (!ListeMandantenstamm.Contains(mandantenstamm)) { ListeMandantenstamm.Add(mandantenstamm); }
                             }
                         }
                         catch (Exception ex) { MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information); }
@@ -578,6 +578,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (string[] Felder_Deb in Liste_Debitoren)
             {
                 Personenkonto Stamm_Debitoren = new Personenkonto();
+                DatenSatz++;
 
                 try
                 {
@@ -695,6 +696,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (string[] Felder_Cre in Liste_Kreditoren)
             {
                 Personenkonto Stamm_Kreditoren = new Personenkonto();
+                DatenSatz++;
 
                 try
                 {
@@ -802,6 +804,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (string[] Felder_Sach in Liste_Sachkonten)
             {
                 Sachkonto    Stamm_Sachkonten    = new Sachkonto();
+                DatenSatz++;
                 Unterkonto   Stamm_Unterkonten   = new Unterkonto();
 
                 try
@@ -937,6 +940,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 Buchung Einzelbuchung = new Buchung();
                 Unterkonto localUnterkonto = new Unterkonto();
+                DatenSatz++;
 
                 try
                 {
@@ -1130,6 +1134,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (string[] Felder_Buchung in Liste_Buchung)
             {
                 Saldo Saldenbuchung         = new Saldo();
+                DatenSatz++;
                 Buchung Einzelbuchung       = new Buchung();
                 Unterkonto localUnterkonto  = new Unterkonto();
 
@@ -1363,6 +1368,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (string[] Felder_Saldenliste in Liste_Saldenliste)
             {
                 Saldo Stamm_Saldo = new Saldo();
+                DatenSatz++;
 
                 try
                 {
