@@ -290,7 +290,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // keeps the bare class name.
                                 m_stamm.PathOriginalFibu = fi.DirectoryName;
                                 m_stamm.Provider = NameDerKlasse.ToString().Split('.').Last();
-                                liste_mandantenstamm.Add(m_stamm);
+                                if (!liste_mandantenstamm.Contains(m_stamm)) { liste_mandantenstamm.Add(m_stamm); }
                             }
                         }
                         catch (Exception ex)
@@ -618,6 +618,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int count = 0;
             foreach (string[] data in ImportData)
             {
+                count++;
                 Personenkonto Debitoren = new Personenkonto();
                 try
                 {
@@ -716,6 +717,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int count = 0;
             foreach (string[] data in ImportData)
             {
+                count++;
                 Personenkonto Kreditoren = new Personenkonto();
                 try
                 {
@@ -798,6 +800,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int count = 0;
             foreach (string[] data in ImportData)
             {
+                count++;
                 Sachkonto Sachkonten = new Sachkonto();
                 Unterkonto Einzelkonto = new Unterkonto();
                 try
@@ -893,6 +896,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int count = 0;
             foreach (string[] data in ImportData)
             {
+                count++;
                 Buchung einzelbuchung = new Buchung();
                 Unterkonto einzelkonto = new Unterkonto();
                 try
@@ -1031,6 +1035,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int count = 0;
             foreach (string[] data in ImportData)
             {
+                count++;
                 Saldo saldoliste = new Saldo();
                 Buchung einzelbuchung = new Buchung();
                 Unterkonto einzelkonto = new Unterkonto();
@@ -1181,6 +1186,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int count = 0;
             foreach (string[] data in ImportData)
             {
+                count++;
                 Saldo saldoliste = new Saldo();
                 try
                 {
