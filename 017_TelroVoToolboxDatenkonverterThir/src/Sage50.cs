@@ -1055,6 +1055,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (faktoren.Chk_Buchungen)
                     {
                         pathE = (FILEcsv.FullName);
+                    }
+                    if (faktoren.Chk_Buchungen || faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
+                    {
                         pathH = (FILEcsv.FullName);
                     }
                     continue;
@@ -3480,7 +3483,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     //Gegenkonto
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KontoHaben", out count))
                     {
-                        buchung.AltGegenkonto = lines[10].Replace("\"", "");
+                        buchung.AltGegenkonto = lines[count].Replace("\"", "");
                         buchung.AltGegenkonto = buchung.AltGegenkonto.Replace("D", faktoren.Praefix_Debitor);
                         buchung.AltGegenkonto = buchung.AltGegenkonto.Replace("K", faktoren.Praefix_Kreditor);
                         buchung.AltGegenkonto = buchung.AltGegenkonto.Replace("S", "");
@@ -3693,11 +3696,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UstSollBetrag", out count))
                     {
-                        buchung.BU_FREIESFELD12 = Convert.ToDouble(lines[26].Replace("\"", "")).ToString();
+                        buchung.BU_FREIESFELD12 = Convert.ToDouble(lines[count].Replace("\"", "")).ToString();
                     }
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UstHabenKonto", out count))
                     {
-                        buchung.BU_FREIESFELD13 = lines[28].Replace("\"", "").Replace("S", "");
+                        buchung.BU_FREIESFELD13 = lines[count].Replace("\"", "").Replace("S", "");
 
                         if (buchung.BU_FREIESFELD13 != "")
                         {
@@ -4008,10 +4011,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                                 
                                 opos.AltKonto = Konto;  //die TORDEREL-Sachkonten-4-stellig kürzen
-                                // The general-ledger number is also passed through the
-                                // person-account converter, and only the part before a dot is
+                                // The general-ledger number is passed through the
+                                // general-ledger converter, and only the part before a dot is
                                 // kept, so "10000.0001" becomes "10000".
-                                opos.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(opos.AltKonto, faktoren.KrWechselAktiv);
+                                opos.KONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(opos.AltKonto, faktoren.KrWechselAktiv);
                                 string[] TempSplit = opos.KONTO.Split('.');  //lets get first part of output like '10000'
                                 if (TempSplit.Length > 1)
                                 {
