@@ -314,13 +314,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         // multiplier 10 gives 700120, which is compared with the
                                         // limits. Anything above the general-ledger limit and
                                         // outside the debtor range is given the creditor suspense
-                                        // account. AltKonto must be numeric here, or
-                                        // Convert.ToInt64 throws.
-                                        if (Convert.ToInt64(withBlock5.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
+                                        // account. A non-numeric creditor prefix is left out of
+                                        // the check; the rest must be numeric, or Convert.ToInt64
+                                        // throws.
+                                        var altNummer = withBlock5.AltKonto;
+                                        var praefixKreditor = Convert.ToString(faktoren.Praefix_Kreditor) ?? string.Empty;
+                                        if (faktoren.Praefix_Personen_Voranstellen && !long.TryParse(altNummer, out _) && altNummer.StartsWith(praefixKreditor))
+                                            altNummer = altNummer.Substring(praefixKreditor.Length);
+
+                                        if (Convert.ToInt64(altNummer) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
                                         {
                                             withBlock5.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                                         }
-                                        else if (Convert.ToInt64(withBlock5.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(withBlock5.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
+                                        else if (Convert.ToInt64(altNummer) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(altNummer) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
                                         {
                                             withBlock5.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
                                         }
