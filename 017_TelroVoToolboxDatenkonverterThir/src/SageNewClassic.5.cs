@@ -264,6 +264,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 saldo4Sum.JvkzSoll += saldo.JvkzSoll;
                                 saldo4Sum.JvkZHaben += saldo.JvkZHaben;
                                 saldo4Sum.EndSaldo += saldo.EndSaldo;
+                                saldo4Sum.JahrBewegung += saldo.JahrBewegung;
 
                                 saldo4Sum.Soll01 += saldo.Soll01;
                                 saldo4Sum.Soll02 += saldo.Soll02;
