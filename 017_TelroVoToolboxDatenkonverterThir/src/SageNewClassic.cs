@@ -813,10 +813,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     {
                                         csvFileInfo = new FileInfo(filex); 
                                         // Only the top level of the journal's folder is searched.
-                                        // A file is copied when its path contains the year prefix,
+                                        // A file is copied when its name contains the year prefix,
                                         // or when it is index.xml, kunden.csv, lieferanten.csv or
                                         // bankverbindungen.csv; every year folder gets those four.
-                                        if (csvFileInfo.FullName.Contains(_JahrPfad) || (csvFileInfo.FullName.ToLower().Contains("index.xml") | csvFileInfo.FullName.ToLower().Contains("kunden.csv") 
+                                        if (csvFileInfo.Name.Contains(_JahrPfad) || (csvFileInfo.FullName.ToLower().Contains("index.xml") | csvFileInfo.FullName.ToLower().Contains("kunden.csv") 
                                             || csvFileInfo.FullName.ToLower().Contains("lieferanten.csv") || csvFileInfo.FullName.ToLower().Contains("bankverbindungen.csv")))
                                         { 
                                             fsNeueCsv.Add(csvFileInfo);
