@@ -139,6 +139,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // shorter than that length, Substring throws and the line goes to
                             // ErrorResult.
                             buchung.AltKonto = buchung.AltKonto.Substring(0, Convert.ToInt32(faktoren.Alt_Skr_Laenge_Personenkonten));
+                            string altKontoOhnePraefix = buchung.AltKonto;
 
                             // The prefix is added after the truncation, so it does not count
                             // toward the configured length.
@@ -298,15 +299,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     buchung.KONTO = konto;
                                     buchung.UKONTO_KONTO = ukonto_Konto;
 
-                                    // The old account must be numeric here. A prefixed,
-                                    // non-numeric account throws at Convert.ToInt64 and the whole
-                                    // line goes to ErrorResult. The ranges are tested in order:
+                                    // A numeric old account is used as it stands. A prefixed,
+                                    // non-numeric account is placed by its number without the
+                                    // prefix. The ranges are tested in order:
                                     // general ledger first, then debtors, and anything else falls
                                     // to creditors.
-                                    if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
+                                    long altKontoNummer;
+                                    if (!long.TryParse(buchung.AltKonto, out altKontoNummer))
+                                        altKontoNummer = Convert.ToInt64(altKontoOhnePraefix);
+                                    if (altKontoNummer * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
-                                    else if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren &&
-                                        Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
+                                    else if (altKontoNummer * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren &&
+                                        altKontoNummer * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
                                     else
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
