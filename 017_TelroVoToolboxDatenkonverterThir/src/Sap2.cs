@@ -659,7 +659,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             try
             {
                 var line0 = SRconv.ReadLine();
-                while (!SRconv.EndOfStream)
+                while (line0 != null)
                 {
                     // Empty lines also advance i, so blank lines within the header count toward
                     // the eight skipped lines.
@@ -846,7 +846,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             try
             {
                 var line0 = SRconv.ReadLine();
-                while (!SRconv.EndOfStream)
+                while (line0 != null)
                 {
                     if (string.IsNullOrEmpty(line0))
                     {
@@ -1044,7 +1044,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             if (dictVerdichtung.ContainsKey(Convert.ToInt64(stammDebitoren.AltKonto).ToString()))
                             {
-                                neuverdichtetesKonto = dictVerdichtung[stammDebitoren.AltKonto];
+                                neuverdichtetesKonto = dictVerdichtung[Convert.ToInt64(stammDebitoren.AltKonto).ToString()];
                             }
 
                             stammDebitoren.VERDICHTKONTO = neuverdichtetesKonto;
@@ -1102,7 +1102,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             try
             {
                 var line0 = SRconv.ReadLine();
-                while (!SRconv.EndOfStream)
+                while (line0 != null)
                 {
                     if (string.IsNullOrEmpty(line0))
                     {
@@ -2044,13 +2044,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     for (int i = 0; i < grpXFibu.Count; i++)
                     {
-                        // BuKr holds the company code of the last line seen in the group. The
+                        // BuKr is set only from lines of the current company code. The
                         // check after the loop uses it to decide whether the account belongs to
                         // the current company code.
-                        saldenSachkonto.BuKr = grpXFibu[i].Buchungskreis.ToString();
-
-                        if (saldenSachkonto.BuKr == currentBukrs)
+                        if (grpXFibu[i].Buchungskreis.ToString() == currentBukrs)
                         {
+                            saldenSachkonto.BuKr = currentBukrs;
                             saldenSachkonto.AltKonto = Convert.ToUInt64(grpXFibu[i].Konto).ToString();
 
                             // Only when SkipGrundSusaSachkonten is set are accounts that the skip
@@ -2530,11 +2529,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     for (int i = 0; i < grpXFibu.Count; i++)
                     {
-                        saldenSachkonto.BuKr = grpXFibu[i].Buchungskreis.ToString();
-
                         // Unlike the G/L balances, the skip list is not consulted here.
-                        if (saldenSachkonto.BuKr == currentBukrs)
+                        if (grpXFibu[i].Buchungskreis.ToString() == currentBukrs)
                         {
+                            saldenSachkonto.BuKr = currentBukrs;
                             saldenSachkonto.AltKonto = grpXFibu[i].Konto.ToString();
                             saldenSachkonto.KONTO = kontenrahmen.KonverterKonto(saldenSachkonto.AltKonto, faktoren.KrWechselAktiv);
 
@@ -2962,10 +2960,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     for (int i = 0; i < grpXFibu.Count; i++)
                     {
-                        saldenSachkonto.BuKr = grpXFibu[i].Buchungskreis.ToString();
-
-                        if (saldenSachkonto.BuKr == currentBukrs)
+                        if (grpXFibu[i].Buchungskreis.ToString() == currentBukrs)
                         {
+                            saldenSachkonto.BuKr = currentBukrs;
                             saldenSachkonto.AltKonto = grpXFibu[i].Konto.ToString();
                             saldenSachkonto.KONTO = kontenrahmen.KonverterKonto(saldenSachkonto.AltKonto, faktoren.KrWechselAktiv);
 
