@@ -75,6 +75,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							{
 								fields = textFieldParser.ReadFields();
 							}
+							catch (MalformedLineException)
+							{
+								fields = null;
+							}
 							finally
 							{
 								textFieldParser.Dispose();
