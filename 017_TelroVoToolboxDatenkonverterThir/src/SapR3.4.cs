@@ -101,9 +101,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // and total lines fail this test and are dropped without any error.
                 if (Int64.TryParse(fields[0], out x))
                 {
-                    // Lines whose fiscal year is below 2000 are ignored. Field 2 must still
-                    // convert to a number, otherwise Convert.ToInt64 throws and the import stops.
-                    if (Convert.ToInt64(fields[2]) >= 2000)
+                    // Lines whose fiscal year is below 2000 are ignored, and so are lines whose
+                    // field 2 is missing or not numeric.
+                    if (fields.Length > 2 && Int64.TryParse(fields[2], out long wj) && wj >= 2000)
                     {
                         sapSusa.Mandant = Convert.ToInt64(fields[0]);
                         sapSusa.Buchungskreis = Convert.ToInt32(fields[1]);
@@ -157,14 +157,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     foreach (SapSusa gruppe in grouping) { groupingList.Add(gruppe); }
                     for (int j = 0; j < groupingList.Count; j++)
                     {
-                        // BuKr is overwritten by every row of the group. After the loop it
-                        // therefore holds the company code of the last row, and that value is what
-                        // the emit check further down compares against.
-                        saldo.BuKr = groupingList[j].Buchungskreis;
+                        // BuKr is set only by rows of the current company code. After the loop it
+                        // therefore holds that code whenever any row of the group belongs to it,
+                        // and that value is what the emit check further down compares against.
                         // Rows of other company codes are passed over here. They are handled in
                         // the outer loop's pass for their own code.
-                        if (saldo.BuKr == Convert.ToInt32(buchungskreisString))
+                        if (groupingList[j].Buchungskreis == Convert.ToInt32(buchungskreisString))
                         {
+                            saldo.BuKr = groupingList[j].Buchungskreis;
+                            buchung = new Buchung();
                             buchung.AltKonto = Convert.ToInt64(groupingList[j].Konto).ToString();
                             double altKontoDoubleWert;
                             if (double.TryParse(buchung.AltKonto, out altKontoDoubleWert)) { buchung.AltKonto = altKontoDoubleWert.ToString(); }
@@ -242,7 +243,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     saldo.Haben13 = 0;
                     saldo.Haben14 = 0;
                     saldo.Haben15 = 0;
-                    // Bookings are only written when the last row of the group belongs to the
+                    // Bookings are only written when a row of the group belongs to the
                     // current company code and at least one row of the group mapped to a new
                     // account. If every row was skipped or rejected, Konto stays empty and nothing
                     // is written.
