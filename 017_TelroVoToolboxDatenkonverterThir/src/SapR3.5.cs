@@ -174,12 +174,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     for (int k = 0; k < werte.Count; k++)
                     {
-                        // BuKr is overwritten by every row of the group, including rows from other
-                        // company codes. After the loop it holds the company code of the group's
-                        // last row, and the check before posting compares against that value.
-                        einzelSaldo.BuKr = werte[k].Buchungskreis;
-                        if (einzelSaldo.BuKr == Convert.ToInt32(buKreis))
+                        // BuKr is set only by rows of this company code. After the loop it holds
+                        // that code if the group has such a row, and the check before posting
+                        // compares against that value.
+                        if (werte[k].Buchungskreis == Convert.ToInt32(buKreis))
                         {
+                            einzelSaldo.BuKr = werte[k].Buchungskreis;
                             buchung.AltKonto = werte[k].Konto.ToString();
                             //Führende 0 entfernen falls Konvertierung kein Problem
                             double dg1;
@@ -383,7 +383,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     einzelSaldo.Haben12 = Math.Round((einzelSaldo.Haben12 + einzelSaldo.Haben13 + einzelSaldo.Haben14 + einzelSaldo.Haben15), 2);
                     einzelSaldo.Haben13 = 0; einzelSaldo.Haben14 = 0; einzelSaldo.Haben15 = 0;
 
-                    // Postings are made only if the group's last row belongs to this company code
+                    // Postings are made only if the group has a row of this company code
                     // and an account number was found for it.
                     if (einzelSaldo.BuKr == Convert.ToInt32(buKreis) && !String.IsNullOrEmpty(konto_sv_neu))
                     {
