@@ -176,13 +176,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     for (int n = 0; n < listSapSusaHelp.Count; n++)
                     {
-                        // BuKr is overwritten for every row. After the loop it holds the company
-                        // code of the account's last row, and that value decides whether postings
-                        // are written below.
-                        saldo.BuKr = listSapSusaHelp[n].Buchungskreis;
-
-                        if (saldo.BuKr == Convert.ToInt32(unbuKrs_02))
+                        // BuKr is set only from rows of the current company code. After the loop
+                        // it holds that code when the account has such a row, and that value
+                        // decides whether postings are written below.
+                        if (listSapSusaHelp[n].Buchungskreis == Convert.ToInt32(unbuKrs_02))
                         {
+                            saldo.BuKr = listSapSusaHelp[n].Buchungskreis;
                             // The account number comes from a long, so this string is a plain
                             // integer without leading zeros.
                             buchung.AltKonto = listSapSusaHelp[n].Konto.ToString();
@@ -214,7 +213,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // processed.
                                 if (buchung.Abgelehnt == true)
                                 {
-                                    ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchung);
+                                    if (!ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Contains(buchung))
+                                    {
+                                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchung);
+                                    }
                                     continue;
                                 }
 
