@@ -110,10 +110,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 SapSusa ss = new SapSusa();
 
                 // Only lines whose first field is numeric and whose third field, the fiscal year,
-                // is at least 2000 are taken. This filters out header rows. The third field is
-                // converted without a check, so a numeric first field followed by a non-numeric
-                // third one throws.
-                if (Int64.TryParse(Data[0], out _) && Convert.ToInt64(Data[2]) >= 2000)
+                // is at least 2000 are taken. This filters out header rows. Lines whose third
+                // field is missing or not numeric are skipped as well.
+                if (Int64.TryParse(Data[0], out _) && Data.Length > 2 && Int64.TryParse(Data[2], out long wjWert) && wjWert >= 2000)
                 {
                     ss.Mandant = Convert.ToInt64(Data[0]);
                     ss.Buchungskreis = Convert.ToInt32(Data[1]);
@@ -194,14 +193,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     for (int j = 0; j < SalenSach.Count; j++)
                     {
-                        // BuKr is overwritten by every row in the group, even by rows of other
-                        // company codes. The check at the output step therefore sees the company
-                        // code of the group's last row.
-                        thirdParty_Saldo.BuKr = SalenSach[j].Buchungskreis;
+                        // BuKr is only taken from rows of the current company code.
                         #region pro BuKr selektieren
                         // Rows of other company codes add no amounts to this record.
-                        if (thirdParty_Saldo.BuKr == Convert.ToInt32(Original_BuchungsKreis))
+                        if (SalenSach[j].Buchungskreis == Convert.ToInt32(Original_BuchungsKreis))
                         {
+                            thirdParty_Saldo.BuKr = SalenSach[j].Buchungskreis;
                             thirdParty_Saldo.AltKonto = Convert.ToInt64(SalenSach[j].Konto).ToString();
 
                             #region SkipKonten List
