@@ -190,12 +190,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         for (int iSusa = 0; iSusa < susa.Count; iSusa++)
                         {
-                            // BuKr is overwritten by every row of the account. After the loop it
-                            // holds the company code of the last row, and the add check further
-                            // down relies on that value.
-                            saldoDebitoren.BuKr = susa[iSusa].Buchungskreis;
-                            if (saldoDebitoren.BuKr == Convert.ToInt32(strBuchungskreis))
+                            // BuKr is set only by rows of the current company code, and the add
+                            // check further down relies on that value.
+                            if (susa[iSusa].Buchungskreis == Convert.ToInt32(strBuchungskreis))
                             {
+                                saldoDebitoren.BuKr = susa[iSusa].Buchungskreis;
                                 saldoDebitoren.AltKonto = susa[iSusa].Konto.ToString();
                                 saldoDebitoren.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(saldoDebitoren.AltKonto, faktoren.KrWechselAktiv);
                                 // Anything after a '.' in the converted account number is dropped,
