@@ -169,12 +169,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     for (int j = 0; j < listeSapSusaKrediotren.Count; j++)
                     {
-                        saldo.BuKr = listeSapSusaKrediotren[j].Buchungskreis;
-                        // The check uses saldo.BuKr, which each row overwrites, so after this loop
-                        // BuKr holds the company code of the group's last row. The check further
-                        // down relies on that value.
-                        if (saldo.BuKr == Convert.ToInt32(lbBuchungskreis))
+                        // BuKr is set only from rows of the company code being processed, so after
+                        // this loop it holds that code whenever the group has such a row. The check
+                        // further down relies on that value.
+                        if (listeSapSusaKrediotren[j].Buchungskreis == Convert.ToInt32(lbBuchungskreis))
                         {
+                            saldo.BuKr = listeSapSusaKrediotren[j].Buchungskreis;
                             saldo.AltKonto = (listeSapSusaKrediotren[j].Konto).ToString();
                             saldo.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(saldo.AltKonto, faktoren.KrWechselAktiv);
                             // Any part after a dot in the converted account number is dropped
@@ -360,7 +360,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         saldo.EbHaben = saldo.EbSaldo * -1;
                     else
                         saldo.EbSoll = saldo.EbSaldo;
-                    // The group's last row has to belong to this company code; a group whose rows
+                    // The group has to hold a row of this company code; a group whose rows
                     // all come from other codes produces no output in this pass.
                     if (saldo.BuKr == Convert.ToInt32(lbBuchungskreis))
                     {
