@@ -363,7 +363,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // becomes an account key and column 1 a company code. Both are
                                     // passed through Int64, which drops leading zeros, so
                                     // "0001000" becomes "1000".
-                                    if (Convert.ToInt64(Arr_Saldenliste[2]) >= 1)
+                                    if (Arr_Saldenliste.Length > 2 && Int64.TryParse(Arr_Saldenliste[2], out long wj) && wj >= 1)
                                     {
                                         buchungskreis = Convert.ToInt64(Arr_Saldenliste[4]).ToString();
                                         altnummer = Convert.ToInt64(Arr_Saldenliste[1]).ToString();
@@ -528,7 +528,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             if (!string.IsNullOrEmpty(pathVerdichtungskonten))
             {
-                Verdichtungskonten(pathBuchungen, faktoren, kontenrahmen_Alt);
+                Verdichtungskonten(pathVerdichtungskonten, faktoren, kontenrahmen_Alt);
             }
             if (!string.IsNullOrEmpty(pathSachkonten))
             {
