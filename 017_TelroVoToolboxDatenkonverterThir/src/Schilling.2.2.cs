@@ -22,6 +22,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // inside the export ends the import there.
             while (!String.IsNullOrEmpty(zeile))
             {
+                zaehler++;
                 Sachkonto neuSachkonto = new Sachkonto();
                 Unterkonto neuUnterkonto = new Unterkonto();
                 StringReader datenstream;
@@ -250,10 +251,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         continue;
                     }
 
-                    // Here quotes become spaces instead of being removed, so offset 97 counts a
-                    // quote as one character. An empty counter account falls back to the clearing
-                    // account.
-                    neuBuchung.AltGegenkonto = zeilenFelder[0].Replace("\"", " ").Substring(97, 8).TrimEnd();
+                    // Quotes are removed here as for the other fields, so all offsets of this line
+                    // read from the same string. An empty counter account falls back to the
+                    // clearing account.
+                    neuBuchung.AltGegenkonto = zeilenFelder[0].Replace("\"", "").Substring(97, 8).TrimEnd();
                     if (neuBuchung.AltGegenkonto == "")
                         neuBuchung.AltGegenkonto = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 
