@@ -58,6 +58,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // empty line. Any rows after a blank line are therefore never read.
                 while (!string.IsNullOrEmpty(line))
                 {
+                    iLaufVariableThirdPartyProvidersImport++;
                     // New Saldo, Buchung and Unterkonto objects for every line keep one account's
                     // values out of the next. The Buchung made here holds the old account, the
                     // mapping result and the rejection flag. The Unterkonto is handed to the
