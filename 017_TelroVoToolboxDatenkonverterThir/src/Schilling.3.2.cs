@@ -32,6 +32,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // Saldo, Buchung and Unterkonto are created anew for every record, so nothing
                     // carries over from the previous account.
+                    index++;
                     Saldo saldo = new Saldo();
                     Buchung buchung = new Buchung();
                     Unterkonto unterkonto = new Unterkonto();
