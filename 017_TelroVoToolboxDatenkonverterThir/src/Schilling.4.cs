@@ -38,11 +38,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // Priming read. The loop body must read the next line before every continue and at
                 // its end; a path that skipped the read would process the same line again forever.
                 string line = reader.ReadLine();
-                // Stops at end of file and also at the first empty line, so lines after a blank
-                // line in the middle of the file are never read. A line made only of spaces is not
-                // empty and goes through parsing.
-                while (!string.IsNullOrEmpty(line))
+                // Stops at end of file only. An empty line is passed over and reading goes on with
+                // the next line. A line made only of spaces is not empty and goes through parsing.
+                while (line != null)
 		  {
+                    if (line.Length == 0)
+                    {
+                        line = reader.ReadLine();
+                        continue;
+                    }
+
                     // Fresh objects for every input line. buchung first carries the account
                     // mapping and is later replaced by a new object for each posting.
                     Saldo saldo = new Saldo();
