@@ -25,6 +25,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 string strLine = sr.ReadLine();
                 while (!string.IsNullOrEmpty(strLine))
                 {
+                    lgZeile++;
                     Saldo saldo = new Saldo();
                     string[] fields;
                     StringReader stringReader;
@@ -337,8 +338,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             using (StreamReader sr = new StreamReader(path, encoding))
             {
                 string strLine = sr.ReadLine();
-                while (!string.IsNullOrEmpty(strLine))
+                while (strLine != null)
                 {
+                    if (strLine.Length == 0)
+                    {
+                        strLine = sr.ReadLine();
+                        continue;
+                    }
+
                     Saldo saldo = new Saldo();
 
                     string[] fields;
