@@ -41,11 +41,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			using (var reader = new StreamReader(path, encoding))
 			{
 				var strLine = reader.ReadLine();
+				long zeile = 0;
 
 				// The loop ends at the first empty line as well as at end of file, so any records
 				// after a blank line are never read.
 				while (!string.IsNullOrEmpty(strLine))
 				{
+					zeile++;
 					var osO = new OffenerPosten();
 
 					string[] fields;
@@ -92,8 +94,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						// Only fields[0] is used: the whole record is expected in one field, cut
 						// up by fixed character positions. The positions count after all double
 						// quotes have been removed. A line shorter than a field's end makes
-						// Substring throw, and the outer catch then drops the whole record without
-						// notice.
+						// Substring throw, and the outer catch then shows the error and drops the
+						// whole record.
 						osO.AltKonto = fields[0].Replace(@"""", "").Substring(0, 8).TrimEnd();
 						// Personal accounts may come back with a decimal part, for example
 						// "10000.00". Everything from the first dot on is cut off, giving "10000".
@@ -166,10 +168,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						thirdPartyProvidersImport.ListeOpDebitoren.Add(osO);
 						thirdPartyProvidersImport.ListeOffenePosten.Add(osO);
 					}
-					catch (Exception)
+					catch (Exception ex)
 					{
-						// Any failure while mapping or cutting the record skips that line and
-						// moves on to the next one.
+						// Any failure while mapping or cutting the record is shown; OK skips that
+						// line and moves on to the next one, any other answer stops reading.
+						if (osO.ErrorResult(ex, zeile).ToString() != "OK")
+							return;
 						strLine = reader.ReadLine();
 						continue;
 					}
@@ -195,10 +199,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			using (var reader = new StreamReader(path, encoding))
 			{
 				var strLine = reader.ReadLine();
+				long zeile = 0;
 
 				// Stops at the first empty line, as in the receivables reader.
 				while (!string.IsNullOrEmpty(strLine))
 				{
+					zeile++;
 					var osO = new OffenerPosten();
 
 					string[] fields;
@@ -291,7 +297,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						osO.ZinsDatum = fields[0].Replace(@"""", "").Substring(247, 10).TrimEnd();
 						osO.BUCHUNGSTEXT = fields[0].Replace(@"""", "").Substring(257, 20).TrimEnd();
 						osO.Memo = fields[0].Replace(@"""", "").Substring(277, 20).TrimEnd();
-						osO.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren;
+						osO.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Kreditoren;
 						osO.BUCHUNGSSL = "90";
 						var KTO = string.Empty;
 						if (dictKontenbeschriftungen.ContainsKey(osO.KONTO))
@@ -303,8 +309,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						thirdPartyProvidersImport.ListeOpKreditoren.Add(osO);
 						thirdPartyProvidersImport.ListeOffenePosten.Add(osO);
 					}
-					catch (Exception)
+					catch (Exception ex)
 					{
+						if (osO.ErrorResult(ex, zeile).ToString() != "OK")
+							return;
 						strLine = reader.ReadLine();
 						continue;
 					}
