@@ -136,7 +136,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 List<string> ListJahre = new List<string>();
                 // Exactly one "bubew" file may lie anywhere below the folder. Two or more mean
                 // several fiscal years were exported together, and the client is rejected.
-                ListJahre = Directory.EnumerateFiles(PathZeitraum, "bubew".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                ListJahre = Directory.EnumerateFiles(PathZeitraum, "*bubew*".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
                 if (ListJahre.Count > 1)
                 {
                     neuerMandant.Error_AnzahlJahre_Result(ListJahre.Count, NameDerKlasse.Split('.').Last()).ToString();
