@@ -35,6 +35,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // blank one are never read.
                 while (!string.IsNullOrEmpty(zeile))
                 {
+                    zeilen_nr++;
                     Sachkonto stammSachkonto = new Sachkonto();
                     Unterkonto stammUnterkonto = new Unterkonto();
 
@@ -307,9 +308,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
 
 
-                        // Here quotes are replaced by spaces rather than removed, so the later
-                        // offsets of this line read from a string whose length differs.
-                        buchung.AltGegenkonto = felder[0].Replace("\"", " ").Substring(97, 8).TrimEnd();
+                        // Quotes are removed here as for the other fields, so all offsets of
+                        // this line read from the same string.
+                        buchung.AltGegenkonto = felder[0].Replace("\"", "").Substring(97, 8).TrimEnd();
                         
                         // A posting without a counter account is booked against the configured
                         // clearing account.
