@@ -457,29 +457,29 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             string path_Buchungen = string.Empty;
             string path_Sachkontenblaetter = string.Empty;
 
-            // Names are compared case-sensitively here, unlike in CanConvert. If a name occurs in
+            // Names are compared in lower case here, as in CanConvert. If a name occurs in
             // several subfolders, the last file found wins.
             foreach (string item in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt", SearchOption.AllDirectories))
             {
                 einzelDatei = new FileInfo(item);
 
-                if (einzelDatei.Name.Equals("Debitoren.txt"))
+                if (einzelDatei.Name.ToLower().Equals("debitoren.txt"))
                 {
                     if (faktoren.Chk_Debitoren)
                         path_Debitoren = einzelDatei.FullName;
                 }
 
-                else if (einzelDatei.Name.Equals("Kreditoren.txt"))
+                else if (einzelDatei.Name.ToLower().Equals("kreditoren.txt"))
                 {
                     if (faktoren.Chk_Kreditoren)
                         path_Kreditoren = einzelDatei.FullName;
                 }
-                else if (einzelDatei.Name.Equals("Kontenplan.txt"))
+                else if (einzelDatei.Name.ToLower().Equals("kontenplan.txt"))
                 {
                     if (faktoren.Chk_Sachkonten)
                         path_Sachkonten = einzelDatei.FullName;
                 }
-                else if (einzelDatei.Name.Equals("Sachkontenblaetter.txt"))
+                else if (einzelDatei.Name.ToLower().Equals("sachkontenblaetter.txt"))
                 {
                     if (faktoren.Chk_Buchungen)
                     {
@@ -496,7 +496,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                 }
 
-                else if (einzelDatei.Name.Equals("Buchungen.txt"))
+                else if (einzelDatei.Name.ToLower().Equals("buchungen.txt"))
                 {
                     if (faktoren.Chk_Buchungen)
                     {
@@ -511,9 +511,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // Keeps only journal rows whose account (column 4, scaled by the
                                 // G/L multiplier) lies above the G/L account range, that is, rows
                                 // on personal accounts. Buchungen uses them to replace the
-                                // collective accounts. A non-numeric account ends the whole loop
-                                // through the catch, leaving the rows collected so far.
-                                if ((Convert.ToInt64(OriginalBuchungen_kompl[i].Split(';').ElementAt(4).Replace("\"", "")) * faktoren.Multiplikator_Sachkonten) > faktoren.Neu_Skr_Bis_Sachkonten)
+                                // collective accounts. A row with a non-numeric account is
+                                // skipped.
+                                string[] journalSpalten = OriginalBuchungen_kompl[i].Split(';');
+                                if (Int64.TryParse(journalSpalten[4].Replace("\"", ""), out long journalKonto) && (journalKonto * faktoren.Multiplikator_Sachkonten) > faktoren.Neu_Skr_Bis_Sachkonten)
                                 {
                                     originalBuchungen.Add(OriginalBuchungen_kompl[i]);
                                 }
