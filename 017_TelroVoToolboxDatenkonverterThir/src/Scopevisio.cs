@@ -593,7 +593,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         }
 
         /// <summary>
-        /// Finds the import files by exact, case-sensitive name anywhere under Path_Import and uses
+        /// Finds the import files by name, ignoring case, anywhere under Path_Import and uses
         /// a file only when its Faktoren checkbox is set; if several copies of a file exist, the
         /// last one enumerated supplies the path.
         /// </summary>
@@ -614,22 +614,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 FileInfo fi = new FileInfo(inputFile);
 
-                if (fi.Name.Equals("Debitoren.txt"))
+                if (fi.Name.Equals("Debitoren.txt", StringComparison.OrdinalIgnoreCase))
                 {
                     if (faktoren.Chk_Debitoren) pathDebitoren = fi.FullName;
                     continue;
                 }
-                if (fi.Name.Equals("Kreditoren.txt"))
+                if (fi.Name.Equals("Kreditoren.txt", StringComparison.OrdinalIgnoreCase))
                 {
                     if (faktoren.Chk_Kreditoren) pathKreditoren = fi.FullName;
                     continue;
                 }
-                if (fi.Name.Equals("Kontenplan.txt"))
+                if (fi.Name.Equals("Kontenplan.txt", StringComparison.OrdinalIgnoreCase))
                 {
                     if (faktoren.Chk_Sachkonten) pathSachkonten = fi.FullName;
                     continue;
                 }
-                if (fi.Name.Equals("Sachkontenblaetter.txt"))
+                if (fi.Name.Equals("Sachkontenblaetter.txt", StringComparison.OrdinalIgnoreCase))
                 {
                     // The posting sheets are read in full here, including their first row, and
                     // handed unchanged to Buchungen; a later copy of the file replaces the lines
@@ -649,7 +649,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     continue;
                 }
-                if (fi.Name.Equals("Buchungen.txt"))
+                if (fi.Name.Equals("Buchungen.txt", StringComparison.OrdinalIgnoreCase))
                 {
                     if (faktoren.Chk_Buchungen)
                     {
@@ -668,9 +668,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // Keeps only rows whose column 4 account times
                                 // Multiplikator_Sachkonten exceeds Neu_Skr_Bis_Sachkonten: with
                                 // factor 1 and limit 9999, 10000 is kept and 4400 is dropped. A
-                                // non-numeric column 4 throws, the message box is shown and the
-                                // rest of that file is not read.
-                                if (Convert.ToInt64(Sachkontenblaetter_Sachkontonummer) * faktoren.Multiplikator_Sachkonten  > faktoren.Neu_Skr_Bis_Sachkonten)
+                                // non-numeric column 4 drops only that row.
+                                long buchungenKonto;
+                                if (Int64.TryParse(Sachkontenblaetter_Sachkontonummer, out buchungenKonto) && buchungenKonto * faktoren.Multiplikator_Sachkonten  > faktoren.Neu_Skr_Bis_Sachkonten)
                                 {
                                     listeOriginalBuchungen.Add(List_Line_In_Text_In_List[j]);
                                 }
