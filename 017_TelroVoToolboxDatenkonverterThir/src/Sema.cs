@@ -456,8 +456,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 {
                                     // Convert.ToInt64 drops leading zeros: "\"0001200\"" becomes
                                     // "1200". A non-numeric number or a row with fewer than three
-                                    // fields throws here. The empty catch below then skips
-                                    // SkrParameter and the rest of this block.
+                                    // fields throws here. The catch below then reports the error
+                                    // and skips SkrParameter and the rest of this block.
                                     return Convert.ToString(Convert.ToInt64(felder.ElementAt(Spalte_Kontonummer).Replace("\"", string.Empty)));
                                 }
                             }
@@ -500,9 +500,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     lstKonten.Clear();
                     lstZeilen.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
-
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm Konten", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
             }
 
@@ -1018,6 +1018,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             buchung.KONTO = Gegenkonto.ToString();
                             bGegenkontoAlsKonto = true;
+                        }
+                        else
+                        {
+                            continue;
                         }
                     }
                     else
