@@ -559,7 +559,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     }
                     FileDatei.Clear();
                     ListeMandKontenplan.Clear();
-                } catch (Exception) {
+                } catch (Exception ex) {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 #endregion torderel Parameter
 
@@ -577,9 +578,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     if (FileDatei.Count > 0) {
                         ListeBuKr = File.ReadAllLines(FileDatei[0], encoding).Skip(1).ToList();
 
-                        // The header is removed by Skip(1) and the loop also starts at 1, so the
-                        // first data row is never read.
-                        for (int i = 1; (i <= (ListeBuKr.Count - 1)); i++) {
+                        // The header is removed by Skip(1), so the loop starts at the first data
+                        // row.
+                        for (int i = 0; (i <= (ListeBuKr.Count - 1)); i++) {
                             buchungskreis = new Buchungskreis();
                             // Column 25 holds the old circle: empty becomes 0 "Standard", "s"
                             // becomes 1 "Kreis 1"; other values keep the defaults of the object.
@@ -618,10 +619,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
                 for (int i = 0; (i <= (FileList.Count - 1)); i++) {
                     if (FileList[i].Contains(".ASC")) {
-                        // The client number is taken from the first sorted URL, not from
-                        // FileList[i]; the loop only decides whether any URL contains ".ASC".
-                        // Example: "12345_bb.ASC" gives Mandantennummer "12345".
-                        string[] MndCut = FileList[0].Split('_');
+                        // The client number is taken from the first sorted URL that contains
+                        // ".ASC". Example: "12345_bb.ASC" gives Mandantennummer "12345".
+                        string[] MndCut = FileList[i].Split('_');
                         mandant.Mandantennummer = MndCut[0];
                         break;
                     }
@@ -748,6 +748,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                 // for names and fiscal year.
                 foreach (string item in FileMandList) {
                     Mandantenstamm mand_alle = new Mandantenstamm();
+                    FileList = new List<string>();
 
                     FileInfo fi = new FileInfo(item);
                     string folder = string.Empty;
@@ -1004,7 +1005,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                         FileDatei = Directory.EnumerateFiles(folder, "*_bb.asc".ToLower(), SearchOption.AllDirectories).ToList();
                         if (FileDatei.Count > 0) {
                             ListeBuKr = File.ReadAllLines(FileDatei[0], encoding).Skip(1).ToList();
-                            for (int i = 1; (i <= (ListeBuKr.Count - 1)); i++) {
+                            for (int i = 0; (i <= (ListeBuKr.Count - 1)); i++) {
                                 buchungskreis = new Buchungskreis();
 
                                 buchungskreis.NummerAlt = ListeBuKr[i].Split(';').ElementAt(25).Replace("\"", string.Empty);
@@ -1031,7 +1032,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
                     for (int i = 0; (i <= (FileList.Count - 1)); i++) {
                         if (FileList[i].Contains(".ASC")) {
-                            string[] MndCut = FileList[0].Split('_');
+                            string[] MndCut = FileList[i].Split('_');
                             mand_alle.Mandantennummer = MndCut[0];
                             if (!dictl_hm_set.ContainsKey(mand_alle.Mandantennummer)) {
                                 break;
@@ -1206,14 +1207,26 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
             // Saldenliste and Buchungen, which look up every field by its header name and skip or
             // leave defaults when a name is missing.
             DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+            if (blnIndexXmlFehlerhaft) {
+                return;
+            }
 
             //Die Buchungskreisverwaltung übernimmt nur SG TORDEREL/ADDISON.
             //Dabei sollen alle Mandanten im Jahr umgeschriebenen werden.
             Buchungskreis.Buchungskreise_Neu_Ermitteln(faktoren);
 
+            #region Verdichtung
+            // Verdichtungskonten must run before Kontenplan, which reads Dict_Verdichtung, and
+            // before Buchungen so the compaction accounts are already in dictSkipkonten when
+            // postings are filtered.
+            if (!string.IsNullOrEmpty(pathVerdichtung)) {
+                Verdichtungskonten(pathVerdichtung, faktoren, kontenrahmen_Alt);
+            }
+            #endregion Verdichtung
+
             #region Kontenplan
-            // Kontenplan only takes accounts listed in Dict_Einzelne_Konten, so without a _kw.asc
-            // file with Saldenlisten enabled the chart of accounts stays empty.
+            // With Saldenlisten enabled, Kontenplan only takes accounts listed in
+            // Dict_Einzelne_Konten.
             if (!String.IsNullOrEmpty(pathKontenplan)) {
                 Kontenplan(pathKontenplan, faktoren, kontenrahmen_Alt, kontenrahmen_Neu, thirdPartyProvidersImport);
             }
@@ -1228,14 +1241,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                 MessageBox.Show("Saldenliste nicht vorhanden", "Saldenliste", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
             #endregion Saldenliste
-
-            #region Verdichtung
-            // Verdichtungskonten must run before Buchungen so the compaction accounts are already
-            // in dictSkipkonten when postings are filtered.
-            if (!string.IsNullOrEmpty(pathVerdichtung)) {
-                Verdichtungskonten(pathVerdichtung, faktoren, kontenrahmen_Alt);
-            }
-            #endregion Verdichtung
 
             #region Buchungen
             if (!string.IsNullOrEmpty(pathBuchungen)) {
@@ -1258,6 +1263,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
             thirdPartyProvidersImport.Dict_Kontenplan = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Saldenliste = new Dictionary<string, int>();
+            blnIndexXmlFehlerhaft = false;
 
             string indexXml = "index.xml";
             //Datenfelder auslesen
@@ -1389,6 +1395,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                             }
                         }
                     } catch (Exception ex) {
+                        blnIndexXmlFehlerhaft = true;
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen."
                             + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     }
@@ -1464,7 +1471,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
                     // A pair is stored only when both numbers were found; the compaction account
                     // is also added to dictSkipkonten, so Buchungen later skips postings on it.
-                    if ((System.Convert.ToInt64(sk) > 0) && (System.Convert.ToInt64(verdMini) != 0)) {
+                    if ((System.Convert.ToInt64(sk) > 0) && !string.IsNullOrEmpty(verdMini) && (System.Convert.ToInt64(verdMini) != 0)) {
                         if (!Dict_Verdichtung.ContainsKey(sk)) {
                             Dict_Verdichtung.Add(sk, verdMini);
                         }
@@ -1493,9 +1500,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     string strKKK = item[0].Replace("\"", ""); //Kontonummer ist gleich konto_Nr_Alt
 
                     #region bspKonto
-                    // Only accounts that appear in the balance file are taken over; other chart
-                    // entries are dropped without notice.
-                    if (this.Dict_Einzelne_Konten.ContainsKey(strKKK)) {
+                    // With Saldenlisten enabled, only accounts that appear in the balance file are
+                    // taken over; other chart entries are dropped without notice.
+                    if (!faktoren.Chk_Saldenlisten || this.Dict_Einzelne_Konten.ContainsKey(strKKK)) {
                         // Scaled account numbers below the first new debtor number are treated as
                         // ledger accounts; everything else is handled as a personal account.
                         if ((System.Convert.ToInt64((strKKK)) * faktoren.Multiplikator_Sachkonten) < faktoren.Neu_Skr_Von_Debitoren) {
@@ -1759,9 +1766,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                         String Gesell = item[i].Replace("\"", "");
                         if (!String.IsNullOrEmpty(Gesell)) {
                             //Gesellschafter
-                            if (Dict_Gesellschafterkonten.ContainsKey(buchung.KONTO)) {
+                            if (Dict_Gesellschafterkonten.ContainsKey(buchung.AltKonto)) {
                                 buchung.UKONTO_KONTO = Gesell;
-                            } else if (Dict_Gesellschafterkonten.ContainsKey(buchung.GEGENKONTO)) {
+                            } else if (Dict_Gesellschafterkonten.ContainsKey(buchung.AltGegenkonto)) {
                                 buchung.UKONTO_GKONTO = Gesell;
                             }
                         }
@@ -1940,7 +1947,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                                     if (System.Convert.ToInt64(strVaa) == faktoren.Neu_Skr_Sv_Sach) {
                                         saldo.EbSoll = betrag;
                                     } else {
-                                        saldo.Soll01 = betrag;
+                                        saldo.Soll01 += betrag;
                                     }
                                 } else {
                                     if (System.Convert.ToInt64(strVaa) == faktoren.Neu_Skr_Sv_Sach) {
@@ -1948,7 +1955,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                                         // for example -250.00 becomes Haben01 250.00.
                                         saldo.EbHaben = betrag * -1;
                                     } else {
-                                        saldo.Haben01 = betrag * -1;
+                                        saldo.Haben01 += betrag * -1;
                                     }
                                 }
                             } else if (System.Convert.ToInt32(strMM) == 12) {
@@ -2182,8 +2189,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     // The account number is read as whole digits, converted to the new chart and
                     // cut at ".", then widened by the asset record.
                     long x = System.Convert.ToInt64(fields[2].Replace("\"", ""));
-                    wrtgter.FibuKonto = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(x), faktoren.KrWechselAktiv));
-                    string[] split = wrtgter.FibuKonto.ToString().Split('.');
+                    string[] split = kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(x), faktoren.KrWechselAktiv).Split('.');
+                    wrtgter.FibuKonto = System.Convert.ToInt64(split[0]);
                     if (split.Length > 1) {
                         wrtgter.FibuKonto = System.Convert.ToInt64(split[0]);
                     }
@@ -2338,7 +2345,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
                     long x = System.Convert.ToInt64(fields[2].Replace("\"", ""));
 
-                    wrtgter.FibuKonto = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(x), faktoren.KrWechselAktiv));
+                    wrtgter.FibuKonto = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(x), faktoren.KrWechselAktiv).Split('.')[0]);
                     string[] split = wrtgter.FibuKonto.ToString().Split('.');
                     if (split.Length > 1) {
                         wrtgter.FibuKonto = System.Convert.ToInt64(split[0]);
@@ -2479,7 +2486,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     bew.NAfa = System.Convert.ToDouble(fields[12].Replace("\"", ""), provider); //GESAMT AFA GESAMT ENDE
 
                     long x = System.Convert.ToInt64(fields[2].Replace("\"", ""));
-                    bew.KontoNrNeu = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(x), faktoren.KrWechselAktiv));
+                    bew.KontoNrNeu = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(x), faktoren.KrWechselAktiv).Split('.')[0]);
                     string[] split = bew.KontoNrNeu.ToString().Split('.');
                     if (split.Length > 1) {
                         bew.KontoNrNeu = System.Convert.ToInt64(split[0]);
@@ -2538,7 +2545,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     wrtgter.Inventarnummer = fields[0].Replace("\"", "");
                     wrtgter.InventarBezeichnung = fields[1].Replace("\"", "");
                     long xz = System.Convert.ToInt64(fields[2].Replace("\"", ""));
-                    wrtgter.FibuKonto = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(xz), faktoren.KrWechselAktiv));
+                    wrtgter.FibuKonto = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(xz), faktoren.KrWechselAktiv).Split('.')[0]);
                     string[] split = wrtgter.FibuKonto.ToString().Split('.');
                     if (split.Length > 1) {
                         wrtgter.FibuKonto = System.Convert.ToInt64(split[0]);
@@ -2579,12 +2586,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     bew.KzIntExt = "i";
                     bew.StWert = "0";
 
-                    bew.AhkBetrag = System.Convert.ToDouble(fields[7].Replace("\"", ""), provider).ToString();
+                    bew.AhkBetrag = System.Convert.ToDouble(fields[8].Replace("\"", ""), provider).ToString();
                     bew.NAfa = System.Convert.ToDouble(fields[13].Replace("\"", ""), provider); //gesamt afa Ende
                     bew.KontoNrNeu = wrtgter.FibuKonto;
                     bew.BuchTxt = wrtgter.InventarBezeichnung;
-                    // A full disposal is written only when the disposal amount is nonzero, but the
-                    // amount stored is the acquisition amount from column 7.
+                    // A full disposal is written only when the disposal amount is nonzero, and the
+                    // amount stored is the disposal amount from column 8.
                     if (AKHKAbgang != 0) {
                         thirdPartyProvidersImport.ListeInventarBewegung.Add(bew);
                         faktoren.Anzahl_Inventar_Abgang = faktoren.Anzahl_Inventar_Abgang + 1;
@@ -2641,7 +2648,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
                     bew.AhkBetrag = System.Convert.ToDouble(fields[6].Replace("\"", ""), provider).ToString();
                     bew.NAfa = System.Convert.ToDouble(fields[12].Replace("\"", ""), provider); //GESAMT AFA GESAMT ENDE
                     long z = System.Convert.ToInt64(fields[2].Replace("\"", ""));
-                    bew.KontoNrNeu = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(z), faktoren.KrWechselAktiv));
+                    bew.KontoNrNeu = System.Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(System.Convert.ToString(z), faktoren.KrWechselAktiv).Split('.')[0]);
                     string[] split = bew.KontoNrNeu.ToString().Split('.');
                     if (split.Length > 1) {
                         bew.KontoNrNeu = System.Convert.ToInt64(split[0]);
@@ -2664,6 +2671,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
         private Dictionary<string, int> Dict_Anlagenbuchhaltung = new Dictionary<string, int>();
 
         private Dictionary<string, int> Dict_Gesellschafterkonten = new Dictionary<string, int>();
+        private bool blnIndexXmlFehlerhaft;
 
         public bool Automatically { get; set; } = true;
 
