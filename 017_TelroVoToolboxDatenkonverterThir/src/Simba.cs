@@ -62,6 +62,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 		/// old chart is "3".
 		/// </summary>
 		private Dictionary<string, int> Dict_Gesellschafterkonten = new Dictionary<string, int>();
+		private bool blnIndexXmlFehlerhaft;
 
 		public string Aufbereitungsart {
 			get { return "BSL 4"; }
@@ -657,8 +658,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					listKontenplan.Clear();
 					listKontenplanInhalt.Clear();
 
-				} catch (Exception) {
-					//ignored
+				} catch (Exception ex) {
+					MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
 				}
 				//Buchungskreise wegen Umleitung
 				try {
@@ -674,12 +675,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					listGefunden = (from file in Directory.EnumerateFiles(PathZeitraum, "*_bb.asc".ToLower(), System.IO.SearchOption.AllDirectories) select file).ToList();
 
 					if (listGefunden.Count > 0) {
-						// The file's header line is already removed by Skip(1), and the loop
-						// starts at index 1, so the first two lines of the file are never read.
+						// The file's header line is removed by Skip(1), and the loop starts at
+						// index 0, so every data line is read.
 						// Column 25 holds the booking circle code.
 						listInhaltAsc = File.ReadAllLines(listGefunden[0], encoding).Skip(1).ToList();
 
-						for (var i = 1; i < listInhaltAsc.Count; i++) {
+						for (var i = 0; i < listInhaltAsc.Count; i++) {
 							buchungskreis = new Buchungskreis();
 							buchungskreis.NummerAlt = listInhaltAsc[i].Split(';').ElementAt(25).Replace("\"", string.Empty);
 							// An empty code maps to circle 0 "Standard" and "s" in any case to
@@ -722,12 +723,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 				}
 				//Konverter Mandantennummer
 				for (int k = 0; k < files.Count; k++) {
-					// The client number is the text before the first '_' of the first sorted URL,
-					// files[0], once any URL contains ".ASC" in upper case. Example:
+					// The client number is the text before the first '_' of the first sorted URL
+					// that contains ".ASC" in upper case. Example:
 					// "12345_BB.ASC" gives "12345". With no such URL the number stays unset. files
 					// comes from the last index.xml of the second pass.
 					if (files[k].Contains(".ASC")) {
-						var namenUeberschrift = files[0].Split('_');
+						var namenUeberschrift = files[k].Split('_');
 						oMandant.Mandantennummer = namenUeberschrift[0];
 						break;
 					}
@@ -863,6 +864,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					listDateneDateien = (from file in Directory.EnumerateFiles(pathImportMandanten, "kontenplan.asc".ToLower(), System.IO.SearchOption.AllDirectories) select file).ToList();
 					foreach (var datei in listDateneDateien) {
 						var oImportMandant = new Mandantenstamm();
+						files = new List<string>();
 						var di = new FileInfo(@datei);
 						var strPath = string.Empty;
 						strPath = di.DirectoryName;
@@ -1128,7 +1130,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 							if (listGefunden.Count > 0) {
 								listInhaltAsc = File.ReadAllLines(listGefunden[0], encoding).Skip(1).ToList();
 
-								for (var i = 1; i < listInhaltAsc.Count; i++) {
+								for (var i = 0; i < listInhaltAsc.Count; i++) {
 									buchungskreis = new Buchungskreis();
 									buchungskreis.NummerAlt = listInhaltAsc[i].Split(';').ElementAt(25).Replace("\"", string.Empty);
 									if (string.IsNullOrEmpty(buchungskreis.NummerAlt)) { //Leere Buchungskreisnummer = nichts
@@ -1152,11 +1154,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
 						//Konverter Mandantennummer
 						for (int k = 0; k < files.Count; k++) {
-							// As in the single-client path, the number comes from files[0]. The
-							// taxation type is set only when the number appears in the client
-							// list; otherwise VersteuerungsArt keeps its default.
+							// As in the single-client path, the number comes from the first URL
+							// that contains ".ASC". The taxation type is set only when the number
+							// appears in the client list; otherwise VersteuerungsArt keeps its default.
 							if (files[k].Contains(".ASC")) {
-								var namenUeberschrift = files[0].Split('_');
+								var namenUeberschrift = files[k].Split('_');
 								oImportMandant.Mandantennummer = namenUeberschrift[0];
 								if (!dictClients.ContainsKey(oImportMandant.Mandantennummer)) {
 									break;
@@ -1259,8 +1261,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
 					var strListSaldenlisteInhalt = new List<string>();
 					// The balance path is recorded even when balances are not selected; in that
-					// case Dict_Einzelne_Konten is not rebuilt, which also limits which chart rows
-					// Kontenplan converts.
+					// case Dict_Einzelne_Konten is not rebuilt.
 					if (faktoren.Chk_Saldenlisten) {
 						path_Saldenliste = di.FullName;
 						try {
@@ -1291,7 +1292,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
 			// For old chart "3" these fixed account numbers are entered as decimal strings without
 			// leading zeros: ranges 800–880, 900–920, 1800–1890 and 1900–1990, plus five single
-			// numbers. Buchungen compares converted KONTO and GEGENKONTO strings against these
+			// numbers. Buchungen compares the old AltKonto and AltGegenkonto strings against these
 			// keys.
 			if (faktoren.Skr_Alt == "3") {
 				for (var iKonto = 800; iKonto <= 880; iKonto++) {
@@ -1335,9 +1336,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 			// Must run before the conversion steps, because they find every column by its field
 			// name in the maps this call fills.
 			DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
+			if (blnIndexXmlFehlerhaft) {
+				return;
+			}
 
 			//Buchungskreis ermitteln
 			Buchungskreis.Buchungskreise_Neu_Ermitteln(faktoren);
+
+			//Verdichtungskonten
+			if (!string.IsNullOrEmpty(path_Buchungssaetze)) {
+				// Runs before Kontenplan, which reads Dict_Verdichtung. It must also run before
+				// Buchungen because it refills kontenrahmen_Alt.dictSkipkonten.
+				Verdichtungskonten(path_Buchungssaetze, faktoren, kontenrahmen_Alt);
+			}
 
 			//Kontenplan
 			if (!String.IsNullOrEmpty(path_Kontenplan)) {
@@ -1353,14 +1364,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 				// A missing balance file is reported but does not stop the conversion; postings
 				// and assets are still processed.
 				MessageBox.Show("Saldenliste nicht vorhanden", "Saldenliste", MessageBoxButtons.OK, MessageBoxIcon.Error);
-			}
-
-			//Verdichtungskonten
-			if (!string.IsNullOrEmpty(path_Buchungssaetze)) {
-				// Runs after Kontenplan, so Kontenplan sees only Dict_Verdichtung entries already
-				// present from an earlier run. It must run before Buchungen because it refills
-				// kontenrahmen_Alt.dictSkipkonten.
-				Verdichtungskonten(path_Buchungssaetze, faktoren, kontenrahmen_Alt);
 			}
 
 			//Buchungen
@@ -1391,6 +1394,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 			thirdPartyProvidersImport.Dict_Kontenplan = new Dictionary<string, int>();
 			thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
 			thirdPartyProvidersImport.Dict_Saldenliste = new Dictionary<string, int>();
+			blnIndexXmlFehlerhaft = false;
 			//Suchstring
 			var filesIndexXml = "index.xml";
 
@@ -1514,8 +1518,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 							}
 						}
 					} catch (Exception ex) {
-						// Shows the error, but the conversion itself continues with whatever maps
-						// were filled so far.
+						// Shows the error and marks the run, so DatenEinlesen stops after this
+						// call.
+						blnIndexXmlFehlerhaft = true;
 						MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK,
 							MessageBoxIcon.Error);
 					}
@@ -1569,9 +1574,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					}
 
 					// A group without a long account keeps "0" and is skipped. If a group has a
-					// long account but no nonzero column 23 or 24, converting the empty
-					// strGegenkonto throws and the catch ends the whole scan.
-					if (Convert.ToInt64(strKonto) > 0 && Convert.ToInt64(strGegenkonto) != 0) {
+					// long account but no nonzero column 23 or 24, it is skipped as well.
+					if (Convert.ToInt64(strKonto) > 0 && !string.IsNullOrEmpty(strGegenkonto) && Convert.ToInt64(strGegenkonto) != 0) {
 						// The first mapping per personal account wins; the account taken from
 						// column 23 or 24 goes into the skip list, so Buchungen drops postings on
 						// it.
@@ -1589,8 +1593,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 		}
 
 		/// <summary>
-		/// Converts the chart of accounts into master records. Only accounts listed in the balance
-		/// file are taken. A row counts as a general account when its old number times
+		/// Converts the chart of accounts into master records. When balances are selected, only
+		/// accounts listed in the balance file are taken. A row counts as a general account when its old number times
 		/// Multiplikator_Sachkonten is below the new debtor start; all other rows become debtors or
 		/// creditors. Afterwards each list is sorted numerically and deduplicated by new number.
 		/// Abort answers in the dialogs return before sorting.
@@ -1612,9 +1616,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 				try {
 					var strKonto = line[0].Replace("\"", "");
 
-					// Accounts not in the balance file are dropped silently, including when that
-					// dictionary is empty because balances were not selected.
-					if (Dict_Einzelne_Konten.ContainsKey(strKonto)) {
+					// When balances are selected, accounts not in the balance file are dropped
+					// silently.
+					if (!faktoren.Chk_Saldenlisten || Dict_Einzelne_Konten.ContainsKey(strKonto)) {
 						// Example: with Multiplikator_Sachkonten 10 and a debtor start of 100000,
 						// account "1200" gives 12000 and becomes a general account; "10001" gives
 						// 100010 and becomes a personal account.
@@ -1877,13 +1881,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 						var strGesellschafter = dateiZeile[iRueckgabe].Replace("\"", "");
 						if (!string.IsNullOrEmpty(strGesellschafter)) {
 
-							// The partner number goes to the side whose converted number is one of
-							// the fixed numbers in Dict_Gesellschafterkonten, with the account
-							// side tested first. If neither matches, for example whenever the old
+							// The partner number goes to the side whose old number is one of the
+							// fixed numbers in Dict_Gesellschafterkonten, with the account side
+							// tested first. If neither matches, for example whenever the old
 							// chart is not "3", the number is dropped.
-							if (Dict_Gesellschafterkonten.ContainsKey(strBuchung.KONTO)) {
+							if (Dict_Gesellschafterkonten.ContainsKey(strBuchung.AltKonto)) {
 								strBuchung.UKONTO_KONTO = strGesellschafter;
-							} else if (Dict_Gesellschafterkonten.ContainsKey(strBuchung.GEGENKONTO)) {
+							} else if (Dict_Gesellschafterkonten.ContainsKey(strBuchung.AltGegenkonto)) {
 								strBuchung.UKONTO_GKONTO = strGesellschafter;
 							}
 						}
@@ -2096,8 +2100,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 
 						// Compared numerically, so "01200" in the file matches account "1200".
 						if (Convert.ToInt64(saldo.AltKonto) == Convert.ToInt64(strKonto)) {
-							// Month 1 values are assigned, so a later month-1 row for the same
-							// account replaces the earlier one; month 12 values are added up.
+							// Month 1 and month 12 values are added up.
 							// Opening balance values are always assigned.
 							if (Convert.ToInt32(strBuchungsmonat) == 1) {
 								// Positive amounts count as debit and negative ones as credit,
@@ -2109,13 +2112,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 									if (Convert.ToInt64(strGegenkonto) == faktoren.Neu_Skr_Sv_Sach) {
 										saldo.EbSoll = Convert.ToDouble(doubleBetrag);
 									} else {
-										saldo.Soll01 = Convert.ToDouble(doubleBetrag);
+										saldo.Soll01 += Convert.ToDouble(doubleBetrag);
 									}
 								} else {
 									if (Convert.ToInt64(strGegenkonto) == faktoren.Neu_Skr_Sv_Sach) {
 										saldo.EbHaben = Convert.ToDouble(doubleBetrag) * -1;
 									} else {
-										saldo.Haben01 = Convert.ToDouble(doubleBetrag) * -1;
+										saldo.Haben01 += Convert.ToDouble(doubleBetrag) * -1;
 									}
 								}
 							} else if (Convert.ToInt32(strBuchungsmonat) == 12) {
@@ -2357,7 +2360,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					// Column 2 is the old ledger account; it must be numeric, and it is converted
 					// and extended like a general account.
 					var lngFibuKonto = Convert.ToInt64(fields[2].Replace("\"", ""));
-					wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngFibuKonto), faktoren.KrWechselAktiv));
+					wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngFibuKonto), faktoren.KrWechselAktiv).Split('.')[0]);
 					var schlüsselInventarKonto = wg.FibuKonto.ToString().Split('.');
 					if (schlüsselInventarKonto.Length > 1) {
 						wg.FibuKonto = Convert.ToInt64(schlüsselInventarKonto[0]);
@@ -2523,7 +2526,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					wg.Inventarnummer = fields[0].Replace("\"", "");
 					wg.InventarBezeichnung = fields[1].Replace("\"", "");
 					var lngFibuKonto = Convert.ToInt64(fields[2].Replace("\"", ""));
-					wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngFibuKonto), faktoren.KrWechselAktiv));
+					wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngFibuKonto), faktoren.KrWechselAktiv).Split('.')[0]);
 					var schlüsselInventarKonto = wg.FibuKonto.ToString().Split('.');
 					if (schlüsselInventarKonto.Length > 1) {
 						wg.FibuKonto = Convert.ToInt64(schlüsselInventarKonto[0]);
@@ -2668,7 +2671,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					var lngKontoNrNeu = Convert.ToInt64(fields[2].Replace("\"", ""));
 					// The account is converted through the old chart, then extended with the
 					// general-account multiplier by the movement itself.
-					inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngKontoNrNeu), faktoren.KrWechselAktiv));
+					inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngKontoNrNeu), faktoren.KrWechselAktiv).Split('.')[0]);
 					var strKontenschlüsselGeneratorabschlußbuchung = inventarbewegung.KontoNrNeu.ToString().Split('.');
 					if (strKontenschlüsselGeneratorabschlußbuchung.Length > 1) {
 						inventarbewegung.KontoNrNeu = Convert.ToInt64(strKontenschlüsselGeneratorabschlußbuchung[0]);
@@ -2729,7 +2732,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					wg.Inventarnummer = fields[0].Replace("\"", "");
 					wg.InventarBezeichnung = fields[1].Replace("\"", "");
 					var lngFibuKonto = Convert.ToInt64(fields[2].Replace("\"", ""));
-					wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngFibuKonto), faktoren.KrWechselAktiv));
+					wg.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngFibuKonto), faktoren.KrWechselAktiv).Split('.')[0]);
 					var schlüsselInventarKonto = wg.FibuKonto.ToString().Split('.');
 					if (schlüsselInventarKonto.Length > 1) {
 						wg.FibuKonto = Convert.ToInt64(schlüsselInventarKonto[0]);
@@ -2773,8 +2776,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					inventarbewegung.IntNrBeweg = "1";
 					inventarbewegung.KzIntExt = "i";
 					inventarbewegung.StWert = "0";
-					// The movement amount is column 7, the depreciation column 13.
-					inventarbewegung.AhkBetrag = Convert.ToDouble(fields[7].Replace("\"", ""), cultureUsDecimal).ToString();
+					// The movement amount is column 8, the depreciation column 13.
+					inventarbewegung.AhkBetrag = Convert.ToDouble(fields[8].Replace("\"", ""), cultureUsDecimal).ToString();
 					inventarbewegung.NAfa = Convert.ToDouble(fields[13].Replace("\"", ""), cultureUsDecimal);
 
 					// Uses the ledger account from wg as it stands after
@@ -2842,7 +2845,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 					// The account goes through the same conversion and multiplier extension as in
 					// the addition pass.
 					var lngKontoNrNeu = Convert.ToInt64(fields[2].Replace("\"", ""));
-					inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngKontoNrNeu), faktoren.KrWechselAktiv));
+					inventarbewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(lngKontoNrNeu), faktoren.KrWechselAktiv).Split('.')[0]);
 					var strKontenschlüsselGeneratorabschlußbuchung = inventarbewegung.KontoNrNeu.ToString().Split('.');
 					if (strKontenschlüsselGeneratorabschlußbuchung.Length > 1) {
 						inventarbewegung.KontoNrNeu = Convert.ToInt64(strKontenschlüsselGeneratorabschlußbuchung[0]);
