@@ -794,10 +794,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // This message reports the failure, but the conversion continues
-                        // afterwards, because all the readers then find empty maps and skip every
-                        // row.
+                        // This message reports the failure. The maps are then emptied, so all
+                        // the readers skip every row.
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                        thirdPartyProvidersImport.Dict_Kontenplan.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Saldenliste.Clear();
                     }
 
 
@@ -995,7 +997,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             _Personenkonto.AltKonto = row[i_end].Replace("\"", "");
                             if (faktoren.Praefix_Personen_Voranstellen)
-                                _Personenkonto.AltKonto = faktoren.Praefix_Debitor + _Personenkonto.AltKonto;
+                                _Personenkonto.AltKonto = faktoren.Praefix_Kreditor + _Personenkonto.AltKonto;
 
                             double _null;
                             if (double.TryParse(_Personenkonto.AltKonto, out _null))
@@ -1403,6 +1405,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Saldo _Saldo = new Saldo();
                 Buchung _Buchung = new Buchung();
                 Unterkonto _unterkonto = new Unterkonto();
+                watch++;
                 // Always 0. Every generated posting gets booking circle 0.
                 int _cnKontenKreis = 0; // Monate
                 string _chkAltKonto = string.Empty;
@@ -2209,6 +2212,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Saldo _Saldo = new Saldo();
                 Buchung _Buchung = new Buchung();
                 Unterkonto _unterkonto = new Unterkonto();
+                watch++;
 
                 try
                 {
