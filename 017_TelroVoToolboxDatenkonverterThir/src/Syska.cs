@@ -789,10 +789,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // A load or parse error shows this message. The method then returns
-                        // normally with the maps as far as they were filled, and DatenEinlesen
-                        // continues with them.
+                        // A load or parse error shows this message. The maps are then emptied, so
+                        // every reader in DatenEinlesen skips all its rows.
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        thirdPartyProvidersImport.Dict_Kontenplan.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Saldenliste.Clear();
                     }
                 }
 
@@ -1009,7 +1011,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             if (faktoren.Praefix_Personen_Voranstellen)
                             {
-                                stammobj.AltKonto = faktoren.Praefix_Debitor + stammobj.AltKonto;
+                                stammobj.AltKonto = faktoren.Praefix_Kreditor + stammobj.AltKonto;
                             }
 
                             double x;
@@ -1453,6 +1455,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Unterkonto unterkonto = new Unterkonto();
 
 
+                i = i + 1;
                 // Never changed below, so BUCHUNGSKREIS is 0 on every generated posting.
                 int _unterkreiskreisnummer = 0;
                 string umwandlung_fromAlt = string.Empty;
@@ -2299,6 +2302,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Buchung buchungobj = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
 
+                i = i + 1;
                 try
                 {
                     // Balance records are dated at fiscal-year end and carry the clearing account
