@@ -374,7 +374,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 break;
                             case "März":
                                 mandantenstamm.WjBeginn = "01.03." + mandantenstamm.Jahr;
-                                mandantenstamm.WjEnde = "28.02." + (iJahr + 1);
+                                mandantenstamm.WjEnde = DateTime.DaysInMonth(iJahr + 1, 2) + ".02." + (iJahr + 1);
                                 break;
                             case "Juli":
                                 mandantenstamm.WjBeginn = "01.07." + mandantenstamm.Jahr;
@@ -391,6 +391,26 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             case "Mai":
                                 mandantenstamm.WjBeginn = "01.05." + mandantenstamm.Jahr;
                                 mandantenstamm.WjEnde = "30.04." + (iJahr + 1);
+                                break;
+                            case "Juni":
+                                mandantenstamm.WjBeginn = "01.06." + mandantenstamm.Jahr;
+                                mandantenstamm.WjEnde = "31.05." + (iJahr + 1);
+                                break;
+                            case "August":
+                                mandantenstamm.WjBeginn = "01.08." + mandantenstamm.Jahr;
+                                mandantenstamm.WjEnde = "31.07." + (iJahr + 1);
+                                break;
+                            case "September":
+                                mandantenstamm.WjBeginn = "01.09." + mandantenstamm.Jahr;
+                                mandantenstamm.WjEnde = "31.08." + (iJahr + 1);
+                                break;
+                            case "November":
+                                mandantenstamm.WjBeginn = "01.11." + mandantenstamm.Jahr;
+                                mandantenstamm.WjEnde = "31.10." + (iJahr + 1);
+                                break;
+                            case "Dezember":
+                                mandantenstamm.WjBeginn = "01.12." + mandantenstamm.Jahr;
+                                mandantenstamm.WjEnde = "30.11." + (iJahr + 1);
                                 break;
                         }//switch-ende----------------------------------------
                     }
@@ -457,8 +477,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             sachkonto = st.Split('\t').ElementAt(iSpalteEins).Replace(@"""", string.Empty);
                             // Round-tripping through Int64 drops leading zeros, e.g. "01200"
                             // becomes "1200", so the length reflects the real digit count. A
-                            // non-numeric number throws here and the outer empty catch skips the
-                            // rest of the length checks.
+                            // non-numeric number throws here and the outer catch reports it and
+                            // skips the rest of the length checks.
                             sachkonto = Convert.ToString(Convert.ToInt64(sachkonto));
                             break;
                         }
@@ -596,8 +616,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 filesBank1.Clear();
                 HeadLineOfSachkonten.Clear();               
             }
-            catch
+            catch (Exception ex)
             {
+                MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
 
 
@@ -1085,7 +1106,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         personenKonten.AltKonto = csv[index].Replace(@"""", @"");
 
                         if (faktoren.Praefix_Personen_Voranstellen)
-                            personenKonten.AltKonto = faktoren.Praefix_Debitor + personenKonten.AltKonto;
+                            personenKonten.AltKonto = faktoren.Praefix_Kreditor + personenKonten.AltKonto;
 
                         double outDouble;
                         if (double.TryParse(personenKonten.AltKonto, out outDouble)) personenKonten.AltKonto = outDouble.ToString();
