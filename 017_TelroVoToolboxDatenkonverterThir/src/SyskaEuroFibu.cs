@@ -418,7 +418,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                     case "März":
                                         mandantenstamm.WjBeginn = "01.03." + mandantenstamm.Jahr;
-                                        mandantenstamm.WjEnde = "28.02." + (year + 1);
+                                        mandantenstamm.WjEnde = DateTime.DaysInMonth(year + 1, 2) + ".02." + (year + 1);
                                         break;
 
                                     case "April":
@@ -431,14 +431,39 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         mandantenstamm.WjEnde = "30.04." + (year + 1);
                                         break;
 
+                                    case "Juni":
+                                        mandantenstamm.WjBeginn = "01.06." + mandantenstamm.Jahr;
+                                        mandantenstamm.WjEnde = "31.05." + (year + 1);
+                                        break;
+
                                     case "Juli":
                                         mandantenstamm.WjBeginn = "01.07." + mandantenstamm.Jahr;
                                         mandantenstamm.WjEnde = "30.06." + (year + 1);
                                         break;
 
+                                    case "August":
+                                        mandantenstamm.WjBeginn = "01.08." + mandantenstamm.Jahr;
+                                        mandantenstamm.WjEnde = "31.07." + (year + 1);
+                                        break;
+
+                                    case "September":
+                                        mandantenstamm.WjBeginn = "01.09." + mandantenstamm.Jahr;
+                                        mandantenstamm.WjEnde = "31.08." + (year + 1);
+                                        break;
+
                                     case "Oktober":
                                         mandantenstamm.WjBeginn = "01.10." + mandantenstamm.Jahr;
                                         mandantenstamm.WjEnde = "30.09." + (year + 1);
+                                        break;
+
+                                    case "November":
+                                        mandantenstamm.WjBeginn = "01.11." + mandantenstamm.Jahr;
+                                        mandantenstamm.WjEnde = "31.10." + (year + 1);
+                                        break;
+
+                                    case "Dezember":
+                                        mandantenstamm.WjBeginn = "01.12." + mandantenstamm.Jahr;
+                                        mandantenstamm.WjEnde = "30.11." + (year + 1);
                                         break;
 
                                     default:
@@ -468,9 +493,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // This second phase finds well-known accounts by their names in the s2
                         // file and measures the lengths of the person-account numbers. Any
-                        // exception here is swallowed by the empty handler further down. That
-                        // skips every remaining step of this block, including the length check and
-                        // its early return.
+                        // exception here is shown by the handler further down. That skips every
+                        // remaining step of this block, including the length check and its early
+                        // return.
                         List<string> ListSachkontenstamm = new List<string>();
                         List<string> ListDebitorenstamm = new List<string>();
                         List<string> ListKreditorenstamm = new List<string>();
@@ -640,8 +665,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         ListSachkontenstamm.Clear();
                         ListMandantenstamm.Clear();
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                     }
 
                     // Ende Ermittlung Debitoren-/Kreditorenlänge
@@ -1150,7 +1176,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         personenkonto.AltKonto = arrLine[index].Replace("\"", "");
                         if (faktoren.Praefix_Personen_Voranstellen)
-                            personenkonto.AltKonto = faktoren.Praefix_Debitor + personenkonto.AltKonto;
+                            personenkonto.AltKonto = faktoren.Praefix_Kreditor + personenkonto.AltKonto;
 
                         if (double.TryParse(personenkonto.AltKonto, out double DKtoNr))
                             personenkonto.AltKonto = DKtoNr.ToString();
