@@ -800,8 +800,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             char[] delimiterChars = { '|' };
                             // Each row before a match needs at least six '|' fields; a shorter row
-                            // makes ElementAt throw, and the empty catch below ends the whole
-                            // range section without a message, leaving later values empty.
+                            // makes ElementAt throw, and the catch below ends the whole
+                            // range section with a message, leaving later values empty.
                             if (analyseFilesString[i].Split(delimiterChars).ElementAt(columnFinBuha).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
                                 LaengeFinance = analyseFilesString[i].Split(delimiterChars).ElementAt(columnValue).Replace("\"", string.Empty);
@@ -894,7 +894,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             mandantenstamm.Art_Laenge_Sachkonten = "ermittelt";
                             // Convert.ToInt32 needs integral text; a value that passes
                             // double.TryParse but has a fraction, such as "6.5", throws here and
-                            // is swallowed by the catch below.
+                            // is reported by the catch below.
                             mandantenstamm.LaengePersonenkonten = Convert.ToString(Convert.ToInt32(mandantenstamm.LaengeSachkonten) + 1);
                             mandantenstamm.Art_Laenge_Personenkonten = "Sachkonten +1";
                             if (Convert.ToInt32(mandantenstamm.LaengeSachkonten) < 4)
@@ -908,7 +908,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         analyseFilesString.Clear();
                     }
                 }
-                catch (Exception) { }
+                catch (Exception msex)
+                {
+                    MessageBox.Show(msex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                }
                 #endregion //SKR-Bereiche für Saldenliste
             }
 
@@ -1254,6 +1257,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // half, the person branch is guarded: the raw number must be at least
                     // Neu_Skr_Von_Debitoren, otherwise nothing is stored for the counter account.
                     konto = splitted[16].Replace("\"", "");
+                    sachkonten = new Sachkonto();
+                    unterkonten = new Unterkonto();
+                    kreditoren_Debitoren = new Personenkonto();
 
                     if (Convert.ToInt64(konto) * faktoren.Multiplikator_Sachkonten < faktoren.Neu_Skr_Von_Debitoren)
                     {
@@ -1398,6 +1404,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             foreach (var splitted in from lines in GetBuchungen(path)
                                      select (lines))
             {
+                numberOfLines++;
                 var buchung = new Buchung();
                 var unterkonto = new Unterkonto();
                 try
