@@ -512,10 +512,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             for (int i = 0; i < _listKontostammdaten.Count; i++)
                             {
-                                // Every row that is not a ledger account counts as a personal
-                                // account. Type "2" counts as a debtor, and every other type,
-                                // including "0", counts as a creditor.
-                                if (_listKontostammdaten[i].Split(';').ElementAt(2).Replace(@"""", String.Empty).ToLower() != "1")
+                                // Only rows of type "2" (debtor) or "3" (creditor) count as
+                                // personal accounts.
+                                if (_listKontostammdaten[i].Split(';').ElementAt(2).Replace(@"""", String.Empty).ToLower() == "2" ||
+                                    _listKontostammdaten[i].Split(';').ElementAt(2).Replace(@"""", String.Empty).ToLower() == "3")
                                 {
                                     string strKonto = _listKontostammdaten[i].Split(';').ElementAt(1).Replace(@"""", String.Empty);
                                     if (!String.IsNullOrEmpty(strKonto))
@@ -564,8 +564,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         _listKontostammdaten.Clear();
 
                     }
-                    catch (Exception)
+                    catch (Exception _e)
                     {
+                        MessageBox.Show(_e.Message, "Hinweis Kontostammdaten", MessageBoxButtons.OK, MessageBoxIcon.Information);
                     }
                     //dtb_mandant2.csv
                     //prüfen ob gespeicherte Mandantenstammdaten zum Wirtschaftsjahr
@@ -1029,9 +1030,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         string Laenge = Zeile[index].Replace("\"", string.Empty);
 
-                        // WjMonat is set only when the raw field parses as an integer. Otherwise
-                        // it keeps its previous value.
-                        if (Int32.TryParse(Zeile[index], out int result))
+                        // WjMonat is set only when the unquoted field, with "EB" read as 1, parses
+                        // as an integer. Otherwise it keeps its previous value.
+                        if (Int32.TryParse(Laenge.Replace("EB", "1"), out int result))
                         {
                             buchung.WjMonat = Convert.ToInt32(Zeile[index].Replace("\"", string.Empty).Replace("EB", "1"));
                         }
