@@ -589,10 +589,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             for (int i = 0; i < asc_data.Count; i++)
                             {
-                                // Every row whose kind is not "1" counts as a personal account for
-                                // the length statistics, including rows of kind "0" and the header
-                                // line.
-                                if (asc_data[i].Split(';').ElementAt(2).Replace("\"", string.Empty).ToLower() != "1")
+                                // Only rows of kind "2" or "3" count as personal accounts for the
+                                // length statistics; rows of kind "0" and the header line are left
+                                // out.
+                                if (asc_data[i].Split(';').ElementAt(2).Replace("\"", string.Empty).ToLower() == "2" ||
+                                    asc_data[i].Split(';').ElementAt(2).Replace("\"", string.Empty).ToLower() == "3")
                                 {
                                     string result = asc_data[i].Split(';').ElementAt(1).Replace("\"", string.Empty);
                                     if (!string.IsNullOrEmpty(result))
@@ -604,9 +605,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         {
                                             result = Laenge_Personenkonten.ToString();
                                         }
-                                        // Kind "2" goes to the debtor lengths and every other
-                                        // non-"1" kind to the creditor lengths; every length also
-                                        // goes into the combined list.
+                                        // Kind "2" goes to the debtor lengths and kind "3" to
+                                        // the creditor lengths; every length also goes into the
+                                        // combined list.
                                         if (asc_data[i].Split(';').ElementAt(2).Replace("\"", string.Empty).ToLower().Equals("2"))
                                         {
                                             //Debitoren
@@ -643,8 +644,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         asc_dat.Clear();
                         asc_data.Clear();
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                        MessageBox.Show(ex.Message, "Hinweis Kontostammdaten", MessageBoxButtons.OK, MessageBoxIcon.Information);
                     }
                     #region Import von Datagate oder Faktoren Pro
                     //******************************************************
@@ -869,6 +871,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int zaehler = 0;
             foreach (var row in dat_buchungen)
             {
+                zaehler++;
                 // All three account objects are created per row, and the row's fields are written
                 // to the ledger account first. A personal account copies them afterwards.
                 int ampel = 0;
@@ -1174,11 +1177,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     //######################################################
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("periode", out ampel))
                     {
-                        row[ampel].Replace("\"", string.Empty);
+                        row[ampel] = row[ampel].Replace("\"", string.Empty);
                         int prove_Number;
-                        // WjMonat is set only when the period text is a plain integer; otherwise
-                        // it keeps its previous value before the booking date is computed from it.
-                        if (int.TryParse(row[ampel], out prove_Number))
+                        // WjMonat is set only when the period text, with "EB" read as 1, is a plain
+                        // integer; otherwise it keeps its previous value before the booking date
+                        // is computed from it.
+                        if (int.TryParse(row[ampel].Replace("EB", "1"), out prove_Number))
                         {
                             buchung.WjMonat = Convert.ToInt32(row[ampel].Replace("\"", string.Empty).Replace("EB", "1"));
                         }
