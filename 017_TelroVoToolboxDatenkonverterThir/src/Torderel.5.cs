@@ -327,7 +327,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         string strEndPath = faktoren.Wj_Beginn.Replace(".", string.Empty);
                         strDestPath = Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Mandant_Nummer_Neu.ToString(), "Fibu", strEndPath);
                         // In the file-system case, any error from creating the folder or splitting
-                        // the files is swallowed, and the booking keeps its current link. In the
+                        // the files is shown, and the booking keeps its current link. In the
                         // SBA case and in the non-addison branch, the same errors propagate to the
                         // caller.
                         try
@@ -343,7 +343,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             multiTif.BelegeAufteilen(belegpfad_Mandant, buchung, faktoren, strDestPath);
                             buchung.BELEGLINK = buchung.BELEGLINK;
                         }
-                        catch (Exception) { ;}
+                        catch (Exception ex) { MessageBox.Show(ex.Message, "Hinweis Import Belege", MessageBoxButtons.OK, MessageBoxIcon.Error); }
                     }
                     else if (faktoren.Dokumente_SBA == 1)
                     {
