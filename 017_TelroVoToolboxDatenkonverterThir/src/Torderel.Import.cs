@@ -89,10 +89,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 if (!string.IsNullOrEmpty(pathPersonenkonten))
                 {
                     // The Buchungssatzprotokoll path may still be empty here if that file was
-                    // absent; Verdichtungskonten then reads an empty path, so the collective
+                    // absent; Verdichtungskonten is then skipped, so the collective
                     // accounts and skip list depend on the posting file even when only
                     // customer/vendor accounts are chosen.
-                    Verdichtungskonten(pathBuchungen, faktoren, kontenrahmen_Alt);
+                    if (!string.IsNullOrEmpty(pathBuchungen))
+                        Verdichtungskonten(pathBuchungen, faktoren, kontenrahmen_Alt);
                     // Must run after Verdichtungskonten, because Dict_Verdichtung and
                     // kontenrahmen_Alt.dictSkipkonten are cleared and refilled there and are meant
                     // to be in place before the personal accounts are read.
@@ -204,14 +205,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             continue;
                                         }
 
-                                        // A repeated field name keeps its first position and does
-                                        // not advance the counter. Every later field therefore
-                                        // gets an index one lower than its actual column.
+                                        // A repeated field name keeps its first position but
+                                        // still advances the counter, so every later field keeps
+                                        // the index of its actual column.
                                         if (!thirdPartyProvidersImport.Dict_Sachkonten.ContainsKey(df.Feld))
                                         {
                                             thirdPartyProvidersImport.Dict_Sachkonten.Add(df.Feld, sachindex);
-                                            sachindex++;
                                         }
+
+                                        sachindex++;
                                     }
                                 }
                                 catch (System.Exception)
@@ -245,8 +247,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         if (!thirdPartyProvidersImport.Dict_Personenkonten.ContainsKey(df.Feld))
                                         {
                                             thirdPartyProvidersImport.Dict_Personenkonten.Add(df.Feld, persindex);
-                                            persindex++;
                                         }
+
+                                        persindex++;
                                     }
                                 }
                                 catch (System.Exception)
@@ -280,8 +283,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(df.Feld))
                                         {
                                             thirdPartyProvidersImport.Dict_Buchungen.Add(df.Feld, buchindex);
-                                            buchindex++;
                                         }
+
+                                        buchindex++;
                                     }
                                 }
                                 catch (System.Exception)
@@ -315,8 +319,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         if (!thirdPartyProvidersImport.Dict_Saldenliste.ContainsKey(df.Feld))
                                         {
                                             thirdPartyProvidersImport.Dict_Saldenliste.Add(df.Feld, saldenindex);
-                                            saldenindex++;
                                         }
+
+                                        saldenindex++;
                                     }
                                 }
                                 catch (System.Exception)
@@ -392,7 +397,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 listSA.Add(items[2].Replace("\"", string.Empty));
                         }
 
-                        // Unlike the XML path, a duplicate name here still uses up its position,
+                        // As in the XML path, a duplicate name here still uses up its position,
                         // because the index is taken from the loop counter and does not depend on
                         // how many names have been added.
                         for (int i = 0; i < listSK.Count; i++)
@@ -439,9 +444,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Dict_Verdichtung.Clear();
 
             // Lines are grouped by the second field, then by the third, and each resulting group
-            // yields at most one pair of personal account and collective account. Any line with
-            // fewer than two fields throws from ElementAt here, outside the try block below.
-            var GroupByProperty = listZeilen.GroupBy(s => s.Split(';').ElementAt(1));
+            // yields at most one pair of personal account and collective account. Lines with
+            // fewer than three fields are left out of the grouping.
+            var GroupByProperty = listZeilen.Where(s => s.Split(';').Length > 2).GroupBy(s => s.Split(';').ElementAt(1));
 
             try
             {
@@ -472,7 +477,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 {
                                     personenkonto = newList[i].Split(';').ElementAt(18).ToString();
 
-                                    // Dots are stripped only for this numeric check; the stored
+                                    // Dots are stripped only for the numeric checks; the stored
                                     // value keeps them. Any non-numeric text resets the account to
                                     // "0", so the group adds nothing below.
                                     if (!long.TryParse(personenkonto.Replace(".", string.Empty), out long val))
@@ -512,7 +517,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Only groups with a positive personal account are recorded. The first
                             // collective account seen for a personal account is kept, and any
                             // later group with the same personal account is ignored.
-                            if (System.Convert.ToInt64(personenkonto) > 0)
+                            if (System.Convert.ToInt64(personenkonto.Replace(".", string.Empty)) > 0)
                             {
                                 if (!Dict_Verdichtung.ContainsKey(personenkonto))
                                     Dict_Verdichtung.Add(personenkonto, verdichtungskonto);
@@ -559,6 +564,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Sachkonto sk = new Sachkonto();
                 Unterkonto uk = new Unterkonto();
                 int spaltenSachkonten = 0;
+                bool sonderkonto = false;
 
                 // Sachkonten lesen
                 try
@@ -621,6 +627,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             sk.KONTENART = "0";
                             sk.SATZART = "KA";
                         }
+
+                        sonderkonto = sk.KONTO == "9251" || sk.KONTO == "9252" || sk.KONTO == "9256" || sk.KONTO == "9257";
                     }
                     else
                     {
@@ -658,9 +666,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // The raw function description replaces the account type. Only the four
                         // mapped descriptions become numeric codes, so for any other value the
-                        // stored account type stays as text, and an earlier "0" set for 9251 to
-                        // 9257 is overwritten.
-                        sk.KONTENART = items[spaltenSachkonten].Replace("\"", "");
+                        // stored account type stays as text; an earlier "0" set for 9251 to
+                        // 9257 is kept.
+                        if (!sonderkonto)
+                            sk.KONTENART = items[spaltenSachkonten].Replace("\"", "");
 
                         // 31.03.2023
                         if (sk.KONTENART.ToLower() == "sachkonto kreditor")
@@ -760,10 +769,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // 12.12.2023 -Steuerprüfung 2023 - Automatische Steuerkontenermittlung
                         else if (sk.KONTENART.ToLower().Equals("steuerpflichtiger innergem. erwerb § 1a ustg (ohne vorsteuerabzug)"))
                         {
-                            // This checks Dict_Steuerkonten but writes to Dict_Sachkonten_EU. A
-                            // repeated account number that is not a tax account therefore throws a
-                            // duplicate-key exception, which is passed to ErrorResult.
-                            if (!Dict_Steuerkonten.ContainsKey(sk.AltKonto))
+                            // This checks Dict_Steuerkonten and Dict_Sachkonten_EU and writes to
+                            // Dict_Sachkonten_EU, so tax accounts and account numbers already
+                            // listed there are not added again.
+                            if (!Dict_Steuerkonten.ContainsKey(sk.AltKonto) && !Dict_Sachkonten_EU.ContainsKey(sk.AltKonto))
                                 Dict_Sachkonten_EU.Add(sk.AltKonto, true);
                         }
 
