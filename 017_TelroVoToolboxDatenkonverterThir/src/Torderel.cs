@@ -610,9 +610,23 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // The same "ANL" path filter as the single-year reader.
                 if (!fichierInfo.FullName.Contains("ANL"))
                 {
-                    // An empty file makes inhalt[0] throw outside any handler, which ends the
-                    // whole loop.
-                    inhalt = File.ReadAllLines(Mandanten[i], encoding).ToList();
+                    // An unreadable or empty file shows an error and is skipped; the loop
+                    // continues with the next file.
+                    try
+                    {
+                        inhalt = File.ReadAllLines(Mandanten[i], encoding).ToList();
+                    }
+                    catch (Exception ex)
+                    {
+                        MessageBox.Show(ex.Message, "Analyse alle Mandanten", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        continue;
+                    }
+
+                    if (inhalt.Count == 0)
+                    {
+                        MessageBox.Show("Die Datei " + fichierInfo.FullName + " ist leer.", "Analyse alle Mandanten", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        continue;
+                    }
 
                     string[] ipts;
 
