@@ -338,11 +338,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                 try
                                 {
-                                    // i counts every child element of VariableLength, including
-                                    // ones without a Name, so each position stays aligned with the
-                                    // column order of the data file. For example, with children
-                                    // Konto, (no name), Unterkonto, these map to positions 0 and
-                                    // 2.
+                                    // i counts only the children of VariableLength that have a
+                                    // Name; one without, such as ColumnDelimiter, takes no column.
+                                    // For example, with children ColumnDelimiter, Konto, Unterkonto,
+                                    // these map to positions 0 and 1.
                                     int i = 0;
                                     foreach (XmlNode xn2 in xn.ChildNodes)
                                     {
