@@ -384,8 +384,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // Each named child of VariableLength is one column, so its running
                                 // number is its field position in a data line. Example: children
                                 // Periode, Konto, Kontoname map to 0, 1 and 2. A table without
-                                // VariableLength throws into the empty catch below and adds
-                                // nothing.
+                                // VariableLength throws; the catch below passes the error on to
+                                // the outer catch.
                                 XmlNode var = item.SelectSingleNode("VariableLength");
                                 try
                                 {
@@ -418,6 +418,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                                 catch (Exception)
                                 {
+                                    throw;
                                 }
 
                             }
@@ -426,9 +427,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     catch (Exception ex)
                     {
                         // Any exception while loading or scanning lands here. Columns found before
-                        // it stay in Dict_Buchungen, and DatenEinlesen still runs both readers
-                        // afterwards.
+                        // it are discarded, so both readers skip every row afterwards.
                         MessageBox.Show(ex.Message + "\r\n\r\n" + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.\r\n\r\nBitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
                     }
                 }
                 else
