@@ -241,7 +241,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     mandantenNr = stammkonten_Encoding[i].Split(';').ElementAt(konto_Value).Replace("\"", string.Empty);
                                     // The round trip through Int64 drops leading zeros, e.g.
                                     // "0001200" becomes "1200". A non-numeric number throws and is
-                                    // swallowed by the empty catch below.
+                                    // reported by the catch below.
                                     mandantenNr = Convert.ToString(Convert.ToInt64(mandantenNr));
                                     break;
                                 }
@@ -366,8 +366,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         stammkonten_Path.Clear();
                         stammkonten_Encoding.Clear();
                     }
-                    catch (Exception)
+                    catch (Exception e)
                     {
+                        MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                     }
                     #endregion
 
