@@ -336,8 +336,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // round-trips it through Int64 to drop leading zeros, e.g. "0001200"
                             // becomes "1200". A prefix with no match leaves its variable empty. A
                             // non-numeric number or a row with fewer than six fields throws into
-                            // the empty catch below, which skips every later step of this block
-                            // including the length detection.
+                            // the catch below, which shows the message and skips every later step
+                            // of this block including the length detection.
                             if (temp_suche[i].Split(';').ElementAt(i_MndtKzl).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
                                 kurzz_1 = temp_suche[i].Split(';').ElementAt(i_mdnr).Replace("\"", string.Empty);
@@ -473,8 +473,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     temp_liste_1.Clear();
                     temp_suche.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
 
                 // Runs whenever no earlier return happened, even if the blocks above failed; every
