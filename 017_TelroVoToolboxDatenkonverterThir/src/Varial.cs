@@ -718,9 +718,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     else if (fileName.Equals("fbexpper.csv"))
                     {
-                        // In this path, person accounts are loaded only when Chk_Kreditoren is
-                        // set; Chk_Debitoren is not consulted.
-                        if (faktoren.Chk_Kreditoren)
+                        // In this path, person accounts are loaded when either Chk_Debitoren or
+                        // Chk_Kreditoren is set.
+                        if (faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
                         {
                             string pathDatenFile = fileInfo.FullName;
                             try { listeOriginalPersonenkonten = File.ReadAllLines(pathDatenFile, encoding).ToList(); }
@@ -1659,7 +1659,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 personenkonto.LAND = Satz[position].Replace("\"", "");
                                 if (Satz[position].Replace("\"", "").Length == 2)
                                 {
-                                    personenkonto.LandIsoCode = Satz[8].Replace("\"", "");
+                                    personenkonto.LandIsoCode = Satz[position].Replace("\"", "");
                                 }
                             }
                             if (thirdPartyProvidersImport.Dict_Personenkonten.TryGetValue("UstID_Nr", out position)) { personenkonto.USTID = Satz[position].Replace("\"", ""); }
@@ -1851,9 +1851,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // neither a currency id nor a rate.
                             if (buchung.WAEHRUNGSID.ToLower() == "eur") { buchung.WAEHRUNGSID = string.Empty; buchung.WKURS = string.Empty; }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Buchungstext", out position)) { buchung.BUCHUNGSTEXT = Satz[position].Replace("\"", "").Replace(";", string.Empty); }
-                            // Every "0,000" is removed from the tax rate, so a zero rate becomes
-                            // empty.
-                            if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Steuersatz", out position)) { buchung.BU_FREIESFELD2 = Satz[position].Replace("\"", "").Replace("0,000", string.Empty); }
+                            // A tax rate of exactly "0,000" becomes empty.
+                            if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Steuersatz", out position)) { buchung.BU_FREIESFELD2 = Satz[position].Replace("\"", ""); if (buchung.BU_FREIESFELD2 == "0,000") { buchung.BU_FREIESFELD2 = string.Empty; } }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Leistungsdatum", out position)) { buchung.LEISTUNGSDATUM = Convert.ToDateTime(Satz[position].Replace("\"", "")).ToShortDateString(); }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("UstID_Nr", out position)) { buchung.BUCH_USTID = Satz[position].Replace("\"", ""); }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("TransaktionsNr", out position)) { buchung.Buchungssatznummer = Satz[position].Replace("\"", ""); }
@@ -2001,7 +2000,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("Kurs", out position)) { buchung.WKURS = Satz[position].Replace("\"", ""); }
                             if (buchung.WAEHRUNGSID.ToLower() == "eur") { buchung.WAEHRUNGSID = string.Empty; buchung.WKURS = string.Empty; }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("Buchungstext", out position)) { buchung.BUCHUNGSTEXT = Satz[position].Replace("\"", "").Replace(";", string.Empty); }
-                            if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("Steuersatz", out position)) { buchung.BU_FREIESFELD2 = Satz[position].Replace("\"", "").Replace("0,000", string.Empty); }
+                            if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("Steuersatz", out position)) { buchung.BU_FREIESFELD2 = Satz[position].Replace("\"", ""); if (buchung.BU_FREIESFELD2 == "0,000") { buchung.BU_FREIESFELD2 = string.Empty; } }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("Leistungsdatum", out position)) { buchung.LEISTUNGSDATUM = Convert.ToDateTime(Satz[position].Replace("\"", "")).ToShortDateString(); }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("UstID_Nr", out position)) { buchung.BUCH_USTID = Satz[position].Replace("\"", ""); }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Debitoren.TryGetValue("TransaktionsNr", out position)) { buchung.Buchungssatznummer = Satz[position].Replace("\"", ""); }
@@ -2137,7 +2136,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("Kurs", out position)) { buchung.WKURS = Satz[position].Replace("\"", ""); }
                             if (buchung.WAEHRUNGSID.ToLower() == "eur") { buchung.WAEHRUNGSID = string.Empty; buchung.WKURS = string.Empty; }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("Buchungstext", out position)) { buchung.BUCHUNGSTEXT = Satz[position].Replace("\"", "").Replace(";", string.Empty); }
-                            if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("Steuersatz", out position)) { buchung.BU_FREIESFELD2 = Satz[position].Replace("\"", "").Replace("0,000", string.Empty); }
+                            if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("Steuersatz", out position)) { buchung.BU_FREIESFELD2 = Satz[position].Replace("\"", ""); if (buchung.BU_FREIESFELD2 == "0,000") { buchung.BU_FREIESFELD2 = string.Empty; } }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("Leistungsdatum", out position)) { buchung.LEISTUNGSDATUM = Convert.ToDateTime(Satz[position].Replace("\"", "")).ToShortDateString(); }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("UstID_Nr", out position)) { buchung.BUCH_USTID = Satz[position].Replace("\"", ""); }
                             if (thirdPartyProvidersImport.Dict_Buchungen_Kreditoren.TryGetValue("TransaktionsNr", out position)) { buchung.Buchungssatznummer = Satz[position].Replace("\"", ""); }
