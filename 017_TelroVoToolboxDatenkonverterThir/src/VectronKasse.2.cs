@@ -326,6 +326,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // The register-to-account map is reset for each import so transit accounts from a
             // previous run are not reused.
             Dict_Kassen_Konten = [];
+            DictBelege = [];
             //pathbuchungssätze ermitteln
             foreach (var item in Directory.EnumerateFiles(faktoren.Path_Import, "*.csv", SearchOption.AllDirectories))
             {
@@ -528,8 +529,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception XMLError)
                     {
-                        // A malformed index.xml only shows a message. The caller goes on with
-                        // whatever maps were filled before the error.
+                        // A malformed index.xml shows a message. All maps are then emptied, so
+                        // the later steps find no columns and produce no postings.
+                        thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        DictTransactions.Clear();
+                        Dict_KartenUmsatz.Clear();
                         MessageBox.Show(XMLError.Message + "\r\n\r\n" + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.\r\n\r\nBitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     }
                 }
@@ -653,6 +658,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     sklKonto7prozent = 4300 * Multi;
                     sklKontofrei = 4000 * Multi;
                 }
+                long sklKontoTransitBasis = sklKontoTransit;
                 // The trailing spaces in these labels are part of the stored short and long names.
                 const string bez7Konto = "Umsatz_Ermaessigt ";
                 const string bez19Konto = "Umsatz_Regelsatz ";
@@ -699,10 +705,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (!Dict_Kassen_Konten.ContainsKey(AkB))
                         {
                             sk = new();
-                            // The counter is added to the previous account number, not to the
-                            // base, so offsets accumulate. With Multi 100 the accounts are 136000,
-                            // 136001 and 136003 for the first three registers.
-                            sklKontoTransit = sklKontoTransit + kassenkontoZaeher;
+                            // The counter is added to the base account number. With Multi 100 the
+                            // accounts are 136000, 136001 and 136002 for the first three registers.
+                            sklKontoTransit = sklKontoTransitBasis + kassenkontoZaeher;
                             sk.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                             sk.MANDANT = faktoren.Mandant_Nummer_Neu;
                             sk.AltKonto = sklKontoTransit.ToString();
@@ -1005,7 +1010,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (Dict_KartenUmsatz.TryGetValue("ZAHLART_NAME", out value))
                                 bu.BELEGNR = (items[value].Replace("\"", ""));
                             //Buchungstext
-                            if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Z_NR", out value))
+                            if (Dict_KartenUmsatz.TryGetValue("Z_NR", out value))
                                 bu.BUCHUNGSTEXT = (items[value].Replace("\"", "")).Replace(";", "-");
                             // Every card booking uses the single card account as offset. Unlike
                             // the sales bookings, there is no receipt match and no tax key.
