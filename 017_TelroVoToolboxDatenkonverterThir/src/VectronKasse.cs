@@ -660,6 +660,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // The register-to-account map is rebuilt for every run, so accounts from an earlier
             // import on this instance are not reused.
             Dict_Kassen_Konten = new Dictionary<string, long>();
+            DictBelege = new Dictionary<string, Buchung>();
 
             List<string> FilesPath = new List<string>();
             FilesPath = Directory.EnumerateFiles(
@@ -950,9 +951,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // A load or parse error only shows this message. The method then returns
-                        // normally, and the caller goes on with the maps as far as they were
-                        // filled before the failure.
+                        // A load or parse error shows this message. All maps are then emptied, so
+                        // the later steps find no columns and produce no postings.
+                        thirdPartyProvidersImport.Dict_Sachkonten.Clear();
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        DictTransactions.Clear();
+                        Dict_KartenUmsatz.Clear();
                         MessageBox.Show(ex.Message + "\r\n\r\n" + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen.\r\n\r\n" +
                             "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.",
                             "Index.xml",
@@ -1221,6 +1225,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // register accounts.
                 if (Data.Count > 0)
                 {
+                    long Neu_Skr_VerrechnungsKonto_Basis = Neu_Skr_VerrechnungsKonto_19Prozent;
                     // Alle betriebskonen anlegen
 
                     foreach (string[] readFieldsArray in Data.Skip(1))
@@ -1232,10 +1237,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (!(Dict_Kassen_Konten.ContainsKey(Z_KASSE_IDDtemp)))
                         {
                             sachkonto = new Sachkonto();
-                            // Each new register adds the running count i to the previous number,
-                            // so the steps grow by one each time. With SKR03 and length 4, the
-                            // first four registers get 1360, 1361, 1363 and 1366.
-                            Neu_Skr_VerrechnungsKonto_19Prozent = Neu_Skr_VerrechnungsKonto_19Prozent + i;
+                            // Each new register adds the running count i to the base number.
+                            // With SKR03 and length 4, the first four registers get 1360, 1361,
+                            // 1362 and 1363.
+                            Neu_Skr_VerrechnungsKonto_19Prozent = Neu_Skr_VerrechnungsKonto_Basis + i;
 
                             sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                             sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
@@ -1760,7 +1765,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             buchung.BELEGNR = readFieldsArray[value].Replace("\"", "");
                         }
 
-                        if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Z_NR", out value))
+                        if (Dict_KartenUmsatz.TryGetValue("Z_NR", out value))
                         {
                             buchung.BUCHUNGSTEXT = readFieldsArray[value].Replace("\"", "").Replace(";", "-");
                         }
