@@ -549,8 +549,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // The header row is scanned too, but it matches only if its own text
                             // starts with the prefix. A row with too few columns throws, and the
-                            // empty catch at the end then skips SkrParameter and the length
-                            // settings entirely.
+                            // catch at the end then reports it and skips SkrParameter and the
+                            // length settings entirely.
                             strDatensatzart = lines_gobdkontenplan[j].Split(';');
                             if (strDatensatzart.ElementAt(DatensatzArt).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
@@ -646,7 +646,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Mandant.SkrParameter(Mandant, Bank, Deb_Sammel, Durchlauf, Kasse, Erloese, SVortrag_SV_Sachkonten, SVortrag_SV_Kreditoren);
                         // Person accounts get one digit more than ledger accounts, e.g. a ledger
                         // length of '4' gives '5', and the two Art_ texts record how each length
-                        // was obtained. A non-numeric length throws and is swallowed by the empty
+                        // was obtained. A non-numeric length throws and is reported by the
                         // catch.
                         if (!string.IsNullOrEmpty(Mandant.LaengeSachkonten))
                         {
@@ -658,9 +658,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     list_gobdkontenplan.Clear();
                     lines_gobdkontenplan.Clear();                  
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
-
+                    System.Windows.Forms.MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Asterisk);
                 }
                 #endregion
             }
@@ -862,6 +862,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int index_Datensatz = 0;
             foreach (var row_Kontenplan in list_Row_Kontenplan.Skip(1))
             {
+                index_Datensatz++;
                 Common.Parameter.Sachkonto stammSachkonto = new Common.Parameter.Sachkonto();
                 Common.Parameter.Unterkonto stammUnterkonto = new Common.Parameter.Unterkonto();
                 try
@@ -1015,6 +1016,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int index_Datensatz = 0;
             foreach (var row_Buchungen in list_Row_Buchungen.Skip(1))
             {
+                index_Datensatz++;
                 Common.Parameter.Buchung stammBuchung = new Common.Parameter.Buchung();
                 Common.Parameter.Unterkonto stammUnterkonto = new Common.Parameter.Unterkonto();
                 Common.Parameter.Personenkonto stammPersonenkonto = new Common.Parameter.Personenkonto();
