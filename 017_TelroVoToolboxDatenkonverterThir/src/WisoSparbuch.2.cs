@@ -682,7 +682,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         private void DatenfelderErmitteln(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
         {
             // Both dictionaries are created anew on every run. If index.xml is missing or cannot
-            // be read, they stay empty or partly filled.
+            // be read, they stay empty.
             thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Saldenliste = new Dictionary<string, int>();
 
@@ -781,12 +781,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception Ex)
                     {
-                        // After this message the method returns normally. Readers then skip every
-                        // row whose account column is not in the dictionaries.
+                        // After this message both dictionaries are emptied, so the readers skip
+                        // every row at its account column.
                         MessageBox.Show(Ex.Message + Environment.NewLine +
                           Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." +
                           Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank." +
                           "", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Saldenliste.Clear();
                     }
                 }
                 else
@@ -1424,7 +1426,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             continue;
                         if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("KontenName", out iIndex))
                         {
-                            _ListeStammSachkonten.KURZBEZ = Saldenliste_Felder[1].Replace("\"", "");
+                            _ListeStammSachkonten.KURZBEZ = Saldenliste_Felder[iIndex].Replace("\"", "");
                             _ListeStammSachkonten.BEZEICHNUNG = _ListeStammSachkonten.KURZBEZ;
                         }
 
