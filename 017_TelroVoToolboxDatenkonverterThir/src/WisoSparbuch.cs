@@ -544,10 +544,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // After the message the method returns normally. DatenEinlesen then
-                        // continues with whatever the dictionaries already hold.
+                        // After the message both dictionaries are emptied, so each reader skips
+                        // every line at its account-number lookup.
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine
                                                                                        + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Saldenliste.Clear();
                     }
                 }
                 else
@@ -1188,11 +1190,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         else
                             continue;
 
-                        // Once the index lists KontenName, the name is taken from column 1, and
-                        // the description copies it.
+                        // Once the index lists KontenName, the name is taken from that column,
+                        // and the description copies it.
                         if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("KontenName", out nr))
                         {
-                            Sachkonto.KURZBEZ = ArrayCsv[1].Replace("\"", "");
+                            Sachkonto.KURZBEZ = ArrayCsv[nr].Replace("\"", "");
                             Sachkonto.BEZEICHNUNG = Sachkonto.KURZBEZ;
                         }
 
