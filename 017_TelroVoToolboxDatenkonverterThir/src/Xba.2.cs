@@ -183,7 +183,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // Fiscal year dates are year-month-day and are reordered into
                                 // day.month.year. An empty value leaves the existing date
                                 // untouched.
-                                string[] Wirtschsft_Beginn = cell[1].Split('-');
+                                string[] Wirtschsft_Beginn = cell[1].Replace("\"", string.Empty).Split('-');
                                 mandantenstamm.WjBeginnJahr = Wirtschsft_Beginn[0];
                                 mandantenstamm.WjBeginnMonat = Wirtschsft_Beginn[1];
                                 mandantenstamm.WjBeginnTag = Wirtschsft_Beginn[2];
@@ -192,7 +192,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                             if (!string.IsNullOrEmpty(cell[2].Replace("\"", string.Empty)))
                             {
-                                string[] Wirtschsft_Ende = cell[2].Split('-');
+                                string[] Wirtschsft_Ende = cell[2].Replace("\"", string.Empty).Split('-');
                                 mandantenstamm.WjEndeJahr = Wirtschsft_Ende[0];
                                 mandantenstamm.WjEndeMonat = Wirtschsft_Ende[1];
                                 mandantenstamm.WjEndeTag = Wirtschsft_Ende[2];
@@ -259,11 +259,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             // Each scan looks for the first general-ledger account whose name
                             // (column 2) starts with a keyword, and takes its number from column
-                            // 1. Customer and supplier accounts (column 3) are excluded. The last
-                            // line of the file is never examined because of Count - 1, and neither
-                            // is the header row. A non-numeric number here throws into the catch
-                            // below, which aborts length detection.
-                            for (int i = 0; i < aokto.Count - 1; i++)
+                            // 1. Customer and supplier accounts (column 3) are excluded. Every
+                            // line of the file is examined, including the header row. A
+                            // non-numeric number here throws into the catch below, which aborts
+                            // length detection.
+                            for (int i = 0; i < aokto.Count; i++)
                             {
                                 if (aokto[i].Split(';').ElementAt(index).Replace("\"", string.Empty).ToLower().StartsWith("bank")
                                     & aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto"
@@ -277,7 +277,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     break;
                                 }
                             }
-                            for (int i = 0; i < aokto.Count - 1; i++)
+                            for (int i = 0; i < aokto.Count; i++)
                             {
                                 if (aokto[i].Split(';').ElementAt(index).Replace("\"", string.Empty).ToLower().StartsWith("kasse")
                                     & aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto"
@@ -288,7 +288,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     break;
                                 }
                             }
-                            for (int i = 0; i < aokto.Count - 1; i++)
+                            for (int i = 0; i < aokto.Count; i++)
                             {
                                 if (aokto[i].Split(';').ElementAt(index).Replace("\"", string.Empty).ToLower().StartsWith("edv-software")
                                     & aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto"
@@ -299,7 +299,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     break;
                                 }
                             }
-                            for (int i = 0; i < aokto.Count - 1; i++)
+                            for (int i = 0; i < aokto.Count; i++)
                             {
                                 if (aokto[i].Split(';').ElementAt(index).Replace("\"", string.Empty).ToLower().StartsWith("forderungen a. l. l.")
                                   & aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto"
@@ -578,6 +578,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Kontenplan.Clear();
                         MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine
                                                    + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine
                                                    + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -901,7 +903,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Matching_ObjectID has mapped to account numbers, so Matching_ObjectID must
                     // run before this method. If the "ObjectIDKonto" column is missing from the
                     // index, every line is skipped. If the column is present but the ID is
-                    // unknown, the line is still processed with no account set.
+                    // unknown, the line is skipped as well.
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("ObjectIDKonto", out int ColSachkontoKonto))
                     {
                         if (Dict_ObjectID.TryGetValue(cell[ColSachkontoKonto].Replace("\"", ""), out string ObjectSachkontoKonto))
@@ -942,6 +944,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchung);
                                 continue;
                             }
+                        }
+                        else
+                        {
+                            continue;
                         }
                     }
                     else
