@@ -257,7 +257,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // catch below.
                                 if (!String.IsNullOrEmpty(rows_aofir[1].Replace("\"", string.Empty)))//wjbeginn
                                 {
-                                    var _splitt = rows_aofir[1].Split('-');
+                                    var _splitt = rows_aofir[1].Replace("\"", string.Empty).Split('-');
                                     mandant.WjBeginnJahr = _splitt[0];
                                     mandant.WjBeginnMonat = _splitt[1];
                                     mandant.WjBeginnTag = _splitt[2];
@@ -269,7 +269,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // the start date.
                                 if (!String.IsNullOrEmpty(rows_aofir[2].Replace("\"", string.Empty)))//wjende
                                 {
-                                    var _splitt = rows_aofir[2].Split('-');
+                                    var _splitt = rows_aofir[2].Replace("\"", string.Empty).Split('-');
                                     mandant.WjEndeJahr = _splitt[0];
                                     mandant.WjEndeMonat = _splitt[1];
                                     mandant.WjEndeTag = _splitt[2];
@@ -351,7 +351,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // non-short-circuit & evaluates all three parts, so a row with
                                 // fewer than four columns throws, and the catch below then ends
                                 // the whole length detection.
-                                for (int i = 0; i < list_aokto.Count-1 ; i++)
+                                for (int i = 0; i < list_aokto.Count ; i++)
                                 {
 
                                     if (list_aokto[i].Split(';').ElementAt(isBank).Replace("\"", string.Empty).ToLower().StartsWith("bank")
@@ -374,7 +374,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // skr03_Verbindlichkeiten_a_Lief_Leist, and "forderungen a. l. l."
                                 // fills skr03_Forderungen_aus_Lief. A prefix that matches no row
                                 // leaves its string empty.
-                                for (int i = 0; i < list_aokto.Count-1; i++)
+                                for (int i = 0; i < list_aokto.Count; i++)
                                 {
                                     if (list_aokto[i].Split(';').ElementAt(isBank).Replace("\"", string.Empty).ToLower().StartsWith("kasse")
                                         & list_aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto" 
@@ -386,7 +386,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
                                 }
 
-                                for (int i = 0; i < list_aokto.Count -1; i++)
+                                for (int i = 0; i < list_aokto.Count; i++)
                                 {
                                     if (list_aokto[i].Split(';').ElementAt(isBank).Replace("\"", string.Empty).ToLower().StartsWith("edv-software")
                                         & list_aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto"
@@ -398,7 +398,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
                                 }
 
-                                for (int i = 0; i < list_aokto.Count - 1; i++)
+                                for (int i = 0; i < list_aokto.Count; i++)
                                 {
                                     if (list_aokto[i].Split(';').ElementAt(isBank).Replace("\"", string.Empty).ToLower().StartsWith("forderungen a. l. l.")
                                         & list_aokto[i].Split(';').ElementAt(3).Replace("\"", string.Empty) != "kundenkonto"
@@ -658,8 +658,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     catch (Exception ex)
                     {
-                        // After a broken index the dictionaries keep whatever was added before the
-                        // error, and the import carries on.
+                        // After a broken index both dictionaries are emptied, so no accounts or
+                        // postings are read.
+                        thirdPartyProvidersImport.Dict_Buchungen.Clear();
+                        thirdPartyProvidersImport.Dict_Kontenplan.Clear();
                         MessageBox.Show(ex.Message + Environment.NewLine 
                             + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine 
                             + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -986,8 +988,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
 
-                    // Without an ObjectIDKonto column every row is skipped. An id not in
-                    // Dict_ObjectID leaves AltKonto and KONTO unset, and the row carries on.
+                    // Without an ObjectIDKonto column every row is skipped, and so is a row
+                    // whose id is not in Dict_ObjectID.
                     if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("ObjectIDKonto", out index))
                     {
                         if (Dict_ObjectID.TryGetValue(item[index].Replace("\"", ""), out string value))
@@ -1025,6 +1027,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchung);
                                 continue;
                             }
+                        }
+                        else
+                        {
+                            continue;
                         }
                     }
                     else
