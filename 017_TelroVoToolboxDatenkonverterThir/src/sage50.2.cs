@@ -648,8 +648,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					if (faktoren.Chk_Buchungen)
 					{
 						pathJournal = objfile.FullName;
-						// The journal is also the source for the collective-account map, so both
-						// paths point to the same file.
+					}
+
+					// The journal is also the source for the collective-account map, so both
+					// paths point to the same file.
+					if (faktoren.Chk_Buchungen || faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
+					{
 						pathVerdichtungskonten = objfile.FullName;
 					}
 				}
@@ -2987,7 +2991,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 					if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KontoHaben", out position) == true)
 					{
-						buchung.AltGegenkonto = buchung_file[10].Replace("\"", ""); //Konto_Haben
+						buchung.AltGegenkonto = buchung_file[position].Replace("\"", ""); //Konto_Haben
 						buchung.AltGegenkonto = buchung.AltGegenkonto.Replace("D", faktoren.Praefix_Debitor);
 						buchung.AltGegenkonto = buchung.AltGegenkonto.Replace("K", faktoren.Praefix_Kreditor);
 						buchung.AltGegenkonto = buchung.AltGegenkonto.Replace("S", "");
@@ -3202,12 +3206,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 					if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UstSollBetrag", out position) == true)
 					{
-						buchung.BU_FREIESFELD12 = Convert.ToDouble(buchung_file[26].Replace("\"", "")).ToString();
+						buchung.BU_FREIESFELD12 = Convert.ToDouble(buchung_file[position].Replace("\"", "")).ToString();
 					}
 
 					if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UstHabenKonto", out position) == true)
 					{
-						buchung.BU_FREIESFELD13 = buchung_file[28].Replace("\"", "").Replace("S", "");
+						buchung.BU_FREIESFELD13 = buchung_file[position].Replace("\"", "").Replace("S", "");
 
 						if (buchung.BU_FREIESFELD13 != "")
 						{
