@@ -69,10 +69,13 @@ namespace TelroVo.DataCube.ZalvoVo
                 return list;
             AddFibuProjectImp rwFibuProjekt = new AddFibuProjectImp();
             rwFibuProjekt.AttachMandantenNr(faktoren.MandantNummer);
+            if (Marshal.IsComObject(RwFibuWJ)) Marshal.ReleaseComObject(RwFibuWJ);
             RwFibuWJ = rwFibuProjekt.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
             if (faktoren.JahrVon.Year <= 1899)
                 return null;
+            if (Marshal.IsComObject(RwDebkonten)) Marshal.ReleaseComObject(RwDebkonten);
             RwDebkonten = RwFibuWJ.m_Debitorkonten;
+            if (Marshal.IsComObject(RwFibuKt)) Marshal.ReleaseComObject(RwFibuKt);
             RwFibuKt = RwDebkonten.GetFirst;
              
             var beginn = RwFibuWJ.m_Beginn;  
@@ -109,6 +112,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     // at both ends. Items with no settlement date are skipped.
                     if (ausd == null || ausd.Value.Date < beginn.Date || ausd.Value.Date > ende.Date)
                     {
+                        if (Marshal.IsComObject(rwOP)) Marshal.ReleaseComObject(rwOP);
                         index++;
                         rwOP = RwOP2[index];
                         continue;
@@ -206,9 +210,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         list = null;
                         list = new List<IDataItem>();
                     }
+                    if (Marshal.IsComObject(rwOP)) Marshal.ReleaseComObject(rwOP);
                     index++;
                     rwOP = RwOP2[index];
                 }
+                if (Marshal.IsComObject(RwOP2)) Marshal.ReleaseComObject(RwOP2);
                 // Each account's COM object is released before the next one is fetched.
                 if (Marshal.IsComObject(RwFibuKt)) Marshal.ReleaseComObject(RwFibuKt);
                 RwFibuKt = RwDebkonten.GetNext;
