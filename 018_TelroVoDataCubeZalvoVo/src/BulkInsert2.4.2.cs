@@ -20,18 +20,19 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Bulk-loads wage-type postings into the given table; every item in the list must be a
         /// LohnBewegungenTko, otherwise the cast in the row loop throws and the whole batch is
-        /// dropped.
+        /// not written.
         /// </summary>
         internal void Insert_Lohn_Bewegungen(List<IDataItem> list, string tabellenname)
         {
+            bool gespeichert = false;
             // Errors are logged, and shown in a dialog only in on-premise mode; they are never
             // rethrown, so the caller cannot tell a failed load from a successful one.
             try
             {
                 using (SqlConnection cn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out var b))
                 {
-                    // When no connection could be opened, the batch is discarded without being
-                    // written, because the finally block still clears the list.
+                    // When no connection could be opened, the batch is not written and stays in
+                    // the list.
                     if (!b)
                     {
 
@@ -119,14 +120,15 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
                             dt.Rows.Add(arrParam);
                         }
-                        // The list is emptied before the write, so if WriteToServer throws, the
-                        // rows exist only in the DataTable and are lost.
-                        list.Clear();
+                        // The list is emptied only after the write, so if WriteToServer throws,
+                        // the rows stay in the list.
 
                         // A single WriteToServer call sends all rows, limited by
                         // Statics.TimeoutInsert; with no batch size set, a failure leaves none of
                         // the rows committed unless the server already held part of them.
                         copy.WriteToServer(dt);
+                        list.Clear();
+                        gespeichert = true;
                         dt.Clear();
                         dt.Dispose();
                     }
@@ -144,9 +146,10 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             finally
             {
-                // Runs on success, on error and on the early return, so the caller always gets an
-                // empty list back.
-                list.Clear();
+                // The list is cleared only after a successful write, so on error or the early
+                // return the caller keeps the rows.
+                if (gespeichert)
+                    list.Clear();
             }
         }
     }
