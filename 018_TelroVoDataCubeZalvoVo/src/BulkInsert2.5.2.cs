@@ -416,13 +416,12 @@ namespace TelroVo.DataCube.ZalvoVo
 
                         foreach (PropertyInfo pi in properties)
                         {
-                            // Add(name) without a type creates string columns, so every property
-                            // value is turned into its string form when the row is added. Null
-                            // property values are stored as DBNull and arrive as NULL. The server
-                            // converts each string to the destination column type during the copy.
-                            // A value whose text the server cannot convert makes WriteToServer
-                            // fail for the whole call.
-                            t.Columns.Add(pi.Name);
+                            // Each column takes the property's type, with Nullable<T> unwrapped to
+                            // T, so values keep their native form and no culture-dependent text is
+                            // produced. Null property values are stored as DBNull and arrive as
+                            // NULL. A value the server cannot convert to the destination column
+                            // type makes WriteToServer fail for the whole call.
+                            t.Columns.Add(pi.Name, Nullable.GetUnderlyingType(pi.PropertyType) ?? pi.PropertyType);
                         }
 
                         // The foreach casts each element to LohnKonten. A list that holds any
@@ -447,8 +446,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // again in every other path.
                         list.Clear();
                         // BatchSize is left unset, so all rows go to the server as a single batch.
-                        // The data is all in memory at once: one DataTable holding every row as
-                        // strings.
+                        // The data is all in memory at once: one DataTable holding every row.
                         bulkCopy1.WriteToServer(t);
                         // Clear and Dispose run only on success. On an exception the table is left
                         // for the garbage collector.
