@@ -159,7 +159,8 @@ namespace TelroVo.DataCube.ZalvoVo
                         return;
                     }
 
-                    using (var bulkCopy = new SqlBulkCopy(connection))
+                    using (var transaction = connection.BeginTransaction())
+                    using (var bulkCopy = new SqlBulkCopy(connection, SqlBulkCopyOptions.Default, transaction))
                     {
                         bulkCopy.DestinationTableName = tabellenname;
                         bulkCopy.BulkCopyTimeout = Statics.TimeoutInsert;
@@ -247,7 +248,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // then 20,000 in the final write after the loop.
                         long counter = 0;
                         // An item that is not a KontenblattDebitoren throws. Batches already
-                        // written before that item stay in the table.
+                        // written before that item are rolled back with the transaction.
                         foreach (KontenblattDebitoren item in list)
                         {
                             var values = new object[ps.Length];
@@ -262,9 +263,9 @@ namespace TelroVo.DataCube.ZalvoVo
                             // reset to 0 right after each flush.
                             if (counter == 50000)
                             {
-                                // Each batch is committed on its own. If a later batch fails,
-                                // earlier batches stay in the table, so a failed call can leave a
-                                // partial import behind.
+                                // Each batch is written within the transaction. If a later batch
+                                // fails, earlier batches are rolled back, so a failed call leaves
+                                // no partial import behind.
                                 bulkCopy.WriteToServer(dt);
                                 // Clear keeps the column schema and drops only the rows, so the
                                 // same table is reused for the next batch.
@@ -272,14 +273,14 @@ namespace TelroVo.DataCube.ZalvoVo
                                 counter = 0;
                             }
                         }
-                        // Clearing here runs only after every row has been copied and every full
-                        // batch has been written. If an exception is thrown first, the list keeps
-                        // all its items.
-                        list.Clear();
                         // This writes whatever is left after the last full batch. When the item
                         // count is an exact multiple of 50,000, the table is empty here and
                         // nothing more is written.
                         bulkCopy.WriteToServer(dt);
+                        transaction.Commit();
+                        // Clearing here runs only after every batch has been written and
+                        // committed. If an exception is thrown first, the list keeps all its items.
+                        list.Clear();
                         dt.Clear();
                         dt.Dispose();
                     }
@@ -295,7 +296,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Same flow as Insert_KontenblattDebitoren, but it copies KontenblattKreditoren postings,
-        /// with batches of 50,000 rows and partial commits on failure. It has no finally block, so
+        /// with batches of 50,000 rows written in one transaction. It has no finally block, so
         /// the list stays filled after an error.
         /// </summary>
         internal void Insert_KontenblattKreditoren(List<IDataItem> list, string tabellenname)
@@ -310,7 +311,8 @@ namespace TelroVo.DataCube.ZalvoVo
                         return;
                     }
 
-                    using (var bulkCopy = new SqlBulkCopy(connection))
+                    using (var transaction = connection.BeginTransaction())
+                    using (var bulkCopy = new SqlBulkCopy(connection, SqlBulkCopyOptions.Default, transaction))
                     {
                         bulkCopy.DestinationTableName = tabellenname;
                         bulkCopy.BulkCopyTimeout = Statics.TimeoutInsert;
@@ -411,18 +413,18 @@ namespace TelroVo.DataCube.ZalvoVo
                             // final write.
                             if (counter == 50000)
                             {
-                                // Each batch is committed separately. A later failure does not
-                                // undo batches that were already written.
+                                // Each batch is written within the transaction. A later failure
+                                // rolls back batches that were already written.
                                 bulkCopy.WriteToServer(dt);
                                 dt.Clear();
                                 counter = 0;
                             }
                         }
-                        // Clearing happens only after the loop finishes. If an exception is
-                        // thrown, the caller keeps the unsent items and also the ones already
-                        // written.
-                        list.Clear();
                         bulkCopy.WriteToServer(dt);
+                        transaction.Commit();
+                        // Clearing happens only after the commit. If an exception is thrown,
+                        // the caller keeps all items and none of them stays written.
+                        list.Clear();
                         dt.Clear();
                         dt.Dispose();
                     }
