@@ -554,8 +554,12 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-                // Unlike the other Insert methods, this one shows no message box even on premises.
-                // Errors appear only in the log.
+                // The message box appears only on premises. Elsewhere the error only goes to the
+                // log.
+                if (Statics.ApplicationRunOnpremise)
+                {
+                    MessageBox.Show(ex.Message, "Insert_StammUnterkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                }
                 ErrorLogger.Log("Fehler: ", ex);
             }
             finally
