@@ -133,6 +133,7 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 if (Statics.ApplicationRunOnpremise)
                 {
+                    MessageBox.Show(ex.Message, "Insert_SaldenSachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 // The exception is logged and not rethrown, so the caller cannot tell a failed
                 // load from a successful one.
