@@ -72,13 +72,15 @@ namespace TelroVo.DataCube.ZalvoVo
                 cmd.CommandType = System.Data.CommandType.Text;
                 cmd.CommandTimeout = this.CommandTimeout;
                 cmd.Parameters.AddWithValue("@functionName", functionName);
-                // The reader is never disposed, and ExecuteNonQuery on the same connection below
+                // The reader is disposed here, since ExecuteNonQuery on the same connection below
                 // depends on it being closed first, unless the connection string allows multiple
                 // active result sets.
-                var result = cmd.ExecuteReader();
-                while (result.Read())
+                using (var result = cmd.ExecuteReader())
                 {
-                    sqlFunctionExists = result.GetBoolean(0);
+                    while (result.Read())
+                    {
+                        sqlFunctionExists = result.GetBoolean(0);
+                    }
                 }
             }
 
@@ -135,8 +137,8 @@ namespace TelroVo.DataCube.ZalvoVo
         }
 
         /// <summary>
-        /// Fills both _Mandanten and _OrgIdName; each query has its own connection, so a failure in
-        /// the first still leaves the second attempted.
+        /// Fills both _Mandanten and _OrgIdName; each query has its own connection, and a failure in
+        /// the first is passed to the caller, so the second is not attempted.
         /// </summary>
         internal void GetMandanten(Faktoren faktoren)
         {
@@ -160,9 +162,9 @@ namespace TelroVo.DataCube.ZalvoVo
                         {
                             while (result.Read())
                             {
-                                // GetString throws on NULL, which ends reading at that row and
-                                // keeps only the clients read so far.
-                                Mandant mdt = new Mandant() { Id = result.GetInt32(0), Nummer = result.GetInt32(1), KurzName = result.GetString(2), Name1 = result.GetString(3), Name2 = result.GetString(4), IstAktiv = result.GetInt32(5) };
+                                // A NULL short name is read as an empty string; GetString throws on
+                                // NULL in the other text columns, and that error reaches the caller.
+                                Mandant mdt = new Mandant() { Id = result.GetInt32(0), Nummer = result.GetInt32(1), KurzName = result.IsDBNull(2) ? string.Empty : result.GetString(2), Name1 = result.GetString(3), Name2 = result.GetString(4), IstAktiv = result.GetInt32(5) };
                                 _Mandanten.Add(mdt);
                             }
                         }
@@ -171,6 +173,7 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception)
             {
+                throw;
             }
 
             // OrgIdName in einer Liste speichern.
@@ -254,7 +257,7 @@ namespace TelroVo.DataCube.ZalvoVo
             foreach (Mandant m in _Mandanten)
             {
                 // The first client per short name wins, e.g. A(Nummer 5) and A(Nummer 9) gives A →
-                // 5; a null KurzName throws ArgumentNullException.
+                // 5.
                 if (!dict.ContainsKey(m.KurzName))
                 {
                     dict.Add(m.KurzName, m.Nummer);
