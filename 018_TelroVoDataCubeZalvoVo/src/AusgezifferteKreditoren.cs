@@ -80,13 +80,16 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 fibuprojekt = new AddFibuProjectImp();
                 fibuprojekt.AttachMandantenNr(faktoren.MandantNummer);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwFWj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFWj);
                 rwFWj = fibuprojekt.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
 
                 // Returns null, not an empty list, for years up to 1899. If the client has no
                 // bookkeeping project, an empty list is returned.
                 if (faktoren.JahrVon.Year <= 1899) return null;
 
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwk)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwk);
                 rwk = rwFWj.m_Kreditorkonten;
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwFk)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFk);
                 rwFk = rwk.GetFirst;
 
                 DateTime start = rwFWj.m_Beginn;
@@ -126,6 +129,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // before continue, or the same item is read forever.
                         if (!aus.HasValue || aus.Value.Date < start.Date || aus.Value.Date > end.Date)
                         {
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(rwOP)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwOP);
                             rwOPCounter++;
                             rwOP = ausgef[rwOPCounter];
                             continue;
@@ -252,9 +256,11 @@ namespace TelroVo.DataCube.ZalvoVo
                             nlist = new List<IDataItem>();
                         }
 
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(rwOP)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwOP);
                         rwOPCounter++;
                         rwOP = ausgef[rwOPCounter];
                     }
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(ausgef)) System.Runtime.InteropServices.Marshal.ReleaseComObject(ausgef);
 
                     // Each account object is released before the next one is fetched.
                     if (System.Runtime.InteropServices.Marshal.IsComObject(rwFk)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFk);
