@@ -140,6 +140,7 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 if (Statics.ApplicationRunOnpremise)
                 {
+                    MessageBox.Show(ex.Message, "Insert_Lohn_LohnStatus", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
@@ -329,6 +330,7 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 if (Statics.ApplicationRunOnpremise)
                 {
+                    MessageBox.Show(ex.Message, "Insert_Lohn_StammPersonal", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
