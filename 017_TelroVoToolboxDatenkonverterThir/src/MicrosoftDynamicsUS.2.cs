@@ -1396,15 +1396,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                             double erg_alt_double;
 
-                                            // A numeric person number is normalised through
-                                            // double, so "00123" becomes "123" before the prefix
-                                            // is added. This keeps the key in the same form as
-                                            // AltKonto in Debitorenstamm and Kreditorenstamm.
-                                            if (double.TryParse(temp.AltGegenkonto, out erg_alt_double))
-                                            {
-                                                temp.AltGegenkonto = erg_alt_double.ToString();
-                                            }
-
                                             // With prefix mode on, customers get Praefix_Debitor
                                             // and vendors Praefix_Kreditor in front. With prefixes
                                             // 1 and 7, customer 123 becomes "1123" and vendor 123
@@ -1419,6 +1410,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                 {
                                                     temp.AltGegenkonto = faktoren.Praefix_Kreditor + temp.AltGegenkonto;
                                                 }
+                                            }
+
+                                            // A numeric person number is normalised after the
+                                            // prefix, the order Debitorenstamm and Kreditorenstamm
+                                            // use for AltKonto: "00123" with prefix 1 gives "100123".
+                                            if (double.TryParse(temp.AltGegenkonto, out erg_alt_double))
+                                            {
+                                                temp.AltGegenkonto = erg_alt_double.ToString();
                                             }
 
                                             temp.GEGENKONTO = temp.AltGegenkonto;
@@ -2129,7 +2128,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         if (line[Convert.ToInt32(value)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().Length == 2)
                         {
-                            kre.LandIsoCode = line[Convert.ToInt32(value)].Replace("\"", "");
+                            kre.LandIsoCode = line[Convert.ToInt32(value)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         }
                     }
                     #endregion
@@ -2353,7 +2352,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     sk.MANDANT = faktoren.Mandant_Nummer_Neu;
 
                     #region Altkonto
-                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int value))
+                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int value) || thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr.", out value))
                     {
                         sk.AltKonto = line[value].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().ToString();
 
