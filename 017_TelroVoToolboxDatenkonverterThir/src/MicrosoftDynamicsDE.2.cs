@@ -554,7 +554,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                 }
 
-                // Everything up to 797 shares one catch that swallows all errors. Any failure in
+                // Everything up to 797 shares one catch that shows the message. Any failure in
                 // the special-account search or the length detection therefore leaves the record
                 // as it stands and continues with the dtb_mandant2.csv step.
                 try
@@ -1021,8 +1021,10 @@ Wollen Sie die Daten dennoch einlesen?", @"Microsoft Dynamics + Navision - Läng
                     ueberschriften_txt_Standart.Clear();
                     ueberschriften_txt.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm Wirtschatfsjahr", MessageBoxButtons.OK,
+                        MessageBoxIcon.Asterisk);
                 }
 
                 // Mandantenstamm aus Auflistung Gesamt
@@ -1761,14 +1763,10 @@ Die Datenaufbereitung wird zu fehlerhaften Ergebnissen führen.",
                                         {
                                             b.AltGegenkonto = split[int_Value].Replace("\"", "").Replace("„", string.Empty)
                                                 .Replace("“", string.Empty).TrimEnd();
-                                            // A numeric person number is normalised before the
-                                            // prefix is added. For example, "00123" with customer
-                                            // prefix 1 becomes "1123".
-                                            if (double.TryParse(b.AltGegenkonto, out double D))
-                                            {
-                                                b.AltGegenkonto = D.ToString();
-                                            }
-
+                                            // A numeric person number is normalised after the
+                                            // prefix is added, as in the customer and vendor
+                                            // masters. For example, "00123" with customer prefix 1
+                                            // becomes "100123".
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                             {
                                                 if (b.Herkunftskz.ToLower().Equals("debitor"))
@@ -1779,6 +1777,11 @@ Die Datenaufbereitung wird zu fehlerhaften Ergebnissen führen.",
                                                 {
                                                     b.AltGegenkonto = faktoren.Praefix_Kreditor + b.AltGegenkonto;
                                                 }
+                                            }
+
+                                            if (double.TryParse(b.AltGegenkonto, out double D))
+                                            {
+                                                b.AltGegenkonto = D.ToString();
                                             }
 
                                             b.GEGENKONTO = b.AltGegenkonto;
@@ -2444,10 +2447,9 @@ Abbrechen = Aufbereitung abbrechen",
                         if (record[Convert.ToInt32(int_Value)].Replace("\"", "").Replace("„", string.Empty)
                                 .Replace("“", string.Empty).TrimEnd().Length == 2)
                         {
-                            // The ISO code here keeps everything except straight quotes, as read
-                            // from the record.
                             personenkonto.LandIsoCode =
-                                record[Convert.ToInt32(int_Value)].Replace("\"", "");
+                                record[Convert.ToInt32(int_Value)].Replace("\"", "").Replace("„", string.Empty)
+                                    .Replace("“", string.Empty).TrimEnd();
                         }
                     }
 
