@@ -1501,12 +1501,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Herkunftsnr", out column))
                                         {
                                             buchung.AltGegenkonto = result[column].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
-                                            // The number is normalised first and the prefix is
-                                            // prepended after that. With prefix 1, "010000"
-                                            // becomes "10000" and then "110000". This is the key
+                                            // The prefix is prepended first and the number is
+                                            // normalised after that, as in the person masters. With
+                                            // prefix 1, "010000" becomes "1010000". This is the key
                                             // that Dict_Verdichtung will hold.
-                                            if (Double.TryParse(buchung.AltGegenkonto, out double parsedValue)) buchung.AltGegenkonto = parsedValue.ToString();
-
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                             {
                                                 if (buchung.Herkunftskz.ToLower().Equals("debitor"))
@@ -1518,6 +1516,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                     buchung.AltGegenkonto = faktoren.Praefix_Kreditor + buchung.AltGegenkonto;
                                                 }
                                             }
+
+                                            if (Double.TryParse(buchung.AltGegenkonto, out double parsedValue)) buchung.AltGegenkonto = parsedValue.ToString();
                                             buchung.GEGENKONTO = buchung.AltGegenkonto;
 
                                             // The redirection table of the old account frame
@@ -2190,7 +2190,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         pk.LAND = item[Convert.ToInt32(column)].Replace("\"", "").Replace("DE", "D").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         if (item[Convert.ToInt32(column)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().Length == 2)
                         {
-                            pk.LandIsoCode = item[Convert.ToInt32(column)].Replace("\"", "");
+                            pk.LandIsoCode = item[Convert.ToInt32(column)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         }
                     }
                     #endregion
