@@ -1227,10 +1227,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Herkunftsnr", out int_Herkunftkontonr))
                                         {
                                             b.AltGegenkonto = split[int_Herkunftkontonr].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(Array.Empty<char>());
-                                            if (double.TryParse(b.AltGegenkonto, out _))
-                                            {
-                                                b.AltGegenkonto = Convert.ToDouble(b.AltGegenkonto).ToString();
-                                            }
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                             {
                                                 if (b.Herkunftskz.ToLower().Equals("debitor"))
@@ -1241,6 +1237,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                 {
                                                     b.AltGegenkonto = faktoren.Praefix_Kreditor + b.AltGegenkonto;
                                                 }
+                                            }
+                                            if (double.TryParse(b.AltGegenkonto, out _))
+                                            {
+                                                b.AltGegenkonto = Convert.ToDouble(b.AltGegenkonto).ToString();
                                             }
                                             b.GEGENKONTO = b.AltGegenkonto;
                                             string value;
@@ -1811,8 +1811,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         p.LAND = sp[Convert.ToInt32(int_KontoLaNlK)].Replace("\"", "").Replace("DE", "D").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(Array.Empty<char>());
                         if (sp[Convert.ToInt32(int_KontoLaNlK)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(Array.Empty<char>()).Length == 2)
                         {
-                            // Here only straight quotes are removed, unlike the other fields.
-                            p.LandIsoCode = sp[Convert.ToInt32(int_KontoLaNlK)].Replace("\"", "");
+                            p.LandIsoCode = sp[Convert.ToInt32(int_KontoLaNlK)].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(Array.Empty<char>());
                         }
                     }
 
@@ -1980,7 +1979,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
 
                     int int_KONTO;
-                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int_KONTO))
+                    if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int_KONTO) || thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr.", out int_KONTO))
                     {
                         string Konto = sp[int_KONTO].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(Array.Empty<char>()).ToString();
                         if (double.TryParse(Konto, out _))
