@@ -1,3 +1,4 @@
+using System.IO;
 using Xunit;
 
 /// <summary>Microsoft Dynamics 365 (UTF-8, German amounts): customer, vendor, glaccount (net change as balance), glentry, custledgerentry, vendorledgerentry .txt, each line against the clearing account; index.xml names the columns and the fiscal year.</summary>
@@ -21,5 +22,22 @@ public class MicrosoftDynamics365Tests : Providers3Lauf
         EnthaeltBuchung(b, "70001", "ER7", "-50", "1590");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("10001", "119");
+    }
+
+    [Fact]
+    public void MicrosoftDynamics365_IsoZeitraum()
+    {
+        // index.xml gives the validity range as ISO timestamps.
+        string quelle = Path.Combine(Arbeit, "iso");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("MicrosoftDynamics365")))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string index = Path.Combine(quelle, "index.xml");
+        File.WriteAllText(index, File.ReadAllText(index).Replace("<From>01.01.2024</From><To>31.12.2024</To>", "<From>2024-01-01T00:00:00</From><To>2024-12-31T00:00:00</To>"));
+
+        Lauf("MicrosoftDynamics365", quelle);
+
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        Assert.Equal("31.12.2024", mandant.WjEnde);
     }
 }
