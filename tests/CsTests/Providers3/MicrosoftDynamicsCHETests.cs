@@ -1,3 +1,4 @@
+using System.IO;
 using Xunit;
 
 /// <summary>Microsoft Dynamics CHE (UTF-8, no header rows): fibukonto, debitor, kreditor, fibuposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
@@ -21,5 +22,21 @@ public class MicrosoftDynamicsCHETests : Providers3Lauf
         Assert.Equal(4, b.Length);
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    [Fact]
+    public void MicrosoftDynamicsCHE_SachkontoNrMitPunkt()
+    {
+        // index.xml names the number column of fibukonto.txt "Nr.", as for the person tables.
+        string quelle = Path.Combine(Arbeit, "nrpunkt");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("MicrosoftDynamicsCHE")))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string index = Path.Combine(quelle, "index.xml");
+        File.WriteAllText(index, File.ReadAllText(index).Replace("<Name>FibuKonto</Name><Validity><Range><From>01.01.2024</From><To>31.12.2024</To></Range></Validity><VariableLength><VariableColumn><Name>Nr</Name>", "<Name>FibuKonto</Name><Validity><Range><From>01.01.2024</From><To>31.12.2024</To></Range></Validity><VariableLength><VariableColumn><Name>Nr.</Name>"));
+
+        Lauf("MicrosoftDynamicsCHE", quelle);
+
+        Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "1200;\"Bank\";0;1119", "4930;\"Bürobedarf\";0;50", "8400;\"Erlöse 19%\";0;-119" }, Ausgabe("Saldenliste.csv"));
     }
 }
