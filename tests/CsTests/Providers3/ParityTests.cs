@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using TelroVo.Toolbox.Common.Parameter;
 using Xunit;
@@ -28,5 +29,19 @@ public class ParityTests : Providers3Lauf
         EnthaeltSaldo("70001", "-50");
         OffenerPosten op = tpi.ListeOpKreditoren.Single();
         Assert.Equal(new object[] { "70001", "ER7", "22.03.2024", -50.0 }, new object[] { op.KONTO, op.BELEGNR, op.BELEGDATUM, op.BETRAG });
+    }
+
+    [Fact]
+    public void Parity_SammelkontoDoppelt_BuchungenWerdenGelesen()
+    {
+        // Two collective accounts name the same ledger account in column 2.
+        Directory.CreateDirectory(Import);
+        File.WriteAllText(Path.Combine(Import, "sammelkonten.csv"), "sammelkonto;bezeichnung;ktonr\r\n1;Forderungen Inland;1400\r\n2;Forderungen Ausland;1400\r\n");
+
+        Lauf("Parity Software", Daten("Parity"));
+
+        string[][] b = Buchungen();
+        Assert.Equal(new[] { "10001;119;1590", "8400;-119;1590" }, b.Where(x => x[6] == "RE1").Select(x => x[4] + ";" + x[9] + ";" + x[12]).ToArray());
+        Assert.Equal(7, b.Length);
     }
 }
