@@ -136,6 +136,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Truncation runs after leading zeros were dropped, so "0012345" is
                             // cut from "12345".
                             buchung.AltKonto = buchung.AltKonto.Substring(0, Convert.ToInt32(faktoren.Alt_Skr_Laenge_Personenkonten));
+                            string altKontoOhnePraefix = buchung.AltKonto;
                             if (faktoren.Praefix_Personen_Voranstellen)
                             {
                                 // The prefix is added after truncation, so it does not count
@@ -280,14 +281,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // debtor range is checked next, and anything else gets the
                                     // creditor account. Each check uses its own multiplier: old
                                     // account 12345 with a multiplier of 10 is compared as 123450.
-                                    // Convert.ToInt64 throws for an old account containing
-                                    // non-digits, such as a letter prefix, so such lines end in
-                                    // the error dialog.
-                                    if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
+                                    // An old account with a non-numeric prefix is compared by its
+                                    // number without the prefix.
+                                    long altKontoNummer;
+                                    if (!long.TryParse(buchung.AltKonto, out altKontoNummer))
+                                        altKontoNummer = Convert.ToInt64(altKontoOhnePraefix);
+                                    if (altKontoNummer * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
                                     {
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                                     }
-                                    else if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
+                                    else if (altKontoNummer * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && altKontoNummer * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
                                     {
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
                                     }
