@@ -121,6 +121,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // "7000123" with length 5 gives "70001". A value shorter than that
                             // length throws, and the row is passed to ErrorResult.
                             buchung.AltKonto = buchung.AltKonto.Substring(0, Convert.ToInt32(faktoren.Alt_Skr_Laenge_Personenkonten));
+                            string altKontoOhnePraefix = buchung.AltKonto;
                             // The prefix is added after the cut, so it does not count toward the
                             // configured length.
                             if (faktoren.Praefix_Personen_Voranstellen)
@@ -274,14 +275,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // the creditor account. Example: with multiplier 1 and a
                                     // debtor range of 10000 to 69999, AltKonto 70001 lands on
                                     // Neu_Skr_Sv_Kred, provided it lies above
-                                    // Neu_Skr_Bis_Sachkonten. AltKonto must be numeric here. A
-                                    // value with a letter prefix throws, and the row goes to
-                                    // ErrorResult.
-                                    if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
+                                    // Neu_Skr_Bis_Sachkonten. A value with a letter prefix is
+                                    // compared by its number without the prefix.
+                                    long altKontoNummer;
+                                    if (!long.TryParse(buchung.AltKonto, out altKontoNummer))
+                                        altKontoNummer = Convert.ToInt64(altKontoOhnePraefix);
+                                    if (altKontoNummer * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
                                     {
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
                                     }
-                                    else if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
+                                    else if (altKontoNummer * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && altKontoNummer * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
                                     {
                                         buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
                                     }
