@@ -648,10 +648,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             FileSystem.GetFiles(_path, Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, "*.*"))
                                     {
                                         _FileInfo = new FileInfo(files);
-                                        // Copies the files whose full path contains the year, plus
+                                        // Copies the files whose name contains the year, plus
                                         // the year-independent files that every year folder needs
                                         // again.
-                                        if (_FileInfo.FullName.Contains(_jahr)
+                                        if (_FileInfo.Name.Contains(_jahr)
                                             || _FileInfo.FullName.ToLower().Contains("index.xml")
                                             || _FileInfo.FullName.ToLower().Contains("kunden.csv")
                                             || _FileInfo.FullName.ToLower().Contains("lieferanten.csv")
