@@ -1,3 +1,6 @@
+using System.IO;
+using System.Linq;
+using System.Text;
 using Xunit;
 
 /// <summary>Sage 50 (cp1252): sg_fib_perioden (fiscal year from 12 periods), sg_adressen (names of D/K numbers), sg_fib_konten (accounts S/D/K with opening, movement and closing balances in fixed columns; D/K replaced by the prefix 1/7), sg_fib_buch (debit and credit account per posting); index.xml names the posting columns.</summary>
@@ -24,5 +27,37 @@ public class Sage50Tests : Providers3Lauf
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
         EnthaeltSaldo("70001", "-50");
+    }
+
+    [Fact]
+    public void Sage50_GegenkontoAusDerSpalteDerIndexXml()
+    {
+        // KontoHaben and Kost1 change places in index.xml and in the journal.
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("Sage50")))
+        {
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        }
+        string index = Path.Combine(quelle, "index.xml");
+        File.WriteAllText(index, File.ReadAllText(index).Replace("<Name>KontoHaben<", "<Name>x<").Replace("<Name>Kost1<", "<Name>KontoHaben<").Replace("<Name>x<", "<Name>Kost1<"));
+        string journal = Path.Combine(quelle, "sg_fib_buch.csv");
+        Encoding cp1252 = Encoding.GetEncoding(1252);
+        File.WriteAllText(journal, string.Concat(File.ReadAllLines(journal, cp1252).Select(z =>
+        {
+            string[] f = z.Split(';');
+            string haben = f[10];
+            f[10] = f[15];
+            f[15] = haben;
+            return string.Join(";", f) + "\r\n";
+        })), cp1252);
+
+        Lauf("Sage50", quelle);
+
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "1200", "EB1", "1000", "9000");
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        Assert.Equal(4, b.Length);
     }
 }
