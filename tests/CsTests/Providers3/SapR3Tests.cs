@@ -1,3 +1,4 @@
+using System.IO;
 using Xunit;
 
 /// <summary>SAP R/3 (UTF-8, TAB, eight header lines per file): TXW_GLACC (accounts that the trial balance names), TXW_CUST, TXW_VENDOR (numbers get the prefix 1/7), TXW_BBACC (balances per period and company code), TXW_FI_POS (document lines; a customer or supplier column puts the line on the person account, the lines of one document are joined).</summary>
@@ -21,5 +22,18 @@ public class SapR3Tests : Providers3Lauf
         Assert.Equal(7, b.Length);
         EnthaeltSaldo("2800", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    [Fact]
+    public void SapR3_SaldoBleibtWennLetzteZeileAndererBuchungskreis()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("SapR3"))) File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        File.AppendAllText(Path.Combine(quelle, "TXW_BBACC.TXT"), "800\t0002\t2024\t1\t2800\t\t500.00\t500.00\tEUR\r\n");
+
+        Lauf("SAP R/3", quelle);
+
+        Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "2800;\"Bank\";1000;1119", "4930;\"Bürobedarf\";0;50", "8400;\"Erlöse 19%\";0;-119" }, Ausgabe("Saldenliste.csv"));
     }
 }
