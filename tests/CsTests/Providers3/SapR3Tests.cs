@@ -36,4 +36,17 @@ public class SapR3Tests : Providers3Lauf
 
         Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "2800;\"Bank\";1000;1119", "4930;\"Bürobedarf\";0;50", "8400;\"Erlöse 19%\";0;-119" }, Ausgabe("Saldenliste.csv"));
     }
+
+    [Fact]
+    public void SapR3_SummenzeileDerSaldenlisteWirdUebergangen()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("SapR3"))) File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        File.AppendAllText(Path.Combine(quelle, "TXW_BBACC.TXT"), "800\t\tSumme\t\t\t\t1000.00\t1050.00\tEUR\r\n");
+
+        Lauf("SAP R/3", quelle);
+
+        Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "2800;\"Bank\";1000;1119", "4930;\"Bürobedarf\";0;50", "8400;\"Erlöse 19%\";0;-119" }, Ausgabe("Saldenliste.csv"));
+    }
 }
