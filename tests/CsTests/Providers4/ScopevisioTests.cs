@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using Xunit;
 
@@ -27,5 +28,19 @@ public class ScopevisioTests : Providers4Lauf
         Assert.Contains("plSkNr_Haben=8400", mta);
         Assert.Contains("pcBetrag=119", mta);
         Assert.Contains("psText=Papier", mta);
+    }
+
+    [Fact]
+    public void Scopevisio_DateinamenKlein()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("Scopevisio"))) File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei).ToLower()));
+
+        Lauf("Scopevisio", quelle);
+
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        Assert.Equal(3, b.Length);
     }
 }
