@@ -25,10 +25,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			using (StreamReader streamReader = new StreamReader(path, this.encoding))
 			{
 				string line = streamReader.ReadLine();
-				// Reading stops at the first empty line, as well as at end of file. Any records
-				// after a blank line are never imported.
-				while (!string.IsNullOrEmpty(line))
+				// Reading stops at end of file only. An empty line is passed over and reading goes
+				// on with the next line.
+				while (line != null)
 				{
+					if (line.Length == 0)
+					{
+						line = streamReader.ReadLine();
+						continue;
+					}
+
 					Saldo saldo = new Saldo();
 					Buchung buchung = new Buchung();
 					TelroVo.Toolbox.Common.Parameter.Unterkonto kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
