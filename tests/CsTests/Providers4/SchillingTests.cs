@@ -1,4 +1,6 @@
+using System.IO;
 using System.Linq;
+using System.Text;
 using Xunit;
 
 /// <summary>AS400-Schilling (cp1252): fixed-width records in sachstamm, debistamm, kredstamm, bubew, sachsusa/debisusa/kredsusa and debiop; the client from index.xml. The open item also goes to AKTE.</summary>
@@ -30,5 +32,43 @@ public class SchillingTests : Providers4Lauf
         Assert.Contains("pcBetrag=238", opos);
         Assert.Contains("psBeleg1=RE2", opos);
         Assert.Contains("pdtDatum_Beleg_OP=31.03.2024", opos);
+    }
+
+    [Fact]
+    public void Schilling_OffenerPostenKreditor_GegenVerrechnungKreditoren()
+    {
+        string daten = Path.Combine(Arbeit, "daten");
+        Directory.CreateDirectory(daten);
+        foreach (string datei in Directory.GetFiles(Daten("Schilling")))
+            File.Copy(datei, Path.Combine(daten, Path.GetFileName(datei)));
+        // The creditor open item has the debtor layout, with the creditor's account.
+        string op = File.ReadAllText(Path.Combine(daten, "debiop.txt"), Encoding.GetEncoding(1252));
+        File.WriteAllText(Path.Combine(daten, "kredop.txt"), "00070001" + op.Substring(8), Encoding.GetEncoding(1252));
+        faktoren.Neu_Skr_Verrechnung_Op_Debitoren = 1410;
+        faktoren.Neu_Skr_Verrechnung_Op_Kreditoren = 1610;
+
+        var tpi = Lauf("AS400-Schilling", daten, 8, 8);
+
+        Assert.Equal(1610, tpi.ListeOpKreditoren.Single().GEGENKONTO);
+        Assert.Equal(1410, tpi.ListeOpDebitoren.Single().GEGENKONTO);
+    }
+
+    [Fact]
+    public void Schilling_SaldenlisteMitLeerzeile_LiestAlleKonten()
+    {
+        string daten = Path.Combine(Arbeit, "daten");
+        Directory.CreateDirectory(daten);
+        foreach (string datei in Directory.GetFiles(Daten("Schilling")))
+            File.Copy(datei, Path.Combine(daten, Path.GetFileName(datei)));
+        // A blank line after the first account (1200); 8400 and 4930 follow it.
+        var sachsusa = File.ReadAllLines(Path.Combine(daten, "sachsusa.txt"), Encoding.GetEncoding(1252)).ToList();
+        sachsusa.Insert(1, "");
+        File.WriteAllLines(Path.Combine(daten, "sachsusa.txt"), sachsusa, Encoding.GetEncoding(1252));
+        faktoren.Aufbereitung_Buchungssatz = 1;
+
+        var tpi = Lauf("AS400-Schilling", daten, 8, 8);
+
+        Assert.Equal(-119, tpi.ListeBuchung.Where(b => b.KONTO == "8400").Sum(b => b.BETRAG));
+        EnthaeltSaldo("8400", "-119");
     }
 }
