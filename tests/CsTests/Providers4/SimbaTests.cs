@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using Xunit;
 
@@ -35,5 +36,19 @@ public class SimbaTests : Providers4Lauf
         Assert.Contains("pdtAnschaffungsdatum=15.01.2023", anlagen);
         Assert.Contains("pcAnschaffungskosten=3000,00", anlagen);
         Assert.Contains("pcBuchwertAnfangWJ=2000,00", anlagen);
+    }
+
+    [Fact]
+    public void Simba_Januarbewegungen_Summiert()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("Simba")))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        File.AppendAllText(Path.Combine(quelle, "00042_kw.asc"), "42;;;;;;;4930;0;202401;30,00\r\n42;;;;;;;4930;0;202401;20,00\r\n");
+
+        Lauf("Simba", quelle);
+
+        Assert.Equal("4930;\"Bürobedarf\";0;100", Ausgabe("Saldenliste.csv").Single(z => z.StartsWith("4930;")));
     }
 }
