@@ -1,3 +1,6 @@
+using System.IO;
+using System.Linq;
+using System.Text;
 using Xunit;
 
 /// <summary>Timeline (cp1252, GDPdU, registered only under Statics.IsVorabstand, chosen by name): kontostammdaten (ktoart 1/2/3), buchungssaetze_gdpdu (one line per account side, US decimals, opening balances against "Saldenvorträge"); buchungsbelege_kontierungen is only recognised.</summary>
@@ -19,5 +22,20 @@ public class TimeLineTests : Providers4Lauf
         EnthaeltBuchung(b, "8400", "RE1", "-119", vk);
         EnthaeltBuchung(b, "70001", "ER7", "-50", vk);
         Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[12] == "9000" && z[15] == "7");
+    }
+
+    [Fact]
+    public void TimeLine_EroeffnungsperiodeEB()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("TimeLine")))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string buchungen = Path.Combine(quelle, "buchungssaetze_gdpdu.csv");
+        File.WriteAllText(buchungen, File.ReadAllText(buchungen, Encoding.GetEncoding(1252)).Replace(";1;20240101;", ";EB;20240101;"), Encoding.GetEncoding(1252));
+
+        Lauf("Timeline", quelle);
+
+        Assert.Equal("01.01.2024", Buchungen().Single(z => z[4] == "1200" && z[6] == "EB")[2]);
     }
 }
