@@ -248,7 +248,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
 
-                // Opening-balance and range detection. Any failure in this block is swallowed and
+                // Opening-balance and range detection. Any failure in this block is shown and
                 // leaves the Skr values at their defaults.
                 try //Saldenvorträge
                 {
@@ -360,8 +360,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         templisteFull.Clear();
                     }
                 }
-                catch (Exception)
-                { }
+                catch (Exception ex)
+                {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                }
             }
             // Runs in every path, including after a failed manual check. If a dtb_mandant2.csv
             // exists anywhere under the path, MandantenstammGespeichert is applied to the record.
@@ -792,6 +794,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             int i = 0;
             foreach (var item in Liste_Stammdaten)
             {
+                i++;
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
                 try
