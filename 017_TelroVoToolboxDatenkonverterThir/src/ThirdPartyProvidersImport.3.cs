@@ -175,10 +175,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 					else if (faktoren.ProviderName.ToLower().Equals("addison"))
 					{
-						// This test reads the fresh Buchung created above, not a line from the
-						// group. The choice between First() and Last() depends only on how that
-						// object is initialised.
-						if (Convert.ToInt64(buchung.GEGENKONTO) > 0)
+						// This test reads the first line of the group. The choice between First()
+						// and Last() depends on that line's contra account.
+						if (Convert.ToInt64(gruppe.First().GEGENKONTO) > 0)
 						{
 							buchung = gruppe.First();
 						}
@@ -814,9 +813,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						{
 							for (int i = 0; i < liste.Count; i++)
 							{
-								// The second operand reads the outer buchung, not liste[i]. Only
-								// KONTO of the list entries decides which amounts are summed.
-								if (Convert.ToInt64(liste[i].KONTO) > faktoren.Neu_Skr_Bis_Sachkonten & buchung.BU_FREIESFELD10 != "0")
+								// Personal lines flagged "0" in BU_FREIESFELD10 are written separately
+								// and so are left out of the sum, except the first, which becomes the head.
+								if (Convert.ToInt64(liste[i].KONTO) > faktoren.Neu_Skr_Bis_Sachkonten & (liste[i].BU_FREIESFELD10 != "0" | liste.FindIndex(b => Convert.ToInt64(b.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten) == i))
 								{
 									summe += Math.Round(liste[i].BETRAG, 2);
 								}
@@ -1126,10 +1125,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 									mehrereKonten = 1;
 								}
 								double summe = 0.0;
-								// In this branch the personal-line sum is built only for
-								// multi-account vouchers. A single-account voucher keeps summe at
-								// 0 and so stops at the check below without emitting anything.
-								if (mehrereKonten == 1)
+								// In this branch the personal-line sum is built for single- and
+								// multi-account vouchers. A voucher whose personal lines sum to 0
+								// stops at the check below without emitting anything.
+								if (mehrereKonten == 0 || mehrereKonten == 1)
 								{
 									for (int j = 0; j < liste.Count; j++)
 									{
