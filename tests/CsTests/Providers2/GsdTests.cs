@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using Xunit;
 
@@ -27,5 +28,26 @@ public class GsdTests : Providers2Lauf
         var tpi = Lauf("GSD", Daten("GsdUnterkonto"));
 
         Assert.Equal("10", tpi.ListeStammUnterkonten.Single().UKTO_KONTONR);
+    }
+
+    /// <summary>A voucher of five lines with one customer: the customer line carries the sum, the others book against it.</summary>
+    [Fact]
+    public void Gsd_FuenfZeilenEinKunde()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("Gsd")))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        File.AppendAllText(Path.Combine(quelle, "2024_buchungen.csv"),
+            "10001;;20.06.2024;20.06.2024;;8400;;Rechnung 2;;RE2;238,00;4;;;;;;;;;;;;;;;\r\n" +
+            "8400;;20.06.2024;20.06.2024;;10001;;Rechnung 2;;RE2;-100,00;4;;;;;;;;;;;;;;;\r\n" +
+            "8400;;20.06.2024;20.06.2024;;10001;;Rechnung 2;;RE2;-100,00;4;;;;;;;;;;;;;;;\r\n" +
+            "4930;;20.06.2024;20.06.2024;;10001;;Rechnung 2;;RE2;-19,00;4;;;;;;;;;;;;;;;\r\n" +
+            "4930;;20.06.2024;20.06.2024;;10001;;Rechnung 2;;RE2;-19,00;4;;;;;;;;;;;;;;;\r\n");
+        Lauf("GSD", quelle);
+
+        string[][] re2 = Buchungen().Where(z => z[6] == "RE2").ToArray();
+        Assert.Equal(new[] { "10001;238;", "8400;-100;10001", "8400;-100;10001", "4930;-19;10001", "4930;-19;10001" },
+            re2.Select(z => z[4] + ";" + z[9] + ";" + z[12]));
     }
 }
