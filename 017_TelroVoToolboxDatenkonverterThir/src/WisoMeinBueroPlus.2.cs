@@ -556,8 +556,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Each search takes the first row whose description starts with the
                             // given text and reads the account number from column 0; leading zeros
                             // are removed through Int64, e.g. "01200" becomes "1200". A
-                            // non-numeric value throws and the empty catch stops detection
-                            // silently.
+                            // non-numeric value throws and the catch reports it and stops
+                            // detection.
                             if (fileInListSkr[i].Split(new Char[] { ';' }).ElementAt(EineStelleNachOben).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
                                 skrBank = fileInListSkr[i].Split(new Char[] { ';' }).ElementAt(index).Replace("\"", string.Empty);
@@ -643,8 +643,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     countKontenplan.Clear(); // kontrolle
                     fileInListSkr.Clear(); // kontrolle
                 }
-                catch (Exception)
+                catch (Exception e)
                 {
+                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 #endregion
             }
@@ -835,6 +836,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             foreach (var item in collection.Skip(1))
             {
+                buchungsnummer++;
                 Sachkonto stammSachkonten = new Sachkonto();
                 Unterkonto stammUnterkonten = new Unterkonto();
 
@@ -956,8 +958,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception z)
                 {
-                    // buchungsnummer is never increased, so ErrorResult always receives 0. "OK"
-                    // skips the row, anything else stops the import before sorting.
+                    // ErrorResult receives the row number. "OK" skips the row, anything else
+                    // stops the import before sorting.
                     if (stammSachkonten.ErrorResult(z, buchungsnummer).ToString() == "OK")
                     {
                         continue;
@@ -988,9 +990,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             int buchungsnummer = 0;
 
-            // buchungsnummer is never increased, so ErrorResult always receives 0.
+            // buchungsnummer counts the data rows for ErrorResult.
             foreach (var item in datamatrix.Skip(1))
             {
+                buchungsnummer++;
                 Buchung stammBuchung = new Buchung();
                 Unterkonto stammUnterkonten = new Unterkonto();
                 Personenkonto stammPerson = new Personenkonto();
