@@ -1,3 +1,5 @@
+using System.IO;
+using System.Text;
 using Xunit;
 
 /// <summary>Xba (cp1252, GDPdU with header lines, registered only under Statics.IsVorabstand, chosen by name): aofir (client, fiscal year), aokto (accounts by ObjectID and Kontotyp), aobzl (one line per account side referring to accounts by ObjectID; SV "Wahr" is a carry-forward).</summary>
@@ -20,5 +22,21 @@ public class XbaTests : Providers4Lauf
         EnthaeltBuchung(b, "8400", "RE1", "-119", vk);
         EnthaeltBuchung(b, "70001", "ER7", "-50", vk);
         Assert.Contains(b, z => z[4] == "1200" && z[9] == "1000" && z[12] == "9000" && z[15] == "7");
+    }
+
+    [Fact]
+    public void Xba_WjInAnfuehrungszeichen()
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(Daten("Xba")))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        File.WriteAllText(Path.Combine(quelle, "aofir.csv"), "ObjectID;WJBeginn;WJEnde;Bezeichnung;Strasse;PLZ;Ort;Telefon;Fax;EMail;URL;Steuernummer;UStID\r\n"
+            + "\"F1\";\"2024-01-01\";\"2024-12-31\";\"Xba Muster GmbH\";\"Hauptstr. 1\";\"12345\";\"Musterstadt\";;;;;\"123/456/78901\";\"DE123456789\"\r\n", Encoding.GetEncoding(1252));
+
+        Lauf("Xba", quelle);
+
+        Assert.Equal("01.01.2024", mandant.WjBeginn);
+        Assert.Equal("31.12.2024", mandant.WjEnde);
     }
 }
