@@ -34,6 +34,16 @@ public abstract class ProviderLauf : IDisposable
         try { Directory.Delete(Arbeit, true); } catch (IOException) { }
     }
 
+    /// <summary>Copies the files of a stored export into a folder of its own, for a case that changes them before the run.</summary>
+    protected string Kopie(string daten)
+    {
+        string quelle = Path.Combine(Arbeit, "quelle");
+        Directory.CreateDirectory(quelle);
+        foreach (string datei in Directory.GetFiles(daten))
+            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        return quelle;
+    }
+
     protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel, int laengeSach = 4, int laengePersonen = 5)
     {
         string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers1", beispiel);

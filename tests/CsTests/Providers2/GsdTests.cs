@@ -34,10 +34,7 @@ public class GsdTests : Providers2Lauf
     [Fact]
     public void Gsd_FuenfZeilenEinKunde()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("Gsd")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("Gsd"));
         File.AppendAllText(Path.Combine(quelle, "2024_buchungen.csv"),
             "10001;;20.06.2024;20.06.2024;;8400;;Rechnung 2;;RE2;238,00;4;;;;;;;;;;;;;;;\r\n" +
             "8400;;20.06.2024;20.06.2024;;10001;;Rechnung 2;;RE2;-100,00;4;;;;;;;;;;;;;;;\r\n" +

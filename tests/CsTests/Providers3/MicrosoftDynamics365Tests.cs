@@ -28,10 +28,7 @@ public class MicrosoftDynamics365Tests : Providers3Lauf
     public void MicrosoftDynamics365_IsoZeitraum()
     {
         // index.xml gives the validity range as ISO timestamps.
-        string quelle = Path.Combine(Arbeit, "iso");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("MicrosoftDynamics365")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("MicrosoftDynamics365"));
         string index = Path.Combine(quelle, "index.xml");
         File.WriteAllText(index, File.ReadAllText(index).Replace("<From>01.01.2024</From><To>31.12.2024</To>", "<From>2024-01-01T00:00:00</From><To>2024-12-31T00:00:00</To>"));
 

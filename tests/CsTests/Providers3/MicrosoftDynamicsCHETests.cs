@@ -28,10 +28,7 @@ public class MicrosoftDynamicsCHETests : Providers3Lauf
     public void MicrosoftDynamicsCHE_SachkontoNrMitPunkt()
     {
         // index.xml names the number column of fibukonto.txt "Nr.", as for the person tables.
-        string quelle = Path.Combine(Arbeit, "nrpunkt");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("MicrosoftDynamicsCHE")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("MicrosoftDynamicsCHE"));
         string index = Path.Combine(quelle, "index.xml");
         File.WriteAllText(index, File.ReadAllText(index).Replace("<Name>FibuKonto</Name><Validity><Range><From>01.01.2024</From><To>31.12.2024</To></Range></Validity><VariableLength><VariableColumn><Name>Nr</Name>", "<Name>FibuKonto</Name><Validity><Range><From>01.01.2024</From><To>31.12.2024</To></Range></Validity><VariableLength><VariableColumn><Name>Nr.</Name>"));
 

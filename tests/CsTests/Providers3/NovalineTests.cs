@@ -30,12 +30,7 @@ public class NovalineTests : Providers3Lauf
     {
         // The customer's collective account is written "01400"; the journal line on 1400 must be
         // skipped as a collective-account line, not imported beside the customer line.
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("Novaline")))
-        {
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
-        }
+        string quelle = Kopie(Daten("Novaline"));
         Encoding cp1252 = Encoding.GetEncoding(1252);
         string debitoren = Path.Combine(quelle, "debitoren.csv");
         File.WriteAllText(debitoren, File.ReadAllText(debitoren, cp1252).Replace("\t1400\r\n", "\t01400\r\n"), cp1252);

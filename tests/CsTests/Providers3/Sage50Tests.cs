@@ -33,12 +33,7 @@ public class Sage50Tests : Providers3Lauf
     public void Sage50_GegenkontoAusDerSpalteDerIndexXml()
     {
         // KontoHaben and Kost1 change places in index.xml and in the journal.
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("Sage50")))
-        {
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
-        }
+        string quelle = Kopie(Daten("Sage50"));
         string index = Path.Combine(quelle, "index.xml");
         File.WriteAllText(index, File.ReadAllText(index).Replace("<Name>KontoHaben<", "<Name>x<").Replace("<Name>Kost1<", "<Name>KontoHaben<").Replace("<Name>x<", "<Name>Kost1<"));
         string journal = Path.Combine(quelle, "sg_fib_buch.csv");

@@ -27,9 +27,7 @@ public class SapR3Tests : Providers3Lauf
     [Fact]
     public void SapR3_SaldoBleibtWennLetzteZeileAndererBuchungskreis()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("SapR3"))) File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("SapR3"));
         File.AppendAllText(Path.Combine(quelle, "TXW_BBACC.TXT"), "800\t0002\t2024\t1\t2800\t\t500.00\t500.00\tEUR\r\n");
 
         Lauf("SAP R/3", quelle);
@@ -40,9 +38,7 @@ public class SapR3Tests : Providers3Lauf
     [Fact]
     public void SapR3_SummenzeileDerSaldenlisteWirdUebergangen()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("SapR3"))) File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("SapR3"));
         File.AppendAllText(Path.Combine(quelle, "TXW_BBACC.TXT"), "800\t\tSumme\t\t\t\t1000.00\t1050.00\tEUR\r\n");
 
         Lauf("SAP R/3", quelle);

@@ -37,10 +37,7 @@ public class SchillingTests : Providers4Lauf
     [Fact]
     public void Schilling_OffenerPostenKreditor_GegenVerrechnungKreditoren()
     {
-        string daten = Path.Combine(Arbeit, "daten");
-        Directory.CreateDirectory(daten);
-        foreach (string datei in Directory.GetFiles(Daten("Schilling")))
-            File.Copy(datei, Path.Combine(daten, Path.GetFileName(datei)));
+        string daten = Kopie(Daten("Schilling"));
         // The creditor open item has the debtor layout, with the creditor's account.
         string op = File.ReadAllText(Path.Combine(daten, "debiop.txt"), Encoding.GetEncoding(1252));
         File.WriteAllText(Path.Combine(daten, "kredop.txt"), "00070001" + op.Substring(8), Encoding.GetEncoding(1252));
@@ -56,10 +53,7 @@ public class SchillingTests : Providers4Lauf
     [Fact]
     public void Schilling_SaldenlisteMitLeerzeile_LiestAlleKonten()
     {
-        string daten = Path.Combine(Arbeit, "daten");
-        Directory.CreateDirectory(daten);
-        foreach (string datei in Directory.GetFiles(Daten("Schilling")))
-            File.Copy(datei, Path.Combine(daten, Path.GetFileName(datei)));
+        string daten = Kopie(Daten("Schilling"));
         // A blank line after the first account (1200); 8400 and 4930 follow it.
         var sachsusa = File.ReadAllLines(Path.Combine(daten, "sachsusa.txt"), Encoding.GetEncoding(1252)).ToList();
         sachsusa.Insert(1, "");

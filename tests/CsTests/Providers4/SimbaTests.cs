@@ -41,10 +41,7 @@ public class SimbaTests : Providers4Lauf
     [Fact]
     public void Simba_Januarbewegungen_Summiert()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("Simba")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("Simba"));
         File.AppendAllText(Path.Combine(quelle, "00042_kw.asc"), "42;;;;;;;4930;0;202401;30,00\r\n42;;;;;;;4930;0;202401;20,00\r\n");
 
         Lauf("Simba", quelle);

@@ -32,10 +32,7 @@ public class SyskaEuroFibuTests : Providers4Lauf
     [Fact]
     public void SyskaEuroFibu_WirtschaftsjahrAbJuni()
     {
-        string ordner = Import;
-        Directory.CreateDirectory(ordner);
-        foreach (string datei in Directory.GetFiles(Daten("SyskaEuroFibu")))
-            File.Copy(datei, Path.Combine(ordner, Path.GetFileName(datei)));
+        string ordner = Kopie(Daten("SyskaEuroFibu"));
         string stamm = Path.Combine(ordner, "stamm.txt");
         File.WriteAllText(stamm, File.ReadAllText(stamm, Encoding.GetEncoding(1252)).Replace("Januar", "Juni"), Encoding.GetEncoding(1252));
 

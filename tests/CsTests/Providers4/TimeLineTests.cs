@@ -27,10 +27,7 @@ public class TimeLineTests : Providers4Lauf
     [Fact]
     public void TimeLine_EroeffnungsperiodeEB()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("TimeLine")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("TimeLine"));
         string buchungen = Path.Combine(quelle, "buchungssaetze_gdpdu.csv");
         File.WriteAllText(buchungen, File.ReadAllText(buchungen, Encoding.GetEncoding(1252)).Replace(";1;20240101;", ";EB;20240101;"), Encoding.GetEncoding(1252));
 

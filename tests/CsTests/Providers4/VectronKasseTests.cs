@@ -24,10 +24,7 @@ public class VectronKasseTests : Providers4Lauf
     [Fact]
     public void VectronKasse_DreiKassen()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("VectronKasse")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("VectronKasse"));
         File.WriteAllText(Path.Combine(quelle, "transactions.csv"), "Z_KASSE_ID;Z_ERSTELLUNG;Z_NR;BON_ID;BON_NR;BON_TYP;BON_NAME;BEDIENER_NAME;UMS_BRUTTO\r\n"
             + "K1;2024-03-31T20:00:00;1;B1;1;Beleg;Kassenbeleg;Anna;119,00\r\nK2;2024-03-31T20:00:00;1;B2;1;Beleg;Kassenbeleg;Anna;119,00\r\nK3;2024-03-31T20:00:00;1;B3;1;Beleg;Kassenbeleg;Anna;119,00\r\n");
         File.WriteAllText(Path.Combine(quelle, "transactions_vat.csv"), "Z_KASSE_ID;Z_ERSTELLUNG;Z_NR;BON_ID;UST_SCHLUESSEL;BON_BRUTTO;BON_NETTO;BON_UST\r\n"

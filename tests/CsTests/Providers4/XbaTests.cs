@@ -27,10 +27,7 @@ public class XbaTests : Providers4Lauf
     [Fact]
     public void Xba_WjInAnfuehrungszeichen()
     {
-        string quelle = Path.Combine(Arbeit, "quelle");
-        Directory.CreateDirectory(quelle);
-        foreach (string datei in Directory.GetFiles(Daten("Xba")))
-            File.Copy(datei, Path.Combine(quelle, Path.GetFileName(datei)));
+        string quelle = Kopie(Daten("Xba"));
         File.WriteAllText(Path.Combine(quelle, "aofir.csv"), "ObjectID;WJBeginn;WJEnde;Bezeichnung;Strasse;PLZ;Ort;Telefon;Fax;EMail;URL;Steuernummer;UStID\r\n"
             + "\"F1\";\"2024-01-01\";\"2024-12-31\";\"Xba Muster GmbH\";\"Hauptstr. 1\";\"12345\";\"Musterstadt\";;;;;\"123/456/78901\";\"DE123456789\"\r\n", Encoding.GetEncoding(1252));
 
