@@ -27,8 +27,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Reads every datatablefreiefelder.csv under Path_AddisonData and its subfolders,
-        /// bulk-loads all records into FreieFelderStamm in one call, and deletes each file once it
-        /// has been read. The returned list is only non-empty when no insert ran. Rows are checked
+        /// bulk-loads all records into FreieFelderStamm in one call, and deletes each file read once
+        /// the insert has run. The returned list is only non-empty when no insert ran. Rows are checked
         /// against gallaNex.Dict_FreieFelder, so that map must hold one entry per CSV column, in
         /// column order, before this is called.
         /// </summary>
@@ -36,6 +36,7 @@ namespace TelroVo.DataCube.ZalvoVo
         {
             var akt = 0;
             var dataList = new List<IDataItem>();
+            var processedFiles = new List<string>();
             // The connection settings in faktoren are stored Base64-encoded and are decoded once
             // here for the final bulk insert.
             var SqlServer = Profile.Base64Decode(faktoren.SqlServer);
@@ -102,6 +103,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                     sr = null;
                                 }
 
+                                if (temp2 == null) continue;
+
                                 // A line that already has exactly one field per known column is a
                                 // complete row and is kept as it is.
                                 if (temp2.Count() == gallaNex.Dict_FreieFelder.Count)
@@ -112,15 +115,14 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                 // Fragments are joined with a single space in place of the line
                                 // break and trailing blanks are dropped. Semicolons inside quoted
-                                // values also count toward x, so such a row can close early or
-                                // never close.
+                                // values also count toward x, so such a row can close early.
                                 buffer += line.ToString().TrimEnd();
                                 buffer += " ";
                                 var x = buffer.Count(c => c == ';');
                                 // A full row with N columns has N-1 separators. With 5 columns,
                                 // the row is complete once 4 semicolons have been collected. A
                                 // fragment still left in buffer at the end of the file is dropped.
-                                if (x == gallaNex.Dict_FreieFelder.Count - 1)
+                                if (x >= gallaNex.Dict_FreieFelder.Count - 1)
                                 {
                                     temp.Add(buffer.TrimEnd());
                                     buffer = string.Empty;
@@ -172,6 +174,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                     {
                                         var nummer = Convert.ToInt64(feldarray[n]);
                                         var erster = gallaNex.Dict_FreieFelder.Keys.First();
+                                        if (feldarray.Length < gallaNex.Dict_FreieFelder.Count)
+                                            throw new IndexOutOfRangeException();
 
                                         var nn = 0;
                                         // Field names and IDs are taken by position from the
@@ -198,28 +202,15 @@ namespace TelroVo.DataCube.ZalvoVo
                                 }
                                 catch (Exception ex)
                                 {
-                                    // A failed row only shows a message. Records already added for
-                                    // that row stay in the list.
+                                    // A failed row only shows a message. A row with too few fields
+                                    // adds no records to the list.
                                     MessageBox.Show(ex.Message, "Freie Felder Mandant");
                                 }
 
                                 akt++;
                             }
 
-                            // The file is deleted even when some rows failed. Those rows cannot be
-                            // read again from this file.
-                            if (File.Exists(filePath))
-                            {
-                                try
-                                {
-                                    File.Delete(filePath);
-                                }
-                                catch (Exception exception)
-                                {
-                                    MessageBox.Show(exception.Message, "Delete File", MessageBoxButtons.OK,
-                                        MessageBoxIcon.Error);
-                                }
-                            }
+                            processedFiles.Add(filePath);
                         }
                         catch (Exception exception2)
                         {
@@ -248,6 +239,24 @@ namespace TelroVo.DataCube.ZalvoVo
                             dataList = null;
                             dataList = new List<IDataItem>();
                         }
+
+                    foreach (var filePath in processedFiles)
+                    {
+                        // The file is deleted even when some rows failed. Those rows cannot be
+                        // read again from this file.
+                        if (File.Exists(filePath))
+                        {
+                            try
+                            {
+                                File.Delete(filePath);
+                            }
+                            catch (Exception exception)
+                            {
+                                MessageBox.Show(exception.Message, "Delete File", MessageBoxButtons.OK,
+                                    MessageBoxIcon.Error);
+                            }
+                        }
+                    }
                 }
             }
 
