@@ -33,8 +33,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Reads every datatablefreiefelder.csv below the data folder and turns each data row into
-        /// one item per entry of Dict_FreieFelder. It deletes each file once processed and loads
-        /// all items in one bulk insert. The returned list is always empty, because it is replaced
+        /// one item per entry of Dict_FreieFelder. It loads all items in one bulk insert and then
+        /// deletes the processed files. The returned list is always empty, because it is replaced
         /// by a new list after the insert.
         /// </summary>
         public List<IDataItem> Get_Mandant_FreieFelder(GallaNex gallaNex, Faktoren faktoren)
@@ -64,6 +64,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // subfolder.
                 if (files.Count > 0)
                 {
+                    var _processedFiles = new List<string>();
                     foreach (var item in files)
                     {
                         try
@@ -80,7 +81,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // Rebuild logical records, since a value containing a line break
                             // splits one record over several physical lines. A line with the
                             // expected field count is taken as it is. Other lines are joined with
-                            // a space until the buffer holds exactly Count-1 semicolons. Example
+                            // a space until the buffer holds at least Count-1 semicolons. Example
                             // with 5 fields: "1;a;b" and "c;d" join to "1;a;b c;d", which has 4
                             // semicolons and forms one record.
                             foreach(var line in _lines) 
@@ -118,7 +119,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                     reader = null;
                                 }
 
-                                if(_data.Count() == gallaNex.Dict_FreieFelder.Count)
+                                if(_data != null && _data.Count() == gallaNex.Dict_FreieFelder.Count)
                                 {
                                     result.Add(line);
                                 }
@@ -129,10 +130,10 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                     var countSemikolon = _correctLine.Count(c => c == ';');
 
-                                    // Only an exact count closes the record. Semicolons inside
+                                    // Reaching the expected count closes the record. Semicolons inside
                                     // quoted values are counted too, and a buffer still open at
                                     // the end of the file is dropped.
-                                    if(countSemikolon == gallaNex.Dict_FreieFelder.Count-1)
+                                    if(countSemikolon >= gallaNex.Dict_FreieFelder.Count-1)
                                     {
                                         result.Add(_correctLine.TrimEnd());
                                         _correctLine = string.Empty;
@@ -183,12 +184,13 @@ namespace TelroVo.DataCube.ZalvoVo
                                         var nummer = Convert.ToInt64(_data[nummerFeld]);
                                         var _firstKey = gallaNex.Dict_FreieFelder.Keys.First();
                                         var _z = 0;
+                                        var _rowItems = new List<IDataItem>();
 
                                         // Each map entry in enumeration order yields one item. ID
                                         // and FF come from the entry at position _z and Wert from
                                         // column _z, so a 4-field map gives 4 items per row. If
-                                        // the row has fewer columns, the items already added stay
-                                        // in the list and the rest of the row goes to the catch.
+                                        // the row has fewer columns, none of its items are kept
+                                        // and the row goes to the catch.
                                         foreach (var feld in gallaNex.Dict_FreieFelder)
                                         {
                                             if(_z > gallaNex.Dict_FreieFelder.Count)
@@ -204,9 +206,10 @@ namespace TelroVo.DataCube.ZalvoVo
                                             // Built from the configured MandantNummer, not from
                                             // the number read from the row.
                                             _newDataItem.MandantId = $"{faktoren.OrgIdName}_{faktoren.MandantNummer}";
-                                            _freieFelderMandantArray.Add(_newDataItem);
+                                            _rowItems.Add(_newDataItem);
                                             _z++;
                                         }
+                                        _freieFelderMandantArray.AddRange(_rowItems);
                                     }
                                 }
                                 catch (Exception ex)
@@ -217,20 +220,10 @@ namespace TelroVo.DataCube.ZalvoVo
                                 z++;
                             }
 
-                            // Deletion happens only after every row of this file has been
+                            // The file is marked for deletion only after every row of this file has been
                             // processed. An exception while reading or rebuilding the lines skips
                             // this step, so the file is kept.
-                            if (File.Exists(item))
-                            {
-                                try
-                                {
-                                    File.Delete(item);
-                                }
-                                catch (Exception ex)
-                                {
-                                    MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                                }
-                            }
+                            _processedFiles.Add(item);
                         }
                         catch (Exception ex)
                         {
@@ -239,8 +232,8 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
 
                     // One insert covers the items of all client folders. The source files are
-                    // already deleted at this point, so a failed insert cannot be repeated from
-                    // them.
+                    // only deleted after the insert. The insert logs its errors and does not
+                    // report them, so the files are deleted even when it fails.
                     if (_freieFelderMandantArray?.Count > 0)
                     {
                         BulkInsert2 bulkInsert = new BulkInsert2()
@@ -257,6 +250,21 @@ namespace TelroVo.DataCube.ZalvoVo
                         _freieFelderMandantArray.Clear();
                         _freieFelderMandantArray = null;
                         _freieFelderMandantArray = new List<IDataItem>();
+                    }
+
+                    foreach (var item in _processedFiles)
+                    {
+                        if (File.Exists(item))
+                        {
+                            try
+                            {
+                                File.Delete(item);
+                            }
+                            catch (Exception ex)
+                            {
+                                MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            }
+                        }
                     }
                 }
             }
