@@ -116,9 +116,9 @@ namespace TelroVo.DataCube.ZalvoVo
                                         }
                                         else
                                         {
-                                            // A duplicate field name gets no row and does not
-                                            // advance in_column, so later fields shift down by one
-                                            // number.
+                                            // A duplicate field name gets no row but still
+                                            // advances in_column, so later fields keep their
+                                            // column number.
                                             if (!gallaNex.Dict_FreieFelder.ContainsKey(m))
                                             {
                                                 gallaNex.Dict_FreieFelder.Add(m, in_column);
@@ -133,9 +133,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 // "Firma_3".
                                                 freiefelderStamm.ID = string.Format("{0}_{1}", freiefelderStamm.OrgIdName, freiefelderStamm.Nummer);
                                                 flatfiles.Add(freiefelderStamm);
-
-                                                in_column++;
                                             } 
+                                            in_column++;
                                         }
                                     }
                                 }
