@@ -264,8 +264,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     faktoren.OrgId = addBOManager.OrganisationId;
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                ErrorLogger.Log("Fehler Datenbank_Verbinden_Automatik: ", ex);
             }
 
             #endregion
