@@ -208,8 +208,6 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     addBOManager.Connect();
                     ct = addBOManager.IsOpen;
-                    faktoren.OrgId = addBOManager.OrganisationId;
-                    this.OrgId = faktoren.OrgId;
                 }
 
                 if (0 < ct)
@@ -219,9 +217,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     this.OrgId = faktoren.OrgId;
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-                
+                ErrorLogger.Log("Fehler Datenbank_Verbinden_Automatik: ", ex);
             }
         }
 
