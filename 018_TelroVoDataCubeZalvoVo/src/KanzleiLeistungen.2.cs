@@ -376,8 +376,9 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                         akt++;
                                     }
-                                    catch (Exception)
+                                    catch (Exception ex)
                                     {
+                                        ErrorLogger.Log("Fehler: ", ex);
                                         akt++;
                                         continue;
                                     }
@@ -397,8 +398,10 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
                             catch (Exception exception)
                             {
-                                MessageBox.Show(exception.Message, "Delete File", MessageBoxButtons.OK,
-                                                MessageBoxIcon.Error);
+                                if (Statics.ApplicationRunOnpremise)
+                                    MessageBox.Show(exception.Message, "Delete File", MessageBoxButtons.OK,
+                                                    MessageBoxIcon.Error);
+                                ErrorLogger.Log("Fehler: ", exception);
                             }
                         }
 
