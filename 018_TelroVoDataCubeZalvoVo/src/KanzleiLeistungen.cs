@@ -499,8 +499,23 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
 
                             // The file is deleted after its rows are read, even when rows were
-                            // dropped. Rows still waiting for the final insert are not yet in the
-                            // database at this point.
+                            // dropped. Rows still waiting are loaded first, so they are in the
+                            // database before the file is removed.
+                            if (_dataItemArray.Count > 0)
+                            {
+                                var _bulkFile = new BulkInsert2()
+                                {
+                                    database = _sqlDbo,
+                                    user = _sqlUser,
+                                    password = _sqlPassword,
+                                    server = _sqlServer,
+                                };
+
+                                _bulkFile.BulkInsert_To_SqlDatabase(_dataItemArray, "KanzLeistungen");
+
+                                _dataItemArray.Clear();
+                            }
+
                             if (File.Exists(item))
                             {
                                 try
