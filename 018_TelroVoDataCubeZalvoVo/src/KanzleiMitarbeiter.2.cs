@@ -163,6 +163,7 @@ namespace TelroVo.DataCube.ZalvoVo
       int i = 0;
       this.DictKanzMitarbeiter = new Dictionary<string, int>();
       List<IDataItem> lstKanzMa = new List<IDataItem>();
+      List<string> lstGeleseneDateien = new List<string>();
       {
         string strSqlServer = faktoren.SqlServer;
         string strSqlDbo = faktoren.SqlDbo;
@@ -289,9 +290,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                       DateTime dtmEintritt;
 
-                      // Dates are parsed with the current culture. Quotes are not removed here, so
-                      // a quoted date does not parse, and the default date stays.
-                      if (DateTime.TryParse(string_array[num], out dtmEintritt))
+                      // Dates are parsed with the current culture after quotes are removed. If a
+                      // date does not parse, the default date stays.
+                      if (DateTime.TryParse(string_array[num].Replace("\"", string.Empty), out dtmEintritt))
                       {
                         konkreterMitarbeiter.Eintritt = (DateTime)dtmEintritt;
                       }
@@ -301,7 +302,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                       DateTime dtmAustritt;
 
-                      if (DateTime.TryParse(string_array[num], out dtmAustritt))
+                      if (DateTime.TryParse(string_array[num].Replace("\"", string.Empty), out dtmAustritt))
                       {
                         konkreterMitarbeiter.Austritt = (DateTime)dtmAustritt;
                       }
@@ -358,42 +359,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
               }
 
-              #region Skript: Datei löschen
-
-              // The file is deleted even if some of its rows were skipped. Rows are only in memory
-              // until the bulk insert below runs.
-              if (File.Exists(text_File))
-              {
-                try
-                {
-                  File.Delete(text_File);
-                }
-                catch (Exception ex)
-                {
-                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-                }
-              }
-
-
-              // The converted copy is expected next to the source as "<name>-konvertiert.csv",
-              // such as datatablemitarbeiter-konvertiert.csv.
-              string dir = Path.GetDirectoryName(text_File);
-              // neu erstellte Datei löschen
-              string zieldatei = "";
-              FileInfo file = new FileInfo(str);
-              zieldatei = file.Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
-              if (File.Exists(Path.Combine(dir, zieldatei)))
-              {
-                try
-                {
-                  File.Delete(Path.Combine(dir, zieldatei));
-                }
-                catch (Exception ex)
-                {
-                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-                }
-              }
-            #endregion
+              lstGeleseneDateien.Add(text_File);
             }
             catch (Exception ex)
             {
@@ -423,6 +389,46 @@ namespace TelroVo.DataCube.ZalvoVo
               lstKanzMa = new List<IDataItem>();
               #endregion
             }
+          }
+
+          foreach (string text_File in lstGeleseneDateien)
+          {
+              #region Skript: Datei löschen
+
+              // The file is deleted even if some of its rows were skipped, but only after the bulk
+              // insert above has run.
+              if (File.Exists(text_File))
+              {
+                try
+                {
+                  File.Delete(text_File);
+                }
+                catch (Exception ex)
+                {
+                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                }
+              }
+
+
+              // The converted copy is expected next to the source as "<name>-konvertiert.csv",
+              // such as datatablemitarbeiter-konvertiert.csv.
+              string dir = Path.GetDirectoryName(text_File);
+              // neu erstellte Datei löschen
+              string zieldatei = "";
+              FileInfo file = new FileInfo(text_File);
+              zieldatei = file.Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
+              if (File.Exists(Path.Combine(dir, zieldatei)))
+              {
+                try
+                {
+                  File.Delete(Path.Combine(dir, zieldatei));
+                }
+                catch (Exception ex)
+                {
+                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                }
+              }
+            #endregion
           }
           #endregion
         }
