@@ -63,9 +63,9 @@ namespace TelroVo.DataCube.ZalvoVo
         private Dictionary<string, int> DictKanzMitarbeiter { get; set; }
 
         /// <summary>
-        /// Reads every datatablemitarbeiter.csv below Path_AddisonData and deletes each file after
-        /// reading. It then replaces the organisation's KanzMitarbeiter rows with the parsed
-        /// records. The returned list is always empty, because loaded records are cleared after the
+        /// Reads every datatablemitarbeiter.csv below Path_AddisonData, replaces the organisation's
+        /// KanzMitarbeiter rows with the parsed records and then deletes each file that was read.
+        /// The returned list is always empty, because loaded records are cleared after the
         /// insert.
         /// </summary>
         public List<IDataItem> Get_Kanzlei_Mitarbeiter(GallaNex gallaNex, Parameter.Faktoren faktoren)
@@ -73,6 +73,7 @@ namespace TelroVo.DataCube.ZalvoVo
             int line = 0;
             DictKanzMitarbeiter = new Dictionary<string, int>();
             List<IDataItem> lstKanzleiMitarbeiter = new List<IDataItem>();
+            List<string> lstReadFiles = new List<string>();
 
             // Connection settings are held Base64-encoded in Faktoren and decoded here for the
             // clear and the bulk insert.
@@ -97,6 +98,8 @@ namespace TelroVo.DataCube.ZalvoVo
                         string _currentFile = string.Empty;
 
                         _currentFile = path_file;
+                        line = 0;
+                        DictKanzMitarbeiter = new Dictionary<string, int>();
 
                         // Files are split on ";" and decoded as Windows-1252. Header names with
                         // umlauts only match under this decoding.
@@ -208,7 +211,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                     {
                                         // Parsed with the current culture. Unparsable dates and
                                         // dates before the year 1900 leave the field null.
-                                        if (DateTime.TryParse(zeile[_pos_Eintritt], out DateTime _Eintritt))
+                                        if (DateTime.TryParse(zeile[_pos_Eintritt].Replace("\"", string.Empty), out DateTime _Eintritt))
                                         {
                                             if (_Eintritt.Year >= 1900)
                                             {
@@ -219,7 +222,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                     //Austritt
                                     if (DictKanzMitarbeiter.TryGetValue("Austritt", out int _pos_Austritt))
                                     {
-                                        if (DateTime.TryParse(zeile[_pos_Austritt], out DateTime _Austritt))
+                                        if (DateTime.TryParse(zeile[_pos_Austritt].Replace("\"", string.Empty), out DateTime _Austritt))
                                         {
                                             if (_Austritt.Year >= 1900)
                                             {
@@ -277,37 +280,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
                         }
 
-                        // The export is deleted even when some of its rows were skipped. If the
-                        // delete fails, a message box is shown and the file stays, so it is read
-                        // again on the next run.
-                        if (System.IO.File.Exists(path_file))
-                        {
-                            try
-                            {
-                                System.IO.File.Delete(path_file);
-                            }
-                            catch (Exception convEx)
-                            {
-                                MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                            }
-                        }
-
-                        var save_dir = System.IO.Path.GetDirectoryName(path_file);
-                        // For datatablemitarbeiter.csv this is
-                        // datatablemitarbeiter-konvertiert.csv in the same folder.
-                        var save_file = new System.IO.FileInfo(_currentFile).Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
-
-                        if (System.IO.File.Exists(System.IO.Path.Combine(save_dir, save_file)))
-                        {
-                            try
-                            {
-                                System.IO.File.Delete(System.IO.Path.Combine(save_dir, save_file));
-                            }
-                            catch (Exception convEx)
-                            {
-                                MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                            }
-                        }
+                        lstReadFiles.Add(path_file);
                     }
                     catch (Exception le)
                     {
@@ -349,6 +322,41 @@ namespace TelroVo.DataCube.ZalvoVo
                     lstKanzleiMitarbeiter = null;
                     // After the insert the method returns a fresh empty list.
                     lstKanzleiMitarbeiter = new List<IDataItem>();
+                }
+
+                foreach (string path_file in lstReadFiles)
+                {
+                    // The export is deleted even when some of its rows were skipped. If the
+                    // delete fails, a message box is shown and the file stays, so it is read
+                    // again on the next run.
+                    if (System.IO.File.Exists(path_file))
+                    {
+                        try
+                        {
+                            System.IO.File.Delete(path_file);
+                        }
+                        catch (Exception convEx)
+                        {
+                            MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        }
+                    }
+
+                    var save_dir = System.IO.Path.GetDirectoryName(path_file);
+                    // For datatablemitarbeiter.csv this is
+                    // datatablemitarbeiter-konvertiert.csv in the same folder.
+                    var save_file = new System.IO.FileInfo(path_file).Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
+
+                    if (System.IO.File.Exists(System.IO.Path.Combine(save_dir, save_file)))
+                    {
+                        try
+                        {
+                            System.IO.File.Delete(System.IO.Path.Combine(save_dir, save_file));
+                        }
+                        catch (Exception convEx)
+                        {
+                            MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        }
+                    }
                 }
             }
             else
