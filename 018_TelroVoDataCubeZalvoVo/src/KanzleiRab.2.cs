@@ -187,6 +187,7 @@ namespace TelroVo.DataCube.ZalvoVo
       int i = 0;
       this.DictRab = new Dictionary<string, int>();
       List<IDataItem> lstKanzRab = new List<IDataItem>();
+      List<string> lstFilesToDelete = new List<string>();
       {
         string strSqlServer = faktoren.SqlServer;
         string strSqlDbo = faktoren.SqlDbo;
@@ -268,10 +269,12 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 if (this.DictRab.TryGetValue("RechnungsNr", out num2))
                 {
-                  // Convert.ToInt64 throws on an empty or non-numeric value. No per-row catch
-                  // exists here, so the rest of that file is abandoned, and the file is not
-                  // deleted.
-                  konkreteRechnung.RgNr = Convert.ToInt64(string_array[num2].Replace("\"", string.Empty));
+                  // An empty or non-numeric value leaves the number at 0.
+                  long rgNr;
+                  if (Int64.TryParse(string_array[num2].Replace("\"", string.Empty), out rgNr))
+                  {
+                    konkreteRechnung.RgNr = rgNr;
+                  }
                 }
 
                 if (this.DictRab.TryGetValue("RechnungsDatum", out num2))
@@ -291,7 +294,11 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 if (this.DictRab.TryGetValue("DebitorNr", out num2))
                 {
-                  konkreteRechnung.DebitorFibu = Convert.ToInt64(string_array[num2].Replace("\"", string.Empty));
+                  long debitorNr;
+                  if (Int64.TryParse(string_array[num2].Replace("\"", string.Empty), out debitorNr))
+                  {
+                    konkreteRechnung.DebitorFibu = debitorNr;
+                  }
                 }
 
                 if (this.DictRab.TryGetValue("Mandant", out num2))
@@ -413,19 +420,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
             #region Skript: Datei löschen
 
-            // The source is deleted only after all its rows have been read. Rows not yet flushed
-            // exist only in memory until the final insert.
-            if (File.Exists(text_File))
-            {
-              try
-              {
-                File.Delete(text_File);
-              }
-              catch (Exception ex)
-              {
-                MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-              }
-            }
+            // The source is queued here and deleted only after the final insert has run.
+            lstFilesToDelete.Add(text_File);
 
 
             string dir = Path.GetDirectoryName(text_File);
@@ -474,6 +470,21 @@ namespace TelroVo.DataCube.ZalvoVo
             GC.Collect();
             GC.WaitForPendingFinalizers();
             #endregion
+          }
+        }
+
+        foreach (string fileToDelete in lstFilesToDelete)
+        {
+          if (File.Exists(fileToDelete))
+          {
+            try
+            {
+              File.Delete(fileToDelete);
+            }
+            catch (Exception ex)
+            {
+              MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+            }
           }
         }
         #endregion
