@@ -114,6 +114,8 @@ namespace TelroVo.DataCube.ZalvoVo
                 try
                 {
                     string _currentFile = path_file;
+                    line = 0;
+                    DictRab = new Dictionary<string, int>();
                     
                     // Files are split on ";" and decoded as Windows-1252. The "Gebühr" header only
                     // matches under this decoding.
