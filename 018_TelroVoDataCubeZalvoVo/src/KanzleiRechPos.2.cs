@@ -391,6 +391,9 @@ namespace TelroVo.DataCube.ZalvoVo
 
             string subdirname = string.Empty;
 
+            // With batching off, source files are deleted only after the final insert has run.
+            List<string> pendingDeletes = new List<string>();
+
             // Every subfolder of the export path is searched. Each match is expected to lie
             // directly in a folder named after the office number.
             List<string> iFiles = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechpos.csv".ToLower(), SearchOption.AllDirectories).ToList();
@@ -399,6 +402,8 @@ namespace TelroVo.DataCube.ZalvoVo
                 try
                 {
                     string sfilename = fname;
+                    iZeile = 0;
+                    DictRgPos.Clear();
 
                     // The file is split on ";" and read as code page 1252 so that German umlauts
                     // in the column names, such as "Gebühr" and "Tätigkeit", match the dictionary
@@ -416,10 +421,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
-                            // The header row is read only while the counter is 0. The counter is
-                            // declared outside the file loop and is only increased, never set
-                            // back. Each column name keeps its first index; a repeated name is
-                            // ignored.
+                            // The header row is read only while the counter is 0. The counter and
+                            // the column map are set back at the start of each file. Each column
+                            // name keeps its first index; a repeated name is ignored.
                             if (iZeile == 0)
                             {
                                 int iPos = 0;
@@ -680,8 +684,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                         // A value in the form "a.bcd/e" is reduced to one decimal
                                         // digit before the slash. Example: "3.123/10" becomes
-                                        // "3.1/10". Values without both "/" and "." are kept as
-                                        // they are. A "." with nothing after it makes Substring
+                                        // "3.1/10". Values without "/", or without "." before it,
+                                        // are kept as they are. A "." with nothing after it makes Substring
                                         // throw, and the row is dropped.
                                         if (!string.IsNullOrEmpty(iTable.Zehntelsatz))
                                         {
@@ -693,7 +697,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                             {
                                                 var valueArray = iTable.Zehntelsatz.Split('/');
 
-                                                if (iTable.Zehntelsatz.Contains("."))
+                                                if (valueArray[0].Contains("."))
                                                 {
                                                     var valueArray2 = valueArray[0].Split('.');
                                                     part1 = valueArray2[0];
@@ -1262,10 +1266,15 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                     }
 
-                    // Deletion runs after every row of the file has been read, whether or not any
-                    // row was kept. Rows that were skipped or failed are not written anywhere
+                    // With batching on, deletion runs after every row of the file has been read,
+                    // whether or not any row was kept; with batching off it waits for the final
+                    // insert. Rows that were skipped or failed are not written anywhere
                     // else, so they are gone once the file is deleted.
-                    if (File.Exists(fname))
+                    if (!Statics.BatchSizeAktiviert)
+                    {
+                        pendingDeletes.Add(fname);
+                    }
+                    else if (File.Exists(fname))
                     {
                         try
                         {
@@ -1273,9 +1282,13 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         catch (Exception ex)
                         {
-                            // A failed delete only shows a message and does not stop the run. The
-                            // same file is then read again on the next run.
-                            MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                            // A failed delete is logged, shows a message only for on-premise runs,
+                            // and does not stop the run. The same file is then read again on the next run.
+                            if (Statics.ApplicationRunOnpremise)
+                            {
+                                MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                            }
+                            ErrorLogger.Log("Fehler: ", ex);
                         }
                     }
 
@@ -1292,7 +1305,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                            if (Statics.ApplicationRunOnpremise)
+                            {
+                                MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                            }
+                            ErrorLogger.Log("Fehler: ", ex);
                         }
                     }
                 }
@@ -1328,6 +1345,25 @@ namespace TelroVo.DataCube.ZalvoVo
                     iTables = null;
                     GC.Collect();
                     GC.WaitForPendingFinalizers();
+                }
+            }
+
+            foreach (string pending in pendingDeletes)
+            {
+                if (File.Exists(pending))
+                {
+                    try
+                    {
+                        File.Delete(pending);
+                    }
+                    catch (Exception ex)
+                    {
+                        if (Statics.ApplicationRunOnpremise)
+                        {
+                            MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                        }
+                        ErrorLogger.Log("Fehler: ", ex);
+                    }
                 }
             }
 
