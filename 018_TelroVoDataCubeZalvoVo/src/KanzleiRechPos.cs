@@ -168,8 +168,8 @@ namespace TelroVo.DataCube.ZalvoVo
         public List<IDataItem> Get_Kanzlei_RechPos(GallaNex gallaNex, Faktoren faktoren)
         {
             int kk1 = 0;
-            // This maps a header name to its column position. It is rebuilt on every call and
-            // filled only from the first row read.
+            // This maps a header name to its column position. It is rebuilt for every file from
+            // that file's first row.
             DictRgPos = new Dictionary<string, int>();
 
             List<IDataItem> list_Sap = new List<IDataItem>();
@@ -188,6 +188,7 @@ namespace TelroVo.DataCube.ZalvoVo
             // The export is searched for in every subfolder. Each match is treated as one office's
             // export, and its parent folder name becomes the Kanzlei number.
             var files = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechpos.csv".ToLower(), SearchOption.AllDirectories).ToList();
+            var zuLoeschendeDateien = new List<string>();
 
             if (files.Count > 0)
             {
@@ -209,6 +210,8 @@ namespace TelroVo.DataCube.ZalvoVo
                 try
                 {
                     string datei00 = datei;
+                    kk1 = 0;
+                    DictRgPos.Clear();
 
                     // Rows are split on ";" and decoded as Windows-1252. Each cell's quotes are
                     // removed field by field below, and every double quote is removed, not only
@@ -230,11 +233,8 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
-                            // kk1 is never reset, so DictRgPos is built only from the first row of
-                            // the first file, and every later file is read with that same column
-                            // layout. A later file's own header row then reaches the data branch,
-                            // fails the MandantNr number check and is skipped like any other bad
-                            // row.
+                            // kk1 is reset for each file, so DictRgPos is built from the first row
+                            // of each file, and every file is read with its own column layout.
                             if (kk1 == 0)
                             {
                                 int kk2 = 0;
@@ -1094,36 +1094,12 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
 
                     #region Delete File 
-                    // The source file is deleted after all of its rows are processed, however many
-                    // were skipped. A failure while reading the file jumps to the outer catch
-                    // before this point, so that file stays on disk for the next run. Delete
-                    // errors always show a message box, whether or not the application runs on
-                    // premise.
-                    if (File.Exists(datei))
-                    {
-                        try
-                        {
-                            File.Delete(datei);
-                        }
-                        catch (Exception e)
-                        {
-                            MessageBox.Show(e.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        }
-                    }
-
-                    // The "-konvertiert.csv" sibling is removed as well, but only if it exists in
-                    // the same folder.
-                    if (File.Exists(Path.Combine(fldr, fileName)))
-                    {
-                        try
-                        {
-                            File.Delete(Path.Combine(fldr, fileName));
-                        }
-                        catch (Exception e)
-                        {
-                            MessageBox.Show(e.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        }
-                    }
+                    // The source file is marked for deletion after all of its rows are processed,
+                    // however many were skipped. A failure while reading the file jumps to the
+                    // outer catch before this point, so that file stays on disk for the next run.
+                    // The "-konvertiert.csv" sibling in the same folder is marked as well.
+                    zuLoeschendeDateien.Add(datei);
+                    zuLoeschendeDateien.Add(Path.Combine(fldr, fileName));
                     #endregion Delete File
                 }
                 catch (Exception eee)
@@ -1139,8 +1115,8 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
             }
 
-            // The last partial batch is written only after every file has been processed and
-            // deleted. If this insert fails, the source files are already gone.
+            // The last partial batch is written after every file has been processed. The source
+            // files are deleted only after this insert has run.
             if (list_Sap?.Count > 0)
             {
                 var bulkInsert = new BulkInsert2
@@ -1156,6 +1132,23 @@ namespace TelroVo.DataCube.ZalvoVo
                 list_Sap.TrimExcess();
                 list_Sap.Clear();
                 list_Sap = null;
+            }
+
+            // Delete errors always show a message box, whether or not the application runs on
+            // premise.
+            foreach (var pfad in zuLoeschendeDateien)
+            {
+                if (File.Exists(pfad))
+                {
+                    try
+                    {
+                        File.Delete(pfad);
+                    }
+                    catch (Exception e)
+                    {
+                        MessageBox.Show(e.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    }
+                }
             }
 
             // The caller gets null when rows were written at the end. It gets an empty list when
