@@ -99,7 +99,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Walks every debtor account of the fiscal year found for JahrVon and builds one record
         /// per posting, writing them to the KontenblattDebitoren table in batches. Returns null
-        /// when the JahrVon year check fails, and an empty list otherwise.
+        /// when no fiscal year is found or the JahrVon year check fails, and an empty list otherwise.
         /// </summary>
         public List<IDataItem> GetKontenblatt(GallaNex gallaNex, AddBOManager addBOManager, Faktoren faktoren)
         {
@@ -125,7 +125,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Looks up the fiscal year by month and year of JahrVon, after the client number
                 // has been attached to the project object.
                 rwFibuWJ = addFibuProjectImp.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
-                if (faktoren.JahrVon.Year < 1899)
+                if (rwFibuWJ == null || faktoren.JahrVon.Year < 1899)
                 {   //Wenn keine WJ vorhanden, dann Export beenden.
                     return null;
                 }
@@ -213,6 +213,10 @@ namespace TelroVo.DataCube.ZalvoVo
                     rwFibuKonto = rwDebitorkonten.GetNext;
 
                 }
+
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwKontenblatt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwDebitorkonten)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwDebitorkonten);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuWJ)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuWJ);
 
                 // Writes whatever is left after the last account. Each flush clears the list, so
                 // the method returns an empty list. The rows reach the caller only through the
