@@ -148,55 +148,65 @@ namespace TelroVo.DataCube.ZalvoVo {
                 // Only the uint value is needed, so the COM object is released straight away.
                 if (System.Runtime.InteropServices.Marshal.IsComObject(rwBuchungskreisTool)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreisTool);
 
-                while (rwFibuKonto != null) {
-                    // Releases the previous ledger COM object before creating one for this
-                    // account. On the first pass this releases the object created at the
-                    // declaration.
+                try {
+                    while (rwFibuKonto != null) {
+                        // Releases the previous ledger COM object before creating one for this
+                        // account. On the first pass this releases the object created at the
+                        // declaration.
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(rwKontenblatt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
+                        rwKontenblatt = new AFibu.RwKontenblatt();
+                        rwKontenblatt.SetBuchungskreis(Buchungskreis);
+
+                        // Loads periods 1 to 14 one at a time, passing the same value as both start
+                        // and end.
+                        for (int m = 1; m <= 14; m++) {
+                            rwKontenblatt.LoadBuchungen(faktoren.MandantNummer, rwFibuKonto.m_KontoNr, faktoren.JahrVon, m, m);
+                            int i = 0;
+
+                            // Any value other than 0 or 1 leaves ExpandVerdichtung as it already is.
+                            if (faktoren.Cbx_Expandieren == 0) {
+                                rwKontenblatt.ExpandVerdichtung = 0;
+                            }
+                            else if (faktoren.Cbx_Expandieren == 1) {
+                                rwKontenblatt.ExpandVerdichtung = 1;
+                            }
+
+                            // KontenblattNormal reads the m_ fields without an index, so each call
+                            // depends on rwKontenblatt[i] having just been evaluated for the current
+                            // i. The loop ends at the first result other than 0.
+                            while (rwKontenblatt[i] == 0) {
+                                KontenblattNormal(rwKontenblatt, faktoren, KontenblattKreditorenItems, database, password, server, user);
+                                i = i + 1;
+                            }
+                        }
+
+                        if (KontenblattKreditorenItems != null) {
+                            // After each account, the list is flushed once it exceeds the batch size,
+                            // whether or not Statics.BatchSizeAktiviert is set.
+                            if (KontenblattKreditorenItems.Count > Statics.BatchSizeValueInsert) {
+                                var dataBulkCopy = new BulkInsert2 { database = database, user = user, password = password, server = server };
+                                dataBulkCopy.BulkInsert_To_SqlDatabase(KontenblattKreditorenItems, "KontenblattKreditoren");
+                                KontenblattKreditorenItems.TrimExcess();
+                                KontenblattKreditorenItems.Clear();
+                                KontenblattKreditorenItems = null;
+                                KontenblattKreditorenItems = new List<IDataItem>();
+                            }
+
+                        }
+
+                        // Releases the account object before moving on. When GetNext returns null, the
+                        // loop ends.
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
+                        rwFibuKonto = rwKreditorkonten.GetNext;
+                    }
+                }
+                finally {
+                    if (rwFibuKonto != null && System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                     if (System.Runtime.InteropServices.Marshal.IsComObject(rwKontenblatt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
-                    rwKontenblatt = new AFibu.RwKontenblatt();
-                    rwKontenblatt.SetBuchungskreis(Buchungskreis);
-
-                    // Loads periods 1 to 14 one at a time, passing the same value as both start
-                    // and end.
-                    for (int m = 1; m <= 14; m++) {
-                        rwKontenblatt.LoadBuchungen(faktoren.MandantNummer, rwFibuKonto.m_KontoNr, faktoren.JahrVon, m, m);
-                        int i = 0;
-
-                        // Any value other than 0 or 1 leaves ExpandVerdichtung as it already is.
-                        if (faktoren.Cbx_Expandieren == 0) {
-                            rwKontenblatt.ExpandVerdichtung = 0;
-                        }
-                        else if (faktoren.Cbx_Expandieren == 1) {
-                            rwKontenblatt.ExpandVerdichtung = 1;
-                        }
-
-                        // KontenblattNormal reads the m_ fields without an index, so each call
-                        // depends on rwKontenblatt[i] having just been evaluated for the current
-                        // i. The loop ends at the first result other than 0.
-                        while (rwKontenblatt[i] == 0) {
-                            KontenblattNormal(rwKontenblatt, faktoren, KontenblattKreditorenItems, database, password, server, user);
-                            i = i + 1;
-                        }
-                    }
-
-                    if (KontenblattKreditorenItems != null) {
-                        // After each account, the list is flushed once it exceeds the batch size,
-                        // whether or not Statics.BatchSizeAktiviert is set.
-                        if (KontenblattKreditorenItems.Count > Statics.BatchSizeValueInsert) {
-                            var dataBulkCopy = new BulkInsert2 { database = database, user = user, password = password, server = server };
-                            dataBulkCopy.BulkInsert_To_SqlDatabase(KontenblattKreditorenItems, "KontenblattKreditoren");
-                            KontenblattKreditorenItems.TrimExcess();
-                            KontenblattKreditorenItems.Clear();
-                            KontenblattKreditorenItems = null;
-                            KontenblattKreditorenItems = new List<IDataItem>();
-                        }
-
-                    }
-
-                    // Releases the account object before moving on. When GetNext returns null, the
-                    // loop ends.
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
-                    rwFibuKonto = rwKreditorkonten.GetNext;
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwKreditorkonten)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKreditorkonten);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(Wirtschaftsjahr)) System.Runtime.InteropServices.Marshal.ReleaseComObject(Wirtschaftsjahr);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(FibuProject)) System.Runtime.InteropServices.Marshal.ReleaseComObject(FibuProject);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(Project)) System.Runtime.InteropServices.Marshal.ReleaseComObject(Project);
                 }
 
 
