@@ -522,11 +522,12 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
                 // Any exception ends the whole export, including a failed runtime conversion of a
-                // field. Batches already flushed stay in the table, and only the unwritten entries
-                // are returned.
+                // field. It is logged; batches already flushed stay in the table, and only the
+                // unwritten entries are returned.
+                ErrorLogger.Log("Fehler: ", ex);
                 return listData;
             }
 
