@@ -154,11 +154,12 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                ErrorLogger.Log("Fehler: ", ex);
             }
             // On success the list was replaced by an empty one after the insert, so callers get an
-            // empty list. After a swallowed exception they get whatever was collected up to that
+            // empty list. After a logged exception they get whatever was collected up to that
             // point.
             return list;
         }
