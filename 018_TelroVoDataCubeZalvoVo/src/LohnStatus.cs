@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace TelroVo.DataCube.ZalvoVo
 {
@@ -485,11 +486,11 @@ namespace TelroVo.DataCube.ZalvoVo
                                         case "9": Lohn_Status.Lohnnachweis = "nicht benötigt"; break;
                                         default: Lohn_Status.Lohnnachweis = ""; break;
                                     }
-                                    // The string is parsed with the current culture. If parsing
+                                    // The string is parsed as day.month.year. If parsing
                                     // fails or gives a year before 1900, AbrMonat stays null, and
                                     // so do AbrMonat_Year and AbrMonat_Month for this record.
                                     DateTime dataMonthDate;
-                                    if (DateTime.TryParse(dataMonth, out dataMonthDate) && dataMonthDate.Year >= 1900)
+                                    if (DateTime.TryParseExact(dataMonth, "d.M.yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out dataMonthDate) && dataMonthDate.Year >= 1900)
                                     {
                                         Lohn_Status.AbrMonat = dataMonthDate;
                                     }
