@@ -370,9 +370,10 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-               // Exceptions are logged and swallowed. Rows collected before a failure are returned
-               // but not inserted, and callers cannot tell a failure from a client without data.
+               // Exceptions are logged and swallowed. After a failure null is returned, so callers
+               // can tell a failure from a client without data.
                SnowFlake.LogToFile(ex);
+               data = null;
 
 
 
