@@ -121,12 +121,15 @@ namespace TelroVo.DataCube.ZalvoVo
                 fibu.AttachMandantenNr(faktoren.MandantNummer);
                 // The fiscal year is chosen by the month and year of JahrBis, the end of the
                 // range, not by JahrVon.
+                ReleaseCom(irwFibuWJ);
                 irwFibuWJ = fibu.get_SearchFibuWJ(faktoren.JahrBis.Month, faktoren.JahrBis.Year);
 
                 if (faktoren.JahrVon.Year > 1899)
                 {
 
+                    ReleaseCom(i_RwKreditorkonten);
                     i_RwKreditorkonten = irwFibuWJ.m_Kreditorkonten;
+                    ReleaseCom(i_RwFibuKonto);
                     i_RwFibuKonto = i_RwKreditorkonten.GetFirst;
 
                     // Connection settings are decoded once, before the loop, and used only for the
@@ -141,6 +144,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         // A new tool for each account, so the circle set in the previous account's
                         // last iteration does not carry over.
+                        ReleaseCom(i_RwBuchungskreisTool);
                         i_RwBuchungskreisTool = new RwBuchungskreisTool();
 
                         // von 0 - x alle Saldenlisten 
@@ -371,6 +375,11 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     }
 
+                    ReleaseCom(i_RwBuchungskreisTool);
+                    ReleaseCom(i_RwKreditorkonten);
+                    ReleaseCom(irwFibuWJ);
+                    ReleaseCom(fibu);
+
                     // All rows stay in memory until every account has been read, then go to the
                     // table SaldenKreditoren in one call. Afterwards the list is replaced by a new
                     // empty one, so the caller never gets the written rows back.
@@ -396,6 +405,11 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     // Returns null here rather than an empty list, so callers have to check for
                     // both.
+                    ReleaseCom(i_RwBuchungskreisTool);
+                    ReleaseCom(i_RwFibuKonto);
+                    ReleaseCom(i_RwKreditorkonten);
+                    ReleaseCom(irwFibuWJ);
+                    ReleaseCom(fibu);
                     return null;
                 }
 
@@ -403,6 +417,14 @@ namespace TelroVo.DataCube.ZalvoVo
 
             return lIDataItem;
 
+        }
+
+        private static void ReleaseCom(object o)
+        {
+            if (o != null && Marshal.IsComObject(o))
+            {
+                Marshal.ReleaseComObject(o);
+            }
         }
     }
 }
