@@ -88,6 +88,10 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     return null;
                 }
+                if (FWJ == null)
+                {
+                    return _liste;
+                }
                 SK = FWJ.m_Sachkonten;
                 FK = (RwFibuKonto)SK.GetFirst;
                 SaldenSachkonten _Saldo;
