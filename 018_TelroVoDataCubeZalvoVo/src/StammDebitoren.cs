@@ -214,7 +214,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // Text fields are cut to their first 250 characters. For example, a
                             // 300-character short name keeps characters 0 to 249. BUCHUNGSTEXT
                             // below keeps 254.
-                            if (Convert.ToInt64(objDebitor.KURZBEZ.Length) > 250)
+                            if (!string.IsNullOrEmpty(objDebitor.KURZBEZ) && Convert.ToInt64(objDebitor.KURZBEZ.Length) > 250)
                             {
                                 objDebitor.KURZBEZ = objDebitor.KURZBEZ.Substring(0, 250);
                             }
