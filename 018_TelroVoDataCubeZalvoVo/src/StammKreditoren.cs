@@ -100,9 +100,9 @@ namespace TelroVo.DataCube.ZalvoVo
                 // year of JahrVon.
                 addFibuProjectImp.AttachMandantenNr(faktoren.MandantNummer);
                 pTarget = addFibuProjectImp.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
-                // A start year up to 1899 gives null. When the client has no Fibu project, an
-                // empty list is returned instead.
-                if (faktoren.JahrVon.Year > 1899)
+                // A start year up to 1899, or no matching fiscal year, gives null. When the client
+                // has no Fibu project, an empty list is returned instead.
+                if (faktoren.JahrVon.Year > 1899 && pTarget != null)
                 {
                     pBase = pTarget.m_Kreditorkonten;
                     pSource = pBase.GetFirst;
