@@ -258,6 +258,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 Kontenrahmen = @Kontenrahmen,
                                                 Hauswaehrung = @Hauswaehrung,
                                                 Versteuerung = @Versteuerung,
+                                                Has_Finanzbuchhaltung = @Has_Finanzbuchhaltung,
+                                                Has_OnlineId = @Has_OnlineId,
                                                 Ap_Haupt_Name = @Ap_Haupt_Name,
                                                 Ap_Fibu_Name = @Ap_Fibu_Name,
                                                 Ap_Lohn_Name = @Ap_Lohn_Name,
@@ -299,9 +301,9 @@ namespace TelroVo.DataCube.ZalvoVo
                                             WHERE MandantId = @MandantId";
 
                             // The update writes the address, tax, contact-name, private and
-                            // mandate columns, but none of the Has_ module columns, so the module
-                            // flags in the table keep the values stored by the first insert for
-                            // that MandantId.
+                            // mandate columns and the Has_ flags of accounting and online id, as
+                            // StammMandant.cs does. The other Has_ flags keep the values stored by
+                            // the first insert or by the Kost1/Kost2 loaders.
                             using (var cmdUpdate = new SqlCommand(updateQuery, connection))
                             {
                                 cmdUpdate.Parameters.AddWithValue("@Exportdatum", stammMandant.Exportdatum);
@@ -348,6 +350,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                 cmdUpdate.Parameters.AddWithValue("@Kontenrahmen", stammMandant.Kontenrahmen);
                                 cmdUpdate.Parameters.AddWithValue("@Hauswaehrung", stammMandant.Hauswaehrung);
                                 cmdUpdate.Parameters.AddWithValue("@Versteuerung", stammMandant.Versteuerung);
+                                cmdUpdate.Parameters.AddWithValue("@Has_Finanzbuchhaltung", stammMandant.Has_Finanzbuchhaltung);
+                                cmdUpdate.Parameters.AddWithValue("@Has_OnlineId", stammMandant.Has_OnlineId);
                                 cmdUpdate.Parameters.AddWithValue("@Ap_Haupt_Name", stammMandant.Ap_Haupt_Name);
                                 cmdUpdate.Parameters.AddWithValue("@Ap_Fibu_Name", stammMandant.Ap_Fibu_Name);
                                 cmdUpdate.Parameters.AddWithValue("@Ap_Lohn_Name", stammMandant.Ap_Lohn_Name);
@@ -431,7 +435,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                     @PStrasse, @PPlz, @POrt, @PLand, @PPlzPostfach, @PPostfach, @PPlzGross, @PTel1Nr, @PTel2Nr, @PFax, @PMobil, @PEmail, @PUrl, @MandatBeginnAm,
                                                     @MandatBeginnAm_Jahr, @MandatBeginnAm_Monat, @MandatBeginnAm_Tag, @MandatBeginnAm_Alter, @MandatEndetAm, @MandatEndetAm_Jahr, @MandatEndetAm_Monat, @MandatEndetAm_Tag, @MandatEndetAm_Alter)";
 
-                            // The insert is the only place the Has_ module flags reach the table;
+                            // The insert is the only place all Has_ module flags reach the table;
                             // each defaults to the string "Nein", so a module that was never
                             // marked is stored as "Nein" rather than as NULL.
                             using (var cmdInsert = new SqlCommand(insertQuery, connection))
