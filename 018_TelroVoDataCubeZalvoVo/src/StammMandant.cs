@@ -410,11 +410,9 @@ namespace TelroVo.DataCube.ZalvoVo
                                     // Having the accounting module is inferred only from a
                                     // non-empty chart of accounts.
                                     if (!string.IsNullOrEmpty(StammZeile.Kontenrahmen)) StammZeile.Has_Finanzbuchhaltung = "Ja";
-                                    // This is a plain text replacement on the number's digits, not
-                                    // a lookup. Value 1 becomes "EUR". Any other code keeps its
-                                    // digits, except that each "1" character in it is replaced as
-                                    // well.
-                                    StammZeile.Hauswaehrung = addFibuWschaftsjahr.m_Hauswaehrung.ToString().Replace("1", "EUR");
+                                    // Value 1 becomes "EUR". Any other code is stored as its
+                                    // number text.
+                                    StammZeile.Hauswaehrung = addFibuWschaftsjahr.m_Hauswaehrung.ToString() == "1" ? "EUR" : addFibuWschaftsjahr.m_Hauswaehrung.ToString();
                                     StammZeile.Versteuerung = addFibuWschaftsjahr.m_Istversteuerer.ToString();
                                     // Only 0 and 1 are mapped to text. Any other code is stored as
                                     // its number text.
@@ -632,10 +630,9 @@ namespace TelroVo.DataCube.ZalvoVo
                         StammZeile.PUrl = Statics.Truncate(addMandant.m_pPrivatMandant.m_URL, 250);
                         StammZeile.PMobil = Statics.Truncate(addMandant.m_pPrivatMandant.m_Mobil, 250);
                         StammZeile.PEmail = Statics.Truncate(addMandant.m_pPrivatMandant.m_Email, 250);
-                        // For "Privat mit Firma" this also clears the business purpose read in the
-                        // company branch above. Mixed clients therefore always store an empty
-                        // UnternehmensGegenstand.
-                        StammZeile.UnternehmensGegenstand = string.Empty;
+                        // The business purpose read in the company branch above is kept for
+                        // clients with a company part.
+                        if (StammZeile.IsFirma != 1 && StammZeile.IsPrivatMitFirma != 1) StammZeile.UnternehmensGegenstand = string.Empty;
                     }
 
                     StammZeile.OrgId = faktoren.OrgId;
@@ -663,7 +660,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Fills gallaNex.Liste_Wirtschaftsjahre and appends display texts for those years to
         /// Liste_Wirtschaftsjahre_String. The text list is not cleared first, so repeated calls add
-        /// to it. Exceptions are swallowed, which leaves the lists as they were at the point of
+        /// to it. Exceptions are logged, and the lists stay as they were at the point of
         /// failure.
         /// </summary>
         public void WirtschaftsjahreHolen(GallaNex gallaNex, AddBOManager addBOManager, Faktoren faktoren)
@@ -706,8 +703,9 @@ namespace TelroVo.DataCube.ZalvoVo
                         gallaNex.Liste_Wirtschaftsjahre_String.Add($"{Year_von} - {Year_bis}");
                     }
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    ErrorLogger.Log($"Fehler: ", ex);
                 }
             }
             else
@@ -924,6 +922,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 Kontenrahmen = @Kontenrahmen,
                                                 Hauswaehrung = @Hauswaehrung,
                                                 Versteuerung = @Versteuerung,
+                                                Has_Finanzbuchhaltung = @Has_Finanzbuchhaltung,
+                                                Has_OnlineId = @Has_OnlineId,
                                                 Ap_Haupt_Name = @Ap_Haupt_Name,
                                                 Ap_Fibu_Name = @Ap_Fibu_Name,
                                                 Ap_Lohn_Name = @Ap_Lohn_Name,
@@ -964,10 +964,10 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 MandatEndetAm_Alter = @MandatEndetAm_Alter
                                             WHERE MandantId = @MandantId";
 
-                            // The UPDATE sets no Has_ column. Those flags are written only by the
-                            // INSERT below, when the row is first created. A later change, for
-                            // example a client gaining an online id, does not reach an existing
-                            // row through this path. MandantId is both set and used in the WHERE
+                            // The UPDATE sets only the Has_ columns computed here,
+                            // Has_Finanzbuchhaltung and Has_OnlineId. The other flags are written
+                            // only by the INSERT below, when the row is first created. MandantId
+                            // is both set and used in the WHERE
                             // clause, so its value never changes here.
                             using (SqlCommand updateCommand = new SqlCommand(updateQuery, conn))
                             {
@@ -1007,6 +1007,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                 AddNullableValue(updateCommand, "@Kontenrahmen", stammMandant.Kontenrahmen);
                                 AddNullableValue(updateCommand, "@Hauswaehrung", stammMandant.Hauswaehrung);
                                 AddNullableValue(updateCommand, "@Versteuerung", stammMandant.Versteuerung);
+                                AddNullableValue(updateCommand, "@Has_Finanzbuchhaltung", stammMandant.Has_Finanzbuchhaltung);
+                                AddNullableValue(updateCommand, "@Has_OnlineId", stammMandant.Has_OnlineId);
                                 AddNullableValue(updateCommand, "@Ap_Haupt_Name", stammMandant.Ap_Haupt_Name);                                
                                 AddNullableValue(updateCommand, "@Ap_Fibu_Name", stammMandant.Ap_Fibu_Name);
                                 AddNullableValue(updateCommand, "@Ap_Lohn_Name", stammMandant.Ap_Lohn_Name);
@@ -1071,7 +1073,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                     @PStrasse, @PPlz, @POrt, @PLand, @PPlzPostfach, @PPostfach, @PPlzGross, @PTel1Nr, @PTel2Nr, @PFax, @PMobil, @PEmail, @PUrl, @MandatBeginnAm,
                                                     @MandatBeginnAm_Jahr, @MandatBeginnAm_Monat, @MandatBeginnAm_Tag, @MandatBeginnAm_Alter, @MandatEndetAm, @MandatEndetAm_Jahr, @MandatEndetAm_Monat, @MandatEndetAm_Tag, @MandatEndetAm_Alter)";
 
-                            // The insert is the only place where the Has_ flags reach the table.
+                            // The insert is the only place where all Has_ flags reach the table.
                             using (SqlCommand insertCommand = new SqlCommand(insertQuery, conn))
                             {
                                 AddNullableValue(insertCommand, "@OrgId", stammMandant.OrgId);
