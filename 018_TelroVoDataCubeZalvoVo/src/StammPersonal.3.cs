@@ -5,7 +5,7 @@ using System.Xml.Serialization;
 
 namespace TelroVo.DataCube.ZalvoVo
 {
-	public class StammPersonal: IDataItem
+	public partial class StammPersonal: IDataItem
 	{
 		/// <summary>
 		/// The _Jahr, _Monat and _Tag properties split a date into integer cube dimensions. An
