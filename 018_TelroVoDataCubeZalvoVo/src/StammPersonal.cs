@@ -98,9 +98,9 @@ namespace TelroVo.DataCube.ZalvoVo
             double num;
             // Invariant culture is tried first so "43831.5" parses on any machine. The second call
             // uses the current culture, which catches values written with that culture's decimal
-            // separator, such as a comma. NumberStyles.Any also accepts thousands separators and
-            // currency symbols.
-            if (!(double.TryParse(Convert.ToString(raw), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out num)
+            // separator, such as a comma. NumberStyles.Float does not accept thousands separators,
+            // so a comma is left to the second call.
+            if (!(double.TryParse(Convert.ToString(raw), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out num)
                 || double.TryParse(Convert.ToString(raw), out num)))
             {
                 return null;
