@@ -732,7 +732,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                 }
                                 catch (Exception ex)
                                 {
-                                    MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                                    if (Statics.ApplicationRunOnpremise)
+                                        MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                                 }
                             }
 
