@@ -4,7 +4,7 @@
  * the TaxElster table. Get_Tax_Elster drives the whole flow: the first row read fills DictColumns
  * with header positions, and every later row is read by column name, checked, converted and
  * labelled through the private enums and GetEnumDescription. Records collect in one list that is
- * written to the database each time it grows past 50000 entries and once more after the last file.
+ * written to the database each time it grows past 50000 entries and once more after each file.
  * Each file is then deleted together with a "-konvertiert" file of the same name in its folder.
  */
 using System;
@@ -629,6 +629,19 @@ namespace TelroVo.DataCube.ZalvoVo
                                         ErrorLogger.Log($"Fehler in Zeile: {j}: ", ex);
                                     }
                                 }
+                            }
+                            // Schreibe offene Datensätze vor dem Löschen der Datei
+                            if (uniqueTaxElster.Count > 0)
+                            {
+                                var bulkInsert = new BulkInsert2
+                                {
+                                    database = sqlDbo,
+                                    user = sqlUser,
+                                    password = sqlPassword,
+                                    server = sqlServer
+                                };
+                                bulkInsert.BulkInsert_To_SqlDatabase(uniqueTaxElster, "TaxElster");
+                                uniqueTaxElster = new List<IDataItem>();
                             }
                             // Lösche alte Datei
                             if (File.Exists(file))
