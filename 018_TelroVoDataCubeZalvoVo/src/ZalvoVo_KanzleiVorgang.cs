@@ -89,6 +89,7 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 try
                 {
+                    if (list == null) { list = new List<IDataItem>(); }
                     string fileName = pathCSV;
 
                     //Reading CSV file and Store all lines into string array
@@ -375,20 +376,6 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
                         }
                     }
-                    // The CSV is deleted before its remaining rows are inserted. If the insert
-                    // below throws, those rows are lost, and the outer catch only shows a message.
-                    if (System.IO.File.Exists(pathCSV)) {
-                        try
-                        {
-                            System.IO.File.Delete(pathCSV); //Delete Original File
-                        }
-                        catch (System.Exception exc)
-                        {
-                            MessageBox.Show(exc.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                        }
-                    }
-
-
                     string directoryname = System.IO.Path.GetDirectoryName(pathCSV);
 
                     // This removes a companion "<name>-konvertiert.csv" beside the source. Because
@@ -423,10 +410,21 @@ namespace TelroVo.DataCube.ZalvoVo
                             bulk.BulkInsert_To_SqlDatabase(list, "KanzVorgaenge");
                             list.TrimExcess();
                             // After the final flush list is null, so the next CSV file in the loop
-                            // starts with list == null. Its rows are then never added or inserted,
-                            // because line 307 skips the add.
+                            // starts with a new list.
                             list.Clear(); list = null;
                             GC.Collect(); GC.WaitForPendingFinalizers();
+                        }
+                    }
+                    // The CSV is deleted only after its remaining rows are inserted. The insert
+                    // logs its errors and does not report them, so the file goes even when it fails.
+                    if (System.IO.File.Exists(pathCSV)) {
+                        try
+                        {
+                            System.IO.File.Delete(pathCSV); //Delete Original File
+                        }
+                        catch (System.Exception exc)
+                        {
+                            MessageBox.Show(exc.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         }
                     }
                 }
