@@ -132,6 +132,7 @@ namespace TelroVo.DataCube.Ausgabe
                 // Also runs after an exception thrown before the earlier Clear, such as a failed
                 // Open or a bad cast. This is what keeps the list empty on every path.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
         /// <summary>
@@ -229,6 +230,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Keeps the list empty even when Open or the cast throws.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
         /// <summary>
@@ -329,6 +331,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Keeps the list empty on every exit path.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
         /// <summary>
@@ -423,6 +426,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Keeps the list empty on every exit path.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
         /// <summary>
@@ -516,6 +520,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Keeps the list empty on every exit path.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
         /// <summary>
@@ -601,6 +606,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Keeps the list empty on every exit path.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
     }
