@@ -113,6 +113,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Clears the list on every path, including failures before line 91 is reached.
                 list.Clear();
+                sqlConn.Dispose();
             }
         }
     }
