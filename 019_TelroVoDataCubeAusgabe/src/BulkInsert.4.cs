@@ -480,6 +480,7 @@ namespace TelroVo.DataCube.Ausgabe
             }
             finally
             {
+                connection.Dispose();
                 // This runs on success and on failure alike, so the caller's list is always empty
                 // when the method returns. The list must not be null, because this Clear would
                 // then throw out of the method.
