@@ -25,7 +25,7 @@ namespace TelroVo.DataCube.Ausgabe
     {
       // The connection string is built from the Server, Dbo, User and Password members of this
       // class, with SQL Server login rather than Windows authentication.
-      SqlConnection con = new SqlConnection("Server = " + Server + " ; Database = " + Dbo + " ; User Id = " + User + " ; Password = " + Password);
+      using (SqlConnection con = new SqlConnection("Server = " + Server + " ; Database = " + Dbo + " ; User Id = " + User + " ; Password = " + Password))
 
       try
       {
@@ -150,7 +150,7 @@ namespace TelroVo.DataCube.Ausgabe
     /// </summary>
     internal void Insert_KontenblattDebitoren(List<IDataItem> list, string tabellenname)
     {
-      SqlConnection con = new SqlConnection("Server = " + Server + " ; Database = " + Dbo + " ; User Id = " + User + " ; Password = " + Password);
+      using (SqlConnection con = new SqlConnection("Server = " + Server + " ; Database = " + Dbo + " ; User Id = " + User + " ; Password = " + Password))
 
       try
       {
@@ -304,7 +304,7 @@ namespace TelroVo.DataCube.Ausgabe
     /// </summary>
     internal void Insert_KontenblattKreditoren(List<IDataItem> list, string tabellenname)
     {
-      SqlConnection con = new SqlConnection("Server = " + Server + " ; Database = " + Dbo + " ; User Id = " + User + " ; Password = " + Password);
+      using (SqlConnection con = new SqlConnection("Server = " + Server + " ; Database = " + Dbo + " ; User Id = " + User + " ; Password = " + Password))
 
       try
       {
