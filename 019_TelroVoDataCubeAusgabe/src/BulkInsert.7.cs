@@ -439,9 +439,9 @@ namespace TelroVo.DataCube.Ausgabe
         }
 
         /// <summary>
-        /// Writes StammUnterkonto items in a single write. Unlike the other methods, any exception
-        /// here, including one from Open or from a bad cast, ends the method with no message. The
-        /// only visible result is the emptied list.
+        /// Writes StammUnterkonto items in a single write. Any exception here, including one from
+        /// Open or from a bad cast, is shown in a message box and not rethrown. The list is always
+        /// emptied.
         /// </summary>
         internal void Insert_StammUnterkonten(List<IDataItem> list, string tabellenname)
         {
@@ -459,7 +459,7 @@ namespace TelroVo.DataCube.Ausgabe
                     // Zero means no timeout.
                     sqlBulkCopy.BulkCopyTimeout = 0;
                     // Mapped by name to StammUnterkonto properties. A mismatch makes the write
-                    // throw, which goes unreported here.
+                    // throw, which is shown in the message box.
                     sqlBulkCopy.ColumnMappings.Add("OrgIdName", "OrgIdName");
                     sqlBulkCopy.ColumnMappings.Add("MandantId", "MandantId");
                     sqlBulkCopy.ColumnMappings.Add("WjId", "WjId");
@@ -517,8 +517,9 @@ namespace TelroVo.DataCube.Ausgabe
                     dataTable.Dispose();
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                MessageBox.Show(ex.Message, "Insert_StammUnterkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
             finally
             {
