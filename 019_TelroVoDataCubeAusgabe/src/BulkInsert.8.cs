@@ -116,6 +116,7 @@ namespace TelroVo.DataCube.Ausgabe
                 // This also runs when opening, casting or writing fails, so the caller's list is
                 // empty afterwards in every case.
                 list.Clear();
+                conn.Dispose();
             }
         }
 
@@ -306,6 +307,7 @@ namespace TelroVo.DataCube.Ausgabe
                 // Keeps the list empty on return even when the failure happened before the earlier
                 // Clear.
                 list.Clear();
+                conn.Dispose();
             }
         }
 
@@ -410,6 +412,7 @@ namespace TelroVo.DataCube.Ausgabe
             finally
             {
                 list.Clear();
+                conn.Dispose();
             }
         }
 
@@ -514,6 +517,7 @@ namespace TelroVo.DataCube.Ausgabe
             finally
             {
                 list.Clear();
+                conn.Dispose();
             }
         }
         #endregion
