@@ -419,6 +419,7 @@ namespace TelroVo.DataCube.Ausgabe
                 // Clears the list again in every case, including errors that occur before the
                 // first Clear, such as a failed Open or a bad cast.
                 list.Clear();
+                conn.Dispose();
             }
         }   // Report_BilanzGuv
         #endregion  // Report-BilanzGuv
@@ -579,6 +580,7 @@ namespace TelroVo.DataCube.Ausgabe
                 // Guarantees the list is empty when the method returns, on both the success path
                 // and the error path.
                 list.Clear();
+                conn.Dispose();
             }
         }   // Insert_StammMandant
         #endregion // StammMandant
@@ -673,6 +675,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Ensures the list is empty after every call, whatever the outcome.
                 list.Clear();
+                conn.Dispose();
             }
         }   // Insert_Wirtschaftsjahre
         #endregion // Wirtschaftsjahre
@@ -804,6 +807,7 @@ namespace TelroVo.DataCube.Ausgabe
                 // Clears the list in every case, so the next call always starts from an empty
                 // list.
                 list.Clear();
+                conn.Dispose();
             }
         }   // AusgeziffertePostenDebitoren
         #endregion // AusgeziffertePostenDebitoren
@@ -931,6 +935,7 @@ namespace TelroVo.DataCube.Ausgabe
             {
                 // Ensures the list is empty on return, whether or not the write succeeded.
                 list.Clear();
+                conn.Dispose();
             }
         }   // AusgeziffertePostenKreditoren
         #endregion // AusgeziffertePostenKreditoren
