@@ -94,6 +94,7 @@ namespace TelroVo.DataCube.Ausgabe
         {
         // Clearing here also covers the failure paths, so a caller never sees leftover items.
         list.Clear();
+        con.Dispose();
         }
       }
 
@@ -158,6 +159,7 @@ namespace TelroVo.DataCube.Ausgabe
       finally
         {
         list.Clear();
+        con.Dispose();
         }
       }
 
@@ -283,6 +285,7 @@ namespace TelroVo.DataCube.Ausgabe
       finally
         {
         list.Clear();
+        con.Dispose();
         }
       }
 
@@ -370,6 +373,7 @@ namespace TelroVo.DataCube.Ausgabe
       finally
         {
         list.Clear();
+        con.Dispose();
         }
       }
 
@@ -461,6 +465,7 @@ namespace TelroVo.DataCube.Ausgabe
       finally
         {
         list.Clear();
+        con.Dispose();
         }
       }
 
@@ -594,6 +599,7 @@ namespace TelroVo.DataCube.Ausgabe
       finally
         {
         list.Clear();
+        con.Dispose();
         }
       }
 
@@ -703,6 +709,7 @@ namespace TelroVo.DataCube.Ausgabe
       finally
         {
         list.Clear();
+        con.Dispose();
         }
       }
     }
