@@ -64,11 +64,11 @@ namespace TelroVo.DataCube.DALTETEC
                     {
                         foreach (string file in files)
                         {
+                            lineCount = 0;
+                            Dict.Clear();
                             try
                             {
-                                // The header map is filled from the first row of the first file
-                                // only; lineCount is never reset, so later files must use the same
-                                // column order and their header rows are read as data.
+                                // The header map is filled from the first row of each file.
                                 foreach (string[] fields in TelroVo.DataCube.Parameter.Faktoren.PrepareData(file, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252)))
                                 {
                                     Krankenkassen krankenkassen = new Krankenkassen();
