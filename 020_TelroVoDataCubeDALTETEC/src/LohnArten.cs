@@ -44,20 +44,21 @@ namespace TelroVo.DataCube.DALTETEC
             System.Collections.Generic.List<string> files = new System.Collections.Generic.List<string>();
             try
             {
-                if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data) && System.IO.File.Exists(System.IO.Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubelohnarten.txt")))
+                if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data))
                 {
                     files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnarten.txt".ToLower(), System.IO.SearchOption.AllDirectories));
                     if (files.Count > 0)
                     {
                         foreach (string file in files)
                         {
+                            lineCount = 0;
+                            Dict.Clear();
                             try
                             {
                                 foreach (string[] fields in TelroVo.DataCube.Parameter.Faktoren.PrepareData(file, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252)))
                                 {
                                     LohnArten lohnArten = new LohnArten();
-                                    // Only the first row of the first file is treated as header;
-                                    // later files must share its column layout.
+                                    // The first row of each file is treated as that file's header.
                                     if (lineCount == 0)
                                     {
                                         int column = 0;
@@ -128,8 +129,9 @@ namespace TelroVo.DataCube.DALTETEC
                     }
                 }
             }
-            catch (System.Exception)
+            catch (System.Exception ex)
             {
+                TelroVo.DataCube.Parameter.ErrorLogger.Log("LohnLohnarten", ex);
                 return list;
             }
             return list;
