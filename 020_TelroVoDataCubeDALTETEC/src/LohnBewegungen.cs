@@ -90,6 +90,8 @@ namespace TelroVo.DataCube.DALTETEC
                     {
                         foreach (string file in files)
                         {
+                            lineCount = 0;
+                            Dict.Clear();
                             try
                             {
                                 foreach (string[] fields in TelroVo.DataCube.Parameter.Faktoren.PrepareData(file, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252)))
@@ -158,14 +160,14 @@ namespace TelroVo.DataCube.DALTETEC
                                                     einheitB = fields[index].Replace("\"", string.Empty);
                                                 }
                                                 double faktorA = 0.0;
-                                                // Parsing uses the current culture, so the decimal
-                                                // separator must match the machine's settings.
-                                                if (Dict.TryGetValue("Faktor A", out index) && double.TryParse(fields[index].Replace("\"", string.Empty), out double parsedFaktorA))
+                                                // Parsing uses German number format with a decimal
+                                                // comma, independent of the machine's settings.
+                                                if (Dict.TryGetValue("Faktor A", out index) && double.TryParse(fields[index].Replace("\"", string.Empty), System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), out double parsedFaktorA))
                                                 {
                                                     faktorA = parsedFaktorA;
                                                 }
                                                 double faktorB = 0.0;
-                                                if (Dict.TryGetValue("Faktor B", out index) && double.TryParse(fields[index].Replace("\"", string.Empty), out double parsedFaktorB))
+                                                if (Dict.TryGetValue("Faktor B", out index) && double.TryParse(fields[index].Replace("\"", string.Empty), System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), out double parsedFaktorB))
                                                 {
                                                     faktorB = parsedFaktorB;
                                                 }
@@ -194,6 +196,10 @@ namespace TelroVo.DataCube.DALTETEC
                                                 // A missing or invalid month or year gives 0, which
                                                 // throws here and ends the rest of the file.
                                                 lohnBewegungen.Abrechnungsmonat = new System.DateTime(jahr, monat, 1);
+                                                if (!jahre.Contains(jahr))
+                                                {
+                                                    continue;
+                                                }
                                                 lohnBewegungen.OrgId = faktoren.OrgId;
                                                 lohnBewegungen.OrgIdName = faktoren.OrgIdName;
                                                 // Keys are built from the organisation name, e.g.
@@ -249,8 +255,9 @@ namespace TelroVo.DataCube.DALTETEC
                     }
                 }
             }
-            catch (System.Exception)
+            catch (System.Exception ex)
             {
+                TelroVo.DataCube.Parameter.ErrorLogger.Log("LohnBewegungen", ex);
                 return list;
             }
             return list;
