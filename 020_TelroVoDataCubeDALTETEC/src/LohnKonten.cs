@@ -69,10 +69,9 @@ namespace TelroVo.DataCube.DALTETEC
     public string AbrUser { get; private set; } = string.Empty;
 
     /// <summary>
-    /// This keeps the same 30.12.1899 placeholder, but it is parsed from text using the current
-    /// culture. It is never set from the file.
+    /// This keeps the same 30.12.1899 placeholder. It is never set from the file.
     /// </summary>
-    public DateTime AbrZeitpunkt { get; private set; } = Convert.ToDateTime("30.12.1899 00:00:00");
+    public DateTime AbrZeitpunkt { get; private set; } = new DateTime(1899, 12, 30);
 
     public int AbrZeitpunkt_Year
     {
@@ -769,6 +768,8 @@ namespace TelroVo.DataCube.DALTETEC
             {
               try
               {
+                num = 0;
+                Dict.Clear();
                 // Each file is split on semicolons and read with Windows-1252 encoding. Every
                 // field is then stripped of double quotes before it is parsed, so quoted and
                 // unquoted values are handled the same way.
@@ -776,10 +777,9 @@ namespace TelroVo.DataCube.DALTETEC
                 lineStringList.ForEach(lineArray =>
                 {
                     LohnKonten lohnKonten = new LohnKonten();
-                    // The counter is shared by every file in the loop and only ever rises to 1. So
-                    // only the first row of the first file fills the column map, and later files
-                    // are read through that same map. Their own first row goes through the data
-                    // branch below.
+                    // The counter is reset for every file and only ever rises to 1. So the first
+                    // row of each file fills the column map, and the remaining rows of that file
+                    // are read through it.
                     if (num == 0)
                     {
                         int v = 0;
@@ -812,11 +812,10 @@ namespace TelroVo.DataCube.DALTETEC
                                 lohnKonten.Mandant = result;
                             if (Dict.TryGetValue("PersNummer", out value1))
                             {
-                                int result1;
-                                // The personnel number is parsed as an int, although the property
-                                // is a long. Values beyond the int range fail to parse and leave
-                                // 0.
-                                if (int.TryParse(lineArray[value1].Replace("\"", string.Empty), out result1))
+                                long result1;
+                                // The personnel number is parsed as a long, matching the property.
+                                // Values that fail to parse leave 0.
+                                if (long.TryParse(lineArray[value1].Replace("\"", string.Empty), out result1))
                                     lohnKonten.PersNummer = result1;
                                 if (Dict.TryGetValue("Name", out value1))
                                     lohnKonten.Name = lineArray[value1].Replace("\"", string.Empty);
@@ -1062,10 +1061,11 @@ namespace TelroVo.DataCube.DALTETEC
           }
         }
       }
-      catch (Exception)
+      catch (Exception ex)
       {
-        // Any exception outside the per-file handling ends processing quietly, and the current
-        // list is returned.
+        // Any exception outside the per-file handling is logged and ends processing, and the
+        // current list is returned.
+        ErrorLogger.Log(nameof(LohnKonten), ex);
         return lohnKontenList;
       }
       // Every batch has already been written and the list replaced by an empty one. So on normal
