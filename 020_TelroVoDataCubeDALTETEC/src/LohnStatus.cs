@@ -410,6 +410,8 @@ namespace TelroVo.DataCube.DALTETEC
               {
               try
                 {
+                count = 0;
+                Dict.Clear();
                 String[] separator = new String[] { ";" };
                 Encoding enc = Encoding.GetEncoding(1252); // ANSI encoding of Windows
                 // Each file is read as Windows-1252 text split on semicolons. Values may still
@@ -417,10 +419,8 @@ namespace TelroVo.DataCube.DALTETEC
                 foreach(var arrayValue in Faktoren.PrepareData(lohnDatafile, separator, enc))
                   {
                   LohnStatus lohnStatus = new LohnStatus();
-                  // count is never reset between files, so only the first row of the first file
-                  // builds the column map. The first row of every later file is read as a data
-                  // record, and every later file is parsed with the column positions taken from
-                  // the first file.
+                  // count and the column map are reset for each file, so the first row of every
+                  // file builds that file's own column map.
                   if(count == 0)
                     {
                     int feldCount = 0;
@@ -450,12 +450,10 @@ namespace TelroVo.DataCube.DALTETEC
                         if(Int32.TryParse(arrayValue[feldindex].Replace("\"", string.Empty), out tmp)) { lohnStatus.AbrMonat_Year = tmp; }
                         if(Dict.TryGetValue("AbrMonat_Month", out feldindex))
                           {
-                          // Builds a "day.month.year" text such as "01.3.2024" and parses it with
-                          // the current culture. If the text does not parse, or the month is 0, an
-                          // exception is thrown and the rest of the file is skipped by the catch
-                          // below. AbrMonat keeps its default of 30.12.1899 only when the month
-                          // value itself fails to parse.
-                          if(Int32.TryParse(arrayValue[feldindex].Replace("\"", string.Empty), out tmp)) { lohnStatus.AbrMonat_Month = tmp; lohnStatus.AbrMonat = Convert.ToDateTime("01." + lohnStatus.AbrMonat_Month.ToString() + "." + lohnStatus.AbrMonat_Year.ToString()); }
+                          // Builds the first day of the given month and year. AbrMonat keeps its
+                          // default of 30.12.1899 when the month value fails to parse or the month
+                          // or year is out of range.
+                          if(Int32.TryParse(arrayValue[feldindex].Replace("\"", string.Empty), out tmp)) { lohnStatus.AbrMonat_Month = tmp; if(tmp >= 1 && tmp <= 12 && lohnStatus.AbrMonat_Year >= 1 && lohnStatus.AbrMonat_Year <= 9999) { lohnStatus.AbrMonat = new DateTime(lohnStatus.AbrMonat_Year, tmp, 1); } }
 
                           // The raw cell is parsed as an integer first, so quoted or padded values
                           // such as "\"02\"" become "2" before the switch. Codes 0, 1, 2 and 9 map
