@@ -19,20 +19,20 @@ namespace TelroVo.DataCube.DALTETEC
         public string MandantGuid { get; private set; } = string.Empty;
         public int Mandant { get; private set; }
         public string PlzPostfach { get; private set; } = string.Empty;
-        public string Name1 { get; private set; }
-        public string Name2 { get; private set; }
-        public string KURZBEZ { get; private set; }
-        public string Strasse { get; private set; }
-        public string Plz { get; private set; }
-        public string Ort { get; private set; }
-        public string Land { get; private set; }
-        public string Postfach { get; private set; }
-        public string PlzGross { get; private set; }
-        public string Tel1Nr { get; private set; }
+        public string Name1 { get; private set; } = string.Empty;
+        public string Name2 { get; private set; } = string.Empty;
+        public string KURZBEZ { get; private set; } = string.Empty;
+        public string Strasse { get; private set; } = string.Empty;
+        public string Plz { get; private set; } = string.Empty;
+        public string Ort { get; private set; } = string.Empty;
+        public string Land { get; private set; } = string.Empty;
+        public string Postfach { get; private set; } = string.Empty;
+        public string PlzGross { get; private set; } = string.Empty;
+        public string Tel1Nr { get; private set; } = string.Empty;
         public string Tel2Nr { get; private set; } = string.Empty;
         public string Fax { get; private set; } = string.Empty;
         public string Mobil { get; private set; } = string.Empty;
-        public string Email { get; private set; }
+        public string Email { get; private set; } = string.Empty;
         public string Url { get; private set; } = string.Empty;
         public string UnternehmensGegenstand { get; private set; } = string.Empty;
         public string Rechtsform { get; private set; } = string.Empty;
@@ -192,10 +192,10 @@ namespace TelroVo.DataCube.DALTETEC
                 if (Directory.Exists(faktoren.Path_DaltetecLohn_Data))
                 {
                     var path = Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubefirmenstamm.txt");
-                    if (File.Exists(path))
+                    if (File.Exists(path) || Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubefirmenstamm.txt", SearchOption.AllDirectories).Any())
                     {
-                        // Enumeration only starts when a file of that name exists directly in the
-                        // top folder. Files that exist only in subfolders are not read.
+                        // Enumeration starts when a file of that name exists in the top folder or
+                        // in any of its subfolders.
                         paths = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubefirmenstamm.txt".ToLower(), SearchOption.AllDirectories).ToList();
                         if (paths.Count > 0)
                         {
