@@ -294,8 +294,8 @@ namespace TelroVo.DataCube.DALTETEC
         /// </summary>
         private Dictionary<string, int> DictPersonal = new Dictionary<string, int>();
         /// <summary>
-        /// Maps each header column name to its position. It is rebuilt on every call, but only from
-        /// the first row that is read.
+        /// Maps each header column name to its position. It is rebuilt from the first row of each
+        /// file that is read.
         /// </summary>
         private Dictionary<string, int> Dict { get; set; }
         /// <summary>
@@ -347,6 +347,10 @@ namespace TelroVo.DataCube.DALTETEC
                     {
                         foreach (var filename in listDatafiles)
                         {
+                            // Each file carries its own header row.
+                            i1 = 0;
+                            Dict = new Dictionary<string, int>();
+
                             try
                             {
                                 // Rows are split on semicolons and read as Windows-1252. Each
@@ -377,8 +381,7 @@ namespace TelroVo.DataCube.DALTETEC
                                     else
                                     {
                                         // Rows whose Mandant or PersNummer is missing or not an
-                                        // integer are dropped without notice. A header row in a
-                                        // later file fails here and is skipped this way.
+                                        // integer are dropped without notice.
                                         if (Dict.TryGetValue("Mandant", out tmpString) == true && int.TryParse(vars[tmpString].Replace("\"", string.Empty), out int iMandant) == true)
                                         {
                                             dlsdata.Mandant = iMandant;
@@ -419,7 +422,7 @@ namespace TelroVo.DataCube.DALTETEC
 
                                                     if (dlsdata.Eintritt.Year <= 1753)
                                                     {
-                                                        dlsdata.Eintritt = Convert.ToDateTime("30.12.1899 00:00:00");
+                                                        dlsdata.Eintritt = new DateTime(1899, 12, 30);
                                                     }
                                                 }
 
@@ -428,7 +431,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     dlsdata.Austritt = dtAustritt;
                                                     if (dlsdata.Austritt.Year <= 1753)
                                                     {
-                                                        dlsdata.Austritt = Convert.ToDateTime("30.12.1899 00:00:00");
+                                                        dlsdata.Austritt = new DateTime(1899, 12, 30);
                                                     }
                                                 }
 
@@ -437,7 +440,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     dlsdata.GebDatum = dtGebdat;
                                                     if (dlsdata.GebDatum.Year <= 1753)
                                                     {
-                                                        dlsdata.GebDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                                                        dlsdata.GebDatum = new DateTime(1899, 12, 30);
                                                     }
                                                 }
 
