@@ -55,10 +55,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             RwOPSuche ofpSuche;
             RwOP OP;
             int indexop;
-            // The timestamp comes from the current culture's date format. Colons and spaces become
-            // dashes so the result can be used in a file name, but date separators such as '/' are
-            // left as they are.
-            string datetime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            // The timestamp comes from the current culture's date format. Colons, spaces and '/'
+            // become dashes so the result can be used in a file name.
+            string datetime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             string file = ".csv";
             if (faktoren.OptExportTxt)
             {
@@ -123,14 +122,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         // DateTime.MinValue. The same rule is applied to every date field below.
                         if (!(newEntry.BELEGDATUM.Year > 1753))
                         {
-                            // Convert.ToDateTime parses this text with the current culture, so the
-                            // result depends on a day.month.year date format.
-                            newEntry.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:01");
+                            // The value is built from its parts, so it does not depend on the
+                            // current culture.
+                            newEntry.BELEGDATUM = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
                         newEntry.NETTODATUM = OP.m_NettoFaelligkeit;
                         if (!(newEntry.NETTODATUM.Year > 1753))
                         {
-                            newEntry.NETTODATUM = Convert.ToDateTime("30.12.1899 00:00:01");
+                            newEntry.NETTODATUM = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
                         if (faktoren.ChkSemikolonBuchungstext)
                         {
@@ -158,17 +157,17 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         newEntry.MAHNDATUM0 = OP[0];
                         if (!(newEntry.MAHNDATUM0.Year > 1753))
                         {
-                            newEntry.MAHNDATUM0 = Convert.ToDateTime("30.12.1899 00:00:01");
+                            newEntry.MAHNDATUM0 = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
                         newEntry.MAHNDATUM1 = OP[1];
                         if (!(newEntry.MAHNDATUM1.Year > 1753))
                         {
-                            newEntry.MAHNDATUM1 = Convert.ToDateTime("30.12.1899 00:00:01");
+                            newEntry.MAHNDATUM1 = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
                         newEntry.MAHNDATUM2 = OP[2];
                         if (!(newEntry.MAHNDATUM2.Year > 1753))
                         {
-                            newEntry.MAHNDATUM2 = Convert.ToDateTime("30.12.1899 00:00:01");
+                            newEntry.MAHNDATUM2 = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
                         newEntry.MAHNSTATUS = OP.m_MahnStatus;
                         newEntry.MAHNSPERRE = OP.m_IsMahnungGesperrt;
@@ -199,7 +198,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         newEntry.Auszifferungsdatum = OP.m_Auszifferungsdatum;
                         if (!(newEntry.Auszifferungsdatum.Year > 1753))
                         {
-                            newEntry.Auszifferungsdatum = Convert.ToDateTime("30.12.1899 00:00:01");
+                            newEntry.Auszifferungsdatum = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
                         if (faktoren.OptAusgeziffertAlle)
                         {
@@ -260,9 +259,12 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             Lines.Clear();
                         } // Direkt ausgabe ja
 
+                        if (Marshal.IsComObject(OP)) Marshal.ReleaseComObject(OP);
                         indexop = indexop + 1;
                         OP = ofpSuche.get_GetAt(indexop);
                     } // while OP
+
+                    if (Marshal.IsComObject(ofpSuche)) Marshal.ReleaseComObject(ofpSuche);
 
                     // Each account's COM object is released before moving on to the next one.
                     if (Marshal.IsComObject(objRwDebitorenKonto)) Marshal.ReleaseComObject(objRwDebitorenKonto);
