@@ -94,10 +94,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             #endregion
 
-            // The timestamp uses the current culture's date format with colons and spaces
-            // replaced, so the file name varies by system locale; slashes in a date would still
-            // create path separators.
-            String timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            // The timestamp uses the current culture's date format with colons, spaces and
+            // slashes replaced, so the file name varies by system locale.
+            String timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             String suffix = ".csv";
             if (faktoren.OptExportTxt) { suffix = ".txt"; }
             String DateiDirektausgabe = string.Empty;
@@ -163,6 +162,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     if (Marshal.IsComObject(RwKontenblatt)) Marshal.ReleaseComObject(RwKontenblatt);
                     RwKontenblatt = new RwKontenblatt();
 
+                    if (Marshal.IsComObject(RwBuchungskreisTool)) Marshal.ReleaseComObject(RwBuchungskreisTool);
                     RwBuchungskreisTool = new RwBuchungskreisTool();
 
                     // All bookkeeping circles 1 to 31 are switched on, so entries from every
@@ -225,9 +225,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.BELEGDATUM.Year > 1753))
             {
-                // The literal is parsed with the current culture, so it depends on a
-                // day.month.year date format.
-                AddKontenDebitoren.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                // The value is built from its parts, so it does not depend on the current
+                // culture.
+                AddKontenDebitoren.BELEGDATUM = new DateTime(1899, 12, 30);
             }
             // TrimStart(null) removes only leading whitespace; trailing spaces in the receipt
             // number remain.
@@ -264,7 +264,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.ErfassungsDatum.Year > 1753))
             {
-                AddKontenDebitoren.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                AddKontenDebitoren.ErfassungsDatum = new DateTime(1899, 12, 30);
             }
             // Null names are left at the empty-string default so the output column never contains
             // null.
@@ -276,7 +276,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.AenderungsDatum.Year > 1753))
             {
-                AddKontenDebitoren.AenderungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                AddKontenDebitoren.AenderungsDatum = new DateTime(1899, 12, 30);
             }
             if (rwKontenblatt.m_GeaendertVon != null)
             {
@@ -290,7 +290,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.KOSTLEISTUNGSDATUM.Year > 1753))
             {
-                AddKontenDebitoren.KOSTLEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                AddKontenDebitoren.KOSTLEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
             AddKontenDebitoren.WAEHRUNGSID = rwKontenblatt.m_WaehrungID;
@@ -307,7 +307,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Datum 30.12.1899 wenn Datum leer !!!
             if (!(AddKontenDebitoren.LEISTUNGSDATUM.Year > 1753))
             {
-                AddKontenDebitoren.LEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                AddKontenDebitoren.LEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
             AddKontenDebitoren.BELEGLINK = rwKontenblatt.m_BelegLink;
             AddKontenDebitoren.ABGESTIMMT = rwKontenblatt.m_IsAbgestimmt;
