@@ -57,10 +57,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             AddKostenstelle clKostenstelle = new AddKostenstelle();
             IAddKostenstellenVerwaltung clKostenstellenVerwaltung;            
             
-            // Colons and spaces are replaced so the timestamp can go into a file name. The text
-            // comes from the current culture, so it may still contain characters such as '/' on
-            // other locales.
-            string strDatumZeit = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            // Colons, spaces and slashes are replaced so the timestamp can go into a file name.
+            // The text comes from the current culture.
+            string strDatumZeit = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             string strString = ".csv";
             if (faktoren.OptExportTxt) strString = ".txt";
             
