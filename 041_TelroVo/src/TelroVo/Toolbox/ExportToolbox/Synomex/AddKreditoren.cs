@@ -368,10 +368,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             bIAddMandant = addBOManager[faktoren.MandantNummer];
             bAddProject = bIAddMandant.GetFibuProject;
 
-            // DateTime.Now.ToString() follows the current culture and contains colons and a space.
-            // Both are replaced so the timestamp can be part of a file name. Example: "01.02.2024
-            // 13:45:10" becomes "01.02.2024-13-45-10".
-            var zeitstempel = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            // DateTime.Now.ToString() follows the current culture and contains colons and a space,
+            // and slashes under some cultures. All are replaced so the timestamp can be part of a
+            // file name. Example: "01.02.2024 13:45:10" becomes "01.02.2024-13-45-10".
+            var zeitstempel = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             var dateiendung = ".csv";
             if (faktoren.OptExportTxt)
             {
@@ -908,7 +908,12 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                     rwFibuKonto = rwKreditorkonten.GetNext;
                 }
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwKreditorkonten)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKreditorkonten);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuWj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuWj);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(projekt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(projekt);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(bAddProject)) System.Runtime.InteropServices.Marshal.ReleaseComObject(bAddProject);
             }
+            if (System.Runtime.InteropServices.Marshal.IsComObject(bIAddMandant)) System.Runtime.InteropServices.Marshal.ReleaseComObject(bIAddMandant);
 
             // Only when direct output is off does the counter equal the number of collected
             // records, and it overwrites any earlier value.
