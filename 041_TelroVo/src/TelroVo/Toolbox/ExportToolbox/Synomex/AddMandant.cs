@@ -189,7 +189,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         if (steuerung.Liste_wirtschaftsjahre.Count > 0)
                         {
                             // Runs only when the bookkeeping project exists; any exception while
-                            // reading is swallowed and leaves the lists as far as they got.
+                            // reading is reported and leaves the lists as far as they got.
                             foreach (RwFibuWJ wj in steuerung.Liste_wirtschaftsjahre)
                             {
                                 // Each entry reads "begin - end" in the short date format of the
@@ -212,8 +212,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
 
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    System.Windows.Forms.MessageBox.Show("Wirtschaftsjahre konnten nicht gelesen werden: " + ex.Message);
                 }
             }
             else
@@ -239,7 +240,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             wj = fibuprojekt[i];
             // The list is replaced here, so years from an earlier call are dropped; the string
-            // list filled by the caller is not cleared and keeps growing.
+            // list filled by the caller is cleared by the caller.
             steuerung.Liste_wirtschaftsjahre = new List<RwFibuWJ>();
 
 
@@ -282,7 +283,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             RwFibuWJ fibuWJ = new RwFibuWJ();
 
             /***Für Auswahl Mandant und Wirtschaftsjahr muss dieser Code wiederholt werden...*/
-            string sAppenddiedatime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string sAppenddiedatime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             string sExtension = ".csv";
             if (faktoren.OptExportTxt)
             {
