@@ -47,9 +47,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             IPersonalVersion objectPersonalVersionTemplate = new IPersonalVersion();
             Addison.Connect.ALohn.Lohn objectLohn = new Addison.Connect.ALohn.Lohn();
 
-            // The current time in the current culture's format, with colons and spaces turned into
-            // dashes so it can be used in a file name.
-            string strNowDateTime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            // The current time in the current culture's format, with colons, spaces and slashes turned
+            // into dashes so it can be used in a file name.
+            string strNowDateTime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             string strCsvOrTxt = ".csv";
             if (faktoren.OptExportTxt) { strCsvOrTxt = ".txt"; }
 
@@ -209,6 +209,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             }
             catch (Exception ex)
             {
+                throw;
             }
 
             #region Anzahl des Imports: bei immediate=0
