@@ -208,10 +208,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             addmandantObject = addBOManager[faktoren.MandantNummer];
             addprojectObject = addmandantObject.GetFibuProject;
-            // DateTime.Now.ToString() follows the current culture. Colons and spaces are replaced
+            // DateTime.Now.ToString() follows the current culture. Colons, slashes and spaces are replaced
             // so the timestamp can sit in a file name. Other characters of the culture's date
             // format, such as dots, stay as they are.
-            string stringNow = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string stringNow = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             // Despite its name, this variable holds the file extension: ".csv" by default, or
             // ".txt" when OptExportTxt is set.
             string csvDelimiter = ".csv";
