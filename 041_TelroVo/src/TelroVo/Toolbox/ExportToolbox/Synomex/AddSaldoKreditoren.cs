@@ -61,10 +61,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             mand = addBOManager[faktoren.MandantNummer];
             fibu_project = mand.GetFibuProject;
-            // The timestamp comes from the current culture's DateTime format, with ':' and ' '
-            // replaced by '-' to make it usable in a file name. Other separators, such as '/' in
-            // some cultures, are left as they are.
-            string datetimeforexport = DateTime.Now.ToString().Replace(':', '-').Replace(' ', '-');
+            // The timestamp comes from the current culture's DateTime format, with ':', ' ' and '/'
+            // replaced by '-' to make it usable in a file name.
+            string datetimeforexport = DateTime.Now.ToString().Replace(':', '-').Replace(' ', '-').Replace('/', '-');
             string Fileendung = ".csv";
             if (faktoren.OptExportTxt) { Fileendung = ".txt"; }
             var filenameSaldenlisteKreditoren = string.Empty;
@@ -89,18 +88,20 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 k = klist.GetFirst;
                 while (k != null)
                 {
-                    // Skipped accounts move straight to the next entry. Their COM object is not
-                    // released on this path.
+                    // Skipped accounts move straight to the next entry. Their COM object is
+                    // released before the next is fetched.
                     if (faktoren.ChkSkipSaldenlisten)
                     {
                         if (steuerung.dictSkipkonten.ContainsKey(k.m_KontoNr))
                         {
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(k)) System.Runtime.InteropServices.Marshal.ReleaseComObject(k);
                             k = klist.GetNext;
                             continue;
                         }
                     }
                     // A fresh tool per account prevents the last circle set for the previous
                     // account from carrying over into pass 0 of this one.
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(BKTool)) System.Runtime.InteropServices.Marshal.ReleaseComObject(BKTool);
                     BKTool = new RwBuchungskreisTool();
                     // Pass 0 leaves the tool as freshly created and reads the account without a
                     // circle selection. Passes 1..BuKrSaldenliste read one circle each, so every
