@@ -75,11 +75,11 @@ public class Faktoren
     public bool ChkSkipSaldenlisten { get; set; }
 
     /// <summary>
-    /// Convert.ToDateTime parses with the current culture; this day.month.year text only yields 1
-    /// January 1900 under a culture using that order.
+    /// The year range defaults to 1 January 1900 through 31 December 1900, independent of the
+    /// current culture.
     /// </summary>
-    public DateTime JahrVon { get; set; } = Convert.ToDateTime("01.01.1900 00:00:01");
-    public DateTime JahrBis { get; set; } = Convert.ToDateTime("31.12.1900 23:59:59");
+    public DateTime JahrVon { get; set; } = new DateTime(1900, 1, 1, 0, 0, 1);
+    public DateTime JahrBis { get; set; } = new DateTime(1900, 12, 31, 23, 59, 59);
     /// <summary>
     /// General ledger accounts default to 1–9999, below the debtor range starting at 10000.
     /// </summary>
@@ -154,6 +154,7 @@ public class Faktoren
         {
             // On .NET Framework, Encoding.Default is the system ANSI code page, so the file must
             // be saved in that code page for umlauts to match.
+            if (File.Exists(Path.Combine(strPathConfig, "Exporttoolbox", faktoren.MandantNummer.ToString(), "Skipkonten.csv")))
             using (StreamReader readCsv = new StreamReader(Path.Combine(strPathConfig, "Exporttoolbox", faktoren.MandantNummer.ToString(), "Skipkonten.csv"), Encoding.Default))
             {
                 var strLine = readCsv.ReadLine();
@@ -162,7 +163,7 @@ public class Faktoren
                 // splitting on the delimiter.
                 while (string.IsNullOrEmpty(strLine) == false)
                 {
-                    steuerung.dictSkipkonten.Add(strLine, 0);
+                    steuerung.dictSkipkonten[strLine] = 0;
                     strLine = readCsv.ReadLine();
                 }
             }
@@ -176,7 +177,7 @@ public class Faktoren
                     var strLine = readCsv.ReadLine();
                     while (string.IsNullOrEmpty(strLine) == false)
                     {
-                        steuerung.dictSkipkonten.Add(strLine, 0);
+                        steuerung.dictSkipkonten[strLine] = 0;
                         strLine = readCsv.ReadLine();
                     }
                 }
