@@ -60,9 +60,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     projekt.AttachMandantenNr(mandant.m_MandantenNr);
                     RwFibuWJ wj = projekt.GetLastWJ;
 
-                    // "01.01.1900" in the short date format marks that no year was chosen. The
-                    // check only matches while the short date pattern is dd.MM.yyyy.
-                    if (faktoren.JahrVon.ToShortDateString() == "01.01.1900")
+                    // A start date of 01.01.1900 marks that no year was chosen.
+                    if (faktoren.JahrVon.Date == new DateTime(1900, 1, 1))
                     {
                         // Without a chosen year, the last fiscal year is used in full: periods 1
                         // to 14, and settlement dates from its start to its end.
@@ -237,9 +236,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         {
             string inArgument = "";
             // Day and time are cut off so the loop steps cleanly by whole months.
-            // Convert.ToDateTime reads "01.MM.yyyy" with the current culture.
-            DateTime beginn = Convert.ToDateTime("01." + vonFaktoren.Month.ToString() + "." + vonFaktoren.Year.ToString());
-            DateTime ende = Convert.ToDateTime("01." + bisFaktoren.Month.ToString() + "." + bisFaktoren.Year.ToString());
+            DateTime beginn = new DateTime(vonFaktoren.Year, vonFaktoren.Month, 1);
+            DateTime ende = new DateTime(bisFaktoren.Year, bisFaktoren.Month, 1);
 
             // If von lies in a later month than bis, the loop never runs and the empty string is
             // returned. The caller then adds no date condition.
@@ -981,9 +979,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     oposList.Mahnstufe = op.m_Mahnstufe.ToString();
                     // 30.12.1899 is the zero date of OLE automation and stands for a missing
                     // reminder date, which is written as an empty field.
-                    oposList.Mahndatum1 = op[0].ToShortDateString().Equals("30.12.1899") ? "" : op[0].ToShortDateString();
-                    oposList.Mahndatum2 = op[1].ToShortDateString().Equals("30.12.1899") ? "" : op[1].ToShortDateString();
-                    oposList.Mahndatum3 = op[2].ToShortDateString().Equals("30.12.1899") ? "" : op[2].ToShortDateString();
+                    oposList.Mahndatum1 = op[0].Date == new DateTime(1899, 12, 30) ? "" : op[0].ToShortDateString();
+                    oposList.Mahndatum2 = op[1].Date == new DateTime(1899, 12, 30) ? "" : op[1].ToShortDateString();
+                    oposList.Mahndatum3 = op[2].Date == new DateTime(1899, 12, 30) ? "" : op[2].ToShortDateString();
                     oposList.Mahnstatus = op.m_MahnStatus;
                     // 0 means reminders are not blocked. Any other value gives "Ja".
                     oposList.Mahnsperre = op.m_IsMahnungGesperrt == 0 ? "Nein" : "Ja";
@@ -995,7 +993,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     oposList.Vermerk = op.m_Vermerk.Replace("\r\n", "").Length <= 255 ? op.m_Vermerk.Replace("\r\n", "") : op.m_Vermerk.Replace("\r\n", "").Substring(0, 254);
                     // A missing settlement date is written as empty, in the same way as the
                     // reminder dates.
-                    oposList.Ausgleichsdatum = op.m_Auszifferungsdatum.ToShortDateString().Equals("30.12.1899") ? "" : op.m_Auszifferungsdatum.ToShortDateString();
+                    oposList.Ausgleichsdatum = op.m_Auszifferungsdatum.Date == new DateTime(1899, 12, 30) ? "" : op.m_Auszifferungsdatum.ToShortDateString();
                     if (ausgeziffert)
                     {
                         // Only settled items have the latest ring document date. For open items
@@ -1254,9 +1252,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 {
                                     // Looks up von directly. If it is missing, the following
                                     // account numbers are probed one by one while the counter does
-                                    // not pass the first account's number.
+                                    // not pass the last account's number.
                                     nextfibu = debitorenKonto[von];
-                                    while (nextfibu == null && Convert.ToInt64(fibu.m_KontoNr) >= vonCounter)
+                                    while (nextfibu == null && Convert.ToInt64(debitorenKonto.GetLast.m_KontoNr) >= vonCounter)
                                     {
                                         nextfibu = debitorenKonto[vonCounter++.ToString()];
                                     }
@@ -1280,13 +1278,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             else if (long.TryParse(bis, out long bisCounter))
                             {
                                 tofibu = debitorenKonto.GetLast;
-                                // Looks up bis directly. If it is missing, numbers from bis upward
-                                // are probed while they stay below the last account's number.
+                                // Looks up bis directly. If it is missing and bis lies below the
+                                // last account's number, numbers from bis downward are probed
+                                // down to the first account's number.
                                 // Otherwise the end stays on the last account.
                                 nextfibu = debitorenKonto[bis];
-                                while (nextfibu == null && Convert.ToInt64(tofibu.m_KontoNr) > bisCounter)
+                                while (nextfibu == null && Convert.ToInt64(tofibu.m_KontoNr) > bisCounter && Convert.ToInt64(debitorenKonto.GetFirst.m_KontoNr) < bisCounter)
                                 {
-                                    nextfibu = debitorenKonto[bisCounter++.ToString()];
+                                    nextfibu = debitorenKonto[(--bisCounter).ToString()];
                                 }
                                 if (nextfibu != null)
                                 {
@@ -1345,7 +1344,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 if (fibu != null)
                                 {
                                     nextfibu = kreditorenKonto[von];
-                                    while (nextfibu == null && Convert.ToInt64(fibu.m_KontoNr) >= vonCounter)
+                                    while (nextfibu == null && Convert.ToInt64(kreditorenKonto.GetLast.m_KontoNr) >= vonCounter)
                                     {
                                         nextfibu = kreditorenKonto[vonCounter++.ToString()];
                                     }
@@ -1368,9 +1367,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             {
                                 tofibu = kreditorenKonto.GetLast;
                                 nextfibu = kreditorenKonto[bis];
-                                while (nextfibu == null && Convert.ToInt64(tofibu.m_KontoNr) > bisCounter)
+                                while (nextfibu == null && Convert.ToInt64(tofibu.m_KontoNr) > bisCounter && Convert.ToInt64(kreditorenKonto.GetFirst.m_KontoNr) < bisCounter)
                                 {
-                                    nextfibu = kreditorenKonto[bisCounter++.ToString()];
+                                    nextfibu = kreditorenKonto[(--bisCounter).ToString()];
                                 }
                                 if (nextfibu != null)
                                 {
