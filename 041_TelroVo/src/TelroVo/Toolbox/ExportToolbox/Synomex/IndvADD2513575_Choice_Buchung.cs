@@ -387,13 +387,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
         /// <summary>
         /// The OLE automation zero date 30.12.1899 marks an empty date and is exported as an empty
-        /// field. Convert.ToDateTime parses that literal with the current culture, so on a culture
-        /// that does not read day-first dotted dates the comparison may fail or throw.
+        /// field. The zero date is built from its parts, so the comparison does not depend on the
+        /// current culture.
         /// </summary>
         private string pruefungdatum(DateTime datum)
         {
             string ergebnis = "";
-            if (datum == Convert.ToDateTime("30.12.1899"))
+            if (datum == new DateTime(1899, 12, 30))
             {
                 ergebnis = "";
             }
