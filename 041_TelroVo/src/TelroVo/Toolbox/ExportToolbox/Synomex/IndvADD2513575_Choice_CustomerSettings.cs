@@ -23,9 +23,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 {
                     Mandant = "";
                 }
-                // Account entries are not trimmed, so "1200; 1300" yields " 1300", which never
-                // equals an account number.
-                Konten = werte[1].Split(';').ToList();
+                // Account entries are trimmed, so "1200; 1300" yields "1300", which matches the
+                // account number.
+                Konten = werte[1].Split(';').Select(k => k.Trim()).ToList();
             }
         }
         public string Mandant { get; set; }
