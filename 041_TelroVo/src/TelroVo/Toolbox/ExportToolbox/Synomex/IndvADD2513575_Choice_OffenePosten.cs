@@ -59,8 +59,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         public string KontenBereich { get; set; }
         public string OPID { get; set; }
         /// <summary>
-        /// Column order must match StringAusgabe. This header ends with a delimiter after "OP-ID"
-        /// while the data line does not, so the header has one extra empty column.
+        /// Column order must match StringAusgabe. Like the data line, this header has no delimiter
+        /// after "OP-ID", so both have the same number of columns.
         /// </summary>
         public string HeaderOPListe(Faktoren faktoren)
         {
@@ -113,7 +113,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             ergebnis += "Ausgleichsdatum" + del;
             ergebnis += "Höchstes Belegdatum" + del;
             ergebnis += "Konten Bereich" + del;
-            ergebnis += "OP-ID" + del;
+            ergebnis += "OP-ID";
 
             return ergebnis;
         }
