@@ -77,10 +77,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 AddFibuProjectImp projektImp = new AddFibuProjectImp();
                 projektImp.AttachMandantenNr(addisonMandant.m_MandantenNr);
 
-                // A start date printing as 01.01.1900 is treated as "no year chosen" and falls
-                // back to the latest fiscal year; the comparison depends on the current culture's
-                // short date format.
-                if (!faktoren.JahrVon.ToShortDateString().Equals("01.01.1900"))
+                // A start date of 01.01.1900 is treated as "no year chosen" and falls
+                // back to the latest fiscal year.
+                if (faktoren.JahrVon.Date != new DateTime(1900, 1, 1))
                 { 
                     wfjAktiv = projektImp.get_GetWJDate(faktoren.JahrVon);
                 }
