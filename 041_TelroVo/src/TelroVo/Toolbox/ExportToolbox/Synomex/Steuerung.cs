@@ -16,8 +16,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         public void DatenbankVerbinden(Parameter parameter)
         {
 
-            // Any failure while connecting is swallowed here, so the caller sees no error and the
-            // client lists stay empty.
+            // Any failure while connecting is shown to the user here; the client lists then stay
+            // empty.
             try
             {
                 int iRet = 0;
@@ -43,6 +43,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             }
             catch (Exception e)
             {
+                MessageBox.Show(e.Message, "Addison Connect", MessageBoxButtons.OK, MessageBoxIcon.Hand);
             }
         }
 
@@ -62,13 +63,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 iRet = addBOManager.IsOpen;
                 if (iRet == 0)
                 {
-                    // The failure message is shown before the parameterless Connect fallback runs,
-                    // so the fallback may still be followed by a success message.
+                    // The failure message is shown before the parameterless Connect fallback runs;
+                    // the fallback is not followed by a success message.
                     MessageBox.Show("Verbindung fehlgeschlagen", "Addison Connect", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     this.addBOManager.Connect();
                     iRet = this.addBOManager.IsOpen;
                 }
-                if (0 < iRet)
+                else if (0 < iRet)
                 {
                     MessageBox.Show("Verbindung erfolgreich", "Addison Connect", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
@@ -76,7 +77,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             }
             catch (Exception ex)
             {
-                // Unlike DatenbankVerbinden, this test path shows the exception text to the user.
+                // Like DatenbankVerbinden, this test path shows the exception text to the user.
                 MessageBox.Show(ex.Message);
             }
         }
