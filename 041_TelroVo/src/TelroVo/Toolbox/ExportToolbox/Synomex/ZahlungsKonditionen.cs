@@ -169,21 +169,29 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // culture's date format; Exportdatum is never assigned.
             ausgabe.Append($"{DateTime.Now}{faktoren.Delimiter}");
             ausgabe.Append($"{this.Nummer}{faktoren.Delimiter}");
-            // Bezeichnung is written unquoted, so a delimiter inside it shifts the following
-            // columns.
-            ausgabe.Append(this.Bezeichnung + faktoren.Delimiter);
+            // Bezeichnung is quoted when it contains the delimiter, so the following columns stay
+            // in place.
+            ausgabe.Append(Feld(this.Bezeichnung, faktoren) + faktoren.Delimiter);
             ausgabe.Append($"{this.NettoTage}{faktoren.Delimiter}");
             // Percentages use the current culture's decimal separator, e.g. 2.5 becomes "2,5"
-            // under German settings, which clashes with a comma delimiter.
-            ausgabe.Append($"{this.SkontoProzent1}{faktoren.Delimiter}");
-            ausgabe.Append($"{this.SkontoProzent2}{faktoren.Delimiter}");
-            ausgabe.Append($"{this.SkontoProzent3}{faktoren.Delimiter}");
+            // under German settings; the value is quoted when it contains the delimiter.
+            ausgabe.Append(Feld($"{this.SkontoProzent1}", faktoren) + faktoren.Delimiter);
+            ausgabe.Append(Feld($"{this.SkontoProzent2}", faktoren) + faktoren.Delimiter);
+            ausgabe.Append(Feld($"{this.SkontoProzent3}", faktoren) + faktoren.Delimiter);
             ausgabe.Append($"{this.SkontoTage1}{faktoren.Delimiter}");
             ausgabe.Append($"{this.SkontoTage2}{faktoren.Delimiter}");
             ausgabe.Append($"{this.SkontoTage3}{faktoren.Delimiter}");
             ausgabe.Append($"{this.SkontoNettoFix}{faktoren.Delimiter}");
 
             return ausgabe.ToString();
+        }
+
+        private static string Feld(string wert, Faktoren faktoren)
+        {
+            string trenner = faktoren.Delimiter.ToString();
+            if (wert == null || trenner.Length == 0 || !wert.Contains(trenner))
+                return wert;
+            return "\"" + wert.Replace("\"", "\"\"") + "\"";
         }
         #endregion
     }
