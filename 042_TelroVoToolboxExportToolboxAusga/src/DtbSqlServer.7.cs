@@ -161,7 +161,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
 
         /// <summary>
         /// Removes every row of the client before the reload. Unlike the other delete methods, a
-        /// failure here is shown and swallowed, so the caller goes on to insert.
+        /// failure here is shown first and then rethrown, so the caller does not go on to insert.
         /// </summary>
         private void Update_StammMandant(string tabellenname, long mandantennummer)
         {
@@ -180,6 +180,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
             catch (Exception ex)
             {
                 MessageBox.Show(ex.Message, "Update Mandant");
+                throw;
             }
         }
 
