@@ -92,9 +92,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                         foreach (Synomex.Wirtschaftsjahre item in list)
                         {
                             // Fiscal years are replaced for the range JahrVon to JahrBis of this
-                            // client, not per item. The same removal runs again for every item in
-                            // the list.
-                            if (this.Clear_Before_Insert == false)
+                            // client, not per item. The removal runs only once, before the first
+                            // item in the list.
+                            if (this.Clear_Before_Insert == false && object.ReferenceEquals(item, list[0]))
                             {
                                 this.Update_Wirtschaftsjahre(TabelleName, Convert.ToInt64(faktoren.MandantNummer), faktoren.JahrVon, faktoren.JahrBis);
                             }
@@ -388,11 +388,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                         ComSQL.CommandText = string.Format(global::TelroVo.Toolbox.ExportToolbox.Ausgabe.Properties.Resources.SQL_Insert_OffenePosten_Debitoren, TabelleName);
                         foreach (Synomex.AddOffenerPostenDebitoren item in list)
                         {
-                            if (this.Clear_Before_Insert == false)
+                            if (this.Clear_Before_Insert == false && object.ReferenceEquals(item, list[0]))
                             {
                                 // Open items are removed by client number alone. The removal is
                                 // therefore not limited to the current item's account or year, and
-                                // it runs once for every item in list.
+                                // it runs only before the first item in list.
                                 this.Update_OffenePosten(TabelleName, Convert.ToInt64(faktoren.MandantNummer));
                             }
                             SetParams(ComSQL, item, faktoren);
@@ -415,7 +415,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                         ComSQL.CommandText = string.Format(global::TelroVo.Toolbox.ExportToolbox.Ausgabe.Properties.Resources.SQL_Insert_OffenePosten_Kreditoren, TabelleName);
                         foreach (Synomex.AddOffenerPostenKreditoren item in list)
                         {
-                            if (this.Clear_Before_Insert == false)
+                            if (this.Clear_Before_Insert == false && object.ReferenceEquals(item, list[0]))
                             {
                                 this.Update_OffenePosten(TabelleName, Convert.ToInt64(faktoren.MandantNummer));
                             }
@@ -442,7 +442,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                         foreach (var item in list)
                         {
                             Synomex.AddAusgeziffertDebitoren datty = (Synomex.AddAusgeziffertDebitoren)item;
-                            if (this.Clear_Before_Insert == false)
+                            if (this.Clear_Before_Insert == false && object.ReferenceEquals(item, list[0]))
                             {
                                 // Cleared items reuse the open-items removal, with the
                                 // cleared-items table name passed in.
@@ -468,7 +468,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                         ComSQL.CommandText = string.Format(global::TelroVo.Toolbox.ExportToolbox.Ausgabe.Properties.Resources.SQL_Insert_AusgeziffertePosten_Kreditoren, TabelleName);
                         foreach (Synomex.AddAusgeziffertKreditoren item in list)
                         {
-                            if (this.Clear_Before_Insert == false)
+                            if (this.Clear_Before_Insert == false && object.ReferenceEquals(item, list[0]))
                             {
                                 this.Update_OffenePosten(TabelleName, Convert.ToInt64(faktoren.MandantNummer));
                             }
@@ -639,9 +639,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                 Conn.Open();
             }
 
+            SqlConnection My_Sqladramcon = null;
             try
             {
-                SqlConnection My_Sqladramcon = new SqlConnection("Server = " + this.Server + " ; Database = " + this.Dbo + " ; User Id = " + this.User + " ; Password = " + this.Password);
+                My_Sqladramcon = new SqlConnection("Server = " + this.Server + " ; Database = " + this.Dbo + " ; User Id = " + this.User + " ; Password = " + this.Password);
                 // A new SqlConnection always starts Closed, so this branch always runs and opens
                 // the connection.
                 if (My_Sqladramcon.State.ToString() == "Closed")
@@ -906,6 +907,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                 // The message shows only the error text. Which table failed can be found from the
                 // flag order above, because the DELETEs stop at the first failure.
                 System.Windows.Forms.MessageBox.Show(E.Message, "Tabellen löschen", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Hand);
+            }
+            finally
+            {
+                if (My_Sqladramcon != null)
+                {
+                    My_Sqladramcon.Dispose();
+                }
             }
         }
 
