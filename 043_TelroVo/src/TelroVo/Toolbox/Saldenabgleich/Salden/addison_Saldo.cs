@@ -60,9 +60,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                 AddFibuProjektTool.AttachMandantenNr(MandantenNr_AddMandant);
              
 
-                // The fiscal year is looked up by Jahr_Von here, while debtors and creditors use
-                // Jahr_Bis.
-                FibuSachkonten = AddFibuProjektTool.get_SearchFibuWJ(faktoren.Jahr_Von.Month, faktoren.Jahr_Von.Year).m_Sachkonten;
+                // The fiscal year is looked up by Jahr_Bis here, as for debtors and creditors.
+                FibuSachkonten = AddFibuProjektTool.get_SearchFibuWJ(faktoren.Jahr_Bis.Month, faktoren.Jahr_Bis.Year).m_Sachkonten;
             
                 FibuSachkonto = FibuSachkonten.GetFirst;
 
@@ -486,6 +485,11 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     strReader = null;
                 }
 
+
+                if (fields == null)
+                {
+                    continue;
+                }
 
                 // Four fields are account, name, opening and closing balance; with five, the third
                 // field is skipped.
