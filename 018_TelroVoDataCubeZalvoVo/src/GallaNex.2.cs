@@ -204,12 +204,11 @@ namespace TelroVo.DataCube.ZalvoVo
                 isOpen = addBOManager.IsOpen;
 
                 // ConnectEx can return without an open connection; the plain Connect call is tried
-                // next, and its OrgId is taken even when that attempt also leaves IsOpen at 0.
+                // next.
                 if (isOpen == 0)
                 {
                     addBOManager.Connect();
                     isOpen = addBOManager.IsOpen;
-                    faktoren.OrgId = addBOManager.OrganisationId;
                 }
 
                 // The client selection is built only on an open connection, so a failed login
@@ -255,7 +254,6 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     addBOManager.Connect();
                     isOpen = addBOManager.IsOpen;
-                    faktoren.OrgId = addBOManager.OrganisationId;
                 }
 
                 if (0 < isOpen)
