@@ -122,7 +122,7 @@ namespace TelroVo.DataCube.ZalvoVo {
 
                 // Returns null instead of a list when the start year is 1899 or earlier, so
                 // callers must handle null.
-                if (faktoren.JahrVon.Year <= 1899) {
+                if (Wirtschaftsjahr == null || faktoren.JahrVon.Year <= 1899) {
                     return null;
                 }
 
