@@ -127,7 +127,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Looks up the fiscal year by month and year of JahrVon, after the client number
                 // has been attached to the project object.
                 rwFibuWJ = addFibuProjectImp.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
-                if (faktoren.JahrVon.Year < 1899)
+                if (rwFibuWJ == null || faktoren.JahrVon.Year < 1899)
                 {   //Wenn keine WJ vorhanden, dann Export beenden.
                     return null;
                 }
