@@ -93,7 +93,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     // The fiscal year is looked up first. A start year of 1899 or earlier then
                     // returns null, not an empty list, so callers must handle null.
-                    if (faktoren.JahrVon.Year <= 1899) return null;
+                    if (rwFibuWJ == null || faktoren.JahrVon.Year <= 1899) return null;
 
                     dKs = rwFibuWJ.m_Debitorkonten;
 
