@@ -124,7 +124,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 ReleaseCom(irwFibuWJ);
                 irwFibuWJ = fibu.get_SearchFibuWJ(faktoren.JahrBis.Month, faktoren.JahrBis.Year);
 
-                if (faktoren.JahrVon.Year > 1899)
+                if (faktoren.JahrVon.Year > 1899 && irwFibuWJ != null)
                 {
 
                     ReleaseCom(i_RwKreditorkonten);
