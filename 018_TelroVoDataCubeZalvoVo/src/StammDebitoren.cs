@@ -184,7 +184,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 // Years before 1900 end the method with null rather than an empty list, so callers
                 // have to handle both results.
-                if (faktoren.JahrVon.Year > 1899)
+                if (faktoren.JahrVon.Year > 1899 && myRwFibuWJ != null)
                 {
                     myRwDebitorkonten = myRwFibuWJ.m_Debitorkonten;
                     myRwFibuKonto = myRwDebitorkonten.GetFirst;
