@@ -97,7 +97,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 rwFibuWJ = oFibuProject.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
                 // A start year of 1899 or earlier ends the method with null rather than an empty
                 // list, so callers must handle both.
-                if (faktoren.JahrVon.Year <= 1899)
+                if (rwFibuWJ == null || faktoren.JahrVon.Year <= 1899)
                 {
                     return null;
                 }
