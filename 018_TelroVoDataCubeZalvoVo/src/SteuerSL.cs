@@ -76,7 +76,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 rwFibuWJ = oFibuProject.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
                 // A start year of 1899 or earlier returns null, not an empty list.
-                if (faktoren.JahrVon.Year <= 1899)
+                if (rwFibuWJ == null || faktoren.JahrVon.Year <= 1899)
                 {
                     return null;
                 }
