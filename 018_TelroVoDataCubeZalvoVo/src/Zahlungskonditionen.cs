@@ -59,7 +59,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 // Only years after 1899 are read. Otherwise nothing is inserted and an empty list
                 // is returned.
-                if (faktoren.JahrVon.Year > 1899)
+                if (faktoren.JahrVon.Year > 1899 && _RwFibuWj != null)
                 {
                     _ZahlungsSlContainer = _RwFibuWj.CreateZahlungsSlContainer;
                     _RwZahlung = _ZahlungsSlContainer.GetFirst;
