@@ -71,7 +71,7 @@ namespace TelroVo.DataCube.ZalvoVo
             rwFibuProjekt.AttachMandantenNr(faktoren.MandantNummer);
             if (Marshal.IsComObject(RwFibuWJ)) Marshal.ReleaseComObject(RwFibuWJ);
             RwFibuWJ = rwFibuProjekt.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
-            if (faktoren.JahrVon.Year <= 1899)
+            if (RwFibuWJ == null || faktoren.JahrVon.Year <= 1899)
                 return null;
             if (Marshal.IsComObject(RwDebkonten)) Marshal.ReleaseComObject(RwDebkonten);
             RwDebkonten = RwFibuWJ.m_Debitorkonten;
