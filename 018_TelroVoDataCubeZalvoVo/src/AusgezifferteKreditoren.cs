@@ -85,7 +85,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 // Returns null, not an empty list, for years up to 1899. If the client has no
                 // bookkeeping project, an empty list is returned.
-                if (faktoren.JahrVon.Year <= 1899) return null;
+                if (rwFWj == null || faktoren.JahrVon.Year <= 1899) return null;
 
                 if (System.Runtime.InteropServices.Marshal.IsComObject(rwk)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwk);
                 rwk = rwFWj.m_Kreditorkonten;
