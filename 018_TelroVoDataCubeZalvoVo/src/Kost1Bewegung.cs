@@ -123,6 +123,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         //Verzeichniss wurde erzeugt
                         if (Directory.Exists(faktoren.Path_AddisonData))
                         {
+                            if (File.Exists(path_addison_data_mandant_demand))
+                            {
+                                File.Delete(path_addison_data_mandant_demand);
+                            }
+
                             try
                             {
                                 config = "Format8";
@@ -135,8 +140,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                 ErrorLogger.Log("Fehler: ", e);
                             }
 
-                            // This runs even when DoExport threw, so any file already at this path
-                            // is imported.
+                            // This runs even when DoExport threw, so a file that this export left
+                            // at this path is imported.
                             if (File.Exists(path_addison_data_mandant_demand))
                             {
                                 var alle_Zeilen_Liste = new List<string>();
@@ -146,16 +151,20 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                 if (alle_Zeilen_Liste.Count > 0)
                                 {
-                                    foreach (string zeile_rohdaten in alle_Zeilen_Liste)
+                                    int spaltenanzahl = 0;
+                                    string zeile_rest = null;
+
+                                    foreach (string zeile_physisch in alle_Zeilen_Liste)
                                     {
+                                        string zeile_rohdaten = zeile_rest == null ? zeile_physisch : zeile_rest + "\n" + zeile_physisch;
                                         string[] zeile_Splits;
 
                                         try
                                         {
                                             // Every line is parsed on its own because ReadAllLines
-                                            // has already split the file. A quoted field
-                                            // containing a line break therefore arrives as two
-                                            // separate lines.
+                                            // has already split the file. A row with fewer fields
+                                            // than the header is joined with the next line, so a
+                                            // quoted field containing a line break is parsed whole.
                                             StringReader stringReader = new StringReader(zeile_rohdaten);
                                             TextFieldParser parserZeile_Liste = new TextFieldParser(stringReader);
 
@@ -209,14 +218,21 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 index++;
                                             }
 
+                                            spaltenanzahl = index;
                                             zeilennummer++;
                                         }
 
                                         else
                                         {
-                                            // A data row with fewer fields than the header makes
-                                            // the index access throw, and that ends the import
-                                            // through the outer handler.
+                                            // A data row with fewer fields than the header is
+                                            // kept and joined with the next line.
+                                            if ((zeile_Splits?.Length ?? 0) < spaltenanzahl)
+                                            {
+                                                zeile_rest = zeile_rohdaten;
+                                                continue;
+                                            }
+
+                                            zeile_rest = null;
                                             Kost1Bewegung kost1Bewegung = new Kost1Bewegung();
 
                                             kost1Bewegung.Mandant = faktoren.MandantNummer;
@@ -475,9 +491,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
 
                                 // The temporary file is deleted before the final batch is
-                                // inserted. Delete errors are swallowed, so a file that could not
-                                // be removed is read again on a later run if that run's export
-                                // fails.
+                                // inserted. Delete errors are swallowed; a file that could not
+                                // be removed is deleted again before the next export.
                                 if (File.Exists(path_addison_data_mandant_demand))
                                 {
                                     try
