@@ -114,12 +114,17 @@ namespace TelroVo.DataCube.ZalvoVo
 
                         if (Directory.Exists(faktoren.Path_AddisonData))
                         {
+                            if (File.Exists(Filepath))
+                            {
+                                File.Delete(Filepath);
+                            }
+
                             try
                             {
                                 FormatString = "Format3";
                                 // If the export throws, the error is only logged. The File.Exists
-                                // check below still runs, so any file already at this path is
-                                // read.
+                                // check below still runs, so a file that this export left at this
+                                // path is read.
                                 export.DoExport(Convert.ToInt32(faktoren.MandantNummer), 2, faktoren.JahrBis, Filepath, FormatString);
                             }
                             catch (Exception ex)
