@@ -74,7 +74,7 @@ namespace CsTests.DataCubeLauf
         public void Dispose() => _standIn.Dispose();
     }
 
-    public class DataCubeLaufTests : IClassFixture<DataCubeLaufFixture>
+    public partial class DataCubeLaufTests : IClassFixture<DataCubeLaufFixture>
     {
         private readonly DataCubeLaufFixture _lauf;
 
