@@ -482,10 +482,11 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                                 _z++;
                                             }
-                                            catch (Exception)
+                                            catch (Exception ex)
                                             {
                                                 // Any conversion error drops only this row, and the
                                                 // line counter still advances.
+                                                ErrorLogger.Log("Fehler: ", ex);
                                                 _z++;
                                                 continue;
                                             }
@@ -524,7 +525,9 @@ namespace TelroVo.DataCube.ZalvoVo
                                 }
                                 catch (Exception ex)
                                 {
-                                    MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                                    if (Statics.ApplicationRunOnpremise)
+                                        MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                                    ErrorLogger.Log("Fehler: ", ex);
                                 }
                             }
 
