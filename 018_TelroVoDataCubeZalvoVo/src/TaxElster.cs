@@ -647,7 +647,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             if (File.Exists(file))
                             {
                                 // Deletion runs only when no exception escaped to the outer catch;
-                                // a failed delete shows a message box whether or not the
+                                // a failed delete shows a message box only when the
                                 // application runs on-premise.
                                 try
                                 {
@@ -655,7 +655,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                 }
                                 catch (Exception ex)
                                 {
-                                    MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                                    if (Statics.ApplicationRunOnpremise)
+                                        MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                 }
                             }
                             // Lösche alte CSV von Konvert ***
