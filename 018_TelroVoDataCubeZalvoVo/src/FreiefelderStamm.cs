@@ -131,10 +131,9 @@ namespace TelroVo.DataCube.ZalvoVo
                                         }
                                         else
                                         {
-                                            // Duplicate names are skipped without advancing
-                                            // number, so numbers count distinct names rather than
-                                            // column positions. For example, "Konto;A;B;A;C" gives
-                                            // A=1, B=2, C=3.
+                                            // Duplicate names are skipped but still advance
+                                            // number, so numbers are column positions. For
+                                            // example, "Konto;A;B;A;C" gives A=1, B=2, C=4.
                                             if (!gallaNex.Dict_FreieFelder.ContainsKey(field))
                                             {
                                                 gallaNex.Dict_FreieFelder.Add(field, number);
@@ -150,8 +149,8 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 freieFelder.ID = string.Format("{0}_{1}", faktoren.OrgIdName, freieFelder.Nummer);
 
                                                 dataItems.Add(freieFelder);
-                                                number++;
                                             }
+                                            number++;
                                         }
                                     }
                                 }
