@@ -188,7 +188,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                         // Each map entry in enumeration order yields one item. ID
                                         // and FF come from the entry at position _z and Wert from
-                                        // column _z, so a 4-field map gives 4 items per row. If
+                                        // its column, so a 4-field map gives 4 items per row. If
                                         // the row has fewer columns, none of its items are kept
                                         // and the row goes to the catch.
                                         foreach (var feld in gallaNex.Dict_FreieFelder)
@@ -200,7 +200,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                             _newDataItem.ID = gallaNex.Dict_FreieFelder.Values.ElementAtOrDefault(_z);
                                             _newDataItem.Mandant = nummer;
                                             _newDataItem.FF = gallaNex.Dict_FreieFelder.Keys.ElementAtOrDefault(_z);
-                                            _newDataItem.Wert = _data[_z];
+                                            _newDataItem.Wert = _data[feld.Value];
                                             _newDataItem.OrgId = faktoren.OrgId;
                                             _newDataItem.OrgIdName = faktoren.OrgIdName;
                                             // Built from the configured MandantNummer, not from
