@@ -432,6 +432,24 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     }
 
+                    // insert 
+                    if (_Kanzleien?.Count > 0)
+                    {
+                        BulkInsert2 bulkInsert2 = new BulkInsert2
+                        {
+                            database = sqlDbo,
+                            user = sqlUser,
+                            password = sqlPwd,
+                            server = sqlServer
+                        };
+                        bulkInsert2.BulkInsert_To_SqlDatabase(_Kanzleien, "KanzVorgaenge");
+                        _Kanzleien.TrimExcess();
+                        _Kanzleien.Clear();
+                        // After this the list is null; the next file recreates it, and the
+                        // method's result depends on what the last file left behind.
+                        _Kanzleien = null;
+                    }
+
                     // delete big csv file
                     if (File.Exists(pathName))
                     {
@@ -460,24 +478,6 @@ namespace TelroVo.DataCube.ZalvoVo
                         {
                             MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         }
-                    }
-
-                    // insert 
-                    if (_Kanzleien?.Count > 0)
-                    {
-                        BulkInsert2 bulkInsert2 = new BulkInsert2
-                        {
-                            database = sqlDbo,
-                            user = sqlUser,
-                            password = sqlPwd,
-                            server = sqlServer
-                        };
-                        bulkInsert2.BulkInsert_To_SqlDatabase(_Kanzleien, "KanzVorgaenge");
-                        _Kanzleien.TrimExcess();
-                        _Kanzleien.Clear();
-                        // After this the list is null; the next file recreates it, and the
-                        // method's result depends on what the last file left behind.
-                        _Kanzleien = null;
                     }
                 }
                 catch (Exception ex)
