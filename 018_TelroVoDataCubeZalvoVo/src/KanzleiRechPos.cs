@@ -515,18 +515,17 @@ namespace TelroVo.DataCube.ZalvoVo
                                             // keeping one digit after the dot. For example,
                                             // "6.50/10" becomes "6.5/10" and "3.25/10" becomes
                                             // "3.2/10", with no rounding. A value without a slash,
-                                            // or with a slash but no dot, is stored as read.
+                                            // or without a dot before the slash, is stored as read.
                                             if (kanzleiRech.Zehntelsatz.Contains("/"))
                                             {
                                                 var strArr = kanzleiRech.Zehntelsatz.Split('/');
-                                                if (kanzleiRech.Zehntelsatz.Contains("."))
+                                                if (strArr[0].Contains("."))
                                                 {
                                                     var strArr1 = strArr[0].Split('.');
 
                                                     // If the part before the slash has nothing after its
-                                                    // dot, for example "6./10" or "6/10.5", strArr1[1]
-                                                    // is missing or empty. That line throws and the row
-                                                    // is dropped.
+                                                    // dot, for example "6./10", strArr1[1] is empty.
+                                                    // That line throws and the row is dropped.
                                                     ss = strArr1[0];
                                                     ss1 = strArr1[1].Substring(0, 1);
                                                     ss2 = strArr[1];
@@ -1134,8 +1133,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 list_Sap = null;
             }
 
-            // Delete errors always show a message box, whether or not the application runs on
-            // premise.
+            // Delete errors are logged, and shown in a message box only on premise.
             foreach (var pfad in zuLoeschendeDateien)
             {
                 if (File.Exists(pfad))
@@ -1146,7 +1144,11 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
                     catch (Exception e)
                     {
-                        MessageBox.Show(e.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        if (Statics.ApplicationRunOnpremise)
+                        {
+                            MessageBox.Show(e.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        }
+                        ErrorLogger.Log("Fehler: ", e);
                     }
                 }
             }
