@@ -183,10 +183,11 @@ namespace TelroVo.DataCube.ZalvoVo
                             if (DictRab.TryGetValue("RechnungsNr", out int _pos_RechnungsNr))
                             {
                                 // Quotes and "-S" are removed, so "\"1234-S\"" gives 1234. An
-                                // empty or non-numeric value throws, which ends this file in the
-                                // outer catch. Rows already listed stay in the list, and the file
-                                // is not deleted.
-                                _KanzleiRechnungsausgangsbuch.RgNr = Convert.ToInt64(zeile[_pos_RechnungsNr].Replace("\"", string.Empty).Replace("-S", string.Empty));
+                                // empty or non-numeric value leaves the number at 0.
+                                if (long.TryParse(zeile[_pos_RechnungsNr].Replace("\"", string.Empty).Replace("-S", string.Empty), out long _RechnungsNr))
+                                {
+                                    _KanzleiRechnungsausgangsbuch.RgNr = _RechnungsNr;
+                                }
                             }
 
                             // Rechnungsdatum
@@ -206,9 +207,12 @@ namespace TelroVo.DataCube.ZalvoVo
                             //DebitorenNummer
                             if (DictRab.TryGetValue("DebitorNr", out int _pos_DebitorNr))
                             {
-                                // Throws on empty or non-numeric values, with the same effect on
-                                // the file as RechnungsNr.
-                                _KanzleiRechnungsausgangsbuch.DebitorFibu = Convert.ToInt64(zeile[_pos_DebitorNr].Replace("\"", string.Empty));
+                                // An empty or non-numeric value leaves the number at 0, as for
+                                // RechnungsNr.
+                                if (long.TryParse(zeile[_pos_DebitorNr].Replace("\"", string.Empty), out long _DebitorNr))
+                                {
+                                    _KanzleiRechnungsausgangsbuch.DebitorFibu = _DebitorNr;
+                                }
                             }
 
                             //Mandant
@@ -332,8 +336,8 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                     }
 
-                    // If the delete fails, a message box is shown and the file stays, so it is
-                    // read again on the next run.
+                    // If the delete fails, the error is logged (and shown on premise) and the file
+                    // stays, so it is read again on the next run.
                     if (System.IO.File.Exists(path_file))
                     {
                         try
@@ -342,7 +346,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         catch (Exception convEx)
                         {
-                            MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            if (Statics.ApplicationRunOnpremise)
+                            {
+                                MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            }
+                            ErrorLogger.Log("Fehler: ", convEx);
                         }
                     }
 
@@ -359,7 +367,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         catch (Exception convEx)
                         {
-                            MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            if (Statics.ApplicationRunOnpremise)
+                            {
+                                MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            }
+                            ErrorLogger.Log("Fehler: ", convEx);
                         }
                     }
 
