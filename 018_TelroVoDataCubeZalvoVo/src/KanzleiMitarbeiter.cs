@@ -327,8 +327,8 @@ namespace TelroVo.DataCube.ZalvoVo
                 foreach (string path_file in lstReadFiles)
                 {
                     // The export is deleted even when some of its rows were skipped. If the
-                    // delete fails, a message box is shown and the file stays, so it is read
-                    // again on the next run.
+                    // delete fails, the error is logged (and shown on premise) and the file
+                    // stays, so it is read again on the next run.
                     if (System.IO.File.Exists(path_file))
                     {
                         try
@@ -337,7 +337,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         catch (Exception convEx)
                         {
-                            MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            if (Statics.ApplicationRunOnpremise)
+                            {
+                                MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            }
+                            ErrorLogger.Log("Fehler: ", convEx);
                         }
                     }
 
@@ -354,7 +358,11 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         catch (Exception convEx)
                         {
-                            MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            if (Statics.ApplicationRunOnpremise)
+                            {
+                                MessageBox.Show(convEx.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            }
+                            ErrorLogger.Log("Fehler: ", convEx);
                         }
                     }
                 }
