@@ -157,9 +157,8 @@ namespace TelroVo.DataCube.ZalvoVo
       GallaNex gallaNex,
       Faktoren faktoren)
     {
-      // Counts header rows. Because it is declared outside the file loop, only the first row of
-      // the first file found is read as a header. Every later row is read as data, including the
-      // first row of later files.
+      // Counts header rows. It and the column map are set back for each file, so the first row of
+      // every file is read as that file's header.
       int i = 0;
       this.DictKanzMitarbeiter = new Dictionary<string, int>();
       List<IDataItem> lstKanzMa = new List<IDataItem>();
@@ -188,6 +187,8 @@ namespace TelroVo.DataCube.ZalvoVo
             try
             {
               string str = text_File;
+              i = 0;
+              this.DictKanzMitarbeiter = new Dictionary<string, int>();
               List<string[]> lst_KurzBezeichnung = Faktoren.PrepareData(str, new string[] { ";" }, Encoding.GetEncoding(1252));
 
               // The parent folder name must be a whole number, such as "12". Otherwise every row
@@ -405,7 +406,12 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
                 catch (Exception ex)
                 {
-                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                  if (Statics.ApplicationRunOnpremise)
+                  {
+                    MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                  }
+
+                  ErrorLogger.Log("Fehler: ", ex);
                 }
               }
 
@@ -425,7 +431,12 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
                 catch (Exception ex)
                 {
-                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                  if (Statics.ApplicationRunOnpremise)
+                  {
+                    MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                  }
+
+                  ErrorLogger.Log("Fehler: ", ex);
                 }
               }
             #endregion
