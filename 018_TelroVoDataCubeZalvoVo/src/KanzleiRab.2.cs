@@ -182,8 +182,8 @@ namespace TelroVo.DataCube.ZalvoVo
       GallaNex gallaNex,
       Faktoren faktoren)
     {
-      // Only the first row of the first file found is read as a header. The column map built from
-      // it is reused for every other file.
+      // The first row of each file is read as that file's header; the counter and the column map
+      // are set back for each file.
       int i = 0;
       this.DictRab = new Dictionary<string, int>();
       List<IDataItem> lstKanzRab = new List<IDataItem>();
@@ -210,6 +210,8 @@ namespace TelroVo.DataCube.ZalvoVo
           try
           {
             string str = text_File;
+            i = 0;
+            this.DictRab = new Dictionary<string, int>();
             List<string[]> lst_testumrechnung = Faktoren.PrepareData(str, new string[] { ";" }, Encoding.GetEncoding(1252));
 
             DirectoryInfo dirInfo = new DirectoryInfo(text_File);
@@ -438,7 +440,12 @@ namespace TelroVo.DataCube.ZalvoVo
               }
               catch (Exception ex)
               {
-                MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                if (Statics.ApplicationRunOnpremise)
+                {
+                  MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                }
+
+                ErrorLogger.Log("Fehler: ", ex);
               }
             }
             #endregion
@@ -483,7 +490,12 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-              MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+              if (Statics.ApplicationRunOnpremise)
+              {
+                MessageBox.Show(ex.Message, "Delete File", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+              }
+
+              ErrorLogger.Log("Fehler: ", ex);
             }
           }
         }
