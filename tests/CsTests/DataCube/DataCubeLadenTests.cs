@@ -14,7 +14,7 @@ namespace CsTests.DataCube
     /// The DataCube's file loads (law-firm CSV exports of ADDISON, DALTETEC payroll text exports)
     /// into the cube, a database in PostgreSQL behind the SQL Server stand-in.
     /// </summary>
-    public class DataCubeLadenTests : IClassFixture<SqlServerStandIn>
+    public partial class DataCubeLadenTests : IClassFixture<SqlServerStandIn>
     {
         internal const string Db = "DataCubeTest";
 
