@@ -43,5 +43,39 @@ CREATE TABLE KanzMitarbeiter (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Export
                 Directory.Delete(ordner, true);
             }
         }
+
+        [Fact]
+        public void Rechnungen_ohne_Debitor_werden_mit_den_folgenden_geladen()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzRechnungsausgangsbuch;
+CREATE TABLE KanzRechnungsausgangsbuch (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, MandantId VARCHAR(100), KanzleiId VARCHAR(100),
+  Kanzlei BIGINT, Mandant BIGINT, Name1 VARCHAR(255), Nr_Name1 VARCHAR(255), DebitorFibu BIGINT, RgNr BIGINT, RgDatum DATE, FkRgDatum DATE,
+  RgDatum_Jahr INT, RgDatum_Monat INT, RgDatum_Tag INT, Netto FLOAT, Steuer FLOAT, Brutto FLOAT, Postpauschale FLOAT, Status VARCHAR(100), Versandweg VARCHAR(100))");
+            string ordner = Ordner();
+            Directory.CreateDirectory(Path.Combine(ordner, "7"));
+            string datei = Path.Combine(ordner, "7", "datatablerechnungen.csv");
+            File.WriteAllText(datei,
+                "MandantNr;Mandant;RechnungsNr;RechnungsDatum;DebitorNr;Gebühr;UStBetrag;Rechnungsbetrag;Status\r\n" +
+                "1000;Muster GmbH;17;15.03.2024;;100,00;19,00;119,00;offen\r\n" +
+                "1001;Beta AG;18;16.03.2024;11001;50,00;9,50;59,50;offen\r\n", Encoding.GetEncoding(1252));
+            // an unattended run: errors are logged, no dialog waits for a click
+            bool onpremise = Statics.ApplicationRunOnpremise;
+            Statics.ApplicationRunOnpremise = false;
+            try
+            {
+                new GallaNex().Get_Kanzlei_Rab(Faktoren(ordner));
+
+                var zeilen = Zeilen("SELECT Mandant, RgNr, DebitorFibu, RgDatum, Brutto, Nr_Name1 FROM KanzRechnungsausgangsbuch ORDER BY Mandant");
+                Assert.Equal(2, zeilen.Count);
+                Assert.Equal(new object[] { 1000L, 17L, 0L, new DateTime(2024, 3, 15), 119.0, "1000 - Muster GmbH" }, zeilen[0]);
+                Assert.Equal(new object[] { 1001L, 18L, 11001L, new DateTime(2024, 3, 16), 59.5, "1001 - Beta AG" }, zeilen[1]);
+                Assert.False(File.Exists(datei));
+            }
+            finally
+            {
+                Statics.ApplicationRunOnpremise = onpremise;
+                Directory.Delete(ordner, true);
+            }
+        }
     }
 }
