@@ -77,5 +77,43 @@ CREATE TABLE KanzRechnungsausgangsbuch (OrgId VARCHAR(100), OrgIdName VARCHAR(10
                 Directory.Delete(ordner, true);
             }
         }
+
+        [Fact]
+        public void Rechnungspositionen_jeder_Kanzlei_mit_eigener_Kopfzeile_und_Zehntelsatz_mit_Punkt_nach_dem_Bruchstrich()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzRechnungspositionen;
+CREATE TABLE KanzRechnungspositionen (OrgId VARCHAR(255), OrgIdName VARCHAR(255), Exportdatum DATETIME, MandantId VARCHAR(255), KanzleiId VARCHAR(255),
+  Kanzlei BIGINT, Mandant BIGINT, Name1 VARCHAR(255), Nr_Name1 VARCHAR(255), Auftrag BIGINT, Auftragsbezeichnung VARCHAR(255),
+  Nr_Auftragsbezeichnung VARCHAR(255), LfdNr BIGINT, Taetigkeit BIGINT, Taetigkeitsbezeichnung VARCHAR(255),
+  Nr_Taetigkeitsbezeichnung VARCHAR(255), Priorität INT, Art VARCHAR(255), Status VARCHAR(255), RgNr VARCHAR(255), RgDatum DATE,
+  FkRgDatum DATE, RgDatum_Jahr INT, RgDatum_Monat INT, RgDatum_Tag INT, Zeitraum DATE, ZeitraumPeriode INT, ZeitraumJahr INT, Gebuehr FLOAT,
+  USt VARCHAR(255), Standort VARCHAR(255), GGW FLOAT, Zehntelsatz VARCHAR(255), Multiplikator VARCHAR(255), Stunden FLOAT, Stundensatz FLOAT,
+  Stueckzahl FLOAT, Stueckpreis FLOAT, Festbetrag FLOAT, Pauschale FLOAT, Postpauschale FLOAT, Auslagen FLOAT, Reisekosten FLOAT,
+  VZintKosten FLOAT, VZextKosten FLOAT, Vorauszahlung FLOAT, Erloesaufteilung VARCHAR(255), LEStunden FLOAT, KostenIntern FLOAT,
+  KostenExtern FLOAT, DB1 FLOAT, DB2 FLOAT, DB3 FLOAT, DB4 FLOAT, HauptansprechpartnerNummer INT, Hauptansprechpartner VARCHAR(255),
+  ZustApNummer INT, ZustAp VARCHAR(255), VolleGebuehr FLOAT, GebuehrabzglVZ FLOAT, UStLeistungsdatum DATE)");
+            string ordner = Ordner();
+            Directory.CreateDirectory(Path.Combine(ordner, "7"));
+            Directory.CreateDirectory(Path.Combine(ordner, "8"));
+            File.WriteAllText(Path.Combine(ordner, "7", "datatablerechpos.csv"),
+                "MandantNr;Mandant;Zehntelsatz\r\n" +
+                "1000;Muster GmbH;6/10.5\r\n", Encoding.GetEncoding(1252));
+            File.WriteAllText(Path.Combine(ordner, "8", "datatablerechpos.csv"),
+                "Zehntelsatz;Mandant;MandantNr\r\n" +
+                "3.25/10;Beta AG;1001\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                new GallaNex().Get_Kanzlei_Rechnungspositionen(Faktoren(ordner));
+
+                var zeilen = Zeilen("SELECT Kanzlei, Mandant, Name1, Zehntelsatz FROM KanzRechnungspositionen ORDER BY Kanzlei");
+                Assert.Equal(2, zeilen.Count);
+                Assert.Equal(new object[] { 7L, 1000L, "Muster GmbH", "6/10.5" }, zeilen[0]);
+                Assert.Equal(new object[] { 8L, 1001L, "Beta AG", "3.2/10" }, zeilen[1]);
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
     }
 }
