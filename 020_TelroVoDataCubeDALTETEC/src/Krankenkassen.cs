@@ -55,9 +55,8 @@ namespace TelroVo.DataCube.DALTETEC
             System.Collections.Generic.List<string> files = new System.Collections.Generic.List<string>();
             try
             {
-                // The file must exist directly in the data folder, even though the search below
-                // also picks up copies in subfolders.
-                if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data) && System.IO.File.Exists(System.IO.Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubekrankenkassen.txt")))
+                // The search picks up the file in the data folder and in its subfolders.
+                if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data))
                 {
                     files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubekrankenkassen.txt".ToLower(), System.IO.SearchOption.AllDirectories));
                     if (files.Count > 0)
@@ -112,7 +111,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     continue;
                                                 }
                                             }
-                                            if (Dict.TryGetValue("GueltigBis", out index) && System.DateTime.TryParse(fields[index].Replace("\"", string.Empty), out System.DateTime gueltigBis))
+                                            if (Dict.TryGetValue("GueltigBis", out index) && System.DateTime.TryParse(fields[index].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out System.DateTime gueltigBis))
                                             {
                                                 krankenkassen.GueltigBis = gueltigBis;
                                                 // Years up to 1753 are mapped to the no-date value,
@@ -184,8 +183,9 @@ namespace TelroVo.DataCube.DALTETEC
                     }
                 }
             }
-            catch (System.Exception)
+            catch (System.Exception ex)
             {
+                TelroVo.DataCube.Parameter.ErrorLogger.Log("LohnKrankenkassen", ex);
                 return list;
             }
             return list;
