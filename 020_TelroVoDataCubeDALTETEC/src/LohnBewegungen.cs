@@ -83,7 +83,7 @@ namespace TelroVo.DataCube.DALTETEC
             System.Collections.Generic.List<string> files = new System.Collections.Generic.List<string>();
             try
             {
-                if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data) && System.IO.File.Exists(System.IO.Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubeberichtsdaten.txt")))
+                if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data))
                 {
                     files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubeberichtsdaten.txt".ToLower(), System.IO.SearchOption.AllDirectories));
                     if (files.Count > 0)
@@ -125,9 +125,7 @@ namespace TelroVo.DataCube.DALTETEC
                                         // LohnartenNummer columns exist.
                                         if (Dict.TryGetValue("PersNummer", out index))
                                         {
-                                            // Parsed as int, so numbers above int range leave
-                                            // PersNummer at 0 even though the property is long.
-                                            if (int.TryParse(fields[index].Replace("\"", string.Empty), out int persNummer))
+                                            if (long.TryParse(fields[index].Replace("\"", string.Empty), out long persNummer))
                                             {
                                                 lohnBewegungen.PersNummer = persNummer;
                                             }
