@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -748,18 +749,18 @@ namespace TelroVo.DataCube.DALTETEC
       string sqlPassword = Profile.Base64Decode(faktoren.SqlPassword);
       List<int> intList = new List<int>();
       // This lists the newest year followed by Lohn_AnzahlVorjahre earlier years. For example,
-      // 2024 with 2 gives 2024, 2023 and 2022.
+      // 2024 with 2 gives 2024, 2023 and 2022. Rows of other payroll months are skipped.
       for (var i = 0; i <= faktoren.Lohn_AnzahlVorjahre; i++)
       {
           intList.Add(faktoren.Lohn_JuengstesJahr - i);
       }
       num = 0;
+      CultureInfo de = CultureInfo.GetCultureInfo("de-DE");
       List<string> stringList1 = new List<string>();
       try
       {
-        // Processing only starts when the file exists directly in the configured folder. After
-        // that check, matching files in all subfolders are also read.
-        if (Directory.Exists(faktoren.Path_DaltetecLohn_Data) && File.Exists(Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubelohnkonten.txt")))
+        // Matching files in the configured folder and in all its subfolders are read.
+        if (Directory.Exists(faktoren.Path_DaltetecLohn_Data))
         {
           stringList1 = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnkonten.txt".ToLower(), SearchOption.AllDirectories).ToList();
           if (stringList1.Count > 0)
@@ -862,140 +863,140 @@ namespace TelroVo.DataCube.DALTETEC
                                     str1 = lineArray[value1].Replace("\"", string.Empty);
                                     // AbrMonat must be exactly six characters in the form yyyyMM.
                                     // For example, "202403" is rebuilt as "1.03.2024" and parsed
-                                    // with the current culture, which gives 1 March 2024. Any
+                                    // as a German date, which gives 1 March 2024. Any
                                     // other length, or a failed parse, keeps the default of
                                     // 30.12.1899.
                                     if (!string.IsNullOrEmpty(str1) && str1.Length == 6)
                                     {
                                         str2 = str1.Substring(0, 4);
                                         str3 = str1.Substring(4, 2);
-                                        if (DateTime.TryParse("1." + str3 + "." + str2, out result3))
+                                        if (DateTime.TryParse("1." + str3 + "." + str2, de, DateTimeStyles.None, out result3))
                                             lohnKonten.AbrMonat = result3;
                                     }
                                 }
                                 // All numeric columns below share one rule. A missing header or an
-                                // unparsable value leaves the property at 0. Parsing uses the
-                                // current culture, so the decimal separator in the file must match
-                                // the machine's culture.
+                                // unparsable value leaves the property at 0. Parsing uses German
+                                // number format with a decimal comma, whatever the machine's
+                                // culture.
                                 double result4;
-                                if (Dict.TryGetValue("DirektzusageBeitragPensionAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result4))
+                                if (Dict.TryGetValue("DirektzusageBeitragPensionAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result4))
                                     lohnKonten.DirektzusageBeitragPensionAN = result4;
                                 double result5;
-                                if (Dict.TryGetValue("Einmalbezug", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result5))
+                                if (Dict.TryGetValue("Einmalbezug", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result5))
                                     lohnKonten.Einmalbezug = result5;
                                 double result6;
-                                if (Dict.TryGetValue("LJ_Abschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result6))
+                                if (Dict.TryGetValue("LJ_Abschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result6))
                                     lohnKonten.LJ_Abschlag = result6;
                                 double result7;
-                                if (Dict.TryGetValue("LJ_Gesamtbrutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result7))
+                                if (Dict.TryGetValue("LJ_Gesamtbrutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result7))
                                     lohnKonten.LJ_Gesamtbrutto = result7;
                                 double result8;
-                                if (Dict.TryGetValue("LJ_Kindergeld", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result8))
+                                if (Dict.TryGetValue("LJ_Kindergeld", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result8))
                                     lohnKonten.LJ_Kindergeld = result8;
                                 double result9;
-                                if (Dict.TryGetValue("LJ_Kirchensteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result9))
+                                if (Dict.TryGetValue("LJ_Kirchensteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result9))
                                     lohnKonten.LJ_Kirchensteuer = result9;
                                 double result10;
-                                if (Dict.TryGetValue("LJ_Lohnsteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result10))
+                                if (Dict.TryGetValue("LJ_Lohnsteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result10))
                                     lohnKonten.LJ_Lohnsteuer = result10;
                                 double result11;
-                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Lohnsteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result11))
+                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Lohnsteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result11))
                                     lohnKonten.LJ_Pauschalsteuer_Lohnsteuer = result11;
                                 double result12;
-                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Solidarzuschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result12))
+                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Solidarzuschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result12))
                                     lohnKonten.LJ_Pauschalsteuer_Solidarzuschlag = result12;
                                 double result13;
-                                if (Dict.TryGetValue("LJ_Rentenversicherung_Brutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result13))
+                                if (Dict.TryGetValue("LJ_Rentenversicherung_Brutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result13))
                                     lohnKonten.LJ_Rentenversicherung_Brutto = result13;
                                 double result14;
-                                if (Dict.TryGetValue("LJ_Solidarzuschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result14))
+                                if (Dict.TryGetValue("LJ_Solidarzuschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result14))
                                     lohnKonten.LJ_Solidarzuschlag = result14;
                                 double result15;
-                                if (Dict.TryGetValue("LJ_Sozialversicherung_Beitrag_Arbeitnehmer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result15))
+                                if (Dict.TryGetValue("LJ_Sozialversicherung_Beitrag_Arbeitnehmer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result15))
                                     lohnKonten.LJ_Sozialversicherung_Beitrag_Arbeitnehmer = result15;
                                 double result16;
-                                if (Dict.TryGetValue("LJ_Steuerbrutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result16))
+                                if (Dict.TryGetValue("LJ_Steuerbrutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result16))
                                     lohnKonten.LJ_Steuerbrutto = result16;
                                 double result17;
-                                if (Dict.TryGetValue("LJ_Ueberzahlung", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result17))
+                                if (Dict.TryGetValue("LJ_Ueberzahlung", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result17))
                                     lohnKonten.LJ_Ueberzahlung = result17;
                                 double result18;
-                                if (Dict.TryGetValue("LJ_VWL", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result18))
+                                if (Dict.TryGetValue("LJ_VWL", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result18))
                                     lohnKonten.LJ_VWL = result18;
                                 double result19;
-                                if (Dict.TryGetValue("LJ_Zahlbetrag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result19))
+                                if (Dict.TryGetValue("LJ_Zahlbetrag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result19))
                                     lohnKonten.LJ_Zahlbetrag = result19;
                                 double result20;
-                                if (Dict.TryGetValue("WoechAz", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result20))
+                                if (Dict.TryGetValue("WoechAz", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result20))
                                     lohnKonten.WoechAz = result20;
                                 double result21;
-                                if (Dict.TryGetValue("KVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result21))
+                                if (Dict.TryGetValue("KVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result21))
                                     lohnKonten.KVLFDAN = result21;
                                 double result22;
-                                if (Dict.TryGetValue("KVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result22))
+                                if (Dict.TryGetValue("KVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result22))
                                     lohnKonten.KVLFDAG = result22;
                                 double result23;
-                                if (Dict.TryGetValue("RVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result23))
+                                if (Dict.TryGetValue("RVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result23))
                                     lohnKonten.RVLFDAN = result23;
                                 double result24;
-                                if (Dict.TryGetValue("RVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result24))
+                                if (Dict.TryGetValue("RVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result24))
                                     lohnKonten.RVLFDAG = result24;
                                 double result25;
-                                if (Dict.TryGetValue("AVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result25))
+                                if (Dict.TryGetValue("AVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result25))
                                     lohnKonten.AVLFDAN = result25;
                                 double result26;
-                                if (Dict.TryGetValue("AVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result26))
+                                if (Dict.TryGetValue("AVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result26))
                                     lohnKonten.AVLFDAG = result26;
                                 double result27;
-                                if (Dict.TryGetValue("PVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result27))
+                                if (Dict.TryGetValue("PVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result27))
                                     lohnKonten.PVLFDAN = result27;
                                 double result28;
-                                if (Dict.TryGetValue("PVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result28))
+                                if (Dict.TryGetValue("PVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result28))
                                     lohnKonten.PVLFDAG = result28;
                                 double result29;
-                                if (Dict.TryGetValue("Umlage1Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result29))
+                                if (Dict.TryGetValue("Umlage1Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result29))
                                     lohnKonten.Umlage1Lfd = result29;
                                 double result30;
-                                if (Dict.TryGetValue("Umlage2Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result30))
+                                if (Dict.TryGetValue("Umlage2Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result30))
                                     lohnKonten.Umlage2Lfd = result30;
                                 double result31;
-                                if (Dict.TryGetValue("Umlage3Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result31))
+                                if (Dict.TryGetValue("Umlage3Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result31))
                                     lohnKonten.Umlage3Lfd = result31;
                                 double result32;
-                                if (Dict.TryGetValue("WinterBauUml", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result32))
+                                if (Dict.TryGetValue("WinterBauUml", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result32))
                                     lohnKonten.WinterBauUml = result32;
                                 double result33;
-                                if (Dict.TryGetValue("WinterBauUmlAN_AG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result33))
+                                if (Dict.TryGetValue("WinterBauUmlAN_AG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result33))
                                     lohnKonten.WinterBauUmlAN_AG = result33;
                                 double result34;
-                                if (Dict.TryGetValue("InsolUml", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result34))
+                                if (Dict.TryGetValue("InsolUml", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result34))
                                     lohnKonten.InsolUml = result34;
                                 double result35;
-                                if (Dict.TryGetValue("ZVKRegelumlageAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result35))
+                                if (Dict.TryGetValue("ZVKRegelumlageAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result35))
                                     lohnKonten.ZVKRegelumlageAG = result35;
                                 double result36;
-                                if (Dict.TryGetValue("KVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result36))
+                                if (Dict.TryGetValue("KVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result36))
                                     lohnKonten.KVBruttoLfd = result36;
                                 double result37;
-                                if (Dict.TryGetValue("RVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result37))
+                                if (Dict.TryGetValue("RVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result37))
                                     lohnKonten.RVBruttoLfd = result37;
                                 double result38;
-                                if (Dict.TryGetValue("AVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result38))
+                                if (Dict.TryGetValue("AVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result38))
                                     lohnKonten.AVBruttoLfd = result38;
                                 double result39;
-                                if (Dict.TryGetValue("PVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result39))
+                                if (Dict.TryGetValue("PVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result39))
                                     lohnKonten.PVBruttoLfd = result39;
                                 double result40;
-                                if (Dict.TryGetValue("InflationsAusgleichsPraemie", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result40))
+                                if (Dict.TryGetValue("InflationsAusgleichsPraemie", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result40))
                                     lohnKonten.InflationsAusgleichsPraemie = result40;
                                 double result41;
-                                if (Dict.TryGetValue("UrlaubLfdJahr", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result41))
+                                if (Dict.TryGetValue("UrlaubLfdJahr", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result41))
                                     lohnKonten.UrlaubLfdJahr = result41;
                                 double result42;
-                                if (Dict.TryGetValue("UrlaubVorjahr", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result42))
+                                if (Dict.TryGetValue("UrlaubVorjahr", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result42))
                                     lohnKonten.UrlaubVorjahr = result42;
                                 double result43;
-                                if (Dict.TryGetValue("Sonderurlaub", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), out result43))
+                                if (Dict.TryGetValue("Sonderurlaub", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result43))
                                     lohnKonten.Sonderurlaub = result43;
                                 
                                 // These tag values come from the settings and are the same for
@@ -1014,6 +1015,8 @@ namespace TelroVo.DataCube.DALTETEC
                                 lohnKonten.SatzId = Guid.NewGuid().ToString();
                                 lohnKonten.Exportdatum = DateTime.Now;
                                 lohnKonten.Nr_Name= string.Format("{0} - {1}", lohnKonten.PersNummer, lohnKonten.Name);
+                                if (!intList.Contains(lohnKonten.AbrMonat.Year))
+                                    return;
                                 lohnKontenList.Add(lohnKonten);
                                 // The flush runs once the list holds more than
                                 // BatchSizeValueInsert items. With a setting of 1000, each batch
