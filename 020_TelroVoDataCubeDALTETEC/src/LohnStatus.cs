@@ -384,8 +384,7 @@ namespace TelroVo.DataCube.DALTETEC
       //Und die Jahre der letzten Monate mitgeben.
       List<int> jahre = new List<int>();
       // The loop runs from 0 up to and including Lohn_AnzahlVorjahre. For example, newest year
-      // 2024 with 2 prior years gives 2024, 2023 and 2022. The list is not used further in this
-      // method.
+      // 2024 with 2 prior years gives 2024, 2023 and 2022. Rows of other years are skipped.
       for(count = 0; count <= faktoren.Lohn_AnzahlVorjahre; count++)
         {
         jahre.Add(faktoren.Lohn_JuengstesJahr - count);
@@ -397,12 +396,10 @@ namespace TelroVo.DataCube.DALTETEC
 
       try
         {
-        if(Directory.Exists(faktoren.Path_DaltetecLohn_Data)
-           && File.Exists(Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubelohnstatus.txt")))
+        if(Directory.Exists(faktoren.Path_DaltetecLohn_Data))
           {
           // Only files named exactly datacubelohnstatus.txt are loaded, at any depth below the
-          // data folder. The File.Exists check above also requires one such file directly in the
-          // folder itself, or nothing is loaded at all.
+          // data folder.
           lohnDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnstatus.txt".ToLower(), SearchOption.AllDirectories).ToList();
           if(lohnDatafiles.Count > 0)
             {
@@ -541,6 +538,7 @@ namespace TelroVo.DataCube.DALTETEC
                           // Every row gets its own DateTime.Now, so the rows of one load can
                           // differ slightly in Exportdatum.
                           lohnStatus.Exportdatum = DateTime.Now;
+                          if(!jahre.Contains(lohnStatus.AbrMonat_Year)) { continue; }
                           lohnStatusList.Add(lohnStatus);
                           }
                         }
@@ -579,7 +577,7 @@ namespace TelroVo.DataCube.DALTETEC
           }
         }
 
-      catch(Exception) { return lohnStatusList; }
+      catch(Exception ex) { ErrorLogger.Log("LohnStatus", ex); return lohnStatusList; }
 
 
       return lohnStatusList;
