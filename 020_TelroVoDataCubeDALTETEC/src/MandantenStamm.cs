@@ -271,14 +271,13 @@ namespace TelroVo.DataCube.DALTETEC
                                                     {
                                                         var ss = s.Split(new char[] { '.' });
                                                         // Day 1 is prefixed, so "03.2015" becomes
-                                                        // "1.03.2015". It is then parsed with the current
-                                                        // culture, which gives the first of March under a
-                                                        // day-first culture. Only the first two
+                                                        // "1.03.2015". It is then parsed as a German date,
+                                                        // which gives the first of March. Only the first two
                                                         // dot-separated parts are used.
                                                         string ee = "1.";
                                                         string rr = ss[0].ToString();
                                                         string tt = ss[1].ToString();
-                                                        if(DateTime.TryParse(ee + rr + "." + tt, out DateTime sd))
+                                                        if(DateTime.TryParse(ee + rr + "." + tt, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime sd))
                                                         {
                                                             daten2.MandatBeginnAm = sd;
                                                         }
@@ -294,7 +293,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                         string ee = "1.";
                                                         string rr = ss[0].ToString();
                                                         string tt = ss[1].ToString();
-                                                        if (DateTime.TryParse(ee + rr + "." + tt, out DateTime sd))
+                                                        if (DateTime.TryParse(ee + rr + "." + tt, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime sd))
                                                         {
                                                             daten2.MandatEndetAm = sd;
                                                         }
@@ -350,8 +349,9 @@ namespace TelroVo.DataCube.DALTETEC
                     return list;
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                ErrorLogger.Log("MandantenStamm", ex);
                 return list;
             }
 
