@@ -337,9 +337,8 @@ namespace TelroVo.DataCube.DALTETEC
             {
                 int tmpString = 0;
 
-                // Nothing is read unless the file exists directly in the data folder. Once it
-                // does, every copy in all subfolders is picked up as well.
-                if ((Directory.Exists(faktoren.Path_DaltetecLohn_Data) == true) && File.Exists(Path.Combine(faktoren.Path_DaltetecLohn_Data, "datacubepersonalstamm.txt")) == true)
+                // Every copy in the data folder and in all its subfolders is picked up.
+                if (Directory.Exists(faktoren.Path_DaltetecLohn_Data) == true)
                 {
                     listDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubepersonalstamm.txt".ToLower(), SearchOption.AllDirectories).ToList();
 
@@ -386,7 +385,7 @@ namespace TelroVo.DataCube.DALTETEC
                                         {
                                             dlsdata.Mandant = iMandant;
 
-                                            if (Dict.TryGetValue("PersNummer", out tmpString) == true && int.TryParse(vars[tmpString].Replace("\"", string.Empty), out int iPersNr) == true)
+                                            if (Dict.TryGetValue("PersNummer", out tmpString) == true && long.TryParse(vars[tmpString].Replace("\"", string.Empty), out long iPersNr) == true)
                                             {
                                                 dlsdata.PersNummer = iPersNr;
 
@@ -416,7 +415,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                 // SQL datetime type accepts, since its earliest year
                                                 // is 1753. A date that cannot be parsed leaves the
                                                 // default in place.
-                                                if (Dict.TryGetValue("Eintritt", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), out DateTime dtEintritt) == true)
+                                                if (Dict.TryGetValue("Eintritt", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtEintritt) == true)
                                                 {
                                                     dlsdata.Eintritt = dtEintritt;
 
@@ -426,7 +425,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("Austritt", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), out DateTime dtAustritt) == true)
+                                                if (Dict.TryGetValue("Austritt", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtAustritt) == true)
                                                 {
                                                     dlsdata.Austritt = dtAustritt;
                                                     if (dlsdata.Austritt.Year <= 1753)
@@ -435,7 +434,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("GebDatum", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), out DateTime dtGebdat) == true)
+                                                if (Dict.TryGetValue("GebDatum", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtGebdat) == true)
                                                 {
                                                     dlsdata.GebDatum = dtGebdat;
                                                     if (dlsdata.GebDatum.Year <= 1753)
@@ -810,10 +809,11 @@ namespace TelroVo.DataCube.DALTETEC
                     }
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
                 // Any failure outside the per-file handling, such as during enumeration or upload,
-                // ends the whole run. The remaining files are not processed.
+                // is logged and ends the whole run. The remaining files are not processed.
+                ErrorLogger.Log("StammPersonal", ex);
                 return dlsDatas;
             }
 
