@@ -1,0 +1,97 @@
+using System;
+using System.Globalization;
+using System.IO;
+using System.Text;
+using System.Threading;
+using CsTests.SqlServer;
+using Xunit;
+
+namespace CsTests.DataCube
+{
+    /// <summary>
+    /// The DALTETEC payroll text exports (020) into the cube: several export files, the payroll
+    /// years of the profile and German numbers on any machine.
+    /// </summary>
+    public class DaltetecLohnTests : IClassFixture<SqlServerStandIn>
+    {
+        private const string Db = DataCubeLadenTests.Db;
+
+        public DaltetecLohnTests(SqlServerStandIn standIn)
+        {
+            SqlServerStandIn.Execute("", "IF DB_ID('" + Db + "') IS NULL CREATE DATABASE [" + Db + "]");
+        }
+
+        [Fact]
+        public void Daltetec_Lohnarten_aus_Unterordnern_lesen_jede_Datei_mit_ihrer_Kopfzeile()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnLohnarten;
+CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, ID VARCHAR(255), PlanLoA INT, Nummer INT, Bezeichnung VARCHAR(255),
+  Nr_Bezeichnung VARCHAR(255), Kostenart INT, Sachkonto INT, AbrufBetrag INT, AbrufKostenart INT, AbrufKostenstelle INT, AbrufKostentraeger INT,
+  AbrufLohnsatz INT, AbrufProzent INT, AbrufStunden INT, AbrufTage INT)");
+            string ordner = DataCubeLadenTests.Ordner();
+            // one export per client folder, none in the data folder itself; the second has another column order
+            Directory.CreateDirectory(Path.Combine(ordner, "1"));
+            Directory.CreateDirectory(Path.Combine(ordner, "2"));
+            File.WriteAllText(Path.Combine(ordner, "1", "datacubelohnarten.txt"),
+                "PlanLoA;Nummer;Bezeichnung\r\n" +
+                "1;100;Gehalt\r\n", Encoding.GetEncoding(1252));
+            File.WriteAllText(Path.Combine(ordner, "2", "datacubelohnarten.txt"),
+                "Nummer;Bezeichnung;PlanLoA\r\n" +
+                "200;Überstunden;2\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnArten(DataCubeLadenTests.Faktoren(ordner));
+
+                var zeilen = DataCubeLadenTests.Zeilen("SELECT PlanLoA, Nummer, Bezeichnung, ID FROM LohnLohnarten ORDER BY Nummer");
+                Assert.Equal(2, zeilen.Count);
+                Assert.Equal(new object[] { 1, 100, "Gehalt", "Kanzlei Test_1_100" }, zeilen[0]);
+                Assert.Equal(new object[] { 2, 200, "Überstunden", "Kanzlei Test_2_200" }, zeilen[1]);
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
+        public void Daltetec_Lohnbewegungen_nur_der_Lohnjahre_mit_deutschen_Zahlen()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnBewegungen;
+CREATE TABLE LohnBewegungen (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, MandantId VARCHAR(100), PersId VARCHAR(100), SatzId VARCHAR(100),
+  DlsId VARCHAR(100), PersNummer BIGINT, Mandant BIGINT, PlanLoA BIGINT, LohnartenNummer BIGINT, LohnartenBezeichnung VARCHAR(255), Nr_Bezeichnung VARCHAR(255),
+  Herkunft BIGINT, Herkunft_Bezeichnung VARCHAR(255), AbrStatus BIGINT, AbrStatus_Bezeichnung VARCHAR(255), Abrechnungsmonat DATE, Abrechnungsmonat_Jahr BIGINT,
+  Abrechnungsmonat_Monat BIGINT, PBI_Abrechnungsmonat_MY VARCHAR(10), PBI_Abrechnungsmonat_YM VARCHAR(10), Version BIGINT, Verrechnungsmonat DATE,
+  Verrechnungsmonat_Jahr BIGINT, Verrechnungsmonat_Monat BIGINT, PBI_Verrechnungsmonat VARCHAR(10), BewDatumTag BIGINT, Lohnsatz FLOAT, Prozentsatz FLOAT,
+  Tage FLOAT, StundenEinheit FLOAT, Betrag FLOAT, Kostenstelle BIGINT, KostenstellenBezeichnung VARCHAR(255), Kostentraeger BIGINT,
+  KostentraegerBezeichnung VARCHAR(255), KontoBuchungsbeleg BIGINT, Kostenart BIGINT, Kostenart2 BIGINT, DLS_Lohnartennummer BIGINT,
+  DLS_Steuerschluessel VARCHAR(255), DLS_PauschalsteuerPrz FLOAT, DLS_Masseinheit VARCHAR(255), DLS_Pers_Version BIGINT, VerknuepfteLohnart BIGINT)");
+            string ordner = DataCubeLadenTests.Ordner();
+            File.WriteAllText(Path.Combine(ordner, "datacubeberichtsdaten.txt"),
+                "Mandant;PersNummer;LohnartenNummer;LohnartenBezeichnung;Einheit Faktor A;Faktor A;Faktor B;Abrechnungsmonat_Monat;Abrechnungsmonat_Jahr\r\n" +
+                "1;3000000001;100;Gehalt;Std;7,5;1.234,56;3;2024\r\n" +
+                "1;42;100;Gehalt;EUR;2.000,00;;3;2021\r\n", Encoding.GetEncoding(1252));
+            var faktoren = DataCubeLadenTests.Faktoren(ordner);
+            // the profile's payroll years: 2024 and the year before
+            faktoren.Lohn_JuengstesJahr = 2024;
+            faktoren.Lohn_AnzahlVorjahre = 1;
+            CultureInfo kultur = Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                // a machine with a decimal point
+                Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo("en-US");
+                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnBewegungen(faktoren);
+                Thread.CurrentThread.CurrentCulture = kultur;
+
+                var zeilen = DataCubeLadenTests.Zeilen("SELECT PersNummer, PersId, StundenEinheit, Betrag, Abrechnungsmonat FROM LohnBewegungen");
+                Assert.Single(zeilen);
+                Assert.Equal(new object[] { 3000000001L, "Kanzlei Test_1_3000000001", 7.5, 1234.56, new DateTime(2024, 3, 1) },
+                    new object[] { Convert.ToInt64(zeilen[0][0]), zeilen[0][1], zeilen[0][2], zeilen[0][3], Convert.ToDateTime(zeilen[0][4]) });
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = kultur;
+                Directory.Delete(ordner, true);
+            }
+        }
+    }
+}
