@@ -66,7 +66,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // DateTime.Now.ToString() follows the current culture; colons and spaces are replaced
             // so the timestamp can be used in a file name, for example "01.02.2024 13:05:00"
             // becomes "01.02.2024-13-05-00".
-            string dirDateTime = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string dirDateTime = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
 
             string ext1 = ".csv";
             if (faktoren.OptExportTxt)
@@ -135,15 +135,15 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         // lower limit of the SQL Server datetime type.
                         if (!(Item.BELEGDATUM.Year > 1753))
                         {
-                            // Convert.ToDateTime parses this string with the current culture, so
-                            // it relies on a day-first date format such as German.
-                            Item.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:01");
+                            // The value is built from its parts, so it does not depend on the
+                            // current culture.
+                            Item.BELEGDATUM = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
 
                         Item.NETTODATUM = op.m_NettoFaelligkeit;
                         if (!(Item.NETTODATUM.Year > 1753))
                         {
-                            Item.NETTODATUM = Convert.ToDateTime("30.12.1899 00:00:01");
+                            Item.NETTODATUM = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
 
                         if (faktoren.ChkSemikolonBuchungstext)
@@ -175,19 +175,19 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         Item.MAHNDATUM0 = op[0];
                         if (!(Item.MAHNDATUM0.Year > 1753))
                         {
-                            Item.MAHNDATUM0 = Convert.ToDateTime("30.12.1899 00:00:01");
+                            Item.MAHNDATUM0 = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
 
                         Item.MAHNDATUM1 = op[1];
                         if (!(Item.MAHNDATUM1.Year > 1753))
                         {
-                            Item.MAHNDATUM1 = Convert.ToDateTime("30.12.1899 00:00:01");
+                            Item.MAHNDATUM1 = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
 
                         Item.MAHNDATUM2 = op[2];
                         if (!(Item.MAHNDATUM2.Year > 1753))
                         {
-                            Item.MAHNDATUM2 = Convert.ToDateTime("30.12.1899 00:00:01");
+                            Item.MAHNDATUM2 = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
 
                         Item.MAHNSTATUS = op.m_MahnStatus;
@@ -225,7 +225,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         Item.Auszifferungsdatum = op.m_Auszifferungsdatum;
                         if (!(Item.Auszifferungsdatum.Year > 1753))
                         {
-                            Item.Auszifferungsdatum = Convert.ToDateTime("30.12.1899 00:00:01");
+                            Item.Auszifferungsdatum = new DateTime(1899, 12, 30, 0, 0, 1);
                         }
 
                         // With OptAusgeziffertAlle set, account range and clearing date limits are
@@ -289,10 +289,12 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             faktoren.AnzahlAusgeziffertKreditoren += 1;
                         }
 
+                        if (Marshal.IsComObject(op)) Marshal.ReleaseComObject(op);
                         j++;
                         op = OPSuche.get_GetAt(j);
 
                     }
+                    if (Marshal.IsComObject(OPSuche)) Marshal.ReleaseComObject(OPSuche);
 
                     // Each account COM object is released before the next one is fetched, so
                     // references do not pile up over long account lists.
