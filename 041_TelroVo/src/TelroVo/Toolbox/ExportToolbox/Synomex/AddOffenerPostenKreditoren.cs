@@ -72,7 +72,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             // Colons and spaces in the current date and time become hyphens so the timestamp can
             // be part of a file name. The format follows the current culture.
-            string dtime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string dtime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             string extension = ".csv";
             if (faktoren.OptExportTxt) { extension = ".txt"; }
             string filename = string.Empty;
@@ -118,9 +118,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         addOffenerPostenKreditoren.BELEGDATUM = offenePoste.m_BelegDatum;
                         // Dates in the year 1753 or earlier are replaced by one fixed value, so
                         // later output never holds such a year.
-                        if (!(addOffenerPostenKreditoren.BELEGDATUM.Year > 1753)) { addOffenerPostenKreditoren.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:01"); }
+                        if (!(addOffenerPostenKreditoren.BELEGDATUM.Year > 1753)) { addOffenerPostenKreditoren.BELEGDATUM = new DateTime(1899, 12, 30, 0, 0, 1); }
                         addOffenerPostenKreditoren.NETTODATUM = offenePoste.m_NettoFaelligkeit;
-                        if (!(addOffenerPostenKreditoren.NETTODATUM.Year > 1753)) { addOffenerPostenKreditoren.NETTODATUM = Convert.ToDateTime("30.12.1899 00:00:01"); }
+                        if (!(addOffenerPostenKreditoren.NETTODATUM.Year > 1753)) { addOffenerPostenKreditoren.NETTODATUM = new DateTime(1899, 12, 30, 0, 0, 1); }
                         if (faktoren.ChkSemikolonBuchungstext)
                         {
                             // Semicolons are replaced only when the option is set. Line breaks
@@ -144,11 +144,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         // The three dunning dates come from indices 0 to 2 of the item and get the
                         // same year check as the other dates.
                         addOffenerPostenKreditoren.MAHNDATUM0 = offenePoste[0];
-                        if (!(addOffenerPostenKreditoren.MAHNDATUM0.Year > 1753)) { addOffenerPostenKreditoren.MAHNDATUM0 = Convert.ToDateTime("30.12.1899 00:00:01"); }
+                        if (!(addOffenerPostenKreditoren.MAHNDATUM0.Year > 1753)) { addOffenerPostenKreditoren.MAHNDATUM0 = new DateTime(1899, 12, 30, 0, 0, 1); }
                         addOffenerPostenKreditoren.MAHNDATUM1 = offenePoste[1];
-                        if (!(addOffenerPostenKreditoren.MAHNDATUM1.Year > 1753)) { addOffenerPostenKreditoren.MAHNDATUM1 = Convert.ToDateTime("30.12.1899 00:00:01"); }
+                        if (!(addOffenerPostenKreditoren.MAHNDATUM1.Year > 1753)) { addOffenerPostenKreditoren.MAHNDATUM1 = new DateTime(1899, 12, 30, 0, 0, 1); }
                         addOffenerPostenKreditoren.MAHNDATUM2 = offenePoste[2];
-                        if (!(addOffenerPostenKreditoren.MAHNDATUM2.Year > 1753)) { addOffenerPostenKreditoren.MAHNDATUM2 = Convert.ToDateTime("30.12.1899 00:00:01"); }
+                        if (!(addOffenerPostenKreditoren.MAHNDATUM2.Year > 1753)) { addOffenerPostenKreditoren.MAHNDATUM2 = new DateTime(1899, 12, 30, 0, 0, 1); }
 
                         addOffenerPostenKreditoren.MAHNSTATUS = offenePoste.m_MahnStatus;
                         addOffenerPostenKreditoren.MAHNSPERRE = offenePoste.m_IsMahnungGesperrt;
@@ -201,9 +201,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             faktoren.AnzahlOffenePostenKreditoren += 1;
                         }
                         //ENDE Schreiben der Ausgabe in List<string> und anschließendem Schreiben in die entsprechende Datei
+                        if (Marshal.IsComObject(offenePoste)) Marshal.ReleaseComObject(offenePoste);
                         k++;
                         offenePoste = opSuche.get_GetAt(k);
                     }
+                    if (Marshal.IsComObject(opSuche)) Marshal.ReleaseComObject(opSuche);
                     // Released before moving on, so each account's COM object is freed once it has
                     // been read.
                     if (Marshal.IsComObject(konto)) Marshal.ReleaseComObject(konto);
