@@ -78,7 +78,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Colons and spaces are replaced so that the time stamp can sit in a file name. For
             // example "dd.MM.yyyy hh:mm:ss" turns into "dd.MM.yyyy-hh-mm-ss". The text follows the
             // current culture.
-            var datum = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            var datum = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             var dateiEndung = ".csv";
 
             if (faktoren.OptExportTxt)
@@ -175,6 +175,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         tesRow++;
                     }
 
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwBuchungskreis)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreis);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(rwKontenblatt)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwKontenblatt);
                     if (System.Runtime.InteropServices.Marshal.IsComObject(rwFibuKonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwFibuKonto);
                     rwFibuKonto = rwKreditorkonten.GetNext;
                 }
@@ -204,11 +206,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenKreditoren.BELEGDATUM = rwKontenblatt.m_BelegDatum;
 
             // Dates in year 1753 or earlier count as unset and are replaced by the fixed
-            // placeholder 30.12.1899. The string is parsed with the current culture, so it needs a
-            // culture that reads day.month.year.
+            // placeholder 30.12.1899, built from its parts, so it does not depend on the current
+            // culture.
             if (addKontenKreditoren.BELEGDATUM.Year <= 1753)
             {
-                addKontenKreditoren.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenKreditoren.BELEGDATUM = new DateTime(1899, 12, 30);
             }
 
             // TrimStart with an empty array strips leading white space only.
@@ -252,7 +254,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (addKontenKreditoren.ErfassungsDatum.Year <= 1753)
             {
-                addKontenKreditoren.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenKreditoren.ErfassungsDatum = new DateTime(1899, 12, 30);
             }
 
             // A null value keeps the string.Empty default, so the column is empty rather than
@@ -266,7 +268,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (addKontenKreditoren.AenderungsDatum.Year <= 1753)
             {
-                addKontenKreditoren.AenderungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenKreditoren.AenderungsDatum = new DateTime(1899, 12, 30);
             }
 
             if (rwKontenblatt.m_GeaendertVon != null)
@@ -282,7 +284,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (addKontenKreditoren.KOSTLEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenKreditoren.KOSTLEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenKreditoren.KOSTLEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
             addKontenKreditoren.WAEHRUNGSID = rwKontenblatt.m_WaehrungID;
@@ -296,7 +298,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (addKontenKreditoren.LEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenKreditoren.LEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenKreditoren.LEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
             addKontenKreditoren.BELEGLINK = rwKontenblatt.m_BelegLink;
