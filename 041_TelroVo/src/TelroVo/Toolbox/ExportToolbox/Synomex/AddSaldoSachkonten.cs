@@ -69,10 +69,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
           new Addison.Connect.AFibu.RwBuchungskreisTool();
       addMandant = addBOManager[faktoren.MandantNummer];
       addProject = addMandant.GetFibuProject;
-      // DateTime.Now.ToString() follows the current culture. Colons and spaces are swapped for
-      // dashes so the time can go into a file name, but other characters, such as slashes in some
-      // date formats, are left as they are.
-      string append = DateTime.Now.ToString().Replace(":","-").Replace(" ","-");
+      // DateTime.Now.ToString() follows the current culture. Colons, spaces and slashes are swapped
+      // for dashes so the time can go into a file name.
+      string append = DateTime.Now.ToString().Replace(":","-").Replace(" ","-").Replace("/","-");
       string appenddatei = ".csv";
       if(faktoren.OptExportTxt){appenddatei=".txt";}
       string outstr = String.Empty;
@@ -97,12 +96,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             {
               if(faktoren.ChkSkipSaldenlisten)
               {
-                // Skipped accounts go to the next account straight away. The COM release further
-                // down is not reached for them.
-                if (steuerung.dictSkipkonten.ContainsKey(fibukonto.m_KontoNr))  {fibukonto = sachkonten.GetNext; continue;}
+                // Skipped accounts release their COM object and go to the next account straight
+                // away.
+                if (steuerung.dictSkipkonten.ContainsKey(fibukonto.m_KontoNr))  {if (System.Runtime.InteropServices.Marshal.IsComObject(fibukonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(fibukonto); fibukonto = sachkonten.GetNext; continue;}
               }
               // A fresh tool per account, so the area flags set for the previous account do not
               // carry over into pass 0 of this one.
+              if (System.Runtime.InteropServices.Marshal.IsComObject(buchungskreistool)) System.Runtime.InteropServices.Marshal.ReleaseComObject(buchungskreistool);
               buchungskreistool = 
                 new Addison.Connect.AFibu.RwBuchungskreisTool();
               // Index 0 is the pass with no booking area switched on. Each later pass i switches
