@@ -134,7 +134,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // The current local time is turned into a file-name part by replacing colons and
             // spaces with dashes. Under a German culture, for example, "15.03.2024 14:05:09"
             // becomes "15.03.2024-14-05-09". The exact text depends on the current culture.
-            string DateiDirektausgabe = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string DateiDirektausgabe = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
 
             string DateiendungExport = ".csv";
             if (faktoren.OptExportTxt)
@@ -475,11 +475,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.BUCHUNGSKREIS = rwKontenblatt.m_Buchungskreis;
             addKontenSachkonten.BUCHUNGSSL = rwKontenblatt.m_Buchungsschluessel;
             addKontenSachkonten.BELEGDATUM = rwKontenblatt.m_BelegDatum;
-            // Dates in the year 1753 or earlier are replaced with 30.12.1899. Convert.ToDateTime
-            // parses that text with the current culture.
+            // Dates in the year 1753 or earlier are replaced with 30.12.1899, built from its
+            // parts, so it does not depend on the current culture.
             if (addKontenSachkonten.BELEGDATUM.Year <= 1753)
             {
-                addKontenSachkonten.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.BELEGDATUM = new DateTime(1899, 12, 30);
             }
             // Leading spaces are removed from the document number, and trailing ones are kept.
             addKontenSachkonten.BELEGNR = rwKontenblatt.m_BelegNr.TrimStart();
@@ -523,7 +523,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
-                addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.ErfassungsDatum = new DateTime(1899, 12, 30);
             }
 
             // A null user name keeps the empty-string default, so no null is concatenated into the
@@ -538,7 +538,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.AenderungsDatum = rwKontenblatt.m_GeaendertAm;
             if (addKontenSachkonten.AenderungsDatum.Year <= 1753)
             {
-                addKontenSachkonten.AenderungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.AenderungsDatum = new DateTime(1899, 12, 30);
             }
 
             if (rwKontenblatt.m_GeaendertVon != null)
@@ -555,7 +555,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.KOSTLEISTUNGSDATUM = rwKontenblatt.m_KostLeistungsDatum;
             if (addKontenSachkonten.KOSTLEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenSachkonten.KOSTLEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.KOSTLEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
 
@@ -571,7 +571,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.LEISTUNGSDATUM = rwKontenblatt.m_LeistungsDatum;
             if (addKontenSachkonten.LEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenSachkonten.LEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.LEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
 
@@ -715,7 +715,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.BELEGDATUM = rwKontenblatt.m_BelegDatum;
             if (addKontenSachkonten.BELEGDATUM.Year <= 1753)
             {
-                addKontenSachkonten.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.BELEGDATUM = new DateTime(1899, 12, 30);
             }
             addKontenSachkonten.BELEGNR = rwKontenblatt.m_BelegNr.TrimStart();
             addKontenSachkonten.BUCHSTEUERSL = rwKontenblatt.m_Steuerschluessel;
@@ -748,7 +748,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
-                addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.ErfassungsDatum = new DateTime(1899, 12, 30);
             }
 
             if (rwKontenblatt.m_ErfasstVon != null)
@@ -761,7 +761,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.AenderungsDatum = rwKontenblatt.m_GeaendertAm;
             if (addKontenSachkonten.AenderungsDatum.Year <= 1753)
             {
-                addKontenSachkonten.AenderungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.AenderungsDatum = new DateTime(1899, 12, 30);
             }
 
             if (rwKontenblatt.m_GeaendertVon != null)
@@ -778,7 +778,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.KOSTLEISTUNGSDATUM = rwKontenblatt.m_KostLeistungsDatum;
             if (addKontenSachkonten.KOSTLEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenSachkonten.KOSTLEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.KOSTLEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
 
@@ -792,7 +792,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.LEISTUNGSDATUM = rwKontenblatt.m_LeistungsDatum;
             if (addKontenSachkonten.LEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenSachkonten.LEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.LEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
 
@@ -928,7 +928,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.BELEGDATUM = rwKontenblatt.m_BelegDatum;
             if (addKontenSachkonten.BELEGDATUM.Year <= 1753)
             {
-                addKontenSachkonten.BELEGDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.BELEGDATUM = new DateTime(1899, 12, 30);
             }
             addKontenSachkonten.BELEGNR = rwKontenblatt.m_BelegNr.TrimStart();
             addKontenSachkonten.BUCHSTEUERSL = rwKontenblatt.m_Steuerschluessel;
@@ -961,7 +961,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.ErfassungsDatum = rwKontenblatt.m_Erfassungsdatum;
             if (addKontenSachkonten.ErfassungsDatum.Year <= 1753)
             {
-                addKontenSachkonten.ErfassungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.ErfassungsDatum = new DateTime(1899, 12, 30);
             }
 
             if (rwKontenblatt.m_ErfasstVon != null)
@@ -974,7 +974,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.AenderungsDatum = rwKontenblatt.m_GeaendertAm;
             if (addKontenSachkonten.AenderungsDatum.Year <= 1753)
             {
-                addKontenSachkonten.AenderungsDatum = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.AenderungsDatum = new DateTime(1899, 12, 30);
             }
 
             if (rwKontenblatt.m_GeaendertVon != null)
@@ -991,7 +991,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.KOSTLEISTUNGSDATUM = rwKontenblatt.m_KostLeistungsDatum;
             if (addKontenSachkonten.KOSTLEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenSachkonten.KOSTLEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.KOSTLEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
 
@@ -1005,7 +1005,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             addKontenSachkonten.LEISTUNGSDATUM = rwKontenblatt.m_LeistungsDatum;
             if (addKontenSachkonten.LEISTUNGSDATUM.Year <= 1753)
             {
-                addKontenSachkonten.LEISTUNGSDATUM = Convert.ToDateTime("30.12.1899 00:00:00");
+                addKontenSachkonten.LEISTUNGSDATUM = new DateTime(1899, 12, 30);
             }
 
 
