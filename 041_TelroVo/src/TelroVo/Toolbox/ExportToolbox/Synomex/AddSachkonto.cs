@@ -56,7 +56,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             mandant = addBOManager[faktoren.MandantNummer];
             projekt = mandant.GetFibuProject;
 
-            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
 
             string EndungCSV = ".csv";
             if (faktoren.OptExportTxt)
