@@ -54,9 +54,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             AddKostenstelle clKostenstelle = new AddKostenstelle();
             IAddKostenstellenVerwaltung clKostenstellenVerwaltung;
              
-            // Colons and spaces are removed for the file name; other culture-specific characters
-            // remain.
-            string strDatumZeit = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            // Colons, spaces and slashes are removed for the file name; other culture-specific
+            // characters remain.
+            string strDatumZeit = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
             string strString = ".csv";
             if (faktoren.OptExportTxt) strString = ".txt";
             
