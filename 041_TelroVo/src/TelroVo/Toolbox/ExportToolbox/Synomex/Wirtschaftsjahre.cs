@@ -47,7 +47,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             Addison.Connect.AFibu.RwFibuWJ rwFibuWJDE = new RwFibuWJ();
 
 
-            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
 
             string EndungCSV = ".csv";
             if (faktoren.OptExportTxt)
