@@ -56,7 +56,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             RwFibuWJ fibuWJ = new RwFibuWJ();
 
             // Filename ermitteln
-            string time = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+            string time = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
 
             string dateiendung = ".csv";
             if (faktoren.OptExportTxt)
