@@ -109,10 +109,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             date = DateTime.MinValue;
             date = DateTime.FromOADate(Convert.ToDouble(personalVersion["Austritt"]));
             // An OLE Automation date of 0 converts to 30.12.1899, which stands for "no leaving
-            // date" and is written as an empty string. The match only works when the current
-            // culture's short date format is dd.MM.yyyy; under any other format, 0 is exported as
-            // a date.
-            if (date.ToShortDateString() == "30.12.1899")
+            // date" and is written as an empty string.
+            if (date.Date == new DateTime(1899, 12, 30))
             {
                 result1.Austritt = "";
             }
