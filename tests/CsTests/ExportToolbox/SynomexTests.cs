@@ -1,0 +1,116 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Threading;
+using System.Windows.Forms;
+using TelroVo.Toolbox.ExportToolbox.Synomex;
+using Xunit;
+
+namespace CsTests.ExportToolbox
+{
+    public class SynomexTests
+    {
+        private static string Daten => Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "ExportToolbox", "AddisonDaten.json");
+
+        /// <summary>
+        /// Under a month-first culture with slashes in its dates (en-US) the settings object is
+        /// built and the direct debtor balance list with a timestamp in its file name is written.
+        /// </summary>
+        [Fact]
+        public void SaldenlisteDebitorenDirektMitZeitstempelUnterEnglischerKultur()
+        {
+            string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
+            CultureInfo kultur = Thread.CurrentThread.CurrentCulture;
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", Daten);
+                Thread.CurrentThread.CurrentCulture = new CultureInfo("en-US");
+                Steuerung steuerung = new Steuerung();
+                steuerung.DatenbankVerbinden(new Parameter { AddisonUser = "ADMIN", AddisonPassword = "geheim" });
+
+                Faktoren faktoren = new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel, OptExportCsv = true, OptDirektAusgabeJa = true, OptTimestampYes = true };
+                steuerung.GetSaldenDebitoren(faktoren);
+
+                string[] dateien = Directory.GetFiles(ziel, "*", SearchOption.AllDirectories);
+                Assert.Single(dateien);
+                Assert.StartsWith("2000_Direkt_Saldenliste_Debitoren_", Path.GetFileName(dateien[0]));
+                string[] zeilen = File.ReadAllLines(dateien[0], Encoding.Default);
+                Assert.Equal(2, zeilen.Length);
+                Assert.Equal(new[] { "10000", "Kunde Müller", "0", "100.5", "357", "119", "338.5", "D", "119", "0", "0", "119", "238", "0" }, zeilen[1].Split(';').Skip(3).Take(14));
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = kultur;
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+
+        /// <summary>
+        /// The skip list: a client folder without Skipkonten.csv gives an empty list, and an
+        /// account listed twice is skipped once the list is read.
+        /// </summary>
+        [Fact]
+        public void SkipkontenOhneDateiUndMitDoppelterZeile()
+        {
+            string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
+            int mandant = 70000 + new Random().Next(20000);
+            string daten = Path.Combine(Path.GetTempPath(), "AddisonDaten_" + Guid.NewGuid().ToString("N") + ".json");
+            string ordner = Path.Combine(Application.StartupPath, "Config", "Exporttoolbox", mandant.ToString());
+            try
+            {
+                File.WriteAllText(daten, File.ReadAllText(Daten).Replace("\"Nummer\": 2000", "\"Nummer\": " + mandant));
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", daten);
+                Steuerung steuerung = new Steuerung();
+                steuerung.DatenbankVerbinden(new Parameter { AddisonUser = "ADMIN", AddisonPassword = "geheim" });
+                Faktoren faktoren = new Faktoren { MandantNummer = mandant, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), ChkSkipSaldenlisten = true };
+
+                Directory.CreateDirectory(ordner);
+                faktoren.GetSkipKonten(steuerung, faktoren);
+                Assert.Empty(steuerung.dictSkipkonten);
+
+                File.WriteAllLines(Path.Combine(ordner, "Skipkonten.csv"), new[] { "10000", "10000" });
+                faktoren.GetSkipKonten(steuerung, faktoren);
+                Assert.Equal(new[] { "10000" }, steuerung.dictSkipkonten.Keys);
+                List<IDataItem> zeilen = steuerung.GetSaldenDebitoren(faktoren);
+                Assert.Empty(zeilen);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
+                if (Directory.Exists(ordner)) Directory.Delete(ordner, true);
+                File.Delete(daten);
+            }
+        }
+
+        /// <summary>
+        /// The open-item file of the individual export 2513575 has as many columns in its header
+        /// as in its data lines.
+        /// </summary>
+        [Fact]
+        public void ChoiceOffenePostenKopfUndZeileGleichVieleSpalten()
+        {
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Faktoren faktoren = new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel };
+                IndvADD2513575_Choice_OffenePosten posten = new IndvADD2513575_Choice_OffenePosten { Mandant = "2000", Konto = "10000", Kurzbezeichnung = "Kunde Müller", Betrag = "119,00", OPID = "1" };
+                new IndvADD2513575_Choice().SchreibenDateien(faktoren, new List<IndvADD2513575_Choice_OffenePosten> { posten }, "OffenePosten");
+
+                string[] zeilen = File.ReadAllLines(Directory.GetFiles(ziel, "*", SearchOption.AllDirectories).Single(), Encoding.UTF8);
+                Assert.Equal(2, zeilen.Length);
+                Assert.Equal(zeilen[1].Split(';').Length, zeilen[0].Split(';').Length);
+                Assert.Equal("OP-ID", zeilen[0].Split(';').Last());
+                Assert.Equal("1", zeilen[1].Split(';').Last());
+            }
+            finally
+            {
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+    }
+}
