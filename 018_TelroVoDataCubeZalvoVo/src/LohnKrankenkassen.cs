@@ -70,7 +70,7 @@ namespace TelroVo.DataCube.ZalvoVo
             if (raw == null) return null;
             // The invariant culture is tried first, and the machine's current culture only if that
             // fails.
-            if (!double.TryParse(Convert.ToString(raw, CultureInfo.InvariantCulture), NumberStyles.Any, CultureInfo.InvariantCulture, out oa))
+            if (!double.TryParse(Convert.ToString(raw, CultureInfo.InvariantCulture), NumberStyles.Float, CultureInfo.InvariantCulture, out oa))
                 if (!double.TryParse(Convert.ToString(raw), out oa)) return null;
             try
             {
