@@ -379,7 +379,7 @@ namespace TelroVo.DataCube.ZalvoVo
             // number styles rather than NumberStyles.Any.
             double value;
             // Wichtig: kulturinvariant parsen
-            if (!double.TryParse(Convert.ToString(raw, System.Globalization.CultureInfo.InvariantCulture), System.Globalization.NumberStyles.Any,
+            if (!double.TryParse(Convert.ToString(raw, System.Globalization.CultureInfo.InvariantCulture), System.Globalization.NumberStyles.Float,
                                  System.Globalization.CultureInfo.InvariantCulture, out value))
             {
                 // letzter Versuch mit CurrentCulture
