@@ -135,7 +135,7 @@ namespace TelroVo.DataCube.ZalvoVo
             double numeric;
             if (!double.TryParse(
                     Convert.ToString(raw),
-                    NumberStyles.Any,
+                    NumberStyles.Float,
                     CultureInfo.InvariantCulture,
                     out numeric))
             {
