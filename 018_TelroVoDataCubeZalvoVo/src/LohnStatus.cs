@@ -546,8 +546,10 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-                // If anything fails, including the bulk insert, the method ends here and returns
-                // the records gathered so far. They have not been written to the database.
+                // If anything fails, including the bulk insert, the error is logged, and the
+                // method ends here and returns the records gathered so far. They have not been
+                // written to the database.
+                TelroVo.DataCube.Parameter.ErrorLogger.Log("Fehler: ", ex);
                 return LohnStatus_List;
             }
             // Reached on the normal path. It returns an empty list whenever records were written,
