@@ -507,7 +507,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
                 // Searches the whole export root, including the folders of other clients and
                 // years. The combined file therefore covers every mandantenErweitert.csv found
                 // there.
-                filePath_Mandantenstämme = Directory.EnumerateFiles(faktoren.Path_Export_Konvertierung, "mandantenErweitert.csv".ToLower(), SearchOption.AllDirectories).ToList();
+                filePath_Mandantenstämme = Directory.EnumerateFiles(faktoren.Path_Export_Konvertierung, "mandantenErweitert.csv", SearchOption.AllDirectories).ToList();
                 foreach (var item in filePath_Mandantenstämme)
                 {
                     CSVFiles.AddRange(File.ReadAllLines(item, Encoding.GetEncoding(1252)).ToList());

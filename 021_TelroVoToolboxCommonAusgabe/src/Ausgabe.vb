@@ -744,7 +744,7 @@ Public Class Ausgabe
 
         ' The search starts at the conversion root and descends into all folders, so it collects
         ' the extended client files of every client and year found there.
-        Dim FileEntries As String() = Directory.GetFiles(faktoren.Path_Export_Konvertierung, "mandantenErweitert.csv".ToLower, _
+        Dim FileEntries As String() = Directory.GetFiles(faktoren.Path_Export_Konvertierung, "mandantenErweitert.csv", _
                                                          SearchOption.AllDirectories)
         Dim FileEntry As String
         For Each FileEntry In FileEntries
