@@ -6,7 +6,8 @@ Partial Public Class DatenkonverterTests
 
     ''' <summary>
     ''' An Agenda export of two fiscal years converted at once: the extended client master file
-    ''' written for ADDISON (mandantenErweitert.csv) holds the client row of each year.
+    ''' written for ADDISON (mandantenErweitert.csv) and the combined mandantenAlle.csv hold the
+    ''' client row of each year.
     ''' </summary>
     <Fact>
     Public Sub Einlesen_MehrereJahre_MandantenstammAllerJahre()
@@ -24,5 +25,6 @@ Partial Public Class DatenkonverterTests
         For Each jahr In {"2023", "2024"}
             Assert.Equal({zeile("2023"), zeile("2024")}, File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "0101" & jahr, "mandantenErweitert.csv"), Encoding.Default))
         Next
+        Assert.Equal({zeile("2023"), zeile("2024")}, File.ReadAllLines(Path.Combine(Export, "mandantenAlle.csv"), Encoding.Default))
     End Sub
 End Class
