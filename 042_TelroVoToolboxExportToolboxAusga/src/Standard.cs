@@ -47,7 +47,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
             // Has one-second resolution and follows the current culture. In a German culture,
             // "31.12.2024 13:45:10" becomes "31.12.2024-13-45-10". Two exports within the same
             // second get the same name, and the later one replaces the earlier.
-            string sTime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string sTime = Faktoren.Zeitstempel;
             string dataFileName = String.Empty;
 
             if (faktoren.OptTimestampYes)

@@ -57,7 +57,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             int indexop;
             // The timestamp comes from the current culture's date format. Colons, spaces and '/'
             // become dashes so the result can be used in a file name.
-            string datetime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string datetime = Faktoren.Zeitstempel;
             string file = ".csv";
             if (faktoren.OptExportTxt)
             {

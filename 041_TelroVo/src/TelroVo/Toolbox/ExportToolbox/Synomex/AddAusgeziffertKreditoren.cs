@@ -66,7 +66,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // DateTime.Now.ToString() follows the current culture; colons and spaces are replaced
             // so the timestamp can be used in a file name, for example "01.02.2024 13:05:00"
             // becomes "01.02.2024-13-05-00".
-            string dirDateTime = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string dirDateTime = Faktoren.Zeitstempel;
 
             string ext1 = ".csv";
             if (faktoren.OptExportTxt)

@@ -96,7 +96,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             // The timestamp uses the current culture's date format with colons, spaces and
             // slashes replaced, so the file name varies by system locale.
-            String timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            String timestamp = Faktoren.Zeitstempel;
             String suffix = ".csv";
             if (faktoren.OptExportTxt) { suffix = ".txt"; }
             String DateiDirektausgabe = string.Empty;

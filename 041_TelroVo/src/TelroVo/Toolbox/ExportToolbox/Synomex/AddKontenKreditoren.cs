@@ -78,7 +78,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Colons and spaces are replaced so that the time stamp can sit in a file name. For
             // example "dd.MM.yyyy hh:mm:ss" turns into "dd.MM.yyyy-hh-mm-ss". The text follows the
             // current culture.
-            var datum = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            var datum = Faktoren.Zeitstempel;
             var dateiEndung = ".csv";
 
             if (faktoren.OptExportTxt)

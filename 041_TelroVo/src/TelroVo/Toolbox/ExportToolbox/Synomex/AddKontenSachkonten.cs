@@ -134,7 +134,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // The current local time is turned into a file-name part by replacing colons and
             // spaces with dashes. Under a German culture, for example, "15.03.2024 14:05:09"
             // becomes "15.03.2024-14-05-09". The exact text depends on the current culture.
-            string DateiDirektausgabe = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string DateiDirektausgabe = Faktoren.Zeitstempel;
 
             string DateiendungExport = ".csv";
             if (faktoren.OptExportTxt)

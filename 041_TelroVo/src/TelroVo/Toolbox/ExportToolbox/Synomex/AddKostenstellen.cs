@@ -59,7 +59,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             
             // Colons, spaces and slashes are replaced so the timestamp can go into a file name.
             // The text comes from the current culture.
-            string strDatumZeit = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string strDatumZeit = Faktoren.Zeitstempel;
             string strString = ".csv";
             if (faktoren.OptExportTxt) strString = ".txt";
             

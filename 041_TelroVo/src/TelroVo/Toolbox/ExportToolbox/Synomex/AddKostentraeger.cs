@@ -56,7 +56,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
              
             // Colons, spaces and slashes are removed for the file name; other culture-specific
             // characters remain.
-            string strDatumZeit = System.DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string strDatumZeit = Faktoren.Zeitstempel;
             string strString = ".csv";
             if (faktoren.OptExportTxt) strString = ".txt";
             

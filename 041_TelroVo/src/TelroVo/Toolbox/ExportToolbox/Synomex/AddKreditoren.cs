@@ -371,7 +371,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // DateTime.Now.ToString() follows the current culture and contains colons and a space,
             // and slashes under some cultures. All are replaced so the timestamp can be part of a
             // file name. Example: "01.02.2024 13:45:10" becomes "01.02.2024-13-45-10".
-            var zeitstempel = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            var zeitstempel = Faktoren.Zeitstempel;
             var dateiendung = ".csv";
             if (faktoren.OptExportTxt)
             {

@@ -283,7 +283,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             RwFibuWJ fibuWJ = new RwFibuWJ();
 
             /***Für Auswahl Mandant und Wirtschaftsjahr muss dieser Code wiederholt werden...*/
-            string sAppenddiedatime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string sAppenddiedatime = Faktoren.Zeitstempel;
             string sExtension = ".csv";
             if (faktoren.OptExportTxt)
             {

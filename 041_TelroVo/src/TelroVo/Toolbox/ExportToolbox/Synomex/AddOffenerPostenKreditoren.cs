@@ -72,7 +72,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             // Colons and spaces in the current date and time become hyphens so the timestamp can
             // be part of a file name. The format follows the current culture.
-            string dtime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string dtime = Faktoren.Zeitstempel;
             string extension = ".csv";
             if (faktoren.OptExportTxt) { extension = ".txt"; }
             string filename = string.Empty;

@@ -49,7 +49,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             // The current time in the current culture's format, with colons, spaces and slashes turned
             // into dashes so it can be used in a file name.
-            string strNowDateTime = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string strNowDateTime = Faktoren.Zeitstempel;
             string strCsvOrTxt = ".csv";
             if (faktoren.OptExportTxt) { strCsvOrTxt = ".txt"; }
 

@@ -211,7 +211,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // DateTime.Now.ToString() follows the current culture. Colons, slashes and spaces are replaced
             // so the timestamp can sit in a file name. Other characters of the culture's date
             // format, such as dots, stay as they are.
-            string stringNow = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string stringNow = Faktoren.Zeitstempel;
             // Despite its name, this variable holds the file extension: ".csv" by default, or
             // ".txt" when OptExportTxt is set.
             string csvDelimiter = ".csv";

@@ -56,7 +56,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             mandant = addBOManager[faktoren.MandantNummer];
             projekt = mandant.GetFibuProject;
 
-            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string Timestamp = Faktoren.Zeitstempel;
 
             string EndungCSV = ".csv";
             if (faktoren.OptExportTxt)

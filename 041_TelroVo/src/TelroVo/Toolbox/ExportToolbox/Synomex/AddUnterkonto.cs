@@ -58,7 +58,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             // Colons and spaces are replaced so the local date-time string can go into a file
             // name, for example "01.02.2024 13:45:10" gives "01.02.2024-13-45-10".
-            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string Timestamp = Faktoren.Zeitstempel;
 
             string EndungCSV = ".csv";
             if (faktoren.OptExportTxt)

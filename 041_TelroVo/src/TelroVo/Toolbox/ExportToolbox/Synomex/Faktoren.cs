@@ -15,6 +15,11 @@ public class Faktoren
 
     public int AlterWjMax { get; set; }
     public string Delimiter { get; set; } = ";";
+    /// <summary>
+    /// The current time in the current culture's format, with colons, spaces and slashes turned into
+    /// dashes, for the exporters' file names.
+    /// </summary>
+    public static string Zeitstempel => DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
     public DateTime AusgezifferteDatumVon { get; set; }
     public DateTime AusgezifferteDatumBis { get; set; }
     /// <summary>

@@ -56,7 +56,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             RwFibuWJ fibuWJ = new RwFibuWJ();
 
             // Filename ermitteln
-            string time = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string time = Faktoren.Zeitstempel;
 
             string dateiendung = ".csv";
             if (faktoren.OptExportTxt)

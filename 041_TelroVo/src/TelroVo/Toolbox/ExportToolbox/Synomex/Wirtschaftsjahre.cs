@@ -47,7 +47,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             Addison.Connect.AFibu.RwFibuWJ rwFibuWJDE = new RwFibuWJ();
 
 
-            string Timestamp = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-").Replace("/", "-");
+            string Timestamp = Faktoren.Zeitstempel;
 
             string EndungCSV = ".csv";
             if (faktoren.OptExportTxt)
