@@ -12,23 +12,13 @@ namespace CsTests.DataCube
     /// The DALTETEC payroll text exports (020) into the cube: several export files, the payroll
     /// years of the profile and German numbers on any machine.
     /// </summary>
-    public class DaltetecLohnTests : IClassFixture<SqlServerStandIn>
+    public partial class DataCubeLadenTests
     {
-        private const string Db = DataCubeLadenTests.Db;
-
-        public DaltetecLohnTests(SqlServerStandIn standIn)
-        {
-            SqlServerStandIn.Execute("", "IF DB_ID('" + Db + "') IS NULL CREATE DATABASE [" + Db + "]");
-        }
-
         [Fact]
         public void Daltetec_Lohnarten_aus_Unterordnern_lesen_jede_Datei_mit_ihrer_Kopfzeile()
         {
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnLohnarten;
-CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, ID VARCHAR(255), PlanLoA INT, Nummer INT, Bezeichnung VARCHAR(255),
-  Nr_Bezeichnung VARCHAR(255), Kostenart INT, Sachkonto INT, AbrufBetrag INT, AbrufKostenart INT, AbrufKostenstelle INT, AbrufKostentraeger INT,
-  AbrufLohnsatz INT, AbrufProzent INT, AbrufStunden INT, AbrufTage INT)");
-            string ordner = DataCubeLadenTests.Ordner();
+            SqlServerStandIn.Execute(Db, TabelleLohnLohnarten);
+            string ordner = Ordner();
             // one export per client folder, none in the data folder itself; the second has another column order
             Directory.CreateDirectory(Path.Combine(ordner, "1"));
             Directory.CreateDirectory(Path.Combine(ordner, "2"));
@@ -40,9 +30,9 @@ CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportda
                 "200;Überstunden;2\r\n", Encoding.GetEncoding(1252));
             try
             {
-                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnArten(DataCubeLadenTests.Faktoren(ordner));
+                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnArten(Faktoren(ordner));
 
-                var zeilen = DataCubeLadenTests.Zeilen("SELECT PlanLoA, Nummer, Bezeichnung, ID FROM LohnLohnarten ORDER BY Nummer");
+                var zeilen = Zeilen("SELECT PlanLoA, Nummer, Bezeichnung, ID FROM LohnLohnarten ORDER BY Nummer");
                 Assert.Equal(2, zeilen.Count);
                 Assert.Equal(new object[] { 1, 100, "Gehalt", "Kanzlei Test_1_100" }, zeilen[0]);
                 Assert.Equal(new object[] { 2, 200, "Überstunden", "Kanzlei Test_2_200" }, zeilen[1]);
@@ -65,12 +55,12 @@ CREATE TABLE LohnBewegungen (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportd
   Tage FLOAT, StundenEinheit FLOAT, Betrag FLOAT, Kostenstelle BIGINT, KostenstellenBezeichnung VARCHAR(255), Kostentraeger BIGINT,
   KostentraegerBezeichnung VARCHAR(255), KontoBuchungsbeleg BIGINT, Kostenart BIGINT, Kostenart2 BIGINT, DLS_Lohnartennummer BIGINT,
   DLS_Steuerschluessel VARCHAR(255), DLS_PauschalsteuerPrz FLOAT, DLS_Masseinheit VARCHAR(255), DLS_Pers_Version BIGINT, VerknuepfteLohnart BIGINT)");
-            string ordner = DataCubeLadenTests.Ordner();
+            string ordner = Ordner();
             File.WriteAllText(Path.Combine(ordner, "datacubeberichtsdaten.txt"),
                 "Mandant;PersNummer;LohnartenNummer;LohnartenBezeichnung;Einheit Faktor A;Faktor A;Faktor B;Abrechnungsmonat_Monat;Abrechnungsmonat_Jahr\r\n" +
                 "1;3000000001;100;Gehalt;Std;7,5;1.234,56;3;2024\r\n" +
                 "1;42;100;Gehalt;EUR;2.000,00;;3;2021\r\n", Encoding.GetEncoding(1252));
-            var faktoren = DataCubeLadenTests.Faktoren(ordner);
+            var faktoren = Faktoren(ordner);
             // the profile's payroll years: 2024 and the year before
             faktoren.Lohn_JuengstesJahr = 2024;
             faktoren.Lohn_AnzahlVorjahre = 1;
@@ -82,7 +72,7 @@ CREATE TABLE LohnBewegungen (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportd
                 new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnBewegungen(faktoren);
                 Thread.CurrentThread.CurrentCulture = kultur;
 
-                var zeilen = DataCubeLadenTests.Zeilen("SELECT PersNummer, PersId, StundenEinheit, Betrag, Abrechnungsmonat FROM LohnBewegungen");
+                var zeilen = Zeilen("SELECT PersNummer, PersId, StundenEinheit, Betrag, Abrechnungsmonat FROM LohnBewegungen");
                 Assert.Single(zeilen);
                 Assert.Equal(new object[] { 3000000001L, "Kanzlei Test_1_3000000001", 7.5, 1234.56, new DateTime(2024, 3, 1) },
                     new object[] { Convert.ToInt64(zeilen[0][0]), zeilen[0][1], zeilen[0][2], zeilen[0][3], Convert.ToDateTime(zeilen[0][4]) });

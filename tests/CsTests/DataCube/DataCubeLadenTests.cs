@@ -17,6 +17,17 @@ namespace CsTests.DataCube
     public partial class DataCubeLadenTests : IClassFixture<SqlServerStandIn>
     {
         internal const string Db = "DataCubeTest";
+        internal const string TabelleKanzMitarbeiter = @"DROP TABLE IF EXISTS KanzMitarbeiter;
+CREATE TABLE KanzMitarbeiter (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, KanzleiId VARCHAR(100), Kanzlei BIGINT,
+  MitarbeiterId VARCHAR(255), MitarbeiterNr BIGINT, BBSUser VARCHAR(255), Eintritt DATE, Austritt DATE, Nachname VARCHAR(255), Vorname VARCHAR(255),
+  KurzBezeichnung VARCHAR(255), Standort VARCHAR(255), Team VARCHAR(255), Kostenstelle VARCHAR(255), StundensatzIntern FLOAT, StundensatzExtern FLOAT)";
+        internal const string TabellenFreieFelder = @"DROP TABLE IF EXISTS FreieFelderStamm, FreieFelderMandant;
+CREATE TABLE FreieFelderStamm (OrgId VARCHAR(100), OrgIdName VARCHAR(100), ID VARCHAR(255), Exportdatum DATETIME, FF VARCHAR(255), Nummer INT);
+CREATE TABLE FreieFelderMandant (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VARCHAR(100), ID INT, Exportdatum DATETIME, Mandant BIGINT, FF VARCHAR(255), Wert VARCHAR(255))";
+        internal const string TabelleLohnLohnarten = @"DROP TABLE IF EXISTS LohnLohnarten;
+CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, ID VARCHAR(255), PlanLoA INT, Nummer INT, Bezeichnung VARCHAR(255),
+  Nr_Bezeichnung VARCHAR(255), Kostenart INT, Sachkonto INT, AbrufBetrag INT, AbrufKostenart INT, AbrufKostenstelle INT, AbrufKostentraeger INT,
+  AbrufLohnsatz INT, AbrufProzent INT, AbrufStunden INT, AbrufTage INT)";
 
         public DataCubeLadenTests(SqlServerStandIn standIn)
         {
@@ -59,10 +70,7 @@ namespace CsTests.DataCube
         [Fact]
         public void Kanzlei_Mitarbeiter_werden_aus_dem_Kanzleiordner_geladen()
         {
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzMitarbeiter;
-CREATE TABLE KanzMitarbeiter (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, KanzleiId VARCHAR(100), Kanzlei BIGINT,
-  MitarbeiterId VARCHAR(255), MitarbeiterNr BIGINT, BBSUser VARCHAR(255), Eintritt DATE, Austritt DATE, Nachname VARCHAR(255), Vorname VARCHAR(255),
-  KurzBezeichnung VARCHAR(255), Standort VARCHAR(255), Team VARCHAR(255), Kostenstelle VARCHAR(255), StundensatzIntern FLOAT, StundensatzExtern FLOAT)");
+            SqlServerStandIn.Execute(Db, TabelleKanzMitarbeiter);
             SqlServerStandIn.Execute(Db, "INSERT INTO KanzMitarbeiter (OrgIdName, MitarbeiterNr) VALUES ('Kanzlei Test', 99)");
             SqlServerStandIn.Execute(Db, "INSERT INTO KanzMitarbeiter (OrgIdName, MitarbeiterNr) VALUES ('Andere Kanzlei', 98)");
             string ordner = Ordner();
@@ -149,9 +157,7 @@ CREATE TABLE TaxElster (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VA
         [Fact]
         public void Freie_Felder_werden_als_Stamm_und_je_Mandant_geladen()
         {
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS FreieFelderStamm, FreieFelderMandant;
-CREATE TABLE FreieFelderStamm (OrgId VARCHAR(100), OrgIdName VARCHAR(100), ID VARCHAR(255), Exportdatum DATETIME, FF VARCHAR(255), Nummer INT);
-CREATE TABLE FreieFelderMandant (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VARCHAR(100), ID INT, Exportdatum DATETIME, Mandant BIGINT, FF VARCHAR(255), Wert VARCHAR(255))");
+            SqlServerStandIn.Execute(Db, TabellenFreieFelder);
             string ordner = Ordner();
             File.WriteAllText(Path.Combine(ordner, "datatablefreiefelder.csv"),
                 "Nummer;Branche;Berater\r\n" +
@@ -214,10 +220,7 @@ CREATE TABLE OffenePostenDebitoren (OrgIdName VARCHAR(100), MandantId VARCHAR(10
         [Fact]
         public void Daltetec_Lohnarten_werden_aus_der_Textdatei_geladen()
         {
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS LohnLohnarten;
-CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, ID VARCHAR(255), PlanLoA INT, Nummer INT, Bezeichnung VARCHAR(255),
-  Nr_Bezeichnung VARCHAR(255), Kostenart INT, Sachkonto INT, AbrufBetrag INT, AbrufKostenart INT, AbrufKostenstelle INT, AbrufKostentraeger INT,
-  AbrufLohnsatz INT, AbrufProzent INT, AbrufStunden INT, AbrufTage INT)");
+            SqlServerStandIn.Execute(Db, TabelleLohnLohnarten);
             string ordner = Ordner();
             File.WriteAllText(Path.Combine(ordner, "datacubelohnarten.txt"),
                 "PlanLoA;Nummer;Bezeichnung;AbrufKostenstelle;AbrufKostentraeger\r\n" +

@@ -10,32 +10,25 @@ namespace CsTests.DataCube
 {
     /// <summary>
     /// The free-field load (datatablefreiefelder.csv) on exports that break lines or repeat a
-    /// field name; set-up as in DataCubeLadenTests.
+    /// field name.
     /// </summary>
-    public class FreieFelderLadenTests : IClassFixture<SqlServerStandIn>
+    public partial class DataCubeLadenTests
     {
-        public FreieFelderLadenTests(SqlServerStandIn standIn)
-        {
-            SqlServerStandIn.Execute("", "IF DB_ID('" + DataCubeLadenTests.Db + "') IS NULL CREATE DATABASE [" + DataCubeLadenTests.Db + "]");
-        }
-
         private static List<object[]> Laden(string csv, string abfrage)
         {
-            SqlServerStandIn.Execute(DataCubeLadenTests.Db, @"DROP TABLE IF EXISTS FreieFelderStamm, FreieFelderMandant;
-CREATE TABLE FreieFelderStamm (OrgId VARCHAR(100), OrgIdName VARCHAR(100), ID VARCHAR(255), Exportdatum DATETIME, FF VARCHAR(255), Nummer INT);
-CREATE TABLE FreieFelderMandant (OrgId VARCHAR(100), OrgIdName VARCHAR(100), MandantId VARCHAR(100), ID INT, Exportdatum DATETIME, Mandant BIGINT, FF VARCHAR(255), Wert VARCHAR(255))");
-            string ordner = DataCubeLadenTests.Ordner();
+            SqlServerStandIn.Execute(Db, TabellenFreieFelder);
+            string ordner = Ordner();
             File.WriteAllText(Path.Combine(ordner, "datatablefreiefelder.csv"), csv, Encoding.GetEncoding(1252));
             try
             {
                 using (new Meldungen())
                 {
-                    Faktoren faktoren = DataCubeLadenTests.Faktoren(ordner);
+                    Faktoren faktoren = Faktoren(ordner);
                     GallaNex gallaNex = new GallaNex();
                     gallaNex.Get_FreieFelderStamm(faktoren);
                     gallaNex.Get_FreieFelderMandant(faktoren);
                 }
-                return DataCubeLadenTests.Zeilen(abfrage);
+                return Zeilen(abfrage);
             }
             finally
             {

@@ -16,10 +16,7 @@ namespace CsTests.DataCube
         [Fact]
         public void Kanzlei_Mitarbeiter_jeder_Kanzlei_werden_nach_ihrer_eigenen_Kopfzeile_gelesen()
         {
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzMitarbeiter;
-CREATE TABLE KanzMitarbeiter (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportdatum DATETIME, KanzleiId VARCHAR(100), Kanzlei BIGINT,
-  MitarbeiterId VARCHAR(255), MitarbeiterNr BIGINT, BBSUser VARCHAR(255), Eintritt DATE, Austritt DATE, Nachname VARCHAR(255), Vorname VARCHAR(255),
-  KurzBezeichnung VARCHAR(255), Standort VARCHAR(255), Team VARCHAR(255), Kostenstelle VARCHAR(255), StundensatzIntern FLOAT, StundensatzExtern FLOAT)");
+            SqlServerStandIn.Execute(Db, TabelleKanzMitarbeiter);
             string ordner = Ordner();
             Directory.CreateDirectory(Path.Combine(ordner, "7"));
             Directory.CreateDirectory(Path.Combine(ordner, "8"));
