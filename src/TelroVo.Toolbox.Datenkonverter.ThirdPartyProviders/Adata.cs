@@ -127,35 +127,35 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		/// </summary>
 		public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
 		{
-			string text = "index.xml".ToLower();
-			string text2 = "fibg".ToLower();
-			string text3 = "sachkonten".ToLower();
-			string text4 = "personenkonten".ToLower();
-			bool flag = false;
-			bool flag2 = false;
-			bool flag3 = false;
-			bool flag4 = false;
+			string gdpduVerzeichnis = "index.xml";
+			string buchungenKennung = "fibg";
+			string sachstammKennung = "sachkonten";
+			string personenstammKennung = "personenkonten";
+			bool sachkontenVorhanden = false;
+			bool buchungenVorhanden = false;
+			bool personenkontenVorhanden = false;
+			bool gdpduVerzeichnisVorhanden = false;
 			foreach (string fremdanbieterInfo in FremdanbieterInfos)
 			{
 				FileInfo fileInfo = new FileInfo(fremdanbieterInfo);
-				if (fileInfo.Name.ToLower().Contains(text2))
+				if (fileInfo.Name.ToLower().Contains(buchungenKennung))
 				{
-					flag2 = true;
+					buchungenVorhanden = true;
 				}
-				if (fileInfo.Name.ToLower().Contains(text3))
+				if (fileInfo.Name.ToLower().Contains(sachstammKennung))
 				{
-					flag = true;
+					sachkontenVorhanden = true;
 				}
-				if (fileInfo.Name.ToLower().Contains(text4))
+				if (fileInfo.Name.ToLower().Contains(personenstammKennung))
 				{
-					flag3 = true;
+					personenkontenVorhanden = true;
 				}
-				if (fileInfo.Name.ToLower().Equals(text))
+				if (fileInfo.Name.ToLower().Equals(gdpduVerzeichnis))
 				{
-					flag4 = true;
+					gdpduVerzeichnisVorhanden = true;
 				}
 			}
-			return flag2 && flag && flag3 && flag4;
+			return buchungenVorhanden && sachkontenVorhanden && personenkontenVorhanden && gdpduVerzeichnisVorhanden;
 		}
 
 		public List<string> EmbeddedProvider()
@@ -173,7 +173,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		public bool SetControls(string ProviderName)
 		{
 			bool result = false;
-			EmbeddedProvider();
 			foreach (string item in EmbeddedProvider())
 			{
 				if (item == ProviderName)
@@ -233,14 +232,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			}
 			else
 			{
-				List<string> list2 = new List<string>();
 				// The search is recursive. More than one fibg*.csv means several fiscal years, and
 				// the folder is then flagged for manual conversion instead of being imported.
-				list2 = Directory.EnumerateFiles(PathZeitraum, "fibg*.csv", SearchOption.AllDirectories).ToList();
-				if (list2.Count > 1)
+				List<string> buchungsDateien = Directory.EnumerateFiles(PathZeitraum, "fibg*.csv", SearchOption.AllDirectories).ToList();
+				if (buchungsDateien.Count > 1)
 				{
-					mandantenstamm.Error_AnzahlJahre_Result(list2.Count, NameDerKlasse.Split('.').Last()).ToString();
-					list2.Clear();
+					mandantenstamm.Error_AnzahlJahre_Result(buchungsDateien.Count, NameDerKlasse.Split('.').Last()).ToString();
+					buchungsDateien.Clear();
 					mandantenstamm.Mandantennummer = string.Empty;
 					mandantenstamm.Name1 = "Manuelle Konvertierung erforderlich";
 					mandantenstamm.Kurzbezeichnung = mandantenstamm.Name1;
@@ -251,13 +249,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				// The single posting file found is recorded as the original ledger source. If
 				// dtb_mandant2.csv exists anywhere below the folder, the stored client data is
 				// filled from it.
-				mandantenstamm.PathOriginalFibu = list2.First();
+				mandantenstamm.PathOriginalFibu = buchungsDateien.First();
 				mandantenstamm.Name1 = "Adata GDPdU";
 				mandantenstamm.Kurzbezeichnung = mandantenstamm.Name1;
-				List<string> list3 = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList();
-				if (list3.Count > 0)
+				List<string> mandantDateien = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList();
+				if (mandantDateien.Count > 0)
 				{
-					mandantenstamm.MandantenstammGespeichert(mandantenstamm, list3);
+					mandantenstamm.MandantenstammGespeichert(mandantenstamm, mandantDateien);
 				}
 			}
 			// Provider becomes the last segment of the type name, for example "Adata".
@@ -273,32 +271,32 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		/// </summary>
 		public void DatenEinlesen(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, Kontenrahmen kontenrahmen_Neu)
 		{
-			string text = string.Empty;
-			string text2 = string.Empty;
-			string text3 = string.Empty;
-			string text4 = string.Empty;
-			string text5 = string.Empty;
+			string pathBuchung = string.Empty;
+			string pathPersonen = string.Empty;
+			string pathSachkonto = string.Empty;
+			string pathSaldenliste = string.Empty;
+			string pathVerdichtungskonto = string.Empty;
 			foreach (string item in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt", SearchOption.TopDirectoryOnly))
 			{
 				FileInfo fileInfo = new FileInfo(item);
-				string text6 = fileInfo.Name.ToLower();
-				if (text6.Contains("personenkonten"))
+				string dateiname = fileInfo.Name.ToLower();
+				if (dateiname.Contains("personenkonten"))
 				{
 					if (faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren)
 					{
-						text2 = fileInfo.FullName;
+						pathPersonen = fileInfo.FullName;
 					}
 				}
-				else if (text6.Contains("sachkonten"))
+				else if (dateiname.Contains("sachkonten"))
 				{
 					if (faktoren.Chk_Sachkonten)
 					{
-						text3 = fileInfo.FullName;
+						pathSachkonto = fileInfo.FullName;
 					}
 				}
-				else if (text6.Contains("saldenliste") && faktoren.Chk_Saldenlisten)
+				else if (dateiname.Contains("saldenliste") && faktoren.Chk_Saldenlisten)
 				{
-					text4 = fileInfo.FullName;
+					pathSaldenliste = fileInfo.FullName;
 				}
 			}
 			foreach (string item2 in Directory.EnumerateFiles(faktoren.Path_Import, "*.csv", SearchOption.TopDirectoryOnly))
@@ -309,52 +307,52 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				// is set.
 				if (fileInfo2.Name.ToLower().Contains("fib"))
 				{
-					text5 = fileInfo2.FullName;
+					pathVerdichtungskonto = fileInfo2.FullName;
 					if (faktoren.Chk_Buchungen)
 					{
-						text = fileInfo2.FullName;
+						pathBuchung = fileInfo2.FullName;
 					}
 				}
 			}
 			// This must come before Personenkonten, which looks up Dict_Verdichtung, and before
 			// Kontenblatt, so the skip dictionary is filled before postings are checked against
 			// the chart.
-			if (!string.IsNullOrEmpty(text5))
+			if (!string.IsNullOrEmpty(pathVerdichtungskonto))
 			{
-				Verdichtungskonten(text5, faktoren, kontenrahmen_Alt);
+				Verdichtungskonten(pathVerdichtungskonto, faktoren, kontenrahmen_Alt);
 			}
-			if (!string.IsNullOrEmpty(text3))
+			if (!string.IsNullOrEmpty(pathSachkonto))
 			{
-				Sachkonten(text3, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+				Sachkonten(pathSachkonto, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 			}
-			if (!string.IsNullOrEmpty(text2))
+			if (!string.IsNullOrEmpty(pathPersonen))
 			{
-				Personenkonten(text2, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+				Personenkonten(pathPersonen, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 			}
 			// Mode 0 builds postings from the account ledger in the fib CSV. Mode 1 builds summary
 			// postings from the balance list. Any other value creates no postings.
 			if (faktoren.Aufbereitung_Buchungssatz == 0)
 			{
-				if (!string.IsNullOrEmpty(text))
+				if (!string.IsNullOrEmpty(pathBuchung))
 				{
-					Kontenblatt(text, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+					Kontenblatt(pathBuchung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 				}
 			}
-			else if (faktoren.Aufbereitung_Buchungssatz == 1 && !string.IsNullOrEmpty(text4))
+			else if (faktoren.Aufbereitung_Buchungssatz == 1 && !string.IsNullOrEmpty(pathSaldenliste))
 			{
-				Buchungen_Saldenliste(text4, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+				Buchungen_Saldenliste(pathSaldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 			}
 			// Balances are read from the balance list in every posting mode, so in mode 1 the same
 			// file is parsed by two readers.
-			if (!string.IsNullOrEmpty(text4))
+			if (!string.IsNullOrEmpty(pathSaldenliste))
 			{
-				Saldenliste(text4, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+				Saldenliste(pathSaldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 			}
 		}
 
 		/// <summary>
-		/// Rows of type "Sachkonto" keep text2 as "0" and are skipped. For other rows, column 2
-		/// (the account) and column 13 (its Verdichtung account) are parsed as Int64, which strips
+		/// Rows of type "Sachkonto" keep verdichtungskonto "0" and are skipped. For other rows,
+		/// column 2 (the account) and column 13 (its Verdichtung account) are parsed as Int64, which strips
 		/// quotes and leading zeros, so "0010000" becomes "10000". Rows whose Verdichtung account
 		/// is 0 are skipped. Every non-zero Verdichtung account is also added once to the old
 		/// chart's skip dictionary, which is cleared first so that only this file's entries remain.
@@ -364,28 +362,28 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			kontenrahmen_Alt.dictSkipkonten.Clear();
 			foreach (string[] item in GetBuchungen(path))
 			{
-				string text = "0";
-				string text2 = "0";
+				string altKonto = "0";
+				string verdichtungskonto = "0";
 				if (item[1].Replace("\"", "") != "Sachkonto")
 				{
 					if (!long.TryParse(item[2].Replace("\"", ""), out long konto) || !long.TryParse(item[13].Replace("\"", ""), out long verdichtung))
 					{
 						continue;
 					}
-					text = konto.ToString();
-					text2 = verdichtung.ToString();
+					altKonto = konto.ToString();
+					verdichtungskonto = verdichtung.ToString();
 				}
-				if (Convert.ToInt64(text2) == 0L)
+				if (Convert.ToInt64(verdichtungskonto) == 0L)
 				{
 					continue;
 				}
-				if (!Dict_Verdichtung.ContainsKey(text))
+				if (!Dict_Verdichtung.ContainsKey(altKonto))
 				{
-					Dict_Verdichtung.Add(text, text2);
+					Dict_Verdichtung.Add(altKonto, verdichtungskonto);
 				}
-				if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(text2))
+				if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(verdichtungskonto))
 				{
-					kontenrahmen_Alt.dictSkipkonten.Add(text2, 0);
+					kontenrahmen_Alt.dictSkipkonten.Add(verdichtungskonto, 0);
 				}
 			}
 		}
@@ -400,10 +398,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			{
 				","
 			}, encoding);
-			int num = 0;
+			int zaehler = 0;
 			foreach (string[] item in list)
 			{
-				num++;
+				zaehler++;
 				Sachkonto sachkonto = new Sachkonto();
 				Unterkonto unterkonto = new Unterkonto();
 				try
@@ -465,7 +463,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					// ErrorResult decides per row: "OK" skips the bad row and goes on, and any
 					// other answer ends the method, which then also skips the final deduplication
 					// and sorting.
-					if (sachkonto.ErrorResult(ex, num).ToString() == "OK")
+					if (sachkonto.ErrorResult(ex, zaehler).ToString() == "OK")
 					{
 						continue;
 					}
@@ -496,10 +494,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			{
 				","
 			}, encoding);
-			int num = 0;
+			int zaehler = 0;
 			foreach (string[] item in list)
 			{
-				num++;
+				zaehler++;
 				Personenkonto personenkonto = new Personenkonto();
 				try
 				{
@@ -550,15 +548,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					personenkonto.STRASSE = item[8].Replace("\"", "").TrimEnd();
 					personenkonto.PLZ = item[9].Replace("\"", "").TrimEnd();
 					personenkonto.ORT = item[10].Replace("\"", "").TrimEnd();
-					string text = "";
+					string verdichtungskonto = "";
 					// The lookup key is AltKonto with leading zeros removed, matching how
 					// Verdichtungskonten built its keys. An account without an entry gets an empty
 					// Verdichtung account, and the extension step is then skipped.
 					if (Dict_Verdichtung.ContainsKey(Convert.ToInt64(personenkonto.AltKonto).ToString()))
 					{
-						text = Dict_Verdichtung[Convert.ToInt64(personenkonto.AltKonto).ToString()];
+						verdichtungskonto = Dict_Verdichtung[Convert.ToInt64(personenkonto.AltKonto).ToString()];
 					}
-					personenkonto.VERDICHTKONTO = text;
+					personenkonto.VERDICHTKONTO = verdichtungskonto;
 					personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
 					if (!string.IsNullOrEmpty(personenkonto.VERDICHTKONTO))
 					{
@@ -581,7 +579,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				}
 				catch (Exception ex)
 				{
-					if (personenkonto.ErrorResult(ex, num).ToString() == "OK")
+					if (personenkonto.ErrorResult(ex, zaehler).ToString() == "OK")
 					{
 						continue;
 					}
@@ -606,10 +604,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		/// </summary>
 		private void Kontenblatt(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
 		{
-			int num = 0;
+			int zaehler = 0;
 			foreach (string[] item in GetBuchungen(path))
 			{
-				num++;
+				zaehler++;
 				Buchung buchung = new Buchung();
 				Unterkonto unterkonto = new Unterkonto();
 				try
@@ -634,9 +632,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					{
 						buchung.AltKonto = Convert.ToString(100000 + Convert.ToInt64(buchung.AltKonto));
 					}
-					bool flag = false;
-					flag = ((!double.TryParse(buchung.AltKonto, out result)) ? kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto) : kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString()));
-					if (flag)
+					bool skipKonto = ((!double.TryParse(buchung.AltKonto, out result)) ? kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto) : kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString()));
+					if (skipKonto)
 					{
 						continue;
 					}
@@ -742,7 +739,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				}
 				catch (Exception ex)
 				{
-					if (buchung.ErrorResult(ex, num).ToString() == "OK")
+					if (buchung.ErrorResult(ex, zaehler).ToString() == "OK")
 					{
 						continue;
 					}
@@ -762,17 +759,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			{
 				";"
 			}, encoding);
-			int num = 0;
+			int zaehler = 0;
 			foreach (string[] item in list)
 			{
 				Saldo saldo = new Saldo();
 				Buchung buchung = new Buchung();
 				Unterkonto unterkonto = new Unterkonto();
-				num++;
-				int num2 = 0;
-				string text = string.Empty;
-				string text2 = string.Empty;
-				string text3 = string.Empty;
+				zaehler++;
+				int buchungskreis = 0;
+				string altKonto = string.Empty;
+				string neuKonto = string.Empty;
+				string unterkontoKonto = string.Empty;
 				try
 				{
 					buchung.AltKonto = item[0].Replace("\"", "");
@@ -786,7 +783,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					{
 						buchung.AltKonto = Convert.ToString(Convert.ToInt64(buchung.AltKonto) + 100000);
 					}
-					bool flag = false;
+					bool skipKonto = false;
 					// A row without an account is booked to the clearing account.
 					if (buchung.AltKonto == string.Empty)
 					{
@@ -800,8 +797,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							buchung.AltKonto = result.ToString();
 						}
 					}
-					flag = ((!double.TryParse(buchung.AltKonto, out double result2)) ? kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto) : kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString()));
-					if (flag)
+					skipKonto = ((!double.TryParse(buchung.AltKonto, out double result2)) ? kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto) : kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString()));
+					if (skipKonto)
 					{
 						continue;
 					}
@@ -813,9 +810,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					}
 					// The resolved old account, new account and subaccount are saved here, because
 					// each posting below starts from a fresh Buchung that copies them.
-					text = buchung.AltKonto;
-					text2 = buchung.KONTO;
-					text3 = buchung.UKONTO_KONTO;
+					altKonto = buchung.AltKonto;
+					neuKonto = buchung.KONTO;
+					unterkontoKonto = buchung.UKONTO_KONTO;
 					// Rows that resolve to one of the three opening contra accounts are skipped,
 					// so those accounts are not booked against themselves.
 					if (buchung.KONTO == faktoren.Neu_Skr_Sv_Deb.ToString() || buchung.KONTO == faktoren.Neu_Skr_Sv_Kred.ToString() || buchung.KONTO == faktoren.Neu_Skr_Sv_Sach.ToString())
@@ -828,12 +825,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						buchung = new Buchung();
 						unterkonto = new Unterkonto();
 						buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-						// num2 is never changed, so every posting here gets company code 0.
-						buchung.BUCHUNGSKREIS = num2;
+						// buchungskreis is never changed, so every posting here gets company code 0.
+						buchung.BUCHUNGSKREIS = buchungskreis;
 						buchung.BUCHUNGSSL = "7";
-						buchung.AltKonto = text;
-						buchung.KONTO = text2;
-						buchung.UKONTO_KONTO = text3;
+						buchung.AltKonto = altKonto;
+						buchung.KONTO = neuKonto;
+						buchung.UKONTO_KONTO = unterkontoKonto;
 						// The contra account is chosen by scaled range. For example, with
 						// multipliers of 1, account 1200 at or below Neu_Skr_Bis_Sachkonten gets
 						// the ledger opening account. A number within the debtor range gets the
@@ -868,11 +865,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						buchung = new Buchung();
 						unterkonto = new Unterkonto();
 						buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-						buchung.BUCHUNGSKREIS = num2;
+						buchung.BUCHUNGSKREIS = buchungskreis;
 						buchung.BUCHUNGSSL = "4";
-						buchung.AltKonto = text;
-						buchung.KONTO = text2;
-						buchung.UKONTO_KONTO = text3;
+						buchung.AltKonto = altKonto;
+						buchung.KONTO = neuKonto;
+						buchung.UKONTO_KONTO = unterkontoKonto;
 						buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 						buchung.BETRAG = saldo.JvkzSoll;
 						// Movement postings take their fiscal month from
@@ -895,11 +892,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						buchung = new Buchung();
 						unterkonto = new Unterkonto();
 						buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-						buchung.BUCHUNGSKREIS = num2;
+						buchung.BUCHUNGSKREIS = buchungskreis;
 						buchung.BUCHUNGSSL = "4";
-						buchung.AltKonto = text;
-						buchung.KONTO = text2;
-						buchung.UKONTO_KONTO = text3;
+						buchung.AltKonto = altKonto;
+						buchung.KONTO = neuKonto;
+						buchung.UKONTO_KONTO = unterkontoKonto;
 						buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 						buchung.BETRAG = saldo.JvkZHaben * -1.0;
 						buchung.WjMonat = saldo.Saldo_LetzterMonat_WjMonat(buchung.WjMonat, faktoren);
@@ -914,7 +911,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				}
 				catch (Exception ex)
 				{
-					if (buchung.ErrorResult(ex, num).ToString() == "OK")
+					if (buchung.ErrorResult(ex, zaehler).ToString() == "OK")
 					{
 						continue;
 					}
@@ -936,10 +933,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			{
 				";"
 			}, encoding);
-			int num = 0;
+			int zaehler = 0;
 			foreach (string[] item in list)
 			{
-				num++;
+				zaehler++;
 				new Unterkonto();
 				Saldo saldo = new Saldo();
 				try
@@ -1008,7 +1005,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 				}
 				catch (Exception ex)
 				{
-					if (saldo.ErrorResult(ex, num).ToString() == "OK")
+					if (saldo.ErrorResult(ex, zaehler).ToString() == "OK")
 					{
 						continue;
 					}
