@@ -203,15 +203,14 @@ public class Datac : IThirdPartyProvider
         }
         else
         {
-            List<string> list31 = new List<string>();
             // Zero matches is allowed and the method goes on; only more than one index.xml stops
             // it.
-            list31 = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+            List<string> indexDateien = Directory.EnumerateFiles(PathZeitraum, "index.xml", System.IO.SearchOption.AllDirectories).ToList();
 
-            if (list31.Count > 1)
+            if (indexDateien.Count > 1)
             {
-                mandantenstamm.Error_AnzahlJahre_Result(list31.Count, NameDerKlasse.Split('.').Last()).ToString();
-                list31.Clear();
+                mandantenstamm.Error_AnzahlJahre_Result(indexDateien.Count, NameDerKlasse.Split('.').Last()).ToString();
+                indexDateien.Clear();
                 mandantenstamm.Mandantennummer = string.Empty;
                 mandantenstamm.Result = false;
                 list.Add(mandantenstamm);
@@ -362,28 +361,27 @@ public class Datac : IThirdPartyProvider
                         }
 
                     }
-                    catch (Exception add)
+                    catch (Exception ex)
                     {
                         // The error message is shown, that file is abandoned and the loop goes on
                         // with the next mandantinfo.csv; entries already added stay in the list.
-                        MessageBox.Show(add.Message, "Hinweis Import Zeitraumdaten", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                        MessageBox.Show(ex.Message, "Hinweis Import Zeitraumdaten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                     }
                 }
 
             }
-            catch (Exception and)
+            catch (Exception ex)
             {
-                MessageBox.Show(and.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
 
-            List<string> list32 = new List<string>();
             // An optional dtb_mandant2.csv anywhere in the tree triggers saving of client data.
-            list32 = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", System.IO.SearchOption.AllDirectories).ToList();
-            if (list32.Count > 0)
+            List<string> mandantDateien = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", System.IO.SearchOption.AllDirectories).ToList();
+            if (mandantDateien.Count > 0)
             {
                 // This runs on the last Mandantenstamm created in the loop (or the initial one if
                 // none was read), passing the found file paths.
-                mandantenstamm.MandantenstammGespeichert(mandantenstamm, list32);
+                mandantenstamm.MandantenstammGespeichert(mandantenstamm, mandantDateien);
             }
 
 
@@ -520,15 +518,13 @@ public class Datac : IThirdPartyProvider
 
         string SearchPattern = "index.xml";
 
-        List<string> list1 = new List<string>();
-
         // Only the first bookings file found is used to locate index.xml.
-        list1 = Directory.EnumerateFiles(faktoren.Path_Import, "buchungen.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
-        if (list1.Count > 0)
+        List<string> buchungsDateien = Directory.EnumerateFiles(faktoren.Path_Import, "buchungen.csv", System.IO.SearchOption.AllDirectories).ToList();
+        if (buchungsDateien.Count > 0)
         {
             // A DirectoryInfo built from the file path has the file's folder as Parent, so
             // index.xml must sit next to buchungen.csv.
-            var directoryInfo = new DirectoryInfo(list1.First());
+            var directoryInfo = new DirectoryInfo(buchungsDateien.First());
             directoryInfo = directoryInfo.Parent;
 
             if (File.Exists(Path.Combine(directoryInfo.FullName, SearchPattern)))
@@ -751,7 +747,7 @@ public class Datac : IThirdPartyProvider
                 MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
 
-            list1.Clear();
+            buchungsDateien.Clear();
         }
 
     }
@@ -766,10 +762,10 @@ public class Datac : IThirdPartyProvider
         DictAdressen = new Dictionary<string, Personenkonto>();
         // PrepareData splits each line on semicolons using the provider encoding; each array is
         // one row of fields.
-        List<string[]> list1 = Faktoren.PrepareData(path, new[] { ";" }, encoding);
+        List<string[]> zeilen = Faktoren.PrepareData(path, new[] { ";" }, encoding);
         int zeile = 0;
 
-        foreach (string[] array in list1)
+        foreach (string[] felder in zeilen)
         {
             zeile++;
 
@@ -782,9 +778,9 @@ public class Datac : IThirdPartyProvider
 
                 // Without a KONTO column there is no key, so every row is skipped and DictAdressen
                 // stays empty.
-                if (DictAdressenIndexXml.TryGetValue("KONTO", out int num))
+                if (DictAdressenIndexXml.TryGetValue("KONTO", out int spalte))
                 {
-                    personenkonto.AltKonto = array[num].Replace("\"", "");
+                    personenkonto.AltKonto = felder[spalte].Replace("\"", "");
 
                     if (double.TryParse(personenkonto.AltKonto, out double result))
                     {
@@ -796,32 +792,32 @@ public class Datac : IThirdPartyProvider
                     continue;
                 }
 
-                if (DictAdressenIndexXml.TryGetValue("STRASSE", out num))
+                if (DictAdressenIndexXml.TryGetValue("STRASSE", out spalte))
                 {
-                    personenkonto.STRASSE = array[num].Replace("\"", "");
+                    personenkonto.STRASSE = felder[spalte].Replace("\"", "");
                 }
 
-                if (DictAdressenIndexXml.TryGetValue("LK", out num))
+                if (DictAdressenIndexXml.TryGetValue("LK", out spalte))
                 {
                     // Every "DE" in the country text is shortened to "D", so "DE" becomes "D".
-                    personenkonto.LAND = array[num].Replace("\"", "").Replace("DE", "D");
+                    personenkonto.LAND = felder[spalte].Replace("\"", "").Replace("DE", "D");
 
                     // The ISO code is only set for two-letter values, so "DE" is kept as "DE" here
                     // while LAND holds "D".
-                    if (array[num].Replace("\"", "").Length == 2)
+                    if (felder[spalte].Replace("\"", "").Length == 2)
                     {
-                        personenkonto.LandIsoCode = array[num].Replace("\"", "");
+                        personenkonto.LandIsoCode = felder[spalte].Replace("\"", "");
                     }
                 }
 
-                if (DictAdressenIndexXml.TryGetValue("PLZ", out num))
+                if (DictAdressenIndexXml.TryGetValue("PLZ", out spalte))
                 {
-                    personenkonto.PLZ = array[num].Replace("\"", "");
+                    personenkonto.PLZ = felder[spalte].Replace("\"", "");
                 }
 
-                if (DictAdressenIndexXml.TryGetValue("ORT", out num))
+                if (DictAdressenIndexXml.TryGetValue("ORT", out spalte))
                 {
-                    personenkonto.ORT = array[num].Replace("\"", "");
+                    personenkonto.ORT = felder[spalte].Replace("\"", "");
                 }
                 // The key is the account text with quotes removed, normalised the same way as in
                 // Debitoren and Kreditoren; a duplicate key makes Add throw and goes to the error
@@ -841,7 +837,7 @@ public class Datac : IThirdPartyProvider
             }
         }
 
-        list1.Clear();
+        zeilen.Clear();
     }
     /// <summary>
     /// Builds customer master accounts from debitor.csv. Each source number is normalised,
@@ -852,10 +848,10 @@ public class Datac : IThirdPartyProvider
     /// </summary>
     private void Debitoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
-        List<string[]> list1 = Faktoren.PrepareData(path, new[] { ";" }, encoding);
+        List<string[]> zeilen = Faktoren.PrepareData(path, new[] { ";" }, encoding);
         int zeile = 0;
 
-        foreach (string[] array in list1)
+        foreach (string[] felder in zeilen)
         {
             zeile++;
 
@@ -866,9 +862,9 @@ public class Datac : IThirdPartyProvider
                 personenkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                 personenkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
 
-                if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("KONTO", out int num))
+                if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("KONTO", out int spalte))
                 {
-                    personenkonto.AltKonto = array[num].Replace("\"", "");
+                    personenkonto.AltKonto = felder[spalte].Replace("\"", "");
 
                     // Round-tripping through double drops leading zeros and similar formatting, so
                     // "01200" becomes "1200"; the same form is used as the address key below.
@@ -883,7 +879,7 @@ public class Datac : IThirdPartyProvider
 
                     // When the chart change is not active, the unmapped account is marked rejected
                     // and listed for the user; when it is active it is dropped silently.
-                    if (!double.TryParse(personenkonto.KONTO, out double result2))
+                    if (!double.TryParse(personenkonto.KONTO, out double _))
                     {
                         if (!faktoren.KrWechselAktiv)
                         {
@@ -934,9 +930,9 @@ public class Datac : IThirdPartyProvider
 
                 // Without a NAME column the short name and description stay unset; with an empty
                 // name a placeholder text is used.
-                if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("NAME", out num))
+                if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("NAME", out spalte))
                 {
-                    personenkonto.KURZBEZ = array[num].Replace("\"", "");
+                    personenkonto.KURZBEZ = felder[spalte].Replace("\"", "");
 
                     if (string.IsNullOrEmpty(personenkonto.KURZBEZ))
                     {
@@ -961,7 +957,7 @@ public class Datac : IThirdPartyProvider
             }
         }
 
-        list1.Clear();
+        zeilen.Clear();
         // The sort converts every KONTO to Int64, so all listed accounts must hold integer text;
         // this holds because only numeric, range-checked numbers are added.
         thirdPartyProvidersImport.ListeStammDebitoren = thirdPartyProvidersImport.ListeStammDebitoren.OrderBy((Personenkonto k) => Convert.ToInt64(k.KONTO)).ToList();
@@ -972,10 +968,10 @@ public class Datac : IThirdPartyProvider
     /// </summary>
     private void Kreditoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
-        List<string[]> list1 = Faktoren.PrepareData(path, new[] { ";" }, encoding);
+        List<string[]> zeilen = Faktoren.PrepareData(path, new[] { ";" }, encoding);
         int zeile = 0;
 
-        foreach (string[] array in list1)
+        foreach (string[] felder in zeilen)
         {
             zeile++;
 
@@ -985,9 +981,9 @@ public class Datac : IThirdPartyProvider
             {
                 personenkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                 personenkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
-                if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("KONTO", out int num))
+                if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("KONTO", out int spalte))
                 {
-                    personenkonto.AltKonto = array[num].Replace("\"", "");
+                    personenkonto.AltKonto = felder[spalte].Replace("\"", "");
 
                     if (double.TryParse(personenkonto.AltKonto, out double result))
                     {
@@ -998,7 +994,7 @@ public class Datac : IThirdPartyProvider
 
                     // Same rejection rule as for customers: the account is listed as a hint only
                     // when the chart change is off.
-                    if (!double.TryParse(personenkonto.KONTO, out double result2))
+                    if (!double.TryParse(personenkonto.KONTO, out double _))
                     {
                         if (!faktoren.KrWechselAktiv)
                         {
@@ -1044,9 +1040,9 @@ public class Datac : IThirdPartyProvider
                     personenkonto.LAND = DictAdressen[personenkonto.AltKonto].LAND;
                 }
 
-                if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("NAME", out num))
+                if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("NAME", out spalte))
                 {
-                    personenkonto.KURZBEZ = array[num].Replace("\"", "");
+                    personenkonto.KURZBEZ = felder[spalte].Replace("\"", "");
 
                     if (string.IsNullOrEmpty(personenkonto.KURZBEZ))
                     {
@@ -1070,7 +1066,7 @@ public class Datac : IThirdPartyProvider
             }
         }
 
-        list1.Clear();
+        zeilen.Clear();
         // Sorted by numeric account number, which requires integer text in every KONTO.
         thirdPartyProvidersImport.ListeStammKreditoren = thirdPartyProvidersImport.ListeStammKreditoren.OrderBy((Personenkonto k) => Convert.ToInt64(k.KONTO)).ToList();
     }
@@ -1082,10 +1078,10 @@ public class Datac : IThirdPartyProvider
     /// </summary>
     private void Sachkonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
-        List<string[]> list1 = Faktoren.PrepareData(path, new[] { ";" }, encoding);
+        List<string[]> zeilen = Faktoren.PrepareData(path, new[] { ";" }, encoding);
         int zeile = 0;
 
-        foreach (string[] array in list1)
+        foreach (string[] felder in zeilen)
         {
             zeile++;
 
@@ -1101,9 +1097,9 @@ public class Datac : IThirdPartyProvider
 
                 // Source numbers are normalised through double before conversion, for example
                 // "04400" becomes "4400".
-                if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("KONTO", out int num))
+                if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("KONTO", out int spalte))
                 {
-                    sachkonto.AltKonto = array[num].Replace("\"", "");
+                    sachkonto.AltKonto = felder[spalte].Replace("\"", "");
 
                     if (double.TryParse(sachkonto.AltKonto, out double result))
                     {
@@ -1114,7 +1110,7 @@ public class Datac : IThirdPartyProvider
 
                     // Accounts without a numeric mapping are skipped; unlike customers and
                     // suppliers, they are not put on a hint list.
-                    if (!double.TryParse(sachkonto.KONTO, out double result2))
+                    if (!double.TryParse(sachkonto.KONTO, out double _))
                     {
                         if (!faktoren.KrWechselAktiv)
                         {
@@ -1130,9 +1126,9 @@ public class Datac : IThirdPartyProvider
                 }
 
                 // Splitting into sub-accounts is only attempted when a NAME column exists.
-                if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("NAME", out num))
+                if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("NAME", out spalte))
                 {
-                    sachkonto.KURZBEZ = array[num].Replace("\"", "");
+                    sachkonto.KURZBEZ = felder[spalte].Replace("\"", "");
                     sachkonto.BEZEICHNUNG = sachkonto.KURZBEZ;
 
                     // Empty names get a placeholder so the account never has a blank description.
@@ -1176,7 +1172,7 @@ public class Datac : IThirdPartyProvider
                 }
 
                 // Numbers are only extended to the target length when the account is numeric.
-                if (double.TryParse(sachkonto.KONTO, out double result3))
+                if (double.TryParse(sachkonto.KONTO, out double _))
                 {
                     sachkonto.Sachkonto_Nummern_Erweitern(sachkonto, faktoren);
                 }
@@ -1203,7 +1199,7 @@ public class Datac : IThirdPartyProvider
             }
         }
 
-        list1.Clear();
+        zeilen.Clear();
         // Both sorts need integer text in KONTO, which is why split accounts keep only the main
         // part.
         thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.OrderBy((Sachkonto k) => Convert.ToInt64(k.KONTO)).ToList();
@@ -1217,31 +1213,28 @@ public class Datac : IThirdPartyProvider
     /// </summary>
     private void Verrechnungskonto(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
-        List<Buchung> list1 = new List<Buchung>();
-
-        List<string[]> list2 = Faktoren.PrepareData(path, new[] { ";" }, encoding);
+        List<string[]> zeilen = Faktoren.PrepareData(path, new[] { ";" }, encoding);
         int zeile = 0;
 
-        foreach (string[] array in list2)
+        foreach (string[] felder in zeilen)
         {
             zeile++;
             Buchung buchung = new Buchung();
 
             Unterkonto uk = new Unterkonto();
 
-            int num = 0;
             try
             {
                 buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
                 buchung.KennungEB = string.Empty;
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHNR", out int num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHNR", out int spalte))
                 {
-                    buchung.Buchungssatznummer = array[num2].Replace("\"", "");
+                    buchung.Buchungssatznummer = felder[spalte].Replace("\"", "");
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_S", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_S", out spalte))
                 {
-                    buchung.AltKonto = array[num2].Replace("\"", "");
+                    buchung.AltKonto = felder[spalte].Replace("\"", "");
 
                     // A row whose debit account field reads "kontonr" is a header line and is
                     // skipped.
@@ -1285,11 +1278,11 @@ public class Datac : IThirdPartyProvider
                     continue;
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_H", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_H", out spalte))
                 {
                     // Every "x" is removed from the credit account, for example "x1200" becomes
                     // "1200"; the cleaned raw value is kept in BU_FREIESFELD1.
-                    buchung.AltGegenkonto = array[num2].Replace("\"", "").Replace("x", string.Empty);
+                    buchung.AltGegenkonto = felder[spalte].Replace("\"", "").Replace("x", string.Empty);
                     buchung.BU_FREIESFELD1 = buchung.AltGegenkonto;
 
                     // An empty credit account falls back to the target clearing account number.
@@ -1308,13 +1301,13 @@ public class Datac : IThirdPartyProvider
                     buchung.BU_FREIESFELD2 = kontenrahmen_Alt.Konverter_Konto_Buchungen(buchung.AltGegenkonto, faktoren.KrWechselAktiv);
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BETRAG", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BETRAG", out spalte))
                 {
                     // Amounts are in hundredths, so "12345" becomes 123.45; a missing or empty
                     // amount leaves 0.
-                    if (!string.IsNullOrEmpty(array[num2].Replace("\"", "")))
+                    if (!string.IsNullOrEmpty(felder[spalte].Replace("\"", "")))
                     {
-                        buchung.BETRAG = Convert.ToDouble(array[num2].Replace("\"", "")) / 100.0;
+                        buchung.BETRAG = Convert.ToDouble(felder[spalte].Replace("\"", "")) / 100.0;
                     }
                 }
 
@@ -1324,16 +1317,16 @@ public class Datac : IThirdPartyProvider
                     continue;
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BELEG", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BELEG", out spalte))
                 {
-                    buchung.BELEGNR = array[num2].Replace("\"", "");
+                    buchung.BELEGNR = felder[spalte].Replace("\"", "");
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BEDATUM", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BEDATUM", out spalte))
                 {
                     // The document date is read as DDMMYYYY; an empty value drops the row, and a
                     // value shorter than eight characters throws and goes to the error prompt.
-                    var belegdatum = array[num2].Replace("\"", string.Empty);
+                    var belegdatum = felder[spalte].Replace("\"", string.Empty);
 
                     if (!string.IsNullOrEmpty(belegdatum))
                     {
@@ -1362,23 +1355,23 @@ public class Datac : IThirdPartyProvider
 
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHTEXT", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHTEXT", out spalte))
                 {
                     // Semicolons are removed from the text, and a text equal to "eb wert" in any
                     // case marks the row as an opening balance.
-                    buchung.BUCHUNGSTEXT = array[num2].Replace("\"", "").Replace(";", "");
+                    buchung.BUCHUNGSTEXT = felder[spalte].Replace("\"", "").Replace(";", "");
                     if (buchung.BUCHUNGSTEXT.ToLower().Equals("eb wert"))
                     {
                         buchung.KennungEB = "true";
                     }
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("PERIODE", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("PERIODE", out spalte))
                 {
                     // The month is taken from the third and fourth characters, for example "0103"
                     // gives month 3; month 0 is treated as month 1 so that BuchungsMonat gets a
                     // valid month.
-                    buchung.WjMonat = Convert.ToInt32(array[num2].Replace("\"", "").Substring(2, 2));
+                    buchung.WjMonat = Convert.ToInt32(felder[spalte].Replace("\"", "").Substring(2, 2));
                     if (buchung.WjMonat == 0)
                     {
                         buchung.WjMonat = 1;
@@ -1485,7 +1478,7 @@ public class Datac : IThirdPartyProvider
             }
         }
 
-        list2.Clear();
+        zeilen.Clear();
     }
     /// <summary>
     /// Reads buchungen.csv with both sides mapped: debit and credit accounts are each converted,
@@ -1496,31 +1489,28 @@ public class Datac : IThirdPartyProvider
     /// </summary>
     private void Buchungen_BSL4(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
     {
-        List<Buchung> list1 = new List<Buchung>();
-
-        List<string[]> list2 = Faktoren.PrepareData(path, new[] { ";" }, encoding);
+        List<string[]> zeilen = Faktoren.PrepareData(path, new[] { ";" }, encoding);
         int zeile = 0;
 
-        foreach (string[] array in list2)
+        foreach (string[] felder in zeilen)
         {
             zeile++;
             Buchung buchung = new Buchung();
 
             Unterkonto uk = new Unterkonto();
 
-            int num = 0;
             try
             {
                 buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
                 buchung.KennungEB = string.Empty;
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHNR", out int num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHNR", out int spalte))
                 {
-                    buchung.Buchungssatznummer = array[num2].Replace("\"", "");
+                    buchung.Buchungssatznummer = felder[spalte].Replace("\"", "");
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_S", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_S", out spalte))
                 {
-                    buchung.AltKonto = array[num2].Replace("\"", "");
+                    buchung.AltKonto = felder[spalte].Replace("\"", "");
 
                     // Header rows are recognised by the debit account field reading "kontonr".
                     if (buchung.AltKonto.ToLower().Equals("kontonr"))
@@ -1562,10 +1552,10 @@ public class Datac : IThirdPartyProvider
                     continue;
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_H", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("KONTO_H", out spalte))
                 {
                     // Every "x" is removed before normalising, for example "x1200" becomes "1200".
-                    buchung.AltGegenkonto = array[num2].Replace("\"", "").Replace("x", string.Empty);
+                    buchung.AltGegenkonto = felder[spalte].Replace("\"", "").Replace("x", string.Empty);
 
                     if (double.TryParse(buchung.AltGegenkonto, out double result))
                     {
@@ -1587,13 +1577,13 @@ public class Datac : IThirdPartyProvider
                     }
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BETRAG", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BETRAG", out spalte))
                 {
-                    if (!string.IsNullOrEmpty(array[num2].Replace("\"", "")))
+                    if (!string.IsNullOrEmpty(felder[spalte].Replace("\"", "")))
                     {
                         // The amount is stored in hundredths, for example "12345" gives 123.45;
                         // empty or zero rows are skipped just below.
-                        buchung.BETRAG = Convert.ToDouble(array[num2].Replace("\"", "")) / 100.0;
+                        buchung.BETRAG = Convert.ToDouble(felder[spalte].Replace("\"", "")) / 100.0;
                     }
                 }
 
@@ -1602,16 +1592,16 @@ public class Datac : IThirdPartyProvider
                     continue;
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BELEG", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BELEG", out spalte))
                 {
-                    buchung.BELEGNR = array[num2].Replace("\"", "");
+                    buchung.BELEGNR = felder[spalte].Replace("\"", "");
                 }
 
                 // Same document date rule as above: DDMMYYYY, empty drops the row, unparsable
                 // falls back to the fiscal-year start.
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BEDATUM", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BEDATUM", out spalte))
                 {
-                    var belegdatum = array[num2].Replace("\"", string.Empty);
+                    var belegdatum = felder[spalte].Replace("\"", string.Empty);
 
                     if (!string.IsNullOrEmpty(belegdatum))
                     {
@@ -1638,21 +1628,21 @@ public class Datac : IThirdPartyProvider
 
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHTEXT", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("BUCHTEXT", out spalte))
                 {
-                    buchung.BUCHUNGSTEXT = array[num2].Replace("\"", "").Replace(";", "");
+                    buchung.BUCHUNGSTEXT = felder[spalte].Replace("\"", "").Replace(";", "");
                     if (buchung.BUCHUNGSTEXT.ToLower().Equals("eb wert"))
                     {
                         buchung.KennungEB = "true";
                     }
                 }
 
-                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("PERIODE", out num2))
+                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("PERIODE", out spalte))
                 {
                     // The month is read from the third and fourth characters of PERIODE, and 0
                     // becomes 1, before the posting date and calendar year and month are derived
                     // from it.
-                    buchung.WjMonat = Convert.ToInt32(array[num2].Replace("\"", "").Substring(2, 2));
+                    buchung.WjMonat = Convert.ToInt32(felder[spalte].Replace("\"", "").Substring(2, 2));
                     if (buchung.WjMonat == 0)
                     {
                         buchung.WjMonat = 1;
@@ -1738,7 +1728,7 @@ public class Datac : IThirdPartyProvider
             }
         }
 
-        list2.Clear();
+        zeilen.Clear();
     }
 
     /// <summary>
