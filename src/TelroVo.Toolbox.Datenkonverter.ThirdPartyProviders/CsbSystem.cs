@@ -91,29 +91,29 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
-            string str1 = "fb-daten";
-            string str2 = "index.xml";
+            string datenDatei = "fb-daten";
+            string indexDatei = "index.xml";
 
 
-            bool flag1 = false;
-            bool flag2 = false;
-            foreach (string str3 in FremdanbieterInfos)
+            bool datenVorhanden = false;
+            bool indexVorhanden = false;
+            foreach (string fremdanbieterInfo in FremdanbieterInfos)
             {
-                FileInfo fileInfo = new FileInfo(str3);
+                FileInfo fileInfo = new FileInfo(fremdanbieterInfo);
                 // "fb-daten" only has to appear somewhere in the lower-cased file name, while the
                 // index file name must match "index.xml" exactly. Both checks ignore case.
-                if (fileInfo.Name.ToLower().Contains(str1))
+                if (fileInfo.Name.ToLower().Contains(datenDatei))
                 {
-                    flag1 = true;
+                    datenVorhanden = true;
                 }
 
-                if (fileInfo.Name.ToLower().Equals(str2))
+                if (fileInfo.Name.ToLower().Equals(indexDatei))
                 {
-                    flag2 = true;
+                    indexVorhanden = true;
                 }
             }
 
-            return flag1 & flag2;
+            return datenVorhanden & indexVorhanden;
         }
 
         public List<string> EmbeddedProvider()
@@ -127,21 +127,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool SetControls(string ProviderName)
         {
-            bool flag = false;
-            this.EmbeddedProvider();
+            bool gefunden = false;
 
 
-            foreach (string str in EmbeddedProvider())
+            foreach (string provider in EmbeddedProvider())
             {
-                if (str == ProviderName)
+                if (provider == ProviderName)
                 {
-                    flag = true;
+                    gefunden = true;
                     break;
                 }
 
             }
 
-            return flag;
+            return gefunden;
         }
         /// <summary>
         /// Builds a one-element list describing the client. In manual mode the folder is checked
@@ -156,7 +155,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             Analyse analyse = new Analyse();
             List<Mandantenstamm> mandantenstammList = new List<Mandantenstamm>();
-            new List<string>();
             Mandantenstamm mandantenstamm = new Mandantenstamm();
             
             // In manual mode FremdanbieterCheckManuell decides mandantenstamm.Result. In any other
@@ -184,18 +182,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
             else
             {
-                string str1 = "index.xml";
-                List<string> list = new List<string>();
+                string indexDatei = "index.xml";
                 // Searches every subfolder, because the export may sit at any depth below
                 // PathZeitraum.
-                List<string> source = Directory.EnumerateFiles(PathZeitraum, str1.ToLower(), SearchOption.AllDirectories).ToList<string>();
+                List<string> indexDateien = Directory.EnumerateFiles(PathZeitraum, indexDatei, SearchOption.AllDirectories).ToList();
                 // More than one index.xml means several exports lie in the folder. The record is
                 // returned with Result false and an empty client number, after the error has been
                 // reported through Error_AnzahlJahre_Result.
-                if (source.Count > 1)
+                if (indexDateien.Count > 1)
                 {
-                    mandantenstamm.Error_AnzahlJahre_Result(source.Count, NameDerKlasse.Split(new char[] { '.' }).Last<string>()).ToString();
-                    source.Clear();
+                    mandantenstamm.Error_AnzahlJahre_Result(indexDateien.Count, NameDerKlasse.Split(new char[] { '.' }).Last()).ToString();
+                    indexDateien.Clear();
                     mandantenstamm.Mandantennummer = string.Empty;
                     mandantenstamm.Result = false;
                     mandantenstammList.Add(mandantenstamm);
@@ -204,19 +201,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 try
                 {
-                    string str2 = source.First<string>();
+                    string indexPfad = indexDateien.First();
                     // DirectoryInfo is built from the file path, so Parent is the folder that
                     // holds index.xml. The existence check below looks again at that same file,
                     // and the folder is stored as PathOriginalFibu.
-                    DirectoryInfo directoryInfo = new DirectoryInfo(str2);
+                    DirectoryInfo directoryInfo = new DirectoryInfo(indexPfad);
                     directoryInfo = directoryInfo.Parent;
 
-                    if (File.Exists(Path.Combine(directoryInfo.FullName, str1)))
+                    if (File.Exists(Path.Combine(directoryInfo.FullName, indexDatei)))
                     {
                         FileInfo fileInfo = new FileInfo(directoryInfo.FullName);
                         List<string> stringList = new List<string>();
                         XmlDocument xmlDocument = new XmlDocument();
-                        xmlDocument.Load(str2);
+                        xmlDocument.Load(indexPfad);
                         // Every DataSupplier element is read. Its InnerXml has child tags such as
                         // <Name>A &amp; B</Name><Location>X</Location><Comment>C</Comment>.
                         XmlNodeList elementsByTagName = xmlDocument.DocumentElement.GetElementsByTagName("DataSupplier");
@@ -239,20 +236,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // For the sample above the split gives ["", "A &amp; B", "", "X", "",
                             // "C", ""]. The name is at index 1, the location at 3 and the comment
                             // at 5.
-                            string[] strArray = stringList[index1].Split(separator, StringSplitOptions.None);
+                            string[] teile = stringList[index1].Split(separator, StringSplitOptions.None);
                             // The XML-escaped ampersand stays escaped in InnerXml, so "&amp;" is
                             // replaced by "und". "A &amp; B" becomes "A und B".
-                            string str5 = strArray[1].Replace("&amp;", "und");
-                            string str3 = strArray[3];
-                            string str4 = strArray[5];
+                            string name = teile[1].Replace("&amp;", "und");
+                            string ort = teile[3];
+                            string kommentar = teile[5];
                             
                             // Each DataSupplier overwrites the same record, so when several are
                             // present the last one wins.
-                            mandantenstamm.Name1 = str5;
-                            mandantenstamm.Kurzbezeichnung = str5;
-                            mandantenstamm.Ort = str3;
+                            mandantenstamm.Name1 = name;
+                            mandantenstamm.Kurzbezeichnung = name;
+                            mandantenstamm.Ort = ort;
                             mandantenstamm.PathOriginalFibu = directoryInfo.FullName;
-                            mandantenstamm.Provider = NameDerKlasse.Split('.').Last<string>();
+                            mandantenstamm.Provider = NameDerKlasse.Split('.').Last();
                             mandantenstamm.Result = true;
                         }
                     }
@@ -261,16 +258,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // Load or parse errors are shown to the user, and the record is returned as
                     // failed.
-                    int num = (int)MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     mandantenstamm.Result = false;
                 }
             }
 
             // A dtb_mandant2.csv anywhere under the folder is passed to MandantenstammGespeichert.
             // This runs on every path that reaches this point, including the failed-check path.
-            List<string> list1 = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList<string>();
-            if (list1.Count > 0)
-                mandantenstamm.MandantenstammGespeichert(mandantenstamm, list1);
+            List<string> mandantDateien = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList();
+            if (mandantDateien.Count > 0)
+                mandantenstamm.MandantenstammGespeichert(mandantenstamm, mandantDateien);
             mandantenstammList.Add(mandantenstamm);
 
             return mandantenstammList;
@@ -332,19 +329,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // A fresh map on each call, so columns from an earlier import never leak into this
             // one.
             thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
-            string str1 = "index.xml";
-            List<string> list = new List<string>();
-            List<string> source = Directory.EnumerateFiles(faktoren.Path_Import, str1.ToLower(), SearchOption.AllDirectories).ToList<string>();
-            if (source.Count > 0)
+            string indexDatei = "index.xml";
+            List<string> indexDateien = Directory.EnumerateFiles(faktoren.Path_Import, indexDatei, SearchOption.AllDirectories).ToList();
+            if (indexDateien.Count > 0)
             {
-                DirectoryInfo directoryInfo = new DirectoryInfo(source.First<string>());
+                DirectoryInfo directoryInfo = new DirectoryInfo(indexDateien.First());
                 directoryInfo = directoryInfo.Parent;
-                if (File.Exists(Path.Combine(directoryInfo.FullName, str1)))
+                if (File.Exists(Path.Combine(directoryInfo.FullName, indexDatei)))
                 {
                     XmlDocument xmlDocument = new XmlDocument();
                     try
                     {
-                        xmlDocument.Load(Path.Combine(directoryInfo.FullName, str1));
+                        xmlDocument.Load(Path.Combine(directoryInfo.FullName, indexDatei));
                         // Examines every Table element under Media at any depth. Only tables whose
                         // URL names the fb-daten file are used.
                         foreach (XmlNode selectNode in xmlDocument.DocumentElement.SelectNodes("//Media//Table"))
@@ -353,7 +349,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 try
                                 {
-                                    int num = 0;
+                                    int spalte = 0;
                                     // The child nodes of VariableLength are taken in document
                                     // order, and that order is taken as the column order of the
                                     // CSV.
@@ -364,7 +360,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         {
                                             // A child without a Name element makes this line
                                             // throw. The continue below then skips that child
-                                            // without advancing num, so it gets no position.
+                                            // without advancing spalte, so it gets no position.
                                             datenfeld.Feld = childNode.SelectSingleNode("Name").InnerText;
                                         }
                                         catch (Exception)
@@ -372,16 +368,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             continue;
                                         }
 
-                                        // Duplicate names keep their first position, but num still
+                                        // Duplicate names keep their first position, but spalte still
                                         // advances. With Konto, Kontenbezeichnung_1 and Konto, the
                                         // map holds Konto→0 and Kontenbezeichnung_1→1, and
                                         // position 2 gets no name.
                                         if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(datenfeld.Feld))
                                         {
-                                            thirdPartyProvidersImport.Dict_Buchungen.Add(datenfeld.Feld, num);
+                                            thirdPartyProvidersImport.Dict_Buchungen.Add(datenfeld.Feld, spalte);
                                         }
 
-                                        ++num;
+                                        ++spalte;
                                     }
                                 }
                                 catch (Exception)
@@ -394,22 +390,21 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // A missing or malformed index.xml is reported here. The method still
                         // returns normally, and the empty-map message below follows.
-                        int num = (int)MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                        MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                     }
                 }
                 else
                 {
-                    int num = (int)MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
 
-                list.Clear();
             }
 
             // An empty map triggers one more message, but callers go on. Every TryGetValue then
             // fails, so the readers add nothing or leave fields unset.
             if (thirdPartyProvidersImport.Dict_Buchungen.Count != 0)
                 return;
-            int num1 = (int)MessageBox.Show("Es konnten keine Buchungsinformationen aus der index.xml ausgelesen werden. Bitte erstellen Sie eine GDPdU Ausgabe nur für die Finanzbuchhaltung.", "Fehler in den Daten", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+            MessageBox.Show("Es konnten keine Buchungsinformationen aus der index.xml ausgelesen werden. Bitte erstellen Sie eine GDPdU Ausgabe nur für die Finanzbuchhaltung.", "Fehler in den Daten", MessageBoxButtons.OK, MessageBoxIcon.Hand);
         }
 
         /// <summary>
@@ -424,12 +419,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (!thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out kontoIndex) || !thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out sammelIndex) || !thirdPartyProvidersImport.Dict_Buchungen.ContainsKey("Sammelkonten-Bezeichnung"))
                 return;
 
-            foreach (string[] strArray in Faktoren.PrepareData(path, new string[] { ";" }, encoding))
+            foreach (string[] felder in Faktoren.PrepareData(path, new string[] { ";" }, encoding))
             {
-                if (strArray.Length <= Math.Max(kontoIndex, sammelIndex) || strArray[kontoIndex].Replace("\"", "").Length != 5)
+                if (felder.Length <= Math.Max(kontoIndex, sammelIndex) || felder[kontoIndex].Replace("\"", "").Length != 5)
                     continue;
 
-                string sammelkonto = strArray[sammelIndex].Replace("\"", "");
+                string sammelkonto = felder[sammelIndex].Replace("\"", "");
                 if (!string.IsNullOrEmpty(sammelkonto) && !kontenrahmen_Alt.dictSkipkonten.ContainsKey(sammelkonto))
                     kontenrahmen_Alt.dictSkipkonten.Add(sammelkonto, 0);
             }
@@ -450,36 +445,36 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             kontenrahmen_Alt.dictSkipkonten.Clear();
             // Each row comes back as the fields split on ";". The same file is read again later
             // for postings.
-            List<string[]> strArrayList = Faktoren.PrepareData(path, new string[1]
+            List<string[]> zeilen = Faktoren.PrepareData(path, new string[1]
             {
         ";"
             }, encoding);
             // One set of converted numbers shared by debtors, creditors and general ledger
             // accounts. The first record to claim a number keeps it, and later rows of any kind
             // with that number are dropped.
-            Dictionary<string, int> dictionary = new Dictionary<string, int>();
-            int num1 = 0;
-            foreach (string[] strArray in strArrayList)
+            Dictionary<string, int> vergebeneKonten = new Dictionary<string, int>();
+            int zaehler = 0;
+            foreach (string[] felder in zeilen)
             {
                 Sachkonto sachkonto = new Sachkonto();
                 Personenkonto personenkonto = new Personenkonto();
                 Unterkonto unterkonto = new Unterkonto();
                 // 1-based row counter, passed to ErrorResult so that a failing row can be named.
-                ++num1;
+                ++zaehler;
                 try
                 {
                     sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                     sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    int num2;
+                    int spalte;
                     // Without a "Konto" column no row yields anything.
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out num2))
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out spalte))
                     {
                         // Quotes are stripped from every field because values arrive enclosed in
                         // double quotes.
-                        sachkonto.AltKonto = strArray[num2].Replace("\"", "");
-                        if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Kontenbezeichnung_1", out num2))
+                        sachkonto.AltKonto = felder[spalte].Replace("\"", "");
+                        if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Kontenbezeichnung_1", out spalte))
                         {
-                            sachkonto.KURZBEZ = strArray[num2].Replace("\"", "");
+                            sachkonto.KURZBEZ = felder[spalte].Replace("\"", "");
                             sachkonto.BEZEICHNUNG = sachkonto.KURZBEZ;
                         }
 
@@ -492,27 +487,27 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             personenkonto.AltKonto = sachkonto.AltKonto;
                             // Without a "Sammelkonten-Bezeichnung" column, five-character accounts
                             // produce neither a debtor nor a creditor.
-                            if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonten-Bezeichnung", out num2))
+                            if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonten-Bezeichnung", out spalte))
                             {
-                                string lower = strArray[num2].Replace("\"", "");
+                                string sammelkontenBezeichnung = felder[spalte].Replace("\"", "");
                                 // A collective-account designation containing "kundenforderungen"
                                 // or "forderungen aus lieferung und leist" (case-insensitive)
                                 // makes the account a debtor. Every other designation leads to the
                                 // creditor branch.
-                                if (lower.ToLower().Contains("kundenforderungen") || lower.ToLower().Contains("forderungen aus lieferung und leist"))
+                                if (sammelkontenBezeichnung.ToLower().Contains("kundenforderungen") || sammelkontenBezeichnung.ToLower().Contains("forderungen aus lieferung und leist"))
                                 {
-                                    double altKonto1;
+                                    double altKontoZahl;
                                     // Round-tripping through double drops leading zeros, so
                                     // "01234" becomes "1234" before the chart-of-accounts
                                     // conversion. Non-numeric values are kept unchanged.
-                                    if (double.TryParse(personenkonto.AltKonto, out altKonto1))
-                                        personenkonto.AltKonto = altKonto1.ToString();
+                                    if (double.TryParse(personenkonto.AltKonto, out altKontoZahl))
+                                        personenkonto.AltKonto = altKontoZahl.ToString();
                                     personenkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(personenkonto.AltKonto, faktoren.KrWechselAktiv);
-                                    double double1;
+                                    double kontoZahl;
                                     // A converted number that is not numeric skips the row. It is
                                     // listed as rejected only when no chart-of-accounts change is
                                     // active.
-                                    if (!double.TryParse(personenkonto.KONTO, out double1))
+                                    if (!double.TryParse(personenkonto.KONTO, out kontoZahl))
                                     {
                                         if (!faktoren.KrWechselAktiv)
                                         {
@@ -543,11 +538,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                     personenkonto.BEZEICHNUNG = sachkonto.BEZEICHNUNG;
                                     personenkonto.KURZBEZ = sachkonto.KURZBEZ;
-                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UST-ID", out num2))
-                                        personenkonto.USTID = strArray[num2].Replace("\"", "");
-                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out num2))
+                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UST-ID", out spalte))
+                                        personenkonto.USTID = felder[spalte].Replace("\"", "");
+                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out spalte))
                                     {
-                                        personenkonto.VERDICHTKONTO = strArray[num2].Replace("\"", "");
+                                        personenkonto.VERDICHTKONTO = felder[spalte].Replace("\"", "");
                                         // The raw collective account is recorded once in
                                         // dictSkipkonten. Empty values are not recorded.
                                         if (!string.IsNullOrEmpty(personenkonto.VERDICHTKONTO) && !kontenrahmen_Alt.dictSkipkonten.ContainsKey(personenkonto.VERDICHTKONTO))
@@ -559,18 +554,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
                                         // Only the part before the first dot of the converted
                                         // collective account is kept. "1400.01" becomes "1400".
-                                        string[] strArray1 = personenkonto.VERDICHTKONTO.Split('.');
-                                        if (strArray1.Length > 1)
-                                            personenkonto.VERDICHTKONTO = strArray1[0];
+                                        string[] kontoTeile = personenkonto.VERDICHTKONTO.Split('.');
+                                        if (kontoTeile.Length > 1)
+                                            personenkonto.VERDICHTKONTO = kontoTeile[0];
                                         if (!string.IsNullOrEmpty(personenkonto.VERDICHTKONTO))
                                             personenkonto.VerdichtungskontoErweitern(Convert.ToInt64(personenkonto.VERDICHTKONTO), faktoren);
                                     }
 
                                     // The debtor is added only if no earlier record of any kind
                                     // has the same converted number.
-                                    if (!dictionary.ContainsKey(personenkonto.KONTO))
+                                    if (!vergebeneKonten.ContainsKey(personenkonto.KONTO))
                                     {
-                                        dictionary.Add(personenkonto.KONTO, 0);
+                                        vergebeneKonten.Add(personenkonto.KONTO, 0);
                                         thirdPartyProvidersImport.ListeStammDebitoren.Add(personenkonto);
                                     }
                                 }
@@ -579,12 +574,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // The creditor path repeats the debtor steps: normalize,
                                     // convert, check the range, read the collective account, then
                                     // add to ListeStammKreditoren.
-                                    double altKonto2;
-                                    if (double.TryParse(personenkonto.AltKonto, out altKonto2))
-                                        personenkonto.AltKonto = altKonto2.ToString();
+                                    double altKontoZahl;
+                                    if (double.TryParse(personenkonto.AltKonto, out altKontoZahl))
+                                        personenkonto.AltKonto = altKontoZahl.ToString();
                                     personenkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(personenkonto.AltKonto, faktoren.KrWechselAktiv);
-                                    double double2;
-                                    if (!double.TryParse(personenkonto.KONTO, out double2))
+                                    double kontoZahl;
+                                    if (!double.TryParse(personenkonto.KONTO, out kontoZahl))
                                     {
                                         if (!faktoren.KrWechselAktiv)
                                         {
@@ -608,11 +603,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                     personenkonto.BEZEICHNUNG = sachkonto.BEZEICHNUNG;
                                     personenkonto.KURZBEZ = sachkonto.KURZBEZ;
-                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UST-ID", out num2))
-                                        personenkonto.USTID = strArray[num2].Replace("\"", "");
-                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out num2))
+                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UST-ID", out spalte))
+                                        personenkonto.USTID = felder[spalte].Replace("\"", "");
+                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonto", out spalte))
                                     {
-                                        personenkonto.VERDICHTKONTO = strArray[num2].Replace("\"", "");
+                                        personenkonto.VERDICHTKONTO = felder[spalte].Replace("\"", "");
                                         if (!string.IsNullOrEmpty(personenkonto.VERDICHTKONTO) && !kontenrahmen_Alt.dictSkipkonten.ContainsKey(personenkonto.VERDICHTKONTO))
                                             kontenrahmen_Alt.dictSkipkonten.Add(personenkonto.VERDICHTKONTO, 0);
                                     }
@@ -620,16 +615,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     if (!string.IsNullOrEmpty(personenkonto.VERDICHTKONTO))
                                     {
                                         personenkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(personenkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
-                                        string[] strArray2 = personenkonto.VERDICHTKONTO.Split('.');
-                                        if (strArray2.Length > 1)
-                                            personenkonto.VERDICHTKONTO = strArray2[0];
+                                        string[] kontoTeile = personenkonto.VERDICHTKONTO.Split('.');
+                                        if (kontoTeile.Length > 1)
+                                            personenkonto.VERDICHTKONTO = kontoTeile[0];
                                         if (!string.IsNullOrEmpty(personenkonto.VERDICHTKONTO))
                                             personenkonto.VerdichtungskontoErweitern(Convert.ToInt64(personenkonto.VERDICHTKONTO), faktoren);
                                     }
 
-                                    if (!dictionary.ContainsKey(personenkonto.KONTO))
+                                    if (!vergebeneKonten.ContainsKey(personenkonto.KONTO))
                                     {
-                                        dictionary.Add(personenkonto.KONTO, 0);
+                                        vergebeneKonten.Add(personenkonto.KONTO, 0);
                                         thirdPartyProvidersImport.ListeStammKreditoren.Add(personenkonto);
                                     }
                                 }
@@ -639,14 +634,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // General ledger path. The number is normalized in the same way but
                             // converted with the general-ledger chart mapping.
-                            double altKonto3;
-                            if (double.TryParse(sachkonto.AltKonto, out altKonto3))
-                                sachkonto.AltKonto = altKonto3.ToString();
+                            double altKontoZahl;
+                            if (double.TryParse(sachkonto.AltKonto, out altKontoZahl))
+                                sachkonto.AltKonto = altKontoZahl.ToString();
                             sachkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(sachkonto.AltKonto, faktoren.KrWechselAktiv);
-                            double double3;
+                            double kontoZahl;
                             // A non-numeric result always skips the row. It is listed as rejected
                             // only when no chart-of-accounts change is active.
-                            if (!double.TryParse(sachkonto.KONTO, out double3))
+                            if (!double.TryParse(sachkonto.KONTO, out kontoZahl))
                             {
                                 if (!faktoren.KrWechselAktiv)
                                 {
@@ -663,18 +658,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // main account "4400", and subaccount "2" is registered under the
                             // mandant and fiscal-year start with this row's designation. The
                             // designation is then cleared on the main account.
-                            string[] strArray3 = sachkonto.KONTO.Split('.');
-                            if (strArray3.Length > 1)
+                            string[] kontoTeile = sachkonto.KONTO.Split('.');
+                            if (kontoTeile.Length > 1)
                             {
-                                sachkonto.KONTO = strArray3[0];
-                                unterkonto.UnterkontoSachkontoErmitteln((object)Convert.ToInt64(faktoren.Mandant_Nummer_Neu), (object)faktoren.Wj_Beginn, (object)strArray3[1], sachkonto.BEZEICHNUNG, (object)strArray3[0]);
+                                sachkonto.KONTO = kontoTeile[0];
+                                unterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, kontoTeile[1], sachkonto.BEZEICHNUNG, kontoTeile[0]);
                                 sachkonto.KURZBEZ = "";
                                 sachkonto.BEZEICHNUNG = "";
                             }
 
-                            if (!dictionary.ContainsKey(sachkonto.KONTO))
+                            if (!vergebeneKonten.ContainsKey(sachkonto.KONTO))
                             {
-                                dictionary.Add(sachkonto.KONTO, 0);
+                                vergebeneKonten.Add(sachkonto.KONTO, 0);
                                 thirdPartyProvidersImport.ListeStammSachkonten.Add(sachkonto);
                             }
                             // The subaccount is kept only when UnterkontoSachkontoErmitteln has
@@ -690,18 +685,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // The failing row is reported with its number. An "OK" answer skips the row,
                     // and any other answer stops reading and skips the sorting.
-                    if (sachkonto.ErrorResult(ex, (long)num1).ToString() == "OK")
+                    if (sachkonto.ErrorResult(ex, zaehler).ToString() == "OK")
                         continue;
                     return;
                 }
             }
-            strArrayList.Clear();
+            zeilen.Clear();
             // Sorting by the Int64 value of KONTO puts "900" before "1200", which string order
             // would reverse.
-            thirdPartyProvidersImport.ListeStammSachkonten = (thirdPartyProvidersImport.ListeStammSachkonten.OrderBy<Sachkonto, long>((Func<Sachkonto, long>)(k => Convert.ToInt64(k.KONTO)))).ToList<Sachkonto>();
-            thirdPartyProvidersImport.ListeStammUnterkonten = (thirdPartyProvidersImport.ListeStammUnterkonten.OrderBy<Unterkonto, long>((Func<Unterkonto, long>)(k => Convert.ToInt64(k.KONTO)))).ToList<Unterkonto>();
-            thirdPartyProvidersImport.ListeStammDebitoren = (thirdPartyProvidersImport.ListeStammDebitoren.OrderBy<Personenkonto, long>((Func<Personenkonto, long>)(k => Convert.ToInt64(k.KONTO)))).ToList<Personenkonto>();
-            thirdPartyProvidersImport.ListeStammKreditoren = (thirdPartyProvidersImport.ListeStammKreditoren.OrderBy<Personenkonto, long>((Func<Personenkonto, long>)(k => Convert.ToInt64(k.KONTO)))).ToList<Personenkonto>();
+            thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeStammUnterkonten = thirdPartyProvidersImport.ListeStammUnterkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeStammDebitoren = thirdPartyProvidersImport.ListeStammDebitoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeStammKreditoren = thirdPartyProvidersImport.ListeStammKreditoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
         }
 
 
@@ -717,30 +712,30 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             Kontenrahmen kontenrahmen_Alt,
             ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            List<string[]> strArrayList = Faktoren.PrepareData(path, new string[1]
+            List<string[]> zeilen = Faktoren.PrepareData(path, new string[1]
             {
         ";",
             }, encoding);
 
-            int num1 = 0;
-            foreach (string[] strArray in strArrayList)
+            int zaehler = 0;
+            foreach (string[] felder in zeilen)
             {
                 // A fresh Buchung and Unterkonto for each row, so values from an earlier row never
                 // carry over.
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
-                string str = string.Empty;
+                string belegart = string.Empty;
 
                 string Sammelkonten_Bezeichnung = string.Empty;
-                ++num1;
+                ++zaehler;
 
                 try
                 {
                     buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    int index;
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out index))
+                    int spalte;
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out spalte))
                     {
-                        buchung.AltKonto = strArray[index].Replace("\"", "");
+                        buchung.AltKonto = felder[spalte].Replace("\"", "");
 
                         double altKonto;
                         // Leading zeros are dropped in the same way Kontenstamm does it, so
@@ -748,20 +743,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         if (double.TryParse(buchung.AltKonto, out altKonto))
                             buchung.AltKonto = altKonto.ToString();
 
-                        bool flag = false;
+                        bool skipKonto = false;
                         // Numeric accounts are checked in their Int64 form. Non-numeric ones are
                         // checked as they stand.
                         if (double.TryParse(buchung.AltKonto, out double _))
                         {
-                            flag = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
+                            skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
                         }
                         else
                         {
-                            flag = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
+                            skipKonto = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
                         }
 
                         // A skipped account yields no posting and no rejection entry.
-                        if (!flag)
+                        if (!skipKonto)
                         {
                             // Ermitteln_Konto gets the new account number and may set Abgelehnt.
                             // Rejected rows go to the notice list in the else branch below.
@@ -772,24 +767,24 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // opening-balance cases below. Its converted form goes to
                                 // BU_FREIESFELD2, which some of those cases use as the posting
                                 // account.
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Gegenkonto", out index))
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Gegenkonto", out spalte))
                                 {
-                                    buchung.AltGegenkonto = strArray[index].Replace("\"", "");
+                                    buchung.AltGegenkonto = felder[spalte].Replace("\"", "");
                                     buchung.BU_FREIESFELD1 = buchung.AltGegenkonto;
                                     buchung.BU_FREIESFELD2 = kontenrahmen_Alt.Konverter_Konto_Buchungen(buchung.AltGegenkonto, faktoren.KrWechselAktiv);
                                 }
 
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegnummer", out index))
-                                    buchung.SortNumber = strArray[index].Replace("\"", "");
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Periode", out index))
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegnummer", out spalte))
+                                    buchung.SortNumber = felder[spalte].Replace("\"", "");
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Periode", out spalte))
                                 {
-                                    string str5 = strArray[index].Replace("\"", string.Empty);
+                                    string periode = felder[spalte].Replace("\"", string.Empty);
                                     // An integer period has "00" replaced by "1", so "00" gives
                                     // month 1 and "12" stays 12. A non-integer value falls back to
                                     // month 1.
-                                    if (int.TryParse(str5, out int _))
+                                    if (int.TryParse(periode, out int _))
                                     {
-                                        buchung.WjMonat = Convert.ToInt32(strArray[index].Replace("\"", string.Empty).Replace("00", "1"));
+                                        buchung.WjMonat = Convert.ToInt32(felder[spalte].Replace("\"", string.Empty).Replace("00", "1"));
                                     }
                                     else
                                     {
@@ -803,55 +798,55 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
                                 }
 
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegdatum", out index))
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegdatum", out spalte))
                                 {
                                     // The document date is split on "/" and rejoined with dots in
                                     // the same part order, and a two-digit year gets the prefix
                                     // "20". "31/12/23" becomes "31.12.2023" and is parsed with the
                                     // current culture.
-                                    string[] strArray1 = strArray[index].Replace("\"", "").Split('/');
-                                    string str6 = strArray1[0];
-                                    string str7 = strArray1[1];
-                                    string str8 = strArray1[2];
-                                    if (str8.Length == 2)
-                                        str8 = "20" + str8;
-                                    buchung.BELEGDATUM = str6 + "." + str7 + "." + str8;
+                                    string[] datumTeile = felder[spalte].Replace("\"", "").Split('/');
+                                    string tag = datumTeile[0];
+                                    string monat = datumTeile[1];
+                                    string jahr = datumTeile[2];
+                                    if (jahr.Length == 2)
+                                        jahr = "20" + jahr;
+                                    buchung.BELEGDATUM = tag + "." + monat + "." + jahr;
                                     buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(buchung.BELEGDATUM), faktoren);
                                 }
 
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("interne Beleg-Nr.", out index))
-                                    buchung.BELEGNR = strArray[index].Replace("\"", "");
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("OP-Beleg-Nr.", out index))
-                                    buchung.BELEGNR2 = strArray[index].Replace("\"", "");
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("interne Beleg-Nr.", out spalte))
+                                    buchung.BELEGNR = felder[spalte].Replace("\"", "");
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("OP-Beleg-Nr.", out spalte))
+                                    buchung.BELEGNR2 = felder[spalte].Replace("\"", "");
                                 // Semicolons are removed from the posting text. The semicolon is
                                 // the same character the input rows are split on.
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Buchungstext", out index))
-                                    buchung.BUCHUNGSTEXT = strArray[index].Replace("\"", "").Replace(";", "");
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("S/H", out index))
-                                    buchung.BetragVorzeichen = strArray[index].Replace("\"", "");
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Buchungstext", out spalte))
+                                    buchung.BUCHUNGSTEXT = felder[spalte].Replace("\"", "").Replace(";", "");
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("S/H", out spalte))
+                                    buchung.BetragVorzeichen = felder[spalte].Replace("\"", "");
                                 // "H" (any case) turns a positive balance negative. A minus sign
                                 // in the value reverses the result again. "H" with "100" gives
                                 // -100, "H" with "-100" gives 100, "S" with "100" gives 100, and
                                 // "S" with "-100" gives -100.
-                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Saldo", out index))
+                                if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Saldo", out spalte))
                                 {
-                                    string str5 = strArray[index].Replace("\"", string.Empty).Replace("-", string.Empty);
-                                    string str6 = strArray[index].Replace("\"", string.Empty);
-                                    bool flag2 = false;
-                                    if (str6.Contains("-"))
-                                        flag2 = true;
+                                    string betragOhneMinus = felder[spalte].Replace("\"", string.Empty).Replace("-", string.Empty);
+                                    string betragText = felder[spalte].Replace("\"", string.Empty);
+                                    bool negativ = false;
+                                    if (betragText.Contains("-"))
+                                        negativ = true;
 
                                     if (buchung.BetragVorzeichen.ToLower().Equals("h"))
                                     {
-                                        buchung.BETRAG = Convert.ToDouble(str5) * -1.0;
-                                        if (flag2)
-                                            buchung.BETRAG = Convert.ToDouble(str5);
+                                        buchung.BETRAG = Convert.ToDouble(betragOhneMinus) * -1.0;
+                                        if (negativ)
+                                            buchung.BETRAG = Convert.ToDouble(betragOhneMinus);
                                     }
                                     else
                                     {
-                                        buchung.BETRAG = Convert.ToDouble(str5);
-                                        if (flag2)
-                                            buchung.BETRAG = Convert.ToDouble(str5) * -1.0;
+                                        buchung.BETRAG = Convert.ToDouble(betragOhneMinus);
+                                        if (negativ)
+                                            buchung.BETRAG = Convert.ToDouble(betragOhneMinus) * -1.0;
                                     }
                                 }
 
@@ -859,13 +854,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // when no "Saldo" column exists.
                                 if (buchung.BETRAG != 0.0)
                                 {
-                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegart", out index))
-                                        str = strArray[index].Replace("\"", "");
-                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonten-Bezeichnung", out index))
-                                        Sammelkonten_Bezeichnung = strArray[index].Replace("\"", "");
+                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegart", out spalte))
+                                        belegart = felder[spalte].Replace("\"", "");
+                                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Sammelkonten-Bezeichnung", out spalte))
+                                        Sammelkonten_Bezeichnung = felder[spalte].Replace("\"", "");
                                     // Document type "sv" (any case) gets booking key "7", and its
                                     // amount is copied to BetragSaldovortrag.
-                                    if (str.ToLower().Equals("sv"))
+                                    if (belegart.ToLower().Equals("sv"))
                                     {
                                         buchung.BUCHUNGSSL = "7";
                                         buchung.BetragSaldovortrag = buchung.BETRAG;
@@ -983,13 +978,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Same handling as in Kontenstamm. An "OK" answer skips the failing row, and
                     // any other answer ends reading. Postings added up to that point stay in
                     // ListeBuchung.
-                    if (buchung.ErrorResult(ex, (long)num1).ToString() == "OK")
+                    if (buchung.ErrorResult(ex, zaehler).ToString() == "OK")
                         continue;
                     return;
                 }
             }
             // Empties the list of parsed rows once every row has been handled.
-            strArrayList.Clear();
+            zeilen.Clear();
         }
     }
 }
