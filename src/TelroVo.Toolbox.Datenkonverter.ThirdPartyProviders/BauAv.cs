@@ -133,8 +133,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             var Bool = false;
 
-            EmbeddedProvider();
-
             foreach (var embProv in EmbeddedProvider())
             {
                 if (embProv == ProviderName)

@@ -231,7 +231,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool r = false;
 
-            this.EmbeddedProvider();
             foreach (var name in this.EmbeddedProvider())
             {
                 if (name == ProviderName)

@@ -325,8 +325,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool result = false;
 
-            EmbeddedProvider();
-
             foreach (string item in EmbeddedProvider())
             {
                 if (item == ProviderName)

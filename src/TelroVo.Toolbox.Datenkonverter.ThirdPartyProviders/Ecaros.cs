@@ -347,7 +347,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		public bool SetControls(string ProviderName)
 		{
 			bool gefunden = false;
-			EmbeddedProvider();
 			foreach (string item in EmbeddedProvider())
 			{
 				if (item == ProviderName)

@@ -278,7 +278,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             var result = false;
-            EmbeddedProvider();
             foreach (var provider in EmbeddedProvider())
             {
                 if (provider == ProviderName)

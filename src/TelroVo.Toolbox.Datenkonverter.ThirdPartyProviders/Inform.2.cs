@@ -97,7 +97,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             var bFound = false;
-            EmbeddedProvider();
             foreach (var i in EmbeddedProvider())
             {
                 if (i == ProviderName)

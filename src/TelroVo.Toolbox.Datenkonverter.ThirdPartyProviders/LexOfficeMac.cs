@@ -125,7 +125,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool found = false;
-            EmbeddedProvider();
             foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)

@@ -190,8 +190,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // because null never equals a list entry.
             bool Found = false;
 
-            EmbeddedProvider();
-
             foreach (var PName in EmbeddedProvider())
             {
                 if (PName == ProviderName)

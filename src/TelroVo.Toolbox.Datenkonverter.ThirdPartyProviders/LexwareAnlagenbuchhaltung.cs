@@ -351,8 +351,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             bool Result = false;
 
             // welche Anbieter sind eingebettet.
-            EmbeddedProvider();
-
             foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)

@@ -159,7 +159,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             var Result = false;
-            EmbeddedProvider();
             foreach (string Provider in EmbeddedProvider())
             {
                 if (Provider == ProviderName)
