@@ -958,7 +958,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (SachUkonto.Length > 1)
             {
               sachkonto.KONTO = SachUkonto[0];
-              Unterkonto.UnterkontoSachkontoErmitteln((object)Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, SachUkonto[1], sachkonto.BEZEICHNUNG, SachUkonto[0]);
+              Unterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, SachUkonto[1], sachkonto.BEZEICHNUNG, SachUkonto[0]);
               sachkonto.KURZBEZ = "";
               sachkonto.BEZEICHNUNG = "";
             }

@@ -514,7 +514,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                 // Lines are kept as raw strings and split again on every test in
                                 // the loops below.
-                                data = System.IO.File.ReadAllLines(paths2[0], encoding).ToList<string>();
+                                data = System.IO.File.ReadAllLines(paths2[0], encoding).ToList();
 
                                 //Bestände
                                 for (int n = 0; n < data.Count; n++)
@@ -851,7 +851,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     List<string> check = new List<string>();
                     // The whole file is read once only to count its lines.
-                    check = System.IO.File.ReadAllLines(path_Buchung, encoding).ToList<string>();
+                    check = System.IO.File.ReadAllLines(path_Buchung, encoding).ToList();
 
                     // Above 400,000 lines, Buchungen_Zeilenweise reads and parses one line at a
                     // time instead of preparing every row of the file first.

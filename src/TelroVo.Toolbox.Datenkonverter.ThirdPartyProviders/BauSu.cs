@@ -310,14 +310,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // Counts index.xml files anywhere below PathZeitraum. Each fiscal year carries its
                 // own index, so more than one means the folder holds several years.
                 List<string> list_Anzahl_Jahre = new List<string>();
-                list_Anzahl_Jahre = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), SearchOption.AllDirectories).ToList<string>();
+                list_Anzahl_Jahre = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), SearchOption.AllDirectories).ToList();
 
                 // With two or more years the record is returned with Result false and an empty
                 // client number, after Error_AnzahlJahre_Result has reported the count under the
                 // short provider name.
                 if (list_Anzahl_Jahre.Count > 1)
                 {
-                    string Result = mandantenstamm.Error_AnzahlJahre_Result(list_Anzahl_Jahre.Count, NameDerKlasse.Split('.').Last<string>()).ToString();
+                    string Result = mandantenstamm.Error_AnzahlJahre_Result(list_Anzahl_Jahre.Count, NameDerKlasse.Split('.').Last()).ToString();
                     list_Anzahl_Jahre.Clear();
 
                     mandantenstamm.Mandantennummer = string.Empty;
@@ -379,7 +379,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         mandantenstamm.PathOriginalFibu = Info.DirectoryName;
                         // The short provider name, "BauSu", from the last segment of the type
                         // name.
-                        mandantenstamm.Provider = NameDerKlasse.Split('.').Last<string>();
+                        mandantenstamm.Provider = NameDerKlasse.Split('.').Last();
                         mandantenstamm.Result = true;
 
                     }
@@ -398,7 +398,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // Only the first kto.asc found is read. The list is cleared at the end of the
                     // block.
-                    list_strKonto_File = Directory.EnumerateFiles(PathZeitraum, "kto.asc".ToLower(), SearchOption.AllDirectories).ToList<string>();
+                    list_strKonto_File = Directory.EnumerateFiles(PathZeitraum, "kto.asc".ToLower(), SearchOption.AllDirectories).ToList();
 
 
                     if (list_strKonto_File.Count > 0)
@@ -418,16 +418,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         // All rows are read as text lines and split again per search below. Quotes
                         // are stripped from every field before it is compared.
-                        list_strKonto_Liste = File.ReadAllLines(list_strKonto_File[0], encoding).ToList<string>();
+                        list_strKonto_Liste = File.ReadAllLines(list_strKonto_File[0], encoding).ToList();
                         // Looks for the first ledger row whose description starts with "bank" and
                         // takes its account number. Parsing through Int64 drops leading zeros, so
                         // "01200" becomes "1200". When no row matches, the value stays empty.
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
                             {
-                                strKonto_Bank = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_Bank = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_Bank = System.Convert.ToString(Convert.ToInt64(strKonto_Bank));
                                 break;
                             }
@@ -440,10 +440,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // through the catch.
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus l.u.l."))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus l.u.l."))
                             {
-                                strKonto_DerivaateForderungen = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_DerivaateForderungen = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_DerivaateForderungen = System.Convert.ToString(Convert.ToInt64(strKonto_DerivaateForderungen));
                                 break;
                             }
@@ -453,10 +453,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // First ledger row whose description starts with "geldtransit".
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit"))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit"))
                             {
-                                strKonto_Diberse = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_Diberse = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_Diberse = System.Convert.ToString(Convert.ToInt64(strKonto_Diberse));
                                 break;
                             }
@@ -466,10 +466,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // First ledger row whose description starts with "kasse".
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
                             {
-                                strKonto_Kasse = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_Kasse = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_Kasse = System.Convert.ToString(Convert.ToInt64(strKonto_Kasse));
                                 break;
                             }
@@ -479,10 +479,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // First ledger row whose description starts with "edv".
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("edv"))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("edv"))
                             {
-                                strKonto_SachkontenartEDV = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_SachkontenartEDV = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_SachkontenartEDV = System.Convert.ToString(Convert.ToInt64(strKonto_SachkontenartEDV));
                                 break;
                             }
@@ -493,10 +493,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // sachkonten".
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("saldenvorträge, sachkonten"))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("saldenvorträge, sachkonten"))
                             {
-                                strKonto_Schulden = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_Schulden = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_Schulden = System.Convert.ToString(Convert.ToInt64(strKonto_Schulden));
                                 break;
                             }
@@ -507,10 +507,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // lieferungen und leistungen".
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() == "s" &
-                                list_strKonto_Liste[i].Split(';').ElementAt<string>(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten aus lieferungen und leistungen"))
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() == "s" &
+                                list_strKonto_Liste[i].Split(';').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten aus lieferungen und leistungen"))
                             {
-                                strKonto_Verbindlichkeiten = list_strKonto_Liste[i].Split(';').ElementAt<string>(Sachkontoart).Replace("\"", string.Empty);
+                                strKonto_Verbindlichkeiten = list_strKonto_Liste[i].Split(';').ElementAt(Sachkontoart).Replace("\"", string.Empty);
                                 strKonto_Verbindlichkeiten = System.Convert.ToString(Convert.ToInt64(strKonto_Verbindlichkeiten));
                                 break;
                             }
@@ -535,9 +535,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         for (int i = 0; i < list_strKonto_Liste.Count; i++)
                         {
-                            if (list_strKonto_Liste[i].Split(';').ElementAt<string>(1).Replace("\"", string.Empty).ToLower() != "s")
+                            if (list_strKonto_Liste[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower() != "s")
                             {
-                                string strKto_Nr = list_strKonto_Liste[i].Split(';').ElementAt<string>(0).Replace("\"", string.Empty);
+                                string strKto_Nr = list_strKonto_Liste[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
                                 double Validation;
                                 // Normalising through double drops leading zeros before the length
                                 // is taken. For example "0010001" parses to 10001, so the length
@@ -589,7 +589,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // detected master data. The exact-case pattern is matched case-insensitively by
             // Windows file search.
             List<string> List_Path_Stammdatenkorrektur = new List<string>();
-            List_Path_Stammdatenkorrektur = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList<string>();
+            List_Path_Stammdatenkorrektur = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList();
 
             if (List_Path_Stammdatenkorrektur.Count > 0)
             {
@@ -626,13 +626,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             string indexFile = "index.xml";
             List<string> list_DateiliesteBuchsa = new List<string>();
-            list_DateiliesteBuchsa = Directory.EnumerateFiles(faktoren.Path_Import, "buchsa.asc".ToLower(), SearchOption.AllDirectories).ToList<string>();
+            list_DateiliesteBuchsa = Directory.EnumerateFiles(faktoren.Path_Import, "buchsa.asc".ToLower(), SearchOption.AllDirectories).ToList();
             if (list_DateiliesteBuchsa.Count > 0)
             {
 
                 // DirectoryInfo on a file path, followed by Parent, yields the folder that
                 // contains buchsa.asc, where index.xml must sit.
-                DirectoryInfo myYearDirectory = new DirectoryInfo(list_DateiliesteBuchsa.First<string>());
+                DirectoryInfo myYearDirectory = new DirectoryInfo(list_DateiliesteBuchsa.First());
                 myYearDirectory = myYearDirectory.Parent;
 
                 if (File.Exists(Path.Combine(myYearDirectory.FullName, indexFile)))
@@ -1422,7 +1422,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // PrepareData already split the row, so the first field is the account number.
                 // Rows whose first field is not an Int32, such as a header row, contribute no
                 // account.
-                if (Int32.TryParse(item.First<string>().Split(';').ElementAt<string>(0).ToString(), out Validation))
+                if (Int32.TryParse(item.First().Split(';').ElementAt(0), out Validation))
                 {
                     if (!Dict_KontenListe.ContainsKey(Validation))
                     {
@@ -2260,7 +2260,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 int Validation;
                 // Only rows whose first field parses as an Int32 contribute an account; header
                 // lines drop out.
-                if (Int32.TryParse(item.First<string>().Split(';').ElementAt<string>(0).ToString(), out Validation))
+                if (Int32.TryParse(item.First().Split(';').ElementAt(0), out Validation))
                 {
                     if (!Dict_KontenListe.ContainsKey(Validation))
                     {

@@ -292,7 +292,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 // When the manual check fails and the user confirms, an entry with an empty client
                 // number is returned. Otherwise execution falls through to the saved-client
                 // lookup.
-                if (((object)Analyse.ErrorResult(ProviderName)).ToString() == "OK")
+                if (Analyse.ErrorResult(ProviderName).ToString() == "OK")
                 {
                     lmdt.Mandantennummer = string.Empty;
                     ListeMandantenstamm.Add(lmdt);
@@ -999,7 +999,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     // If the user confirms the row error, the row is skipped. Otherwise the import
                     // stops, and the sorting step is not reached.
-                    if (((object)stamm_Sachkonto.ErrorResult(es, i)).ToString() == "OK")
+                    if (stamm_Sachkonto.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -1164,7 +1164,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ep)
                 {
-                    if (((object)stamm_Debitoren.ErrorResult(ep, i)).ToString() == "OK")
+                    if (stamm_Debitoren.ErrorResult(ep, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -1322,7 +1322,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ep)
                 {
-                    if (((object)stamm_Kreditoren.ErrorResult(ep, i)).ToString() == "OK")
+                    if (stamm_Kreditoren.ErrorResult(ep, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -1541,7 +1541,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception es)
                 {
-                    if (((object)stamm_Buchung.ErrorResult(es, i)).ToString() == "OK")
+                    if (stamm_Buchung.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -1786,7 +1786,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception es)
                 {
-                    if (((object)stamm_Buchung.ErrorResult(es, i)).ToString() == "OK")
+                    if (stamm_Buchung.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -2005,7 +2005,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 catch (Exception es)
                 {
-                    if (((object)stamm_Buchung.ErrorResult(es, i)).ToString() == "OK")
+                    if (stamm_Buchung.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -2222,7 +2222,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception es)
                 {
-                    if (((object)stamm_Buchung.ErrorResult(es, i)).ToString() == "OK")
+                    if (stamm_Buchung.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -2337,7 +2337,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception es)
                 {
-                    if (((object)saldenSachkonto.ErrorResult(es, i)).ToString() == "OK")
+                    if (saldenSachkonto.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -2460,7 +2460,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception es)
                 {
-                    if (((object)saldenDebitoren.ErrorResult(es, i)).ToString() == "OK")
+                    if (saldenDebitoren.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }
@@ -2580,7 +2580,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception es)
                 {
-                    if (((object)saldenKreditoren.ErrorResult(es, i)).ToString() == "OK")
+                    if (saldenKreditoren.ErrorResult(es, i).ToString() == "OK")
                     {
                         continue;
                     }

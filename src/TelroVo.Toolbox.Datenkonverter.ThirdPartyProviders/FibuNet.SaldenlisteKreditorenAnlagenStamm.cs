@@ -346,7 +346,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // The final list is sorted numerically by account. String order would place "10000"
             // before "9000". Every KONTO must therefore be a whole number, or the sort throws here
             // outside any catch.
-            thirdPartyProvidersImport.ListeSaldenKreditoren = thirdPartyProvidersImport.ListeSaldenKreditoren.OrderBy<Saldo, long>(k => Convert.ToInt64(k.KONTO)).ToList<Saldo>();
+            thirdPartyProvidersImport.ListeSaldenKreditoren = thirdPartyProvidersImport.ListeSaldenKreditoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
 
         }
 

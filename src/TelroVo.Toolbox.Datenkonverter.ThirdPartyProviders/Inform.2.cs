@@ -227,7 +227,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
                             // The table file names are sorted, so the periods below are collected
                             // in file-name order.
-                            liDatum = (from q in liDatum orderby q select q).ToList<string>();
+                            liDatum = (from q in liDatum orderby q select q).ToList();
                         }
                         catch (Exception) { }
 

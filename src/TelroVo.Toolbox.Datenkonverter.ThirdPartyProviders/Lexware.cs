@@ -2479,17 +2479,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(0).Replace("\"", ""))
+                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(0).Replace("\"", ""))
                             {
                                 // Mirror columns used here: 5 AKHKBeginnWj, 6 Akhk_Zugang, 8
                                 // Akhk_Abgang, 10 Akhk_Zuschreibung, 9 the transfer value, 12
                                 // StWertWjBeg, 14 StWertWjEnd and 13 NAfaWjEnd.
-                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(5).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(6).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(8).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(10).Replace("\"", ""));
+                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(5).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(6).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(8).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(10).Replace("\"", ""));
 
-                                inventarentwicklung.Akhk_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(9).Replace("\"", ""));
+                                inventarentwicklung.Akhk_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(9).Replace("\"", ""));
                                 // A negative transfer value is moved to Akhk_UmbuchungMinus as a
                                 // positive amount, so -3040 gives Plus 0 and Minus 3040.
                                 if (inventarentwicklung.Akhk_UmbuchungPlus < 0)
@@ -2498,7 +2498,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     inventarentwicklung.Akhk_UmbuchungPlus = 0;
                                 }
 
-                                inventarentwicklung.Buchwert_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(9).Replace("\"", ""));
+                                inventarentwicklung.Buchwert_UmbuchungPlus = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(9).Replace("\"", ""));
                                 if (inventarentwicklung.Buchwert_UmbuchungPlus < 0)
                                 {
                                     inventarentwicklung.Buchwert_UmbuchungMinus = inventarentwicklung.Buchwert_UmbuchungPlus * -1;
@@ -2507,17 +2507,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
 
-                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(12).Replace("\"", ""));
-                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(14).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(12).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(14).Replace("\"", ""));
 
-                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(13).Replace("\"", ""));
+                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(13).Replace("\"", ""));
 
                                 break;
                             }
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt<string>(0).Replace("\"", ""));
+                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt(0).Replace("\"", ""));
                         }
                     }
 
@@ -2823,27 +2823,27 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(0).Replace("\"", ""))
+                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(0).Replace("\"", ""))
                             {
-                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(5).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(6).Replace("\"", ""));
+                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(5).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(6).Replace("\"", ""));
 
-                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(8).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(10).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(8).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(10).Replace("\"", ""));
 
 
 
-                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(12).Replace("\"", ""));
-                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(14).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(12).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(14).Replace("\"", ""));
 
-                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(13).Replace("\"", ""));
+                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(13).Replace("\"", ""));
 
                                 break;
                             }
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt<string>(0).Replace("\"", ""));
+                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt(0).Replace("\"", ""));
                         }
                     }
 
@@ -3080,20 +3080,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(0).Replace("\"", ""))
+                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(0).Replace("\"", ""))
                             {
-                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(5).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(6).Replace("\"", ""));
-                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(14).Replace("\"", ""));
+                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(5).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(6).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(14).Replace("\"", ""));
 
-                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(13).Replace("\"", ""));
+                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(13).Replace("\"", ""));
 
                                 break;
                             }
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt<string>(0).Replace("\"", ""));
+                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt(0).Replace("\"", ""));
                         }
                     }
 
@@ -3341,16 +3341,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(0).Replace("\"", ""))
+                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(0).Replace("\"", ""))
                             {
-                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(5).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(6).Replace("\"", ""));
+                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(5).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(6).Replace("\"", ""));
 
-                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(8).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(10).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(8).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(10).Replace("\"", ""));
 
 
-                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(12).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(12).Replace("\"", ""));
                                 // The year-end book value is likewise 0 instead of being read from
                                 // column 14.
                                 wirtschaftsgut.StWertWjEnd = 0;
@@ -3360,7 +3360,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt<string>(0).Replace("\"", ""));
+                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt(0).Replace("\"", ""));
                         }
                     }
 
@@ -3380,13 +3380,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         try
                         {
-                            if (InventarnummerA == listeOriginalAnlagenAbgang[zeileAnlagenAbgang].Split('\t').ElementAt<string>(0).Replace("\"", ""))
+                            if (InventarnummerA == listeOriginalAnlagenAbgang[zeileAnlagenAbgang].Split('\t').ElementAt(0).Replace("\"", ""))
                             {
                                 // Column 5 of the disposal row is taken as the movement date text
                                 // and column 4 as the proceeds, both unchanged apart from removed
                                 // quotes.
-                                inventarbewegung.BewegDatum = listeOriginalAnlagenAbgang[zeileAnlagenAbgang].Split('\t').ElementAt<string>(5).Replace("\"", "");
-                                inventarbewegung.Erloes = listeOriginalAnlagenAbgang[zeileAnlagenAbgang].Split('\t').ElementAt<string>(4).Replace("\"", "");
+                                inventarbewegung.BewegDatum = listeOriginalAnlagenAbgang[zeileAnlagenAbgang].Split('\t').ElementAt(5).Replace("\"", "");
+                                inventarbewegung.Erloes = listeOriginalAnlagenAbgang[zeileAnlagenAbgang].Split('\t').ElementAt(4).Replace("\"", "");
                                 break;
                             }
                         }
@@ -3561,25 +3561,25 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         try
                         {
 
-                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(0).Replace("\"", ""))
+                            if (InventarnummerA == listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(0).Replace("\"", ""))
                             {
-                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(5).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(6).Replace("\"", ""));
+                                wirtschaftsgut.AKHKBeginnWj = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(5).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zugang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(6).Replace("\"", ""));
 
-                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(8).Replace("\"", ""));
-                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(10).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Abgang = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(8).Replace("\"", ""));
+                                inventarentwicklung.Akhk_Zuschreibung = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(10).Replace("\"", ""));
 
 
-                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(12).Replace("\"", ""));
-                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(14).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjBeg = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(12).Replace("\"", ""));
+                                wirtschaftsgut.StWertWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(14).Replace("\"", ""));
 
-                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt<string>(13).Replace("\"", ""));
+                                wirtschaftsgut.NAfaWjEnd = Convert.ToDouble(listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split('\t').ElementAt(13).Replace("\"", ""));
                                 break;
                             }
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt<string>(0).Replace("\"", ""));
+                            MessageBox.Show(ex.Message + listeOriginalAnlagenSpiegel[zeileAnlagenSpiegel].Split(';').ElementAt(0).Replace("\"", ""));
                         }
                     }
 
