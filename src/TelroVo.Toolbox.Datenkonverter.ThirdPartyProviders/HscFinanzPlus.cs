@@ -224,42 +224,41 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// <summary>
         /// Returns true only when the given paths together contain names that, lowercased, include
         /// all four marker strings. Matching is by substring, so one file can set several flags and
-        /// a name such as x_buchungen.csv also counts. The constant names do not describe their
-        /// values. An empty list returns false.
+        /// a name such as x_buchungen.csv also counts. An empty list returns false.
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
             const string BetriebFile = "betrieb";
-            const string ProductID = "buchungen.csv";
-            const string ProductVersion = "sachkonten.csv";
-            const string Date = "index.xml";
-            var HscFinanzPlus_FileCheck_01 = false;
-            var HscFinanzPlus_FileCheck_02 = false;
-            var HscFinanzPlus_FileCheck_03 = false;
-            var HscFinanzPlus_FileCheck_04 = false;
+            const string BuchungenFile = "buchungen.csv";
+            const string SachkontenFile = "sachkonten.csv";
+            const string IndexFile = "index.xml";
+            var betriebGefunden = false;
+            var buchungenGefunden = false;
+            var sachkontenGefunden = false;
+            var indexGefunden = false;
             foreach (var datei in FremdanbieterInfos)
             {
                 // FileInfo only parses the path for its Name, so the file does not have to exist.
                 var Datei = new System.IO.FileInfo(datei);
                 if (Datei.Name.ToLower().Contains(BetriebFile))
                 {
-                    HscFinanzPlus_FileCheck_01 = true;
+                    betriebGefunden = true;
                 }
-                if (Datei.Name.ToLower().Contains(ProductID))
+                if (Datei.Name.ToLower().Contains(BuchungenFile))
                 {
-                    HscFinanzPlus_FileCheck_02 = true;
+                    buchungenGefunden = true;
                 }
-                if (Datei.Name.ToLower().Contains(ProductVersion))
+                if (Datei.Name.ToLower().Contains(SachkontenFile))
                 {
-                    HscFinanzPlus_FileCheck_03 = true;
+                    sachkontenGefunden = true;
                 }
-                if (Datei.Name.ToLower().Contains(Date))
+                if (Datei.Name.ToLower().Contains(IndexFile))
                 {
-                    HscFinanzPlus_FileCheck_04 = true;
+                    indexGefunden = true;
                 }
             }
             // All four flags must be set; their order in the expression has no effect.
-            return HscFinanzPlus_FileCheck_02 && HscFinanzPlus_FileCheck_01 && HscFinanzPlus_FileCheck_03 && HscFinanzPlus_FileCheck_04;
+            return buchungenGefunden && betriebGefunden && sachkontenGefunden && indexGefunden;
         }
 
         /// <summary>
