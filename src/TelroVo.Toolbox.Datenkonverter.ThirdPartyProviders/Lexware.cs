@@ -1564,7 +1564,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             string datumTag = datum[0];
                             string datumMonat = datum[1];
                             string datumJahr = datum[2];
-                            //Ticket 177326
                             buchung.BELEGDATUM = datumTag + "." + datumMonat + "." + "20" + datumJahr;
                         }
                         catch (Exception ex)
@@ -1592,7 +1591,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         string datumTag = datum3[0];
                         string datumMonat = datum3[1];
                         string datumJahr = datum3[2];
-                        //Ticket 177326
                         buchung.BELEGDATUM = datumTag + "." + datumMonat + "." + "20" + datumJahr;
                         buchung.BUCHUNGSDATUMTAG = buchung.BELEGDATUM;
                         buchung.WjMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month;
