@@ -1135,13 +1135,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
           buchung.BU_FREIESFELD3 = item[38].Replace("\"", string.Empty).TrimEnd();
           buchung.BUCHUNGSTEXT = item[3].Replace("\"", "");
           //##
-          string item34 = item[34].Replace("\"", "");
+          string itemBetragSoll = item[34].Replace("\"", "");
           // Contains rather than StartsWith also catches a trailing minus: "1234.50-" becomes
           // -1234.5.
-          if (item34.Contains("-"))
-            buchung.BetragSoll = Convert.ToDouble(item34.Replace("-", string.Empty), culture_EN) * -1;
+          if (itemBetragSoll.Contains("-"))
+            buchung.BetragSoll = Convert.ToDouble(itemBetragSoll.Replace("-", string.Empty), culture_EN) * -1;
           else
-            buchung.BetragSoll = Convert.ToDouble(item34, culture_EN);
+            buchung.BetragSoll = Convert.ToDouble(itemBetragSoll, culture_EN);
 
           string itemBetragHaben = String.Empty;
           // A row with exactly 50 fields holds the credit amount in field 48. Every other width
@@ -1242,8 +1242,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
           // Field 9 is the signed opening balance. -250 gives EbSaldo -250 and EbHaben 250, with
           // EbSoll untouched; 250 gives EbSoll 250.
-          string item9 = item[9].Replace("\"", "").TrimStart();
-          if (item9.StartsWith("-"))
+          string itemEbSaldo = item[9].Replace("\"", "").TrimStart();
+          if (itemEbSaldo.StartsWith("-"))
             saldo.EbSaldo = Convert.ToDouble(item[9].Replace("\"", "").Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           else
             saldo.EbSaldo = Convert.ToDouble(item[9].Replace("\"", "").TrimStart(), culture_EN);
@@ -1255,24 +1255,24 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
           // Fields 10 and 11 are the year's debit and credit movements. Only a leading minus is
           // recognised here, while the postings reader also accepts a trailing one.
-          string item10 = item[10].Replace("\"", "").TrimStart();
-          if (item10.StartsWith("-"))
+          string itemJvkzSoll = item[10].Replace("\"", "").TrimStart();
+          if (itemJvkzSoll.StartsWith("-"))
           {
-            saldo.JvkzSoll = Convert.ToDouble(item10.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
+            saldo.JvkzSoll = Convert.ToDouble(itemJvkzSoll.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           }
           else
           {
-            saldo.JvkzSoll = Convert.ToDouble(item10.TrimStart(), culture_EN);
+            saldo.JvkzSoll = Convert.ToDouble(itemJvkzSoll.TrimStart(), culture_EN);
           }
 
-          string item11 = item[11].Replace("\"", "");
-          if (item11.StartsWith("-"))
+          string itemJvkzHaben = item[11].Replace("\"", "");
+          if (itemJvkzHaben.StartsWith("-"))
           {
-            saldo.JvkZHaben = Convert.ToDouble(item11.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
+            saldo.JvkZHaben = Convert.ToDouble(itemJvkzHaben.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           }
           else
           {
-            saldo.JvkZHaben = Convert.ToDouble(item11.TrimStart(), culture_EN);
+            saldo.JvkZHaben = Convert.ToDouble(itemJvkzHaben.TrimStart(), culture_EN);
           }
           saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2); //-> S-H-Error wird selbstständig gemappt.
 
@@ -1393,8 +1393,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             saldo.KONTO = Convert.ToString(Convert.ToInt64(saldo.KONTO) * faktoren.Multiplikator_Personenkonten);
           }
 
-          string item9 = item[9].Replace("\"", "").TrimStart();
-          if (item9.StartsWith("-"))
+          string itemEbSaldo = item[9].Replace("\"", "").TrimStart();
+          if (itemEbSaldo.StartsWith("-"))
             saldo.EbSaldo = Convert.ToDouble(item[9].Replace("\"", "").Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           else
             saldo.EbSaldo = Convert.ToDouble(item[9].Replace("\"", "").TrimStart(), culture_EN);
@@ -1404,24 +1404,24 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
           else
             saldo.EbSoll = saldo.EbSaldo;
 
-          string item10 = item[10].Replace("\"", "").TrimStart();
-          if (item10.StartsWith("-"))
+          string itemJvkzSoll = item[10].Replace("\"", "").TrimStart();
+          if (itemJvkzSoll.StartsWith("-"))
           {
-            saldo.JvkzSoll = Convert.ToDouble(item10.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
+            saldo.JvkzSoll = Convert.ToDouble(itemJvkzSoll.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           }
           else
           {
-            saldo.JvkzSoll = Convert.ToDouble(item10.TrimStart(), culture_EN);
+            saldo.JvkzSoll = Convert.ToDouble(itemJvkzSoll.TrimStart(), culture_EN);
           }
 
-          string item11 = item[11].Replace("\"", "");
-          if (item11.StartsWith("-"))
+          string itemJvkzHaben = item[11].Replace("\"", "");
+          if (itemJvkzHaben.StartsWith("-"))
           {
-            saldo.JvkZHaben = Convert.ToDouble(item11.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
+            saldo.JvkZHaben = Convert.ToDouble(itemJvkzHaben.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           }
           else
           {
-            saldo.JvkZHaben = Convert.ToDouble(item11.TrimStart(), culture_EN);
+            saldo.JvkZHaben = Convert.ToDouble(itemJvkzHaben.TrimStart(), culture_EN);
           }
           saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2); //-> S-H-Error wird selbstständig gemappt. 
           #region " SvJesLaufenderMonatDopplung: Kontrolle, da Cobra die von Sevdesk auf SollH und Haben Saldierte Saldi zu doppelt Buchen würde. " //-> Wird in SaldoLetzterMonat_Korrektur_SvEb_Monatsaldo() um Logik des Saldo berichtigt
@@ -1530,8 +1530,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             saldo.KONTO = Convert.ToString(Convert.ToInt64(saldo.KONTO) * faktoren.Multiplikator_Personenkonten);
           }        
 
-          string item9 = item[9].Replace("\"", "").TrimStart();
-          if (item9.StartsWith("-"))
+          string itemEbSaldo = item[9].Replace("\"", "").TrimStart();
+          if (itemEbSaldo.StartsWith("-"))
             saldo.EbSaldo = Convert.ToDouble(item[9].Replace("\"", "").Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           else
             saldo.EbSaldo = Convert.ToDouble(item[9].Replace("\"", "").TrimStart(), culture_EN);
@@ -1541,24 +1541,24 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
           else
             saldo.EbSoll = saldo.EbSaldo;
 
-          string item10 = item[10].Replace("\"", "").TrimStart();
-          if (item10.StartsWith("-"))
+          string itemJvkzSoll = item[10].Replace("\"", "").TrimStart();
+          if (itemJvkzSoll.StartsWith("-"))
           {
-            saldo.JvkzSoll = Convert.ToDouble(item10.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
+            saldo.JvkzSoll = Convert.ToDouble(itemJvkzSoll.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           }
           else
           {
-            saldo.JvkzSoll = Convert.ToDouble(item10.TrimStart(), culture_EN);
+            saldo.JvkzSoll = Convert.ToDouble(itemJvkzSoll.TrimStart(), culture_EN);
           }
 
-          string item11 = item[11].Replace("\"", "");
-          if (item11.StartsWith("-"))
+          string itemJvkzHaben = item[11].Replace("\"", "");
+          if (itemJvkzHaben.StartsWith("-"))
           {
-            saldo.JvkZHaben = Convert.ToDouble(item11.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
+            saldo.JvkZHaben = Convert.ToDouble(itemJvkzHaben.Replace("-", string.Empty).TrimStart(), culture_EN) * -1;
           }
           else
           {
-            saldo.JvkZHaben = Convert.ToDouble(item11.TrimStart(), culture_EN);
+            saldo.JvkZHaben = Convert.ToDouble(itemJvkzHaben.TrimStart(), culture_EN);
           }
           saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2); //-> S-H-Error wird selbstständig gemappt. 
           #region " SvJesLaufenderMonatDopplung: Kontrolle, da Cobra die von Sevdesk auf SollH und Haben Saldierte Saldi zu doppelt Buchen würde. " //-> Wird in SaldoLetzterMonat_Korrektur_SvEb_Monatsaldo() um Logik des Saldo berichtigt

@@ -103,47 +103,47 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
-            string datenfeld1 = "betrieb_v";
-            string datenfeld2 = "journ_v";
-            string datenfeld3 = "ktpl_bp";
-            string datenfeld4 = "susa_bp";
-            string datenfeld5 = "index.xml";
+            string betriebDatei = "betrieb_v";
+            string journalDatei = "journ_v";
+            string kontenplanDatei = "ktpl_bp";
+            string susaDatei = "susa_bp";
+            string indexDatei = "index.xml";
 
-            bool result1 = false;
-            bool result2 = false;
-            bool result3 = false;
-            bool result4 = false;
-            bool result5 = false;
+            bool betriebGefunden = false;
+            bool journalGefunden = false;
+            bool kontenplanGefunden = false;
+            bool susaGefunden = false;
+            bool indexGefunden = false;
 
             foreach (string item_FremdanbieterInfos in FremdanbieterInfos)
             {
                 // FileInfo only parses the path here; reading Name does not require the file to
                 // exist.
                 FileInfo fileinfo = new FileInfo(item_FremdanbieterInfos);
-                if (fileinfo.Name.ToLower().Contains(datenfeld1))
+                if (fileinfo.Name.ToLower().Contains(betriebDatei))
                 {
-                    result1 = true;
+                    betriebGefunden = true;
                 }
-                if (fileinfo.Name.ToLower().Contains(datenfeld2))
+                if (fileinfo.Name.ToLower().Contains(journalDatei))
                 {
-                    result2 = true;
+                    journalGefunden = true;
                 }
-                if (fileinfo.Name.ToLower().Contains(datenfeld3))
+                if (fileinfo.Name.ToLower().Contains(kontenplanDatei))
                 {
-                    result3 = true;
+                    kontenplanGefunden = true;
                 }
-                if (fileinfo.Name.ToLower().Contains(datenfeld4))
+                if (fileinfo.Name.ToLower().Contains(susaDatei))
                 {
-                    result4 = true;
+                    susaGefunden = true;
                 }
-                if (fileinfo.Name.ToLower().Contains(datenfeld5))
+                if (fileinfo.Name.ToLower().Contains(indexDatei))
                 {
-                    result5 = true;
+                    indexGefunden = true;
                 }
             }
             // Non-short-circuit AND of all five flags; the order of the operands has no effect on
             // the result.
-            return result1 & result2 & result4 & result3 & result5;
+            return betriebGefunden & journalGefunden & susaGefunden & kontenplanGefunden & indexGefunden;
         }
 
         /// <summary>

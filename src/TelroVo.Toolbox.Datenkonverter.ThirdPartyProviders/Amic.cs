@@ -89,24 +89,24 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
-            const string ziel01 = "positionen";
-            const string ziel02 = "index.xml";
-            const string ziel03 = "susa";
-            bool result1 = false;
-            bool result2 = false;
-            bool result3 = false;
+            const string positionenDatei = "positionen";
+            const string indexDatei = "index.xml";
+            const string susaDatei = "susa";
+            bool positionenGefunden = false;
+            bool indexGefunden = false;
+            bool susaGefunden = false;
 
-            foreach (var fi in FremdanbieterInfos)
+            foreach (var pfad in FremdanbieterInfos)
             {
                 // FileInfo only supplies the name part here; the file is not required to exist.
-                var dir = new FileInfo(fi);
-                if (dir.Name.ToLower().Contains(ziel01)) result1 = true;
+                var datei = new FileInfo(pfad);
+                if (datei.Name.ToLower().Contains(positionenDatei)) positionenGefunden = true;
                 // Exact equality, unlike the substring checks for the other two files, so a name
                 // such as "index.xml.bak" does not count.
-                if (dir.Name.ToLower().Equals(ziel02)) result2 = true;
-                if (dir.Name.ToLower().Contains(ziel03)) result3 = true;
+                if (datei.Name.ToLower().Equals(indexDatei)) indexGefunden = true;
+                if (datei.Name.ToLower().Contains(susaDatei)) susaGefunden = true;
             }
-            return result1 && result2 && result3;
+            return positionenGefunden && indexGefunden && susaGefunden;
         }
 
         /// <summary>
@@ -211,11 +211,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // has to be set here before they run.
                         faktoren.Path_Import = PathZeitraum;
                         
-                        string item2 = items.FirstOrDefault();
+                        string indexPfad = items.FirstOrDefault();
 
-                        if (File.Exists(item2))
+                        if (File.Exists(indexPfad))
                         {
-                            fileInfo = new FileInfo(item2);
+                            fileInfo = new FileInfo(indexPfad);
                             var dir = fileInfo.Directory.Name;
 
                             var lines = new List<string>();

@@ -131,17 +131,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool SetControls(string ProviderName)
         {
-            var Bool = false;
+            var gefunden = false;
 
             foreach (var embProv in EmbeddedProvider())
             {
                 if (embProv == ProviderName)
                 {
-                    Bool = true;
+                    gefunden = true;
                     break;
                 }
             }
-            return Bool;
+            return gefunden;
         }
 
         /// <summary>

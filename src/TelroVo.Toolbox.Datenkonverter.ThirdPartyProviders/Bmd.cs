@@ -229,13 +229,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool SetControls(string ProviderName)
         {
-            bool r = false;
+            bool gefunden = false;
 
             foreach (var name in this.EmbeddedProvider())
             {
                 if (name == ProviderName)
                 {
-                    r = true;
+                    gefunden = true;
                     break;
                 }
             }
@@ -244,7 +244,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
 
-            return r;
+            return gefunden;
         }
 
         /// <summary>

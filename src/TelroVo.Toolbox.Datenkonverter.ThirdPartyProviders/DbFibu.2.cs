@@ -90,24 +90,23 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
-            var chk1 = "Mandstam";
-            var chk2 = "Buchbelg";
-            var chk3 = "Perskont";
-            var chk4 = "Kontplan";
-            var result1 = false;
-            var result2 = false;
-            var result3 = false;
-            var result4 = false;
+            var mandstamDatei = "Mandstam";
+            var buchbelgDatei = "Buchbelg";
+            var perskontDatei = "Perskont";
+            var kontplanDatei = "Kontplan";
+            var mandstamGefunden = false;
+            var buchbelgGefunden = false;
+            var perskontGefunden = false;
+            var kontplanGefunden = false;
             foreach(string Datei in FremdanbieterInfos)
             {
                 var fi = new FileInfo(Datei);
-                if (fi.Name.ToLower().Contains(chk1.ToLower())) result1 = true;
-                if (fi.Name.ToLower().Contains(chk2.ToLower())) result2 = true;
-                if (fi.Name.ToLower().Contains(chk4.ToLower())) result4 = true;
-                if (fi.Name.ToLower().Contains(chk3.ToLower())) result3 = true;
+                if (fi.Name.ToLower().Contains(mandstamDatei.ToLower())) mandstamGefunden = true;
+                if (fi.Name.ToLower().Contains(buchbelgDatei.ToLower())) buchbelgGefunden = true;
+                if (fi.Name.ToLower().Contains(kontplanDatei.ToLower())) kontplanGefunden = true;
+                if (fi.Name.ToLower().Contains(perskontDatei.ToLower())) perskontGefunden = true;
             }
-            var result = result2 && result1 && result3 && result4;
-            return result;
+            return buchbelgGefunden && mandstamGefunden && perskontGefunden && kontplanGefunden;
         }
 
        public List<string> EmbeddedProvider()
@@ -191,7 +190,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 LIST_MANDSTAM = System.IO.Directory.EnumerateFiles(PathZeitraum, "mandstam*.csv".ToLower(), SearchOption.AllDirectories).ToList();
                 if (LIST_MANDSTAM.Count > 1)
                 {
-                    var x = mandant.Error_AnzahlJahre_Result(LIST_MANDSTAM.Count, NameDerKlasse.Split('.').Last());
+                    mandant.Error_AnzahlJahre_Result(LIST_MANDSTAM.Count, NameDerKlasse.Split('.').Last());
                     LIST_MANDSTAM.Clear();
                     mandant.Mandantennummer = string.Empty;
                     mandant.Result = false;

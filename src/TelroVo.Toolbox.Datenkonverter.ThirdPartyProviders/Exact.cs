@@ -246,18 +246,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         //<param name="ProviderName">Name des fremden Anbieter</param>
         public bool SetControls(string ProviderName)
         {
-            bool b = false;
+            bool gefunden = false;
 
             // The comparison is exact and case-sensitive against the list of embedded providers.
             foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)
                 {
-                    b = true;
+                    gefunden = true;
                     break;
                 }
             }
-            return b;
+            return gefunden;
         }
         //<summary>
         //ermittelt den Mandantenstamm aus den Fremddaten

@@ -62,18 +62,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Buchung.AltKonto = line[FieldIndex].Replace("\"", string.Empty);
                         // Normalises numeric account numbers, so "0010001" becomes "10001".
                         // Non-numeric numbers keep their text.
-                        double dummy;
+                        double kontoZahl;
 
-                        if (double.TryParse(Buchung.AltKonto, out dummy))
+                        if (double.TryParse(Buchung.AltKonto, out kontoZahl))
                         {
                             // double.ToString uses the current culture and switches to exponent
                             // notation for very large values; a long account number can then come
                             // back as text like "1E+15".
-                            Buchung.AltKonto = dummy.ToString();
+                            Buchung.AltKonto = kontoZahl.ToString();
                         }
 
                         // Soll Konto übersprungen werden?
-                        bool b1 = false;
+                        bool skipKonto = false;
                         // The second TryParse repeats the first check on the already normalised
                         // text so that SkipKonto_Check is always fed the integer form.
                         double dummy2;
@@ -83,16 +83,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Convert.ToInt64 rounds a decimal value to the nearest integer, so
                             // "10001.6" is checked as "10002". Values beyond the Int64 range throw
                             // and go to the catch.
-                            b1 = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString());
+                            skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString());
                         }
                         else
                         {
                             // Non-numeric account numbers are checked as plain text, because the
                             // skip list may also contain such numbers.
-                            b1 = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto);
+                            skipKonto = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto);
                         }
                         // A skipped account produces neither bookings nor a note.
-                        if (b1)
+                        if (skipKonto)
                         {
                             continue;
                         }

@@ -140,16 +140,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool SetControls(string ProviderName)
         {
-            bool b = false;
+            bool gefunden = false;
             foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)
                 {
-                    b = true;
+                    gefunden = true;
                     break;
                 }
             }
-            return b;
+            return gefunden;
         }
         /// <summary>
         /// Builds the client record for one export folder and always returns a list with exactly

@@ -175,16 +175,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		/// </summary>
 		public bool SetControls(string ProviderName)
 		{
-			var b = false;
+			var gefunden = false;
 			foreach (var item in EmbeddedProvider())
 			{
 				if (item == ProviderName)
 				{
-					b = true;
+					gefunden = true;
 					break;
 				}
 			}
-			return b;
+			return gefunden;
 		}
 
 		/// <summary>

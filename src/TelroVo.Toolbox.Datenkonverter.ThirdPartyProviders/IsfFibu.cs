@@ -523,7 +523,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // take no position. A duplicate name keeps its first position but still uses
                     // up one. For example, A, (no Name), B, A gives A→0 and B→1, and the second A
                     // uses up position 2.
-                    int o = 0;
+                    int spalte = 0;
 
                     foreach (XmlNode nodelist_VariableLength in nodVariableLength.ChildNodes)
                     {
@@ -538,9 +538,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                       }
                       if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(datenfeld.Feld))
                       {
-                        thirdPartyProvidersImport.Dict_Buchungen.Add(datenfeld.Feld, o);
+                        thirdPartyProvidersImport.Dict_Buchungen.Add(datenfeld.Feld, spalte);
                       }
-                      o += 1;
+                      spalte += 1;
                     }
                   }
                   catch (Exception) { }

@@ -109,11 +109,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             string SachkontenDatei = "d371.txt";                    //Sachkonten
             string PersonenkontenDatei = "d311.txt";                //Personenkonten und Adressdatei
-            string OffenePostenDatei = "index.xml";                 //Offene Posten
+            string IndexDatei = "index.xml";                        //GDPdU-Index
 
-            bool result1 = false;
-            bool result2 = false;
-            bool result3 = false;
+            bool sachkontenGefunden = false;
+            bool personenkontenGefunden = false;
+            bool indexGefunden = false;
 
             // Matching is case-insensitive containment, so a name such as "D311.TXT" or one with
             // extra text around the marker also counts. One file can set several flags.
@@ -123,22 +123,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 if (file.Name.ToLower().Contains(SachkontenDatei))
                 {
-                    result1 = true;
+                    sachkontenGefunden = true;
                 }
 
                 if (file.Name.ToLower().Contains(PersonenkontenDatei))
                 {
-                    result2 = true;
+                    personenkontenGefunden = true;
                 }
 
-                if (file.Name.ToLower().Contains(OffenePostenDatei))
+                if (file.Name.ToLower().Contains(IndexDatei))
                 {
-                    result3 = true;
+                    indexGefunden = true;
                 }
             }
             // All three markers are required; an empty sequence leaves every flag false and
             // returns false.
-            return result1 && result2 && result3;
+            return sachkontenGefunden && personenkontenGefunden && indexGefunden;
         }
 
         /// <summary>
