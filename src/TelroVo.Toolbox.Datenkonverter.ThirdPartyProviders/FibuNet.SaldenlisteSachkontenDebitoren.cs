@@ -207,14 +207,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2);
                     saldo.EndSaldo = Math.Round(saldo.EbSaldo + saldo.JahrBewegung, 2);
 
-                    string text = string.Empty;
+                    string bezeichnung = string.Empty;
                     // Accounts without a label keep an empty BEZEICHNUNG.
                     if (Dict_Beschriftungen.ContainsKey(saldo.KONTO))
                     {
-                        text = Dict_Beschriftungen[saldo.KONTO];
+                        bezeichnung = Dict_Beschriftungen[saldo.KONTO];
                     }
 
-                    saldo.BEZEICHNUNG = text;
+                    saldo.BEZEICHNUNG = bezeichnung;
 
                     // Several old accounts can map to the same new account. The first one creates
                     // the entry, and later ones are added onto it. Dict_Abgleich_Saldenliste is
@@ -227,8 +227,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     else
                     {
-                        double num = thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO];
-                        thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO] = num + saldo.EndSaldo;
+                        double bisherigerSaldo = thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO];
+                        thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO] = bisherigerSaldo + saldo.EndSaldo;
 
                         // If the key came from the other list, Find returns null here, and only
                         // the dictionary total is raised.
@@ -294,22 +294,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         buchung.AltKonto = saldo.AltKonto;
                         buchung.KONTO = saldo.KONTO;
 
-                        bool flag;
+                        bool skipKonto;
 
                         // The skip list is checked against the integer form, so "480.0" and "480"
                         // are treated alike.
                         if (double.TryParse(buchung.AltKonto, out double check_value))
                         {
-                            flag = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
+                            skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
                         }
                         else
                         {
-                            flag = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
+                            skipKonto = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
                         }
 
                         // Skipping here only drops the posting. The balance entry above has
                         // already been recorded.
-                        if (flag)
+                        if (skipKonto)
                         {
                             continue;
                         }
@@ -525,13 +525,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2);
                     saldo.EndSaldo = Math.Round(saldo.EbSaldo + saldo.JahrBewegung, 2);
 
-                    string text = string.Empty;
+                    string bezeichnung = string.Empty;
                     if (Dict_Beschriftungen.ContainsKey(saldo.KONTO))
                     {
-                        text = Dict_Beschriftungen[saldo.KONTO];
+                        bezeichnung = Dict_Beschriftungen[saldo.KONTO];
                     }
 
-                    saldo.BEZEICHNUNG = text;
+                    saldo.BEZEICHNUNG = bezeichnung;
 
                     // This check uses the dictionary shared with the general-ledger import, so a
                     // customer number equal to an already stored general-ledger number is merged
@@ -543,8 +543,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     else
                     {
-                        double num = thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO];
-                        thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO] = num + saldo.EndSaldo;
+                        double bisherigerSaldo = thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO];
+                        thirdPartyProvidersImport.Dict_Abgleich_Saldenliste[saldo.KONTO] = bisherigerSaldo + saldo.EndSaldo;
 
                         var saldo2 = thirdPartyProvidersImport.ListeSaldenDebitoren.Find(y => y.KONTO == saldo.KONTO);
                         if (saldo2 != null)
