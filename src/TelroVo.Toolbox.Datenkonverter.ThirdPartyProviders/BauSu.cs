@@ -1510,7 +1510,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         // A row whose account field is not an Int32 keeps
                                         // altKonto_Int at 0 and so matches no account other than
                                         // 0.
-                                        if (Int32.TryParse(item[0].ToString(), out Validation_Int))
+                                        if (Int32.TryParse(item[0], out Validation_Int))
                                         {
                                             altKonto_Int = Validation_Int;
                                         }
@@ -1519,7 +1519,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         // for example a value ending "05" gives month 5. The field
                                         // needs at least six characters, because Substring throws
                                         // otherwise and no handler in this method catches it.
-                                        if (Int32.TryParse(item[1].Substring(4, 2).ToString(), out Validation_Int))
+                                        if (Int32.TryParse(item[1].Substring(4, 2), out Validation_Int))
                                         {
                                             Laufzeit_j_n = Validation_Int;
                                         }
@@ -2331,14 +2331,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         int Validation_Int;
 
 
-                        if (Int32.TryParse(item[0].ToString(), out Validation_Int))
+                        if (Int32.TryParse(item[0], out Validation_Int))
                         {
                             altKonto_Int = Validation_Int;
                         }
 
                         // Positions 4–5 of the second field give the period; the field must have
                         // at least six characters.
-                        if (Int32.TryParse(item[1].Substring(4, 2).ToString(), out Validation_Int))
+                        if (Int32.TryParse(item[1].Substring(4, 2), out Validation_Int))
                         {
                             Laufzeit_j_n = Validation_Int;
                         }

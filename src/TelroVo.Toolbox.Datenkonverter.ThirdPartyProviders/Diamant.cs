@@ -1006,8 +1006,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // ends.
                         if (Convert.ToInt64(line[21].Replace("\"", "").Replace(">", string.Empty).Length) > faktoren.Alt_Skr_Laenge_Sachkonten)
                         {
-                            intAltkontonummer = line[21].Replace("\"", "").Replace(">", string.Empty).ToString();
-                            Sachkontonummer = line[19].Replace("\"", "").Replace(">", string.Empty).ToString();
+                            intAltkontonummer = line[21].Replace("\"", "").Replace(">", string.Empty);
+                            Sachkontonummer = line[19].Replace("\"", "").Replace(">", string.Empty);
                         }
                     }
 

@@ -672,7 +672,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					{
 						// The double round trip normalises the number, e.g. "0004400" becomes
 						// "4400".
-						sk.AltKonto = dataType[index].Replace("\"", "").ToString();
+						sk.AltKonto = dataType[index].Replace("\"", "");
 						double altKonto;
 						if (double.TryParse(sk.AltKonto, out altKonto))
 						{

@@ -995,7 +995,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						stammDebitor.MANDANT = faktoren.Mandant_Nummer_Neu;
 						if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("KUND_NR", out int Index))
 						{
-							stammDebitor.AltKonto = "D" + ir_zeile[Index].Replace("\"", "").TrimEnd().ToString();
+							stammDebitor.AltKonto = "D" + ir_zeile[Index].Replace("\"", "").TrimEnd();
 							// After the "D" prefix is added, the account never parses as a double,
 							// so this normalisation has no effect here.
 							if (double.TryParse(stammDebitor.AltKonto, out double result))
@@ -1190,7 +1190,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					stammKreditor.MANDANT = faktoren.Mandant_Nummer_Neu;
 					if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("LIEF_NR", out int Index))
 					{
-						stammKreditor.AltKonto = "K" + ir_zeile[Index].Replace("\"", "").TrimEnd().ToString();
+						stammKreditor.AltKonto = "K" + ir_zeile[Index].Replace("\"", "").TrimEnd();
 						// This exact source account is always skipped, in the master data, the
 						// postings and the balances alike.
 						if (stammKreditor.AltKonto.ToLower().Equals("k1t892"))
@@ -1351,7 +1351,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					ir_Sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
 					if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("KONTO", out int Index))
 					{
-						ir_Sachkonto.AltKonto = ir_zeile[Index].Replace("\"", "").ToString();
+						ir_Sachkonto.AltKonto = ir_zeile[Index].Replace("\"", "");
 						// This exact source account is skipped in the ledger master, the ledger
 						// postings and the ledger balances.
 						if (ir_Sachkonto.AltKonto.ToLower().Equals("a1b1c"))

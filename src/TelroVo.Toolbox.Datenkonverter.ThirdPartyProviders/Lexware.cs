@@ -793,7 +793,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 {
                                     fileInfo = new FileInfo(listeahrjour[ii].ToString());
                                     Lexware_Dir = fileInfo.DirectoryName;
-                                    Pfad_parent_Dir = fileInfo.Directory.Parent.FullName.ToString();
+                                    Pfad_parent_Dir = fileInfo.Directory.Parent.FullName;
 
                                     Teilung_Lexware_Dir = Lexware_Dir.Split('\\');
                                     // The year is the part after the first underscore without bp
@@ -824,7 +824,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     {
                                         fileInfo = new FileInfo(item);
 
-                                        if (fileInfo.Name.ToString().Contains(jahr) || fileInfo.FullName.ToLower().Contains("index.xml") || fileInfo.Name.EndsWith(".pdf"))
+                                        if (fileInfo.Name.Contains(jahr) || fileInfo.FullName.ToLower().Contains("index.xml") || fileInfo.Name.EndsWith(".pdf"))
                                             filesInfo.Add(fileInfo);
                                     }
 
@@ -951,7 +951,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             if (listeJournal.Count > 0)
             {
                 var fileInfo1 = new FileInfo(listeJournal[0]);
-                string pfad_Jahr2 = fileInfo1.Directory.Parent.FullName.ToString();
+                string pfad_Jahr2 = fileInfo1.Directory.Parent.FullName;
                 listeFiles2 = Directory.EnumerateFiles(pfad_Jahr2, "*.txt".ToLower(), SearchOption.AllDirectories).ToList();
             }
 
