@@ -1,6 +1,6 @@
 /*
  * Agenda: semicolon-separated AGF_*.csv tables (accounts, customers, suppliers, postings, yearly
- * totals) and the client record agc_man.csv, read by the VB importer 024 AgendaImport, whose
+ * totals) and the client record agc_man.csv, read by the VB importer AgendaImport, whose
  * readers run one by one. MandantenAlleEinlesen collects every client of an archive folder for
  * Analyse_Archiv.
  */

@@ -1,7 +1,7 @@
 /*
  * AKTE / DALTETEC exports (cs:Plus, tse:nit, ADDISON DALTETEC Rewe): *saldenliste*,
  * *buchungsliste* with the *Kontenliste.csv beside it, *opliste* and the documents below
- * Dokumente\, read by the VB importer 025 AkteDALTETECImport.
+ * Dokumente\, read by the VB importer AkteDALTETECImport.
  */
 using System.Collections.Generic;
 using TelroVo.Toolbox.Common.Parameter;

@@ -1,6 +1,6 @@
 /*
  * AS400-Beos: pipe-separated c_ideaf*.txt files (master data, account postings, totals, open
- * items), read by the VB importer 015 BeosImport.
+ * items), read by the VB importer BeosImport.
  */
 using System.Collections.Generic;
 using TelroVo.Toolbox.Common.Parameter;

@@ -1,6 +1,6 @@
 /*
  * Hannibal: semicolon-separated CSV files told apart by letters in their names (accounts,
- * persons, postings), read by the VB importer 008 HannibalImport.
+ * persons, postings), read by the VB importer HannibalImport.
  */
 using System.Collections.Generic;
 using TelroVo.Toolbox.Common.Parameter;
