@@ -353,10 +353,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool setConterolStates = false;
-            List<string> embeddedProvider = new List<string>();
-            embeddedProvider = this.EmbeddedProvider();
 
-            foreach (string Str in embeddedProvider)
+            foreach (string Str in this.EmbeddedProvider())
             {
                 if (Str == ProviderName)
                 {

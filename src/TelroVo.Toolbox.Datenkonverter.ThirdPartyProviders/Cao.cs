@@ -159,7 +159,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Returns true only when ProviderName equals "CAO" exactly; the comparison is ordinal
             // and case-sensitive, so "cao" gives false.
             bool valid = false;
-            var LK = EmbeddedProvider();
             foreach (var EP in EmbeddedProvider())
             {
                 if (EP == ProviderName)

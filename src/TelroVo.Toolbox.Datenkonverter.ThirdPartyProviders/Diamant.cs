@@ -172,7 +172,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             var Erkannt = false;
-            _ = EmbeddedProvider();
 
             foreach (var Provider in EmbeddedProvider())
             {
