@@ -58,49 +58,47 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         break;
                     default:
                         {
-                            List<Buchung> list = new List<Buchung>();
+                            List<Buchung> positionen = new List<Buchung>();
                             foreach (Buchung item in Group)
                             {
-                                list.Add(item);
+                                positionen.Add(item);
                             }
                             // Sorts the entries by absolute amount, largest first. Every later
                             // First, Last and index choice depends on this order. BETRAG must be
                             // numeric, or the sort throws.
-                            list = (from maxBetrag in list
+                            positionen = (from maxBetrag in positionen
                                     orderby Math.Abs(Convert.ToDouble(maxBetrag.BETRAG)) descending
                                     select maxBetrag).ToList<Buchung>();
-                            // flag is true as soon as any entry touches an EU general ledger
+                            // euSachkontoBeteiligt is true as soon as any entry touches an EU general ledger
                             // account (Dict_Sachkonten_EU) on either side. It then takes priority
-                            // over flag2 in the filter below.
-                            bool flag = false;
-                            for (int j = 0; j < list.Count; j++)
+                            // over euLieferungBeteiligt in the filter below.
+                            bool euSachkontoBeteiligt = false;
+                            for (int j = 0; j < positionen.Count; j++)
                             {
-                                bool flag1;
-                                if (Dict_Sachkonten_EU.TryGetValue(list[j].AltKonto, out flag1))
+                                if (Dict_Sachkonten_EU.TryGetValue(positionen[j].AltKonto, out _))
                                 {
-                                    flag = true;
+                                    euSachkontoBeteiligt = true;
                                     break;
                                 }
-                                if (Dict_Sachkonten_EU.TryGetValue(list[j].AltGegenkonto, out flag1))
+                                if (Dict_Sachkonten_EU.TryGetValue(positionen[j].AltGegenkonto, out _))
                                 {
-                                    flag = true;
+                                    euSachkontoBeteiligt = true;
                                     break;
                                 }
                             }
-                            // flag2 marks groups where any entry touches an EU delivery tax
+                            // euLieferungBeteiligt marks groups where any entry touches an EU delivery tax
                             // account on either side.
-                            bool flag2 = false;
-                            for (int k = 0; k < list.Count; k++)
+                            bool euLieferungBeteiligt = false;
+                            for (int k = 0; k < positionen.Count; k++)
                             {
-                                bool flag3;
-                                if (Dict_Steuerkonten_EU_Lieferung.TryGetValue(list[k].AltKonto, out flag3))
+                                if (Dict_Steuerkonten_EU_Lieferung.TryGetValue(positionen[k].AltKonto, out _))
                                 {
-                                    flag2 = true;
+                                    euLieferungBeteiligt = true;
                                     break;
                                 }
-                                else if (Dict_Steuerkonten_EU_Lieferung.TryGetValue(list[k].AltGegenkonto, out flag3))
+                                else if (Dict_Steuerkonten_EU_Lieferung.TryGetValue(positionen[k].AltGegenkonto, out _))
                                 {
-                                    flag2 = true;
+                                    euLieferungBeteiligt = true;
                                     break;
                                 }
                             }
@@ -110,128 +108,125 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // match whether the lookup succeeds or fails. If no entry qualifies,
                             // BUCHSTEUERSL stays empty.
                             string BUCHSTEUERSL = string.Empty;
-                            foreach (Buchung item in list)
+                            foreach (Buchung item in positionen)
                             {
                                 if (!string.IsNullOrEmpty(item.Torderel_BuSl) & !Convert.ToDouble(item.Torderel_Steuersatz).Equals(0.0))
                                 {
                                     BUCHSTEUERSL = item.Torderel_BuSl;
-                                    double num;
-                                    if (kontenrahmen_Alt.Dict_SSL.TryGetValue(Convert.ToDouble(BUCHSTEUERSL), out num))
+                                    double steuerschluessel;
+                                    if (kontenrahmen_Alt.Dict_SSL.TryGetValue(Convert.ToDouble(BUCHSTEUERSL), out steuerschluessel))
                                     {
-                                        BUCHSTEUERSL = num.ToString();
+                                        BUCHSTEUERSL = steuerschluessel.ToString();
                                         break;
                                     }
                                     break;
                                 }
                             }
-                            // list2 collects copies of the entries that survive a filter chosen by
-                            // the flags. For an EU ledger group (flag), entries that touch a tax
+                            // verbleibende collects copies of the entries that survive a filter chosen by
+                            // the flags. For an EU ledger group (euSachkontoBeteiligt), entries that touch a tax
                             // account on either side are dropped. For an EU delivery group
-                            // (flag2), entries that touch an EU delivery tax account are dropped.
+                            // (euLieferungBeteiligt), entries that touch an EU delivery tax account are dropped.
                             // Otherwise, entries that touch a plain tax account are kept only when
                             // that same account is also an EU tax account.
-                            List<Buchung> list2 = new List<Buchung>();
-                            foreach (Buchung item in list)
+                            List<Buchung> verbleibende = new List<Buchung>();
+                            foreach (Buchung item in positionen)
                             {
-                                if (flag)
+                                if (euSachkontoBeteiligt)
                                 {
-                                    bool flag1;
-                                    if (!Dict_Steuerkonten.TryGetValue(item.AltKonto, out flag1))
+                                    if (!Dict_Steuerkonten.TryGetValue(item.AltKonto, out _))
                                     {
-                                        if (!Dict_Steuerkonten.TryGetValue(item.AltGegenkonto, out flag1))
+                                        if (!Dict_Steuerkonten.TryGetValue(item.AltGegenkonto, out _))
                                         {
                                             buchung = new Buchung(item);
                                             buchung.BUCHSTEUERSL = BUCHSTEUERSL;
-                                            list2.Add(buchung);
+                                            verbleibende.Add(buchung);
                                         }
                                     }
                                 }
-                                else if (flag2)
+                                else if (euLieferungBeteiligt)
                                 {
-                                    bool flag3;
-                                    if (!Dict_Steuerkonten_EU_Lieferung.TryGetValue(item.AltKonto, out flag3))
+                                    if (!Dict_Steuerkonten_EU_Lieferung.TryGetValue(item.AltKonto, out _))
                                     {
-                                        if (!Dict_Steuerkonten_EU_Lieferung.TryGetValue(item.AltGegenkonto, out flag3))
+                                        if (!Dict_Steuerkonten_EU_Lieferung.TryGetValue(item.AltGegenkonto, out _))
                                         {
                                             buchung = new Buchung(item);
                                             buchung.BUCHSTEUERSL = BUCHSTEUERSL;
-                                            list2.Add(buchung);
+                                            verbleibende.Add(buchung);
                                         }
                                     }
                                 }
                                 else
                                 {
-                                    bool flag4;
-                                    if (Dict_Steuerkonten.TryGetValue(item.AltKonto, out flag4))
+                                    if (Dict_Steuerkonten.TryGetValue(item.AltKonto, out _))
                                     {
-                                        if (Dict_Steuerkonten_EU.TryGetValue(item.AltKonto, out flag4))
+                                        if (Dict_Steuerkonten_EU.TryGetValue(item.AltKonto, out _))
                                         {
                                             buchung = new Buchung(item);
-                                            if (!(Dict_Steuerkonten.TryGetValue(item.AltKonto, out flag4)))
+                                            if (!(Dict_Steuerkonten.TryGetValue(item.AltKonto, out _)))
                                             {
                                                 buchung.BUCHSTEUERSL = BUCHSTEUERSL;
                                             }
-                                            list2.Add(buchung);
+                                            verbleibende.Add(buchung);
                                         }
                                     }
-                                    else if (Dict_Steuerkonten.TryGetValue(item.AltGegenkonto, out flag4))
+                                    else if (Dict_Steuerkonten.TryGetValue(item.AltGegenkonto, out _))
                                     {
-                                        if (Dict_Steuerkonten_EU.TryGetValue(item.AltGegenkonto, out flag4))
+                                        if (Dict_Steuerkonten_EU.TryGetValue(item.AltGegenkonto, out _))
                                         {
                                             buchung = new Buchung(item);
                                             buchung.BUCHSTEUERSL = BUCHSTEUERSL;
-                                            list2.Add(buchung);
+                                            verbleibende.Add(buchung);
                                         }
                                     }
                                     else
                                     {
                                         buchung = new Buchung(item);
                                         buchung.BUCHSTEUERSL = BUCHSTEUERSL;
-                                        list2.Add(buchung);
+                                        verbleibende.Add(buchung);
                                     }
                                 }
                             }
-                            // Exactly two surviving entries are merged into one booking. For flag
+                            // Exactly two surviving entries are merged into one booking. For euSachkontoBeteiligt
                             // groups and keys 89–92 and 94–97, the booking is built from the
                             // smaller-amount entry (Last). In every other case it is built from
                             // the larger one (First).
-                            if (list2.Count == 2)
+                            if (verbleibende.Count == 2)
                             {
-                                if (flag)
+                                if (euSachkontoBeteiligt)
                                 {
-                                    buchung = new Buchung(list2.Last<Buchung>());
+                                    buchung = new Buchung(verbleibende.Last<Buchung>());
                                 }
                                 else
                                 {
                                     if (BUCHSTEUERSL == "89" || BUCHSTEUERSL == "90" || BUCHSTEUERSL == "91" || BUCHSTEUERSL == "92" ||
                                         BUCHSTEUERSL == "94" || BUCHSTEUERSL == "95" || BUCHSTEUERSL == "96" || BUCHSTEUERSL == "97")
                                     {
-                                        buchung = new Buchung(list2.Last<Buchung>());
+                                        buchung = new Buchung(verbleibende.Last<Buchung>());
                                     }
                                     else
                                     {
-                                        buchung = new Buchung(list2.First<Buchung>());
+                                        buchung = new Buchung(verbleibende.First<Buchung>());
                                     }
                                 }
                                 // Kontenart is looked up for both sides. An account that is
                                 // missing from the dictionary yields an empty string.
-                                string value = string.Empty;
-                                string text;
-                                if (Dict_Kontenart.TryGetValue(buchung.AltKonto, out text))
+                                string kontenartKonto = string.Empty;
+                                string eintragKonto;
+                                if (Dict_Kontenart.TryGetValue(buchung.AltKonto, out eintragKonto))
                                 {
-                                    value = text;
+                                    kontenartKonto = eintragKonto;
                                 }
-                                string value2 = string.Empty;
-                                string text2;
-                                if (Dict_Kontenart.TryGetValue(buchung.AltGegenkonto, out text2))
+                                string kontenartGegenkonto = string.Empty;
+                                string eintragGegenkonto;
+                                if (Dict_Kontenart.TryGetValue(buchung.AltGegenkonto, out eintragGegenkonto))
                                 {
-                                    value2 = text2;
+                                    kontenartGegenkonto = eintragGegenkonto;
                                 }
                                 // BUCHUNGSSL becomes "4" only when both accounts share the same
                                 // non-empty Kontenart and the copied booking already carried a tax
                                 // key. This check runs before BUCHSTEUERSL is overwritten on the
                                 // next line, so it sees the key carried from item.
-                                if (((!string.IsNullOrEmpty(value) && value == value2) && (buchung.BUCHSTEUERSL != string.Empty)))
+                                if (((!string.IsNullOrEmpty(kontenartKonto) && kontenartKonto == kontenartGegenkonto) && (buchung.BUCHSTEUERSL != string.Empty)))
                                 {
                                     buchung.BUCHUNGSSL = "4";
                                 }
@@ -243,20 +238,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // With any count other than two, index 1 is skipped. That entry is
                                 // the second largest by amount. Every other survivor is added with
                                 // the group tax key. For example, four survivors produce bookings
-                                // from indices 0, 2 and 3. An empty list2 adds nothing.
-                                for (int j = 0; j < list2.Count; j++)
+                                // from indices 0, 2 and 3. An empty verbleibende adds nothing.
+                                for (int j = 0; j < verbleibende.Count; j++)
                                 {
                                     switch (j)
                                     {
                                         case 0:
-                                            buchung = new Buchung(list2.First<Buchung>());
+                                            buchung = new Buchung(verbleibende.First<Buchung>());
                                             buchung.BUCHSTEUERSL = BUCHSTEUERSL;
                                             thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                                             break;
                                         case 1:
                                             break;
                                         default:
-                                            buchung = new Buchung(list2[j]);
+                                            buchung = new Buchung(verbleibende[j]);
                                             buchung.BUCHSTEUERSL = BUCHSTEUERSL;
                                             thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                                             break;
