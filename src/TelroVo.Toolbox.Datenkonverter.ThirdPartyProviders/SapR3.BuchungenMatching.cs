@@ -13,7 +13,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
     public partial class SapR3 : IThirdPartyProvider
     {
 		/// <summary>
-		/// Reads one posting per line and converts it, skipping the first eight lines (num 0 to 7)
+		/// Reads one posting per line and converts it, skipping the first eight lines (zeilenNummer 0 to 7)
 		/// as header. Reading stops at the first empty line, so anything after a blank line is
 		/// never read.
 		/// </summary>
@@ -21,21 +21,21 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		{
 			StringReader stringReader;
 			CultureInfo cultureInfo = CultureInfo.CreateSpecificCulture("en-US");
-			List<Buchung> list = new List<Buchung>();
-			int num = 0;
+			List<Buchung> listeBuchungen = new List<Buchung>();
+			int zeilenNummer = 0;
 			StreamReader streamReader = new StreamReader(pathBuchungenSachkonten, System.Text.Encoding.UTF8);
 			try
 			{
-				string text = streamReader.ReadLine();
-				while (!String.IsNullOrEmpty(text))
+				string zeile = streamReader.ReadLine();
+				while (!String.IsNullOrEmpty(zeile))
 				{
-					if (num <= 7)
+					if (zeilenNummer <= 7)
 					{
-						num++;
-						text = streamReader.ReadLine();
+						zeilenNummer++;
+						zeile = streamReader.ReadLine();
 					}
 					else {
-						num++;
+						zeilenNummer++;
 
 						Buchung buchung = new Buchung();
 						Unterkonto unterkonto = new Unterkonto();
@@ -45,7 +45,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						//Exportformate Sap sind unterschiedlich!
 						try
 						{
-							stringReader = new StringReader(text);
+							stringReader = new StringReader(zeile);
 							textFieldParser = new TextFieldParser(stringReader);
 							textFieldParser.Delimiters = new string[] { "\t" };
 							textFieldParser.TextFieldType = FieldType.Delimited;
@@ -66,7 +66,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						if (fields != null && fields.Length == 1)
 						{
 							fields = null;
-							stringReader = new StringReader(text);
+							stringReader = new StringReader(zeile);
 							textFieldParser = new TextFieldParser(stringReader);
 							textFieldParser.Delimiters = new string[] { ";" };
 							textFieldParser.TextFieldType = FieldType.Delimited;
@@ -94,40 +94,40 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							buchung.SortNumber = fields[2].Replace("\"", "");
 
 							buchung.AltKonto = Convert.ToInt64(fields[9].Replace("\"", "")).ToString();
-							double num2;
-							if (double.TryParse(buchung.AltKonto, out num2))
+							double kontoZahl;
+							if (double.TryParse(buchung.AltKonto, out kontoZahl))
 							{
-								buchung.AltKonto = num2.ToString();
+								buchung.AltKonto = kontoZahl.ToString();
 							}
-							string value = fields[23].Replace("\"", "");
-							string value2 = fields[22].Replace("\"", "");
+							string debitor = fields[23].Replace("\"", "");
+							string kreditor = fields[22].Replace("\"", "");
 							// A debtor number in field 23 wins over a creditor number in field 22;
 							// either one replaces the general-ledger account from field 9 and gets
 							// its prefix.
-							if (!String.IsNullOrEmpty(value))
+							if (!String.IsNullOrEmpty(debitor))
 							{
-								buchung.AltKonto = Convert.ToInt64(value).ToString();
+								buchung.AltKonto = Convert.ToInt64(debitor).ToString();
 								buchung.AltKonto = faktoren.Praefix_Debitor + buchung.AltKonto;
 							}
-							else if (!String.IsNullOrEmpty(value2))
+							else if (!String.IsNullOrEmpty(kreditor))
 							{
-								buchung.AltKonto = Convert.ToInt64(value2).ToString();
+								buchung.AltKonto = Convert.ToInt64(kreditor).ToString();
 								buchung.AltKonto = faktoren.Praefix_Kreditor + buchung.AltKonto;
 							}
 							// Numeric account keys are normalised through Int64 before the skip
 							// check, so leading zeros do not stop a match, while prefixed keys are
 							// checked as they stand.
-							if (double.TryParse(buchung.AltKonto, out num2))
+							if (double.TryParse(buchung.AltKonto, out kontoZahl))
 							{
 								if (kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString()))
 								{
-									text = streamReader.ReadLine();
+									zeile = streamReader.ReadLine();
 									continue;
 								}
 							}
 							else if (kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto))
 							{
-								text = streamReader.ReadLine();
+								zeile = streamReader.ReadLine();
 								continue;
 							}
 							buchung.KONTO = buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, unterkonto).ToString();
@@ -136,7 +136,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 								//Abgelehnte Buchung in der Liste mit können.
 								ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchung);
 								//Nächsten Datensatz
-								text = streamReader.ReadLine();
+								zeile = streamReader.ReadLine();
 								continue;
 							}
 
@@ -150,15 +150,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							// Amounts use en-US format and may carry the minus sign at the end,
 							// e.g. "150.00-" becomes -150.0. Negative amounts go to Haben,
 							// positive to Soll.
-							string text2 = fields[14].Replace("\"", string.Empty);
-							if (text2.Contains("-"))
+							string betrag = fields[14].Replace("\"", string.Empty);
+							if (betrag.Contains("-"))
 							{
-								text2 = text2.Replace("-", string.Empty);
-								buchung.BETRAG = Convert.ToDouble(text2, cultureInfo) * -1.0;
+								betrag = betrag.Replace("-", string.Empty);
+								buchung.BETRAG = Convert.ToDouble(betrag, cultureInfo) * -1.0;
 							}
 							else
 							{
-								buchung.BETRAG = Convert.ToDouble(text2, cultureInfo);
+								buchung.BETRAG = Convert.ToDouble(betrag, cultureInfo);
 							}
 							if (buchung.BETRAG < 0.0)
 							{
@@ -173,7 +173,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							if(buchung.BETRAG == 0.0)
 							{
 								//Wenn Betrag = 0 dann auch Buchung löschen
-								text = streamReader.ReadLine();
+								zeile = streamReader.ReadLine();
 								continue;
 							}
 
@@ -212,12 +212,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 								buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
 							}
 							DateTime dateTime;
-							bool rechnungsdatumIstZeichenkette = DateTime.TryParse(rechnungsdatum, out dateTime);
-							bool ok;
-							DateTime _dateTime;
-							ok = DateTime.TryParse(rechnungsdatum, out _dateTime);
+							bool rechnungsdatumLesbar = DateTime.TryParse(rechnungsdatum, out dateTime);
 							//Ist Rechnungsdatum vor Wirtschaftsjahr-Beginn vom falschen Monat?
-							if (rechnungsdatumIstZeichenkette && ok && Convert.ToDateTime(rechnungsdatum) < Convert.ToDateTime(faktoren.Wj_Beginn))
+							if (rechnungsdatumLesbar && Convert.ToDateTime(rechnungsdatum) < Convert.ToDateTime(faktoren.Wj_Beginn))
 							{
 								// An unreadable or empty posting date leaves BELEGDATUM unchanged
 								// instead of failing the line.
@@ -252,7 +249,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							}
 							else
 							{
-								list.Add(buchung);
+								listeBuchungen.Add(buchung);
 							}
 
 						}
@@ -260,10 +257,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						{
 							// Any parse or conversion error goes to ErrorResult with the line
 							// counter; OK skips the line, anything else aborts the whole import,
-							// and the postings collected so far in list are then never handed on.
-							if (buchung.ErrorResult(ex, (long)num).ToString() == DialogResult.OK.ToString())
+							// and the postings collected so far in listeBuchungen are then never handed on.
+							if (buchung.ErrorResult(ex, zeilenNummer).ToString() == DialogResult.OK.ToString())
 							{
-								text = streamReader.ReadLine();
+								zeile = streamReader.ReadLine();
 								continue;
 							}
 							else
@@ -271,7 +268,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 								return;
 							}
 						}
-						text = streamReader.ReadLine();
+						zeile = streamReader.ReadLine();
 					}
 				}
 			}
@@ -279,7 +276,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			{
 				if (streamReader != null)
 				{
-					((IDisposable)streamReader).Dispose();
+					streamReader.Dispose();
 				}
 			}
 
@@ -287,7 +284,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 			{
 
 				//Buchungen Buchungssatz 4
-				thirdPartyProvidersImport.Buchungen_Einzeln_BSL4(list, faktoren);
+				thirdPartyProvidersImport.Buchungen_Einzeln_BSL4(listeBuchungen, faktoren);
 
 			}
 
