@@ -715,10 +715,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             string konto18stellig = x.Split(';').ElementAt(0).Replace("\"", string.Empty);
 
-                            double num = 0;
-                            if (double.TryParse(konto18stellig, out num))
+                            double kontoZahl = 0;
+                            if (double.TryParse(konto18stellig, out kontoZahl))
                             {
-                                konto18stellig = num.ToString();
+                                konto18stellig = kontoZahl.ToString();
                             }
 
                             tmpK.Add(konto18stellig.Length);
@@ -747,10 +747,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             string konto18stellig = x.Split(';').ElementAt(0).Replace("\"", string.Empty);
 
-                            double num1 = 0;
-                            if (double.TryParse(konto18stellig, out num1))
+                            double kontoZahl = 0;
+                            if (double.TryParse(konto18stellig, out kontoZahl))
                             {
-                                konto18stellig = num1.ToString();
+                                konto18stellig = kontoZahl.ToString();
                             }
 
                             tmpD.Add(konto18stellig.Length);
@@ -920,10 +920,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         StammSachkonten.MANDANT = faktoren.Mandant_Nummer_Neu;
                         StammSachkonten.AltKonto = kontoNummer;
 
-                        double value;
-                        if (double.TryParse(StammSachkonten.AltKonto, out value))
+                        double kontoZahl;
+                        if (double.TryParse(StammSachkonten.AltKonto, out kontoZahl))
                         {
-                            StammSachkonten.AltKonto = (value).ToString();
+                            StammSachkonten.AltKonto = kontoZahl.ToString();
                         }
 
                         // The old number is mapped to the target chart; a non-numeric result means
@@ -931,8 +931,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // to the static hint list; with a chart change they are dropped silently.
                         StammSachkonten.KONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(StammSachkonten.AltKonto, faktoren.KrWechselAktiv);
 
-                        double val;
-                        if (!double.TryParse(StammSachkonten.KONTO, out val))
+                        if (!double.TryParse(StammSachkonten.KONTO, out _))
                         {
                             if (!faktoren.KrWechselAktiv)
                             {
@@ -959,20 +958,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // account and hands "01", the name and "1200" to
                         // UnterkontoSachkontoErmitteln, after which the general-ledger account
                         // itself gets empty names.
-                        string[] hallo = StammSachkonten.KONTO.Split('.');
+                        string[] kontoTeile = StammSachkonten.KONTO.Split('.');
 
-                        if (hallo.Length > 1)
+                        if (kontoTeile.Length > 1)
                         {
-                            StammSachkonten.KONTO = hallo[0];
-                            StammUnterkonten.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, hallo[1], StammSachkonten.BEZEICHNUNG, hallo[0]);
+                            StammSachkonten.KONTO = kontoTeile[0];
+                            StammUnterkonten.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, kontoTeile[1], StammSachkonten.BEZEICHNUNG, kontoTeile[0]);
                             StammSachkonten.KURZBEZ = "";
                             StammSachkonten.BEZEICHNUNG = "";
                         }
 
                         #endregion
 
-                        double value2;
-                        if (double.TryParse(StammSachkonten.KONTO, out value2))
+                        if (double.TryParse(StammSachkonten.KONTO, out _))
                         {
                             // Sachkonto_Nummern_Erweitern runs only for a numeric number and
                             // receives the account object and faktoren.
@@ -998,18 +996,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         StammPersonenkonten.MANDANT = faktoren.Mandant_Nummer_Neu;
                         StammPersonenkonten.AltKonto = kontoNummer;
 
-                        double value;
-                        if (double.TryParse(StammPersonenkonten.AltKonto, out value))
+                        double kontoZahl;
+                        if (double.TryParse(StammPersonenkonten.AltKonto, out kontoZahl))
                         {
-                            StammPersonenkonten.AltKonto = (value).ToString();
+                            StammPersonenkonten.AltKonto = kontoZahl.ToString();
                         }
 
                         // Same mapping rule as for general-ledger accounts, using the
                         // person-account converter and the person-account hint list.
                         StammPersonenkonten.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(StammPersonenkonten.AltKonto, faktoren.KrWechselAktiv);
 
-                        double val;
-                        if (!double.TryParse(StammPersonenkonten.KONTO, out val))
+                        if (!double.TryParse(StammPersonenkonten.KONTO, out _))
                         {
                             if (!faktoren.KrWechselAktiv)
                             {
@@ -1191,27 +1188,26 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         Stamm.AltKonto = x[5].Replace("\"", "");
                     }
 
-                    double value;
-                    if (double.TryParse(Stamm.AltKonto, out value))
+                    double kontoZahl;
+                    if (double.TryParse(Stamm.AltKonto, out kontoZahl))
                     {
-                        Stamm.AltKonto = value.ToString();
+                        Stamm.AltKonto = kontoZahl.ToString();
                     }
 
-                    // isnumeric carries the answer of SkipKonto_Check: true drops the whole line,
+                    // ueberspringen carries the answer of SkipKonto_Check: true drops the whole line,
                     // VAT parts included. Integer-looking accounts are checked without leading
                     // zeros, others as read.
-                    bool isnumeric = false;
-                    double result_num;
-                    if (double.TryParse(Stamm.AltKonto, out result_num))
+                    bool ueberspringen = false;
+                    if (double.TryParse(Stamm.AltKonto, out _))
                     {
-                        isnumeric = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Stamm.AltKonto).ToString());
+                        ueberspringen = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Stamm.AltKonto).ToString());
                     }
                     else
                     {
-                        isnumeric = kontenrahmen_Alt.SkipKonto_Check(Stamm.AltKonto);
+                        ueberspringen = kontenrahmen_Alt.SkipKonto_Check(Stamm.AltKonto);
                     }
 
-                    if (isnumeric)
+                    if (ueberspringen)
                     {
                         continue;
                     }
@@ -1238,22 +1234,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
 
-                    if (double.TryParse(Stamm.AltGegenkonto, out value))
+                    if (double.TryParse(Stamm.AltGegenkonto, out kontoZahl))
                     {
-                        Stamm.AltGegenkonto = value.ToString();
+                        Stamm.AltGegenkonto = kontoZahl.ToString();
                     }
 
 
-                    if (double.TryParse(Stamm.AltGegenkonto, out result_num))
+                    if (double.TryParse(Stamm.AltGegenkonto, out _))
                     {
-                        isnumeric = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Stamm.AltGegenkonto).ToString());
+                        ueberspringen = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Stamm.AltGegenkonto).ToString());
                     }
                     else
                     {
-                        isnumeric = kontenrahmen_Alt.SkipKonto_Check(Stamm.AltGegenkonto);
+                        ueberspringen = kontenrahmen_Alt.SkipKonto_Check(Stamm.AltGegenkonto);
                     }
 
-                    if (isnumeric)
+                    if (ueberspringen)
                     {
                         continue;
                     }
