@@ -21,7 +21,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 		{
 			// This value is passed to ErrorResult as the position of the failing line. It stays 0
 			// throughout the method.
-			int num = 0;
+			int fehlerPosition = 0;
 			using (StreamReader streamReader = new StreamReader(path, this.encoding))
 			{
 				string line = streamReader.ReadLine();
@@ -39,11 +39,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 					Buchung buchung = new Buchung();
 					TelroVo.Toolbox.Common.Parameter.Unterkonto kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 					// The booking circle is 0 for every booking created from this file.
-					int num2 = 0;
-					var text = string.Empty;
-					var text2 = string.Empty;
-					var text3 = string.Empty;
-					string[] array;
+					int buchungskreis = 0;
+					var altkonto = string.Empty;
+					var neukonto = string.Empty;
+					var unterkontoKonto = string.Empty;
+					string[] felder;
 					// The line is parsed first with quoted fields. If the quoting is malformed and
 					// ReadFields throws, the same line is parsed again with quotes treated as
 					// plain text. Only the first field is used afterwards.
@@ -54,7 +54,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						textFieldParser.Delimiters = new string[] { "\t" };
 						textFieldParser.TextFieldType = FieldType.Delimited;
 						textFieldParser.HasFieldsEnclosedInQuotes = true;
-						array = textFieldParser.ReadFields();
+						felder = textFieldParser.ReadFields();
 						textFieldParser.Dispose();
 						stringReader.Dispose();
 						stringReader = null;
@@ -66,7 +66,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						textFieldParser.Delimiters = new string[] { "\t" };
 						textFieldParser.TextFieldType = FieldType.Delimited;
 						textFieldParser.HasFieldsEnclosedInQuotes = false;
-						array = textFieldParser.ReadFields();
+						felder = textFieldParser.ReadFields();
 						textFieldParser.Dispose();
 						stringReader.Dispose();
 						stringReader = null;
@@ -76,29 +76,28 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						// The old account number is the first 8 characters with quotes removed and
 						// trailing blanks trimmed. A line shorter than 8 characters throws here
 						// and is handled by the outer catch.
-						buchung.AltKonto = array[0].Replace("\"", "").Substring(0, 8).TrimEnd(new char[0]);
-						double num3;
+						buchung.AltKonto = felder[0].Replace("\"", "").Substring(0, 8).TrimEnd(new char[0]);
+						double kontoZahl;
 						// Numeric account numbers are normalised so that leading zeros drop out.
 						// For example, "00001200" becomes "1200". The account is then stored and
 						// matched in that form.
-						if (double.TryParse(buchung.AltKonto, out num3))
+						if (double.TryParse(buchung.AltKonto, out kontoZahl))
 						{
-							buchung.AltKonto = num3.ToString();
+							buchung.AltKonto = kontoZahl.ToString();
 						}
-						bool flag;
-						double num4;
+						bool ueberspringen;
 						// For the skip check, numeric accounts are converted to an integer string.
 						// Non-numeric accounts are checked exactly as read.
-						if (double.TryParse(buchung.AltKonto, out num4))
+						if (double.TryParse(buchung.AltKonto, out _))
 						{
-							flag = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
+							ueberspringen = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
 						}
 						else
 						{
-							flag = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
+							ueberspringen = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
 						}
 						// Excluded accounts are dropped silently, with no booking and no note.
-						if (flag)
+						if (ueberspringen)
 						{
 							line = streamReader.ReadLine();
 							continue;
@@ -116,9 +115,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 							}
 							else
 							{
-								text = buchung.AltKonto;
-								text2 = buchung.KONTO;
-								text3 = buchung.UKONTO_KONTO;
+								altkonto = buchung.AltKonto;
+								neukonto = buchung.KONTO;
+								unterkontoKonto = buchung.UKONTO_KONTO;
 								// Accounts that map onto one of the opening-balance clearing
 								// accounts (debtors, creditors or general ledger) are left out.
 								// Their balances would otherwise be booked against the clearing
@@ -130,48 +129,48 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 								}
 								else
 								{
-									saldo.EbSoll = Convert.ToDouble(array[0].Replace("\"", "").Substring(17, 14).TrimEnd(new char[0]));
-									saldo.EbHaben = Convert.ToDouble(array[0].Replace("\"", "").Substring(32, 14).TrimEnd(new char[0]));
+									saldo.EbSoll = Convert.ToDouble(felder[0].Replace("\"", "").Substring(17, 14).TrimEnd(new char[0]));
+									saldo.EbHaben = Convert.ToDouble(felder[0].Replace("\"", "").Substring(32, 14).TrimEnd(new char[0]));
 									// The opening balance is the debit minus the credit, rounded
 									// to cents. For example, 1000.00 - 250.10 gives 749.90. A
 									// result of exactly 0 means no opening booking is created.
 									saldo.EbSaldo = Math.Round(saldo.EbSoll - saldo.EbHaben, 2);
-									saldo.Soll01 = Convert.ToDouble(array[0].Replace("\"", "").Substring(47, 14).TrimEnd(new char[0]));
-									saldo.Haben01 = Convert.ToDouble(array[0].Replace("\"", "").Substring(62, 14).TrimEnd(new char[0]));
-									saldo.Soll02 = Convert.ToDouble(array[0].Replace("\"", "").Substring(77, 14).TrimEnd(new char[0]));
-									saldo.Haben02 = Convert.ToDouble(array[0].Replace("\"", "").Substring(92, 14).TrimEnd(new char[0]));
-									saldo.Soll03 = Convert.ToDouble(array[0].Replace("\"", "").Substring(107, 14).TrimEnd(new char[0]));
-									saldo.Haben03 = Convert.ToDouble(array[0].Replace("\"", "").Substring(122, 14).TrimEnd(new char[0]));
-									saldo.Soll04 = Convert.ToDouble(array[0].Replace("\"", "").Substring(137, 14).TrimEnd(new char[0]));
-									saldo.Haben04 = Convert.ToDouble(array[0].Replace("\"", "").Substring(152, 14).TrimEnd(new char[0]));
-									saldo.Soll05 = Convert.ToDouble(array[0].Replace("\"", "").Substring(167, 14).TrimEnd(new char[0]));
-									saldo.Haben05 = Convert.ToDouble(array[0].Replace("\"", "").Substring(182, 14).TrimEnd(new char[0]));
-									saldo.Soll06 = Convert.ToDouble(array[0].Replace("\"", "").Substring(197, 14).TrimEnd(new char[0]));
-									saldo.Haben06 = Convert.ToDouble(array[0].Replace("\"", "").Substring(212, 14).TrimEnd(new char[0]));
-									saldo.Soll07 = Convert.ToDouble(array[0].Replace("\"", "").Substring(227, 14).TrimEnd(new char[0]));
-									saldo.Haben07 = Convert.ToDouble(array[0].Replace("\"", "").Substring(242, 14).TrimEnd(new char[0]));
-									saldo.Soll08 = Convert.ToDouble(array[0].Replace("\"", "").Substring(257, 14).TrimEnd(new char[0]));
-									saldo.Haben08 = Convert.ToDouble(array[0].Replace("\"", "").Substring(272, 14).TrimEnd(new char[0]));
-									saldo.Soll09 = Convert.ToDouble(array[0].Replace("\"", "").Substring(287, 14).TrimEnd(new char[0]));
-									saldo.Haben09 = Convert.ToDouble(array[0].Replace("\"", "").Substring(302, 14).TrimEnd(new char[0]));
-									saldo.Soll10 = Convert.ToDouble(array[0].Replace("\"", "").Substring(317, 14).TrimEnd(new char[0]));
-									saldo.Haben10 = Convert.ToDouble(array[0].Replace("\"", "").Substring(332, 14).TrimEnd(new char[0]));
-									saldo.Soll11 = Convert.ToDouble(array[0].Replace("\"", "").Substring(347, 14).TrimEnd(new char[0]));
-									saldo.Haben11 = Convert.ToDouble(array[0].Replace("\"", "").Substring(362, 14).TrimEnd(new char[0]));
-									saldo.Soll12 = Convert.ToDouble(array[0].Replace("\"", "").Substring(377, 14).TrimEnd(new char[0]));
-									saldo.Haben12 = Convert.ToDouble(array[0].Replace("\"", "").Substring(392, 14).TrimEnd(new char[0]));
-									saldo.Soll13 = Convert.ToDouble(array[0].Replace("\"", "").Substring(407, 14).TrimEnd(new char[0]));
-									saldo.Haben13 = Convert.ToDouble(array[0].Replace("\"", "").Substring(422, 14).TrimEnd(new char[0]));
-									saldo.Soll14 = Convert.ToDouble(array[0].Replace("\"", "").Substring(437, 14).TrimEnd(new char[0]));
-									saldo.Haben14 = Convert.ToDouble(array[0].Replace("\"", "").Substring(452, 14).TrimEnd(new char[0]));
-									saldo.Soll15 = Convert.ToDouble(array[0].Replace("\"", "").Substring(467, 14).TrimEnd(new char[0]));
+									saldo.Soll01 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(47, 14).TrimEnd(new char[0]));
+									saldo.Haben01 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(62, 14).TrimEnd(new char[0]));
+									saldo.Soll02 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(77, 14).TrimEnd(new char[0]));
+									saldo.Haben02 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(92, 14).TrimEnd(new char[0]));
+									saldo.Soll03 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(107, 14).TrimEnd(new char[0]));
+									saldo.Haben03 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(122, 14).TrimEnd(new char[0]));
+									saldo.Soll04 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(137, 14).TrimEnd(new char[0]));
+									saldo.Haben04 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(152, 14).TrimEnd(new char[0]));
+									saldo.Soll05 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(167, 14).TrimEnd(new char[0]));
+									saldo.Haben05 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(182, 14).TrimEnd(new char[0]));
+									saldo.Soll06 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(197, 14).TrimEnd(new char[0]));
+									saldo.Haben06 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(212, 14).TrimEnd(new char[0]));
+									saldo.Soll07 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(227, 14).TrimEnd(new char[0]));
+									saldo.Haben07 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(242, 14).TrimEnd(new char[0]));
+									saldo.Soll08 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(257, 14).TrimEnd(new char[0]));
+									saldo.Haben08 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(272, 14).TrimEnd(new char[0]));
+									saldo.Soll09 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(287, 14).TrimEnd(new char[0]));
+									saldo.Haben09 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(302, 14).TrimEnd(new char[0]));
+									saldo.Soll10 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(317, 14).TrimEnd(new char[0]));
+									saldo.Haben10 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(332, 14).TrimEnd(new char[0]));
+									saldo.Soll11 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(347, 14).TrimEnd(new char[0]));
+									saldo.Haben11 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(362, 14).TrimEnd(new char[0]));
+									saldo.Soll12 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(377, 14).TrimEnd(new char[0]));
+									saldo.Haben12 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(392, 14).TrimEnd(new char[0]));
+									saldo.Soll13 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(407, 14).TrimEnd(new char[0]));
+									saldo.Haben13 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(422, 14).TrimEnd(new char[0]));
+									saldo.Soll14 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(437, 14).TrimEnd(new char[0]));
+									saldo.Haben14 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(452, 14).TrimEnd(new char[0]));
+									saldo.Soll15 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(467, 14).TrimEnd(new char[0]));
 									// The credit column for period 15 is the last one and may be
 									// cut off on shorter lines. Only this column falls back to 0.
 									// Any earlier column that is missing or unreadable still
 									// throws, and the outer catch handles the whole line.
 									try
 									{
-										saldo.Haben15 = Convert.ToDouble(array[0].Replace("\"", "").Substring(482, 14).TrimEnd(new char[0]));
+										saldo.Haben15 = Convert.ToDouble(felder[0].Replace("\"", "").Substring(482, 14).TrimEnd(new char[0]));
 									}
 									catch (Exception ex2)
 									{
@@ -192,7 +191,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 									saldo.Haben15 = 0.0;
 									// Bookings are created only when the mapping returned a
 									// non-empty new account.
-									if (!string.IsNullOrEmpty(text2))
+									if (!string.IsNullOrEmpty(neukonto))
 									{
 										// The opening balance is booked once, with booking key
 										// "7". It is posted against the general-ledger
@@ -207,11 +206,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "7";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
 											buchung.BETRAG = saldo.EbSaldo;
 											buchung.WjMonat = 1;
@@ -243,11 +242,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll01;
 											buchung.WjMonat = 1;
@@ -264,11 +263,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											// Credits are booked as negative amounts against the
 											// same clearing account. For example, a credit of
@@ -289,11 +288,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll02;
 											buchung.WjMonat = 2;
@@ -310,11 +309,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben02 * (0.0 - 1.0);
 											buchung.WjMonat = 2;
@@ -331,11 +330,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll03;
 											buchung.WjMonat = 3;
@@ -352,11 +351,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben03 * (0.0 - 1.0);
 											buchung.WjMonat = 3;
@@ -373,11 +372,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll04;
 											buchung.WjMonat = 4;
@@ -394,11 +393,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben04 * (0.0 - 1.0);
 											buchung.WjMonat = 4;
@@ -415,11 +414,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll05;
 											buchung.WjMonat = 5;
@@ -436,11 +435,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben05 * (0.0 - 1.0);
 											buchung.WjMonat = 5;
@@ -457,11 +456,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll06;
 											buchung.WjMonat = 6;
@@ -478,11 +477,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben06 * (0.0 - 1.0);
 											buchung.WjMonat = 6;
@@ -499,11 +498,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll07;
 											buchung.WjMonat = 7;
@@ -520,11 +519,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben07 * (0.0 - 1.0);
 											buchung.WjMonat = 7;
@@ -541,11 +540,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll08;
 											buchung.WjMonat = 8;
@@ -562,11 +561,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben08 * (0.0 - 1.0);
 											buchung.WjMonat = 8;
@@ -583,11 +582,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll09;
 											buchung.WjMonat = 9;
@@ -604,11 +603,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben09 * (0.0 - 1.0);
 											buchung.WjMonat = 9;
@@ -625,11 +624,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll10;
 											buchung.WjMonat = 10;
@@ -646,11 +645,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben10 * (0.0 - 1.0);
 											buchung.WjMonat = 10;
@@ -667,11 +666,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll11;
 											buchung.WjMonat = 11;
@@ -688,11 +687,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben11 * (0.0 - 1.0);
 											buchung.WjMonat = 11;
@@ -709,11 +708,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Soll12;
 											buchung.WjMonat = 12;
@@ -730,11 +729,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 											buchung = new Buchung();
 											kontoeindeutigerkennit = new TelroVo.Toolbox.Common.Parameter.Unterkonto();
 											buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-											buchung.BUCHUNGSKREIS = num2;
+											buchung.BUCHUNGSKREIS = buchungskreis;
 											buchung.BUCHUNGSSL = "4";
-											buchung.AltKonto = text;
-											buchung.KONTO = text2;
-											buchung.UKONTO_KONTO = text3;
+											buchung.AltKonto = altkonto;
+											buchung.KONTO = neukonto;
+											buchung.UKONTO_KONTO = unterkontoKonto;
 											buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
 											buchung.BETRAG = saldo.Haben12 * (0.0 - 1.0);
 											buchung.WjMonat = 12;
@@ -758,7 +757,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 						// stops and the remaining lines are not imported. Otherwise the line is
 						// skipped and reading continues. Bookings already added for the failing
 						// line stay in the list.
-						if (buchung.ErrorResult(ex3, num).ToString() != "OK")
+						if (buchung.ErrorResult(ex3, fehlerPosition).ToString() != "OK")
 						{
 							break;
 						}
