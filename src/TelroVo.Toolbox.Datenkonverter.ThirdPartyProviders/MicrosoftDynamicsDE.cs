@@ -447,19 +447,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
             else
             {
-                List<string> list = new List<string>();
+                List<string> indexDateien = new List<string>();
                 // Searches the whole tree for index.xml; Windows file name matching ignores case.
                 // Two or more hits are reported through Error_AnzahlJahre_Result and end here.
                 // Zero hits leave path null below, so both index.xml blocks are skipped and only
                 // the table scans that follow run.
-                list = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
-                if (list.Count > 1)
+                indexDateien = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+                if (indexDateien.Count > 1)
                 {
                     // Error_AnzahlJahre_Result receives the hit count and the bare class name; its
                     // return value is turned into a string and not kept, and the record goes back
                     // with Result false.
-                    mandantenstamm.Error_AnzahlJahre_Result(list.Count, this.NameDerKlasse.Split('.').Last()).ToString();
-                    list.Clear();
+                    mandantenstamm.Error_AnzahlJahre_Result(indexDateien.Count, this.NameDerKlasse.Split('.').Last()).ToString();
+                    indexDateien.Clear();
                     mandantenstamm.Mandantennummer = string.Empty;
                     mandantenstamm.Result = false;
                     result.Add(mandantenstamm);
@@ -481,7 +481,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // The single hit; with no hit FirstOrDefault gives null and File.Exists
                     // answers false.
-                    string path = list.FirstOrDefault();
+                    string path = indexDateien.FirstOrDefault();
                     if (File.Exists(path))
                     {
                         info = new FileInfo(path);
@@ -554,7 +554,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }
 
                             Zeitraum zeitraum = new Zeitraum();
-                            List<Zeitraum> list5 = new List<Zeitraum>();
+                            List<Zeitraum> zeitraeume = new List<Zeitraum>();
                             XmlDocument doc5 = new XmlDocument();
                             doc5.Load(info.FullName);
                             // All Table elements at any depth under any Media element; each is
@@ -594,7 +594,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                         {
                                                             continue;
                                                         }
-                                                        list5.Add(zeitraum);
+                                                        zeitraeume.Add(zeitraum);
                                                         break;
                                                     }
                                                 }
@@ -610,19 +610,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                             }
 
-                            List<string> list6 = new List<string>();
+                            List<string> zeitraumTexte = new List<string>();
                             // Only the first collected period is used: the loop adds one entry and
                             // breaks. With no period found, all fiscal-year fields stay unset.
-                            if (list5.Count > 0)
+                            if (zeitraeume.Count > 0)
                             {
-                                foreach (Zeitraum zeitraum2 in list5)
+                                foreach (Zeitraum zeitraum2 in zeitraeume)
                                 {
-                                    list6.Add(zeitraum2.Anfang + ";" + zeitraum2.Ende);
+                                    zeitraumTexte.Add(zeitraum2.Anfang + ";" + zeitraum2.Ende);
                                     break;
                                 }
                                 // Start and end were joined with a semicolon and are split again
                                 // here, giving the start at index 0 and the end at index 1.
-                                string[] zeitraumPruef = list6[0].Split(new char[]
+                                string[] zeitraumPruef = zeitraumTexte[0].Split(new char[]
                                 {
                                     ';'
                                 });
@@ -681,15 +681,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // dtb_mandant2.csv search.
                     try
                     {
-                        List<string> list4 = new List<string>();
-                        List<string> list7 = new List<string>();
+                        List<string> sachkontoDateien = new List<string>();
+                        List<string> sachkontoZeilen = new List<string>();
                         // Looks for sachkonto.txt anywhere under the folder, then for the spelling
                         // with a space before the extension; the first hit is the one read.
-                        list4 = Directory.EnumerateFiles(PathZeitraum, vorgabe_Sachkonto.Replace(" ", string.Empty).ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
-                        if (list4.Count == 0)
-                            list4 = Directory.EnumerateFiles(PathZeitraum, "sachkonto .txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+                        sachkontoDateien = Directory.EnumerateFiles(PathZeitraum, vorgabe_Sachkonto.Replace(" ", string.Empty).ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+                        if (sachkontoDateien.Count == 0)
+                            sachkontoDateien = Directory.EnumerateFiles(PathZeitraum, "sachkonto .txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
 
-                        if (list4.Count > 0)
+                        if (sachkontoDateien.Count > 0)
                         {
                             // Column positions come from the index.xml mapping; without it the
                             // name is assumed in column 1 and the number in column 0. The key Nr.
@@ -709,19 +709,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Holders for the numbers of the accounts found by name below; a name
                             // that never matches leaves its holder as an empty string when it
                             // reaches SkrParameter.
-                            string str = string.Empty;
-                            string str1 = string.Empty;
-                            string str2 = string.Empty;
-                            string str3 = string.Empty;
-                            string str4 = string.Empty;
-                            string str5 = string.Empty;
-                            string str6 = string.Empty;
+                            string kontoBank = string.Empty;
+                            string kontoFll = string.Empty;
+                            string kontoGeldtransit = string.Empty;
+                            string kontoKasse = string.Empty;
+                            string kontoSoftware = string.Empty;
+                            string kontoSvSachkonten = string.Empty;
+                            string kontoVll = string.Empty;
 
                             // The whole ledger table is held in memory and scanned once per
                             // searched name; each scan starts at the top and stops at its first
                             // match.
-                            list7 = File.ReadAllLines(list4[0], encoding).ToList<String>();
-                            for (var p = 0; p < list7.Count; p++)
+                            sachkontoZeilen = File.ReadAllLines(sachkontoDateien[0], encoding).ToList<String>();
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
                                 // Every scan applies the same row filter: a row whose column 1,
                                 // quotes removed and lower-cased, contains summe is a total row
@@ -729,29 +729,29 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // column 2 contains summe, ueberschrift, bis-summe or von-summe. A
                                 // row with fewer than two columns makes ElementAt throw, which
                                 // lands in the catch of the enclosing try.
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -761,49 +761,49 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     // Plain quotes and German low and high quotes are stripped and
                                     // the name lower-cased before the prefix test, so Bank 1 and
                                     // „BANK“ both match bank, while Hausbank does not.
-                                    if ((list7[p].Split(new char[]
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("bank")))
                                     {
-                                        str = list7[p].Split(new char[]
+                                        kontoBank = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
                                         // Converting through Int64 drops leading zeros, so 01200
                                         // becomes 1200; a non-numeric number throws and abandons
                                         // all later scans through the catch of the enclosing try.
-                                        str = Convert.ToString(Convert.ToInt64(str));
+                                        kontoBank = Convert.ToString(Convert.ToInt64(kontoBank));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -811,47 +811,47 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
 
                                     // Second scan with the same filter: the first name beginning
-                                    // with ford lul supplies str1.
-                                    if ((list7[p].Split(new char[]
+                                    // with ford lul supplies kontoFll.
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("ford lul")))
                                     {
-                                        str1 = list7[p].Split(new char[]
+                                        kontoFll = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str1 = Convert.ToString(Convert.ToInt64(str1));
+                                        kontoFll = Convert.ToString(Convert.ToInt64(kontoFll));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -859,47 +859,47 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
 
                                     // Third scan: the first name beginning with geldtransit
-                                    // supplies str2.
-                                    if ((list7[p].Split(new char[]
+                                    // supplies kontoGeldtransit.
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("geldtransit")))
                                     {
-                                        str2 = list7[p].Split(new char[]
+                                        kontoGeldtransit = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str2 = Convert.ToString(Convert.ToInt64(str2));
+                                        kontoGeldtransit = Convert.ToString(Convert.ToInt64(kontoGeldtransit));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -907,48 +907,48 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
 
                                     // Fourth scan: the first name beginning with kasse supplies
-                                    // str3; the quote removals after lower-casing find nothing
+                                    // kontoKasse; the quote removals after lower-casing find nothing
                                     // left to remove.
-                                    if ((list7[p].Split(new char[]
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().Replace("„", string.Empty).Replace("“", string.Empty).StartsWith("kasse")))
                                     {
-                                        str3 = list7[p].Split(new char[]
+                                        kontoKasse = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str3 = Convert.ToString(Convert.ToInt64(str3));
+                                        kontoKasse = Convert.ToString(Convert.ToInt64(kontoKasse));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -956,96 +956,96 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
 
                                     // Fifth scan: the first name beginning with entgelt erworb
-                                    // konz supplies str4.
-                                    if (list7[p].Split(new char[]
+                                    // konz supplies kontoSoftware.
+                                    if (sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("entgelt erworb konz"))
                                     {
-                                        str4 = list7[p].Split(new char[]
+                                        kontoSoftware = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str4 = Convert.ToString(Convert.ToInt64(str4));
+                                        kontoSoftware = Convert.ToString(Convert.ToInt64(kontoSoftware));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                                                    {
                                     ';'
                                                                    }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
                                             continue;
                                     }
 
-                                    // Sixth scan writes str4 as well, so a name beginning with
+                                    // Sixth scan writes kontoSoftware as well, so a name beginning with
                                     // edv-software, when present, replaces the value found by the
                                     // fifth scan.
-                                    if ((list7[p].Split(new char[]
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("edv-software")))
                                     {
-                                        str4 = list7[p].Split(new char[]
+                                        kontoSoftware = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str4 = Convert.ToString(Convert.ToInt64(str4));
+                                        kontoSoftware = Convert.ToString(Convert.ToInt64(kontoSoftware));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -1053,47 +1053,47 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
 
                                     // Seventh scan: the first name beginning with
-                                    // bilanzeroeffnungskonto supplies str5.
-                                    if ((list7[p].Split(new char[]
+                                    // bilanzeroeffnungskonto supplies kontoSvSachkonten.
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("bilanzeroeffnungskonto")))
                                     {
-                                        str5 = list7[p].Split(new char[]
+                                        kontoSvSachkonten = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str5 = Convert.ToString(Convert.ToInt64(str5));
+                                        kontoSvSachkonten = Convert.ToString(Convert.ToInt64(kontoSvSachkonten));
                                         break;
                                     }
                                 }
                             }
 
-                            for (var p = 0; p < list7.Count; p++)
+                            for (var p = 0; p < sachkontoZeilen.Count; p++)
                             {
-                                if (list7[p].Split(new char[]
+                                if (sachkontoZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(1).Replace("\"", string.Empty).ToLower().Contains("summe"))
                                     continue;
                                 else
                                 {
-                                    int j = list7[p].Split(new char[]
+                                    int j = sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).Count();
                                     if (j > 2)
                                     {
-                                        if ((list7[p].Split(new char[]
+                                        if ((sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("ueberschrift")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
-                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (list7[p].Split(new char[]
+                                        }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("bis-summe")) || (sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(2).Replace("\"", string.Empty).ToLower().Contains("von-summe")))
@@ -1101,17 +1101,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     }
 
                                     // Last scan: the first name beginning with verbdlk lul
-                                    // supplies str6.
-                                    if ((list7[p].Split(new char[]
+                                    // supplies kontoVll.
+                                    if ((sachkontoZeilen[p].Split(new char[]
                                     {
                                     ';'
                                     }).ElementAt(nameResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty).ToLower().StartsWith("verbdlk lul")))
                                     {
-                                        str6 = list7[p].Split(new char[]
+                                        kontoVll = sachkontoZeilen[p].Split(new char[]
                                         {
                                         ';'
                                         }).ElementAt(nrResult).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
-                                        str6 = Convert.ToString(Convert.ToInt64(str6));
+                                        kontoVll = Convert.ToString(Convert.ToInt64(kontoVll));
                                         break;
                                     }
                                 }
@@ -1120,71 +1120,71 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // SkrParameter receives the record and the seven numbers, empty ones
                             // included; when it leaves LaengeSachkonten set, the length source is
                             // marked ermittelt.
-                            mandantenstamm.SkrParameter(mandantenstamm, str, str1, str2, str3, str4, str5, str6);
+                            mandantenstamm.SkrParameter(mandantenstamm, kontoBank, kontoFll, kontoGeldtransit, kontoKasse, kontoSoftware, kontoSvSachkonten, kontoVll);
                             if (!string.IsNullOrEmpty(mandantenstamm.LaengeSachkonten))
                                 mandantenstamm.Art_Laenge_Sachkonten = "ermittelt";
                         }
 
-                        List<string> list8 = new List<string>();
-                        List<string> list9 = new List<string>();
-                        List<int> list12 = new List<int>();
-                        List<int> list13 = new List<int>();
-                        List<int> list14 = new List<int>();
+                        List<string> personenDateien = new List<string>();
+                        List<string> personenZeilen = new List<string>();
+                        List<int> laengenPersonen = new List<int>();
+                        List<int> laengenDebitoren = new List<int>();
+                        List<int> laengenKreditoren = new List<int>();
 
                         // Debtor and creditor lengths are measured on column 0 of every line,
                         // quotes removed. A value that parses as a number is rewritten without
                         // leading zeros, so 000123 counts as length 3, while a non-numeric value
-                        // keeps its raw length. All lengths go to list12; debtors also go to
-                        // list13 and creditors to list14.
-                        list8 = Directory.EnumerateFiles(PathZeitraum, vorgabe_Debitor.ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
-                        if (list8.Count > 0)
+                        // keeps its raw length. All lengths go to laengenPersonen; debtors also go to
+                        // laengenDebitoren and creditors to laengenKreditoren.
+                        personenDateien = Directory.EnumerateFiles(PathZeitraum, vorgabe_Debitor.ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+                        if (personenDateien.Count > 0)
                         {
-                            list9 = File.ReadAllLines(list8[0], encoding).ToList<String>();
+                            personenZeilen = File.ReadAllLines(personenDateien[0], encoding).ToList<String>();
 
-                            for (var p = 0; p < list9.Count; p++)
+                            for (var p = 0; p < personenZeilen.Count; p++)
                             {
-                                string str3 = list9[p].Split(new char[]
+                                string personenkonto = personenZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(0).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
                                 double kontoResult;
 
-                                if (double.TryParse(str3, out kontoResult))
-                                    str3 = kontoResult.ToString();
+                                if (double.TryParse(personenkonto, out kontoResult))
+                                    personenkonto = kontoResult.ToString();
 
-                                list12.Add(str3.Length);
-                                list13.Add(str3.Length);
+                                laengenPersonen.Add(personenkonto.Length);
+                                laengenDebitoren.Add(personenkonto.Length);
                             }
                         }
 
-                        list8.Clear();
-                        list9.Clear();
+                        personenDateien.Clear();
+                        personenZeilen.Clear();
 
-                        list8 = Directory.EnumerateFiles(PathZeitraum, vorgabe_Kreditor.ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
-                        if (list8.Count > 0)
+                        personenDateien = Directory.EnumerateFiles(PathZeitraum, vorgabe_Kreditor.ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+                        if (personenDateien.Count > 0)
                         {
-                            list9 = File.ReadAllLines(list8[0], encoding).ToList<String>();
+                            personenZeilen = File.ReadAllLines(personenDateien[0], encoding).ToList<String>();
 
-                            for (var p = 0; p < list9.Count; p++)
+                            for (var p = 0; p < personenZeilen.Count; p++)
                             {
-                                string str3 = list9[p].Split(new char[]
+                                string personenkonto = personenZeilen[p].Split(new char[]
                                 {
                                 ';'
                                 }).ElementAt(0).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
                                 double kontoResult;
 
-                                if (double.TryParse(str3, out kontoResult))
-                                    str3 = kontoResult.ToString();
+                                if (double.TryParse(personenkonto, out kontoResult))
+                                    personenkonto = kontoResult.ToString();
 
-                                list12.Add(str3.Length);
-                                list14.Add(str3.Length);
+                                laengenPersonen.Add(personenkonto.Length);
+                                laengenKreditoren.Add(personenkonto.Length);
                             }
                         }
 
                         // Personen_Laengen receives the debtor, creditor and combined lengths and
                         // can leave Result false, in which case the record returns at once with an
                         // empty Mandantennummer.
-                        mandantenstamm.Personen_Laengen(mandantenstamm, list13, list14, list12);
+                        mandantenstamm.Personen_Laengen(mandantenstamm, laengenDebitoren, laengenKreditoren, laengenPersonen);
                         if (!mandantenstamm.Result)
                         {
                             mandantenstamm.Mandantennummer = string.Empty;
@@ -1197,34 +1197,34 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             if (MessageBox.Show(@"Die Personenkonten haben eine Länge kleiner 5-stellig." + "\r\n\r\n" + "Bitte fertigen Sie eine Umleitungstabelle an." +
                                 "\r\n\r\n" + "Diese können nicht mit dem Schalter Präfix voranstellen umgeleitet werden." + "\r\n\r\n" + @"Wollen Sie die Daten dennoch einlesen?", @"Microsoft Dynamics + Navision - Länge Personenkonten", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk) == DialogResult.Yes)
                             {
-                                list8.Clear();
-                                list12.Clear();
-                                list13.Clear();
-                                list14.Clear();
-                                list4.Clear();
-                                list7.Clear();
-                                list9.Clear();
+                                personenDateien.Clear();
+                                laengenPersonen.Clear();
+                                laengenDebitoren.Clear();
+                                laengenKreditoren.Clear();
+                                sachkontoDateien.Clear();
+                                sachkontoZeilen.Clear();
+                                personenZeilen.Clear();
                             }
                             else
                             {
-                                list8.Clear();
-                                list12.Clear();
-                                list13.Clear();
-                                list14.Clear();
-                                list4.Clear();
-                                list7.Clear();
-                                list9.Clear();
+                                personenDateien.Clear();
+                                laengenPersonen.Clear();
+                                laengenDebitoren.Clear();
+                                laengenKreditoren.Clear();
+                                sachkontoDateien.Clear();
+                                sachkontoZeilen.Clear();
+                                personenZeilen.Clear();
                                 mandantenstamm = new Mandantenstamm();
                                 result.Add(mandantenstamm);
                                 return result;
                             }
                         }
 
-                        list8.Clear();
-                        list9.Clear();
-                        list12.Clear();
-                        list4.Clear();
-                        list7.Clear();
+                        personenDateien.Clear();
+                        personenZeilen.Clear();
+                        laengenPersonen.Clear();
+                        sachkontoDateien.Clear();
+                        sachkontoZeilen.Clear();
 
                     }
                     catch (Exception ex)
@@ -1232,13 +1232,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         MessageBox.Show(ex.Message, "Hinweis Mandantenstamm Wirtschatfsjahr", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
 
-                    List<string> list10 = new List<string>();
+                    List<string> mandantDateien = new List<string>();
                     // A dtb_mandant2.csv anywhere under the folder is handed to
                     // MandantenstammGespeichert with all paths found; this runs even when the
                     // scans above ended in the catch.
-                    list10 = Directory.EnumerateFiles(PathZeitraum, @"dtb_mandant2.csv", System.IO.SearchOption.AllDirectories).ToList<string>();
-                    if (list10.Count > 0)
-                        mandantenstamm.MandantenstammGespeichert(mandantenstamm, list10);
+                    mandantDateien = Directory.EnumerateFiles(PathZeitraum, @"dtb_mandant2.csv", System.IO.SearchOption.AllDirectories).ToList<string>();
+                    if (mandantDateien.Count > 0)
+                        mandantenstamm.MandantenstammGespeichert(mandantenstamm, mandantDateien);
                 }
             }
 
@@ -1820,7 +1820,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Amounts are parsed with German number format, so 1.234,56 reads as 1234.56 whatever
             // the machine culture is.
             CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
-            List<Buchung> list = new List<Buchung>();
+            List<Buchung> buchungen = new List<Buchung>();
             int i = 0;
             using (StreamReader reader = new StreamReader(path, encoding))
             {
@@ -1832,7 +1832,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 {
                     i++;
                     Buchung buchung = new Buchung();
-                    string[] array;
+                    string[] felder;
                     try
                     {
                         // Each line is parsed alone with quote handling, so a quoted A;B followed
@@ -1844,7 +1844,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         parser.Delimiters = new string[] { ";" };
                         parser.TextFieldType = FieldType.Delimited;
                         parser.HasFieldsEnclosedInQuotes = true;
-                        array = parser.ReadFields();
+                        felder = parser.ReadFields();
                         parser.Close();
                         sr.Close();
                         sr = null;
@@ -1856,7 +1856,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         parser.Delimiters = new string[] { ";" };
                         parser.TextFieldType = FieldType.Delimited;
                         parser.HasFieldsEnclosedInQuotes = false;
-                        array = parser.ReadFields();
+                        felder = parser.ReadFields();
                         parser.Close();
                         sr.Close();
                         sr = null;
@@ -1871,14 +1871,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // TrimEnd with an empty array trims trailing white space; German low
                             // and high quotes are removed along with plain ones, and the origin
                             // type is compared lower-cased.
-                            buchung.Herkunftskz = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.Herkunftskz = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                             if ((buchung.Herkunftskz.ToLower().Equals("debitor")) || (buchung.Herkunftskz.ToLower().Equals("kreditor")))
                             {
                                 if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("MwStProduktbuchungsgruppe", out iResult))
                                 {
                                     // Only rows with an empty MwStProduktbuchungsgruppe go on;
                                     // semicolons in it are replaced by hyphens first.
-                                    buchung.BU_FREIESFELD1 = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }); ;
+                                    buchung.BU_FREIESFELD1 = felder[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }); ;
                                     if (string.IsNullOrEmpty(buchung.BU_FREIESFELD1))
                                     {
                                         // The origin number is the person account. The prefix goes
@@ -1890,7 +1890,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Herkunftsnr", out iResult))
                                         {
                                             //HERKUNFTSNUMMER
-                                            buchung.AltGegenkonto = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                                            buchung.AltGegenkonto = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                                             if (faktoren.Praefix_Personen_Voranstellen)
                                                 if (buchung.Herkunftskz.ToLower().Equals("debitor"))
                                                     buchung.AltGegenkonto = faktoren.Praefix_Debitor + buchung.AltGegenkonto;
@@ -1919,10 +1919,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             {
                                                 // The transaction number is the grouping key in
                                                 // Verdichtungen2.
-                                                buchung.SortNumber = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
+                                                buchung.SortNumber = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
                                                 if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("GlobalerDimensionscode1", out iResult))
                                                 {
-                                                    buchung.BU_FREIESFELD2 = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                                                    buchung.BU_FREIESFELD2 = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                                                     // Rows with a dimension value stop here, as do rows
                                                     // whose Gegenkontoart is debitor or kreditor.
                                                     if (string.IsNullOrEmpty(buchung.BU_FREIESFELD2))
@@ -1930,13 +1930,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                         // GEGENKONTOART
                                                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Gegenkontoart", out iResult))
                                                         {
-                                                            string str1 = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
-                                                            if ((str1.ToLower() != "debitor") & (str1.ToLower() != "kreditor"))
+                                                            string gegenkontoart = felder[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                                                            if ((gegenkontoart.ToLower() != "debitor") & (gegenkontoart.ToLower() != "kreditor"))
                                                             {
                                                                 if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Sachkontonr", out iResult))
                                                                 {
                                                                     //SACHKONTONUMMER
-                                                                    buchung.AltKonto = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                                                                    buchung.AltKonto = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                                                                     // A row without a ledger number is skipped; a
                                                                     // numeric one loses its leading zeros, so 04400
                                                                     // becomes 4400, which the StartsWith tests in
@@ -1956,9 +1956,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                                         // The row is collected only after its amount parses;
                                                                         // a malformed amount throws and the catch below
                                                                         // skips the row.
-                                                                        buchung.BETRAG = Convert.ToDouble(array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
+                                                                        buchung.BETRAG = Convert.ToDouble(felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
 
-                                                                        list.Add(buchung);
+                                                                        buchungen.Add(buchung);
                                                                     }
                                                                 }
                                                             }
@@ -1988,7 +1988,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
             }
             // Hands the collected rows to the grouping step, which clears the list when done.
-            Verdichtungen2(list, kontenrahmen_Alt);
+            Verdichtungen2(buchungen, kontenrahmen_Alt);
         }
 
         // KONTONUMMERN FÜR DIE VERDICHTUNG ERMITTELN
@@ -2594,7 +2594,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// Reads the ledger table into Sachkonto masters, sub-accounts and balances. Total and
         /// heading rows are skipped, each number is converted to the new chart, dotted numbers are
         /// split into account and sub-account, and numbers are extended through
-        /// Sachkonto_Nummern_Erweitern. Masters collect in list1 and only the first per new number
+        /// Sachkonto_Nummern_Erweitern. Masters collect in sachkonten and only the first per new number
         /// is kept; a balance is skipped when SkipKonto_Check answers true for its account. All
         /// three result lists are sorted at the end.
         /// </summary>
@@ -2602,7 +2602,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             // Local collection so that duplicates by new number can be removed before anything
             // reaches ListeStammSachkonten.
-            List<Sachkonto> list1 = new List<Sachkonto>();
+            List<Sachkonto> sachkonten = new List<Sachkonto>();
             List<string[]> test1 = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int p = 0;
@@ -2721,7 +2721,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // The master is kept before the balance check below, so an account whose
                     // balance is skipped still appears in the master list.
-                    list1.Add(stammsatzTempS);
+                    sachkonten.Add(stammsatzTempS);
 
                     // stammsatzTempU is filled only in the split branch above; it reaches
                     // ListeStammUnterkonten only when its SATZARTUKTO reads UK.
@@ -2824,14 +2824,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             // Doppelte Konten aus dem Stamm entfernen
-            foreach (var item in list1.GroupBy(k => k.KONTO))
+            foreach (var item in sachkonten.GroupBy(k => k.KONTO))
             {
                 // The first master read for each new number wins, so two old accounts mapped to
                 // 4400 keep the first row's designation.
                 thirdPartyProvidersImport.ListeStammSachkonten.Add(item.First());
             }
 
-            list1.Clear();
+            sachkonten.Clear();
             test1.Clear();
 
             // Liste nach Kontonummern sortieren
@@ -2855,7 +2855,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // are rejected go to Liste_Hinweis_Konten_Buchungen. Ledger accounts for which
             // SkipKonto_Check answers true are replaced by the row's person account. The finished
             // list goes to Buchungen_Einzeln_BSL4 unless an error dialog ends the read first.
-            List<Buchung> list = new List<Buchung>();
+            List<Buchung> buchungen = new List<Buchung>();
             // Amounts always parse in German format; dates use the machine culture through
             // DateTime.TryParse.
             CultureInfo ci = CultureInfo.CreateSpecificCulture("de-DE");
@@ -2871,7 +2871,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     i++;
                     Buchung buchung = new Buchung();
                     Unterkonto unterkonto = new Unterkonto();
-                    string[] array;
+                    string[] felder;
                     string personenkonto = string.Empty;
                     // BU_FREIESFELD11 starts as an empty string, so a file without a Systembuchung
                     // column still yields a defined value.
@@ -2886,7 +2886,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         parser.Delimiters = new string[] { ";" };
                         parser.TextFieldType = FieldType.Delimited;
                         parser.HasFieldsEnclosedInQuotes = true;
-                        array = parser.ReadFields();
+                        felder = parser.ReadFields();
                         parser.Close();
                         sr.Close();
                         sr = null;
@@ -2898,7 +2898,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         parser.Delimiters = new string[] { ";" };
                         parser.TextFieldType = FieldType.Delimited;
                         parser.HasFieldsEnclosedInQuotes = false;
-                        array = parser.ReadFields();
+                        felder = parser.ReadFields();
                         parser.Close();
                         sr.Close();
                         sr = null;
@@ -2915,7 +2915,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // counter-account prefix further down; rows typed anlage are not imported.
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Gegenkontoart", out iResult))
                         {
-                            buchung.BU_FREIESFELD13 = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BU_FREIESFELD13 = felder[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                             if (buchung.BU_FREIESFELD13.ToLower().Equals("anlage"))
                             {
                                 line = reader.ReadLine();
@@ -2930,7 +2930,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // value DateTime.TryParse cannot read skips the row. The date is
                             // rebuilt from its parts with a two-digit month, 3. becoming 03., and
                             // from it come the fiscal-year month and the calendar month and year.
-                            buchung.BUCHUNGSDATUMTAG = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BUCHUNGSDATUMTAG = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                             buchung.BuchungsDatumTag_Pruefung(buchung.BUCHUNGSDATUMTAG, faktoren);
 
                             if (DateTime.TryParse(buchung.BUCHUNGSDATUMTAG, out DateTime dateResult))
@@ -2958,7 +2958,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // The origin type decides below whether Herkunftsnr is taken as a
                             // person account.
-                            buchung.Herkunftskz = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.Herkunftskz = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Herkunftsnr", out iResult))
@@ -2970,7 +2970,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // person account, prefixed by type when prefixes are on; it is
                                 // used as read, without the numeric normalization applied to the
                                 // ledger and counter numbers.
-                                personenkonto = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                                personenkonto = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                                 if (faktoren.Praefix_Personen_Voranstellen)
                                 {
                                     if (buchung.Herkunftskz.ToLower().Equals("debitor"))
@@ -2986,13 +2986,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // The transaction number is later joined with the posting date to form
                             // SortNumber.
-                            buchung.SortNumber = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
+                            buchung.SortNumber = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
                         }
 
                         //BELEGART
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Belegart", out iResult))
                         {
-                            buchung.BU_FREIESFELD12 = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BU_FREIESFELD12 = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         //SACHKONTONUMMER
@@ -3000,7 +3000,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // An empty ledger number skips the row; a numeric one loses its
                             // leading zeros.
-                            buchung.AltKonto = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.AltKonto = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                             if (string.IsNullOrEmpty(buchung.AltKonto))
                             {
                                 line = reader.ReadLine();
@@ -3064,7 +3064,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //BELEGDATUM
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Belegdatum", out iResult))
                         {
-                            buchung.BELEGDATUM = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BELEGDATUM = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                             if (!DateTime.TryParse(buchung.BELEGDATUM, out DateTime dateResult))
                             {
                                 // Datum kann nicht aufbereitet werden - Buchung wird übersprungen
@@ -3094,13 +3094,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // Semicolons in the document number become hyphens, as they do in the
                             // posting text below.
-                            buchung.BELEGNR = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BELEGNR = felder[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         //Externe Belegnummer
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("ExterneBelegnummer", out iResult))
                         {
-                            buchung.BELEGNR2 = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BELEGNR2 = felder[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         buchung.BELEGNR2 = buchung.SortNumber;
@@ -3108,14 +3108,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         //BUCHUNGSTEXT
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Beschreibung", out iResult))
                         {
-                            buchung.BUCHUNGSTEXT = array[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BUCHUNGSTEXT = felder[iResult].Replace("\"", "").Replace(";", "-").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         //GEGENKONTO
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Gegenkontonr", out iResult))
                         {
                             //ALTKONTO
-                            buchung.AltGegenkonto = array[iResult].Replace("\"", "").Replace("DIVERSE", "0").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.AltGegenkonto = felder[iResult].Replace("\"", "").Replace("DIVERSE", "0").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                             // DIVERSE and an empty value both become 0 as the old counter account.
                             if (string.IsNullOrEmpty(buchung.AltGegenkonto))
                                 buchung.AltGegenkonto = "0";
@@ -3159,7 +3159,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // The Systembuchung value is carried through unchanged apart from
                             // quote removal.
-                            buchung.BU_FREIESFELD11 = array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
+                            buchung.BU_FREIESFELD11 = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         //SOLLBETRAG
@@ -3167,20 +3167,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // Debit and credit amounts are parsed in German format when their
                             // columns exist.
-                            buchung.BetragSoll = Convert.ToDouble(array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
+                            buchung.BetragSoll = Convert.ToDouble(felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
                         }
 
                         //HABENBETRAG
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Habenbetrag", out iResult))
                         {
-                            buchung.BetragHaben = Convert.ToDouble(array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
+                            buchung.BetragHaben = Convert.ToDouble(felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
                         }
 
                         // A Betrag column wins; without one the amount is debit minus credit,
                         // rounded to 2 decimals, so debit 0 and credit 250,50 give -250.5.
                         if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("Betrag", out iResult))
                         {
-                            buchung.BETRAG = Convert.ToDouble(array[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
+                            buchung.BETRAG = Convert.ToDouble(felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }), ci);
                         }
                         else
                         {
@@ -3216,7 +3216,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // stay apart.
                         buchung.SortNumber = buchung.SortNumber + "_" + buchung.BUCHUNGSDATUMTAG;
 
-                        list.Add(buchung);
+                        buchungen.Add(buchung);
                     }
                     catch (Exception exbuc)
                     {
@@ -3235,7 +3235,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
 
             // All surviving rows are handed over in file order.
-            thirdPartyProvidersImport.Buchungen_Einzeln_BSL4(list, faktoren);
+            thirdPartyProvidersImport.Buchungen_Einzeln_BSL4(buchungen, faktoren);
         }
         #endregion BUCHUNGEN SACHKONTEN ONLY
     }
