@@ -201,20 +201,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             List<string[]> data_Banken = Faktoren.PrepareData(path, new[] { ";" }, encoding);
             int count = 0;
 
-            foreach (string[] array in data_Banken.Skip(1))
+            foreach (string[] felder in data_Banken.Skip(1))
             {
                 count++;
                 try
                 {
-                    string satzart = array[0].Replace("\"", "");
+                    string satzart = felder[0].Replace("\"", "");
                     string altKonto;
                     if (satzart == "D")
                     {
-                        altKonto = PersonenkontoAlt(array[1], faktoren.Praefix_Debitor, faktoren);
+                        altKonto = PersonenkontoAlt(felder[1], faktoren.Praefix_Debitor, faktoren);
                     }
                     else if (satzart == "K")
                     {
-                        altKonto = PersonenkontoAlt(array[1], faktoren.Praefix_Kreditor, faktoren);
+                        altKonto = PersonenkontoAlt(felder[1], faktoren.Praefix_Kreditor, faktoren);
                     }
                     else
                     {
@@ -222,14 +222,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
                     Bankenstamm bank = new Bankenstamm();
-                    bank.IBAN = array[3].Replace("\"", "");
-                    bank.SWIFT = array[4].Replace("\"", "");
-                    bank.BANKNAME = array[5].Replace("\"", "");
-                    bank.BLZ = array[19].Replace("\"", "");
-                    bank.BANKKONTO = array[20].Replace("\"", "");
+                    bank.IBAN = felder[3].Replace("\"", "");
+                    bank.SWIFT = felder[4].Replace("\"", "");
+                    bank.BANKNAME = felder[5].Replace("\"", "");
+                    bank.BLZ = felder[19].Replace("\"", "");
+                    bank.BANKKONTO = felder[20].Replace("\"", "");
 
                     Dictionary<string, Bankenstamm> dict;
-                    switch (Convert.ToInt32(array[2].Replace("\"", "")))
+                    switch (Convert.ToInt32(felder[2].Replace("\"", "")))
                     {
                         case 1: dict = Dict_Bank1; break;
                         case 2: dict = Dict_Bank2; break;
@@ -327,7 +327,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             List<string[]> data_Sachkonten = Faktoren.PrepareData(path, new[] { ";" }, encoding);
             int count = 0;
 
-            foreach (string[] array in data_Sachkonten.Skip(1))
+            foreach (string[] felder in data_Sachkonten.Skip(1))
             {
                 count++;
                 Sachkonto stammSachkonto = new Sachkonto();
@@ -339,7 +339,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     stammSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
                     // The number is written as "S0001000"; quotes and the "S" are removed as in
                     // MandantenstammAusWirtschaftsjahr, and leading zeros are dropped.
-                    stammSachkonto.AltKonto = array[0].Replace("\"", "").Replace("S", "");
+                    stammSachkonto.AltKonto = felder[0].Replace("\"", "").Replace("S", "");
                     if (double.TryParse(stammSachkonto.AltKonto, out double result))
                     {
                         stammSachkonto.AltKonto = result.ToString();
@@ -357,8 +357,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         continue;
                     }
 
-                    stammSachkonto.KURZBEZ = array[1].Replace("\"", "");
-                    stammSachkonto.BEZEICHNUNG = array[1].Replace("\"", "");
+                    stammSachkonto.KURZBEZ = felder[1].Replace("\"", "");
+                    stammSachkonto.BEZEICHNUNG = felder[1].Replace("\"", "");
 
                     string[] _umwandeln = stammSachkonto.KONTO.Split('.');
                     if (_umwandeln.Length > 1)
@@ -379,7 +379,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     if (!Dict_Beschriftungen.ContainsKey(stammSachkonto.KONTO))
                     {
-                        Dict_Beschriftungen.Add(stammSachkonto.KONTO, array[1].Replace("\"", ""));
+                        Dict_Beschriftungen.Add(stammSachkonto.KONTO, felder[1].Replace("\"", ""));
                     }
 
                     if (stammUnterkonto.SATZARTUKTO == "UK")

@@ -20,7 +20,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             // The first row is the header and is skipped. A data row is only used when the
             // Kundennummer column is mapped; without it every row is skipped.
-            foreach (string[] array in data_Stammdaten.Skip(1))
+            foreach (string[] felder in data_Stammdaten.Skip(1))
             {
                 // count starts at 1 for the first data row. ErrorResult is given this count, so it
                 // does not count the header.
@@ -34,7 +34,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         personenkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                         personenkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
                         personenkonto.TypKonto = "D";
-                        personenkonto.AltKonto = array[index].Replace("\"", "");
+                        personenkonto.AltKonto = felder[index].Replace("\"", "");
                         // A numeric value is round-tripped through double to drop formatting such
                         // as leading zeros or a decimal part, e.g. "010023" becomes "10023". The
                         // parse uses the current culture.
@@ -102,111 +102,111 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // value.
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Name1", out index))
                     {
-                        personenkonto.BEZEICHNUNG = array[index].Replace("\"", "");
+                        personenkonto.BEZEICHNUNG = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Name2", out index))
                     {
-                        personenkonto.BEZEICHNUNG2 = array[index].Replace("\"", "");
+                        personenkonto.BEZEICHNUNG2 = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Kurzbezeichnung", out index))
                     {
-                        personenkonto.KURZBEZ = array[index].Replace("\"", "");
+                        personenkonto.KURZBEZ = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Strasse", out index))
                     {
-                        personenkonto.STRASSE = array[index].Replace("\"", "");
+                        personenkonto.STRASSE = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Ort", out index))
                     {
-                        personenkonto.ORT = array[index].Replace("\"", "");
+                        personenkonto.ORT = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Waehrung", out index))
                     {
-                        personenkonto.WID_KONTO = array[index].Replace("\"", "");
+                        personenkonto.WID_KONTO = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("USt_Schluessel", out index))
                     {
-                        personenkonto.SLKONTIERHILFE = array[index].Replace("\"", "");
+                        personenkonto.SLKONTIERHILFE = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Telefon", out index))
                     {
-                        personenkonto.TELEFON1 = array[index].Replace("\"", "");
+                        personenkonto.TELEFON1 = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Telefax", out index))
                     {
-                        personenkonto.TELEFAX = array[index].Replace("\"", "");
+                        personenkonto.TELEFAX = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Postfach", out index))
                     {
-                        personenkonto.POSTFACH = array[index].Replace("\"", "");
+                        personenkonto.POSTFACH = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Ust_IdNr", out index))
                     {
-                        personenkonto.USTID = array[index].Replace("\"", "");
+                        personenkonto.USTID = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Postleitzahl", out index))
                     {
                         // Strips the literal "0   E" from postal codes in this export.
-                        personenkonto.PLZ = array[index].Replace("\"", "").Replace("0   E", "");
+                        personenkonto.PLZ = felder[index].Replace("\"", "").Replace("0   E", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Laendercode", out index))
                     {
                         // Replace works on the whole string, so every "DE" inside a longer value
                         // also becomes "D". LandIsoCode is set only from a two-character raw
                         // value, so it keeps "DE".
-                        personenkonto.LAND = array[index].Replace("\"", "").Replace("DE", "D");
-                        if (array[index].Replace("\"", "").Length == 2)
+                        personenkonto.LAND = felder[index].Replace("\"", "").Replace("DE", "D");
+                        if (felder[index].Replace("\"", "").Length == 2)
                         {
-                            personenkonto.LandIsoCode = array[index].Replace("\"", "");
+                            personenkonto.LandIsoCode = felder[index].Replace("\"", "");
                         }
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("Homepage", out index))
                     {
-                        personenkonto.WEBADRESSE = array[index].Replace("\"", "");
+                        personenkonto.WEBADRESSE = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Debitoren.TryGetValue("E_Mail", out index))
                     {
-                        personenkonto.EMAIL = array[index].Replace("\"", "");
+                        personenkonto.EMAIL = felder[index].Replace("\"", "");
                     }
                     // For exports with exactly 84, 88 or 92 columns, these fixed positions
                     // override the mapped USt-IdNr, postcode, country, homepage and e-mail. Each
                     // layout shifts the positions by 4. Other column counts keep the mapped
                     // values.
-                    if (array.Length == 84)
+                    if (felder.Length == 84)
                     {
-                        personenkonto.USTID = array[56].Replace("\"", "");
-                        personenkonto.PLZ = array[61].Replace("\"", "");
-                        personenkonto.LAND = array[62].Replace("\"", "").Replace("DE", "D");
-                        if (array[62].Replace("\"", "").Length == 2)
+                        personenkonto.USTID = felder[56].Replace("\"", "");
+                        personenkonto.PLZ = felder[61].Replace("\"", "");
+                        personenkonto.LAND = felder[62].Replace("\"", "").Replace("DE", "D");
+                        if (felder[62].Replace("\"", "").Length == 2)
                         {
-                            personenkonto.LandIsoCode = array[62].Replace("\"", "");
+                            personenkonto.LandIsoCode = felder[62].Replace("\"", "");
                         }
-                        personenkonto.WEBADRESSE = array[64].Replace("\"", "");
-                        personenkonto.EMAIL = array[65].Replace("\"", "");
+                        personenkonto.WEBADRESSE = felder[64].Replace("\"", "");
+                        personenkonto.EMAIL = felder[65].Replace("\"", "");
                     }
-                    else if (array.Length == 88)
+                    else if (felder.Length == 88)
                     {
-                        personenkonto.USTID = array[60].Replace("\"", "");
-                        personenkonto.PLZ = array[65].Replace("\"", "");
-                        personenkonto.LAND = array[66].Replace("\"", "").Replace("DE", "D");
-                        if (array[66].Replace("\"", "").Length == 2)
+                        personenkonto.USTID = felder[60].Replace("\"", "");
+                        personenkonto.PLZ = felder[65].Replace("\"", "");
+                        personenkonto.LAND = felder[66].Replace("\"", "").Replace("DE", "D");
+                        if (felder[66].Replace("\"", "").Length == 2)
                         {
-                            personenkonto.LandIsoCode = array[66].Replace("\"", "");
+                            personenkonto.LandIsoCode = felder[66].Replace("\"", "");
                         }
-                        personenkonto.WEBADRESSE = array[68].Replace("\"", "");
-                        personenkonto.EMAIL = array[69].Replace("\"", "");
+                        personenkonto.WEBADRESSE = felder[68].Replace("\"", "");
+                        personenkonto.EMAIL = felder[69].Replace("\"", "");
                     }
-                    else if (array.Length == 92)
+                    else if (felder.Length == 92)
                     {
-                        personenkonto.USTID = array[64].Replace("\"", "");
-                        personenkonto.PLZ = array[69].Replace("\"", "");
-                        personenkonto.LAND = array[70].Replace("\"", "").Replace("DE", "D");
-                        if (array[70].Replace("\"", "").Length == 2)
+                        personenkonto.USTID = felder[64].Replace("\"", "");
+                        personenkonto.PLZ = felder[69].Replace("\"", "");
+                        personenkonto.LAND = felder[70].Replace("\"", "").Replace("DE", "D");
+                        if (felder[70].Replace("\"", "").Length == 2)
                         {
-                            personenkonto.LandIsoCode = array[70].Replace("\"", "");
+                            personenkonto.LandIsoCode = felder[70].Replace("\"", "");
                         }
-                        personenkonto.WEBADRESSE = array[72].Replace("\"", "");
-                        personenkonto.EMAIL = array[73].Replace("\"", "");
+                        personenkonto.WEBADRESSE = felder[72].Replace("\"", "");
+                        personenkonto.EMAIL = felder[73].Replace("\"", "");
                     }
                     // Bank details are looked up by the old account, including any prefix. The
                     // bank dictionaries must be keyed the same way.
@@ -294,7 +294,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             List<string[]> data_Stammdaten = Faktoren.PrepareData(path, new[] { ";" }, encoding);
             int count = 0;
 
-            foreach (string[] array in data_Stammdaten.Skip(1))
+            foreach (string[] felder in data_Stammdaten.Skip(1))
             {
                 count++;
                 Personenkonto personenkonto = new Personenkonto();
@@ -311,14 +311,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // Semicolons in the short name become dashes and leading blanks are
                         // trimmed. The "gelöscht" check below relies on this trimming.
-                        personenkonto.KURZBEZ = array[index].Replace("\"", "").Replace(";", "-").TrimStart();
+                        personenkonto.KURZBEZ = felder[index].Replace("\"", "").Replace(";", "-").TrimStart();
                         if (personenkonto.KURZBEZ == "gelöscht") continue; // prevent deleted accounts from being imported
                     }
                     // Without a mapped Lieferantennummer column every row is skipped, just as the
                     // customer number gates customer rows.
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Lieferantennummer", out index))
                     {
-                        personenkonto.AltKonto = array[index].Replace("\"", "");
+                        personenkonto.AltKonto = felder[index].Replace("\"", "");
                         if (double.TryParse(personenkonto.AltKonto, out double result))
                         {
                             personenkonto.AltKonto = result.ToString();
@@ -376,70 +376,70 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Name1", out index))
                     {
-                        personenkonto.BEZEICHNUNG = array[index].Replace("\"", "");
+                        personenkonto.BEZEICHNUNG = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Name2", out index))
                     {
-                        personenkonto.BEZEICHNUNG2 = array[index].Replace("\"", "");
+                        personenkonto.BEZEICHNUNG2 = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Strasse", out index))
                     {
-                        personenkonto.STRASSE = array[index].Replace("\"", "");
+                        personenkonto.STRASSE = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Ort", out index))
                     {
-                        personenkonto.ORT = array[index].Replace("\"", "");
+                        personenkonto.ORT = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Waehrung", out index))
                     {
-                        personenkonto.WID_KONTO = array[index].Replace("\"", "");
+                        personenkonto.WID_KONTO = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Vorsteuerschluessel", out index))
                     {
-                        personenkonto.SLKONTIERHILFE = array[index].Replace("\"", "");
+                        personenkonto.SLKONTIERHILFE = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Telefon", out index))
                     {
-                        personenkonto.TELEFON1 = array[index].Replace("\"", "");
+                        personenkonto.TELEFON1 = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Telefax", out index))
                     {
-                        personenkonto.TELEFAX = array[index].Replace("\"", "");
+                        personenkonto.TELEFAX = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("EigeneKundenNrBeimLieferanten", out index))
                     {
-                        personenkonto.KUNDENNUMMER = array[index].Replace("\"", "");
+                        personenkonto.KUNDENNUMMER = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Postfach", out index))
                     {
-                        personenkonto.POSTFACH = array[index].Replace("\"", "");
+                        personenkonto.POSTFACH = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Ust_IdNr", out index))
                     {
-                        personenkonto.USTID = array[index].Replace("\"", "");
+                        personenkonto.USTID = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Postleitzahl", out index))
                     {
                         // The same postcode clean-up as for customers.
-                        personenkonto.PLZ = array[index].Replace("\"", "").Replace("0   E", "");
+                        personenkonto.PLZ = felder[index].Replace("\"", "").Replace("0   E", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Laendercode", out index))
                     {
                         // As for customers, every "DE" substring becomes "D", while LandIsoCode
                         // keeps the two-character raw code.
-                        personenkonto.LAND = array[index].Replace("\"", "").Replace("DE", "D");
-                        if (array[index].Replace("\"", "").Length == 2)
+                        personenkonto.LAND = felder[index].Replace("\"", "").Replace("DE", "D");
+                        if (felder[index].Replace("\"", "").Length == 2)
                         {
-                            personenkonto.LandIsoCode = array[index].Replace("\"", "");
+                            personenkonto.LandIsoCode = felder[index].Replace("\"", "");
                         }
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("Homepage", out index))
                     {
-                        personenkonto.WEBADRESSE = array[index].Replace("\"", "");
+                        personenkonto.WEBADRESSE = felder[index].Replace("\"", "");
                     }
                     if (thirdPartyProvidersImport.Dict_Kreditoren.TryGetValue("E_Mail", out index))
                     {
-                        personenkonto.EMAIL = array[index].Replace("\"", "");
+                        personenkonto.EMAIL = felder[index].Replace("\"", "");
                     }
                     // The bank dictionaries are shared with customers and keyed by the prefixed
                     // old account. The prefix is what keeps customer and supplier numbers apart
