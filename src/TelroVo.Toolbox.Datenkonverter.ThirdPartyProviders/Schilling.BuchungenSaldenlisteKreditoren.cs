@@ -252,7 +252,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // the read at its end.
                         if (!String.IsNullOrEmpty(ukonto))
                         {
-                            //29.01.2015 #11032 Eb erfassen
+                            //Eb erfassen
                             if (saldo.EbSaldo != 0)
                             {
                                 // The opening balance is posted once per account, with the sign as
@@ -289,7 +289,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             }
 
-                            //17.03.2015 #11089
                             if (saldo.Soll01 != 0)
                             {
                                 // Monthly debit postings use key "4" and
