@@ -404,7 +404,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // with a folder part or different case still matches. A Table
                                 // without a URL child makes SelectSingleNode return null; the
                                 // access then throws into the outer catch.
-                                if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("buchungsjournal.txt"))
+                                if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("buchungsjournal.txt"))
                                 {
                                     XmlNode xmlNodeWj = xmlNode.SelectSingleNode("Description");
                                     {
@@ -896,7 +896,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // only its own dictionary.
                         foreach (XmlNode xmlNode in doc.DocumentElement.SelectNodes("//Media//Table"))
                         {
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_sachkonten.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_sachkonten.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -943,7 +943,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Customer master columns go into Dict_Debitoren, which
                             // Stamm_Debitoren uses. Missing names and duplicates are handled as
                             // for the ledger table.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_debitoren.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_debitoren.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -978,7 +978,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }//if (xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_debitoren.txt"))
                             // Supplier master columns go into Dict_Kreditoren, which
                             // Stamm_Kreditoren uses.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_kreditoren.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_kreditoren.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1012,7 +1012,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             }//if (xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("stammdaten_kreditoren.txt"))
 
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("buchungsjournal.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("buchungsjournal.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1047,7 +1047,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             // Customer account-sheet columns go into Dict_Buchungen_Debitoren,
                             // which BuchungenDebitoren uses in mode 0.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_debitoren.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_debitoren.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1082,7 +1082,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }//if (xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_debitoren.txt"))
                             // Supplier account-sheet columns go into Dict_Buchungen_Kreditoren,
                             // which BuchungenKreditoren uses in mode 0.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_kreditoren.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_kreditoren.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1117,7 +1117,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             }//if (xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_kreditoren.txt"))
                             // Ledger account-sheet columns go into Dict_Buchungen_Sachkonten,
                             // which BuchungenSachkonten uses in mode 0.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_sachkonten.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("kontenblaetter_sachkonten.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1153,7 +1153,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Customer balance-list columns go into Dict_Saldenliste_Debitoren.
                             // Both Saldenliste_Debitoren and, in mode 1,
                             // Buchungen_Saldenliste_Debitoren read with this map.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("saldenliste_debitoren.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("saldenliste_debitoren.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1189,7 +1189,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Supplier balance-list columns go into Dict_Saldenliste_Kreditoren,
                             // which the supplier balance reader and the mode-1 posting builder
                             // share.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("saldenliste_kreditoren.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("saldenliste_kreditoren.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 
@@ -1225,7 +1225,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // Ledger balance-list columns go into Dict_Saldenliste_Sachkonten,
                             // which the ledger balance reader and the mode-1 posting builder
                             // share.
-                            if ((string)xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("saldenliste_sachkonten.txt"))
+                            if (xmlNode.SelectSingleNode("URL").InnerText != null && xmlNode.SelectSingleNode("URL").InnerText.ToLower().Contains("saldenliste_sachkonten.txt"))
                             {
                                 XmlNode xmlNodeVarLange = xmlNode.SelectSingleNode("VariableLength");
 

@@ -872,7 +872,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     if (Unterkonten.Length > 1)
                     {
                         Sachkonto.KONTO = Unterkonten[0];
-                        Unterkonto.UnterkontoSachkontoErmitteln((object)Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, Unterkonten[1], Sachkonto.BEZEICHNUNG, Unterkonten[0]);
+                        Unterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, Unterkonten[1], Sachkonto.BEZEICHNUNG, Unterkonten[0]);
                         Sachkonto.KURZBEZ = "";
                         Sachkonto.BEZEICHNUNG = "";
                     }

@@ -3260,7 +3260,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 // Closes the file on every exit from the loop, including the early returns.
                 if (sr is IDisposable)
-                    ((IDisposable)sr).Dispose();
+                    sr.Dispose();
             }
 
             //Vervollständigungen wegen Addison oder TORDEREL inkompatibel
@@ -4151,7 +4151,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 // Closes the file on every exit from the loop.
                 if (sr is IDisposable)
-                    ((IDisposable)sr).Dispose();
+                    sr.Dispose();
             }
 
             // Sorted by account and then by invoice date, both converted with the current culture

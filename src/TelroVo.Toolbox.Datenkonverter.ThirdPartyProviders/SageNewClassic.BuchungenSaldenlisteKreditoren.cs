@@ -975,7 +975,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // non-numeric account in the range check, is passed to ErrorResult
                             // with the line number. Only the answer "OK" moves on to the next
                             // line.
-                            if (((object)saldo.ErrorResult(ex, rowID)).ToString() == "OK")
+                            if (saldo.ErrorResult(ex, rowID).ToString() == "OK")
                             {
                                 text_Saldenliste = sr_Saldenliste.ReadLine();
                                 continue;
