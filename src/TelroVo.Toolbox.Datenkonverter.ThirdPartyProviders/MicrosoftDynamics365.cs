@@ -2213,7 +2213,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // from the glaccount.txt column names.
                     if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("No.", out Dict_Sachkonten_AltKonto))
                     {
-                        sk.AltKonto = data[Dict_Sachkonten_AltKonto].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().ToString();
+                        sk.AltKonto = data[Dict_Sachkonten_AltKonto].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
                         double MBtestDouble;
                         // The numeric round trip drops leading zeros, so "0400" is mapped as
                         // "400".

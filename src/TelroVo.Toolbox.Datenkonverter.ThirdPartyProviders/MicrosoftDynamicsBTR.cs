@@ -2407,7 +2407,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Only a column named "Nr" ("Nr." in index.xml) is used. Without it every line is skipped.
                     if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out var column))
                     {
-                        sk.AltKonto = item[column].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().ToString();
+                        sk.AltKonto = item[column].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
 
                         if (Double.TryParse(sk.AltKonto, out double parsedValue)) sk.AltKonto = parsedValue.ToString();
 

@@ -2030,7 +2030,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // The account number column is looked up as "Nr" or "Nr."; field names in
                         // this table keep their dots.
-                        s.AltKonto = elements[Pos].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd().ToString();
+                        s.AltKonto = elements[Pos].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd();
 
                         double outValue;
                         if (double.TryParse(s.AltKonto, out outValue))

@@ -1919,7 +1919,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             {
                                                 // The transaction number is the grouping key in
                                                 // Verdichtungen2.
-                                                buchung.SortNumber = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
+                                                buchung.SortNumber = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                                                 if (thirdPartyProvidersImport.Dict_Buchungen_Sachkonten.TryGetValue("GlobalerDimensionscode1", out iResult))
                                                 {
                                                     buchung.BU_FREIESFELD2 = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
@@ -2647,7 +2647,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Without an Nr column no ledger masters are read.
                     if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out iResult))
                     {
-                        stammsatzTempS.AltKonto = xx[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
+                        stammsatzTempS.AltKonto = xx[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         double result;
                         if (double.TryParse(stammsatzTempS.AltKonto, out result))
                             stammsatzTempS.AltKonto = result.ToString();
@@ -2986,7 +2986,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // The transaction number is later joined with the posting date to form
                             // SortNumber.
-                            buchung.SortNumber = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { }).ToString();
+                            buchung.SortNumber = felder[iResult].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(new char[] { });
                         }
 
                         //BELEGART

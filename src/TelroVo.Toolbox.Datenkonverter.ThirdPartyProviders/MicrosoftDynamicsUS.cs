@@ -2301,7 +2301,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // row is skipped.
                     if (thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr", out int _value) || thirdPartyProvidersImport.Dict_Sachkonten.TryGetValue("Nr.", out _value))
                     {
-                        sachkonto_Detail.AltKonto = fields[_value].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(null).ToString();
+                        sachkonto_Detail.AltKonto = fields[_value].Replace("\"", "").Replace("„", string.Empty).Replace("“", string.Empty).TrimEnd(null);
 
                         // Numeric text goes through double, dropping leading zeros: "0480" becomes
                         // "480".

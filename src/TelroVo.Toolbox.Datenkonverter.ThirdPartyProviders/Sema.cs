@@ -256,7 +256,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             // InnerXml keeps "&" escaped as "&amp;", which is written as "und".
                             // Line breaks inside the name become spaces.
-                            string DataSupplierName = result[1].Replace("&amp;", "und").Replace("\r", " ").Replace("\n", " ").ToString();
+                            string DataSupplierName = result[1].Replace("&amp;", "und").Replace("\r", " ").Replace("\n", " ");
                             string DataSupplierLocation = result[3].ToString();
                             string DataSupplierComment = result[5].ToString();
 

@@ -1567,9 +1567,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 						if (resultVerrechnungGeg == false) { verrechnungskontoGegenkonto = 0; }
 
 						if (Convert.ToInt64(verrechnungskontoKonto) != 0) {
-							strGegenkonto = eintrag[23].Replace("\"", "").ToString();
+							strGegenkonto = eintrag[23].Replace("\"", "");
 						} else if (Convert.ToInt64(verrechnungskontoGegenkonto) != 0) {
-							strGegenkonto = eintrag[24].Replace("\"", "").ToString();
+							strGegenkonto = eintrag[24].Replace("\"", "");
 						}
 					}
 

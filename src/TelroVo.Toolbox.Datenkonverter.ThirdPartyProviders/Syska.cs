@@ -1153,7 +1153,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             // Leading zeros of numeric numbers are dropped below, as for personal
                             // accounts.
-                            saldoobj.AltKonto = personenkonto[ix].Replace("\"", "").ToString();
+                            saldoobj.AltKonto = personenkonto[ix].Replace("\"", "");
                             double x;
                             if (double.TryParse(saldoobj.AltKonto, out x))
                             {

@@ -532,7 +532,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // fewer than two fields, throws and ends the whole block.
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    bank1 = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    bank1 = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     bank1 = Convert.ToString(Convert.ToInt64(bank1));
                                     break;
                                 }
@@ -546,7 +546,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    forderungen = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    forderungen = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     forderungen = Convert.ToString(Convert.ToInt64(forderungen));
                                     break;
                                 }
@@ -557,7 +557,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    geldtransit = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    geldtransit = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     geldtransit = Convert.ToString(Convert.ToInt64(geldtransit));
                                     break;
                                 }
@@ -568,7 +568,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    kasse = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    kasse = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     kasse = Convert.ToString(Convert.ToInt64(kasse));
                                     break;
                                 }
@@ -580,7 +580,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    edv = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    edv = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     edv = Convert.ToString(Convert.ToInt64(edv));
                                     break;
                                 }
@@ -592,7 +592,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    svkto = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    svkto = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     svkto = Convert.ToString(Convert.ToInt64(svkto));
                                     break;
                                 }
@@ -603,7 +603,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 if (ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr1).Replace("\"", string.Empty).ToLower().StartsWith(lookFor))
                                 {
-                                    verbindl = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty).ToString();
+                                    verbindl = ListMandantenstamm[i].Split('\t').ElementAt(col_KtoNr2).Replace("\"", string.Empty);
                                     verbindl = Convert.ToString(Convert.ToInt64(verbindl));
                                     break;
                                 }
@@ -1278,7 +1278,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     {
                         // Quotes are stripped and a numeric number is reformatted to drop leading
                         // zeros. No prefix is prepended for general-ledger accounts.
-                        sachkonto.AltKonto = arrLine[index].Replace("\"", "").ToString();
+                        sachkonto.AltKonto = arrLine[index].Replace("\"", "");
 
                         if (double.TryParse(sachkonto.AltKonto, out double DKtoNr))
                             sachkonto.AltKonto = DKtoNr.ToString();

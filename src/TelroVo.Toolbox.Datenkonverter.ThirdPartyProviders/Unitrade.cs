@@ -583,7 +583,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                     sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
 
-                    sachkonto.AltKonto = item[0].Replace("\"", string.Empty).ToString();
+                    sachkonto.AltKonto = item[0].Replace("\"", string.Empty);
 
                     double z;
                     // Numeric normalisation drops leading zeros, e.g. "00420" becomes "420", so
