@@ -1250,16 +1250,16 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             //besser so, weil viele Fremdanbieter einen speziellen Unterkenzeichen haben
                             //als ein Unterkonto in die Nummer invers geschrieben haben
                             //d.h. 1578.3 also 1578 mit Unterkonto 3
-                            var array = sachkonto.KONTO.Split('.');
+                            var kontoTeile = sachkonto.KONTO.Split('.');
                             // The sub-account takes over the account's name, and the main
                             // account's descriptions are emptied, so after a split the name sits
                             // only on the sub-account. Convert.ToInt64 on the client number throws
                             // if Mandant_Nummer_Neu is not numeric, and that row goes to
                             // ErrorResult.
-                            if (array.Length > 1)
+                            if (kontoTeile.Length > 1)
                             {
-                                sachkonto.KONTO = array[0];
-                                unterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, array[1], sachkonto.BEZEICHNUNG, array[0]);
+                                sachkonto.KONTO = kontoTeile[0];
+                                unterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, kontoTeile[1], sachkonto.BEZEICHNUNG, kontoTeile[0]);
                                 sachkonto.KURZBEZ = "";
                                 sachkonto.BEZEICHNUNG = "";
                             }
@@ -2100,10 +2100,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // dropped. 1578.3 is therefore treated as 1578, and no sub-account is
                         // created here.
                         saldo.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(saldo.AltKonto, faktoren.KrWechselAktiv);
-                        var array = saldo.KONTO.Split('.');
-                        if (array.Length > 1)
+                        var kontoTeile = saldo.KONTO.Split('.');
+                        if (kontoTeile.Length > 1)
                         {
-                            saldo.KONTO = array[0];
+                            saldo.KONTO = kontoTeile[0];
                         }
                         #region Konto prüfen - Standardkontenzuordnung in der DLL!!
                         // NEU_KontoNummernErweiternKonto gets the new account as a number. A
@@ -2415,10 +2415,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Int64 test = tryResult;
                             Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(test), faktoren.KrWechselAktiv));
                             long astr = Anlagenstamm.FibuKonto;
-                            string[] array = astr.ToString().Split('.');
-							if (array.Length>1)
+                            string[] kontoTeile = astr.ToString().Split('.');
+							if (kontoTeile.Length>1)
 							{
-                                Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                                Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                             }
                             Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto),faktoren);
                         }
@@ -2771,10 +2771,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Int64 test = tryResult;
                             Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(test), faktoren.KrWechselAktiv));
                             long astr = Anlagenstamm.FibuKonto;
-                            string[] array = astr.ToString().Split('.');
-                            if (array.Length > 1)
+                            string[] kontoTeile = astr.ToString().Split('.');
+                            if (kontoTeile.Length > 1)
                             {
-                                Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                                Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                             }
                             Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto), faktoren);
                         }
@@ -3093,10 +3093,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Int64 test = tryResult;
                             Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(test), faktoren.KrWechselAktiv));
                             long astr = Anlagenstamm.FibuKonto;
-                            string[] array = astr.ToString().Split('.');
-                            if (array.Length > 1)
+                            string[] kontoTeile = astr.ToString().Split('.');
+                            if (kontoTeile.Length > 1)
                             {
-                                Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                                Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                             }
                             Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto), faktoren);
                         }
@@ -3435,10 +3435,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Int64 test = tryResult;
                             Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(test), faktoren.KrWechselAktiv));
                             long astr = Anlagenstamm.FibuKonto;
-                            string[] array = astr.ToString().Split('.');
-                            if (array.Length > 1)
+                            string[] kontoTeile = astr.ToString().Split('.');
+                            if (kontoTeile.Length > 1)
                             {
-                                Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                                Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                             }
                             Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto), faktoren);
                         }
@@ -3761,10 +3761,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Int64 test = tryResult;
                             Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(test),faktoren.KrWechselAktiv));
                             long astr = Anlagenstamm.FibuKonto;
-                            string[] array = astr.ToString().Split('.');
-                            if (array.Length > 1)
+                            string[] kontoTeile = astr.ToString().Split('.');
+                            if (kontoTeile.Length > 1)
                             {
-                                Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                                Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                             }
                             Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto), faktoren);
                         }
@@ -4118,10 +4118,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             Int64 test = tryResult;
                             Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(test), faktoren.KrWechselAktiv));
                             long astr = Anlagenstamm.FibuKonto;
-                            string[] array = astr.ToString().Split('.');
-                            if (array.Length > 1)
+                            string[] kontoTeile = astr.ToString().Split('.');
+                            if (kontoTeile.Length > 1)
                             {
-                                Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                                Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                             }
                             Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto), faktoren);
                         }
@@ -4436,10 +4436,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Int64 ibastr1 = Convert.ToInt64(Values[2].Replace("\"", ""));
                     Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(ibastr1),faktoren.KrWechselAktiv));
 
-                    string[] array = Anlagenstamm.FibuKonto.ToString().Split('.');
-                    if (array.Length > 1)
+                    string[] kontoTeile = Anlagenstamm.FibuKonto.ToString().Split('.');
+                    if (kontoTeile.Length > 1)
                     {
-                        Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                        Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                     }
                     Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto),faktoren);
 
@@ -4614,10 +4614,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // Any part after a dot in the mapped account is dropped before the numbers are
                     // extended.
                     inventarBewegung_Zugang.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(ibastr1), faktoren.KrWechselAktiv));
-                    string[] array = inventarBewegung_Zugang.KontoNrNeu.ToString().Split('.');
-                    if (array.Length > 1)
+                    string[] kontoTeile = inventarBewegung_Zugang.KontoNrNeu.ToString().Split('.');
+                    if (kontoTeile.Length > 1)
                     {
-                        inventarBewegung_Zugang.KontoNrNeu = Convert.ToInt64(array[0]);
+                        inventarBewegung_Zugang.KontoNrNeu = Convert.ToInt64(kontoTeile[0]);
                     }
                     inventarBewegung_Zugang.KontoNummernErweitern(faktoren.KrWechselAktiv, Convert.ToInt64(inventarBewegung_Zugang.KontoNrNeu), faktoren.Multiplikator_Sachkonten);
                     // Column 6 is the value that Anlagenbuchhaltung_BewegungNeu reads as
@@ -4693,10 +4693,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Anlagenstamm.InventarBezeichnung = Values[1].Replace("\"", "");
                     Int64 ibastr1 = Convert.ToInt64(Values[2].Replace("\"", ""));
                     Anlagenstamm.FibuKonto = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(ibastr1), faktoren.KrWechselAktiv));
-                    string[] array = Anlagenstamm.FibuKonto.ToString().Split('.');
-                    if (array.Length > 1)
+                    string[] kontoTeile = Anlagenstamm.FibuKonto.ToString().Split('.');
+                    if (kontoTeile.Length > 1)
                     {
-                        Anlagenstamm.FibuKonto = Convert.ToInt64(array[0]);
+                        Anlagenstamm.FibuKonto = Convert.ToInt64(kontoTeile[0]);
                     }
                     Anlagenstamm.NEU_KontoNummernErweiternKonto(Convert.ToInt64(Anlagenstamm.FibuKonto),faktoren);
 
@@ -4824,10 +4824,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     inventarBewegung.NAfa = Convert.ToDouble(Values[12].Replace("\"", ""), culture);
                     Int64 ibastr1 = Convert.ToInt64(Values[2].Replace("\"", ""));
                     inventarBewegung.KontoNrNeu = Convert.ToInt64(kontenrahmen_Alt.Konverter_Konto_Kontenplan(Convert.ToString(ibastr1), faktoren.KrWechselAktiv));
-                    string[] array = inventarBewegung.KontoNrNeu.ToString().Split('.');
-                    if (array.Length > 1)
+                    string[] kontoTeile = inventarBewegung.KontoNrNeu.ToString().Split('.');
+                    if (kontoTeile.Length > 1)
                     {
-                        inventarBewegung.KontoNrNeu = Convert.ToInt64(array[0]);
+                        inventarBewegung.KontoNrNeu = Convert.ToInt64(kontoTeile[0]);
                     }
                     // KontoNummernErweitern gets the mapped account together with KrWechselAktiv
                     // and Multiplikator_Sachkonten.
