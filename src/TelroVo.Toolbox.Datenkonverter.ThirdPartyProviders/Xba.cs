@@ -696,7 +696,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Matching_ObjectID(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            var array = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
+            var zeilen = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int anzahl = 0;
 
@@ -705,7 +705,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             // Skip(1) drops the header. A row that is too short throws, the error is shown, and
             // the loop goes on with the next row.
-            foreach (string[] item in array.Skip(1))
+            foreach (string[] item in zeilen.Skip(1))
             {
                 anzahl++;
 
@@ -719,7 +719,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 catch (Exception ex) { MessageBox.Show(ex.Message, "Ermitteln ObjectID"); }
             }
 
-            array.Clear();
+            zeilen.Clear();
         }
 
         /// <summary>
@@ -729,10 +729,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Kontenstamm(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            var array = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
+            var zeilen = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int anzahl = 0;
-            foreach (string[] item in array.Skip(1))
+            foreach (string[] item in zeilen.Skip(1))
             {
                 Sachkonto stamm = new Sachkonto();
                 Personenkonto stamm_personen = new Personenkonto();
@@ -956,7 +956,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                 }
             }
-            array.Clear();
+            zeilen.Clear();
             // Sorting converts each KONTO to Int64, so it relies on every kept number being an
             // integer string.
             thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
@@ -973,10 +973,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Verrechnungskonto_Buchungen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            var array = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
+            var zeilen = Faktoren.PrepareData(path, new string[] { ";" }, encoding);
 
             int anzahl = 0;
-            foreach (string[] item in array.Skip(1))
+            foreach (string[] item in zeilen.Skip(1))
             {
                 Buchung buchung = new Buchung();
                 Unterkonto unterkonto = new Unterkonto();
@@ -1154,7 +1154,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                 }
             }
-            array.Clear();
+            zeilen.Clear();
         }
         #endregion Einlesevorgang
     }
