@@ -235,7 +235,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool bResult = false;
-            EmbeddedProvider();
             foreach (string provider in EmbeddedProvider())
             {
                 if (provider == ProviderName)

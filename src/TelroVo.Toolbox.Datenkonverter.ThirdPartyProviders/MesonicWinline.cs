@@ -201,7 +201,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // only in letter case or has a trailing space returns false.
             bool result = false;
 
-            EmbeddedProvider(); 
             foreach (string Embedded in EmbeddedProvider())
             {
                 if (Embedded == ProviderName)

@@ -188,7 +188,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool FoundControls = false;
-            EmbeddedProvider();
 
             // The comparison is ordinal and case-sensitive, so "microsoftdynamicsbtr" returns
             // false. The loop stops at the first equal entry.

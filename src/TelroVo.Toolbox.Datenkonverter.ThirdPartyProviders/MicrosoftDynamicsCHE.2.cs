@@ -247,7 +247,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             bool blnOk = false;
 
             // The result of this first call is not used; the loop below calls the method again.
-            EmbeddedProvider();
 
             // Only the provider names in the embedded list turn on this provider's controls; the
             // comparison is case sensitive.

@@ -392,9 +392,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool result = false;
-            List<string> list = new List<string>();
-            list = EmbeddedProvider();
-            foreach (string item in list)
+            foreach (string item in EmbeddedProvider())
             {
                 if (item == ProviderName)
                 {

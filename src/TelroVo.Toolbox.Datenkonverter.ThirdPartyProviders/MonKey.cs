@@ -193,7 +193,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool SetControls = false;
-            this.EmbeddedProvider();
             foreach (string item in this.EmbeddedProvider())
             {
                 if (item == ProviderName)

@@ -330,7 +330,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool result = false;
-            EmbeddedProvider();
 
             foreach (string item in EmbeddedProvider())
             {

@@ -187,8 +187,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool b = false;
 
-            EmbeddedProvider();
-
             foreach (string p in EmbeddedProvider())
             {
                 if (p == ProviderName)

@@ -128,7 +128,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool Result = false;
-            EmbeddedProvider();
             foreach (string name in EmbeddedProvider())
             {
                 if (name == ProviderName)

@@ -111,7 +111,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool result = false;
-            EmbeddedProvider();
             foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)

@@ -263,8 +263,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool Provider_gefunden = false;
 
-            EmbeddedProvider();
-
             foreach (string Provider_Name in EmbeddedProvider())
             {
                 if (Provider_Name == ProviderName)

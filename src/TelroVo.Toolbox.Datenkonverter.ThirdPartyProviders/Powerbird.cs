@@ -167,8 +167,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool isEmbeddedProvider = false;
 
-            EmbeddedProvider();
-
             foreach (string stringprovider in EmbeddedProvider())
             {
                 if (stringprovider == ProviderName)

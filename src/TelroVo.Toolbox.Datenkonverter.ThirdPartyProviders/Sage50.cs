@@ -495,7 +495,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool result = false;
-            EmbeddedProvider();
             // Compares with == and is therefore case-sensitive and exact; the loop stops at the
             // first hit, and any other name, including null, leaves result false.
             foreach (var item in EmbeddedProvider())

@@ -88,7 +88,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
             // This call's result is discarded; only the list from the loop below decides the
             // match.
-            EmbeddedProvider();
             foreach (var p in EmbeddedProvider())
             {
                 // Comparison is exact and case-sensitive, so the name must match "Sage PC

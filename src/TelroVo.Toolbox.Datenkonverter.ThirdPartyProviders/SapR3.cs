@@ -110,8 +110,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool ProviderGefunden = false;
 
-            EmbeddedProvider();
-
             foreach (string Provider in EmbeddedProvider())
             {
                 if (Provider == ProviderName)

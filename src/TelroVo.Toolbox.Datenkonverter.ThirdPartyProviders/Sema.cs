@@ -139,7 +139,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool bProviderFound = false;
 
-            EmbeddedProvider();
             foreach (string provider in EmbeddedProvider())
             {
                 if (provider == ProviderName)

@@ -280,7 +280,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 		/// </summary>
 		public Boolean SetControls(string ProviderName) {
 			var ret = false;
-			EmbeddedProvider();
 
 			foreach (var provider in EmbeddedProvider()) {
 				if (provider == ProviderName) {

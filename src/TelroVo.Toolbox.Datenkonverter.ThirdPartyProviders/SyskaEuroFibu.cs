@@ -197,7 +197,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool flag = false;
-            EmbeddedProvider();
             foreach (string s in EmbeddedProvider())
             {
                 if (s == ProviderName)

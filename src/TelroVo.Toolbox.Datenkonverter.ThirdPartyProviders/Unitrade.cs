@@ -167,10 +167,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool provider = false;
-            List<string> temp_list = new List<string>();
-            temp_list = EmbeddedProvider();
 
-            foreach (var themen in temp_list)
+            foreach (var themen in EmbeddedProvider())
             {
                 if (themen == ProviderName)
                 {

@@ -328,7 +328,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         {
             bool Embedded = false;
 
-            EmbeddedProvider();
             foreach (string Provider in EmbeddedProvider())
             {
                 if (Provider == ProviderName)

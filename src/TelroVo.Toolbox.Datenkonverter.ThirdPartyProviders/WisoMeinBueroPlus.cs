@@ -223,7 +223,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool result = false;
-            EmbeddedProvider();
             foreach (var p in EmbeddedProvider())
             {
                 if (p == ProviderName)

@@ -240,7 +240,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool result = false;
-            EmbeddedProvider();
             foreach (string vs in EmbeddedProvider())
             {
                 if (vs == ProviderName)

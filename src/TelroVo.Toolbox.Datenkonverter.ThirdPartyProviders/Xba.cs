@@ -153,7 +153,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             bool localBool = false;
-            EmbeddedProvider();
             foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)
