@@ -127,7 +127,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
             // Microsoft Dynamics + Navision
-            bool LexOffice = false;
+            bool result = false;
 
             // Zu prüfende Dateien
             string muster_1 = "03_sachposten.txt";
@@ -161,9 +161,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             // Their order in the input and any duplicates make no difference.
             if (muster_1_bool && muster_2_bool)
             {
-                LexOffice = true;
+                result = true;
             }
-            return LexOffice;
+            return result;
         }
 
         /// <summary>

@@ -174,25 +174,25 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
             bool it_is = false;
-            string stammdaten_debitoren = "gl_entry.txt";
-            string vermerk = "index";
+            string buchungsdatei = "gl_entry.txt";
+            string indexdatei = "index";
 
             bool Buchungen = false;
-            bool provider_result = false;
+            bool indexGefunden = false;
 
             foreach (var info in FremdanbieterInfos)
             {
                 FileInfo details = new FileInfo(info);
 
-                if (details.Name.ToLower().Equals(stammdaten_debitoren))
+                if (details.Name.ToLower().Equals(buchungsdatei))
                     Buchungen = true;
 
-                if (details.Name.ToLower().Contains(vermerk))
-                    provider_result = true;
+                if (details.Name.ToLower().Contains(indexdatei))
+                    indexGefunden = true;
             }
             // Each flag is set on its own across the whole list, so the two files may appear in
             // any order and in different folders.
-            if (Buchungen & provider_result)
+            if (Buchungen & indexGefunden)
                 it_is = true;
 
             return it_is;

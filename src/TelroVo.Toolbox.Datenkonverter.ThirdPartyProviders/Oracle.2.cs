@@ -77,24 +77,24 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
             var param = "parameter.csv";
-            var dd = "clx_job";
-            var ga = "index.xml";
+            var clx = "clx_job";
+            var indexXml = "index.xml";
 
             var result = false;
             var resultParam = false;
             var resultClx = false;
-            var resultTwins = false;
+            var resultIndex = false;
             foreach (var path in FremdanbieterInfos) 
             {
                 var fiPath = new FileInfo(path);
 
                 if (fiPath.Name.ToLower().Contains(param)) { resultParam = true; }
-                if (fiPath.Name.ToLower().Contains(dd)) { resultClx = true; }
-                if (fiPath.Name.ToLower().Contains(ga)) { resultTwins = true; }
+                if (fiPath.Name.ToLower().Contains(clx)) { resultClx = true; }
+                if (fiPath.Name.ToLower().Contains(indexXml)) { resultIndex = true; }
             }
             // Non-short-circuit AND of three flags. One missing marker file is enough to reject
             // the export.
-            result = resultParam & resultClx & resultTwins;
+            result = resultParam & resultClx & resultIndex;
             return result;
         }
 

@@ -61,7 +61,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
-            string key_bubew = "bubew"; string key_debistamm = "sachstamm";  //Die zu untersuchenden Dateien
+            string key_bubew = "bubew"; string key_sachstamm = "sachstamm";  //Die zu untersuchenden Dateien
             string key_xml = "index.xml"; //Die zu untersuchenden Dateien
             bool bubew = false; bool sachstamm = false;
             bool indexxml = false;
@@ -69,7 +69,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 var fi = new FileInfo(sRow);
                 if (fi.Name.ToLower().Contains(key_bubew)) { bubew = true; }
-                if (fi.Name.ToLower().Contains(key_debistamm)) { sachstamm = true; }
+                if (fi.Name.ToLower().Contains(key_sachstamm)) { sachstamm = true; }
                 if (fi.Name.ToLower().Contains(key_xml)) { indexxml = true; }
             }
 
@@ -91,7 +91,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool SetControls(string ProviderName)
         {
             // The match against the embedded provider names is exact and case-sensitive.
-            bool key = false; EmbeddedProvider();
+            bool key = false;
 
             foreach (var Row in EmbeddedProvider())
             {

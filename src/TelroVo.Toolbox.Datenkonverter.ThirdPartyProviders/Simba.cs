@@ -235,11 +235,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 		/// without the index file the result is false. An empty sequence gives false.
 		/// </summary>
 		public bool CanConvert(IEnumerable<string> FremdanbieterInfos) {
-			// The variable names do not match their contents: strKontenplan holds the postings
-			// marker and strBuchungsstapel holds the chart-of-accounts name. The flag names below
-			// do match the tests.
-			var strKontenplan = "_bb.asc";
-			var strBuchungsstapel = "kontenplan.asc";
+			var strBuchungsstapel = "_bb.asc";
+			var strKontenplan = "kontenplan.asc";
 			var strIndexXml = "index.xml";
 
 			var blnGefundenBB = false;
@@ -249,10 +246,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders {
 			foreach (var FremdanbieterInfo in FremdanbieterInfos) {
 				var info = new FileInfo(FremdanbieterInfo);
 
-				if (info.Name.ToLower().Contains(strKontenplan)) {
+				if (info.Name.ToLower().Contains(strBuchungsstapel)) {
 					blnGefundenBB = true;
 				}
-				if (info.Name.ToLower().Contains(strBuchungsstapel)) {
+				if (info.Name.ToLower().Contains(strKontenplan)) {
 					blnGefundenKontenplan = true;
 				}
 				// Only index.xml is matched by equality; the other two markers are substring
