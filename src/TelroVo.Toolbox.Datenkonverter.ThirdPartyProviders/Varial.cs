@@ -215,8 +215,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public Boolean SetControls(String ProviderName)
         {
             Boolean providerControls = false;
-            (this as IThirdPartyProvider).EmbeddedProvider();
-            foreach (String str in (this as IThirdPartyProvider).EmbeddedProvider()) { if (str == ProviderName) { providerControls = true; break; } }
+            foreach (String str in EmbeddedProvider()) { if (str == ProviderName) { providerControls = true; break; } }
            
             return providerControls;
         }
