@@ -1,6 +1,6 @@
 /*
  * Sage 100: khk*.csv tables (addresses, banks, accounts, journal, account totals, open items),
- * read by the VB importer 036 Sage100Import.
+ * read by the VB importer Sage100Import.
  */
 using System.Collections.Generic;
 using TelroVo.Toolbox.Common.Parameter;

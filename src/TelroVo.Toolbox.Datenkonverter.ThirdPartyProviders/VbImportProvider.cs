@@ -1,6 +1,6 @@
 /*
- * Common part of the providers whose reading lives in the older VB importers: Hannibal (008),
- * Beos (015), Agenda (024), AkteDaltetec (025) and Sage100 (036). Those importers keep their own
+ * Common part of the providers whose reading lives in the older VB importers: Hannibal,
+ * Beos, Agenda, AkteDaltetec and Sage100. Those importers keep their own
  * FaktorenImportieren / OrdnerAuslesen steps and public result lists; the classes here answer the
  * form's provider questions, run the importer and hand its lists to ThirdPartyProvidersImport, so
  * that Dateien_Erstellen_NEU writes them like the lists of any other provider.
