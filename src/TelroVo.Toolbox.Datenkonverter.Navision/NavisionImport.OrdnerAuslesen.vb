@@ -14,7 +14,7 @@ Partial Public Class NavisionImport
         Dim ListeDateienPfad As New List(Of FileInfo)
         Dim letzterOrdnerString = ""
         Dim Datei As FileInfo
-        Dim diesDas As String
+        Dim dateipfad As String
         Dim l_Personenkonto As New List(Of String)
         Dim l_Sachkonto As New List(Of String)
         Dim l_Buchung As New List(Of String)
@@ -84,12 +84,12 @@ Partial Public Class NavisionImport
                                 ' label repaint before a possibly long read, and it also
                                 ' processes any pending user input at that point.
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
                                     ' Every file is decoded as UTF-8. ToList creates a new
                                     ' list on each read, so the list variable holds only the
                                     ' current file's lines.
-                                    l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Personenkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     DebitorenEinlesen(l_Personenkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -99,9 +99,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Kreditoren = True Then
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Personenkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     KreditorenEinlesen(l_Personenkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -111,9 +111,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Sachkonten = True Then
                                 statusBar.SetTsLabel1("Sachkonten")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Sachkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Sachkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     SachkontenEinlesen(l_Sachkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -127,9 +127,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesen(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -139,9 +139,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesen(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -153,9 +153,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesen(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -165,9 +165,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesen(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -179,9 +179,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenSachkontenEinlesen(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -201,9 +201,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Debitoren = True Then
                                 statusBar.SetTsLabel1("Debitoren")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Personenkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     DebitorenEinlesenSwiss(l_Personenkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -213,9 +213,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Kreditoren = True Then
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Personenkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     KreditorenEinlesenSwiss(l_Personenkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -227,9 +227,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Sachkonten = True Then
                                 statusBar.SetTsLabel1("Sachkonten")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Sachkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Sachkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     SachkontenEinlesenSwiss(l_Sachkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -241,9 +241,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesenSwiss(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -253,9 +253,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesenSwiss(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -267,9 +267,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesenSwiss(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -279,9 +279,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesenSwiss(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -291,9 +291,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenSachkontenEinlesenSwiss(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -312,9 +312,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Debitoren = True Then
                                 statusBar.SetTsLabel1("Debitoren")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Personenkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     DebitorenEinlesenUSA(l_Personenkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -324,9 +324,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Kreditoren = True Then
                                 statusBar.SetTsLabel1("Kreditoren")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Personenkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Personenkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     KreditorenEinlesenUSA(l_Personenkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -336,9 +336,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Sachkonten = True Then
                                 statusBar.SetTsLabel1("Sachkonten")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Sachkonto = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Sachkonto = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     SachkontenEinlesenUSA(l_Sachkonto)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Import Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -348,9 +348,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Debitor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenDebitorenEinlesenUSA(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Debitoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -360,9 +360,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Kreditor")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenKreditorenEinlesenUSA(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Kreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -372,9 +372,9 @@ Partial Public Class NavisionImport
                             If faktoren.Chk_Buchungen Then
                                 statusBar.SetTsLabel1("Buchungen Sachkonten")
                                 Application.DoEvents()
-                                diesDas = Datei.ToString
+                                dateipfad = Datei.ToString
                                 Try
-                                    l_Buchung = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                    l_Buchung = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                     BuchungenSachkontenEinlesenUSA(l_Buchung)
                                 Catch ex As IOException
                                     MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Buchungen Sachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -394,10 +394,10 @@ Partial Public Class NavisionImport
                         If faktoren.Chk_Anlagenbuchhaltung = True Then
                             statusBar.SetTsLabel1("Anlag Afa")
                             Application.DoEvents()
-                            diesDas = Datei.ToString
+                            dateipfad = Datei.ToString
                             Try
                                 ' afa.txt is taken unfiltered, one entry per line.
-                                l_Anz.AddRange(File.ReadAllLines(diesDas, Encoding.UTF8))
+                                l_Anz.AddRange(File.ReadAllLines(dateipfad, Encoding.UTF8))
                             Catch ex As IOException
                                 MessageBox.Show("Datei im Zugriff. Bitte schließen", "Hinweis Anlag Afa", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
@@ -406,12 +406,12 @@ Partial Public Class NavisionImport
                         If faktoren.Chk_Anlagenbuchhaltung = True Then
                             statusBar.SetTsLabel1("Anlag Posten")
                             Application.DoEvents()
-                            diesDas = Datei.ToString
+                            dateipfad = Datei.ToString
                             ' A fresh list for each anlagenposten.txt, so only lines that pass
                             ' the filter reach l_Anlag.
                             Dim anlage As New List(Of String)
                             Try
-                                anlage = File.ReadAllLines(diesDas, Encoding.UTF8).ToList
+                                anlage = File.ReadAllLines(dateipfad, Encoding.UTF8).ToList
                                 For h = 0 To anlage.Count - 1
                                     ' Lines are split on ";". A line with fewer than six
                                     ' fields, such as a blank line, is left out. The "AFA" test
