@@ -67,12 +67,12 @@ Public Class HannibalImport
                         ' DoEvents lets the status label repaint before the blocking read; it
                         ' also processes other pending UI input at this point.
                         Application.DoEvents()
-                        Dim DeathString As String = fi.ToString
+                        Dim Dateipfad As String = fi.ToString
                         Try
                             ' General ledger and posting files are read with the system ANSI
                             ' code page, person files as UTF-8; changing either changes how
                             ' non-ASCII characters decode.
-                            ListeSachkonten = File.ReadAllLines(DeathString, System.Text.Encoding.Default).ToList()
+                            ListeSachkonten = File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                             'sachkonten lesen
                             SachkontenEinlesen(ListeSachkonten)
@@ -89,10 +89,10 @@ Public Class HannibalImport
                     ElseIf faktoren.Chk_Debitoren = True Or faktoren.Chk_Kreditoren = True Then
                         statusBar.SetTsLabel1("Personen")
                         Application.DoEvents()
-                        Dim DeathString As String = fi.ToString
+                        Dim Dateipfad As String = fi.ToString
 
                         Try
-                            ListePersonen = File.ReadAllLines(DeathString, System.Text.Encoding.UTF8).ToList()
+                            ListePersonen = File.ReadAllLines(Dateipfad, System.Text.Encoding.UTF8).ToList()
                             'personneneinlesen
                             PersonenEinlesen(ListePersonen)
                         Catch ex As Exception
@@ -104,10 +104,10 @@ Public Class HannibalImport
                     If faktoren.Chk_Buchungen = True Then
                         statusBar.SetTsLabel1("Buchungen")
                         Application.DoEvents()
-                        Dim DeathString As String = fi.ToString
+                        Dim Dateipfad As String = fi.ToString
 
                         Try
-                            ListeBuchungen = File.ReadAllLines(DeathString, System.Text.Encoding.Default).ToList()
+                            ListeBuchungen = File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                             'buchungeneinlesen
                             BuchungenEinlesen(ListeBuchungen)
                         Catch ex As Exception
