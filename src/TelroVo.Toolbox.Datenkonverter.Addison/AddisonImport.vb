@@ -289,17 +289,17 @@ REM Aufruf Verrechnungskonto/Buchungssatz oder Liste offener Posten lesen* OP *
                         sachKto.BEZEICHNUNG = Replace(csvRow(3), """", "", 1, -1)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
+                        Dim Kontoteile() As String
                         ' A number with exactly one "." is a main account with a subaccount. For
                         ' example, "1200.5" becomes account "1200" with subaccount "5". No dot, or
                         ' more than one, leaves the number unchanged.
-                        AlleSaldodataen = Split(sachKto.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            sachKto.KONTO = AlleSaldodataen(0)
+                        Kontoteile = Split(sachKto.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            sachKto.KONTO = Kontoteile(0)
                             ' The subaccount must receive the ledger name before the name is
                             ' cleared on the next lines. Swapping the two steps would give the
                             ' subaccount an empty name.
-                            uKonto.UnterkontoSachkontoErmitteln(aktFaktoren.Mandant_Nummer_Neu, aktFaktoren.Wj_Beginn, AlleSaldodataen(1), sachKto.BEZEICHNUNG, AlleSaldodataen(0))
+                            uKonto.UnterkontoSachkontoErmitteln(aktFaktoren.Mandant_Nummer_Neu, aktFaktoren.Wj_Beginn, Kontoteile(1), sachKto.BEZEICHNUNG, Kontoteile(0))
 
                             ' When a subaccount is split off, the ledger account keeps no name of
                             ' its own.
@@ -493,13 +493,13 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
+                        Dim Kontoteile() As String
                         ' Same rule as in the master data: exactly one dot splits the number into
                         ' a main account and a subaccount. Here KONTO is replaced by the account
                         ' that UnterkontoBuchungErmitteln resolves.
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -567,10 +567,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -631,10 +631,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -694,10 +694,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -797,10 +797,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -963,10 +963,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -1029,10 +1029,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -1093,10 +1093,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -1113,10 +1113,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.GEGENKONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltGegenkonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleGegenTaten() As String
-                        AlleGegenTaten = Split(aktBuchung.GEGENKONTO, ".", , CompareMethod.Binary)
-                        If AlleGegenTaten.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleGegenTaten(0), AlleGegenTaten(1))
+                        Dim Gegenkontoteile() As String
+                        Gegenkontoteile = Split(aktBuchung.GEGENKONTO, ".", , CompareMethod.Binary)
+                        If Gegenkontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Gegenkontoteile(0), Gegenkontoteile(1))
                             aktBuchung.UKONTO_GKONTO = uKonto.UKTO_KONTONR
                             aktBuchung.GEGENKONTO = uKonto.KONTO
                         End If
@@ -1168,10 +1168,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -1267,10 +1267,10 @@ REM *** *** 11 Erzeugung einer Liste Buchungssätze
                         aktBuchung.KONTO = krUmleitungImport.KonverterKonto(aktBuchung.AltKonto, aktFaktoren.KrWechselAktiv)
 
                         'Auf Unterkonto prüfen
-                        Dim AlleSaldodataen() As String
-                        AlleSaldodataen = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
-                        If AlleSaldodataen.Length = 2 Then
-                            uKonto.UnterkontoBuchungErmitteln(AlleSaldodataen(0), AlleSaldodataen(1))
+                        Dim Kontoteile() As String
+                        Kontoteile = Split(aktBuchung.KONTO, ".", , CompareMethod.Binary)
+                        If Kontoteile.Length = 2 Then
+                            uKonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                             aktBuchung.UKONTO_KONTO = uKonto.UKTO_KONTONR
                             aktBuchung.KONTO = uKonto.KONTO
                         End If
@@ -1658,14 +1658,14 @@ REM *** *** 15 Multiplikatoren: Konten, Steuerkonten
                 Dim bu_Text As String = csvRow(3)
 
                 'Auf Unterkonto prüfen
-                Dim AlleSaldodataen() As String
-                AlleSaldodataen = Split(SaldoDaten.KONTO, ".", , CompareMethod.Binary)
+                Dim Kontoteile() As String
+                Kontoteile = Split(SaldoDaten.KONTO, ".", , CompareMethod.Binary)
                 ' Only the main account number stays in KONTO. The subaccount part goes into
                 ' uKonto, which is not stored anywhere.
-                If AlleSaldodataen.Length = 2 Then
+                If Kontoteile.Length = 2 Then
                     uKonto.SATZARTUKTO = "UK"
-                    uKonto.UKTO_KONTONR = AlleSaldodataen(1)
-                    SaldoDaten.KONTO = AlleSaldodataen(0)
+                    uKonto.UKTO_KONTONR = Kontoteile(1)
+                    SaldoDaten.KONTO = Kontoteile(0)
                 End If
 
                 SaldoDaten.BEZEICHNUNG = ""
