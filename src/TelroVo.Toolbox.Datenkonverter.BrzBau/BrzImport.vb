@@ -276,14 +276,14 @@ Public Class BrzImport
                 Sachkonto.AltKonto = Replace(CurrentRow(1), """", "")
                 Sachkonto.KONTO = krUmleitungImport.KonverterKonto(Sachkonto.AltKonto, faktoren.KrWechselAktiv)
 
-                Dim Dokunder As String()
+                Dim Kontoteile As String()
                 ' KonverterKonto may return a main account and a subaccount joined by ".". Only
                 ' exactly one dot splits the number; any other count leaves it whole.
-                Dokunder = Split(Sachkonto.KONTO, ".")
+                Kontoteile = Split(Sachkonto.KONTO, ".")
                 'if unterkonto
-                If Dokunder.Length = 2 Then
-                    Sachkonto.KONTO = Dokunder(0)
-                    Unterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, Dokunder(1), Sachkonto.BEZEICHNUNG, Dokunder(0))
+                If Kontoteile.Length = 2 Then
+                    Sachkonto.KONTO = Kontoteile(0)
+                    Unterkonto.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, Kontoteile(1), Sachkonto.BEZEICHNUNG, Kontoteile(0))
                     Sachkonto.KURZBEZ = ""
                     Sachkonto.BEZEICHNUNG = ""
                 End If
@@ -527,10 +527,10 @@ Public Class BrzImport
                 Buchung.KONTO = krUmleitungImport.KonverterKonto(Buchung.AltKonto, faktoren.KrWechselAktiv)
 
                 'Unterkonto auflösen
-                Dim Dokunder As String()
-                Dokunder = Split(BuchungsartTYP, ".")
-                If Dokunder.Length = 2 Then
-                    Unterkonto.UnterkontoBuchungErmitteln(Dokunder(0), Dokunder(1))
+                Dim Kontoteile As String()
+                Kontoteile = Split(BuchungsartTYP, ".")
+                If Kontoteile.Length = 2 Then
+                    Unterkonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                     Buchung.UKONTO_KONTO = Unterkonto.UKTO_KONTONR
                     Buchung.KONTO = Unterkonto.KONTO
                 End If
@@ -681,13 +681,13 @@ Public Class BrzImport
                 Saldo.KONTO = krUmleitungImport.KonverterKonto(BuchungsartTYP, faktoren.KrWechselAktiv)
                 Saldo.KontoNummernErweiternSusaSachKto(faktoren.KrWechselAktiv, Saldo.KONTO, faktoren.Multiplikator_Sachkonten)
                 Saldo.KONTO = Saldo.KONTO
-                Dim Dokunder As String()
-                Dokunder = Split(Saldo.KONTO, ".")
+                Dim Kontoteile As String()
+                Kontoteile = Split(Saldo.KONTO, ".")
                 'if unterkonto
-                If Dokunder.Length = 2 Then
+                If Kontoteile.Length = 2 Then
                     Unterkonto.SATZARTUKTO = "UK"
-                    Unterkonto.UKTO_KONTONR = Dokunder(1)
-                    Saldo.KONTO = Dokunder(0)
+                    Unterkonto.UKTO_KONTONR = Kontoteile(1)
+                    Saldo.KONTO = Kontoteile(0)
                 End If
                 Saldo.BEZEICHNUNG = ""
                 Saldo.BuKr = "0"
