@@ -230,10 +230,10 @@ Public Class AkteDALTETECImport
                 ' A converted number with exactly one "." is main account plus sub-account.
                 ' Example: "1200.5" gives KONTO "1200" and sub-account "5". The account names
                 ' then move to the sub-account and are blanked on the main account.
-                Dim stammBreakTmp() As String = Split(stammBuchungen.KONTO, ".")
-                If stammBreakTmp.Length = 2 Then
-                    stammSachkonten.KONTO = stammBreakTmp(0)
-                    stammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, stammBreakTmp(1), stammSachkonten.BEZEICHNUNG, stammBreakTmp(0))
+                Dim kontoteile() As String = Split(stammBuchungen.KONTO, ".")
+                If kontoteile.Length = 2 Then
+                    stammSachkonten.KONTO = kontoteile(0)
+                    stammUnterkonten.UnterkontoSachkontoErmitteln(faktoren.Mandant_Nummer_Neu, faktoren.Wj_Beginn, kontoteile(1), stammSachkonten.BEZEICHNUNG, kontoteile(0))
                     stammSachkonten.KURZBEZ = ""
                     stammSachkonten.BEZEICHNUNG = ""
                 End If
@@ -393,9 +393,9 @@ Public Class AkteDALTETECImport
                         End If
 
                         stammBuchungen.KONTO = krUmleitungImport.KonverterKonto(stammBuchungen.AltKonto, faktoren.KrWechselAktiv)
-                        Dim stammBreakTmp() As String = Split(stammBuchungen.KONTO, ".")
-                        If stammBreakTmp.Length = 2 Then
-                            stammUnterkonten.UnterkontoBuchungErmitteln(stammBreakTmp(0), stammBreakTmp(1))
+                        Dim kontoteile() As String = Split(stammBuchungen.KONTO, ".")
+                        If kontoteile.Length = 2 Then
+                            stammUnterkonten.UnterkontoBuchungErmitteln(kontoteile(0), kontoteile(1))
                             stammBuchungen.UKONTO_KONTO = stammUnterkonten.UKTO_KONTONR
                             stammBuchungen.KONTO = stammUnterkonten.KONTO
                         End If
