@@ -107,13 +107,13 @@ Public Class SageNewClassicImport
             ' handles pending user input, so UI handlers can run at this point.
             Application.DoEvents()
 
-            Dim Datei01 As String = di.ToString
+            Dim Dateipfad As String = di.ToString
 
             ' Open stream.
             Try
                 ' Encoding.Default is the machine's ANSI code page under .NET Framework. An
                 ' export written in another encoding shows wrong umlauts rather than failing.
-                ListeOriginalAdressenBank = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                ListeOriginalAdressenBank = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                 BankenEinlesen(ListeOriginalAdressenBank)
             Catch ex As Exception
                 ' Any exception that escapes the read or the called method ends up here with
@@ -139,11 +139,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -156,11 +156,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -173,11 +173,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -190,11 +190,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -206,11 +206,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -223,11 +223,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -240,11 +240,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -257,11 +257,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -274,11 +274,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -290,11 +290,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Sachkonten")
                     Application.DoEvents()
 
-                    Dim Datei01 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSachkonten = IO.File.ReadAllLines(Datei01, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         SachkontenEinlesen(ListeOriginalSachkonten)
 
                     Catch ex As Exception
@@ -307,10 +307,10 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Debitoren")
                     Application.DoEvents()
 
-                    Dim Datei02 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
                     ' Open stream.
                     Try
-                        ListeOriginalDebitoren = IO.File.ReadAllLines(Datei02, System.Text.Encoding.Default).ToList()
+                        ListeOriginalDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         DebitorenEinlesen(ListeOriginalDebitoren)
 
                     Catch ex As Exception
@@ -322,11 +322,11 @@ Public Class SageNewClassicImport
                 If faktoren.Chk_Kreditoren = True Then
                     statusBar.SetTsLabel1("Kreditoren")
                     Application.DoEvents()
-                    Dim Datei03 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalKreditoren = IO.File.ReadAllLines(Datei03, System.Text.Encoding.Default).ToList()
+                        ListeOriginalKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         KreditorenEinlesen(ListeOriginalKreditoren)
 
                     Catch ex As Exception
@@ -339,11 +339,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("OP Debitoren")
                     Application.DoEvents()
 
-                    Dim Datei09 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalOpDebitoren = IO.File.ReadAllLines(Datei09, System.Text.Encoding.Default).ToList()
+                        ListeOriginalOpDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         OffenePostenDebitorenEinlesen(ListeOriginalOpDebitoren)
 
                     Catch ex As Exception
@@ -356,11 +356,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("OP Kreditoren")
                     Application.DoEvents()
 
-                    Dim Datei10 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalOpKreditoren = IO.File.ReadAllLines(Datei10, System.Text.Encoding.Default).ToList()
+                        ListeOriginalOpKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
                         OffenePostenKreditorenEinlesen(ListeOriginalOpKreditoren)
 
                     Catch ex As Exception
@@ -372,11 +372,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -389,11 +389,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -407,11 +407,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -425,11 +425,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -443,11 +443,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -461,11 +461,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -479,11 +479,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -497,11 +497,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -515,11 +515,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -533,11 +533,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Buchungen")
                     Application.DoEvents()
 
-                    Dim Datei05 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalBuchung = IO.File.ReadAllLines(Datei05, System.Text.Encoding.Default).ToList()
+                        ListeOriginalBuchung = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         BuchungenEinlesen(ListeOriginalBuchung)
 
@@ -552,11 +552,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -568,11 +568,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -584,11 +584,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -600,11 +600,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -616,11 +616,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -632,11 +632,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -648,11 +648,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -664,11 +664,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -680,11 +680,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -696,11 +696,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteSachkonten = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteSachkontenEinlesen(ListeOriginalSaldenlisteSachkonten)
                     Catch ex As Exception
@@ -713,11 +713,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -729,11 +729,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -745,11 +745,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -761,11 +761,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -777,11 +777,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -793,11 +793,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -809,11 +809,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -825,11 +825,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -841,11 +841,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -857,11 +857,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteDebitoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteDebitorenEinlesen(ListeOriginalSaldenlisteDebitoren)
                     Catch ex As Exception
@@ -874,11 +874,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -890,11 +890,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -906,11 +906,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -922,11 +922,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -938,11 +938,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -954,11 +954,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -970,11 +970,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -986,11 +986,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -1002,11 +1002,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
@@ -1018,11 +1018,11 @@ Public Class SageNewClassicImport
                     statusBar.SetTsLabel1("Salden")
                     Application.DoEvents()
 
-                    Dim Datei06 As String = di.ToString
+                    Dim Dateipfad As String = di.ToString
 
                     ' Open stream.
                     Try
-                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Datei06, System.Text.Encoding.Default).ToList()
+                        ListeOriginalSaldenlisteKreditoren = IO.File.ReadAllLines(Dateipfad, System.Text.Encoding.Default).ToList()
 
                         SaldenlisteKreditorenEinlesen(ListeOriginalSaldenlisteKreditoren)
                     Catch ex As Exception
