@@ -384,7 +384,6 @@ Public Class AkteDALTETECImport
                         stammBuchungen.SATZART = "B"
                         stammBuchungen.MANDANT = faktoren.Mandant_Nummer_Neu
                         '-----------------------------------------------------------------------------
-                        Dim test = CsvCurrentRow(0)
                         stammBuchungen.AltKonto = Replace(CsvCurrentRow(7), "DIV", "0")
                         If faktoren.SkipKonten_Buchungen = True Then
                             stammBuchungen.AltKonto = skipKontenImport.SkipKontoCheck(stammBuchungen.AltKonto)
