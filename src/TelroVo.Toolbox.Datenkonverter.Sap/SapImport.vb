@@ -352,7 +352,7 @@ Public Class SapImport
                     .KONTO = .KONTO
                     .KURZBEZ = itemRowSplitted(2)
                     .BEZEICHNUNG = itemRowSplitted(3)
-                    '#3928 Unterkonto vorhanden?
+                    ' Unterkonto vorhanden?
                     Dim strTokens() As String = Split(.KONTO, ".")
                     ' With two or more dots the number is kept unchanged and later makes the
                     ' numeric sort fail.
