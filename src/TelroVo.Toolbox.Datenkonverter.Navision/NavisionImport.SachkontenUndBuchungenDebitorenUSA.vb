@@ -148,13 +148,13 @@ Partial Public Class NavisionImport
                             Continue For
                         End If
                     Case Else
-                        Dim dgfsfrfr As DialogResult = MessageBox.Show(
+                        Dim dlgResult As DialogResult = MessageBox.Show(
                             "Fehler bei Konto: " & SachWork(0) & vbNewLine &
                             "Datensatzlänge: " & SachWork.Length,
                             "Hinweis Sachkonten", MessageBoxButtons.OKCancel,
                             MessageBoxIcon.Error)
-                        If (dgfsfrfr = DialogResult.OK) Then
-                        ElseIf (dgfsfrfr = DialogResult.Cancel) Then
+                        If (dlgResult = DialogResult.OK) Then
+                        ElseIf (dlgResult = DialogResult.Cancel) Then
                             Exit Sub
                         End If
                         Continue For
@@ -169,14 +169,14 @@ Partial Public Class NavisionImport
                 ListeSaldenSachkonten.Add(SaldoSachkonto)
             Catch ex As Exception
                 If SachWork Is Nothing Then Continue For
-                Dim dgfsfrfr As DialogResult = MessageBox.Show(
+                Dim dlgResult As DialogResult = MessageBox.Show(
                     "Fehler bei Konto: " & SachWork(0) & vbNewLine &
                     SachWork.Length & vbNewLine &
                     ex.Message,
                     "Hinweis Sachkonten", MessageBoxButtons.OKCancel,
                     MessageBoxIcon.Error)
-                If (dgfsfrfr = DialogResult.OK) Then
-                ElseIf (dgfsfrfr = DialogResult.Cancel) Then
+                If (dlgResult = DialogResult.OK) Then
+                ElseIf (dlgResult = DialogResult.Cancel) Then
                     Exit Sub
                 End If
             End Try
@@ -325,13 +325,13 @@ Partial Public Class NavisionImport
                         ' wrapped in one pair of quotes, so `Rent "May"  ` becomes `"Rent May"`.
                         BuchungDebitoren53.BUCHUNGSTEXT = """" & RTrim(Replace(BuchungKreditoren(27), """", "")) & """"
                     Case Else
-                        Dim dgfsfrfr As DialogResult = MessageBox.Show(
+                        Dim dlgResult As DialogResult = MessageBox.Show(
                         "Fehler bei Konto: " & BuchungKreditoren(0) & vbNewLine &
                         "Datensatzlänge: " & BuchungKreditoren.Length,
                         "Hinweis Buchungen Debitoren", MessageBoxButtons.OKCancel,
                         MessageBoxIcon.Error)
-                        If (dgfsfrfr = DialogResult.OK) Then
-                        ElseIf (dgfsfrfr = DialogResult.Cancel) Then
+                        If (dlgResult = DialogResult.OK) Then
+                        ElseIf (dlgResult = DialogResult.Cancel) Then
                             Exit For
                         End If
                 End Select
@@ -359,14 +359,14 @@ Partial Public Class NavisionImport
                 End Select
             Catch ex As Exception
                 If BuchungKreditoren Is Nothing Then Continue For
-                Dim dgfsfrfr As DialogResult = MessageBox.Show(
+                Dim dlgResult As DialogResult = MessageBox.Show(
                 "Fehler bei Konto: " & BuchungKreditoren(0) & vbNewLine &
                 BuchungKreditoren.Length & vbNewLine &
                 ex.Message,
                 "Hinweis Buchungen Debitoren", MessageBoxButtons.OKCancel,
                 MessageBoxIcon.Error)
-                If (dgfsfrfr = DialogResult.OK) Then
-                ElseIf (dgfsfrfr = DialogResult.Cancel) Then
+                If (dlgResult = DialogResult.OK) Then
+                ElseIf (dlgResult = DialogResult.Cancel) Then
                     Exit For
                 End If
             End Try
