@@ -933,7 +933,7 @@ Public Class LexwarePremiumImport
                                         ' The path is built by plain concatenation of
                                         ' PathAddisonDaten, the client number and "\Belege\",
                                         ' so PathAddisonDaten must end with a path separator.
-                                        objBuchungsstapel.BELEGLINK = CStr("file://" & mFaktoren.PathAddisonDaten & mFaktoren.MandantNeu & "\Belege\" & MandantDaten(17))
+                                        objBuchungsstapel.BELEGLINK = "file://" & mFaktoren.PathAddisonDaten & mFaktoren.MandantNeu & "\Belege\" & MandantDaten(17)
                                     Case "akte"
                                         objBuchungsstapel.BELEGLINK = CStr(MandantDaten(17))
                                 End Select
@@ -1249,7 +1249,7 @@ Public Class LexwarePremiumImport
                             If mFaktoren.DokumenteFilesystem = 1 Then
                                 Select Case mFaktoren.AusgabeFormat.ToLower
                                     Case "addison"
-                                        objBuchungsstapel.BELEGLINK = CStr("file://" & mFaktoren.PathAddisonDaten & mFaktoren.MandantNeu & "\Belege\" & MandantDaten(17))
+                                        objBuchungsstapel.BELEGLINK = "file://" & mFaktoren.PathAddisonDaten & mFaktoren.MandantNeu & "\Belege\" & MandantDaten(17)
                                     Case "akte"
                                         objBuchungsstapel.BELEGLINK = CStr(MandantDaten(17))
                                 End Select
