@@ -513,11 +513,11 @@ Partial Public Class NavisionImport
 
                 temp_Inventarstamm.FibuKonto = Convert.ToUInt64(Convert.ToString(krUmleitungImport.KonverterKonto(Convert.ToString(KontonummerNew), faktoren.KrWechselAktiv)).Split("."c)(0))
 
-                Dim test = temp_Inventarstamm.FibuKonto.ToString.Split("."c)
+                Dim einzelkonten = temp_Inventarstamm.FibuKonto.ToString.Split("."c)
 
-                If test.Length > 1 Then
+                If einzelkonten.Length > 1 Then
 
-                    temp_Inventarstamm.FibuKonto = Convert.ToUInt64(test(0))
+                    temp_Inventarstamm.FibuKonto = Convert.ToUInt64(einzelkonten(0))
 
                 End If
 
@@ -704,11 +704,11 @@ Partial Public Class NavisionImport
                 temp_InventarBewegung.KontoNrNeu = Convert.ToUInt64(Convert.ToString(krUmleitungImport.KonverterKonto(Convert.ToString(KontonummerOld), faktoren.KrWechselAktiv)).Split("."c)(0))
 
 
-                Dim test = temp_InventarBewegung.KontoNrNeu.ToString.Split("."c)
+                Dim einzelkonten = temp_InventarBewegung.KontoNrNeu.ToString.Split("."c)
 
-                If test.Length > 1 Then
+                If einzelkonten.Length > 1 Then
 
-                    temp_InventarBewegung.KontoNrNeu = Convert.ToUInt64(test(0))
+                    temp_InventarBewegung.KontoNrNeu = Convert.ToUInt64(einzelkonten(0))
 
                 End If
 
