@@ -440,8 +440,6 @@ Public Class MesonicImport
                 Buchung.BU_FREIESFELD3 = Buchungsfelder(9)
                 Buchung.BU_FREIESFELD4 = Buchungsfelder(10)
 
-                Dim test = Buchungsfelder(11)
-
                 ' A row needs at least 13 fields. A shorter row throws and goes to the row
                 ' handler.
                 Buchung.Buchungssatznummer = Buchungsfelder(12)
