@@ -24,11 +24,11 @@ namespace TelroVo.DataCube.ZalvoVo
         
                 // The using blocks dispose the connection and the bulk copy also when an exception
                 // goes to the catch block.
-                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool fehler))
+                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
 
                 {
                     // On this return the list keeps its items, and nothing has been written.
-                    if (fehler == false)
+                    if (verbunden == false)
                     {
                        ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
@@ -200,11 +200,11 @@ namespace TelroVo.DataCube.ZalvoVo
 
             try
             {
-                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool fehler))
+                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // A return inside the try still runs the finally block, so the list is emptied
                     // even though nothing was written.
-                    if (fehler == false)
+                    if (verbunden == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
@@ -368,11 +368,11 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                
 
-                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool   fehler))
+                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool   verbunden))
                 {
                     // Returning here still runs the finally block, which empties the list although
                     // nothing was written.
-                    if (fehler == false)
+                    if (verbunden == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
@@ -498,11 +498,11 @@ namespace TelroVo.DataCube.ZalvoVo
             try
             {
 
-                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool fehler))
+                using (System.Data.SqlClient.SqlConnection connection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // Returning here still runs the finally block, so the list is emptied with
                     // nothing written.
-                    if (fehler == false)
+                    if (verbunden == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;

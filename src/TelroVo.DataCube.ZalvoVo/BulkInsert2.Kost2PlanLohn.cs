@@ -22,17 +22,17 @@ namespace TelroVo.DataCube.ZalvoVo
             try
             {
                 // Bulk Insert in Datenbank
-                using (SqlConnection quelleConn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool flag))
+                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // Prüfe ob Verbindung aufgebaut werden konnte?
-                    if (flag == false)
+                    if (verbunden == false)
                     {
                         // There is no exception here, so null is passed. The finally block still
                         // empties the list after this return.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
                     }
-                    using (SqlBulkCopy copy = new SqlBulkCopy(quelleConn))
+                    using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
                         copy.DestinationTableName = tabellenname;
                         copy.BulkCopyTimeout = Statics.TimeoutInsert;
@@ -103,7 +103,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         list.Clear();
 
                         // An empty list still reaches this call, with a zero-row table.
-                        WriteToServerWithStringLengthHandling(quelleConn, copy, dataTable);
+                        WriteToServerWithStringLengthHandling(conn, copy, dataTable);
                         dataTable.Clear();
                         dataTable.Dispose();
                     }
@@ -134,17 +134,17 @@ namespace TelroVo.DataCube.ZalvoVo
             try
             {
                 // Bulk Insert in Datenbank
-                using (SqlConnection quelleConn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool flag))
+                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // Prüfe ob Verbindung aufgebaut werden konnte?
-                    if (flag == false)
+                    if (verbunden == false)
                     {
                         // There is no exception here, so null is passed. The list is still cleared
                         // in the finally block.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
                     }
-                    using (SqlBulkCopy copy = new SqlBulkCopy(quelleConn))
+                    using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
                         copy.DestinationTableName = tabellenname;
                         copy.BulkCopyTimeout = Statics.TimeoutInsert;
@@ -205,7 +205,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // The source objects are released before the write.
                         list.Clear();
 
-                        WriteToServerWithStringLengthHandling(quelleConn, copy, dataTable);
+                        WriteToServerWithStringLengthHandling(conn, copy, dataTable);
                         dataTable.Clear();
                         dataTable.Dispose();
                     }
@@ -230,17 +230,17 @@ namespace TelroVo.DataCube.ZalvoVo
             try
             {
                 // Bulk Insert in Datenbank
-                using (SqlConnection quelleConn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool flag))
+                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // Prüfe ob Verbindung aufgebaut werden konnte?
-                    if (flag == false)
+                    if (verbunden == false)
                     {
                         // There is no exception here, so null is passed. The list is still cleared
                         // in the finally block.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
                     }
-                    using (SqlBulkCopy copy = new SqlBulkCopy(quelleConn))
+                    using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
                         copy.DestinationTableName = tabellenname;
                         copy.BulkCopyTimeout = Statics.TimeoutInsert;
@@ -292,7 +292,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         list.Clear();
 
-                        WriteToServerWithStringLengthHandling(quelleConn, copy, dataTable);
+                        WriteToServerWithStringLengthHandling(conn, copy, dataTable);
                         dataTable.Clear();
                         dataTable.Dispose();
                     }
@@ -317,17 +317,17 @@ namespace TelroVo.DataCube.ZalvoVo
             try
             {
                 // Bulk Insert in Datenbank
-                using (SqlConnection quelleConn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool flag))
+                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // Prüfe ob Verbindung aufgebaut werden konnte?
-                    if (flag == false)
+                    if (verbunden == false)
                     {
                         // There is no exception here, so null is passed. The list is still cleared
                         // in the finally block.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
                         return;
                     }
-                    using (SqlBulkCopy copy = new SqlBulkCopy(quelleConn))
+                    using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
                         copy.DestinationTableName = tabellenname;
                         copy.BulkCopyTimeout = Statics.TimeoutInsert;
@@ -406,7 +406,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                         list.Clear();
 
-                        WriteToServerWithStringLengthHandling(quelleConn, copy, dataTable);
+                        WriteToServerWithStringLengthHandling(conn, copy, dataTable);
                         dataTable.Clear();
                         dataTable.Dispose();
                     }

@@ -595,11 +595,11 @@ namespace TelroVo.DataCube.ZalvoVo
         {
             try
             {
-                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool fehler))
+                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // The bulk copy runs only when the out flag is true. Returning here still
                     // passes through the finally block, which clears the list.
-                    if (!fehler)
+                    if (!verbunden)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
                         return;
@@ -730,11 +730,11 @@ namespace TelroVo.DataCube.ZalvoVo
         {
             try
             {
-                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool fehler))
+                using (SqlConnection conn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verbunden))
                 {
                     // The bulk copy runs only when the out flag is true. The finally block still
                     // clears the list.
-                    if (!fehler)
+                    if (!verbunden)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
                         return;
