@@ -739,7 +739,7 @@ namespace TelroVo.DataCube.DALTETEC
     public List<IDataDALTETEC> Get_Lohnkonten(FactoryDALTETEC factoryDALTETEC, Faktoren faktoren)
     {
       List<IDataDALTETEC> lohnKontenList = new List<IDataDALTETEC>();
-      int num = 0;
+      int count = 0;
       Dict = new Dictionary<string, int>();
       // The connection settings are stored Base64-encoded and are decoded once here for all batch
       // inserts.
@@ -747,29 +747,29 @@ namespace TelroVo.DataCube.DALTETEC
       string sqlDbo = Profile.Base64Decode(faktoren.SqlDbo);
       string sqlUser = Profile.Base64Decode(faktoren.SqlUser);
       string sqlPassword = Profile.Base64Decode(faktoren.SqlPassword);
-      List<int> intList = new List<int>();
+      List<int> jahre = new List<int>();
       // This lists the newest year followed by Lohn_AnzahlVorjahre earlier years. For example,
       // 2024 with 2 gives 2024, 2023 and 2022. Rows of other payroll months are skipped.
       for (var i = 0; i <= faktoren.Lohn_AnzahlVorjahre; i++)
       {
-          intList.Add(faktoren.Lohn_JuengstesJahr - i);
+          jahre.Add(faktoren.Lohn_JuengstesJahr - i);
       }
-      num = 0;
+      count = 0;
       CultureInfo de = CultureInfo.GetCultureInfo("de-DE");
-      List<string> stringList1 = new List<string>();
+      List<string> lohnDatafiles = new List<string>();
       try
       {
         // Matching files in the configured folder and in all its subfolders are read.
         if (Directory.Exists(faktoren.Path_DaltetecLohn_Data))
         {
-          stringList1 = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnkonten.txt".ToLower(), SearchOption.AllDirectories).ToList();
-          if (stringList1.Count > 0)
+          lohnDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnkonten.txt".ToLower(), SearchOption.AllDirectories).ToList();
+          if (lohnDatafiles.Count > 0)
           {
-            foreach (string path in stringList1)
+            foreach (string path in lohnDatafiles)
             {
               try
               {
-                num = 0;
+                count = 0;
                 Dict.Clear();
                 // Each file is split on semicolons and read with Windows-1252 encoding. Every
                 // field is then stripped of double quotes before it is parsed, so quoted and
@@ -781,97 +781,97 @@ namespace TelroVo.DataCube.DALTETEC
                     // The counter is reset for every file and only ever rises to 1. So the first
                     // row of each file fills the column map, and the remaining rows of that file
                     // are read through it.
-                    if (num == 0)
+                    if (count == 0)
                     {
-                        int v = 0;
+                        int feldCount = 0;
                         // This builds the map from column header to column index. If a header
                         // appears twice, the first index is kept, because later duplicates are
                         // skipped.
                         foreach (string key in lineArray)
                         {
                             if (!Dict.ContainsKey(key))
-                                Dict.Add(key, v);
-                            ++v;
+                                Dict.Add(key, feldCount);
+                            ++feldCount;
                         }
-                        ++num;
+                        ++count;
                     }
                     else
                     {
-                        int value1;
+                        int feldindex;
                         // Rows are only turned into records when the map holds a "Mandant" column
                         // and a "PersNummer" column. Without either header, no row of any file
                         // produces a record. If a value fails to parse, that record still goes
                         // ahead and keeps the default of 0.
-                        if (Dict.TryGetValue("Mandant", out value1))
+                        if (Dict.TryGetValue("Mandant", out feldindex))
                         {
                             int result;
                             // If a row has fewer fields than a mapped index, indexing throws. The
                             // catch around the file then shows the message and skips the rest of
                             // that file. Records gathered before the throw are still inserted by
                             // the flush after the catch.
-                            if (int.TryParse(lineArray[value1].Replace("\"", string.Empty), out result))
+                            if (int.TryParse(lineArray[feldindex].Replace("\"", string.Empty), out result))
                                 lohnKonten.Mandant = result;
-                            if (Dict.TryGetValue("PersNummer", out value1))
+                            if (Dict.TryGetValue("PersNummer", out feldindex))
                             {
                                 long result1;
                                 // The personnel number is parsed as a long, matching the property.
                                 // Values that fail to parse leave 0.
-                                if (long.TryParse(lineArray[value1].Replace("\"", string.Empty), out result1))
+                                if (long.TryParse(lineArray[feldindex].Replace("\"", string.Empty), out result1))
                                     lohnKonten.PersNummer = result1;
-                                if (Dict.TryGetValue("Name", out value1))
-                                    lohnKonten.Name = lineArray[value1].Replace("\"", string.Empty);
-                                if (Dict.TryGetValue("Vorname", out value1))
-                                    lohnKonten.Vorname = lineArray[value1].Replace("\"", string.Empty);
-                                if (Dict.TryGetValue("Personengruppe", out value1))
-                                    lohnKonten.Personengruppe = lineArray[value1].Replace("\"", string.Empty);
-                                if (Dict.TryGetValue("KVSchl", out value1))
+                                if (Dict.TryGetValue("Name", out feldindex))
+                                    lohnKonten.Name = lineArray[feldindex].Replace("\"", string.Empty);
+                                if (Dict.TryGetValue("Vorname", out feldindex))
+                                    lohnKonten.Vorname = lineArray[feldindex].Replace("\"", string.Empty);
+                                if (Dict.TryGetValue("Personengruppe", out feldindex))
+                                    lohnKonten.Personengruppe = lineArray[feldindex].Replace("\"", string.Empty);
+                                if (Dict.TryGetValue("KVSchl", out feldindex))
                                 {
-                                    lohnKonten.KVSchl = lineArray[value1].Replace("\"", string.Empty);
+                                    lohnKonten.KVSchl = lineArray[feldindex].Replace("\"", string.Empty);
                                     // The social-insurance keys are cut to their first two
                                     // characters. For example, "0110" becomes "01". Values of two
                                     // characters or fewer are kept unchanged.
                                     if (lohnKonten.KVSchl.Length > 2)
                                         lohnKonten.KVSchl = lohnKonten.KVSchl.Substring(0, 2);
                                 }
-                                if (Dict.TryGetValue("PVSchl", out value1))
+                                if (Dict.TryGetValue("PVSchl", out feldindex))
                                 {
-                                    lohnKonten.PVSchl = lineArray[value1].Replace("\"", string.Empty);
+                                    lohnKonten.PVSchl = lineArray[feldindex].Replace("\"", string.Empty);
                                     if (lohnKonten.PVSchl.Length > 2)
                                         lohnKonten.PVSchl = lohnKonten.PVSchl.Substring(0, 2);
                                 }
-                                if (Dict.TryGetValue("AVSchl", out value1))
+                                if (Dict.TryGetValue("AVSchl", out feldindex))
                                 {
-                                    lohnKonten.AVSchl = lineArray[value1].Replace("\"", string.Empty);
+                                    lohnKonten.AVSchl = lineArray[feldindex].Replace("\"", string.Empty);
                                     if (lohnKonten.AVSchl.Length > 2)
                                         lohnKonten.AVSchl = lohnKonten.AVSchl.Substring(0, 2);
                                 }
-                                if (Dict.TryGetValue("RVSchl", out value1))
+                                if (Dict.TryGetValue("RVSchl", out feldindex))
                                 {
-                                    lohnKonten.RVSchl = lineArray[value1].Replace("\"", string.Empty);
+                                    lohnKonten.RVSchl = lineArray[feldindex].Replace("\"", string.Empty);
                                     if (lohnKonten.RVSchl.Length > 2)
                                         lohnKonten.RVSchl = lohnKonten.RVSchl.Substring(0, 2);
                                 }
                                 int result2;
-                                if (Dict.TryGetValue("AbrGruppe", out value1) && int.TryParse(lineArray[value1].Replace("\"", string.Empty), out result2))
+                                if (Dict.TryGetValue("AbrGruppe", out feldindex) && int.TryParse(lineArray[feldindex].Replace("\"", string.Empty), out result2))
                                     lohnKonten.AbrGruppe = result2;
-                                string str1;
-                                string str2;
-                                string str3;
-                                DateTime result3;
-                                if (Dict.TryGetValue("AbrMonat", out value1))
+                                string abrMonat;
+                                string jahr;
+                                string monat;
+                                DateTime abrMonatDatum;
+                                if (Dict.TryGetValue("AbrMonat", out feldindex))
                                 {
-                                    str1 = lineArray[value1].Replace("\"", string.Empty);
+                                    abrMonat = lineArray[feldindex].Replace("\"", string.Empty);
                                     // AbrMonat must be exactly six characters in the form yyyyMM.
                                     // For example, "202403" is rebuilt as "1.03.2024" and parsed
                                     // as a German date, which gives 1 March 2024. Any
                                     // other length, or a failed parse, keeps the default of
                                     // 30.12.1899.
-                                    if (!string.IsNullOrEmpty(str1) && str1.Length == 6)
+                                    if (!string.IsNullOrEmpty(abrMonat) && abrMonat.Length == 6)
                                     {
-                                        str2 = str1.Substring(0, 4);
-                                        str3 = str1.Substring(4, 2);
-                                        if (DateTime.TryParse("1." + str3 + "." + str2, de, DateTimeStyles.None, out result3))
-                                            lohnKonten.AbrMonat = result3;
+                                        jahr = abrMonat.Substring(0, 4);
+                                        monat = abrMonat.Substring(4, 2);
+                                        if (DateTime.TryParse("1." + monat + "." + jahr, de, DateTimeStyles.None, out abrMonatDatum))
+                                            lohnKonten.AbrMonat = abrMonatDatum;
                                     }
                                 }
                                 // All numeric columns below share one rule. A missing header or an
@@ -879,124 +879,124 @@ namespace TelroVo.DataCube.DALTETEC
                                 // number format with a decimal comma, whatever the machine's
                                 // culture.
                                 double result4;
-                                if (Dict.TryGetValue("DirektzusageBeitragPensionAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result4))
+                                if (Dict.TryGetValue("DirektzusageBeitragPensionAN", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result4))
                                     lohnKonten.DirektzusageBeitragPensionAN = result4;
                                 double result5;
-                                if (Dict.TryGetValue("Einmalbezug", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result5))
+                                if (Dict.TryGetValue("Einmalbezug", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result5))
                                     lohnKonten.Einmalbezug = result5;
                                 double result6;
-                                if (Dict.TryGetValue("LJ_Abschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result6))
+                                if (Dict.TryGetValue("LJ_Abschlag", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result6))
                                     lohnKonten.LJ_Abschlag = result6;
                                 double result7;
-                                if (Dict.TryGetValue("LJ_Gesamtbrutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result7))
+                                if (Dict.TryGetValue("LJ_Gesamtbrutto", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result7))
                                     lohnKonten.LJ_Gesamtbrutto = result7;
                                 double result8;
-                                if (Dict.TryGetValue("LJ_Kindergeld", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result8))
+                                if (Dict.TryGetValue("LJ_Kindergeld", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result8))
                                     lohnKonten.LJ_Kindergeld = result8;
                                 double result9;
-                                if (Dict.TryGetValue("LJ_Kirchensteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result9))
+                                if (Dict.TryGetValue("LJ_Kirchensteuer", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result9))
                                     lohnKonten.LJ_Kirchensteuer = result9;
                                 double result10;
-                                if (Dict.TryGetValue("LJ_Lohnsteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result10))
+                                if (Dict.TryGetValue("LJ_Lohnsteuer", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result10))
                                     lohnKonten.LJ_Lohnsteuer = result10;
                                 double result11;
-                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Lohnsteuer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result11))
+                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Lohnsteuer", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result11))
                                     lohnKonten.LJ_Pauschalsteuer_Lohnsteuer = result11;
                                 double result12;
-                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Solidarzuschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result12))
+                                if (Dict.TryGetValue("LJ_Pauschalsteuer_Solidarzuschlag", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result12))
                                     lohnKonten.LJ_Pauschalsteuer_Solidarzuschlag = result12;
                                 double result13;
-                                if (Dict.TryGetValue("LJ_Rentenversicherung_Brutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result13))
+                                if (Dict.TryGetValue("LJ_Rentenversicherung_Brutto", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result13))
                                     lohnKonten.LJ_Rentenversicherung_Brutto = result13;
                                 double result14;
-                                if (Dict.TryGetValue("LJ_Solidarzuschlag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result14))
+                                if (Dict.TryGetValue("LJ_Solidarzuschlag", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result14))
                                     lohnKonten.LJ_Solidarzuschlag = result14;
                                 double result15;
-                                if (Dict.TryGetValue("LJ_Sozialversicherung_Beitrag_Arbeitnehmer", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result15))
+                                if (Dict.TryGetValue("LJ_Sozialversicherung_Beitrag_Arbeitnehmer", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result15))
                                     lohnKonten.LJ_Sozialversicherung_Beitrag_Arbeitnehmer = result15;
                                 double result16;
-                                if (Dict.TryGetValue("LJ_Steuerbrutto", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result16))
+                                if (Dict.TryGetValue("LJ_Steuerbrutto", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result16))
                                     lohnKonten.LJ_Steuerbrutto = result16;
                                 double result17;
-                                if (Dict.TryGetValue("LJ_Ueberzahlung", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result17))
+                                if (Dict.TryGetValue("LJ_Ueberzahlung", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result17))
                                     lohnKonten.LJ_Ueberzahlung = result17;
                                 double result18;
-                                if (Dict.TryGetValue("LJ_VWL", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result18))
+                                if (Dict.TryGetValue("LJ_VWL", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result18))
                                     lohnKonten.LJ_VWL = result18;
                                 double result19;
-                                if (Dict.TryGetValue("LJ_Zahlbetrag", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result19))
+                                if (Dict.TryGetValue("LJ_Zahlbetrag", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result19))
                                     lohnKonten.LJ_Zahlbetrag = result19;
                                 double result20;
-                                if (Dict.TryGetValue("WoechAz", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result20))
+                                if (Dict.TryGetValue("WoechAz", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result20))
                                     lohnKonten.WoechAz = result20;
                                 double result21;
-                                if (Dict.TryGetValue("KVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result21))
+                                if (Dict.TryGetValue("KVLFDAN", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result21))
                                     lohnKonten.KVLFDAN = result21;
                                 double result22;
-                                if (Dict.TryGetValue("KVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result22))
+                                if (Dict.TryGetValue("KVLFDAG", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result22))
                                     lohnKonten.KVLFDAG = result22;
                                 double result23;
-                                if (Dict.TryGetValue("RVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result23))
+                                if (Dict.TryGetValue("RVLFDAN", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result23))
                                     lohnKonten.RVLFDAN = result23;
                                 double result24;
-                                if (Dict.TryGetValue("RVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result24))
+                                if (Dict.TryGetValue("RVLFDAG", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result24))
                                     lohnKonten.RVLFDAG = result24;
                                 double result25;
-                                if (Dict.TryGetValue("AVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result25))
+                                if (Dict.TryGetValue("AVLFDAN", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result25))
                                     lohnKonten.AVLFDAN = result25;
                                 double result26;
-                                if (Dict.TryGetValue("AVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result26))
+                                if (Dict.TryGetValue("AVLFDAG", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result26))
                                     lohnKonten.AVLFDAG = result26;
                                 double result27;
-                                if (Dict.TryGetValue("PVLFDAN", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result27))
+                                if (Dict.TryGetValue("PVLFDAN", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result27))
                                     lohnKonten.PVLFDAN = result27;
                                 double result28;
-                                if (Dict.TryGetValue("PVLFDAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result28))
+                                if (Dict.TryGetValue("PVLFDAG", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result28))
                                     lohnKonten.PVLFDAG = result28;
                                 double result29;
-                                if (Dict.TryGetValue("Umlage1Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result29))
+                                if (Dict.TryGetValue("Umlage1Lfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result29))
                                     lohnKonten.Umlage1Lfd = result29;
                                 double result30;
-                                if (Dict.TryGetValue("Umlage2Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result30))
+                                if (Dict.TryGetValue("Umlage2Lfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result30))
                                     lohnKonten.Umlage2Lfd = result30;
                                 double result31;
-                                if (Dict.TryGetValue("Umlage3Lfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result31))
+                                if (Dict.TryGetValue("Umlage3Lfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result31))
                                     lohnKonten.Umlage3Lfd = result31;
                                 double result32;
-                                if (Dict.TryGetValue("WinterBauUml", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result32))
+                                if (Dict.TryGetValue("WinterBauUml", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result32))
                                     lohnKonten.WinterBauUml = result32;
                                 double result33;
-                                if (Dict.TryGetValue("WinterBauUmlAN_AG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result33))
+                                if (Dict.TryGetValue("WinterBauUmlAN_AG", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result33))
                                     lohnKonten.WinterBauUmlAN_AG = result33;
                                 double result34;
-                                if (Dict.TryGetValue("InsolUml", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result34))
+                                if (Dict.TryGetValue("InsolUml", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result34))
                                     lohnKonten.InsolUml = result34;
                                 double result35;
-                                if (Dict.TryGetValue("ZVKRegelumlageAG", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result35))
+                                if (Dict.TryGetValue("ZVKRegelumlageAG", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result35))
                                     lohnKonten.ZVKRegelumlageAG = result35;
                                 double result36;
-                                if (Dict.TryGetValue("KVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result36))
+                                if (Dict.TryGetValue("KVBruttoLfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result36))
                                     lohnKonten.KVBruttoLfd = result36;
                                 double result37;
-                                if (Dict.TryGetValue("RVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result37))
+                                if (Dict.TryGetValue("RVBruttoLfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result37))
                                     lohnKonten.RVBruttoLfd = result37;
                                 double result38;
-                                if (Dict.TryGetValue("AVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result38))
+                                if (Dict.TryGetValue("AVBruttoLfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result38))
                                     lohnKonten.AVBruttoLfd = result38;
                                 double result39;
-                                if (Dict.TryGetValue("PVBruttoLfd", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result39))
+                                if (Dict.TryGetValue("PVBruttoLfd", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result39))
                                     lohnKonten.PVBruttoLfd = result39;
                                 double result40;
-                                if (Dict.TryGetValue("InflationsAusgleichsPraemie", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result40))
+                                if (Dict.TryGetValue("InflationsAusgleichsPraemie", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result40))
                                     lohnKonten.InflationsAusgleichsPraemie = result40;
                                 double result41;
-                                if (Dict.TryGetValue("UrlaubLfdJahr", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result41))
+                                if (Dict.TryGetValue("UrlaubLfdJahr", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result41))
                                     lohnKonten.UrlaubLfdJahr = result41;
                                 double result42;
-                                if (Dict.TryGetValue("UrlaubVorjahr", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result42))
+                                if (Dict.TryGetValue("UrlaubVorjahr", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result42))
                                     lohnKonten.UrlaubVorjahr = result42;
                                 double result43;
-                                if (Dict.TryGetValue("Sonderurlaub", out value1) && double.TryParse(lineArray[value1].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result43))
+                                if (Dict.TryGetValue("Sonderurlaub", out feldindex) && double.TryParse(lineArray[feldindex].Replace("\"", string.Empty), NumberStyles.Float | NumberStyles.AllowThousands, de, out result43))
                                     lohnKonten.Sonderurlaub = result43;
                                 
                                 // These tag values come from the settings and are the same for
@@ -1015,7 +1015,7 @@ namespace TelroVo.DataCube.DALTETEC
                                 lohnKonten.SatzId = Guid.NewGuid().ToString();
                                 lohnKonten.Exportdatum = DateTime.Now;
                                 lohnKonten.Nr_Name= string.Format("{0} - {1}", lohnKonten.PersNummer, lohnKonten.Name);
-                                if (!intList.Contains(lohnKonten.AbrMonat.Year))
+                                if (!jahre.Contains(lohnKonten.AbrMonat.Year))
                                     return;
                                 lohnKontenList.Add(lohnKonten);
                                 // The flush runs once the list holds more than
