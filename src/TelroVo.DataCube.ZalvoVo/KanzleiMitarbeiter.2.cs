@@ -195,20 +195,20 @@ namespace TelroVo.DataCube.ZalvoVo
               // in that file is skipped.
               DirectoryInfo dirInfo = new DirectoryInfo(text_File);
               dirInfo = dirInfo.Parent;
-              string strDir = dirInfo.Name;
+              string ordnerName = dirInfo.Name;
 
-              foreach (string[] string_array in lst_KurzBezeichnung)
+              foreach (string[] zeile in lst_KurzBezeichnung)
               {
                 KanzleiMitarbeiter konkreterMitarbeiter = new KanzleiMitarbeiter();
 
                 if (i == 0)
                 {
                   int j = 0;
-                  foreach (string str3 in string_array)
+                  foreach (string spalte in zeile)
                   {
-                    if (!this.DictKanzMitarbeiter.ContainsKey(str3))
+                    if (!this.DictKanzMitarbeiter.ContainsKey(spalte))
                     {
-                      this.DictKanzMitarbeiter.Add(str3, j);
+                      this.DictKanzMitarbeiter.Add(spalte, j);
                     }
                     j++;
                   }
@@ -220,12 +220,12 @@ namespace TelroVo.DataCube.ZalvoVo
                   // drops only that row. The rest of the file goes on.
                   try
                   {
-                    int num;
-                    long num2;
+                    int pos;
+                    long kanzlei;
 
-                    if (Int64.TryParse(strDir, out num2))
+                    if (Int64.TryParse(ordnerName, out kanzlei))
                     {
-                      konkreterMitarbeiter.Kanzlei = num2;
+                      konkreterMitarbeiter.Kanzlei = kanzlei;
                     }
                     else
                     {
@@ -234,13 +234,13 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     // A row is kept only if the MitarbeiterNr column exists and its value, with
                     // quotes removed, parses as a long. Every other column is optional.
-                    if (DictKanzMitarbeiter.TryGetValue("MitarbeiterNr", out num))
+                    if (DictKanzMitarbeiter.TryGetValue("MitarbeiterNr", out pos))
                     {
-                      long num4;
+                      long mitarbeiterNr;
 
-                      if (Int64.TryParse(string_array[num].Replace("\"", string.Empty), out num4))
+                      if (Int64.TryParse(zeile[pos].Replace("\"", string.Empty), out mitarbeiterNr))
                       {
-                        konkreterMitarbeiter.MitarbeiterNr = num4;
+                        konkreterMitarbeiter.MitarbeiterNr = mitarbeiterNr;
                       }
                       else
                       {
@@ -252,82 +252,82 @@ namespace TelroVo.DataCube.ZalvoVo
                       continue;
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Vorname", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Vorname", out pos))
                     {
-                      konkreterMitarbeiter.Vorname = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.Vorname = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Nachname", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Nachname", out pos))
                     {
-                      konkreterMitarbeiter.Nachname = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.Nachname = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("KurzBezeichnung", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("KurzBezeichnung", out pos))
                     {
-                      konkreterMitarbeiter.KurzBezeichnung = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.KurzBezeichnung = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("BBSUser", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("BBSUser", out pos))
                     {
-                      konkreterMitarbeiter.BBSUser = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.BBSUser = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Standort", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Standort", out pos))
                     {
-                      konkreterMitarbeiter.Standort = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.Standort = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Team", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Team", out pos))
                     {
-                      konkreterMitarbeiter.Team = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.Team = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Kostenstelle", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Kostenstelle", out pos))
                     {
-                      konkreterMitarbeiter.Kostenstelle = string_array[num].Replace("\"", string.Empty);
+                      konkreterMitarbeiter.Kostenstelle = zeile[pos].Replace("\"", string.Empty);
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Eintritt", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Eintritt", out pos))
                     {
                       DateTime dtmEintritt;
 
                       // Dates are parsed with the current culture after quotes are removed. If a
                       // date does not parse, the default date stays.
-                      if (DateTime.TryParse(string_array[num].Replace("\"", string.Empty), out dtmEintritt))
+                      if (DateTime.TryParse(zeile[pos].Replace("\"", string.Empty), out dtmEintritt))
                       {
                         konkreterMitarbeiter.Eintritt = (DateTime)dtmEintritt;
                       }
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("Austritt", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("Austritt", out pos))
                     {
                       DateTime dtmAustritt;
 
-                      if (DateTime.TryParse(string_array[num].Replace("\"", string.Empty), out dtmAustritt))
+                      if (DateTime.TryParse(zeile[pos].Replace("\"", string.Empty), out dtmAustritt))
                       {
                         konkreterMitarbeiter.Austritt = (DateTime)dtmAustritt;
                       }
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("StundensatzIntern", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("StundensatzIntern", out pos))
                     {
-                      double num5;
+                      double stundensatzIntern;
 
-                      if (double.TryParse(string_array[num].Replace("\"", string.Empty), out num5))
+                      if (double.TryParse(zeile[pos].Replace("\"", string.Empty), out stundensatzIntern))
                       {
                         // Parsed with the current culture's decimal separator, then rounded to 2
                         // places. For example, 85.456 becomes 85.46.
-                        konkreterMitarbeiter.StundensatzIntern = Math.Round(num5, 2);
+                        konkreterMitarbeiter.StundensatzIntern = Math.Round(stundensatzIntern, 2);
                       }
                     }
 
-                    if (this.DictKanzMitarbeiter.TryGetValue("StundensatzExtern", out num))
+                    if (this.DictKanzMitarbeiter.TryGetValue("StundensatzExtern", out pos))
                     {
-                      double num7;
+                      double stundensatzExtern;
 
-                      if (double.TryParse(string_array[num].Replace("\"", string.Empty), out num7))
+                      if (double.TryParse(zeile[pos].Replace("\"", string.Empty), out stundensatzExtern))
                       {
-                        konkreterMitarbeiter.StundensatzExtern = Math.Round(num7, 2);
+                        konkreterMitarbeiter.StundensatzExtern = Math.Round(stundensatzExtern, 2);
                       }
                     }
 

@@ -216,20 +216,20 @@ namespace TelroVo.DataCube.ZalvoVo
 
             DirectoryInfo dirInfo = new DirectoryInfo(text_File);
             dirInfo = dirInfo.Parent;
-            string strDir = dirInfo.Name;
+            string ordnerName = dirInfo.Name;
 
-            foreach (string[] string_array in lst_testumrechnung)
+            foreach (string[] zeile in lst_testumrechnung)
             {
               KanzleiRab konkreteRechnung = new KanzleiRab();
 
               if (i == 0)
               {
                 int j = 0;
-                foreach (string str3 in string_array)
+                foreach (string spalte in zeile)
                 {
-                  if (!this.DictRab.ContainsKey(str3))
+                  if (!this.DictRab.ContainsKey(spalte))
                   {
-                    this.DictRab.Add(str3, j);
+                    this.DictRab.Add(spalte, j);
                   }
                   j++;
                 }
@@ -237,25 +237,25 @@ namespace TelroVo.DataCube.ZalvoVo
               }
               else
               {
-                long num;
+                long kanzlei;
                 // The office number comes from the parent folder name. Rows in a folder whose name
                 // is not numeric are skipped.
-                if (Int64.TryParse(strDir, out num))
+                if (Int64.TryParse(ordnerName, out kanzlei))
                 {
-                  konkreteRechnung.Kanzlei = num;
+                  konkreteRechnung.Kanzlei = kanzlei;
                 }
                 else
                 {
                   continue;
                 }
 
-                int num2;
+                int pos;
                 // A row needs a MandantNr column whose value parses as a long. If not, the row is
                 // dropped.
-                if (this.DictRab.TryGetValue("MandantNr", out num2))
+                if (this.DictRab.TryGetValue("MandantNr", out pos))
                 {
                   long MandantNr;
-                  if (Int64.TryParse(string_array[num2].Replace("\"", string.Empty), out MandantNr))
+                  if (Int64.TryParse(zeile[pos].Replace("\"", string.Empty), out MandantNr))
                   {
                     konkreteRechnung.Mandant = MandantNr;
                   }
@@ -269,20 +269,20 @@ namespace TelroVo.DataCube.ZalvoVo
                   continue;
                 }
 
-                if (this.DictRab.TryGetValue("RechnungsNr", out num2))
+                if (this.DictRab.TryGetValue("RechnungsNr", out pos))
                 {
                   // An empty or non-numeric value leaves the number at 0.
                   long rgNr;
-                  if (Int64.TryParse(string_array[num2].Replace("\"", string.Empty), out rgNr))
+                  if (Int64.TryParse(zeile[pos].Replace("\"", string.Empty), out rgNr))
                   {
                     konkreteRechnung.RgNr = rgNr;
                   }
                 }
 
-                if (this.DictRab.TryGetValue("RechnungsDatum", out num2))
+                if (this.DictRab.TryGetValue("RechnungsDatum", out pos))
                 {
                   DateTime rechnungsdatum;
-                  if (DateTime.TryParse(string_array[num2].Replace("\"", string.Empty), out rechnungsdatum))
+                  if (DateTime.TryParse(zeile[pos].Replace("\"", string.Empty), out rechnungsdatum))
                   {
                     konkreteRechnung.RgDatum = (DateTime)rechnungsdatum;
                     // SQL Server datetime starts in 1753, so older parsed dates are reset to the
@@ -294,27 +294,27 @@ namespace TelroVo.DataCube.ZalvoVo
                   }
                 }
 
-                if (this.DictRab.TryGetValue("DebitorNr", out num2))
+                if (this.DictRab.TryGetValue("DebitorNr", out pos))
                 {
                   long debitorNr;
-                  if (Int64.TryParse(string_array[num2].Replace("\"", string.Empty), out debitorNr))
+                  if (Int64.TryParse(zeile[pos].Replace("\"", string.Empty), out debitorNr))
                   {
                     konkreteRechnung.DebitorFibu = debitorNr;
                   }
                 }
 
-                if (this.DictRab.TryGetValue("Mandant", out num2))
+                if (this.DictRab.TryGetValue("Mandant", out pos))
                 {
-                  konkreteRechnung.Name1 = string_array[num2].Replace("\"", string.Empty);
+                  konkreteRechnung.Name1 = zeile[pos].Replace("\"", string.Empty);
                 }
 
-                if (this.DictRab.TryGetValue("Gebühr", out num2))
+                if (this.DictRab.TryGetValue("Gebühr", out pos))
                 {
                   double gebuehr;
 
                   // A missing or unparsable amount is stored as 0. Parsed amounts are rounded to 2
                   // places.
-                  if (double.TryParse(string_array[num2].Replace("\"", string.Empty), out gebuehr))
+                  if (double.TryParse(zeile[pos].Replace("\"", string.Empty), out gebuehr))
                   {
                     konkreteRechnung.Netto = Math.Round(gebuehr, 2);
                   }
@@ -324,11 +324,11 @@ namespace TelroVo.DataCube.ZalvoVo
                   }
                 }
 
-                if (this.DictRab.TryGetValue("UStBetrag", out num2))
+                if (this.DictRab.TryGetValue("UStBetrag", out pos))
                 {
                   double ustBetrag;
 
-                  if (double.TryParse(string_array[num2].Replace("\"", string.Empty), out ustBetrag))
+                  if (double.TryParse(zeile[pos].Replace("\"", string.Empty), out ustBetrag))
                   {
                     konkreteRechnung.Steuer = Math.Round(ustBetrag, 2);
                   }
@@ -338,11 +338,11 @@ namespace TelroVo.DataCube.ZalvoVo
                   }
                 }
 
-                if (this.DictRab.TryGetValue("Rechnungsbetrag", out num2))
+                if (this.DictRab.TryGetValue("Rechnungsbetrag", out pos))
                 {
                   double rechnungsbetrag;
 
-                  if (double.TryParse(string_array[num2].Replace("\"", string.Empty), out rechnungsbetrag))
+                  if (double.TryParse(zeile[pos].Replace("\"", string.Empty), out rechnungsbetrag))
                   {
                     konkreteRechnung.Brutto = Math.Round(rechnungsbetrag, 2);
                   }
@@ -352,11 +352,11 @@ namespace TelroVo.DataCube.ZalvoVo
                   }
                 }
 
-                if (this.DictRab.TryGetValue("Postpauschale", out num2))
+                if (this.DictRab.TryGetValue("Postpauschale", out pos))
                 {
                   double postpauschale;
 
-                  if (double.TryParse(string_array[num2].Replace("\"", string.Empty), out postpauschale))
+                  if (double.TryParse(zeile[pos].Replace("\"", string.Empty), out postpauschale))
                   {
                     konkreteRechnung.Postpauschale = Math.Round(postpauschale, 2);
                   }
@@ -366,9 +366,9 @@ namespace TelroVo.DataCube.ZalvoVo
                   }
                 }
 
-                if (this.DictRab.TryGetValue("Status", out num2))
+                if (this.DictRab.TryGetValue("Status", out pos))
                 {
-                  konkreteRechnung.Status = string_array[num2].Replace("\"", string.Empty);
+                  konkreteRechnung.Status = zeile[pos].Replace("\"", string.Empty);
                   // This must follow the amount columns, which set the values it zeroes. The match
                   // ignores case, so "Storniert" also counts, and the row is still kept with zero
                   // amounts.
@@ -381,9 +381,9 @@ namespace TelroVo.DataCube.ZalvoVo
                   }
                 }
 
-                if (this.DictRab.TryGetValue("Versandweg", out num2))
+                if (this.DictRab.TryGetValue("Versandweg", out pos))
                 {
-                  konkreteRechnung.Versandweg = string_array[num2].Replace("\"", string.Empty);
+                  konkreteRechnung.Versandweg = zeile[pos].Replace("\"", string.Empty);
                 }
 
                 konkreteRechnung.OrgId = faktoren.OrgId;
