@@ -34,7 +34,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     using (SqlBulkCopy sbc = new SqlBulkCopy(cnSql))
                     {
                         sbc.DestinationTableName = tabellenname;
-                        sbc.BulkCopyTimeout = Statics.TimeoutInsert; // #25 2016.05.09
+                        sbc.BulkCopyTimeout = Statics.TimeoutInsert;
 
                         sbc.ColumnMappings.Add("OrgIdName", "OrgIdName");
                         sbc.ColumnMappings.Add("MandantId", "MandantId");
@@ -139,7 +139,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     using (SqlBulkCopy sbc = new SqlBulkCopy(cnSql))
                     {
                         sbc.DestinationTableName = tabellenname;
-                        sbc.BulkCopyTimeout = Statics.TimeoutInsert; // #25 2016.05.09
+                        sbc.BulkCopyTimeout = Statics.TimeoutInsert;
 
                         // ---------------------------------
                         // Mapping: ggf. alt: generisch mit Tabellenname, sonst neu fest
@@ -262,7 +262,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     using (SqlBulkCopy sbc = new SqlBulkCopy(cnSql))
                     {
                         sbc.DestinationTableName = tabellenname;
-                        sbc.BulkCopyTimeout = Statics.TimeoutInsert; // #25 2016.05.09
+                        sbc.BulkCopyTimeout = Statics.TimeoutInsert;
 
                         // ---------------------------------
                         // Mapping: ggf. alt: generisch mit Tabellenname, sonst neu fest
