@@ -131,11 +131,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
-                            var _content = item;
-
                             // Each file becomes a list of field arrays, split on ";" and read as
                             // code page 1252.
-                            var _values = Faktoren.PrepareData(_content, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252));
+                            var _values = Faktoren.PrepareData(item, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252));
 
                             // der Name des Ordners, in dem die Datei liegt, ist die Kanzleinummer
                             var cDirInfo = new DirectoryInfo(item);
@@ -536,7 +534,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // The companion file in the same folder is also removed. For example,
                             // datatableleistungen.csv pairs with
                             // datatableleistungen-konvertiert.csv.
-                            var f = $"{new FileInfo(_content).Name.Replace(".csv", string.Empty)}-konvertiert.csv";
+                            var f = $"{new FileInfo(item).Name.Replace(".csv", string.Empty)}-konvertiert.csv";
 
                             if (File.Exists(Path.Combine(d, f)))
                             {

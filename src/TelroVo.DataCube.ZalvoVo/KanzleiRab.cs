@@ -113,13 +113,12 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 try
                 {
-                    string _currentFile = path_file;
                     line = 0;
                     DictRab = new Dictionary<string, int>();
                     
                     // Files are split on ";" and decoded as Windows-1252. The "Gebühr" header only
                     // matches under this decoding.
-                    List<string[]> Daten = Parameter.Faktoren.PrepareData(_currentFile, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252));
+                    List<string[]> Daten = Parameter.Faktoren.PrepareData(path_file, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252));
 
                     //Nächste Ordner-Ebene hoch
                     System.IO.DirectoryInfo parent = new System.IO.DirectoryInfo(path_file);
@@ -357,7 +356,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     var save_dir = System.IO.Path.GetDirectoryName(path_file);
                     // For datatablerechnungen.csv this is datatablerechnungen-konvertiert.csv in
                     // the same folder.
-                    var save_file = new System.IO.FileInfo(_currentFile).Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
+                    var save_file = new System.IO.FileInfo(path_file).Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
 
                     if (System.IO.File.Exists(System.IO.Path.Combine(save_dir, save_file)))
                     {

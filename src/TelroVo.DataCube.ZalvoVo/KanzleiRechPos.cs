@@ -209,14 +209,13 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 try
                 {
-                    string datei00 = datei;
                     kk1 = 0;
                     DictRgPos.Clear();
 
                     // Rows are split on ";" and decoded as Windows-1252. Each cell's quotes are
                     // removed field by field below, and every double quote is removed, not only
                     // the outer ones.
-                    var listSapFaktoren = Faktoren.PrepareData(datei00, new string[] { ";" }, encoding);
+                    var listSapFaktoren = Faktoren.PrepareData(datei, new string[] { ";" }, encoding);
 
                     DirectoryInfo diFile = new DirectoryInfo(datei);
                     diFile = diFile.Parent;
@@ -227,7 +226,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     // This is the name of a converted sibling file, for example
                     // "datatablerechpos.csv" gives "datatablerechpos-konvertiert.csv". Replace
                     // removes every ".csv" in the name, not only the extension.
-                    string fileName = $"{new FileInfo(datei00).Name.Replace(".csv", string.Empty)}-konvertiert.csv";
+                    string fileName = $"{new FileInfo(datei).Name.Replace(".csv", string.Empty)}-konvertiert.csv";
 
                     foreach (var item in listSapFaktoren)
                     {

@@ -114,11 +114,8 @@ namespace TelroVo.DataCube.ZalvoVo
                     // here for the next file.
                     if (_Kanzleien == null) _Kanzleien = new List<IDataItem>();
 
-                    // get filelist data 
-                    string _bigCsvFile_toGo = pathName;
-
                     // get the data correct separated as well as the right stlye codepage 1252
-                    List<string[]> _dataList = Faktoren.PrepareData(_bigCsvFile_toGo, new[] { ";" }, System.Text.Encoding.GetEncoding(1252));
+                    List<string[]> _dataList = Faktoren.PrepareData(pathName, new[] { ";" }, System.Text.Encoding.GetEncoding(1252));
 
                     // get the related directory name for mapping
                     DirectoryInfo directoryInfo = new DirectoryInfo(pathName);
@@ -466,7 +463,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     // delete konvertiert csv files
                     string dir2 = System.IO.Path.GetDirectoryName(pathName);
                     // For "vorgang.csv" this is "vorgang-konvertiert.csv" in the same folder.
-                    string fil2 = $"{new FileInfo(_bigCsvFile_toGo).Name.Replace(".csv", string.Empty)}-konvertiert" + ".csv";
+                    string fil2 = $"{new FileInfo(pathName).Name.Replace(".csv", string.Empty)}-konvertiert" + ".csv";
 
                     if (File.Exists(System.IO.Path.Combine(dir2, fil2)))
                     {

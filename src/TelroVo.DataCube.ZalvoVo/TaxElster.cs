@@ -242,10 +242,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
-                            string source_file = file;
                             // Each row comes back as an array of cells split on ";", read with the
                             // Windows-1252 code page.
-                            List<string[]> faktorenDaten = Faktoren.PrepareData(source_file, new string[] { ";" }, Encoding.GetEncoding(1252));
+                            List<string[]> faktorenDaten = Faktoren.PrepareData(file, new string[] { ";" }, Encoding.GetEncoding(1252));
                             foreach (string[] lineItems in faktorenDaten)
                             {
                                 // A record is created for every row, the header included, but only
@@ -663,7 +662,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             string datapath = Path.GetDirectoryName(file);
                             // E.g. "datatableelsterauftraege.csv" gives
                             // "datatableelsterauftraege-konvertiert.csv" in the same folder.
-                            string newFilename = new FileInfo(source_file).Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
+                            string newFilename = new FileInfo(file).Name.Replace(".csv", string.Empty) + "-konvertiert" + ".csv";
                             if (File.Exists(Path.Combine(datapath, newFilename)))
                             {
                                 try
