@@ -361,7 +361,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // final write of 20000 rows below. Nothing here wraps the batches in
                             // one transaction, so if a later batch fails the earlier ones stay in
                             // the target table and the exception is only logged.
-                            if (counter == 50000)
+                            if (counter == BulkInsertBatchSize)
                             {
                                 this.WriteToServerWithStringLengthHandling(connection, sqlBulkCopy, dataTable);
                                 // Clear removes the rows but keeps the columns, so the same table
@@ -454,7 +454,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             counter = counter + 1;
                             // Batch boundary: 50000 rows are sent, then the table is emptied for
                             // the next batch. The counter restarts at zero.
-                            if (counter == 50000)
+                            if (counter == BulkInsertBatchSize)
                             {
                                 this.WriteToServerWithStringLengthHandling(connection, sqlBulkCopy, dataTable);
                                 dataTable.Clear();
@@ -548,7 +548,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             counter = counter + 1;
                             // Batch boundary: 50000 rows are sent, then the table is emptied for
                             // the next batch. The counter restarts at zero.
-                            if (counter == 50000)
+                            if (counter == BulkInsertBatchSize)
                             {
                                 this.WriteToServerWithStringLengthHandling(connection, sqlBulkCopy, dataTable);
                                 dataTable.Clear();

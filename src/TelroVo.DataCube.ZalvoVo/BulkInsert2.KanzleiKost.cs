@@ -113,7 +113,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             table.Rows.Add(row);
 
                             sendCounter++;
-                            if (sendCounter == 50000) // For riesen Listen mit mehr als 100.000 Einträge gibt es aus irgendeinem Grund ein Fehler beim Senden, daher wird nach 50.000 gesplittet
+                            if (sendCounter == BulkInsertBatchSize) // For riesen Listen mit mehr als 100.000 Einträge gibt es aus irgendeinem Grund ein Fehler beim Senden, daher wird nach 50.000 gesplittet
                             {
                                 WriteToServerWithStringLengthHandling(myConnection, bulkCopy, table); // Daten in die Datenbank schreiben
                                 table.Clear();
@@ -225,7 +225,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             table.Rows.Add(row);
 
                             sendCounter++;
-                            if (sendCounter == 50000) // For riesen Listen mit mehr als 100.000 Einträge gibt es aus irgendeinem Grund ein Fehler beim Senden, daher wird nach 50.000 gesplittet
+                            if (sendCounter == BulkInsertBatchSize) // For riesen Listen mit mehr als 100.000 Einträge gibt es aus irgendeinem Grund ein Fehler beim Senden, daher wird nach 50.000 gesplittet
                             {
                                 WriteToServerWithStringLengthHandling(myConnection, bulkCopy, table); // Daten in die Datenbank schreiben
                                 table.Clear();

@@ -158,7 +158,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                     // Rows are flushed every 50,000 so the DataTable never holds
                                     // more than one batch. For example, 120,000 items are written
                                     // as 50,000, then 50,000, then the last 20,000 after the loop.
-                                    if (zeile == 50000)
+                                    if (zeile == BulkInsertBatchSize)
                                     {
                                         WriteToServerWithStringLengthHandling(connection, bulkCopy, table);
                                         // Clear removes the rows but keeps the columns, so the
@@ -320,7 +320,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             zeile++;
                             // Example: 75,000 items give one write of 50,000 inside the loop and
                             // one of 25,000 after it.
-                            if (zeile == 50000)
+                            if (zeile == BulkInsertBatchSize)
                             {
                                 WriteToServerWithStringLengthHandling(connection, bulkCopy, table);
                                 table.Clear();

@@ -278,7 +278,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // Once 50000 rows are buffered, they are written and the buffer
                             // restarts. For example, 120000 items give writes of 50000, 50000 and
                             // then 20000 after the loop.
-                            if (zaehler == 50000)
+                            if (zaehler == BulkInsertBatchSize)
                             {
                                 WriteToServerWithStringLengthHandling(rcbCon, copy, table);
                                 // Clear removes the rows but keeps the columns, so the same table
@@ -443,7 +443,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             zaehler += 1;
                             // Every 50000 rows are flushed. For example, 75000 items give one
                             // write of 50000 here and 25000 after the loop.
-                            if (zaehler == 50000)
+                            if (zaehler == BulkInsertBatchSize)
                             {
                                 WriteToServerWithStringLengthHandling(rcbCon, copy, table);
                                 // The rows are dropped, but the columns stay for the next batch.

@@ -621,7 +621,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // Example: 120,000 items give writes of 50,000 and 50,000 here and a
                             // final 20,000 after the loop; with exactly 100,000 items the final
                             // write gets an empty table.
-                            if (I == 50000)
+                            if (I == BulkInsertBatchSize)
                             {
                                 // Liste schreiben
                                 WriteToServerWithStringLengthHandling(Verbindung, Copy, table);
@@ -770,7 +770,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // Same batching as for receivables: a write every 50,000 rows, the
                             // remainder written after the loop, and an empty final write when the
                             // count is an exact multiple.
-                            if (I == 50000)
+                            if (I == BulkInsertBatchSize)
                             {
                                 // Liste schreiben
                                 WriteToServerWithStringLengthHandling(Verbindung, Copy, table);
