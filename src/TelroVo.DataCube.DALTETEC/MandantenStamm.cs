@@ -264,38 +264,36 @@ namespace TelroVo.DataCube.DALTETEC
                                                 // Extended Infos
                                                 if(Dict.TryGetValue("MandatBeginnAm", out colIndex))
                                                 {
-                                                    var s = daten[colIndex].Replace("\"", string.Empty);
+                                                    var wert = daten[colIndex].Replace("\"", string.Empty);
                                                     // A value is expected as month.year. A value without
                                                     // a dot is ignored and the placeholder remains.
-                                                    if(!String.IsNullOrEmpty(s) && s.Contains('.'))
+                                                    if(!String.IsNullOrEmpty(wert) && wert.Contains('.'))
                                                     {
-                                                        var ss = s.Split(new char[] { '.' });
+                                                        var teile = wert.Split(new char[] { '.' });
                                                         // Day 1 is prefixed, so "03.2015" becomes
                                                         // "1.03.2015". It is then parsed as a German date,
                                                         // which gives the first of March. Only the first two
                                                         // dot-separated parts are used.
-                                                        string ee = "1.";
-                                                        string rr = ss[0].ToString();
-                                                        string tt = ss[1].ToString();
-                                                        if(DateTime.TryParse(ee + rr + "." + tt, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime sd))
+                                                        string monat = teile[0];
+                                                        string jahr = teile[1];
+                                                        if(DateTime.TryParse("1." + monat + "." + jahr, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime datum))
                                                         {
-                                                            daten2.MandatBeginnAm = sd;
+                                                            daten2.MandatBeginnAm = datum;
                                                         }
                                                     }
                                                 }
                                                 if (Dict.TryGetValue("MandatEndetAm", out colIndex))
                                                 {
-                                                    var s = daten[colIndex].Replace("\"", string.Empty);
+                                                    var wert = daten[colIndex].Replace("\"", string.Empty);
                                                     // Same month.year handling as MandatBeginnAm.
-                                                    if (!String.IsNullOrEmpty(s) && s.Contains('.'))
+                                                    if (!String.IsNullOrEmpty(wert) && wert.Contains('.'))
                                                     {
-                                                        var ss = s.Split(new char[] { '.' });
-                                                        string ee = "1.";
-                                                        string rr = ss[0].ToString();
-                                                        string tt = ss[1].ToString();
-                                                        if (DateTime.TryParse(ee + rr + "." + tt, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime sd))
+                                                        var teile = wert.Split(new char[] { '.' });
+                                                        string monat = teile[0];
+                                                        string jahr = teile[1];
+                                                        if (DateTime.TryParse("1." + monat + "." + jahr, System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime datum))
                                                         {
-                                                            daten2.MandatEndetAm = sd;
+                                                            daten2.MandatEndetAm = datum;
                                                         }
                                                     }
                                                 }
