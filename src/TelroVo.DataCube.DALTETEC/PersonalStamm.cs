@@ -335,7 +335,7 @@ namespace TelroVo.DataCube.DALTETEC
 
             try
             {
-                int tmpString = 0;
+                int feldindex = 0;
 
                 // Every copy in the data folder and in all its subfolders is picked up.
                 if (Directory.Exists(faktoren.Path_DaltetecLohn_Data) == true)
@@ -363,16 +363,16 @@ namespace TelroVo.DataCube.DALTETEC
 
                                     if (i1 == 0)
                                     {
-                                        int i2 = 0;
-                                        foreach (string v1 in vars)
+                                        int feldCount = 0;
+                                        foreach (string spalte in vars)
                                         {
                                             // If a column name appears more than once, the first
                                             // position wins.
-                                            if (!Dict.ContainsKey(v1))
+                                            if (!Dict.ContainsKey(spalte))
                                             {
-                                                Dict.Add(v1, i2);
+                                                Dict.Add(spalte, feldCount);
                                             }
-                                            i2++;
+                                            feldCount++;
                                         }
 
                                         i1++;
@@ -381,33 +381,33 @@ namespace TelroVo.DataCube.DALTETEC
                                     {
                                         // Rows whose Mandant or PersNummer is missing or not an
                                         // integer are dropped without notice.
-                                        if (Dict.TryGetValue("Mandant", out tmpString) == true && int.TryParse(vars[tmpString].Replace("\"", string.Empty), out int iMandant) == true)
+                                        if (Dict.TryGetValue("Mandant", out feldindex) == true && int.TryParse(vars[feldindex].Replace("\"", string.Empty), out int iMandant) == true)
                                         {
                                             dlsdata.Mandant = iMandant;
 
-                                            if (Dict.TryGetValue("PersNummer", out tmpString) == true && long.TryParse(vars[tmpString].Replace("\"", string.Empty), out long iPersNr) == true)
+                                            if (Dict.TryGetValue("PersNummer", out feldindex) == true && long.TryParse(vars[feldindex].Replace("\"", string.Empty), out long iPersNr) == true)
                                             {
                                                 dlsdata.PersNummer = iPersNr;
 
                                                 // Stammdaten
-                                                if (Dict.TryGetValue("Name", out tmpString) == true)
+                                                if (Dict.TryGetValue("Name", out feldindex) == true)
                                                 {
-                                                    dlsdata.Name = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Name = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Vorname", out tmpString) == true)
+                                                if (Dict.TryGetValue("Vorname", out feldindex) == true)
                                                 {
-                                                    dlsdata.Vorname = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Vorname = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("StammKst", out tmpString) == true)
+                                                if (Dict.TryGetValue("StammKst", out feldindex) == true)
                                                 {
-                                                    dlsdata.StammKst = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.StammKst = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Geschlecht", out tmpString) == true)
+                                                if (Dict.TryGetValue("Geschlecht", out feldindex) == true)
                                                 {
-                                                    dlsdata.Geschlecht = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Geschlecht = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
                                                 // Any date in year 1753 or earlier is replaced with
@@ -415,7 +415,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                 // SQL datetime type accepts, since its earliest year
                                                 // is 1753. A date that cannot be parsed leaves the
                                                 // default in place.
-                                                if (Dict.TryGetValue("Eintritt", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtEintritt) == true)
+                                                if (Dict.TryGetValue("Eintritt", out feldindex) == true && DateTime.TryParse(vars[feldindex].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtEintritt) == true)
                                                 {
                                                     dlsdata.Eintritt = dtEintritt;
 
@@ -425,7 +425,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("Austritt", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtAustritt) == true)
+                                                if (Dict.TryGetValue("Austritt", out feldindex) == true && DateTime.TryParse(vars[feldindex].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtAustritt) == true)
                                                 {
                                                     dlsdata.Austritt = dtAustritt;
                                                     if (dlsdata.Austritt.Year <= 1753)
@@ -434,7 +434,7 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("GebDatum", out tmpString) == true && DateTime.TryParse(vars[tmpString].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtGebdat) == true)
+                                                if (Dict.TryGetValue("GebDatum", out feldindex) == true && DateTime.TryParse(vars[feldindex].Replace("\"", string.Empty), System.Globalization.CultureInfo.GetCultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out DateTime dtGebdat) == true)
                                                 {
                                                     dlsdata.GebDatum = dtGebdat;
                                                     if (dlsdata.GebDatum.Year <= 1753)
@@ -443,64 +443,64 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("Strasse", out tmpString) == true)
+                                                if (Dict.TryGetValue("Strasse", out feldindex) == true)
                                                 {
-                                                    dlsdata.Strasse = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Strasse = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("PLZ", out tmpString) == true)
+                                                if (Dict.TryGetValue("PLZ", out feldindex) == true)
                                                 {
-                                                    dlsdata.PLZ = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PLZ = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Ort", out tmpString) == true)
+                                                if (Dict.TryGetValue("Ort", out feldindex) == true)
                                                 {
-                                                    dlsdata.Ort = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Ort = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Nation", out tmpString) == true)
+                                                if (Dict.TryGetValue("Nation", out feldindex) == true)
                                                 {
-                                                    dlsdata.Nation = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Nation = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Staatsangeh", out tmpString) == true)
+                                                if (Dict.TryGetValue("Staatsangeh", out feldindex) == true)
                                                 {
-                                                    dlsdata.Staatsangeh = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Staatsangeh = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Telefon", out tmpString) == true)
+                                                if (Dict.TryGetValue("Telefon", out feldindex) == true)
                                                 {
-                                                    dlsdata.Telefon = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Telefon = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Email", out tmpString) == true)
+                                                if (Dict.TryGetValue("Email", out feldindex) == true)
                                                 {
-                                                    dlsdata.Email = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Email = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Mobil", out tmpString) == true)
+                                                if (Dict.TryGetValue("Mobil", out feldindex) == true)
                                                 {
-                                                    dlsdata.Mobil = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Mobil = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Familienstand", out tmpString) == true)
+                                                if (Dict.TryGetValue("Familienstand", out feldindex) == true)
                                                 {
-                                                    dlsdata.Familienstand = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Familienstand = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Konfession", out tmpString) == true)
+                                                if (Dict.TryGetValue("Konfession", out feldindex) == true)
                                                 {
-                                                    dlsdata.Konfession = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Konfession = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("KonfessionEG", out tmpString) == true)
+                                                if (Dict.TryGetValue("KonfessionEG", out feldindex) == true)
                                                 {
-                                                    dlsdata.KonfessionEG = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.KonfessionEG = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Kirchensteuerpflicht", out tmpString) == true)
+                                                if (Dict.TryGetValue("Kirchensteuerpflicht", out feldindex) == true)
                                                 {
-                                                    dlsdata.Kirchensteuerpflicht = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Kirchensteuerpflicht = vars[feldindex].Replace("\"", string.Empty);
 
                                                     // Values of 10 characters or more are cut to 10 so
                                                     // they fit the target column. The same limit applies
@@ -511,19 +511,19 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("PortalStatus", out tmpString) == true)
+                                                if (Dict.TryGetValue("PortalStatus", out feldindex) == true)
                                                 {
-                                                    dlsdata.PortalStatus = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PortalStatus = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("PortalBeantragt", out tmpString) == true)
+                                                if (Dict.TryGetValue("PortalBeantragt", out feldindex) == true)
                                                 {
-                                                    dlsdata.PortalBeantragt = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PortalBeantragt = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("PortalDeaktiviert", out tmpString) == true)
+                                                if (Dict.TryGetValue("PortalDeaktiviert", out feldindex) == true)
                                                 {
-                                                    dlsdata.PortalDeaktiviert = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PortalDeaktiviert = vars[feldindex].Replace("\"", string.Empty);
 
                                                     if (dlsdata.PortalDeaktiviert.Length >= 10)
                                                     {
@@ -531,39 +531,39 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("PortalLogin", out tmpString) == true)
+                                                if (Dict.TryGetValue("PortalLogin", out feldindex) == true)
                                                 {
-                                                    dlsdata.PortalLogin = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PortalLogin = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Stammktr", out tmpString) == true)
+                                                if (Dict.TryGetValue("Stammktr", out feldindex) == true)
                                                 {
-                                                    dlsdata.Stammktr = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Stammktr = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Personengruppe", out tmpString) == true)
+                                                if (Dict.TryGetValue("Personengruppe", out feldindex) == true)
                                                 {
-                                                    dlsdata.Personengruppe = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Personengruppe = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("RVVersnr", out tmpString) == true)
+                                                if (Dict.TryGetValue("RVVersnr", out feldindex) == true)
                                                 {
-                                                    dlsdata.RVVersnr = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.RVVersnr = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("TaetigkSchlNeuBezeichnung", out tmpString) == true)
+                                                if (Dict.TryGetValue("TaetigkSchlNeuBezeichnung", out feldindex) == true)
                                                 {
-                                                    dlsdata.TaetigkSchlNeuBezeichnung = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.TaetigkSchlNeuBezeichnung = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Status", out tmpString) == true)
+                                                if (Dict.TryGetValue("Status", out feldindex) == true)
                                                 {
-                                                    dlsdata.Status = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Status = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("KVSchl", out tmpString) == true)
+                                                if (Dict.TryGetValue("KVSchl", out feldindex) == true)
                                                 {
-                                                    dlsdata.KVSchl = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.KVSchl = vars[feldindex].Replace("\"", string.Empty);
 
                                                     // Only the first two characters of the insurance key
                                                     // are kept. For example, "0110" becomes "01". The
@@ -574,9 +574,9 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("RVSchl", out tmpString) == true)
+                                                if (Dict.TryGetValue("RVSchl", out feldindex) == true)
                                                 {
-                                                    dlsdata.RVSchl = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.RVSchl = vars[feldindex].Replace("\"", string.Empty);
 
                                                     if (dlsdata.RVSchl.Length > 2)
                                                     {
@@ -584,9 +584,9 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("AVSchl", out tmpString) == true)
+                                                if (Dict.TryGetValue("AVSchl", out feldindex) == true)
                                                 {
-                                                    dlsdata.AVSchl = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.AVSchl = vars[feldindex].Replace("\"", string.Empty);
 
                                                     if (dlsdata.AVSchl.Length > 2)
                                                     {
@@ -594,9 +594,9 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("PVSchl", out tmpString) == true)
+                                                if (Dict.TryGetValue("PVSchl", out feldindex) == true)
                                                 {
-                                                    dlsdata.PVSchl = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PVSchl = vars[feldindex].Replace("\"", string.Empty);
 
                                                     if (dlsdata.PVSchl.Length > 2)
                                                     {
@@ -604,39 +604,39 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("KVKasse", out tmpString) == true)
+                                                if (Dict.TryGetValue("KVKasse", out feldindex) == true)
                                                 {
-                                                    dlsdata.KVKasse = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.KVKasse = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("KVKasseBez", out tmpString) == true)
+                                                if (Dict.TryGetValue("KVKasseBez", out feldindex) == true)
                                                 {
-                                                    dlsdata.KVKasseBez = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.KVKasseBez = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("KVKasseBetrNr", out tmpString) == true)
+                                                if (Dict.TryGetValue("KVKasseBetrNr", out feldindex) == true)
                                                 {
-                                                    dlsdata.KVKasseBetrNr = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.KVKasseBetrNr = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("ULKasse", out tmpString) == true)
+                                                if (Dict.TryGetValue("ULKasse", out feldindex) == true)
                                                 {
-                                                    dlsdata.ULKasse = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ULKasse = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("ULKasseBetrNr", out tmpString) == true)
+                                                if (Dict.TryGetValue("ULKasseBetrNr", out feldindex) == true)
                                                 {
-                                                    dlsdata.ULKasseBetrNr = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ULKasseBetrNr = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("ULKasseBez", out tmpString) == true)
+                                                if (Dict.TryGetValue("ULKasseBez", out feldindex) == true)
                                                 {
-                                                    dlsdata.ULKasseBez = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ULKasseBez = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("PKVersichert", out tmpString) == true)
+                                                if (Dict.TryGetValue("PKVersichert", out feldindex) == true)
                                                 {
-                                                    dlsdata.PKVersichert = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.PKVersichert = vars[feldindex].Replace("\"", string.Empty);
                                                     // Values are cut to a maximum of 2 characters.
                                                     if (dlsdata.PKVersichert.Length >= 2)
                                                     {
@@ -644,17 +644,17 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("Steuerklasse", out tmpString) == true)
+                                                if (Dict.TryGetValue("Steuerklasse", out feldindex) == true)
                                                 {
-                                                    dlsdata.Steuerklasse = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Steuerklasse = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("STIDNR", out tmpString) == true)
+                                                if (Dict.TryGetValue("STIDNR", out feldindex) == true)
                                                 {
-                                                    dlsdata.STIDNR = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.STIDNR = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("AbrGruppe", out tmpString) == true && int.TryParse(vars[tmpString].Replace("\"", string.Empty), out int iAbrGruppe) == true)
+                                                if (Dict.TryGetValue("AbrGruppe", out feldindex) == true && int.TryParse(vars[feldindex].Replace("\"", string.Empty), out int iAbrGruppe) == true)
                                                 {
                                                     dlsdata.AbrGruppe = iAbrGruppe;
                                                 }
@@ -663,49 +663,49 @@ namespace TelroVo.DataCube.DALTETEC
                                                 // default 1899 or 12 stays. AbrMonat then builds its
                                                 // date from whatever pair ends up set, so a month
                                                 // outside 1 to 12 throws when AbrMonat is read.
-                                                if (Dict.TryGetValue("AbrMonat_Year", out tmpString) == true && int.TryParse(vars[tmpString].Replace("\"", string.Empty), out int iAbrMonat_Year) == true)
+                                                if (Dict.TryGetValue("AbrMonat_Year", out feldindex) == true && int.TryParse(vars[feldindex].Replace("\"", string.Empty), out int iAbrMonat_Year) == true)
                                                 {
                                                     dlsdata.AbrMonat_Year = iAbrMonat_Year;
                                                 }
 
-                                                if (Dict.TryGetValue("AbrMonat_Month", out tmpString) == true && int.TryParse(vars[tmpString].Replace("\"", string.Empty), out int iAbrMonat_Month) == true)
+                                                if (Dict.TryGetValue("AbrMonat_Month", out feldindex) == true && int.TryParse(vars[feldindex].Replace("\"", string.Empty), out int iAbrMonat_Month) == true)
                                                 {
                                                     dlsdata.AbrMonat_Month = iAbrMonat_Month;
                                                 }
 
-                                                if (Dict.TryGetValue("AbrStatus", out tmpString) == true)
+                                                if (Dict.TryGetValue("AbrStatus", out feldindex) == true)
                                                 {
-                                                    dlsdata.AbrStatus = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.AbrStatus = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("AbwBetriebsstaette", out tmpString) == true)
+                                                if (Dict.TryGetValue("AbwBetriebsstaette", out feldindex) == true)
                                                 {
-                                                    dlsdata.AbwBetriebsstaette = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.AbwBetriebsstaette = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("SchwerbehinderterMensch", out tmpString) == true)
+                                                if (Dict.TryGetValue("SchwerbehinderterMensch", out feldindex) == true)
                                                 {
-                                                    dlsdata.SchwerbehinderterMensch = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.SchwerbehinderterMensch = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("Mehrfachbesch", out tmpString) == true)
+                                                if (Dict.TryGetValue("Mehrfachbesch", out feldindex) == true)
                                                 {
-                                                    dlsdata.Mehrfachbesch = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.Mehrfachbesch = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("BeschaeftArt", out tmpString) == true)
+                                                if (Dict.TryGetValue("BeschaeftArt", out feldindex) == true)
                                                 {
-                                                    dlsdata.BeschaeftArt = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.BeschaeftArt = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("VergModell", out tmpString) == true)
+                                                if (Dict.TryGetValue("VergModell", out feldindex) == true)
                                                 {
-                                                    dlsdata.VergModell = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.VergModell = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("StatusKZAnmeld", out tmpString) == true)
+                                                if (Dict.TryGetValue("StatusKZAnmeld", out feldindex) == true)
                                                 {
-                                                    dlsdata.StatusKZAnmeld = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.StatusKZAnmeld = vars[feldindex].Replace("\"", string.Empty);
 
                                                     if (dlsdata.StatusKZAnmeld.Length >= 10)
                                                     {
@@ -713,34 +713,34 @@ namespace TelroVo.DataCube.DALTETEC
                                                     }
                                                 }
 
-                                                if (Dict.TryGetValue("ImmatrikuliertVon", out tmpString) == true)
+                                                if (Dict.TryGetValue("ImmatrikuliertVon", out feldindex) == true)
                                                 {
-                                                    dlsdata.ImmatrikuliertVon = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ImmatrikuliertVon = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("ImmatrikuliertBis", out tmpString) == true)
+                                                if (Dict.TryGetValue("ImmatrikuliertBis", out feldindex) == true)
                                                 {
-                                                    dlsdata.ImmatrikuliertBis = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ImmatrikuliertBis = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("AufenthaltVon", out tmpString) == true)
+                                                if (Dict.TryGetValue("AufenthaltVon", out feldindex) == true)
                                                 {
-                                                    dlsdata.AufenthaltVon = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.AufenthaltVon = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("AufenthaltBis", out tmpString) == true)
+                                                if (Dict.TryGetValue("AufenthaltBis", out feldindex) == true)
                                                 {
-                                                    dlsdata.AufenthaltBis = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.AufenthaltBis = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("ArbErlaubnVon", out tmpString) == true)
+                                                if (Dict.TryGetValue("ArbErlaubnVon", out feldindex) == true)
                                                 {
-                                                    dlsdata.ArbErlaubnVon = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ArbErlaubnVon = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
-                                                if (Dict.TryGetValue("ArbErlaubnBis", out tmpString) == true)
+                                                if (Dict.TryGetValue("ArbErlaubnBis", out feldindex) == true)
                                                 {
-                                                    dlsdata.ArbErlaubnBis = vars[tmpString].Replace("\"", string.Empty);
+                                                    dlsdata.ArbErlaubnBis = vars[feldindex].Replace("\"", string.Empty);
                                                 }
 
                                                 // PersId combines the organisation name, Mandant and
