@@ -167,7 +167,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// </summary>
         public List<IDataItem> Get_Kanzlei_RechPos(GallaNex gallaNex, Faktoren faktoren)
         {
-            int kk1 = 0;
+            int count = 0;
             // This maps a header name to its column position. It is rebuilt for every file from
             // that file's first row.
             DictRgPos = new Dictionary<string, int>();
@@ -209,7 +209,7 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 try
                 {
-                    kk1 = 0;
+                    count = 0;
                     DictRgPos.Clear();
 
                     // Rows are split on ";" and decoded as Windows-1252. Each cell's quotes are
@@ -232,25 +232,25 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
-                            // kk1 is reset for each file, so DictRgPos is built from the first row
+                            // count is reset for each file, so DictRgPos is built from the first row
                             // of each file, and every file is read with its own column layout.
-                            if (kk1 == 0)
+                            if (count == 0)
                             {
-                                int kk2 = 0;
+                                int feldCount = 0;
                                 foreach (string value in item)
                                 {
                                     // If a header name appears twice, the first column wins and
-                                    // later ones are ignored. kk2 still counts every column, so
+                                    // later ones are ignored. feldCount still counts every column, so
                                     // the positions stay aligned with the row.
                                     if (!DictRgPos.ContainsKey(value))
                                     {
-                                        DictRgPos.Add(value, kk2);
+                                        DictRgPos.Add(value, feldCount);
                                     }
 
-                                    kk2++;
+                                    feldCount++;
                                 }
 
-                                kk1++;
+                                count++;
                             }
                             else
                             {
@@ -506,9 +506,9 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                         if (!string.IsNullOrEmpty(kanzleiRech.Zehntelsatz))
                                         {
-                                            string ss = string.Empty;
-                                            string ss1 = string.Empty;
-                                            string ss2 = string.Empty;
+                                            string vorKomma = string.Empty;
+                                            string nachKomma = string.Empty;
+                                            string nenner = string.Empty;
 
                                             // Only values shaped like "a.b/c" are rewritten,
                                             // keeping one digit after the dot. For example,
@@ -525,11 +525,11 @@ namespace TelroVo.DataCube.ZalvoVo
                                                     // If the part before the slash has nothing after its
                                                     // dot, for example "6./10", strArr1[1] is empty.
                                                     // That line throws and the row is dropped.
-                                                    ss = strArr1[0];
-                                                    ss1 = strArr1[1].Substring(0, 1);
-                                                    ss2 = strArr[1];
+                                                    vorKomma = strArr1[0];
+                                                    nachKomma = strArr1[1].Substring(0, 1);
+                                                    nenner = strArr[1];
 
-                                                    kanzleiRech.Zehntelsatz = $"{ss}.{ss1}/{ss2}";
+                                                    kanzleiRech.Zehntelsatz = $"{vorKomma}.{nachKomma}/{nenner}";
                                                 }
                                             }
                                         }

@@ -269,13 +269,13 @@ namespace TelroVo.DataCube.ZalvoVo {
 
             // Takes the integer part of the absolute amount. 1234.56 gives "1234" and
             // ErsteZiffer_2 = 12. 7.5 gives "7", which is a single digit, so 7 is used.
-            string tt = Convert.ToString(Math.Truncate(kontenblattKreditoren.BETRAG_ABS));
+            string formattedBetrag = Convert.ToString(Math.Truncate(kontenblattKreditoren.BETRAG_ABS));
 
-            if (tt.Length >= 2) {
-                kontenblattKreditoren.ErsteZiffer_2 = Convert.ToInt32(tt.Substring(0, 2));
+            if (formattedBetrag.Length >= 2) {
+                kontenblattKreditoren.ErsteZiffer_2 = Convert.ToInt32(formattedBetrag.Substring(0, 2));
             }
             else {
-                kontenblattKreditoren.ErsteZiffer_2 = Convert.ToInt32(tt.Substring(0, 1));
+                kontenblattKreditoren.ErsteZiffer_2 = Convert.ToInt32(formattedBetrag.Substring(0, 1));
             }
 
             // Replaces semicolons and line breaks so the text stays on one line without ";".
