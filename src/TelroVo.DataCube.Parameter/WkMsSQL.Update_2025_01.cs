@@ -14,7 +14,7 @@ namespace TelroVo.DataCube.Parameter
         /// </summary>
         public bool Update_2025_01_NEU(string dbo, string server, string user, string password, bool automatic)
         {
-            var sts = false;
+            var ausgefuehrt = false;
             string sql;
             // The target is kept in fields because every later connection is rebuilt from them
             // through Sql_Helper.BuildConnectionString.
@@ -213,12 +213,12 @@ namespace TelroVo.DataCube.Parameter
                     catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Remove Stored Procedures"); }
                 }
                 // Set regardless of how many steps above reported an error.
-                sts = true;
+                ausgefuehrt = true;
             }
             else
             {
                 // A YesNo box returns only Yes or No. Only Yes runs the update, and every other
-                // case leaves sts false.
+                // case leaves ausgefuehrt false.
                 var nachfrage = System.Windows.Forms.MessageBox.Show(
                     "Bitte führen Sie das Datenbankupdate 2025-01 für die Microsoft SQL-Server Datenbank durch.",
                     dbo,
@@ -373,7 +373,7 @@ namespace TelroVo.DataCube.Parameter
                             try { using (sqlConn) { if (sqlConn.State != System.Data.ConnectionState.Open) sqlConn.Open(); using (var command = new System.Data.SqlClient.SqlCommand(sql, sqlConn) { CommandType = System.Data.CommandType.Text }) command.ExecuteNonQuery(); } }
                             catch (Exception ex) { System.Windows.Forms.MessageBox.Show(ex.Message, "Remove Stored Procedures"); }
                         }
-                        sts = true;
+                        ausgefuehrt = true;
                         break;
 
                     case System.Windows.Forms.DialogResult.Abort:
@@ -394,7 +394,7 @@ namespace TelroVo.DataCube.Parameter
             }
             // True only after the automatic run or a Yes answer.
             sqlConn.Dispose();
-            return sts;
+            return ausgefuehrt;
         }
 
         /// <summary>

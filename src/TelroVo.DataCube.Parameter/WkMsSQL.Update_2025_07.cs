@@ -162,12 +162,12 @@ namespace TelroVo.DataCube.Parameter
         /// </summary>
         public bool Update_2025_07(bool automatic, string user, string password)
         {
-            bool vFlag = false;
+            bool ausgefuehrt = false;
             if (automatic) //Automatisch durchführen und ohne Nachfrage
             {
                 Reihenfolge(Sql_Helper.BuildConnectionString(server, database, user, password));
 
-                vFlag = true;
+                ausgefuehrt = true;
             }
             else
             {
@@ -184,14 +184,14 @@ namespace TelroVo.DataCube.Parameter
                     case DialogResult.OK:
 
                         Reihenfolge(Sql_Helper.BuildConnectionString(server, database, user, password));
-                        vFlag = true;
+                        ausgefuehrt = true;
                         break;
 
                     default:
                         break;
                 }
             }
-            return vFlag;
+            return ausgefuehrt;
         }
 
 
