@@ -446,13 +446,13 @@ namespace TelroVo.DataCube.Ausgabe
                         // Every item must be a LohnKonten. One item of another type throws
                         // InvalidCastException before anything reaches the server, so the whole
                         // batch is skipped and then cleared.
-                        var eenmaal = (LohnKonten)item;
+                        var lohnKonto = (LohnKonten)item;
                         var values = new object[Props.Length];
                         // GetValue runs each property getter. An exception from a getter ends the
                         // whole batch through the handler below.
                         for (int i = 0; i < Props.Length; i++)
                         {
-                            values[i] = Props[i].GetValue(eenmaal, null);
+                            values[i] = Props[i].GetValue(lohnKonto, null);
                         }
                         // The values follow the order of Props and so the order of the columns. A
                         // null property value becomes DBNull here, and the destination column must
