@@ -88,15 +88,15 @@ namespace TelroVo.DataCube.ZalvoVo
                         {
                             // Zu Beginn müssen wir ein Objektarray deklarieren, welches später den Inhalt der Klasseneigenschaften hält.
                             // Die Größe davon ist abhängig von der Anzahl der Reflektion PropertyInfos.
-                            Object[] _oPropterties = new Object[properties.Length];
+                            Object[] propValues = new Object[properties.Length];
                             // Values are read through the same properties array that created the
                             // columns. Position i in the row therefore always matches column i,
                             // whatever order reflection returns.
                             for (int i = 0; i < properties.Length; i++)
                             {
-                                _oPropterties[i] = properties[i].GetValue(item, null);
+                                propValues[i] = properties[i].GetValue(item, null);
                             }
-                            dataTable.Rows.Add(_oPropterties);
+                            dataTable.Rows.Add(propValues);
                         }
                         // Once their values are in the table, the source objects are released
                         // before the write.
@@ -193,14 +193,14 @@ namespace TelroVo.DataCube.ZalvoVo
                         {
                             // Zu Beginn müssen wir ein Objektarray deklarieren, welches später den Inhalt der Klasseneigenschaften hält.
                             // Die Größe davon ist abhängig von der Anzahl der Reflektion PropertyInfos.
-                            Object[] _oPropterties = new Object[properties.Length];
+                            Object[] propValues = new Object[properties.Length];
                             // Columns and values come from the same properties array, so they stay
                             // aligned.
                             for (int i = 0; i < properties.Length; i++)
                             {
-                                _oPropterties[i] = properties[i].GetValue(item, null);
+                                propValues[i] = properties[i].GetValue(item, null);
                             }
-                            dataTable.Rows.Add(_oPropterties);
+                            dataTable.Rows.Add(propValues);
                         }
                         // The source objects are released before the write.
                         list.Clear();
@@ -281,14 +281,14 @@ namespace TelroVo.DataCube.ZalvoVo
                         {
                             // Zu Beginn müssen wir ein Objektarray deklarieren, welches später den Inhalt der Klasseneigenschaften hält.
                             // Die Größe davon ist abhängig von der Anzahl der Reflektion PropertyInfos.
-                            Object[] _oPropterties = new Object[properties.Length];
+                            Object[] propValues = new Object[properties.Length];
                             // Columns and values come from the same properties array, so they stay
                             // aligned.
                             for (int i = 0; i < properties.Length; i++)
                             {
-                                _oPropterties[i] = properties[i].GetValue(item, null);
+                                propValues[i] = properties[i].GetValue(item, null);
                             }
-                            dataTable.Rows.Add(_oPropterties);
+                            dataTable.Rows.Add(propValues);
                         }
                         list.Clear();
 
@@ -395,14 +395,14 @@ namespace TelroVo.DataCube.ZalvoVo
                         {
                             // Zu Beginn müssen wir ein Objektarray deklarieren, welches später den Inhalt der Klasseneigenschaften hält.
                             // Die Größe davon ist abhängig von der Anzahl der Reflektion PropertyInfos.
-                            Object[] _oPropterties = new Object[properties.Length];
+                            Object[] propValues = new Object[properties.Length];
                             // Columns and values come from the same properties array, so they stay
                             // aligned.
                             for (int i = 0; i < properties.Length; i++)
                             {
-                                _oPropterties[i] = properties[i].GetValue(item, null);
+                                propValues[i] = properties[i].GetValue(item, null);
                             }
-                            dataTable.Rows.Add(_oPropterties);
+                            dataTable.Rows.Add(propValues);
                         }
                         list.Clear();
 
