@@ -11,19 +11,19 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Each part property returns null whenever its date is null, so no default date leaks into
         /// the year, month or day columns.
         /// </summary>
-        public int? Austritt_Jahr { get { return Austritt == null ? (int?)null : (int?)((DateTime)Austritt).Year; } }
-        public int? Austritt_Monat { get { return Austritt == null ? (int?)null : (int?)((DateTime)Austritt).Month; } }
-        public int? Austritt_Tag { get { return Austritt == null ? (int?)null : (int?)((DateTime)Austritt).Day; } }
+        public int? Austritt_Jahr { get { return Austritt == null ? (int?)null : ((DateTime)Austritt).Year; } }
+        public int? Austritt_Monat { get { return Austritt == null ? (int?)null : ((DateTime)Austritt).Month; } }
+        public int? Austritt_Tag { get { return Austritt == null ? (int?)null : ((DateTime)Austritt).Day; } }
 
         public DateTime? Eintritt { get; private set; }
-        public int? Eintritt_Jahr { get { return Eintritt == null ? (int?)null : (int?)((DateTime)Eintritt).Year; } }
-        public int? Eintritt_Monat { get { return Eintritt == null ? (int?)null : (int?)((DateTime)Eintritt).Month; } }
-        public int? Eintritt_Tag { get { return Eintritt == null ? (int?)null : (int?)((DateTime)Eintritt).Day; } }
+        public int? Eintritt_Jahr { get { return Eintritt == null ? (int?)null : ((DateTime)Eintritt).Year; } }
+        public int? Eintritt_Monat { get { return Eintritt == null ? (int?)null : ((DateTime)Eintritt).Month; } }
+        public int? Eintritt_Tag { get { return Eintritt == null ? (int?)null : ((DateTime)Eintritt).Day; } }
 
         public DateTime? GebDatum { get; private set; }
-        public int? GebDatum_Jahr { get { return GebDatum == null ? (int?)null : (int?)((DateTime)GebDatum).Year; } }
-        public int? GebDatum_Monat { get { return GebDatum == null ? (int?)null : (int?)((DateTime)GebDatum).Month; } }
-        public int? GebDatum_Tag { get { return GebDatum == null ? (int?)null : (int?)((DateTime)GebDatum).Day; } }
+        public int? GebDatum_Jahr { get { return GebDatum == null ? (int?)null : ((DateTime)GebDatum).Year; } }
+        public int? GebDatum_Monat { get { return GebDatum == null ? (int?)null : ((DateTime)GebDatum).Month; } }
+        public int? GebDatum_Tag { get { return GebDatum == null ? (int?)null : ((DateTime)GebDatum).Day; } }
 
         public int Mandant { get; private set; }
 
@@ -33,23 +33,23 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Payroll months expose only year and month, because the day is not meaningful for them.
         /// </summary>
-        public int? AbrMonatFirst_Year { get { return AbrMonatFirst == null ? (int?)null : (int?)((DateTime)AbrMonatFirst).Year; } }
-        public int? AbrMonatFirst_Month { get { return AbrMonatFirst == null ? (int?)null : (int?)((DateTime)AbrMonatFirst).Month; } }
+        public int? AbrMonatFirst_Year { get { return AbrMonatFirst == null ? (int?)null : ((DateTime)AbrMonatFirst).Year; } }
+        public int? AbrMonatFirst_Month { get { return AbrMonatFirst == null ? (int?)null : ((DateTime)AbrMonatFirst).Month; } }
 
         public DateTime? AbrMonatLast { get; private set; }
-        public int? AbrMonatLast_Year { get { return AbrMonatLast == null ? (int?)null : (int?)((DateTime)AbrMonatLast).Year; } }
-        public int? AbrMonatLast_Month { get { return AbrMonatLast == null ? (int?)null : (int?)((DateTime)AbrMonatLast).Month; } }
+        public int? AbrMonatLast_Year { get { return AbrMonatLast == null ? (int?)null : ((DateTime)AbrMonatLast).Year; } }
+        public int? AbrMonatLast_Month { get { return AbrMonatLast == null ? (int?)null : ((DateTime)AbrMonatLast).Month; } }
 
         public int AbrGruppe { get; private set; }
 
         public DateTime? AbrMonat { get; private set; }
-        public int? AbrMonat_Year { get { return AbrMonat == null ? (int?)null : (int?)((DateTime)AbrMonat).Year; } }
-        public int? AbrMonat_Month { get { return AbrMonat == null ? (int?)null : (int?)((DateTime)AbrMonat).Month; } }
+        public int? AbrMonat_Year { get { return AbrMonat == null ? (int?)null : ((DateTime)AbrMonat).Year; } }
+        public int? AbrMonat_Month { get { return AbrMonat == null ? (int?)null : ((DateTime)AbrMonat).Month; } }
 
         public DateTime? AbrZeitpunkt { get; private set; }
-        public int? AbrZeitpunkt_Year { get { return AbrZeitpunkt == null ? (int?)null : (int?)((DateTime)AbrZeitpunkt).Year; } }
-        public int? AbrZeitpunkt_Month { get { return AbrZeitpunkt == null ? (int?)null : (int?)((DateTime)AbrZeitpunkt).Month; } }
-        public int? AbrZeitpunkt_Day { get { return AbrZeitpunkt == null ? (int?)null : (int?)((DateTime)AbrZeitpunkt).Day; } }
+        public int? AbrZeitpunkt_Year { get { return AbrZeitpunkt == null ? (int?)null : ((DateTime)AbrZeitpunkt).Year; } }
+        public int? AbrZeitpunkt_Month { get { return AbrZeitpunkt == null ? (int?)null : ((DateTime)AbrZeitpunkt).Month; } }
+        public int? AbrZeitpunkt_Day { get { return AbrZeitpunkt == null ? (int?)null : ((DateTime)AbrZeitpunkt).Day; } }
 
         public int AbschlagZahlung { get; private set; }
 
