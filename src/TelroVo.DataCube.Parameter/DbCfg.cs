@@ -83,7 +83,7 @@ namespace TelroVo.DataCube.Parameter
                 {
                     if (File.Exists(Path.Combine(appData, "todebug.ini".ToLower())))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(appData.ToString(), "todebug.ini".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(appData, "todebug.ini".ToLower()), System.Text.Encoding.Default).ToList())
                         {
                             if (!string.IsNullOrEmpty(slines))
                             {
@@ -102,7 +102,7 @@ namespace TelroVo.DataCube.Parameter
                 {
                     if (File.Exists(Path.Combine(appData, "dbauswahl.ini".ToLower())))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(appData.ToString(), "dbauswahl.ini".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(appData, "dbauswahl.ini".ToLower()), System.Text.Encoding.Default).ToList())
                         {
                             if (!string.IsNullOrEmpty(slines))
                             {
@@ -130,7 +130,7 @@ namespace TelroVo.DataCube.Parameter
                     
                     if (File.Exists(Path.Combine(dbIni, "db.cfg").ToLower()))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(dbIni.ToString(), "db.cfg".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(dbIni, "db.cfg".ToLower()), System.Text.Encoding.Default).ToList())
                         {
                             DbCfg = new DbCfg();
 
@@ -233,7 +233,7 @@ namespace TelroVo.DataCube.Parameter
                    
                     else if (File.Exists(Path.Combine(pathZmis, "db.cfg").ToLower()))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(pathZmis.ToString(), "db.cfg".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(pathZmis, "db.cfg".ToLower()), System.Text.Encoding.Default).ToList())
                         {
                             DbCfg = new DbCfg();
                             

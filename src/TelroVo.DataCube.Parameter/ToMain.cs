@@ -33,10 +33,10 @@ namespace TelroVo.DataCube.Parameter
             {
                 if (Directory.Exists(strpathtomanin))
                 {
-                    if (File.Exists(Path.Combine(strpathtomanin.ToString(), "tomain.ini".ToLower())))
+                    if (File.Exists(Path.Combine(strpathtomanin, "tomain.ini".ToLower())))
                     {
                         List<string> All_Paths_ToMain_Ini = new List<string>();
-                        All_Paths_ToMain_Ini = File.ReadAllLines(Path.Combine(strpathtomanin.ToString(), "tomain.ini".ToLower()), Encoding.Default).ToList();
+                        All_Paths_ToMain_Ini = File.ReadAllLines(Path.Combine(strpathtomanin, "tomain.ini".ToLower()), Encoding.Default).ToList();
 
 
 
@@ -159,14 +159,14 @@ namespace TelroVo.DataCube.Parameter
                     else
                     {
 
-                        MessageBox.Show("Tomain.ini nicht gefunden" + strpathtomanin.ToString(), "Hinweis");
+                        MessageBox.Show("Tomain.ini nicht gefunden" + strpathtomanin, "Hinweis");
                         ErrorLogger.Log("Tomain.ini nicht gefunden", null);
                     }
                 }
                 else
                 {
-                    MessageBox.Show("Pfad nicht gefunden: " + strpathtomanin.ToString(), "Hinweis");
-                    ErrorLogger.Log("Pfad nicht gefunden: " + strpathtomanin.ToString(), null);
+                    MessageBox.Show("Pfad nicht gefunden: " + strpathtomanin, "Hinweis");
+                    ErrorLogger.Log("Pfad nicht gefunden: " + strpathtomanin, null);
                 }
 
             }
