@@ -81,9 +81,9 @@ namespace TelroVo.DataCube.Parameter
             {
                 if (Directory.Exists(appData))
                 {
-                    if (File.Exists(Path.Combine(appData, "todebug.ini".ToLower())))
+                    if (File.Exists(Path.Combine(appData, "todebug.ini")))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(appData, "todebug.ini".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(appData, "todebug.ini"), System.Text.Encoding.Default).ToList())
                         {
                             if (!string.IsNullOrEmpty(slines))
                             {
@@ -100,9 +100,9 @@ namespace TelroVo.DataCube.Parameter
 
                 if (string.IsNullOrEmpty(dbIni))
                 {
-                    if (File.Exists(Path.Combine(appData, "dbauswahl.ini".ToLower())))
+                    if (File.Exists(Path.Combine(appData, "dbauswahl.ini")))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(appData, "dbauswahl.ini".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(appData, "dbauswahl.ini"), System.Text.Encoding.Default).ToList())
                         {
                             if (!string.IsNullOrEmpty(slines))
                             {
@@ -130,7 +130,7 @@ namespace TelroVo.DataCube.Parameter
                     
                     if (File.Exists(Path.Combine(dbIni, "db.cfg").ToLower()))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(dbIni, "db.cfg".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(dbIni, "db.cfg"), System.Text.Encoding.Default).ToList())
                         {
                             DbCfg = new DbCfg();
 
@@ -233,7 +233,7 @@ namespace TelroVo.DataCube.Parameter
                    
                     else if (File.Exists(Path.Combine(pathZmis, "db.cfg").ToLower()))
                     {
-                        foreach (var slines in File.ReadAllLines(Path.Combine(pathZmis, "db.cfg".ToLower()), System.Text.Encoding.Default).ToList())
+                        foreach (var slines in File.ReadAllLines(Path.Combine(pathZmis, "db.cfg"), System.Text.Encoding.Default).ToList())
                         {
                             DbCfg = new DbCfg();
                             

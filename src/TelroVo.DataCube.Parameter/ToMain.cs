@@ -33,10 +33,10 @@ namespace TelroVo.DataCube.Parameter
             {
                 if (Directory.Exists(strpathtomanin))
                 {
-                    if (File.Exists(Path.Combine(strpathtomanin, "tomain.ini".ToLower())))
+                    if (File.Exists(Path.Combine(strpathtomanin, "tomain.ini")))
                     {
                         List<string> All_Paths_ToMain_Ini = new List<string>();
-                        All_Paths_ToMain_Ini = File.ReadAllLines(Path.Combine(strpathtomanin, "tomain.ini".ToLower()), Encoding.Default).ToList();
+                        All_Paths_ToMain_Ini = File.ReadAllLines(Path.Combine(strpathtomanin, "tomain.ini"), Encoding.Default).ToList();
 
 
 
