@@ -58,7 +58,7 @@ namespace TelroVo.DataCube.ZalvoVo
                  *             mandant1\Daten etc.
                  */
 
-                var files  = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablefreiefelder.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                var files  = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablefreiefelder.csv", System.IO.SearchOption.AllDirectories).ToList();
 
                 // The search is recursive because every client keeps its export in its own Daten
                 // subfolder.

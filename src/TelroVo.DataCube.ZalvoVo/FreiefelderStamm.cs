@@ -58,7 +58,7 @@ namespace TelroVo.DataCube.ZalvoVo
             if (Directory.Exists(faktoren.Path_AddisonData))
             {
                 // All subdirectories are searched, and every match is read.
-                var resultFiles = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablefreiefelder.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                var resultFiles = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablefreiefelder.csv", System.IO.SearchOption.AllDirectories).ToList();
 
                 if (resultFiles.Count > 0)
                 {

@@ -111,7 +111,7 @@ namespace TelroVo.DataCube.ZalvoVo
             if (Directory.Exists(faktoren.Path_AddisonData))
             {
                 /* dateien in den unterverzeichnissen von Daten suchen !!! neu ab version 4.4.2846 der arbeitsplatzsoftware */
-                var _leistungen = Directory.EnumerateFiles(Path.Combine(new string[] { faktoren.Path_AddisonData }), "datatableleistungen.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                var _leistungen = Directory.EnumerateFiles(Path.Combine(new string[] { faktoren.Path_AddisonData }), "datatableleistungen.csv", System.IO.SearchOption.AllDirectories).ToList();
 
                 // Existing rows for this OrgIdName are deleted only when at least one file was
                 // found, so a run without exports keeps the last loaded data. If no connection can

@@ -89,7 +89,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 // Searches all subfolders. Each file's containing folder name is read as the
                 // office number.
-                List<string> lstfiles = System.IO.Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablemitarbeiter.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+                List<string> lstfiles = System.IO.Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablemitarbeiter.csv", System.IO.SearchOption.AllDirectories).ToList();
                 foreach(string path_file in lstfiles)
                 {
                     try

@@ -94,7 +94,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
             // Path_AddisonData must exist. Otherwise EnumerateFiles throws
             // DirectoryNotFoundException before anything is cleared.
-            List<string> lstfiles = System.IO.Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechnungen.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
+            List<string> lstfiles = System.IO.Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechnungen.csv", System.IO.SearchOption.AllDirectories).ToList();
 
             // Earlier rows are cleared as soon as any export file is found, before parsing. If
             // every file then fails, the organisation is left with no invoice rows.

@@ -187,7 +187,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
             // The export is searched for in every subfolder. Each match is treated as one office's
             // export, and its parent folder name becomes the Kanzlei number.
-            var files = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechpos.csv".ToLower(), SearchOption.AllDirectories).ToList();
+            var files = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechpos.csv", SearchOption.AllDirectories).ToList();
             var zuLoeschendeDateien = new List<string>();
 
             if (files.Count > 0)

@@ -87,7 +87,7 @@ namespace TelroVo.DataCube.ZalvoVo
             string sqlPwd = Profile.Base64Decode(faktoren.SqlPassword);
 
             // find csv files name vorgang.csv in all soubdirs
-            List<string> fileList = Directory.EnumerateFiles(faktoren.Path_AddisonData, "vorgang.csv".ToLower(), SearchOption.AllDirectories).ToList();
+            List<string> fileList = Directory.EnumerateFiles(faktoren.Path_AddisonData, "vorgang.csv", SearchOption.AllDirectories).ToList();
 
             // only when files 
             if (fileList.Count > 0)

@@ -234,7 +234,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Searches the folder and all its subfolders; every match is processed in turn
                 // into the same batch.
                 var list = Directory.EnumerateFiles(
-                    faktoren.Path_AddisonData, "datatableelsterauftraege.csv".ToLower(), SearchOption.AllDirectories).ToList();
+                    faktoren.Path_AddisonData, "datatableelsterauftraege.csv", SearchOption.AllDirectories).ToList();
 
                 if (list.Count > 0)
                 {
