@@ -58,7 +58,7 @@ namespace TelroVo.DataCube.DALTETEC
                 // The search picks up the file in the data folder and in its subfolders.
                 if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data))
                 {
-                    files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubekrankenkassen.txt".ToLower(), System.IO.SearchOption.AllDirectories));
+                    files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubekrankenkassen.txt", System.IO.SearchOption.AllDirectories));
                     if (files.Count > 0)
                     {
                         foreach (string file in files)

@@ -85,7 +85,7 @@ namespace TelroVo.DataCube.DALTETEC
             {
                 if (System.IO.Directory.Exists(faktoren.Path_DaltetecLohn_Data))
                 {
-                    files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubeberichtsdaten.txt".ToLower(), System.IO.SearchOption.AllDirectories));
+                    files = System.Linq.Enumerable.ToList(System.IO.Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubeberichtsdaten.txt", System.IO.SearchOption.AllDirectories));
                     if (files.Count > 0)
                     {
                         foreach (string file in files)

@@ -762,7 +762,7 @@ namespace TelroVo.DataCube.DALTETEC
         // Matching files in the configured folder and in all its subfolders are read.
         if (Directory.Exists(faktoren.Path_DaltetecLohn_Data))
         {
-          lohnDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnkonten.txt".ToLower(), SearchOption.AllDirectories).ToList();
+          lohnDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnkonten.txt", SearchOption.AllDirectories).ToList();
           if (lohnDatafiles.Count > 0)
           {
             foreach (string path in lohnDatafiles)

@@ -400,7 +400,7 @@ namespace TelroVo.DataCube.DALTETEC
           {
           // Only files named exactly datacubelohnstatus.txt are loaded, at any depth below the
           // data folder.
-          lohnDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnstatus.txt".ToLower(), SearchOption.AllDirectories).ToList();
+          lohnDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubelohnstatus.txt", SearchOption.AllDirectories).ToList();
           if(lohnDatafiles.Count > 0)
             {
             foreach(string lohnDatafile in lohnDatafiles)

@@ -196,7 +196,7 @@ namespace TelroVo.DataCube.DALTETEC
                     {
                         // Enumeration starts when a file of that name exists in the top folder or
                         // in any of its subfolders.
-                        paths = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubefirmenstamm.txt".ToLower(), SearchOption.AllDirectories).ToList();
+                        paths = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubefirmenstamm.txt", SearchOption.AllDirectories).ToList();
                         if (paths.Count > 0)
                         {
                             foreach (string pathItem in paths)

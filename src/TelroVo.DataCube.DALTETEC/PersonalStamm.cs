@@ -340,7 +340,7 @@ namespace TelroVo.DataCube.DALTETEC
                 // Every copy in the data folder and in all its subfolders is picked up.
                 if (Directory.Exists(faktoren.Path_DaltetecLohn_Data) == true)
                 {
-                    listDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubepersonalstamm.txt".ToLower(), SearchOption.AllDirectories).ToList();
+                    listDatafiles = Directory.EnumerateFiles(faktoren.Path_DaltetecLohn_Data, "datacubepersonalstamm.txt", SearchOption.AllDirectories).ToList();
 
                     if (listDatafiles.Count > 0)
                     {
