@@ -471,7 +471,7 @@ Public Class DatenkonverterTests
     ''' </summary>
     <Fact>
     Public Sub Aufbereiten_Navision_ZifferVoranstellen()
-        Dim navision = Kopie("Providers3", "MicrosoftDynamicsDE")
+        Dim navision = Kopie("Providers", "MicrosoftDynamicsDE")
         Using m As New Meldungen, f As New HauptForm
             f.Show()
             Application.DoEvents()
@@ -493,13 +493,13 @@ Public Class DatenkonverterTests
     ''' Addisonimport.csv, or AKTE's posting file, and the same names of the free fields.
     ''' </summary>
     <Theory>
-    <InlineData("MicrosoftDynamicsDE", "Navision", "Providers3", "MicrosoftDynamicsDE", True, 0)>
-    <InlineData("Diamant", "Candis", "Providers1", "Diamant", False, 0)>
-    <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 0)>
-    <InlineData("Vectron Kassensystem", "bluepos", "Providers4", "VectronKasse", False, 1)>
-    <InlineData("Eurodata", "edRewe-bwa", "Providers1", "Eurodata", False, 0)>
-    <InlineData("eGECKO", "pds", "Providers1", "Egecko", False, 0)>
-    <InlineData("MicrosoftDynamicsCHE", "MicrosoftDynamicsLI", "Providers3", "MicrosoftDynamicsCHE", False, 0)>
+    <InlineData("MicrosoftDynamicsDE", "Navision", "Providers", "MicrosoftDynamicsDE", True, 0)>
+    <InlineData("Diamant", "Candis", "Providers", "Diamant", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "Providers", "VectronKasse", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "Providers", "VectronKasse", False, 1)>
+    <InlineData("Eurodata", "edRewe-bwa", "Providers", "Eurodata", False, 0)>
+    <InlineData("eGECKO", "pds", "Providers", "Egecko", False, 0)>
+    <InlineData("MicrosoftDynamicsCHE", "MicrosoftDynamicsLI", "Providers", "MicrosoftDynamicsCHE", False, 0)>
     Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer)
         Assert.Equal(Aufbereiten(erster, bereich, ordner, praefix, ausgabe), Aufbereiten(anderer, bereich, ordner, praefix, ausgabe))
     End Sub
@@ -542,7 +542,7 @@ Public Class DatenkonverterTests
     <InlineData(0, "Ggkto Alt", "Ggkto Neu")>
     <InlineData(1, "", "")>
     Public Sub Aufbereiten_Adata_FreieFelder(jaNein As Integer, feld1 As String, feld2 As String)
-        Dim adata = Kopie("Providers1", "Adata")
+        Dim adata = Kopie("Providers", "Adata")
         Using m As New Meldungen, f As New HauptForm
             f.Show()
             Application.DoEvents()

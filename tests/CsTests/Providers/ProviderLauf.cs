@@ -7,7 +7,7 @@ using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>
-/// Shared by the provider tests of this folder: copies a small export of tests/CsTests/Data/Providers1
+/// Shared by the provider tests of this folder: copies a small export of tests/CsTests/Data/Providers
 /// into a temporary folder (PrepareData writes *-konvertiert copies beside the input) and drives
 /// ThirdPartyProvidersImport as the Datenkonverter form does: MandantenDaten (provider chosen by its
 /// UI name), the form's settings into Faktoren, Ordnerauslesen, Dateien_Erstellen_NEU with
@@ -46,7 +46,7 @@ public abstract class ProviderLauf : IDisposable
 
     protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel, int laengeSach = 4, int laengePersonen = 5)
     {
-        string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers1", beispiel);
+        string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers", beispiel);
         foreach (string datei in Directory.GetFiles(quelle, "*", SearchOption.AllDirectories))
         {
             string ziel = Path.Combine(Import, datei.Substring(quelle.Length + 1));

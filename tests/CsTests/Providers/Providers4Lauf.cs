@@ -9,14 +9,14 @@ using Xunit;
 /// <summary>
 /// The provider tests of this folder run as those of Providers1 do (ProviderLauf: MandantenDaten,
 /// Ordnerauslesen, Dateien_Erstellen_NEU with ZalvoVo "addison"); their small exports lie under
-/// tests/CsTests/Data/Providers4. Akte writes the lists read once more with ZalvoVo "akte", as the
+/// tests/CsTests/Data/Providers. Akte writes the lists read once more with ZalvoVo "akte", as the
 /// form does when AKTE is the target, and gives the lines of one MTA file.
 /// </summary>
 public abstract class Providers4Lauf : ProviderLauf
 {
     protected static string Daten(string beispiel)
     {
-        return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers4", beispiel);
+        return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers", beispiel);
     }
 
     protected string[] Akte(ThirdPartyProvidersImport tpi, string art)
