@@ -2,7 +2,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>Fibu.Net: mandant.txt, fibukonto.txt (accounts and persons), debitor/kreditor.txt, fibujournal.txt, *vz.txt balance lists.</summary>
-public class FibuNetTests : Providers2Lauf
+public class FibuNetTests : ProviderLauf
 {
     [Fact]
     public void FibuNet_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Gdi: sachkonten, kunden, lieferanten, buchung .csv with header rows; each line is posted against the clearing account, opening balances with key 7.</summary>
-public class GdiTests : Providers2Lauf
+public class GdiTests : ProviderLauf
 {
     [Fact]
     public void Gdi_NachAddison()

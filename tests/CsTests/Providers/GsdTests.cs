@@ -3,7 +3,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>GSD: sachkonten-, debitoren-, kreditorenstamm and a booking file named 2*.csv with fixed columns; both lines of a voucher share its number and make one posting.</summary>
-public class GsdTests : Providers2Lauf
+public class GsdTests : ProviderLauf
 {
     [Fact]
     public void Gsd_NachAddison()

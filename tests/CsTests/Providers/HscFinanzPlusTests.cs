@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>HSC-FinanzPlus: betrieb.csv, sachkonten, kunden, lieferanten and buchungen.csv (account sheets, each line against the clearing account; "EB" texts are opening balances); the fiscal year comes from the index.xml comment.</summary>
-public class HscFinanzPlusTests : Providers2Lauf
+public class HscFinanzPlusTests : ProviderLauf
 {
     [Fact]
     public void HscFinanzPlus_NachAddison()

@@ -2,7 +2,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>IN-Form (TAB, header rows): firma, kontenplan (accounts that carry balances), kontoblattbuchungen (against the clearing account), monatsverkehrszahlen (balances and opening-balance postings); the fiscal year comes from the Validity of index.xml.</summary>
-public class InformTests : Providers2Lauf
+public class InformTests : ProviderLauf
 {
     [Fact]
     public void Inform_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Integra (LF line ends, header rows): ssk100.csv general ledger, bfi100.csv postings whose account kind 1/2 turns a person number into a customer (1...) or supplier (7...) account; each line against the clearing account.</summary>
-public class IntegraTests : Providers2Lauf
+public class IntegraTests : ProviderLauf
 {
     [Fact]
     public void Integra_NachAddison()

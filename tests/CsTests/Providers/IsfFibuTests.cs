@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>ISF-Finanzbuchhaltung: one mdr*.csv posting table (amounts in cents, dates yyyyMMdd) that also names the accounts; tax key 99 marks opening balances and skipped collective postings.</summary>
-public class IsfFibuTests : Providers2Lauf
+public class IsfFibuTests : ProviderLauf
 {
     [Fact]
     public void IsfFibu_NachAddison()

@@ -2,7 +2,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>AS400-Kaps2 (registered only as Vorabstand, chosen by name): fdgobd (client), fdksakp (accounts), fdksa (ledger account sheets, en-US amounts, yyyyMMdd dates), fdksas (balances, opening balances as postings with key 7).</summary>
-public class Kaps2Tests : Providers2Lauf
+public class Kaps2Tests : ProviderLauf
 {
     [Fact]
     public void Kaps2_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>LexOfficeMac, chosen as "Lexware Office Mac" (UTF-8, header rows): export_kontenplan, export_debitoren-/kreditorenstammdaten, export_journal (postings of later years left out, input tax as its own posting); client and fiscal year from index.xml.</summary>
-public class LexOfficeMacTests : Providers2Lauf
+public class LexOfficeMacTests : ProviderLauf
 {
     [Fact]
     public void LexOfficeMac_NachAddison()

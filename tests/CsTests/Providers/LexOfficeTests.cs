@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>LexOffice, chosen as "Lexware Office" (TAB, header rows): export_konten_von_*, export_personenkonten_von_*, export_buchungen_von_* (fiscal year from the file name, columns by header, sales tax as its own posting).</summary>
-public class LexOfficeTests : Providers2Lauf
+public class LexOfficeTests : ProviderLauf
 {
     [Fact]
     public void LexOffice_NachAddison()

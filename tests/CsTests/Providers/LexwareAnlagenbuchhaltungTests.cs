@@ -4,7 +4,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>Lexware Anlagenbuchhaltung Pro (TAB, header and sum rows): firma_bp, listeas_bp2024 (assets), spiegeas_bp2024 (asset schedule) into the ANL files.</summary>
-public class LexwareAnlagenbuchhaltungTests : Providers2Lauf
+public class LexwareAnlagenbuchhaltungTests : ProviderLauf
 {
     [Fact]
     public void LexwareAnlagenbuchhaltung_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Lexware, chosen as "Lexware Financial Office" (TAB, header rows): firma_bp2024 (client, chart, fiscal year), ktpl_bp2024 (only accounts of the balance list), jour_bp2024 (period in the last column, tax account as its own posting), sald_bp2024.</summary>
-public class LexwareTests : Providers2Lauf
+public class LexwareTests : ProviderLauf
 {
     [Fact]
     public void Lexware_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Loco-Soft (TAB, no header rows): d311 accounts, d111 persons (K = customer, L = supplier), d371 account sheets (cents, yyyyMMdd, 91xx statistics accounts left out), sachkontenwerte balances (opening balance with inverted sign); client and fiscal year from index.xml.</summary>
-public class LocosoftTests : Providers2Lauf
+public class LocosoftTests : ProviderLauf
 {
     [Fact]
     public void Locosoft_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Maxima: folder GDPdU_&lt;year&gt;_&lt;client&gt; with mandantendaten, sachkontenstamm, debitorenkreditorenstammdaten (collective accounts left out of the postings), kontobuchungen (each line against the clearing account), mvz-susaverkehrszahlen (balances, opening balances as postings).</summary>
-public class MaximaTests : Providers2Lauf
+public class MaximaTests : ProviderLauf
 {
     [Fact]
     public void Maxima_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Mention: stammdaten_sachkonten/_debitoren/_kreditoren, kontenblaetter_* (each line against the clearing account, "Alter Saldo" lines left to the balance list), saldenliste_* (balances, opening balances as postings); fiscal year from the journal's Description in index.xml.</summary>
-public class MentionTests : Providers2Lauf
+public class MentionTests : ProviderLauf
 {
     [Fact]
     public void Mention_NachAddison()

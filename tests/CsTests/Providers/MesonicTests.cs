@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Mesonic (cp1252, no index.xml): saldenliste.txt (accounts, customers and suppliers with opening and year balances), kontoblatt.txt (one line per account side, each posted against the clearing account), journal.txt (only recognised).</summary>
-public class MesonicTests : Providers3Lauf
+public class MesonicTests : ProviderLauf
 {
     [Fact]
     public void Mesonic_NachAddison()

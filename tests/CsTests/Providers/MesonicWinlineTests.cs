@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Mesonic Winline (cp1252): mandantenstamm.txt (client, fiscal year), kontenplan/debitoren/kreditoren.txt, kontoblatt.txt (one line per side against the clearing account, period column), saldenliste.txt (opening balances become postings); index.xml names the columns.</summary>
-public class MesonicWinlineTests : Providers3Lauf
+public class MesonicWinlineTests : ProviderLauf
 {
     [Fact]
     public void MesonicWinline_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Micos (only under IsVorabstand in the list, chosen here by name): fibu_sachkonten, fibu_personenkonten, fibu_buchungskopf (voucher, dates, opening-balance kind) and fibu_buchungen (lines with S/H sign) .txt; index.xml names the columns.</summary>
-public class MicosTests : Providers3Lauf
+public class MicosTests : ProviderLauf
 {
     [Fact]
     public void Micos_NachAddison()

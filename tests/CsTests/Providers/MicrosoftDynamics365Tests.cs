@@ -2,7 +2,7 @@ using System.IO;
 using Xunit;
 
 /// <summary>Microsoft Dynamics 365 (UTF-8, German amounts): customer, vendor, glaccount (net change as balance), glentry, custledgerentry, vendorledgerentry .txt, each line against the clearing account; index.xml names the columns and the fiscal year.</summary>
-public class MicrosoftDynamics365Tests : Providers3Lauf
+public class MicrosoftDynamics365Tests : ProviderLauf
 {
     [Fact]
     public void MicrosoftDynamics365_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Microsoft Dynamics BTR (UTF-8, no header rows): 02_Sachkonto, 04_Debitor, 06_Kreditor, 03_Sachposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
-public class MicrosoftDynamicsBTRTests : Providers3Lauf
+public class MicrosoftDynamicsBTRTests : ProviderLauf
 {
     [Fact]
     public void MicrosoftDynamicsBTR_NachAddison()

@@ -2,7 +2,7 @@ using System.IO;
 using Xunit;
 
 /// <summary>Microsoft Dynamics CHE (UTF-8, no header rows): fibukonto, debitor, kreditor, fibuposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
-public class MicrosoftDynamicsCHETests : Providers3Lauf
+public class MicrosoftDynamicsCHETests : ProviderLauf
 {
     [Fact]
     public void MicrosoftDynamicsCHE_NachAddison()

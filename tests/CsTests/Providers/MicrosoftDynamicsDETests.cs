@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Microsoft Dynamics DE (Navision) (UTF-8, no header rows): sachkonto, debitor, kreditor, sachposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
-public class MicrosoftDynamicsDETests : Providers3Lauf
+public class MicrosoftDynamicsDETests : ProviderLauf
 {
     [Fact]
     public void MicrosoftDynamicsDE_NachAddison()

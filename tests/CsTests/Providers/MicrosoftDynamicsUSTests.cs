@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Microsoft Dynamics US (UTF-8, no header rows): gl_account, customer, vendor, gl_entry .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
-public class MicrosoftDynamicsUSTests : Providers3Lauf
+public class MicrosoftDynamicsUSTests : ProviderLauf
 {
     [Fact]
     public void MicrosoftDynamicsUS_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>MonKey (cp1252, TAB): mandant.txt (client; the fiscal year from the name of buchungen2024.txt), kontenrahmen2024.txt (accounts, customers, suppliers), sachkonten/debitoren/kreditoren2024.txt (account sheets; "EB-Wert:" lines are opening balances).</summary>
-public class MonKeyTests : Providers3Lauf
+public class MonKeyTests : ProviderLauf
 {
     [Fact]
     public void MonKey_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>msu (UTF-8): mandant.txt (client; the fiscal year from the name of journal2024.txt), kontenrahmen.txt (general ledger by length, customers and suppliers by range), journal2024.txt (postings with debit and credit account).</summary>
-public class MsuTests : Providers3Lauf
+public class MsuTests : ProviderLauf
 {
     [Fact]
     public void Msu_NachAddison()

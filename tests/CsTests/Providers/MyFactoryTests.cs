@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>myfactory (UTF-8): impersonalaccount (general ledger), addresses + customers/suppliers (D/K numbers, the letter replaced by the prefix 1/7), bookingdetails (account or personal account, contra account, debit/credit/tax, period); index.xml gives the fiscal year.</summary>
-public class MyFactoryTests : Providers3Lauf
+public class MyFactoryTests : ProviderLauf
 {
     [Fact]
     public void MyFactory_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Netsuite (UTF-8, TAB): company (client, "FY 2024"), accountslist, receivable/payable_master_data, genledger, receivables, payables (one line per side against the clearing account), account_balances (year balance of each account).</summary>
-public class NetsuiteTests : Providers3Lauf
+public class NetsuiteTests : ProviderLauf
 {
     [Fact]
     public void Netsuite_NachAddison()

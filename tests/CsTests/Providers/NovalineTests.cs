@@ -4,7 +4,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>Novaline (cp1252, TAB): sachkonten, adressen + debitoren/kreditoren (collective accounts skipped), buchungen.csv (one line per side with S/H flag and period; the lines of one posting number are joined), staaten.csv; index.xml gives client and fiscal year.</summary>
-public class NovalineTests : Providers3Lauf
+public class NovalineTests : ProviderLauf
 {
     [Fact]
     public void Novaline_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Oracle (only under IsVorabstand in the list, chosen here by name; UTF-8, LF): parameter.csv (client, periods), *_NaturalAccountValues, *_CustomersMasterData/*_SupplierMasterData (collective accounts skipped), *_AccountsOpeningBalances, *_GeneralLedgerAccountingEntries, *_ReceivablesAccounting, *_PayablesAccounting (expense lines; the supplier gets the reversed amount), each line against the clearing account; the manual check needs a clx_job file.</summary>
-public class OracleTests : Providers3Lauf
+public class OracleTests : ProviderLauf
 {
     [Fact]
     public void Oracle_NachAddison()

@@ -4,7 +4,7 @@ using TelroVo.Toolbox.Common.Parameter;
 using Xunit;
 
 /// <summary>Parity Software (UTF-8): firmenstamm, sachkonten, personenkonten + anschriften, journalzeilen (one line per account side, sign from S/H and the posting key), kontensummen (opening and monthly totals), offeneposten; index.xml names the columns and the fiscal year.</summary>
-public class ParityTests : Providers3Lauf
+public class ParityTests : ProviderLauf
 {
     [Fact]
     public void Parity_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Powerbird (cp1252, no header rows): ELFDA (client), ELOPE (fiscal year), ELOSK, ELKUN, ELLIF (accounts), ELOPJ (posting lines with contra account; the lines of one posting number are joined), ELJKT (opening balance and year movement per account).</summary>
-public class PowerbirdTests : Providers3Lauf
+public class PowerbirdTests : ProviderLauf
 {
     [Fact]
     public void Powerbird_NachAddison()

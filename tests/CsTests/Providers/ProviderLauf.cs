@@ -143,4 +143,33 @@ public abstract class ProviderLauf : IDisposable
         Assert.True(salden.Any(z => z.Split(';').Contains(konto) && z.Split(';').Contains(betrag)),
             konto + " " + betrag + " nicht in:\n" + string.Join("\n", salden));
     }
+
+    /// <summary>The clearing account and the opening-balance account the run set in Faktoren.</summary>
+    protected string Verrechnung => faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+    protected string Vortrag => faktoren.Neu_Skr_Sv_Sach.ToString();
+
+    /// <summary>The folder of a stored export under tests/CsTests/Data/Providers.</summary>
+    protected static string Daten(string beispiel)
+    {
+        return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers", beispiel);
+    }
+
+    /// <summary>
+    /// Writes the lists read once more with ZalvoVo "akte", as the form does when AKTE is the
+    /// target, and gives the lines of one MTA file.
+    /// </summary>
+    protected string[] Akte(ThirdPartyProvidersImport tpi, string art)
+    {
+        faktoren.ZalvoVo = "akte";
+        using (var m = new Meldungen())
+        {
+            var kontenrahmen = new Kontenrahmen();
+            tpi.Dateien_Erstellen_NEU(faktoren, kontenrahmen, kontenrahmen);
+            Assert.True(m.Texte.Count == 0, string.Join("\n---\n", m.Texte));
+        }
+        string datei = Path.Combine(Export, faktoren.Mandant_Nummer_Neu.ToString(), "Fibu", Convert.ToDateTime(faktoren.Wj_Beginn).ToString("ddMMyyyy"),
+            art + "_" + faktoren.Mandant_Nummer_Neu + "_" + Convert.ToDateTime(faktoren.Wj_Beginn).ToString("yyyyMMdd") + "-" + Convert.ToDateTime(faktoren.Wj_Ende).ToString("yyyyMMdd") + ".mta");
+        Assert.True(File.Exists(datei), string.Join(", ", Directory.GetFiles(Export, "*", SearchOption.AllDirectories)));
+        return File.ReadAllLines(datei, Encoding.GetEncoding("ISO-8859-15")).Select(z => z.Trim()).ToArray();
+    }
 }

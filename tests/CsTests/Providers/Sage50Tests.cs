@@ -4,7 +4,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>Sage 50 (cp1252): sg_fib_perioden (fiscal year from 12 periods), sg_adressen (names of D/K numbers), sg_fib_konten (accounts S/D/K with opening, movement and closing balances in fixed columns; D/K replaced by the prefix 1/7), sg_fib_buch (debit and credit account per posting); index.xml names the posting columns.</summary>
-public class Sage50Tests : Providers3Lauf
+public class Sage50Tests : ProviderLauf
 {
     [Fact]
     public void Sage50_NachAddison()

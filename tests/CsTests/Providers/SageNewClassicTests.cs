@@ -3,7 +3,7 @@ using System.IO;
 using Xunit;
 
 /// <summary>Sage New Classic end to end: the export that ThirdParty/SageNewClassicEinlesenTests reads, with the v00_mandantfeldformate.csv (account length, fiscal year) that the manual check and MandantenDaten need; the client number comes from the DataSupplier name "(00123) ...".</summary>
-public class SageNewClassicTests : Providers3Lauf
+public class SageNewClassicTests : ProviderLauf
 {
     [Fact]
     public void SageNewClassic_NachAddison()

@@ -2,7 +2,7 @@ using System.IO;
 using Xunit;
 
 /// <summary>SAP R/3 (UTF-8, TAB, eight header lines per file): TXW_GLACC (accounts that the trial balance names), TXW_CUST, TXW_VENDOR (numbers get the prefix 1/7), TXW_BBACC (balances per period and company code), TXW_FI_POS (document lines; a customer or supplier column puts the line on the person account, the lines of one document are joined).</summary>
-public class SapR3Tests : Providers3Lauf
+public class SapR3Tests : ProviderLauf
 {
     [Fact]
     public void SapR3_NachAddison()

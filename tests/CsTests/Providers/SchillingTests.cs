@@ -4,7 +4,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>AS400-Schilling (cp1252): fixed-width records in sachstamm, debistamm, kredstamm, bubew, sachsusa/debisusa/kredsusa and debiop; the client from index.xml. The open item also goes to AKTE.</summary>
-public class SchillingTests : Providers4Lauf
+public class SchillingTests : ProviderLauf
 {
     [Fact]
     public void Schilling_NachAddisonUndAkte()

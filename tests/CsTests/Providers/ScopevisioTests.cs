@@ -3,7 +3,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>Scopevisio (cp1252, no index.xml): Firma, Kontenplan, Debitoren, Kreditoren; Sachkontenblaetter (one line per account sheet) with the personal accounts behind the collective accounts 1400/1600 taken from Buchungen.txt. The postings also go to AKTE.</summary>
-public class ScopevisioTests : Providers4Lauf
+public class ScopevisioTests : ProviderLauf
 {
     [Fact]
     public void Scopevisio_NachAddisonUndAkte()

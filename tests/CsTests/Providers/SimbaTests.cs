@@ -3,7 +3,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>Simba (cp1252, GDPdU): kontenplan.asc (accounts that the balance file names), *_bb.asc (postings), *_kw.asc (balances: opening against 9000 in month 1, year movements in month 12), *_an.asc (assets, US decimals). The postings and the asset also go to AKTE.</summary>
-public class SimbaTests : Providers4Lauf
+public class SimbaTests : ProviderLauf
 {
     [Fact]
     public void Simba_NachAddisonUndAkte()

@@ -6,7 +6,7 @@ using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>SyskaEuroFibu (cp1252, TAB, LF line ends, header lines): stamm.txt (client, fiscal-year start month), s2024 (year from the file name), d2024, k2024, b2024 (both sides of a posting under one Buchungszaehler), sald2024 (opening balance also as a carry-forward posting).</summary>
-public class SyskaEuroFibuTests : Providers4Lauf
+public class SyskaEuroFibuTests : ProviderLauf
 {
     [Fact]
     public void SyskaEuroFibu_NachAddison()

@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Syska (UTF-8, GDPdU without header lines): fibu_firmendaten, fibu_konto (accounts, customers, suppliers by c_kontoart), fibu_belegzeile (one line per account side against the clearing account), fibu_periodensaldo (opening balance also as a carry-forward posting).</summary>
-public class SyskaTests : Providers4Lauf
+public class SyskaTests : ProviderLauf
 {
     [Fact]
     public void Syska_NachAddison()

@@ -4,7 +4,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>Timeline (cp1252, GDPdU, registered only under Statics.IsVorabstand, chosen by name): kontostammdaten (ktoart 1/2/3), buchungssaetze_gdpdu (one line per account side, US decimals, opening balances against "Saldenvorträge"); buchungsbelege_kontierungen is only recognised.</summary>
-public class TimeLineTests : Providers4Lauf
+public class TimeLineTests : ProviderLauf
 {
     [Fact]
     public void TimeLine_NachAddison()

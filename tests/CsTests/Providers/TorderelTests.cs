@@ -4,7 +4,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>Torderel archive export (cp1252, GDPdU without header lines): index.csv, mandantendaten (advisor, client, fiscal year, account length), bereichsuebersicht (posting areas), sachkontenstamm, debitorenkreditorenstammdaten, buchungssatzprotokoll (the line of the collective account, Kontorolle 2, is skipped), mvz (monthly balances). The files go to advisor\client\Fibu\year, as the form sets the advisor number from the client.</summary>
-public class TorderelTests : Providers4Lauf
+public class TorderelTests : ProviderLauf
 {
     [Fact]
     public void Torderel_NachAddison()

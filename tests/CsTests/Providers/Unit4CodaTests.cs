@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Unit4Coda (cp1252, GDPdU, registered only under Statics.IsVorabstand, chosen by name): unit4coda.txt marks the export, export_*.csv holds one signed line per account side (accounts and their names come from the postings).</summary>
-public class Unit4CodaTests : Providers4Lauf
+public class Unit4CodaTests : ProviderLauf
 {
     [Fact]
     public void Unit4Coda_NachAddison()

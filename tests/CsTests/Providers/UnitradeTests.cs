@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Unitrade (cp1252, GDPdU): *_kto.csv (accounts, customers and suppliers with their collective account, whose postings are skipped), *_buch.csv (one line per account side, US decimals, S/H), *_susa.csv (header line, balances).</summary>
-public class UnitradeTests : Providers4Lauf
+public class UnitradeTests : ProviderLauf
 {
     [Fact]
     public void Unitrade_NachAddison()

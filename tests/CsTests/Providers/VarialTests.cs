@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Varial (cp1252, GDPdU with header lines): firma, sachkonto, personenkonto (collective accounts are skipped in the postings), sach-/debitoren-/kreditorenbuchungen (account sheets, Buchungsart "SV" as carry-forward).</summary>
-public class VarialTests : Providers4Lauf
+public class VarialTests : ProviderLauf
 {
     [Fact]
     public void Varial_NachAddison()

@@ -3,7 +3,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>Vectron Kassensystem (UTF-8, GDPdU cash register with header lines): cashpointclosing (client, month of the closing as fiscal period), transactions (which receipts count, "Anfangsbestand" is left out), transactions_vat (gross amount per tax key against the register's transit account; key 1 goes to 8400, key 2 to 8300).</summary>
-public class VectronKasseTests : Providers4Lauf
+public class VectronKasseTests : ProviderLauf
 {
     [Fact]
     public void VectronKasse_NachAddison()

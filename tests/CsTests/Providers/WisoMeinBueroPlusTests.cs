@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Wiso Mein Büro-Plus / Orgamax (cp1252, header lines): gobdmandant, gobdkontenplan, gobdbuchungssaetze (the collective account 10000 is replaced by the customer or supplier number the posting names, which also creates that person account).</summary>
-public class WisoMeinBueroPlusTests : Providers4Lauf
+public class WisoMeinBueroPlusTests : ProviderLauf
 {
     [Fact]
     public void WisoMeinBueroPlus_NachAddison()

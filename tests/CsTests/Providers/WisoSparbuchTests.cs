@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>Wiso Sparbuch (cp1252, header lines): firmenstammblatt (client, chart), susaliste (accounts, customers and suppliers with their balances), buchungsliste (both sides of a posting under one Buchungsnummer).</summary>
-public class WisoSparbuchTests : Providers4Lauf
+public class WisoSparbuchTests : ProviderLauf
 {
     [Fact]
     public void WisoSparbuch_NachAddison()

@@ -3,7 +3,7 @@ using System.Text;
 using Xunit;
 
 /// <summary>Xba (cp1252, GDPdU with header lines, registered only under Statics.IsVorabstand, chosen by name): aofir (client, fiscal year), aokto (accounts by ObjectID and Kontotyp), aobzl (one line per account side referring to accounts by ObjectID; SV "Wahr" is a carry-forward).</summary>
-public class XbaTests : Providers4Lauf
+public class XbaTests : ProviderLauf
 {
     [Fact]
     public void Xba_NachAddison()
