@@ -4,12 +4,12 @@ using TelroVo.Toolbox.Common.Parameter;
 using Xunit;
 
 /// <summary>
-/// 006 Analyse and Inventarentwicklung: recognising an asset-only export and writing the ANL
-/// client line.
+/// Common.Parameter's Analyse and Inventarentwicklung: recognising an asset-only export and
+/// writing the ANL client line.
 /// </summary>
 public class AnalyseAnlagenTests : IDisposable
 {
-    private readonly string Import = Path.Combine(Path.GetTempPath(), "CsTests006a_" + Guid.NewGuid().ToString("N"));
+    private readonly string Import = Path.Combine(Path.GetTempPath(), "AnalyseAnlagen_" + Guid.NewGuid().ToString("N"));
 
     public AnalyseAnlagenTests() => Directory.CreateDirectory(Import);
 

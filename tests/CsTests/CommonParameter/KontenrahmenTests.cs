@@ -7,13 +7,14 @@ using TelroVo.Toolbox.Common.Parameter;
 using Xunit;
 
 /// <summary>
-/// 006 Kontenrahmen: reads skr.ini, builds the skip accounts (standard from skr.ini or the
-/// client's dtb_skipkonten.csv) and the chart-of-accounts redirect (standard table KRxxKRyy.csv
-/// beside the program, or the client's dtb_umleitung.csv), then converts account numbers.
+/// Common.Parameter's Kontenrahmen: reads skr.ini, builds the skip accounts (standard from skr.ini
+/// or the client's dtb_skipkonten.csv) and the chart-of-accounts redirect (standard table
+/// KRxxKRyy.csv beside the program, or the client's dtb_umleitung.csv), then converts account
+/// numbers.
 /// </summary>
 public class KontenrahmenTests : IDisposable
 {
-    private readonly string Arbeit = Path.Combine(Path.GetTempPath(), "CsTests006_" + Guid.NewGuid().ToString("N"));
+    private readonly string Arbeit = Path.Combine(Path.GetTempPath(), "Kontenrahmen_" + Guid.NewGuid().ToString("N"));
     private readonly string Import;
     // The standard tables ship beside the program: Application.StartupPath\DesktopToolbox\Config\KrUmleitung\Standard.
     private readonly string StandardOrdner = Path.Combine(Application.StartupPath, "DesktopToolbox", "Config", "KrUmleitung", "Standard");

@@ -9,8 +9,8 @@ using Xunit;
 namespace CsTests.DataCube
 {
     /// <summary>
-    /// The DALTETEC payroll text exports (020) into the cube: several export files, the payroll
-    /// years of the profile and German numbers on any machine.
+    /// The DALTETEC payroll text exports (DataCube.DALTETEC) into the cube: several export files,
+    /// the payroll years of the profile and German numbers on any machine.
     /// </summary>
     public partial class DataCubeLadenTests
     {

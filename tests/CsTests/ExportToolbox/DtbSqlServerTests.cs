@@ -10,8 +10,8 @@ using Xunit;
 namespace CsTests.ExportToolbox
 {
     /// <summary>
-    /// The SQL output of the ExportToolbox (042 DtbSqlServer) into a database behind the SQL Server
-    /// stand-in, with the items read from the ADDISON stand-in.
+    /// The SQL output of the ExportToolbox (ExportToolbox.Ausgabe's DtbSqlServer) into a database
+    /// behind the SQL Server stand-in, with the items read from the ADDISON stand-in.
     /// </summary>
     public class DtbSqlServerTests : IClassFixture<SqlServerStandIn>
     {

@@ -11,12 +11,12 @@ using Xunit;
 using InventarBewegung = TelroVo.Toolbox.Common.Parameter.InventarBewegung;
 
 /// <summary>
-/// 007: BuildMTA writes the AKTE transfer file (MTA) for one client and fiscal year from the Daten
-/// objects, as 021 Akte.DoExport calls it; the file is ISO-8859-15.
+/// BuildMTA writes the AKTE transfer file (MTA) for one client and fiscal year from the Daten
+/// objects, as Common.Ausgabe's Akte.DoExport calls it; the file is ISO-8859-15.
 /// </summary>
 public class BuildMtaTests : IDisposable
 {
-    private readonly string Ausgabe = Path.Combine(Path.GetTempPath(), "CsTests007_" + Guid.NewGuid().ToString("N"));
+    private readonly string Ausgabe = Path.Combine(Path.GetTempPath(), "MTABuilder_" + Guid.NewGuid().ToString("N"));
     private readonly Mandant mandant = new Mandant { MandNr = "10001", WjVon = "2024.01.01", WjBis = "2024.12.31" };
     private readonly Faktoren faktoren = new Faktoren { ProviderName = "addison" };
 

@@ -16,7 +16,7 @@ using Xunit;
 /// </summary>
 public abstract class ProviderLauf : IDisposable
 {
-    protected readonly string Arbeit = Path.Combine(Path.GetTempPath(), "CsTestsP1_" + Guid.NewGuid().ToString("N"));
+    protected readonly string Arbeit = Path.Combine(Path.GetTempPath(), "Providers_" + Guid.NewGuid().ToString("N"));
     protected readonly string Import;
     protected readonly string Export;
     protected readonly Faktoren faktoren = new Faktoren();

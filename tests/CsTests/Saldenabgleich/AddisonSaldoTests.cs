@@ -6,8 +6,8 @@ using static CsTests.Saldenabgleich.SaldenabgleichTests;
 namespace CsTests.Saldenabgleich
 {
     /// <summary>
-    /// Saldenabgleich (004 with 043 Addison_Saldo): the balance list that matches the host in every
-    /// account, read with a blank line, and compared against a short fiscal year.
+    /// Saldenabgleich (with Saldenabgleich.Salden's Addison_Saldo): the balance list that matches
+    /// the host in every account, read with a blank line, and compared against a short fiscal year.
     /// </summary>
     public class AddisonSaldoTests
     {

@@ -7,9 +7,9 @@ using static CsTests.Saldenabgleich.SaldenabgleichTests;
 namespace CsTests.Saldenabgleich
 {
     /// <summary>
-    /// Saldenabgleich (004 with 044) in the AKTE environment: clients, fiscal years and balances come
-    /// from AKTE tables, held in PostgreSQL behind the SQL Server stand-in. The 2024 balances of
-    /// client 1001 are the same as in the ADDISON test data.
+    /// Saldenabgleich (with Saldenabgleich.AkteDALTETECSalden) in the AKTE environment: clients,
+    /// fiscal years and balances come from AKTE tables, held in PostgreSQL behind the SQL Server
+    /// stand-in. The 2024 balances of client 1001 are the same as in the ADDISON test data.
     /// </summary>
     public class SaldenabgleichAkteTests : IClassFixture<SqlServerStandIn>
     {

@@ -13,10 +13,11 @@ using Xunit;
 namespace CsTests.Saldenabgleich
 {
     /// <summary>
-    /// Saldenabgleich (004 with 043): the jobs of FormMain against the ADDISON stand-in, driven as
-    /// a user would (client search, file dialog, bar buttons). The host holds client 1001 with two
-    /// fiscal years; its 2024 balances differ from Saldenliste.csv in account 1200 (100,00), 8400
-    /// is missing in the file, 9999 is missing in the host, 0480 (all zero) is missing in the file.
+    /// Saldenabgleich (with Saldenabgleich.Salden): the jobs of FormMain against the ADDISON
+    /// stand-in, driven as a user would (client search, file dialog, bar buttons). The host holds
+    /// client 1001 with two fiscal years; its 2024 balances differ from Saldenliste.csv in account
+    /// 1200 (100,00), 8400 is missing in the file, 9999 is missing in the host, 0480 (all zero) is
+    /// missing in the file.
     /// </summary>
     public class SaldenabgleichTests
     {

@@ -8,8 +8,9 @@ using Xunit;
 namespace CsTests.SqlServer
 {
     /// <summary>
-    /// Saldenabgleich's AKTE side (044) reads clients, fiscal years, balances and the product name
-    /// from an AKTE database; here the AKTE tables live in PostgreSQL behind the SQL Server stand-in.
+    /// Saldenabgleich's AKTE side (Saldenabgleich.AkteDALTETECSalden) reads clients, fiscal years,
+    /// balances and the product name from an AKTE database; here the AKTE tables live in PostgreSQL
+    /// behind the SQL Server stand-in.
     /// </summary>
     public class AkteSaldenTests : IClassFixture<SqlServerStandIn>
     {
@@ -53,11 +54,11 @@ INSERT INTO dbo.Einstellungen VALUES (N'InfoSetupTyp', N'1'), (N'Anderes', N'4')
         private static SaldenAkteDALTETEC Akte() =>
             new SaldenAkteDALTETEC(Convert.ToBase64String(Encoding.UTF8.GetBytes("127.0.0.1," + SqlServerStandIn.Port + "|" + Db + "|toolbox|toolbox")));
 
-        /// <summary>044 shows a modal message box on any failure: run it with a time limit.</summary>
+        /// <summary>The AKTE side shows a modal message box on any failure: run it with a time limit.</summary>
         private static T Within<T>(Func<T> f)
         {
             var task = Task.Run(f);
-            Assert.True(task.Wait(TimeSpan.FromSeconds(30)), "044 did not answer (an error message box is open)");
+            Assert.True(task.Wait(TimeSpan.FromSeconds(30)), "The AKTE side did not answer (an error message box is open)");
             return task.Result;
         }
 

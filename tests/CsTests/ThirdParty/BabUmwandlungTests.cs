@@ -8,14 +8,14 @@ using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>
-/// 017: ThirdPartyProvidersImport driven as the Datenkonverter form drives it: MandantenDaten
-/// (provider chosen by name) reads the client from the export, Ordnerauslesen reads accounts,
-/// postings and balances, Dateien_Erstellen_NEU writes them through 021 (ADDISON files or the
-/// AKTE MTA file). The export is a small BAB one (fib_prisum.unl, bil_bk.unl, index.xml).
+/// ThirdPartyProvidersImport driven as the Datenkonverter form drives it: MandantenDaten (provider
+/// chosen by name) reads the client from the export, Ordnerauslesen reads accounts, postings and
+/// balances, Dateien_Erstellen_NEU writes them through Common.Ausgabe (ADDISON files or the AKTE
+/// MTA file). The export is a small BAB one (fib_prisum.unl, bil_bk.unl, index.xml).
 /// </summary>
 public class BabUmwandlungTests : IDisposable
 {
-    private readonly string Arbeit = Path.Combine(Path.GetTempPath(), "CsTests017_" + Guid.NewGuid().ToString("N"));
+    private readonly string Arbeit = Path.Combine(Path.GetTempPath(), "BabUmwandlung_" + Guid.NewGuid().ToString("N"));
     private readonly string Import;
     private readonly string Export;
 

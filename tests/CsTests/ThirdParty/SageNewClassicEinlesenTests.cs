@@ -6,14 +6,14 @@ using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>
-/// 017 SageNewClassic.DatenEinlesen as Ordnerauslesen reaches it: field maps from index.xml,
-/// bank details and collective accounts looked up by the customer reader, general ledger
+/// ThirdPartyProviders' SageNewClassic.DatenEinlesen as Ordnerauslesen reaches it: field maps from
+/// index.xml, bank details and collective accounts looked up by the customer reader, general ledger
 /// accounts, the three balance lists (Haben written negative, other currencies left out) and the
 /// postings built from them.
 /// </summary>
 public class SageNewClassicEinlesenTests : IDisposable
 {
-    private readonly string Import = Path.Combine(Path.GetTempPath(), "CsTests017Sage_" + Guid.NewGuid().ToString("N"));
+    private readonly string Import = Path.Combine(Path.GetTempPath(), "SageNewClassicEinlesen_" + Guid.NewGuid().ToString("N"));
 
     public SageNewClassicEinlesenTests()
     {

@@ -4,7 +4,7 @@ Imports TelroVo.Toolbox.DesktopTools.Parameter
 
 Namespace AdExport
 
-    ''' <summary>039's readers on host data given to the ADDISON stand-in (TestData/AdExport/AddisonDaten.json).</summary>
+    ''' <summary>DesktopTools.AdExport's readers on host data given to the ADDISON stand-in (TestData/AdExport/AddisonDaten.json).</summary>
     Public Class AdexportAuslesenTest
 
         Private Shared Function Auslesen() As AdexportAuslesen

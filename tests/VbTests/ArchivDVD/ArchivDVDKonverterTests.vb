@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports HauptForm = ArchivDVDKonverter.Form1
 
 ''' <summary>
-''' 009: the Archiv-DVD-Konverter main form (Form1) run as a user does on a small archive DVD: two
+''' The Archiv-DVD-Konverter main form (Form1) run as a user does on a small archive DVD: two
 ''' Torderel clients (one year each: mandantendaten.csv, index.xml, Sachkonten, Buchungen, MVZ,
 ''' a receipt), one Eurodata client (stammdaten.csv, susa, journal), one Agenda client (agc_man,
 ''' AGF_* files) and one Simba client (client list at the top; index.xml naming its *.ASC files, as
@@ -16,7 +16,7 @@ Public Class ArchivDVDKonverterTests
     Implements IDisposable
 
     Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
-    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests009_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "ArchivDVDKonverter_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Archiv As String = Path.Combine(Arbeit, "in", "Archiv")
     Private ReadOnly Export As String = Path.Combine(Arbeit, "out")
     Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports ArchivAdminForm = TelroVo.Toolbox.ArchivDVDKonverter.Administration.Form1
 
 ''' <summary>
-''' 002: the Archiv-DVD administration form loads Lizenz.tko, EinstellungenArchivDVDKonverter.ini
+''' The Archiv-DVD administration form loads Lizenz.tko, EinstellungenArchivDVDKonverter.ini
 ''' (Base64 lines) and skr.ini from &lt;cwd&gt;\Config and PfadangabenArchivDVDKonverter.ini from
 ''' Documents\DesktopToolbox, and Speichern writes them back. No Config\Administration.ini: the
 ''' admin parts stay locked.
@@ -12,7 +12,7 @@ Public Class ArchivDvdAdministrationTests
     Implements IDisposable
 
     Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
-    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests002_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "ArchivDvdAdministration_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")
     Private ReadOnly PfadDatei As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox", "PfadangabenArchivDVDKonverter.ini")
     Private ReadOnly PfadDateiAlt As Byte()

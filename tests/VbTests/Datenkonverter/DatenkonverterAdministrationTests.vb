@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports AdminForm = TelroVo.Toolbox.Datenkonverter.Administration.Form1
 
 ''' <summary>
-''' 023: the Datenkonverter administration form loads Lizenz.tko, EinstellungenDatenKonverter.ini
+''' The Datenkonverter administration form loads Lizenz.tko, EinstellungenDatenKonverter.ini
 ''' and skr.ini from &lt;cwd&gt;\Config and the paths file from Documents\DesktopToolbox, and
 ''' Speichern writes them back. No Config\Administration.ini: the admin parts stay locked.
 ''' </summary>
@@ -17,7 +17,7 @@ Public Class DatenkonverterAdministrationTests
         "PruefMandantImport PruefMandantExport DokumenteBewegen").Split(" "c)
 
     Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
-    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests023_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "DatenkonverterAdministration_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")
     Private ReadOnly PfadDatei As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "DesktopToolbox", "PfadangabenDatenKonverter.ini")
     Private ReadOnly PfadDateiAlt As Byte()

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports HauptForm = Datenkonverter.Form1
 
 ''' <summary>
-''' 013: the GDPdU-Konverter main form (Form1) run as a user does on a small BAB export
+''' The GDPdU-Konverter main form (Form1) run as a user does on a small BAB export
 ''' (index.xml, fib_prisum.unl, bil_bk.unl): read it with the provider chosen by hand and found by
 ''' AutoFinder, convert it (Aufbereiten) into ADDISON files with and without a change of the chart
 ''' of accounts, the settings form, New, Exit and About. The chart table skr.ini and the standard
@@ -16,7 +16,7 @@ Public Class DatenkonverterTests
     Implements IDisposable
 
     Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
-    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests013_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "Datenkonverter_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Import As String = Path.Combine(Arbeit, "in", "20241001")
     Private ReadOnly Export As String = Path.Combine(Arbeit, "out")
     Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports AdminForm = TelroVo.Toolbox.DesktopTools.Administration.Form1
 
 ''' <summary>
-''' 040: the DesktopTools administration form loads Manuell.ini, Automatik.ini,
+''' The DesktopTools administration form loads Manuell.ini, Automatik.ini,
 ''' EinstellungenDesktoptools.ini, Login.ini and Automatik_Mandanten.ini from &lt;cwd&gt;\Config and
 ''' PfadangabenDesktoptools.ini from Documents\DesktopToolbox; Speichern writes them back.
 ''' No Administration.ini: the admin parts stay locked.
@@ -12,7 +12,7 @@ Public Class DesktopToolsAdministrationTests
     Implements IDisposable
 
     Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
-    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests040_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "DesktopToolsAdministration_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")
     Private ReadOnly PfadDatei As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox", "PfadangabenDesktoptools.ini")
     Private ReadOnly PfadDateiAlt As Byte()

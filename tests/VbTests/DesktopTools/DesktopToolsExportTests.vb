@@ -3,16 +3,17 @@ Imports System.Windows.Forms
 Imports ExportForm = DesktopTools.Form1
 
 ''' <summary>
-''' 003: the Export-Toolbox form (behind Program's -Key: check) signs in to the ADDISON stand-in
-''' with Config\Login.ini, lists the clients, and writes one file per chosen section through 039's
-''' AdexportAuslesen. Host data: TestData/DesktopTools/AddisonDaten.json. No Lizenz.tko and no
-''' Manuell.ini: the licence leaves every section disabled; the tests tick the sections behind it.
+''' The Export-Toolbox form (behind Program's -Key: check) signs in to the ADDISON stand-in with
+''' Config\Login.ini, lists the clients, and writes one file per chosen section through
+''' DesktopTools.AdExport's AdexportAuslesen. Host data: TestData/DesktopTools/AddisonDaten.json. No
+''' Lizenz.tko and no Manuell.ini: the licence leaves every section disabled; the tests tick the
+''' sections behind it.
 ''' </summary>
 Public Class DesktopToolsExportTests
     Implements IDisposable
 
     Private ReadOnly AltesVerzeichnis As String = Directory.GetCurrentDirectory()
-    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "VbTests003_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Arbeit As String = Path.Combine(Path.GetTempPath(), "DesktopToolsExport_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Config As String = Path.Combine(Arbeit, "Config")
     Private ReadOnly Export As String = Path.Combine(Arbeit, "Export")
     Private ReadOnly Jahr As String = Path.Combine(Arbeit, "Export", "01.01.2024 - 31.12.2024")
@@ -73,7 +74,7 @@ Public Class DesktopToolsExportTests
         End Using
     End Sub
 
-    ''' <summary>Settings as 040 writes them; the program flags (the licence) stay 0.</summary>
+    ''' <summary>Settings as DesktopTools.Administration writes them; the program flags (the licence) stay 0.</summary>
     Private Sub Einstellungen(csv As String, txt As String, encoding As String, semikolon As String, skipSusa As String, zeitstempel As String)
         Dim werte = {"0", "0", semikolon, ",", semikolon, ",", "0", "0", "0", "0", "0", "0", csv, txt, "0", "0", "0", "0", encoding, "0", "0", skipSusa, "0", zeitstempel}
         File.WriteAllLines(Path.Combine(Config, "EinstellungenDesktoptools.ini"), werte.Select(AddressOf B64), Text.Encoding.Default)

@@ -2,9 +2,9 @@ Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 ''' <summary>
-''' 024 AgendaImport, joined as provider "Agenda" of 017: the client (number, fiscal year, name)
-''' comes from agc_man.csv; accounts, persons, postings (AGF_KBU details to the AGF_SDK rows) and
-''' yearly totals go to Addisonimport.csv and Saldenliste.csv.
+''' AgendaImport (Datenkonverter.Agenda), joined as provider "Agenda" of ThirdPartyProviders: the
+''' client (number, fiscal year, name) comes from agc_man.csv; accounts, persons, postings (AGF_KBU
+''' details to the AGF_SDK rows) and yearly totals go to Addisonimport.csv and Saldenliste.csv.
 ''' </summary>
 Public Class AgendaImportTests
     <Fact>

@@ -1,9 +1,10 @@
 Imports TelroVo.Toolbox.Common.Parameter
 
 ''' <summary>
-''' 025 AkteDALTETECImport, joined as provider "cs:Plus" of 017: accounts and balances from
-''' *saldenliste*, postings from the *Kontenliste.csv beside *buchungsliste*, open items from
-''' *opliste*; the documents below Dokumente\&lt;client&gt; are copied into the export.
+''' AkteDALTETECImport (Datenkonverter.AkteDALTETEC), joined as provider "cs:Plus" of
+''' ThirdPartyProviders: accounts and balances from *saldenliste*, postings from the
+''' *Kontenliste.csv beside *buchungsliste*, open items from *opliste*; the documents below
+''' Dokumente\&lt;client&gt; are copied into the export.
 ''' </summary>
 Public Class AkteDaltetecImportTests
     <Fact>

@@ -1,9 +1,9 @@
 Imports TelroVo.Toolbox.Common.Parameter
 
 ''' <summary>
-''' 015 BeosImport, joined as provider "AS400-Beos" of 017: the pipe-separated c_ideaf*.txt files
-''' (master data, postings, totals, open items) go to Addisonimport.csv, Saldenliste.csv and
-''' OpListe.csv.
+''' BeosImport (Datenkonverter.Beos), joined as provider "AS400-Beos" of ThirdPartyProviders: the
+''' pipe-separated c_ideaf*.txt files (master data, postings, totals, open items) go to
+''' Addisonimport.csv, Saldenliste.csv and OpListe.csv.
 ''' </summary>
 Public Class BeosImportTests
     <Fact>

@@ -1,8 +1,9 @@
 Imports TelroVo.Toolbox.Common.Parameter
 
 ''' <summary>
-''' 008 HannibalImport, joined as provider "Hannibal" of 017: accounts (konten.csv, ANSI), persons
-''' (personen.csv, UTF-8) and postings (buchungen.csv) go to Addisonimport.csv.
+''' HannibalImport (Datenkonverter.Hannibal), joined as provider "Hannibal" of ThirdPartyProviders:
+''' accounts (konten.csv, ANSI), persons (personen.csv, UTF-8) and postings (buchungen.csv) go to
+''' Addisonimport.csv.
 ''' </summary>
 Public Class HannibalImportTests
     <Fact>

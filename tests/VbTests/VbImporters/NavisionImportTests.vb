@@ -5,8 +5,9 @@ Imports TelroVo.Toolbox.Datenkonverter.Navision
 Imports TelroVo.Toolbox.Datenkonverter.NavisionExcel
 
 ''' <summary>
-''' 034 NavisionImport (Navision TXT) and 035 NavisionExcelImport (Navision Excel saves), driven
-''' directly: nothing in the programs calls them yet.
+''' NavisionImport (Datenkonverter.Navision, Navision TXT) and NavisionExcelImport
+''' (Datenkonverter.NavisionExcel, Navision Excel saves), driven directly: nothing in the programs
+''' calls them yet.
 ''' </summary>
 Public Class NavisionImportTests
     Private ReadOnly Ordner As String = Path.Combine(Path.GetTempPath(), "Navision_" & Guid.NewGuid().ToString("N"))

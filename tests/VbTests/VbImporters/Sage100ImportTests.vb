@@ -1,9 +1,10 @@
 Imports TelroVo.Toolbox.Common.Parameter
 
 ''' <summary>
-''' 036 Sage100Import, joined as provider "Sage100" of 017: the khk*.csv tables go to
-''' Addisonimport.csv, Saldenliste.csv and OpListe.csv. Persons take name, address and bank from
-''' khkadressen/khkbankverbindungend by their address id; amounts in the tables are en-US.
+''' Sage100Import (Datenkonverter.Sage100), joined as provider "Sage100" of ThirdPartyProviders: the
+''' khk*.csv tables go to Addisonimport.csv, Saldenliste.csv and OpListe.csv. Persons take name,
+''' address and bank from khkadressen/khkbankverbindungend by their address id; amounts in the
+''' tables are en-US.
 ''' </summary>
 Public Class Sage100ImportTests
     <Fact>
