@@ -1,6 +1,6 @@
 // Stand-in for the ADDISON host's COM library addisonbasics (Addison.Connect.ABasic and
-// Addison.Connect.ATools) as far as the DataCube (018 ZalvoVo, 005 Parameter) calls it: the
-// business-object manager with its clients, the licence helper (every feature answers
+// Addison.Connect.ATools) as far as the DataCube (DataCube.ZalvoVo, DataCube.Parameter) calls
+// it: the business-object manager with its clients, the licence helper (every feature answers
 // "not licensed") and the destination manager (install paths). Clients and users come from the
 // ADDISON stand-in's data file (ConnectDataCubeDaten.cs).
 using System;

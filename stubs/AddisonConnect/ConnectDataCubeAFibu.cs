@@ -1,5 +1,5 @@
 // Stand-in for the ADDISON host's COM library afibu (Addison.Connect.AFibu) as far as the DataCube
-// loaders (018 ZalvoVo) call it: fiscal years of a client with their accounts, account sheets
+// loaders (DataCube.ZalvoVo) call it: fiscal years of a client with their accounts, account sheets
 // (postings), open items, tax keys and payment terms; ConnectDataCubeDaten.cs fills the lists from
 // the ADDISON stand-in's data file.
 using System;

@@ -1,6 +1,6 @@
 // Stand-in for the ADDISON host's COM libraries AddisonLohn (Addison.Connect.ALohn) and AKOSTLib
-// (Addison.Connect.AKost) as far as the DataCube loaders (018 ZalvoVo) call them: payroll staff
-// with their versions and movements, wage types, health insurers and processing status; cost
+// (Addison.Connect.AKost) as far as the DataCube loaders (DataCube.ZalvoVo) call them: payroll
+// staff with their versions and movements, wage types, health insurers and processing status; cost
 // circles with their cost centres and the cost-posting export file. Staff and cost centres come
 // from the ADDISON stand-in's data file (ConnectDataCubeDaten.cs).
 using System;

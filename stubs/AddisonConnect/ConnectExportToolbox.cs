@@ -1,5 +1,5 @@
 // Stand-in for the ADDISON host's Addison.Connect.* COM types as far as the ExportToolbox
-// (041 Synomex) calls them beyond what the DataCube part (ConnectDataCube*.cs) declares.
+// (ExportToolbox.Synomex) calls them beyond what the DataCube part (ConnectDataCube*.cs) declares.
 // Data comes from the ADDISON stand-in's data file (stubs/Addison, Addison.Stub.AddisonDaten).
 using System;
 using System.Collections.Generic;

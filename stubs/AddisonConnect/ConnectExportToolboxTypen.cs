@@ -1,6 +1,6 @@
 // Stand-in for the ADDISON host's Addison.Connect.* COM types: the properties the ExportToolbox
-// (041 Synomex) reads beyond what the DataCube part (ConnectDataCube*.cs) declares. Values come
-// from the ADDISON stand-in's data file through the fiscal year / item they belong to.
+// (ExportToolbox.Synomex) reads beyond what the DataCube part (ConnectDataCube*.cs) declares.
+// Values come from the ADDISON stand-in's data file through the fiscal year / item they belong to.
 using System;
 using System.Collections.Generic;
 using System.Globalization;

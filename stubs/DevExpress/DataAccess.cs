@@ -1,5 +1,6 @@
 // Stand-in for the namespace DevExpress.Data.Access (DevExpress data layer, not served by NuGet),
-// which 004's FormMandantSearch imports: here it holds only how the grid reads a field of a row.
+// which Saldenabgleich's FormMandantSearch imports: here it holds only how the grid reads a field
+// of a row.
 using System.ComponentModel;
 
 namespace DevExpress.Data.Access

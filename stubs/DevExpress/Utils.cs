@@ -1,6 +1,6 @@
-// Stand-in for DevExpress.Utils (DevExpress WinForms, not served by NuGet): the appearance,
-// format, tooltip and mouse types that 004 Saldenabgleich uses, as plain classes over Windows Forms.
-// Only the members that 004 calls; a change to an appearance or format is reported to its owner,
+// Stand-in for DevExpress.Utils (DevExpress WinForms, not served by NuGet): the appearance, format,
+// tooltip and mouse types that Saldenabgleich uses, as plain classes over Windows Forms. Only the
+// members that Saldenabgleich calls; a change to an appearance or format is reported to its owner,
 // which applies it to the Windows Forms control.
 using System;
 using System.Collections.Generic;

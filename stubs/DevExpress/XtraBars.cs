@@ -1,7 +1,7 @@
 // Stand-in for DevExpress.XtraBars and DevExpress.XtraBars.Navigation (DevExpress WinForms, not
 // served by NuGet): the bar manager with its bars and items, and the tab pane, as thin classes over
 // Windows Forms (a FlowLayoutPanel of buttons, labels, text and combo boxes; TabControl). Only the
-// members that 004 Saldenabgleich calls. BarManager.EndInit builds one panel per visible bar into
+// members that Saldenabgleich calls. BarManager.EndInit builds one panel per visible bar into
 // the dock control of its side.
 using System;
 using System.Collections.Generic;

@@ -1,6 +1,6 @@
 // Stand-in for DevExpress.XtraEditors (DevExpress WinForms, not served by NuGet): XtraForm,
-// GroupControl, SimpleButton and the repository items (editor settings) that 004 Saldenabgleich
-// uses, as thin classes over Windows Forms. Only the members that 004 calls.
+// GroupControl, SimpleButton and the repository items (editor settings) that Saldenabgleich
+// uses, as thin classes over Windows Forms. Only the members that Saldenabgleich calls.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

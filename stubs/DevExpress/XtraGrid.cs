@@ -1,8 +1,8 @@
 // Stand-in for DevExpress.XtraGrid (DevExpress WinForms, not served by NuGet): GridControl,
-// GridView, GridColumn and GridHitInfo as used by 004 Saldenabgleich, as a thin layer over a
-// Windows Forms DataGridView. Only the members that 004 calls. The view makes one column per
-// public property of the bound list's item type; the auto filter row is a strip of text boxes
-// above the grid (one per visible column, "contains" on the display text); ExportToXlsx writes the
+// GridView, GridColumn and GridHitInfo as used by Saldenabgleich, as a thin layer over a Windows
+// Forms DataGridView. Only the members that Saldenabgleich calls. The view makes one column per
+// public property of the bound list's item type; the auto filter row is a strip of text boxes above
+// the grid (one per visible column, "contains" on the display text); ExportToXlsx writes the
 // visible columns and the shown rows with ClosedXML.
 using System;
 using System.Collections;
