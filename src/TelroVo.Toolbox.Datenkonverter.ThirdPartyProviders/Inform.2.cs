@@ -1,32 +1,52 @@
+/*
+ * Converts one bookkeeping export folder into the converter's client record, account master data,
+ * postings and balances. MandantenstammAusWirtschaftsjahr runs on its own and first: it reads
+ * company data from firma.txt, takes the fiscal year from a validity period in index.xml, and
+ * checks account number lengths in kontenplan.txt, always returning one Mandantenstamm.
+ * DatenEinlesen then locates the text files and records every account number from
+ * monatsverkehrszahlen.txt in Dict_Konten_Einzeln. Next, Datenfelder_Ermitteln maps column names
+ * to positions from index.xml, and only then are Konten, one of the two posting readers, and
+ * Saldenliste called, in that order. Every reader appends to the lists of the
+ * ThirdPartyProvidersImport it is given, and all files are decoded with the shared encoding.
+ */
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
-using System.Text;
 using System.Windows.Forms;
+using System.IO;
 using System.Xml;
 using TelroVo.Toolbox.Common.Parameter;
+using System.Text;
 using Microsoft.VisualBasic.FileIO;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {
     /// <summary>
-    /// Converts a tax-audit export made of tab-separated text files plus an index.xml, which
-    /// describes the columns of each file. It recognises the export, reads company data and the
-    /// fiscal year, and fills the import lists for accounts, postings and balances.
+    /// Most members below are fixed values exposed through IThirdPartyProvider. Of them, the
+    /// parsing methods in this class read only encoding and NameDerKlasse, so changing any other
+    /// constant changes what the interface reports, not how the files are parsed here.
     /// </summary>
     class Inform : IThirdPartyProvider
     {
+        /// <summary>
+        /// Windows code page 1252 is used for every read in this class, both File.ReadAllLines and
+        /// the Faktoren.PrepareData calls. Assigning another Encoding before an import changes how
+        /// all text files are decoded, including the umlaut in the description prefix searched in
+        /// kontenplan.txt.
+        /// </summary>
+        public Encoding encoding { get; set; } = Encoding.GetEncoding(1252);
+        public string Aufbereitungsart { get { return "Verrechnungskonto"; } }
         public bool Automatically { get; set; }
-        public string Aufbereitungsart
-        {
-            // Tells the host that postings are taken over against a clearing account.
-            get { return @"Verrechnungskonto"; }
-        }
+        public bool cbx_Aufbereitung_Enabled { get; set; } = true;
         public bool Buchungskreisverwaltung { get; set; } = false;
         public bool Controlling_Verwaltung { get { return true; } }
         public bool Steuerschluessel_Verwaltung { get { return false; } }
-        public bool cbx_Aufbereitung_Enabled { get; set; } = true;
+
+        /// <summary>
+        /// Switches for the import steps. Postings, debtors, creditors, general ledger, ledger
+        /// accounts and balance lists are enabled and checked. The client step is checked but not
+        /// enabled. Asset accounting and open-item lists are both disabled and unchecked.
+        /// </summary>
         public bool chk_Anlagenbuchhaltung_Enabled { get { return false; } }
         public bool chk_Anlagenbuchhaltung_Checked { get { return false; } }
         public bool chk_Buchungen_Enabled { get { return true; } }
@@ -48,6 +68,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool Dokumente_Aufbereiten { get { return false; } }
         public bool FreieFelder { get { return true; } }
         public bool skipKonten_Standard { get { return true; } }
+
+        /// <summary>
+        /// All prefix options are disabled and unchecked, and both prefix values are 0, so these
+        /// settings never ask for debtor or creditor numbers from this export to be prefixed or
+        /// replaced.
+        /// </summary>
         public bool Praefix_Freischalten { get { return false; } }
         public bool Praefix_Chk_Ersetzen_Checked { get { return false; } }
         public bool Praefix_Chk_Voranstellen_Checked { get { return false; } }
@@ -55,560 +81,753 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         public bool Praefix_Chk_Voranstellen_Enabled { get { return false; } }
         public int Praefix_Txt_Debitoren_Value { get { return 0; } }
         public int Praefix_Txt_Kreditoren_Value { get { return 0; } }
-        /// <summary>
-        /// The export text files are read as Windows-1252. Umlauts and the euro sign depend on
-        /// this.
-        /// </summary>
-        public Encoding encoding { get; set; } = Encoding.GetEncoding(1252);
-        public string NameDerKlasse { get { return ToString(); } }
-        /// <summary>
-        /// The export is recognised only when firma.txt, kontoblattbuchungen.txt, kontenplan.txt
-        /// and index.xml are all among the given paths. Names are compared in lower case. An empty
-        /// list returns false.
-        /// </summary>
-        public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
-        {
-            var firma = "firma.txt";
-            var kontoblatt = "kontoblattbuchungen.txt";
-            var konten = "kontenplan.txt";
-            var index = "index.xml";
-            var bInfo_Firma = false;
-            var bInfo_Konten = false;
-            var bInfo_Buchungen = false;
-            var bInfo_Index = false;
 
-            foreach (var item in FremdanbieterInfos)
-            {
-                var fi = new FileInfo(item);
-                if (fi.Name.ToLower().Equals(firma)) { bInfo_Firma = true; }
-                if (fi.Name.ToLower().Equals(kontoblatt)) { bInfo_Konten = true; }
-                if (fi.Name.ToLower().Equals(konten)) { bInfo_Buchungen = true; }
-                if (fi.Name.ToLower().Equals(index)) { bInfo_Index = true; }
-            }
-            return (bInfo_Firma && bInfo_Konten && bInfo_Buchungen && bInfo_Index);
-        }
-        public List<string> EmbeddedProvider()
-        {
-            return new List<string> { "IN-Form" };
-        }
         /// <summary>
-        /// Returns true only for the exact, case-sensitive name "IN-Form".
+        /// Object.ToString is not overridden in this class, so it returns the full type name
+        /// including the namespace. Callers below keep only the part after the last dot, which is
+        /// the bare class name, and store it as the Provider of the client record.
         /// </summary>
-        public bool SetControls(string ProviderName)
+        public String NameDerKlasse { get { return ToString(); } }
+
+        /// <summary>
+        /// Set of account numbers found in monatsverkehrszahlen.txt, with leading zeros removed.
+        /// DatenEinlesen clears and fills it and Konten reads it: only accounts listed here become
+        /// master records, unless it is empty. The int value is always 0; only the keys matter.
+        /// </summary>
+        private Dictionary<string, int> Dict_Konten_Einzeln = new Dictionary<string, int>();
+
+        /// <summary>
+        /// Answers true only when all four named files occur among the entries. Only the file-name
+        /// part of each entry is compared, after lowercasing, so the directory, letter case and any
+        /// extra files play no part. monatsverkehrszahlen.txt is not required here, although
+        /// DatenEinlesen reports an error when it is absent.
+        /// </summary>
+        public bool CanConvert(IEnumerable<String> FremdanbieterInfos)
         {
-            var bFound = false;
-            foreach (var i in EmbeddedProvider())
+            string sFirma_txt = "firma.txt";
+            string sKontoblattbuchungen_txt = "kontoblattbuchungen.txt";
+            string sKontenplan_txt = "kontenplan.txt";
+            string sIndex_xml = "index.xml";
+
+            bool bFirma_txt = false;
+            bool bKontoblattbuchungen_txt = false;
+            bool bKontenplan_txt = false;
+            bool bindex_xml = false;
+
+            foreach (string sDateisystemEintrag in FremdanbieterInfos)
             {
-                if (i == ProviderName)
+                FileInfo oDateiInformationen = new FileInfo(sDateisystemEintrag);
+                if (oDateiInformationen.Name.ToLower().Equals(sFirma_txt)) bFirma_txt = true;
+                if (oDateiInformationen.Name.ToLower().Equals(sKontoblattbuchungen_txt)) bKontoblattbuchungen_txt = true;
+                if (oDateiInformationen.Name.ToLower().Equals(sKontenplan_txt)) bKontenplan_txt = true;
+                if (oDateiInformationen.Name.ToLower().Equals(sIndex_xml)) bindex_xml = true;
+            }
+
+            return bFirma_txt && bKontoblattbuchungen_txt && bKontenplan_txt && bindex_xml;
+        }
+
+        /// <summary>
+        /// The single provider name this class accepts; SetControls compares the requested name
+        /// against this list.
+        /// </summary>
+        public List<String> EmbeddedProvider()
+        {
+            return new List<String> { "IN-Form" };
+        }
+
+        /// <summary>
+        /// Returns true only when ProviderName equals the list entry exactly. The string ==
+        /// operator compares ordinally and case-sensitively, so a name differing only in case, or
+        /// null, yields false.
+        /// </summary>
+        public Boolean SetControls(String ProviderName)
+        {
+            bool Providerprüfung = false;
+
+            List<String> liste = EmbeddedProvider();
+
+            foreach (string Angebunden in liste)
+            {
+                if (Angebunden == ProviderName)
                 {
-                    bFound = true;
+                    Providerprüfung = true;
                     break;
                 }
             }
-            return bFound;
+            return Providerprüfung;
         }
 
         /// <summary>
-        /// Builds the single company record for the selected period folder. It reads company data
-        /// from firma.txt, the fiscal year from index.xml, special accounts and account-number
-        /// lengths from kontenplan.txt, and a saved company record if one exists. On failure the
-        /// record comes back with an empty Mandantennummer.
+        /// Builds the client record for the chosen folder. It always returns a list holding exactly
+        /// one Mandantenstamm, whose Result and Mandantennummer tell the caller whether detection
+        /// failed. Steps run in this order: provider check, single index.xml check, firma.txt,
+        /// period from index.xml, kontenplan.txt analysis, length flags, and finally an optional
+        /// dtb_mandant2.csv. Errors in the firma.txt and index.xml steps appear in message boxes,
+        /// errors in the kontenplan step are swallowed, and none of them stops the steps that
+        /// follow.
         /// </summary>
-        public List<Mandantenstamm> MandantenstammAusWirtschaftsjahr(string ProviderName, string PathZeitraum, string ErkennungArt, Faktoren faktoren)
+        public List<Mandantenstamm> MandantenstammAusWirtschaftsjahr(String ProviderName, String PathZeitraum, String ErkennungArt, Faktoren faktoren)
         {
-            var oAnalyse = new Analyse();
-            var liMandantenstamm = new List<Mandantenstamm>();
-            FileInfo fi;
-            var liInfo = new List<string>();
+            //*--------------Analyse Pfad----------*
+            Analyse analyse = new Analyse();
+            //*--------------Mandantenstammliste----------------*
+            List<Mandantenstamm> mandantenstammliste = new List<Mandantenstamm>();
 
-            var oMandantenstamm = new Mandantenstamm();
-            // Only manual detection checks the folder first. Automatic detection treats the folder
-            // as already matched.
+            FileInfo foI;
+            List<string> listeDATEI = new List<string>();
+            Mandantenstamm MSD = new Mandantenstamm();
+
+            // In manual detection mode FremdanbieterCheckManuell checks the folder against
+            // ProviderName and sets MSD.Result. Any other ErkennungArt skips that check and sets
+            // Result to true.
             if (ErkennungArt == "manuell")
             {
-                oAnalyse.FremdanbieterCheckManuell(ProviderName, PathZeitraum, oMandantenstamm);
+                analyse.FremdanbieterCheckManuell(ProviderName, PathZeitraum, MSD);
             }
-            else { oMandantenstamm.Result = true; }
-            if (!oMandantenstamm.Result)
+            else
             {
-                // When the check failed and the user confirms the error, an entry with an empty
-                // number is returned. Otherwise the method goes on to the length and saved-record
-                // steps below, with the company data unread.
-                if (oAnalyse.ErrorResult(ProviderName).ToString() == "OK")
+                MSD.Result = true;
+            }
+
+            // After a failed manual check the method returns at once with an empty Mandantennummer
+            // when ErrorResult answers "OK". With any other answer the file steps in the else
+            // branch are skipped, but the length flags and the dtb_mandant2.csv check at the end
+            // still run.
+            if (MSD.Result == false)
+            {
+                //Prüfung Providername
+                string Result = analyse.ErrorResult(ProviderName);
+                if (Result.ToString() == "OK")
                 {
-                    oMandantenstamm.Mandantennummer = string.Empty;
-                    liMandantenstamm.Add(oMandantenstamm);
-                    return liMandantenstamm;
+                    MSD.Mandantennummer = string.Empty;
+                    mandantenstammliste.Add(MSD);
+                    return mandantenstammliste;
                 }
             }
             else
             {
-                var liTempList = new List<string>();
-                liTempList = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
-                // More than one index.xml under the folder means several fiscal years. That is
-                // refused, because this import handles exactly one year.
-                if (liTempList.Count > 1)
+                //*--------Prüfen, ob Index.xml mehr als einmal vorhanden------*
+                List<String> IndexXmls = new List<string>();
+                // The whole subtree is searched. File-name matching on Windows ignores case, so
+                // Index.xml is found as well. More than one hit aborts with Result false, an empty
+                // Mandantennummer and a message from Error_AnzahlJahre_Result, which receives the
+                // count and the bare class name.
+                IndexXmls = Directory.EnumerateFiles(PathZeitraum, "index.xml".ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+
+                if (IndexXmls.Count > 1)
                 {
-                    oMandantenstamm.Error_AnzahlJahre_Result(liTempList.Count, NameDerKlasse.Split('.').Last()).ToString();
-                    liTempList.Clear();
-                    oMandantenstamm.Mandantennummer = string.Empty;
-                    oMandantenstamm.Result = false;
-                    liMandantenstamm.Add(oMandantenstamm);
-                    return liMandantenstamm;
+                    string Result = MSD.Error_AnzahlJahre_Result(IndexXmls.Count, NameDerKlasse.Split('.').Last());
+                    IndexXmls.Clear();
+                    MSD.Mandantennummer = string.Empty;
+                    MSD.Result = false;
+
+                    mandantenstammliste.Add(MSD);
+                    return mandantenstammliste;
                 }
 
+                //*-----------Mandantenstamm aus Firma.txt---------------*
                 try
                 {
-                    foreach (var item in Directory.EnumerateFiles(PathZeitraum, "firma.txt".ToLower(), System.IO.SearchOption.AllDirectories))
+                    // Every firma.txt below the folder is read. When there are several, each one
+                    // overwrites the same MSD fields, so the last one enumerated wins.
+                    foreach (var file in Directory.EnumerateFiles(PathZeitraum, "firma.txt".ToLower(), System.IO.SearchOption.AllDirectories))
                     {
-                        fi = new FileInfo(item);
-                        var filename = fi.Name.ToLower();
-                        liInfo = File.ReadAllLines(fi.FullName, encoding).ToList();
-                        // Only the first data row, after the header line, fills the company data.
-                        // Any later rows are read but ignored.
-                        for (var i = 1; i < liInfo.Count; i++)
+                        foI = new FileInfo(file);
+                        string foITest = foI.Name;
+                        string testString = foITest.ToLower();
+                        listeDATEI.Clear();
+                        listeDATEI = File.ReadAllLines(foI.FullName, encoding).ToList();
+
+                        // Only line index 1 is used. The loop skips the header, and the i <= 1
+                        // test ignores every later line, so a file with nothing but a header
+                        // leaves the company fields untouched.
+                        for (int i = 1; i < listeDATEI.Count; i++)
                         {
                             if (i <= 1)
                             {
-                                var Info = liInfo[i].Split('\t');
-                                // Field order in firma.txt: name lines 1 to 3, street, postcode
-                                // and town, country, phone, fax, VAT ID, tax number, currency. An
-                                // index past the end throws, and the catch below shows the
-                                // message.
-                                oMandantenstamm.Kurzbezeichnung = Info[0].Replace("\"", "");
-                                oMandantenstamm.Name1 = Info[0].Replace("\"", "");
-                                oMandantenstamm.Name2 = Info[1].Replace("\"", "");
-                                oMandantenstamm.Name3 = Info[2].Replace("\"", "");
-                                oMandantenstamm.Strasse = Info[3].Replace("\"", "");
-                                // Postcode and town share one field. The part before the first
-                                // space becomes the postcode and the rest becomes the town,
-                                // so "12345 Musterstadt" gives "12345" and "Musterstadt".
-                                var infoTemp1 = Info[4].Replace("\"", "").Split(new[] { ' ' }, 2);
-                                oMandantenstamm.Plz = infoTemp1[0];
-                                oMandantenstamm.Ort = infoTemp1.Length > 1 ? infoTemp1[1] : string.Empty;
-                                oMandantenstamm.EuLand = Info[5].Replace("\"", "");
-                                oMandantenstamm.Telefon1 = Info[6].Replace("\"", "");
-                                oMandantenstamm.Fax = Info[7].Replace("\"", "");
-                                oMandantenstamm.UstID = Info[8].Replace("\"", "");
-                                // Slashes are removed from the tax number, so "12/345/67890"
-                                // becomes "1234567890".
-                                oMandantenstamm.SteuerNummer = Info[9].Replace("\"", "").Replace("/", "");
-                                // The euro sign is stored as the code "EUR".
-                                oMandantenstamm.Hauswaehrung = Info[10].Replace("\"", "").Replace("€", "EUR");
-                                oMandantenstamm.PathOriginalFibu = fi.DirectoryName;
-                                oMandantenstamm.Provider = NameDerKlasse.Split('.').Last();
-                                oMandantenstamm.Result = true;
+                                var splitDatatStamm = listeDATEI[i].Split('\t');
+
+                                // Fields are split on tabs and stripped of all double quotes;
+                                // column 0 fills both Kurzbezeichnung and Name1. A line with fewer
+                                // than eleven columns throws IndexOutOfRangeException. The catch
+                                // below shows that as a message and leaves the fields assigned so
+                                // far in place.
+                                MSD.Kurzbezeichnung = splitDatatStamm[0].Replace("\"", "");
+                                MSD.Name1 = splitDatatStamm[0].Replace("\"", "");
+                                MSD.Name2 = splitDatatStamm[1].Replace("\"", "");
+                                MSD.Name3 = splitDatatStamm[2].Replace("\"", "");
+                                MSD.Strasse = splitDatatStamm[3].Replace("\"", "");
+                                // Column 4 holds postcode and town separated by a space: element 0
+                                // becomes Plz and the rest becomes Ort. A value without any space
+                                // leaves Ort empty.
+                                var splitO = splitDatatStamm[4].Replace("\"", "").Split(new[] { ' ' }, 2);
+                                MSD.Plz = splitO[0];
+                                MSD.Ort = splitO.Length > 1 ? splitO[1] : string.Empty;
+                                MSD.EuLand = splitDatatStamm[5].Replace("\"", "");
+                                MSD.Telefon1 = splitDatatStamm[6].Replace("\"", "");
+                                MSD.Fax = splitDatatStamm[7].Replace("\"", "");
+                                MSD.UstID = splitDatatStamm[8].Replace("\"", "");
+                                // Slashes are removed from the tax number, and the euro sign in
+                                // the currency column is replaced by the code EUR, so "€" becomes
+                                // "EUR".
+                                MSD.SteuerNummer = splitDatatStamm[9].Replace("\"", "").Replace("/", "");
+                                MSD.Hauswaehrung = splitDatatStamm[10].Replace("\"", "").Replace("€", "EUR");
+                                // PathOriginalFibu first points to the folder of firma.txt and is
+                                // overwritten below with the folder of index.xml.
+                                MSD.PathOriginalFibu = foI.DirectoryName;
+
+                                MSD.Provider = NameDerKlasse.Split('.').Last();
+                                MSD.Result = true;
                             }
                         }
                     }
                 }
-                catch (Exception e)
+                catch (Exception ex)
                 {
-                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
 
+                //*-------Mandantenstamm aus Index.xml----*
                 try
                 {
-                    foreach (var item in Directory.EnumerateFiles(PathZeitraum, "index.xml", System.IO.SearchOption.AllDirectories))
+                    // The single index.xml left after the check above is parsed twice: first for
+                    // the list of table URLs, then for each table's Validity entries.
+                    foreach (var File in Directory.EnumerateFiles(PathZeitraum, "index.xml", System.IO.SearchOption.AllDirectories))
                     {
-                        //TimeStamp
-                        var liDatum = new List<string>();
-                        fi = new FileInfo(item);
-                        oMandantenstamm.PathOriginalFibu = fi.DirectoryName;
-                        var Source = new XmlDocument();
+                        List<String> dateiNamen = new List<String>();
 
+                        foI = new FileInfo(File);
+                        MSD.PathOriginalFibu = foI.DirectoryName;
+
+                        XmlDocument xmlDoc = new XmlDocument();
+                        // Setting XmlResolver to null stops XmlDocument from resolving external
+                        // DTDs or entities referenced in the file.
+                        xmlDoc.XmlResolver = null;
                         try
                         {
-                            Source.Load(fi.FullName);
-                            var nl = Source.DocumentElement.GetElementsByTagName("URL");
-                            for (var i2 = 0; i2 <= nl.Count - 1; i2++)
+                            xmlDoc.Load(foI.FullName);
+                            // All URL elements anywhere under the root are collected and sorted
+                            // with the default string comparer. That order decides which table's
+                            // period is chosen later. If loading fails here, the empty catch
+                            // leaves dateiNamen empty, no period is found, and indexing
+                            // KontenZeitraeume below throws into the outer message box.
+                            XmlNodeList urlNodes = xmlDoc.DocumentElement.GetElementsByTagName("URL");
+                            for (int iCounter = 0, maxCounter = urlNodes.Count - 1; iCounter <= maxCounter; iCounter++)
                             {
-                                liDatum.Add(nl[i2].InnerXml);
+                                dateiNamen.Add(urlNodes[iCounter].InnerXml);
                             }
-                            // The table file names are sorted, so the periods below are collected
-                            // in file-name order.
-                            liDatum = (from q in liDatum orderby q select q).ToList();
+                            dateiNamen = dateiNamen.OrderBy(q => q).ToList<string>();
                         }
-                        catch (Exception) { }
+                        catch (Exception)
+                        {
 
-                        var oZeitraum = new Zeitraum();
-                        var liZeitraeume = new List<Zeitraum>();
-                        var Source2 = new XmlDocument();
-                        Source2.Load(fi.FullName);
-                        var nodes = Source2.DocumentElement.SelectNodes(("//Media//" + "Table"));
+                        }
 
 
+                        Zeitraum zeitraum = new Zeitraum();
+                        List<Zeitraum> zeitraumListe = new List<Zeitraum>();
+                        XmlDocument doc = new XmlDocument();
+                        doc.XmlResolver = null;
+                        doc.Load(foI.FullName);
+                        // Finds Table elements at any depth below any Media element. Because the
+                        // outer loop runs over the sorted names, tables are visited in name order,
+                        // not in document order.
+                        XmlNodeList nodeList = doc.DocumentElement.SelectNodes("//Media//Table");
                         try
                         {
-                            for (var i = 0; i < liDatum.Count; i++)
+                            for (int i = 0; i < dateiNamen.Count; i++)
                             {
-                                foreach (XmlNode item2 in nodes)
+                                foreach (XmlNode oKnoten in nodeList)
                                 {
-                                    // Each table is matched to its file name through its URL
-                                    // element.
-                                    if ((item2.SelectSingleNode("URL").InnerText ?? "") == (liDatum[i] ?? ""))
+                                    // A Table without a URL child throws NullReferenceException
+                                    // here. The empty catch around the whole loop then ends period
+                                    // collection for all remaining names.
+                                    if ((oKnoten.SelectSingleNode("URL").InnerText ?? "") == (dateiNamen[i] ?? ""))
                                     {
-                                        XmlNode nodeDS = item2.SelectSingleNode("Validity");
+                                        var sZeitraunNodes = oKnoten.SelectSingleNode("Validity");
+
                                         try
                                         {
-                                            foreach (XmlNode nodeBestandteilDS in nodeDS.ChildNodes)
+                                            // Only the first Validity child that has both From and
+                                            // To produces a Zeitraum. Children missing either one
+                                            // are passed over with continue, and break stops after
+                                            // the first complete one. A table without Validity
+                                            // throws, and the empty catch ignores it.
+                                            foreach (XmlNode sZeitraumNode in sZeitraunNodes.ChildNodes)
                                             {
-                                                oZeitraum = new Zeitraum();
-                                                oZeitraum.Datei = liDatum[i];
+                                                zeitraum = new Zeitraum();
+                                                zeitraum.Datei = dateiNamen[i];
+
                                                 try
                                                 {
-                                                    oZeitraum.Anfang = nodeBestandteilDS.SelectSingleNode("From").InnerText;
-                                                    oZeitraum.Ende = nodeBestandteilDS.SelectSingleNode("To").InnerText;
+                                                    zeitraum.Anfang = sZeitraumNode.SelectSingleNode("From").InnerText;
+                                                    zeitraum.Ende = sZeitraumNode.SelectSingleNode("To").InnerText;
                                                 }
-                                                catch (Exception) { continue; }
-                                                liZeitraeume.Add(oZeitraum);
-                                                // Only the first validity entry that has both From
-                                                // and To is taken for each table.
+                                                catch (Exception)
+                                                {
+                                                    continue;
+                                                }
+                                                zeitraumListe.Add(zeitraum);
                                                 break;
                                             }
                                         }
-                                        catch (Exception) { }
+                                        catch (Exception)
+                                        { }
                                     }
                                 }
                             }
                         }
-                        catch (Exception) { }
-
-                        var liZeitraumBuchungen = new List<string>();
-                        foreach (var itemZeitraum in liZeitraeume)
+                        catch (Exception)
                         {
-                            // The fiscal year comes from the first period whose file name contains
-                            // a capital "K". If none does, the index access below throws, and the
-                            // outer catch shows the message.
-                            if (itemZeitraum.Datei.Contains("K"))
+                        }
+
+                        List<String> KontenZeitraeume = new List<String>();
+
+                        foreach (var ZR in zeitraumListe)
+                        {
+                            // Chooses the period of the first table, in sorted order, whose URL
+                            // contains an uppercase K. The test is case-sensitive, so an
+                            // all-lowercase URL never qualifies. If none qualifies,
+                            // KontenZeitraeume stays empty, the indexing below throws, and the
+                            // outer message box appears with the fiscal year still unset.
+                            if (ZR.Datei.Contains("K"))
                             {
-                                liZeitraumBuchungen.Add(itemZeitraum.Anfang + ";" + itemZeitraum.Ende);
+                                KontenZeitraeume.Add(ZR.Anfang + ";" + ZR.Ende);
                                 break;
                             }
                         }
-                        var sZeitraum = liZeitraumBuchungen[0].Split(';');
-                        var formate = new[] { "dd/MM/yyyy", "M/d/yyyy h:mm tt", "MM/dd/yyyy hh:mm:ss", "M/d/yyyy h:mm:ss", "M/d/yyyy hh:mm tt", "M/d/yyyy hh tt", "M/d/yyyy h:mm", "M/d/yyyy h:mm", "MM/dd/yyyy hh:mm", "M/dd/yyyy hh:mm" };
-                        // With the de-DE culture, "/" stands for "." in these formats, so
-                        // "01.01.2023" parses, and day, month and year are then cut at positions
-                        // 0, 3 and 6.
-                        if (DateTime.TryParseExact(sZeitraum[0], formate, new System.Globalization.CultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out var dt))
+
+                        // Anfang and Ende were joined with ';' above, so element 0 is the start
+                        // and element 1 is the end.
+                        string[] separatedZeitraum = KontenZeitraeume[0].Split(';');
+
+                        // Under the de-DE culture the '/' in a format stands for the culture's
+                        // date separator '.', so a start written dd.MM.yyyy matches the first
+                        // entry. Only the start value is tested; the end is then cut with the same
+                        // positions.
+                        var formats = new[] { "dd/MM/yyyy", "M/d/yyyy h:mm tt", "MM/dd/yyyy hh:mm:ss", "M/d/yyyy h:mm:ss", "M/d/yyyy hh:mm tt", "M/d/yyyy hh tt", "M/d/yyyy h:mm", "M/d/yyyy h:mm", "MM/dd/yyyy hh:mm", "M/dd/yyyy hh:mm" };
+                        DateTime erg = new DateTime();
+
+                        if (DateTime.TryParseExact(separatedZeitraum[0], formats, new System.Globalization.CultureInfo("de-DE"), System.Globalization.DateTimeStyles.None, out erg))
                         {
-                            oMandantenstamm.WjBeginn = sZeitraum[0];
-                            oMandantenstamm.WjBeginnTag = sZeitraum[0].Substring(0, 2);
-                            oMandantenstamm.WjBeginnMonat = sZeitraum[0].Substring(3, 2);
-                            oMandantenstamm.WjBeginnJahr = sZeitraum[0].Substring(6, 4);
-                            oMandantenstamm.Jahr = oMandantenstamm.WjBeginnJahr;
-                            oMandantenstamm.WjEnde = sZeitraum[1];
-                            oMandantenstamm.WjEndeTag = sZeitraum[1].Substring(0, 2);
-                            oMandantenstamm.WjEndeMonat = sZeitraum[1].Substring(3, 2);
-                            oMandantenstamm.WjEndeJahr = sZeitraum[1].Substring(6, 4);
+                            // Parsed case: the parts are cut by position from the original text,
+                            // day at 0-1, month at 3-4 and year at 6-9, and the text itself is
+                            // kept as WjBeginn or WjEnde. The DateTime in erg is not used.
+                            MSD.WjBeginn = separatedZeitraum[0];
+                            MSD.WjBeginnTag = separatedZeitraum[0].Substring(0, 2);
+                            MSD.WjBeginnMonat = separatedZeitraum[0].Substring(3, 2);
+                            MSD.WjBeginnJahr = separatedZeitraum[0].Substring(6, 4);
+                            MSD.Jahr = MSD.WjBeginnJahr;
+                            MSD.WjEnde = separatedZeitraum[1];
+                            MSD.WjEndeTag = separatedZeitraum[1].Substring(0, 2);
+                            MSD.WjEndeMonat = separatedZeitraum[1].Substring(3, 2);
+                            MSD.WjEndeJahr = separatedZeitraum[1].Substring(6, 4);
                         }
                         else
                         {
-                            // A date that none of the formats accepts is read as yyyyMMdd. For
-                            // example, "20230101" gives day "01", month "01", year "2023" and
-                            // "01.01.2023".
-                            oMandantenstamm.WjBeginnTag = sZeitraum[0].Substring(6, 2);
-                            oMandantenstamm.WjBeginnMonat = sZeitraum[0].Substring(4, 2);
-                            oMandantenstamm.WjBeginnJahr = sZeitraum[0].Substring(0, 4);
-                            oMandantenstamm.Jahr = oMandantenstamm.WjBeginnJahr;
-                            oMandantenstamm.WjBeginn = oMandantenstamm.WjBeginnTag + "." + oMandantenstamm.WjBeginnMonat + "." + oMandantenstamm.WjBeginnJahr;
-                            oMandantenstamm.WjEndeTag = sZeitraum[1].Substring(6, 2);
-                            oMandantenstamm.WjEndeMonat = sZeitraum[1].Substring(4, 2);
-                            oMandantenstamm.WjEndeJahr = sZeitraum[1].Substring(0, 4);
-                            oMandantenstamm.WjEnde = oMandantenstamm.WjEndeTag + "." + oMandantenstamm.WjEndeMonat + "." + oMandantenstamm.WjEndeJahr;
+                            // Fallback case: the value is read as yyyyMMdd, so the year sits at
+                            // 0-3, the month at 4-5 and the day at 6-7. WjBeginn and WjEnde are
+                            // rebuilt as day.month.year. A shorter value throws
+                            // ArgumentOutOfRangeException into the outer catch.
+                            MSD.WjBeginnTag = separatedZeitraum[0].Substring(6, 2);
+                            MSD.WjBeginnMonat = separatedZeitraum[0].Substring(4, 2);
+                            MSD.WjBeginnJahr = separatedZeitraum[0].Substring(0, 4);
+                            MSD.Jahr = MSD.WjBeginnJahr;
+                            MSD.WjBeginn = MSD.WjBeginnTag + "." + MSD.WjBeginnMonat + "." + MSD.WjBeginnJahr;
+
+                            MSD.WjEndeTag = separatedZeitraum[1].Substring(6, 2);
+                            MSD.WjEndeMonat = separatedZeitraum[1].Substring(4, 2);
+                            MSD.WjEndeJahr = separatedZeitraum[1].Substring(0, 4);
+                            MSD.WjEnde = MSD.WjEndeTag + "." + MSD.WjEndeMonat + "." + MSD.WjEndeJahr;
                         }
                     }
                 }
-                catch (Exception e)
+                catch (Exception ex)
                 {
-                    MessageBox.Show(e.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
+
+                //*----------Prüfung Längen Personen- und Sachkonten-------*
+                #region Prüfung_Längen_Sach_-_und_Personenkonten
 
                 try
                 {
-                    var liTempListe = new List<string>();
-                    var liFile = new List<string>();
-                    var liLaengenPersonenkonto = new List<int>();
-                    var liLaengenDebitoren = new List<int>();
-                    var liLaengenKreditoren = new List<int>();
+                    List<String> list_dateien_kontenplan = new List<string>();
+                    List<string> listeKontenplan = new List<string>();
 
-                    liTempListe = Directory.EnumerateFiles(PathZeitraum, "kontenplan.txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
-                    if (liTempListe.Count > 0)
-                    {
-                        var intAltKontoCol = 1;
-                        var intTxtCol = 0;
-                        var strBankkonto = string.Empty;
-                        var strDebitorenkonto = string.Empty;
-                        var strDebitorenkontoBuch = string.Empty;
-                        var strKassekonto = string.Empty;
-                        var strSaldenvortrag = string.Empty;
-                        var strHerkunftEdv = string.Empty;
-                        var strKreditorenkonto = string.Empty;
+                    List<int> debitorenLaengen = new List<int>();
+                    List<int> kreditorenLaengen = new List<int>();
+                    List<int> _LaengePersonenkonten = new List<int>();
 
-                        liFile = File.ReadAllLines(liTempListe[0], encoding).ToList();
-                        // The account list is searched for accounts by the start of their name,
-                        // and the first match wins. Convert.ToInt64 removes leading zeros, so
-                        // "0001200" becomes "1200". A non-numeric number throws and ends this
-                        // whole block.
-                        for (var y = 1; y < liFile.Count; y++) //y = 1 wegen Info jeweils in 1. Zeile
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
-                            {
-                                strBankkonto = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strBankkonto = Convert.ToString(Convert.ToInt64(strBankkonto));
-                                break;
-                            }
-                        }
-                        for (var y = 1; y < liFile.Count; y++)
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus"))
-                            {
-                                strDebitorenkonto = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strDebitorenkonto = Convert.ToString(Convert.ToInt64(strDebitorenkonto));
-                                break;
-                            }
-                        }
-                        for (var y = 1; y < liFile.Count; y++)
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit"))
-                            {
-                                strDebitorenkontoBuch = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strDebitorenkontoBuch = Convert.ToString(Convert.ToInt64(strDebitorenkontoBuch));
-                                break;
-                            }
-                        }
-                        for (var y = 1; y < liFile.Count; y++)
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
-                            {
-                                strKassekonto = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strKassekonto = Convert.ToString(Convert.ToInt64(strKassekonto));
-                                break;
-                            }
-                        }
-                        for (var y = 1; y < liFile.Count; y++)
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("edv"))
-                            {
-                                strHerkunftEdv = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strHerkunftEdv = Convert.ToString(Convert.ToInt64(strHerkunftEdv));
-                                break;
-                            }
-                        }
-                        for (var y = 1; y < liFile.Count; y++)
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("saldenvorträge, sachkonten"))
-                            {
-                                strSaldenvortrag = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strSaldenvortrag = Convert.ToString(Convert.ToInt64(strSaldenvortrag));
-                                break;
-                            }
-                        }
-                        for (var y = 1; y < liFile.Count; y++)
-                        {
-                            if (liFile[y].Split('\t').ElementAt(intAltKontoCol).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten aus"))
-                            {
-                                strKreditorenkonto = liFile[y].Split('\t').ElementAt(intTxtCol).Replace("\"", string.Empty);
-                                strKreditorenkonto = Convert.ToString(Convert.ToInt64(strKreditorenkonto));
-                                break;
-                            }
-                        }
-                        // The special accounts found are handed over together. A name that was not
-                        // found is passed as an empty string.
-                        oMandantenstamm.SkrParameter(oMandantenstamm, strBankkonto, strDebitorenkonto, strDebitorenkontoBuch, strKassekonto, strHerkunftEdv, strSaldenvortrag, strKreditorenkonto);
-                    }
-                    //Kontenplan
-                    if (liFile.Count > 0)
-                    {
-                        foreach (var item in liFile)
-                        {
-                            // The lengths are measured after leading zeros are removed, for
-                            // example "01200" has length 4. They come from column 2, which marks
-                            // debtors and creditors.
-                            var konto = item.Split('\t').ElementAt(0).Replace("\"", string.Empty); // KTNR
-                            if (double.TryParse(konto, out var result)) { konto = result.ToString(); }
-                            if ((item.Split('\t').ElementAt(2).Replace("\"", string.Empty).ToLower() == "debitoren"))
-                            {
-                                liLaengenDebitoren.Add(konto.Length);
-                                liLaengenPersonenkonto.Add(konto.Length);
-                            }
-                            else if ((item.Split('\t').ElementAt(2).Replace("\"", string.Empty).ToLower() == "kreditoren"))
-                            {
-                                liLaengenKreditoren.Add(konto.Length);
-                                liLaengenPersonenkonto.Add(konto.Length);
-                            }
-                        }
-                    }
-                    // This works out the personal-account lengths from the lengths collected. If
-                    // it sets Result to false, the record is returned at once without the length
-                    // markers below.
-                    oMandantenstamm.Personen_Laengen(oMandantenstamm, liLaengenDebitoren, liLaengenKreditoren, liLaengenPersonenkonto);
+                    // Only the first kontenplan.txt found is used. The searches below rely on
+                    // fixed positions, column 1 for the description and column 0 for the number,
+                    // and do not consult index.xml.
+                    list_dateien_kontenplan = Directory.EnumerateFiles(PathZeitraum, "kontenplan.txt".ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
 
-                    if (!oMandantenstamm.Result)
+                    int Spalte = 1;
+                    int SpalteSpeicher = 0;
+
+                    // Each special account starts empty and stays empty when no description
+                    // matches. SkrParameter receives whatever was found.
+                    string Kasse_1000 = string.Empty;
+                    string Debitoren_15000 = string.Empty;
+                    string EDVAnlagen_18000 = string.Empty;
+                    string Geldtransit_1360 = string.Empty;
+                    string Kreditoren_21000 = string.Empty;
+                    string Saldenvortraege_2000 = string.Empty;
+                    string Bank_1120 = string.Empty;
+
+                    if (list_dateien_kontenplan.Count > 0)
                     {
-                        oMandantenstamm.Mandantennummer = string.Empty;
-                        liMandantenstamm.Add(oMandantenstamm);
-                        return liMandantenstamm;
+                        listeKontenplan = File.ReadAllLines(list_dateien_kontenplan[0], encoding).ToList();
+
+                        #region Bankkonto
+                        // Each search scans data rows from index 1, lowercases the quote-free
+                        // description, and takes the first row that starts with the given prefix;
+                        // break keeps later matches from replacing it. The number goes through
+                        // Int64 to drop leading zeros, so "000123" becomes "123". A non-numeric
+                        // number throws and ends the whole block in the silent catch.
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("bank"))
+                            {
+                                Bank_1120 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                Bank_1120 = Convert.ToString(Convert.ToInt64(Bank_1120));
+                                break;
+                            }
+                        }
+                        #endregion Bankkonto
+
+                        #region Debitorenkonto
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            // Same scan as above. Because prefixes are matched, the first
+                            // description that begins with these words is used, even if more rows
+                            // share the beginning.
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("forderungen aus"))
+                            {
+                                Debitoren_15000 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                Debitoren_15000 = Convert.ToString(Convert.ToInt64(Debitoren_15000));
+                                break;
+                            }
+                        }
+                        #endregion Debitorenkonto
+
+                        #region Geldtransitkonto
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("geldtransit"))
+                            {
+                                Geldtransit_1360 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                Geldtransit_1360 = Convert.ToString(Convert.ToInt64(Geldtransit_1360));
+                                break;
+                            }
+                        }
+                        #endregion Geldtransitkonto
+
+                        #region Kassenkonto
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("kasse"))
+                            {
+                                Kasse_1000 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                Kasse_1000 = Convert.ToString(Convert.ToInt64(Kasse_1000));
+                                break;
+                            }
+                        }
+                        #endregion Kassenkonto
+
+                        #region EDV_Anlagen_18000
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("edv"))
+                            {
+                                EDVAnlagen_18000 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                EDVAnlagen_18000 = Convert.ToString(Convert.ToInt64(EDVAnlagen_18000));
+                                break;
+                            }
+                        }
+                        #endregion EDV_Anlagen_18000
+
+                        #region Saldenvorträge_Sachkonten
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            // The prefix contains a comma and an umlaut, so it matches only when
+                            // the file was decoded with the code page in encoding.
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("saldenvorträge, sachkonten"))
+                            {
+                                Saldenvortraege_2000 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                Saldenvortraege_2000 = Convert.ToString(Convert.ToInt64(Saldenvortraege_2000));
+                                break;
+                            }
+                        }
+                        #endregion Saldenvorträge_Sachkonten
+
+                        #region Kreditorenkonto
+                        for (int i = 1; i < listeKontenplan.Count; i++)
+                        {
+                            if (listeKontenplan[i].Split('\t').ElementAt(Spalte).Replace("\"", string.Empty).ToLower().StartsWith("verbindlichkeiten aus"))
+                            {
+                                Kreditoren_21000 = listeKontenplan[i].Split('\t').ElementAt(SpalteSpeicher).Replace("\"", string.Empty);
+                                Kreditoren_21000 = Convert.ToString(Convert.ToInt64(Kreditoren_21000));
+                                break;
+                            }
+                        }
+                        #endregion Kreditorenkonto
+
+                        // SkrParameter receives the seven numbers in a fixed order: bank,
+                        // receivables, transit, cash, EDV, carry-forward and payables, matching
+                        // the local variable names. It runs only when a kontenplan.txt was found.
+                        MSD.SkrParameter(MSD, Bank_1120, Debitoren_15000, Geldtransit_1360, Kasse_1000, EDVAnlagen_18000, Saldenvortraege_2000, Kreditoren_21000);
                     }
-                    liLaengenDebitoren.Clear();
-                    liLaengenKreditoren.Clear();
-                    liLaengenPersonenkonto.Clear();
-                    liTempListe.Clear();
-                    liFile.Clear();
+
+
+                    if (listeKontenplan.Count > 0)
+                    {
+                        // Length collection runs over every line, including the header. Column 2
+                        // holds the account type, compared lowercased with "debitoren" and
+                        // "kreditoren"; other types are ignored.
+                        foreach (string listeKonto in listeKontenplan)
+                        {
+                            // The number is normalised through double, so "010001" becomes "10001"
+                            // with length 5. A value that does not parse keeps its quote-free text
+                            // and that text's length.
+                            string KontoZahl = listeKonto.Split('\t').ElementAt(0).Replace("\"", string.Empty);
+                            double d16;
+                            if (Double.TryParse(KontoZahl, out d16))
+                            {
+                                KontoZahl = d16.ToString();
+                            }
+
+                            if (listeKonto.Split('\t').ElementAt(2).Replace("\"", string.Empty).ToLower() == "debitoren")
+                            {
+                                kreditorenLaengen.Add(KontoZahl.Length);
+                                debitorenLaengen.Add(KontoZahl.Length);
+                            }
+                            else if (listeKonto.Split('\t').ElementAt(2).Replace("\"", string.Empty).ToLower() == "kreditoren")
+                            {
+                                _LaengePersonenkonten.Add(KontoZahl.Length);
+                                debitorenLaengen.Add(KontoZahl.Length);
+                            }
+                        }
+                    }
+                    //*--------------Prüfung auf Sachkontenlänge------------*
+                    MSD.Personen_Laengen(MSD, kreditorenLaengen, _LaengePersonenkonten, debitorenLaengen);
+                    // If Personen_Laengen leaves Result false, the method returns at once with an
+                    // empty Mandantennummer and skips the length flags and the dtb_mandant2.csv
+                    // check.
+                    if (MSD.Result == false)
+                    {
+                        MSD.Mandantennummer = string.Empty;
+                        mandantenstammliste.Add(MSD);
+                        return mandantenstammliste;
+                    }
+
+                    kreditorenLaengen.Clear();
+                    _LaengePersonenkonten.Clear();
+                    debitorenLaengen.Clear();
+                    list_dateien_kontenplan.Clear();
+                    listeKontenplan.Clear();
                 }
-                catch (Exception) { }
-            }
-            //Längen und Stellen kommen per se
+                catch (Exception)
+                {
+                }
+                #endregion Längen_Prüfung
 
-            if (!string.IsNullOrEmpty(oMandantenstamm.LaengeSachkonten))
-            {
-                oMandantenstamm.Art_Laenge_Sachkonten = "ermittelt";
             }
 
-            if (!string.IsNullOrEmpty(oMandantenstamm.LaengePersonenkonten))
+            //*--------LängenSachkonten und LängenPersonenkonten auf Ermittelt stellen-----------*
+            if (!String.IsNullOrEmpty(MSD.LaengeSachkonten))
             {
-                oMandantenstamm.Art_Laenge_Personenkonten = "ermittelt";
+                // A non-empty length value, whether set by the calls above or already present,
+                // marks its kind as "ermittelt". An empty one leaves the Art field as it was.
+                MSD.Art_Laenge_Sachkonten = "ermittelt";
+            }
+            if (!String.IsNullOrEmpty(MSD.LaengePersonenkonten))
+            {
+                MSD.Art_Laenge_Personenkonten = "ermittelt";
             }
 
-            // A company file saved before under the folder takes precedence through
-            // MandantenstammGespeichert.
-            var liExistingSteuerschlüsselMandanten = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", System.IO.SearchOption.AllDirectories).ToList();
-            if (liExistingSteuerschlüsselMandanten.Count > 0)
+            //*---Prüfen, ob eine Ladedatei aus einem vgl. Standardprogramm/ Konverter vorhanden---*
+            List<String> ListDateienMandant = new List<string>();
+            // A dtb_mandant2.csv anywhere below the folder is handed to MandantenstammGespeichert
+            // together with MSD. This runs last, after every detected field is set.
+            ListDateienMandant = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", System.IO.SearchOption.AllDirectories).ToList<string>();
+
+            if (ListDateienMandant.Count > 0)
             {
-                oMandantenstamm.MandantenstammGespeichert(oMandantenstamm, liExistingSteuerschlüsselMandanten);
+                MSD.MandantenstammGespeichert(MSD, ListDateienMandant);
             }
-            liMandantenstamm.Add(oMandantenstamm);
-            return liMandantenstamm;
+
+            mandantenstammliste.Add(MSD);
+            return mandantenstammliste;
         }
 
         /// <summary>
-        /// Reads the export under the import path and converts it in a fixed order: column layout,
-        /// chart of accounts, postings or monthly postings, then balances. Which files are used
-        /// depends on the options in faktoren.
+        /// Runs the import in a fixed order: locate the files, collect account numbers from the
+        /// monthly figures, map columns from index.xml, then read accounts, postings and balances.
+        /// Konten depends on Dict_Konten_Einzeln, and every reader depends on the column
+        /// dictionaries, so this order must be kept. Each reader appends to
+        /// thirdPartyProvidersImport and reports per-row errors through ErrorResult.
         /// </summary>
         public void DatenEinlesen(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, Kontenrahmen kontenrahmen_Neu)
         {
-            FileInfo fi;
-            string konten = string.Empty;
-            string buchungen = string.Empty;
-            string saldenliste = string.Empty;
+            FileInfo foI;
+            String Path_Kontenplan = String.Empty;
+            String Path_Buchungen = String.Empty;
+            String Path_Saldenliste = String.Empty;
             Dict_Konten_Einzeln.Clear();
 
-            // The first pass only records paths, according to the options chosen. The balance list
-            // is the one file read here, so that its account numbers are known before the chart of
-            // accounts is converted.
-            foreach (var item in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt".ToLower(), System.IO.SearchOption.AllDirectories))
+            //*--FInden der erwarteten Dateien. IN den Variablen wird der komplette Pfad gespeichert--*
+            foreach (var file in Directory.EnumerateFiles(faktoren.Path_Import, "*.txt".ToLower(), System.IO.SearchOption.AllDirectories))
             {
-                fi = new FileInfo(item);
-                var filename = fi.Name.ToLower();
+                // Every .txt file below Path_Import is considered, and lowercased names are
+                // matched exactly. A path is stored only when its step is selected in faktoren, so
+                // an empty path later means the file is missing or the step is off. With several
+                // files of the same name, the last one enumerated is kept.
+                foI = new FileInfo(file);
+                string test = foI.Name.ToLower();
 
-                if (filename.Equals("kontenplan.txt"))
+                if (test.Equals("kontenplan.txt"))
                 {
-                    if (faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren || faktoren.Chk_Sachkonten) { konten = fi.FullName; }
+                    if (faktoren.Chk_Debitoren || faktoren.Chk_Kreditoren || faktoren.Chk_Sachkonten)
+                    {
+                        Path_Kontenplan = foI.FullName;
+                    }
                 }
-                else if (filename.Equals("kontoblattbuchungen.txt"))
+                else if (test.Equals("kontoblattbuchungen.txt"))
                 {
-                    if (faktoren.Chk_Buchungen) { buchungen = fi.FullName; }
+                    if (faktoren.Chk_Buchungen)
+                    {
+                        Path_Buchungen = foI.FullName;
+                    }
                 }
-                else if (filename.Equals("monatsverkehrszahlen.txt"))
+                else if (test.Equals("monatsverkehrszahlen.txt"))
                 {
                     if (faktoren.Chk_Saldenlisten)
                     {
-                        saldenliste = fi.FullName;
-                        var liFile = new List<string>();
+                        // The balance file is scanned here to fill Dict_Konten_Einzeln, before any
+                        // column positions are known. The scan always takes field 0 as the account
+                        // number, regardless of index.xml.
+                        Path_Saldenliste = foI.FullName;
+
+                        #region Ermittlung Einzelkonten aus Saldenliste
+                        List<String> listeKonten = new List<string>();
+
                         try
                         {
-                            liFile = File.ReadAllLines(saldenliste, encoding).ToList();
-                            // Line 0 holds the column names and is skipped.
-                            for (var y = 1; y < liFile.Count; y++)//y=1 da Info in die erste Zeile
+                            //Lesen aller Zeilen einer Textdatei in einem List<string>
+                            listeKonten = File.ReadAllLines(Path_Saldenliste, encoding).ToList();
+                            //eine neue Liste enthält alle Werte der Liste, die ersten eins überschrungen werden. Die Überschrift wird rausgelassen
+                            for (int i = 1; i < listeKonten.Count; i++)
                             {
-                                var strKonto = "";
-                                string[] strFields;
+                                #region variables Trennzeichen in der Saldenliste
+                                string[] splitData = { };
+                                StringReader stringReader;
+                                TextFieldParser fieldParser;
+                                #endregion variables Trennzeichen in der Saldenliste
 
+                                #region Definieren Saldenliste
+                                // Each line gets its own TextFieldParser over a StringReader. The
+                                // first attempt honours quoted fields. A line with malformed
+                                // quotes makes ReadFields throw, and the retry in the catch parses
+                                // the same line again with quotes treated as plain text.
                                 try
                                 {
-                                    // Each line is first parsed with quoted fields. If the quoting
-                                    // is malformed and the parser throws, the line is parsed again
-                                    // with quotes treated as plain text.
-                                    var reader = new StringReader(liFile[y]);
-                                    var parser = new TextFieldParser(reader)
+                                    stringReader = new StringReader(listeKonten[i]);
+                                    fieldParser = new TextFieldParser(stringReader);
+                                    fieldParser.Delimiters = new string[] { "\t" };
+                                    fieldParser.TextFieldType = FieldType.Delimited;
+                                    fieldParser.HasFieldsEnclosedInQuotes = true;
+
+                                    using (var parser = fieldParser)
                                     {
-                                        Delimiters = new[] { "\t" },
-                                        TextFieldType = FieldType.Delimited,
-                                        HasFieldsEnclosedInQuotes = true
-                                    };
-                                    strFields = parser.ReadFields();
-                                    parser.Dispose();
-                                    reader.Dispose();
-                                    reader = null;
+                                        splitData = fieldParser.ReadFields();
+                                        parser.Dispose();
+                                    }
+                                    stringReader.Dispose();
+                                    stringReader = null;
                                 }
                                 catch (Exception)
                                 {
-                                    var reader = new StringReader(liFile[y]);
-                                    var parser = new TextFieldParser(reader)
+
+                                    //Liest eine Zeile von der csv ein, ließt Text in ein Array lässt die Texterkennung weg und teilt diese dann auf
+                                    stringReader = new StringReader(listeKonten[i]);
+                                    fieldParser = new TextFieldParser(stringReader);
+                                    fieldParser.Delimiters = new string[] { "\t" };
+                                    fieldParser.TextFieldType = FieldType.Delimited;
+                                    fieldParser.HasFieldsEnclosedInQuotes = false;
+
+                                    using (var parser = fieldParser)
                                     {
-                                        Delimiters = new[] { "\t" },
-                                        TextFieldType = FieldType.Delimited,
-                                        HasFieldsEnclosedInQuotes = false
-                                    };
-                                    strFields = parser.ReadFields();
-                                    parser.Dispose();
-                                    reader.Dispose();
-                                    reader = null;
+                                        splitData = fieldParser.ReadFields();
+                                        parser.Dispose();
+                                    }
+                                    stringReader.Dispose();
+                                    stringReader = null;
                                 }
+                                #endregion Definieren Saldenliste
 
-                                // Convert.ToInt64 removes leading zeros, for example "0001200"
-                                // becomes "1200". A non-numeric account number throws, and the
-                                // outer catch stops reading the rest of the balance list.
-                                strKonto = Convert.ToInt64(strFields[0].Replace("\"", "")).ToString();
+                                // The number goes through Int64, dropping quotes and leading
+                                // zeros, so "001200" becomes "1200". This is the same form Konten
+                                // produces for AltKonto through double, so the keys match. A
+                                // non-numeric value ends the whole scan through the catch below
+                                // with one message, and the keys from earlier lines stay.
+                                string Konto = Convert.ToInt64(splitData[0].Replace("\"", "")).ToString();
 
-                                if (!Dict_Konten_Einzeln.ContainsKey(strKonto))
+                                // A repeated account line is ignored; the stored value 0 is never
+                                // read.
+                                if (!Dict_Konten_Einzeln.ContainsKey(Konto))
                                 {
-                                    Dict_Konten_Einzeln.Add(strKonto, 0);
+                                    Dict_Konten_Einzeln.Add(Konto, 0);
                                 }
                             }
                         }
-                        catch (Exception e)
+                        catch (Exception ex)
                         {
-                            MessageBox.Show(e.Message, "Hinweis Import Saldenlisten", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                            MessageBox.Show(ex.Message, "Hinweis Import Saldenlisten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         }
+                        #endregion Ermittlung Einzelkonten aus Saldenliste
                     }
                 }
             }
+            //*---------Ermittlung der Spaltenreihenfolge-------*
+            Datenfelder_Ermitteln(thirdPartyProvidersImport, faktoren);
 
-            // This must run before Konten, Buchungen, Buchungen_Saldenliste and Saldenliste. Those
-            // methods find every column through the dictionaries filled here, and a missing column
-            // name makes them skip the field or the whole row. The file loop above must also
-            // finish before Konten, because it fills Dict_Konten_Einzeln.
-            DatenfelderErmitteln(thirdPartyProvidersImport, faktoren);
-
-            if (!string.IsNullOrEmpty(konten))
+            //*----Konten----*
+            if (!String.IsNullOrEmpty(Path_Kontenplan))
             {
-                Konten(konten, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                // Konten runs only when kontenplan.txt was found and debtors, creditors or ledger
+                // accounts are selected.
+                Konten(Path_Kontenplan, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
             }
-            // Mode 0 converts individual postings from the account-sheet file. Mode 1 builds
-            // monthly postings from the balance list instead. Any other value creates no postings.
+
+            //*-----Buchungen-----*
             if (faktoren.Aufbereitung_Buchungssatz == 0)
             {
-                if (!string.IsNullOrEmpty(buchungen))
+                // In mode 0 of Aufbereitung_Buchungssatz, postings come from the single lines of
+                // kontoblattbuchungen.txt. In mode 1 they are built from the monthly figures in
+                // monatsverkehrszahlen.txt. Any other value creates no postings.
+                if (!String.IsNullOrEmpty(Path_Buchungen))
                 {
-                    Buchungen(buchungen, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                    Buchungen(Path_Buchungen, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
                 }
             }
             else if (faktoren.Aufbereitung_Buchungssatz == 1)
             {
-                if (!string.IsNullOrEmpty(saldenliste))
+                if (!String.IsNullOrEmpty(Path_Saldenliste))
                 {
-                    Buchungen_Saldenliste(saldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                    Buchungen_Saldenliste(Path_Saldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
                 }
             }
-
-            // The balance list is always converted when present, whatever the posting mode.
-            // Without it, the user is told it is missing, and the earlier steps still run.
-            if (!string.IsNullOrEmpty(saldenliste))
+            //*-----Saldenliste-----*
+            if (!String.IsNullOrEmpty(Path_Saldenliste))
             {
-                Saldenliste(saldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
+                // Balances are read in both modes. In mode 0, Saldenliste also adds the
+                // carry-forward postings that Buchungen_Saldenliste already creates in mode 1. A
+                // missing or deselected balance file only shows an error box; the accounts and
+                // postings read above are kept.
+                Saldenliste(Path_Saldenliste, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
             }
             else
             {
@@ -616,90 +835,103 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             }
         }
 
-        #region DatenfelderErmitteln
         /// <summary>
-        /// Reads the column names of the chart of accounts, the account sheet and the balance list
-        /// from the first index.xml. A broken or missing index.xml leaves the dictionaries empty
-        /// and shows a message, so the later steps then find no columns.
+        /// Fills three maps from column name to column position, using the column descriptions in
+        /// index.xml, so the readers can find fields by name. The maps are replaced on every call.
+        /// When they stay empty, the posting and balance readers find no account column and skip
+        /// every row.
         /// </summary>
-        private void DatenfelderErmitteln(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
+        private void Datenfelder_Ermitteln(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren)
         {
-            // The dictionaries are rebuilt on every run, so columns from an earlier import never
-            // carry over. Each value is the field's position in the index.xml column list.
             thirdPartyProvidersImport.Dict_Kontenplan = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Buchungen = new Dictionary<string, int>();
             thirdPartyProvidersImport.Dict_Saldenliste = new Dictionary<string, int>();
 
-            var strSearchpattern_Fibu = "index.xml";
-            var liIndex = new List<string>();
-
-            liIndex = Directory.EnumerateFiles(faktoren.Path_Import, strSearchpattern_Fibu.ToLower(), System.IO.SearchOption.AllDirectories).ToList();
-
-            if (liIndex.Count > 0)
+            String Index_xml = "index.xml";
+            List<string> indexXml = new List<string>();
+            // Only the first index.xml found is used. When there is none, the method returns with
+            // empty maps and shows no message.
+            indexXml = Directory.EnumerateFiles(faktoren.Path_Import, Index_xml.ToLower(), System.IO.SearchOption.AllDirectories).ToList<string>();
+            if (indexXml.Count > 0)
             {
-                // erst prüfen, ob index.xml überhaupt vollständig und ordentlich ist
                 try
                 {
-                    // Only the first index.xml found is used. DirectoryInfo is used only to get
-                    // the full path of that file.
-                    var fi = new DirectoryInfo(liIndex.First());
-
-                    if (File.Exists(Path.Combine(fi.FullName)))
+                    FileInfo fileInfo = new FileInfo(indexXml.First<String>());
+                    if (File.Exists(Path.Combine(fileInfo.FullName)))
                     {
-                        var Source = new XmlDocument();
+
+                        XmlDocument doc = new XmlDocument();
+                        doc.XmlResolver = null;
                         try
                         {
-                            Source.Load(Path.Combine(fi.FullName));
-                            XmlNode node;
-
-                            foreach (XmlNode item in Source.DocumentElement.SelectNodes(("//Media//" + "Table")))
+                            doc.Load(Path.Combine(fileInfo.FullName));
+                            foreach (XmlNode oKnoten in doc.DocumentElement.SelectNodes("//Media//Table"))
                             {
-                                //Kontenplan
-                                if ((item.SelectSingleNode("URL").InnerText ?? "").ToLower().Equals("kontenplan.txt"))
+                                // A table is recognised by its URL, compared lowercased.
+                                // kontenplan.txt and kontoblattbuchungen.txt must match exactly,
+                                // while the balance file only has to contain
+                                // monatsverkehrszahlen.txt.
+                                if ((oKnoten.SelectSingleNode("URL").InnerText ?? "").ToLower().Equals("kontenplan.txt"))
                                 {
-                                    node = item.SelectSingleNode("VariableLength");
+                                    XmlNode vlNode = oKnoten.SelectSingleNode("VariableLength");
+
                                     try
                                     {
-                                        var i = 0;
-
-                                        foreach (XmlNode subitem in node.ChildNodes)
+                                        // i is the column position. Each VariableLength child that
+                                        // has a Name gets the next index in document order, so
+                                        // Kontonummer, Kontobezeichnung and a third name get 0, 1
+                                        // and 2. A child without a Name is skipped before i is
+                                        // incremented and takes no position. A repeated name keeps
+                                        // its first index, while i still advances.
+                                        int i = 0;
+                                        foreach (XmlNode feldname in vlNode.ChildNodes)
                                         {
-                                            var datenfeld = new Datenfeld();
+                                            Datenfeld datenfeld = new Datenfeld();
+
                                             try
                                             {
-                                                datenfeld.Feld = subitem.SelectSingleNode("Name").InnerText;
+                                                datenfeld.Feld = feldname.SelectSingleNode("Name").InnerText;
                                             }
-                                            catch (Exception) { continue; }
+                                            catch (Exception)
+                                            {
+                                                continue;
+                                            }
 
                                             if (!thirdPartyProvidersImport.Dict_Kontenplan.ContainsKey(datenfeld.Feld))
                                             {
                                                 thirdPartyProvidersImport.Dict_Kontenplan.Add(datenfeld.Feld, i);
                                             }
-                                            // The position goes up for every column that has a
-                                            // name, duplicates included, so the indexes stay in
-                                            // step with the file columns. A child without a Name
-                                            // element does not move the position.
                                             i++;
                                         }
                                     }
-                                    catch (Exception) { continue; }
+                                    catch (Exception)
+                                    {
+                                        // A table without VariableLength throws here, and continue
+                                        // moves on to the next Table, skipping the remaining URL
+                                        // tests for this one.
+                                        continue;
+                                    }
+
                                 }
-                                //Kontoblatt
-                                if ((item.SelectSingleNode("URL").InnerText ?? "").ToLower().Equals("kontoblattbuchungen.txt"))
+                                if ((oKnoten.SelectSingleNode("URL").InnerText ?? "").ToLower().Equals("kontoblattbuchungen.txt"))
                                 {
-                                    node = item.SelectSingleNode("VariableLength");
+                                    XmlNode vlNode = oKnoten.SelectSingleNode("VariableLength");
+
                                     try
                                     {
-                                        var i = 0;
-
-                                        foreach (XmlNode subitem in node.ChildNodes)
+                                        int i = 0;
+                                        foreach (XmlNode feldname in vlNode.ChildNodes)
                                         {
-                                            var datenfeld = new Datenfeld();
+                                            Datenfeld datenfeld = new Datenfeld();
+
                                             try
                                             {
-                                                datenfeld.Feld = subitem.SelectSingleNode("Name").InnerText;
+                                                datenfeld.Feld = feldname.SelectSingleNode("Name").InnerText;
                                             }
-                                            catch (Exception) { continue; }
+                                            catch (Exception)
+                                            {
+                                                continue;
+                                            }
 
                                             if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(datenfeld.Feld))
                                             {
@@ -708,24 +940,31 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             i++;
                                         }
                                     }
-                                    catch (Exception) { continue; }
+                                    catch (Exception)
+                                    {
+                                        continue;
+                                    }
+
                                 }
-                                //Saldenliste
-                                if ((item.SelectSingleNode("URL").InnerText ?? "").ToLower().Contains("monatsverkehrszahlen.txt"))
+                                if ((oKnoten.SelectSingleNode("URL").InnerText ?? "").ToLower().Contains("monatsverkehrszahlen.txt"))
                                 {
-                                    node = item.SelectSingleNode("VariableLength");
+                                    XmlNode vlNode = oKnoten.SelectSingleNode("VariableLength");
+
                                     try
                                     {
-                                        var i = 0;
-
-                                        foreach (XmlNode subitem in node.ChildNodes)
+                                        int i = 0;
+                                        foreach (XmlNode feldname in vlNode.ChildNodes)
                                         {
-                                            var datenfeld = new Datenfeld();
+                                            Datenfeld datenfeld = new Datenfeld();
+
                                             try
                                             {
-                                                datenfeld.Feld = subitem.SelectSingleNode("Name").InnerText;
+                                                datenfeld.Feld = feldname.SelectSingleNode("Name").InnerText;
                                             }
-                                            catch (Exception) { continue; }
+                                            catch (Exception)
+                                            {
+                                                continue;
+                                            }
 
                                             if (!thirdPartyProvidersImport.Dict_Saldenliste.ContainsKey(datenfeld.Feld))
                                             {
@@ -734,150 +973,222 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             i++;
                                         }
                                     }
-                                    catch (Exception) { }
+                                    catch (Exception)
+                                    {
+
+                                    }
                                 }
                             }
+
                         }
-                        catch (Exception e)
+                        catch (Exception ex)
                         {
-                            MessageBox.Show(e.Message + Environment.NewLine + Environment.NewLine + "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine + "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
+
+                            // An error while loading or querying ends the mapping with an error
+                            // box. Entries added so far stay, and DatenEinlesen carries on with
+                            // them.
+                            MessageBox.Show(ex.Message + Environment.NewLine + Environment.NewLine +
+                                "Keine oder fehlerhafte index.xml vorhanden. Die Konvertierung wird abgebrochen." + Environment.NewLine + Environment.NewLine +
+                                "Bitte geben Sie die GDPdU Daten vollständig aus. Vielen Dank.", "Index.xml", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         }
 
                     }
-                    else { MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "Datenfelder ermitteln", MessageBoxButtons.OK, MessageBoxIcon.Error); }
-                    liIndex.Clear();
+                    else
+                    {
+                        MessageBox.Show("Keine index.xml gefunden. Konvertierung kann nicht durchgeführt werden.",
+                            "Datenfelder ermitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    }
+
+                    indexXml.Clear();
+
                 }
                 catch (Exception)
-                { MessageBox.Show("Fehlerhafte index.xml gefunden. Konvertierung kann nicht durchgeführt werden.", "Datenfelder ermitteln", MessageBoxButtons.OK, MessageBoxIcon.Error); }
+                {
+                    MessageBox.Show("Fehlerhafte index.xml gefunden. Konvertierung kann nicht durchgeführt werden.",
+                        "Datenfelder ermitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                }
             }
         }
-        #endregion
 
-        #region Konten
         /// <summary>
-        /// Converts the chart of accounts into general-ledger accounts, sub-accounts, debtors and
-        /// creditors for the target system, using the old chart of accounts and the number ranges
-        /// in faktoren.
+        /// Creates master records from kontenplan.txt. Each row whose normalised number is in
+        /// Dict_Konten_Einzeln is converted through kontenrahmen_Alt and becomes a ledger account,
+        /// with an optional sub-account, a debtor or a creditor, depending on AltKonto times
+        /// Multiplikator_Sachkonten. Unconvertible or out-of-range accounts go to the shared hint
+        /// lists, and the four result lists are sorted numerically at the end.
         /// </summary>
-        private void Konten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void Konten(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            // The first row is the header. The zeile counter starts at 1 for the first data row
-            // and is what ErrorResult reports.
-            var liKonten = Faktoren.PrepareData(path, new[] { "\t" }, encoding);
-            var zeile = 0;
-            foreach (var items in liKonten.Skip(1))
+            //*-------Einlesen Kontobezeichnung mit dem Array----------*
+            String[] buchungssätze = { "\t" };
+            List<string[]> kontoBezeichnung = new List<string[]>();
+            // PrepareData receives the path, the tab separator and the shared encoding and returns
+            // one string array per line; the first array is the header.
+            kontoBezeichnung = Faktoren.PrepareData(path, buchungssätze, encoding);
+
+            int z = 0;
+            // Skip(1) drops the header. z counts data rows from 1 and is passed to ErrorResult so
+            // the failing row can be named.
+            foreach (string[] s3 in kontoBezeichnung.Skip(1)) //Kopfzeile überspringen
             {
-                zeile++;
-                int intColName;
-                var oSachkonto = new Sachkonto();
-                var oUnterkonto = new Unterkonto();
-                var oPersonenkonto = new Personenkonto();
+                z++;
+
+                Sachkonto sachkontenstamm = new Sachkonto();
+
+                Unterkonto Unterkonto_Stamm = new Unterkonto();
+                Personenkonto personenkonto = new Personenkonto();
+
+                int iKontonummer;
 
                 try
                 {
-                    oSachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                    oSachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    oPersonenkonto.BUCHUNGSDATUMTAG = oSachkonto.BUCHUNGSDATUMTAG;
-                    oPersonenkonto.MANDANT = oSachkonto.MANDANT;
+                    // Master records are dated at Wj_Beginn and carry the new client number; the
+                    // person account receives the same two values.
+                    sachkontenstamm.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
+                    sachkontenstamm.MANDANT = faktoren.Mandant_Nummer_Neu;
 
-                    if (thirdPartyProvidersImport.Dict_Kontenplan.TryGetValue("Kontonummer", out intColName))
+                    personenkonto.BUCHUNGSDATUMTAG = sachkontenstamm.BUCHUNGSDATUMTAG;
+                    personenkonto.MANDANT = sachkontenstamm.MANDANT;
+
+                    // AltKonto is normalised through double, so "0001200" becomes "1200" and
+                    // matches the keys stored by the balance scan. Without a Kontonummer column,
+                    // AltKonto is never taken from the row.
+                    if (thirdPartyProvidersImport.Dict_Kontenplan.TryGetValue("Kontonummer", out iKontonummer))
                     {
-                        // double.TryParse turns "01200" into "1200". A number that does not parse
-                        // stays as written.
-                        oSachkonto.AltKonto = items[intColName].Replace("\"", ""); // KTNR
-                        if (double.TryParse(oSachkonto.AltKonto, out var result)) { oSachkonto.AltKonto = result.ToString(); }
-                    }
-                    // Only accounts that also appear in the balance list become master data. If
-                    // the balance list gave no account numbers in this run, every account is
-                    // taken over. The key is compared after double.TryParse has
-                    // turned "01200" into "1200", which matches how DatenEinlesen built the key
-                    // with Convert.ToInt64.
-                    if (Dict_Konten_Einzeln.Count == 0 || Dict_Konten_Einzeln.ContainsKey(oSachkonto.AltKonto))
-                    {
-                        oSachkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(oSachkonto.AltKonto, faktoren.KrWechselAktiv);
-                        // A converted number that is not numeric is rejected. Without a
-                        // chart-of-accounts change, it goes onto the hint list for the user. With
-                        // a change active, the row is skipped without a hint.
-                        if (!double.TryParse(oSachkonto.KONTO, out _))
+                        /*-------SachkontenstammKONTO umschreiben und mit Fibu_Neu_Felder belegen-----*/
+                        sachkontenstamm.AltKonto = s3[iKontonummer].Replace("\"", "");
+                        double d2;
+                        if (Double.TryParse(sachkontenstamm.AltKonto, out d2))
                         {
-                            if (!faktoren.KrWechselAktiv)
+                            sachkontenstamm.AltKonto = d2.ToString();
+                        }
+
+                    }
+
+                    // Accounts missing from the balance file are skipped without any notice;
+                    // without account numbers from a balance file every account is taken.
+                    if (Dict_Konten_Einzeln.Count == 0 || Dict_Konten_Einzeln.ContainsKey(sachkontenstamm.AltKonto))
+                    {
+                        /*-------SachkontenstammKONTO umschreiben und mit Fibu_Neu_Felder belegen-----*/
+                        sachkontenstamm.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(sachkontenstamm.AltKonto, faktoren.KrWechselAktiv);
+
+                        double d2;
+                        // A non-numeric KONTO from Konverter_Konto_Kontenplan rejects the account.
+                        // Without an active chart change it is flagged Abgelehnt and listed in
+                        // Liste_Hinweis_Konten_Sachkonten; with an active change it is dropped
+                        // without a listing.
+                        if (!double.TryParse(sachkontenstamm.KONTO, out d2))
+                        {
+                            #region KR-Wechsel_Konto_wird_abgelehnt
+                            if (faktoren.KrWechselAktiv == false)
                             {
-                                oSachkonto.Abgelehnt = true;
-                                ThirdPartyProvidersImport.Liste_Hinweis_Konten_Sachkonten.Add(oSachkonto);
+                                sachkontenstamm.Abgelehnt = true;
+                                ThirdPartyProvidersImport.Liste_Hinweis_Konten_Sachkonten.Add(sachkontenstamm);
                                 continue;
                             }
-                            else
-                            {
-                                if (faktoren.KrWechselAktiv)
-                                {
-                                    continue;
-                                }
-                            }
-                        }
-                        if (thirdPartyProvidersImport.Dict_Kontenplan.TryGetValue("Kontobezeichnung", out intColName))
-                        {
-                            oSachkonto.KURZBEZ = items[intColName].Replace("\"", ""); // KONTEXT
-                            oSachkonto.BEZEICHNUNG = oSachkonto.KURZBEZ;
+                            else if (faktoren.KrWechselAktiv == true) { continue; }
+                            #endregion KR-Wechsel_Konto_wird_abgelehnt
                         }
 
-                        // A dot in the converted number marks a sub-account, for example "1200.5".
-                        // The part before the dot becomes the account. A sub-account is built from
-                        // the rest, and the account's own name is cleared so the name stays with
-                        // the sub-account.
-                        var s = oSachkonto.KONTO.Split('.');
-                        if (s.Length > 1)
+                        // iKontonummer is reused for every lookup and now holds the position of
+                        // the description column.
+                        if (thirdPartyProvidersImport.Dict_Kontenplan.TryGetValue("Kontobezeichnung", out iKontonummer))
                         {
-                            oSachkonto.KONTO = s[0];
-                            oUnterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, s[1], oSachkonto.BEZEICHNUNG, s[0]);
-                            oSachkonto.KURZBEZ = "";
-                            oSachkonto.BEZEICHNUNG = "";
+                            sachkontenstamm.KURZBEZ = s3[iKontonummer].Replace("\"", "");
+                            sachkontenstamm.BEZEICHNUNG = sachkontenstamm.KURZBEZ;
                         }
 
-                        if (double.TryParse(oSachkonto.KONTO, out _))
+                        #region SachUndUnterkonto
+                        // A converted number with a dot carries a sub-account: "1200.5" gives
+                        // KONTO "1200" and sub-account "5". The sub-account receives the
+                        // description, and the ledger record's names are then cleared.
+                        string[] separatedSachUndUnterkonto = sachkontenstamm.KONTO.Split('.');
+
+                        if (separatedSachUndUnterkonto.Length > 1)
                         {
-                            // The result is not used; only the effect on oSachkonto matters.
-                            _ = oSachkonto.Sachkonto_Nummern_Erweitern(oSachkonto, faktoren);
+                            sachkontenstamm.KONTO = separatedSachUndUnterkonto[0];
+
+                            Unterkonto_Stamm.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn,
+                                separatedSachUndUnterkonto[1], sachkontenstamm.BEZEICHNUNG, separatedSachUndUnterkonto[0]);
+
+                            sachkontenstamm.KURZBEZ = "";
+                            sachkontenstamm.BEZEICHNUNG = "";
                         }
-                        // Accounts are sorted by the old number times the ledger multiplier. Below
-                        // the first debtor number gives a general-ledger account. Above the last
-                        // general-ledger number and below the first creditor number gives a
-                        // debtor. Everything else is a creditor. For example, with multiplier 10,
-                        // a debtor range from 100000 and creditors from 700000, account 10001
-                        // becomes 100010 and counts as a debtor.
-                        if (Convert.ToInt64(oSachkonto.AltKonto) * faktoren.Multiplikator_Sachkonten < faktoren.Neu_Skr_Von_Debitoren)
+                        #endregion SachUndUnterkonto
+
+                        //*-----Prüfung ob das Konto evtl. eingekürzt werden muss----*
+                        double d27;
+                        // Only a numeric KONTO reaches Sachkonto_Nummern_Erweitern, which receives
+                        // the whole record and faktoren.
+                        if (Double.TryParse(sachkontenstamm.KONTO, out d27))
                         {
-                            oSachkonto.TypKonto = "S";
-                            thirdPartyProvidersImport.ListeStammSachkonten.Add(oSachkonto);
-                            // A sub-account is only added when UnterkontoSachkontoErmitteln marked
-                            // it as "UK". Sub-accounts are kept only under general-ledger
-                            // accounts.
-                            if (oUnterkonto.SATZARTUKTO == "UK")
+                            sachkontenstamm.Sachkonto_Nummern_Erweitern(sachkontenstamm, faktoren);
+                        }
+
+                        #region Sachkonten
+                        // Classification uses the original AltKonto scaled by
+                        // Multiplikator_Sachkonten, not the converted KONTO. With multiplier 10
+                        // and a debtor range starting at 100000, AltKonto 1200 gives 12000, which
+                        // is below that start, so type "S". 15000 gives 150000, which is a debtor
+                        // when it lies above Neu_Skr_Bis_Sachkonten and below
+                        // Neu_Skr_Von_Kreditoren. Everything else is treated as a creditor.
+                        if ((Convert.ToInt64(sachkontenstamm.AltKonto) * faktoren.Multiplikator_Sachkonten) < faktoren.Neu_Skr_Von_Debitoren)
+                        {
+                            sachkontenstamm.TypKonto = "S";
+                            thirdPartyProvidersImport.ListeStammSachkonten.Add(sachkontenstamm);
+
+                            #region Unterkonto
+                            // The sub-account is kept only in the ledger branch and only when its
+                            // SATZARTUKTO is "UK"; debtor and creditor rows never add one.
+                            if (Unterkonto_Stamm.SATZARTUKTO == "UK")
                             {
-                                thirdPartyProvidersImport.ListeStammUnterkonten.Add(oUnterkonto);
+                                thirdPartyProvidersImport.ListeStammUnterkonten.Add(Unterkonto_Stamm);
                             }
+                            #endregion Unterkonto
                         }
-                        else
-                        if (Convert.ToInt64(oSachkonto.AltKonto) * faktoren.Multiplikator_Sachkonten > faktoren.Neu_Skr_Bis_Sachkonten && Convert.ToInt64(oSachkonto.AltKonto) * faktoren.Multiplikator_Sachkonten < faktoren.Neu_Skr_Von_Kreditoren)
+                        #endregion Sachkonten
+
+                        #region Debitoren
+                        else if ((Convert.ToInt64(sachkontenstamm.AltKonto) * faktoren.Multiplikator_Sachkonten) > faktoren.Neu_Skr_Bis_Sachkonten && (Convert.ToInt64(sachkontenstamm.AltKonto) * faktoren.Multiplikator_Sachkonten) < faktoren.Neu_Skr_Von_Kreditoren)
                         {
-                            oPersonenkonto.AltKonto = oSachkonto.AltKonto;
-                            if (double.TryParse(oPersonenkonto.AltKonto, out var result)) { oPersonenkonto.AltKonto = result.ToString(); }
-                            oPersonenkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(oPersonenkonto.AltKonto, faktoren.KrWechselAktiv);
-                            // Personal accounts are scaled only when the multiplier is above 1.
-                            // For example, 12345 × 10 gives 123450. The scaled number must then
-                            // fall inside the target range checked below.
+                            personenkonto.AltKonto = sachkontenstamm.AltKonto;
+
+                            double d12;
+                            if (double.TryParse(personenkonto.AltKonto, out d12))
+                            {
+                                personenkonto.AltKonto = d12.ToString();
+                            }
+
+                            // Debtor numbers are converted again, starting from AltKonto, through
+                            // Konverter_Konto_Personenkonten.
+                            personenkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(personenkonto.AltKonto, faktoren.KrWechselAktiv);
+
+                            #region Multiplikator
+
+                            // A multiplier above 1 scales the converted number, so 10001 × 10
+                            // gives 100010. A multiplier of 1 or less leaves the number as
+                            // returned.
                             if (faktoren.Multiplikator_Personenkonten > 1)
                             {
-                                oPersonenkonto.KONTO = Convert.ToString(Convert.ToInt64(oPersonenkonto.KONTO) * faktoren.Multiplikator_Personenkonten);
+                                personenkonto.KONTO = Convert.ToString(Convert.ToInt64(personenkonto.KONTO) * faktoren.Multiplikator_Personenkonten);
                             }
-                            if (Convert.ToInt64(oPersonenkonto.KONTO) < faktoren.Neu_Skr_Von_Debitoren || Convert.ToInt64(oPersonenkonto.KONTO) > faktoren.Neu_Skr_Bis_Debitoren)
+
+                            #endregion
+
+                            //wenn Personenkonto keinen Sachkontobereich trifft
+                            if ((Convert.ToInt64(personenkonto.KONTO) < faktoren.Neu_Skr_Von_Debitoren) || ((Convert.ToInt64(personenkonto.KONTO) > faktoren.Neu_Skr_Bis_Debitoren)))
                             {
-                                // An out-of-range personal account is shown to the user. OK puts
-                                // it on the hint list and moves to the next row. Any other answer
-                                // leaves the method at once, which also skips the sorting at the
-                                // end.
-                                if (oPersonenkonto.Error_Multiplizieren(@"Debitoren") == DialogResult.OK)
+                                // A debtor number outside
+                                // Neu_Skr_Von_Debitoren..Neu_Skr_Bis_Debitoren opens the
+                                // Error_Multiplizieren dialog. OK lists the account in
+                                // Liste_Hinweis_Konten_Personenkonten and goes on with the next
+                                // row. Any other answer returns at once, leaving the remaining
+                                // rows unread and the lists unsorted.
+                                DialogResult drPersonenkonto = personenkonto.Error_Multiplizieren("Debitoren");
+
+                                if (drPersonenkonto == DialogResult.OK)
                                 {
-                                    ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(oPersonenkonto);
+                                    ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(personenkonto);
                                     continue;
                                 }
                                 else
@@ -885,25 +1196,49 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     return;
                                 }
                             }
-                            oPersonenkonto.KURZBEZ = oSachkonto.KURZBEZ;
-                            oPersonenkonto.BEZEICHNUNG = oSachkonto.KURZBEZ;
-                            oPersonenkonto.TypKonto = "D";
-                            thirdPartyProvidersImport.ListeStammDebitoren.Add(oPersonenkonto);
+
+                            // The names come from the ledger record, so when the sub-account split
+                            // above has cleared them, the debtor gets empty names as well.
+                            personenkonto.KURZBEZ = sachkontenstamm.KURZBEZ;
+                            personenkonto.BEZEICHNUNG = sachkontenstamm.KURZBEZ;
+                            personenkonto.TypKonto = "D";
+                            thirdPartyProvidersImport.ListeStammDebitoren.Add(personenkonto);
                         }
+                        #endregion Debitoren
+
+                        #region Kreditoren
                         else
                         {
-                            oPersonenkonto.AltKonto = oSachkonto.AltKonto;
-                            if (double.TryParse(oPersonenkonto.AltKonto, out var result)) { oPersonenkonto.AltKonto = result.ToString(); }
-                            oPersonenkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(oPersonenkonto.AltKonto, faktoren.KrWechselAktiv);
+
+                            // Follows the debtor branch, using the creditor range
+                            // Neu_Skr_Von_Kreditoren..Neu_Skr_Bis_Kreditoren, the dialog label
+                            // "Kreditoren" and type "K".
+                            personenkonto.AltKonto = sachkontenstamm.AltKonto;
+                            double d12;
+                            if (double.TryParse(personenkonto.AltKonto, out d12))
+                            {
+                                personenkonto.AltKonto = d12.ToString();
+                            }
+
+                            personenkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(personenkonto.AltKonto, faktoren.KrWechselAktiv);
+
+                            #region Multiplikator
+
                             if (faktoren.Multiplikator_Personenkonten > 1)
                             {
-                                oPersonenkonto.KONTO = Convert.ToString(Convert.ToInt64(oPersonenkonto.KONTO) * faktoren.Multiplikator_Personenkonten);
+                                personenkonto.KONTO = Convert.ToString(Convert.ToInt64(personenkonto.KONTO) * faktoren.Multiplikator_Personenkonten);
                             }
-                            if (Convert.ToInt64(oPersonenkonto.KONTO) < faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(oPersonenkonto.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
+
+                            #endregion
+
+                            //wenn Personenkonto keinen Sachkontobereich trifft
+                            if ((Convert.ToInt64(personenkonto.KONTO) < faktoren.Neu_Skr_Von_Kreditoren) || ((Convert.ToInt64(personenkonto.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)))
                             {
-                                if (oPersonenkonto.Error_Multiplizieren(@"Kreditoren") == DialogResult.OK)
+                                DialogResult drPersonenkonto = personenkonto.Error_Multiplizieren("Kreditoren");
+
+                                if (drPersonenkonto == DialogResult.OK)
                                 {
-                                    ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(oPersonenkonto);
+                                    ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(personenkonto);
                                     continue;
                                 }
                                 else
@@ -912,1283 +1247,1646 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 }
                             }
 
-                            oPersonenkonto.KURZBEZ = oSachkonto.KURZBEZ;
-                            oPersonenkonto.BEZEICHNUNG = oSachkonto.KURZBEZ;
-                            oPersonenkonto.TypKonto = "K";
-                            thirdPartyProvidersImport.ListeStammKreditoren.Add(oPersonenkonto);
+                            personenkonto.KURZBEZ = sachkontenstamm.KURZBEZ;
+                            personenkonto.BEZEICHNUNG = sachkontenstamm.KURZBEZ;
+                            personenkonto.TypKonto = "K";
+                            thirdPartyProvidersImport.ListeStammKreditoren.Add(personenkonto);
                         }
+                        #endregion Kreditoren
                     }
                 }
-                catch (Exception e)
+                catch (Exception ex)
                 {
-                    if (oSachkonto.ErrorResult(e, zeile).ToString() == "OK") { continue; }
-                    // Any answer other than OK stops the import of the chart of accounts. The
-                    // lists filled so far stay unsorted.
-                    return;
-                }
-            }
-            liKonten.Clear();
-            // The lists are sorted numerically, not as text, so 900 comes before 1000.
-            // Convert.ToInt64 throws here if a non-numeric KONTO got into a list.
-            thirdPartyProvidersImport.ListeStammSachkonten = (from k in thirdPartyProvidersImport.ListeStammSachkonten orderby Convert.ToInt64(k.KONTO) select k).ToList();
-            thirdPartyProvidersImport.ListeStammUnterkonten = (from k in thirdPartyProvidersImport.ListeStammUnterkonten orderby Convert.ToInt64(k.KONTO) select k).ToList();
-            thirdPartyProvidersImport.ListeStammDebitoren = (from k in thirdPartyProvidersImport.ListeStammDebitoren orderby Convert.ToInt64(k.KONTO) select k).ToList();
-            thirdPartyProvidersImport.ListeStammKreditoren = (from k in thirdPartyProvidersImport.ListeStammKreditoren orderby Convert.ToInt64(k.KONTO) select k).ToList();
-        }
-        #endregion
+                    // Any exception in a row, such as a non-numeric AltKonto in the range test, is
+                    // passed to ErrorResult with the row number. "OK" goes on with the next row;
+                    // any other answer returns without sorting.
+                    string result = sachkontenstamm.ErrorResult(ex, z);
 
-        #region Buchungen
-        /// <summary>
-        /// Converts each row of the account sheet into one posting against the clearing account or
-        /// a carry-forward account. Skipped, rejected and zero-amount rows produce no posting.
-        /// </summary>
-        private void Buchungen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
-        {
-            var liBuchungen = Faktoren.PrepareData(path, new[] { "\t" }, encoding);
-            var zeile = 0;
-            foreach (var items in liBuchungen.Skip(1))
-            {
-                zeile++;
-                var oBuchung = new Buchung();
-                var oUnterkonto = new Unterkonto();
-
-                try
-                {
-                    oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out var intColName))
-                    {
-                        oBuchung.AltKonto = items[intColName].Replace("\"", ""); // KONTO
-                        if (double.TryParse(oBuchung.AltKonto, out var result)) { oBuchung.AltKonto = result.ToString(); }
-
-                        var skip = false;
-                        if (double.TryParse(oBuchung.AltKonto, out _))
-                        {
-                            // Numeric account numbers are checked in their integer form, so a skip
-                            // entry "1200" also matches "01200".
-                            skip = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(oBuchung.AltKonto).ToString());
-                        }
-                        else
-                        {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(oBuchung.AltKonto);
-                        }
-                        if (skip == true) { continue; }
-
-                        // Ermitteln_Konto sets Abgelehnt for accounts it cannot map. Those rows go
-                        // onto the hint list instead of the posting list.
-                        oBuchung.KONTO = oBuchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, oUnterkonto).ToString();
-                        if (oBuchung.Abgelehnt)
-                        {
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(oBuchung);
-                            continue;
-                        }
-                    }
-                    else { continue; }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Gkto", out intColName))
-                    {
-                        // Convert.ToInt64 throws on a non-numeric counter-account. The catch below
-                        // then asks the user through ErrorResult.
-                        oBuchung.AltGegenkonto = Convert.ToInt64(items[intColName].Replace("\"", "")).ToString(); // GKTO
-                        if (double.TryParse(oBuchung.AltGegenkonto, out var result)) { oBuchung.AltGegenkonto = result.ToString(); }
-                        // A counter-account of 0 means the export gives none, so the clearing
-                        // account is used. That number is then checked against the skip list like
-                        // any other counter-account.
-                        if (oBuchung.AltGegenkonto == "0") { oBuchung.AltGegenkonto = faktoren.Neu_Skr_VerrechnungsKonto.ToString(); }
-
-                        var skip = false;
-                        if (double.TryParse(oBuchung.AltGegenkonto, out _))
-                        {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(oBuchung.AltGegenkonto).ToString());
-                        }
-                        else
-                        {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(oBuchung.AltGegenkonto);
-                        }
-                        // A skipped counter-account drops the whole posting, not just the counter
-                        // side.
-                        if (skip == true) { continue; }
-
-                        // The old counter-account number is kept in a free field. GEGENKONTO
-                        // itself is set further down.
-                        oBuchung.BU_FREIESFELD1 = oBuchung.AltGegenkonto;
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Datum", out intColName))
-                    {
-                        oBuchung.BELEGDATUM = items[intColName].Replace("\"", "");
-                        // The document date must pass the fiscal-year check before it becomes the
-                        // posting date. The fiscal month used here is the calendar month of that
-                        // date.
-                        oBuchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(oBuchung.BELEGDATUM), faktoren);
-                        oBuchung.BUCHUNGSDATUMTAG = oBuchung.BELEGDATUM;
-                        oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                        oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                        oBuchung.WjMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month;
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegnummer", out intColName))
-                    {
-                        oBuchung.BELEGNR = items[intColName].Replace("\"", ""); // BELEGNR
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Buchungstext", out intColName))
-                    {
-                        // Semicolons are removed from the posting text.
-                        oBuchung.BUCHUNGSTEXT = items[intColName].Replace("\"", "").Replace(";", ""); // BUCHUNGSTEXT
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Soll", out intColName))
-                    {
-                        oBuchung.BetragSoll = Convert.ToDouble(items[intColName].Replace("\"", "")); // SOLL
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Haben", out intColName))
-                    {
-                        oBuchung.BetragHaben = Convert.ToDouble(items[intColName].Replace("\"", "")); // HABEN
-                    }
-                    // A positive amount is a debit and a negative amount is a credit. For example,
-                    // Soll 250 / Haben 0 gives 250, and Soll 0 / Haben 250 gives −250. Rounding to
-                    // two places keeps double noise from leaving a near-zero amount.
-                    oBuchung.BETRAG = Math.Round(oBuchung.BetragSoll - oBuchung.BetragHaben, 2);
-                    // Rows whose debit and credit cancel to zero are dropped. Rows with neither
-                    // column present also land here.
-                    if (oBuchung.BETRAG == 0)
+                    if (result.ToString() == "OK")
                     {
                         continue;
                     }
-
-                    //KOST1
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Kostenstelle", out intColName))
-                    {
-                        if (string.IsNullOrEmpty(items[intColName].Replace("\"", "")))
-                        {
-                            oBuchung.KOST1 = "";
-                        }
-                        else
-                        {
-                            oBuchung.KOST1 = items[intColName].Replace("\"", ""); // KOTR_KOST1
-                            // A non-empty cost centre that is not an integer is replaced by
-                            // "99999" on both sides. An empty cost centre stays "" and matches no
-                            // entry in Dict_Kost1.
-                            if (!Int64.TryParse(oBuchung.KOST1, out Int64 result))
-                            {
-                                oBuchung.KOST1 = "99999";
-                                oBuchung.GKOST1 = "99999";
-                            }
-                        }
-                    }
-                    // Mapped cost centres replace the imported value, and the counter cost centre
-                    // gets the same value. When the "Kostenstelle" column is missing, KOST1 keeps
-                    // its default value from Buchung.
-                    if (kontenrahmen_Alt.Dict_Kost1.ContainsKey(oBuchung.KOST1))
-                    {
-                        oBuchung.KOST1 = kontenrahmen_Alt.Dict_Kost1[oBuchung.KOST1];
-                        //default auf Gegan der Kost
-                        oBuchung.GKOST1 = oBuchung.KOST1;
-                    }
-
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UStId Nr", out intColName))
-                    {
-                        oBuchung.BUCH_USTID = items[intColName].Replace("\"", ""); // USTIDNR
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("USt", out intColName))
-                    {
-                        oBuchung.BU_FREIESFELD2 = items[intColName].Replace("\"", ""); // USTVERPROZ
-                    }
-                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("USt Satz", out intColName))
-                    {
-                        oBuchung.BU_FREIESFELD3 = items[intColName].Replace("\"", ""); // USTPROZ
-                    }
-
-                    // If the old counter-account equals one of the new carry-forward accounts, the
-                    // row is kept as a carry-forward posting with key "7", and its amount is also
-                    // stored as BetragSaldovortrag. Every other row is posted against the clearing
-                    // account with key "4".
-                    if (Convert.ToInt64(oBuchung.AltGegenkonto) == faktoren.Neu_Skr_Sv_Sach)
-                    {
-                        oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
-                        oBuchung.BUCHUNGSSL = "7";
-                        oBuchung.BetragSaldovortrag = oBuchung.BETRAG;
-                    }
-                    else
-                        if (Convert.ToInt64(oBuchung.AltGegenkonto) == faktoren.Neu_Skr_Sv_Deb)
-                    {
-                        oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
-                        oBuchung.BUCHUNGSSL = "7";
-                        oBuchung.BetragSaldovortrag = oBuchung.BETRAG;
-                    }
-                    else
-                            if (Convert.ToInt64(oBuchung.AltGegenkonto) == faktoren.Neu_Skr_Sv_Kred)
-                    {
-                        oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
-                        oBuchung.BUCHUNGSSL = "7";
-                        oBuchung.BetragSaldovortrag = oBuchung.BETRAG;
-                    }
                     else
                     {
-                        oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                        oBuchung.BUCHUNGSSL = "4";
+                        return;
                     }
-
-                    thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                }
-                catch (Exception e)
-                {
-                    if (oBuchung.ErrorResult(e, zeile).ToString() == "OK") { continue; }
-                    return;
                 }
             }
-            liBuchungen.Clear();
+            //*-----Konten Sortierung de Listen----*
+            kontoBezeichnung.Clear();
+
+            // The lists are re-sorted by numeric KONTO, which replaces the list objects held by
+            // thirdPartyProvidersImport. Every KONTO must convert to Int64, otherwise the
+            // exception leaves this method.
+            thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeStammUnterkonten = thirdPartyProvidersImport.ListeStammUnterkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeStammDebitoren = thirdPartyProvidersImport.ListeStammDebitoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeStammKreditoren = thirdPartyProvidersImport.ListeStammKreditoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
         }
 
         /// <summary>
-        /// Builds postings from the balance list: one opening-balance posting and one posting per
-        /// non-zero monthly debit or credit total, for months 1 to 12, each against the clearing
-        /// account.
+        /// Turns each line of kontoblattbuchungen.txt into one Buchung on the converted account.
+        /// GEGENKONTO is always replaced by Neu_Skr_VerrechnungsKonto or by one of the
+        /// carry-forward accounts, and the source counter account is kept in BU_FREIESFELD1. Lines
+        /// on skipped or rejected accounts, and lines with a zero amount, are dropped. Fields are
+        /// located by name through Dict_Buchungen.
         /// </summary>
-        private void Buchungen_Saldenliste(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void Buchungen(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            var liBuchungen = Faktoren.PrepareData(path, new[] { "\t" }, encoding);
-            var zeile = 0;
-            foreach (var items in liBuchungen.Skip(1))
-            {
-                zeile++;
+            //*-------Einlesen Buchungen  mit dem Array----------*
+            String[] buchungssätze = { "\t" };
+            List<string[]> liste_buchungen = new List<string[]>();
+            liste_buchungen = Faktoren.PrepareData(path, buchungssätze, encoding);
 
-                var oSaldo = new Saldo();
-                var oBuchung = new Buchung();
-                var oUnterkonto = new Unterkonto();
-                var intBuchungskreis = 0;
-                // These keep the account data found at the start of the row. Every booking created
-                // for the row reuses them after oBuchung is replaced by a new object.
-                var strKontoNeu_Eroject = string.Empty;       //Null (1234)
-                var strKontoNeu = string.Empty;             //Null (1234)
-                var strUKonto = string.Empty;               //Null (Kost)
+            int z = 0;
+            // The header row is skipped; z numbers the data rows from 1 for ErrorResult.
+            foreach (string[] s3 in liste_buchungen.Skip(1))
+            {
+                z++;
+
+                Buchung buchungstamm = new Buchung();
+
+                Unterkonto Unterkonto_Stamm = new Unterkonto();
+
+                int iKontonummer;
 
                 try
                 {
-                    //KONTO
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontonummer", out var intColName))
-                    {
-                        oBuchung.AltKonto = items[intColName].Replace("\"", string.Empty);
-                        if (double.TryParse(oBuchung.AltKonto, out var result)) { oBuchung.AltKonto = result.ToString(); }
+                    buchungstamm.MANDANT = faktoren.Mandant_Nummer_Neu;
 
-                        var skip = false;
-                        if (double.TryParse(oBuchung.AltKonto, out _))
+
+                    #region Konto
+                    // Without a Konto column, every line is skipped.
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Konto", out iKontonummer))
+                    {
+                        //*---------Konto-------*
+                        buchungstamm.AltKonto = s3[iKontonummer].Replace("\"", "");
+
+                        double d14;
+                        if (Double.TryParse(buchungstamm.AltKonto, out d14))
                         {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(oBuchung.AltKonto).ToString());
+                            buchungstamm.AltKonto = d14.ToString();
+                        }
+
+                        #region Überschlagen_von_Konten
+                        // Accounts on the skip list of kontenrahmen_Alt drop the whole line. A
+                        // numeric number is passed in Int64 form; any other text is passed as it
+                        // stands.
+                        bool Konto = false;
+                        double Dtest;
+                        if (Double.TryParse(buchungstamm.AltKonto, out Dtest))
+                        {
+                            Konto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchungstamm.AltKonto).ToString());
                         }
                         else
                         {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(oBuchung.AltKonto);
+                            Konto = kontenrahmen_Alt.SkipKonto_Check(buchungstamm.AltKonto);
                         }
-                        if (skip == true) { continue; }
-                        oBuchung.KONTO = oBuchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, oUnterkonto).ToString();
 
-                        if (oBuchung.Abgelehnt)
+                        if (Konto == true)
                         {
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(oBuchung);
                             continue;
                         }
 
-                        strKontoNeu_Eroject = oBuchung.AltKonto;
-                        strKontoNeu = oBuchung.KONTO;
-                        strUKonto = oBuchung.UKONTO_KONTO;
+                        #endregion Überschlagen_von_Konten
+
+                        #region Ermittlung Buchungskonto
+                        // Ermitteln_Konto converts AltKonto with faktoren and kontenrahmen_Alt and
+                        // also receives Unterkonto_Stamm. A rejected account goes to
+                        // Liste_Hinweis_Konten_Buchungen instead of the postings.
+                        buchungstamm.KONTO = buchungstamm.Ermitteln_Konto(faktoren, kontenrahmen_Alt, Unterkonto_Stamm).ToString();
+
+                        if (buchungstamm.Abgelehnt == true)
+                        {
+                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchungstamm);
+                            continue;
+                        }
+                        #endregion Ermittlung Buchungskonto
                     }
                     else { continue; }
+                    #endregion Konto
 
-                    //SVkontos können mich mal...
-                    if (!(oBuchung.KONTO == faktoren.Neu_Skr_Sv_Deb.ToString() || oBuchung.KONTO == faktoren.Neu_Skr_Sv_Kred.ToString() || oBuchung.KONTO == faktoren.Neu_Skr_Sv_Sach.ToString()))
+                    #region Gegenkonto
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Gkto", out iKontonummer))
                     {
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Soll", out intColName))
                         {
-                            oSaldo.EbSoll = Convert.ToDouble(items[intColName].Replace("\"", "")); // EBSOLL
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Haben", out intColName))
-                        {
-                            oSaldo.EbHaben = Convert.ToDouble(items[intColName].Replace("\"", "")); // EBHABEN
-                        }
-                        // Opening balance = debit carry-forward − credit carry-forward, rounded to
-                        // two places. For example, 1,500.00 − 200.00 gives 1,300.00.
-                        oSaldo.EbSaldo = Math.Round(oSaldo.EbSoll - oSaldo.EbHaben, 2);
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Soll", out intColName))
-                        {
-                            oSaldo.Soll01 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU1
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Haben", out intColName))
-                        {
-                            oSaldo.Haben01 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB1
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Soll", out intColName))
-                        {
-                            oSaldo.Soll02 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU2
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Haben", out intColName))
-                        {
-                            oSaldo.Haben02 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB2
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Soll", out intColName))
-                        {
-                            oSaldo.Soll03 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU3
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Haben", out intColName))
-                        {
-                            oSaldo.Haben03 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB3
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Soll", out intColName))
-                        {
-                            oSaldo.Soll04 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU4
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Haben", out intColName))
-                        {
-                            oSaldo.Haben04 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB4
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Soll", out intColName))
-                        {
-                            oSaldo.Soll05 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU5
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Haben", out intColName))
-                        {
-                            oSaldo.Haben05 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB5
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Soll", out intColName))
-                        {
-                            oSaldo.Soll06 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU6
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Haben", out intColName))
-                        {
-                            oSaldo.Haben06 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB6
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Soll", out intColName))
-                        {
-                            oSaldo.Soll07 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU7
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Haben", out intColName))
-                        {
-                            oSaldo.Haben07 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB7
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Soll", out intColName))
-                        {
-                            oSaldo.Soll08 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU8
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Haben", out intColName))
-                        {
-                            oSaldo.Haben08 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB8
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Soll", out intColName))
-                        {
-                            oSaldo.Soll09 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU9
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Haben", out intColName))
-                        {
-                            oSaldo.Haben09 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB9
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Soll", out intColName))
-                        {
-                            oSaldo.Soll10 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU10
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Haben", out intColName))
-                        {
-                            oSaldo.Haben10 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB10
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Soll", out intColName))
-                        {
-                            oSaldo.Soll11 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU11
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Haben", out intColName))
-                        {
-                            oSaldo.Haben11 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB11
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Soll", out intColName))
-                        {
-                            oSaldo.Soll12 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU12
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Haben", out intColName))
-                        {
-                            oSaldo.Haben12 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB12
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Soll", out intColName))
-                        {
-                            oSaldo.Soll13 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU13
-                        }
-                        if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Haben", out intColName))
-                        {
-                            oSaldo.Haben13 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB13
-                        }
-                        //dieser ersetzt SU12
-                        oSaldo.Soll12 = Math.Round(oSaldo.Soll12 + oSaldo.Soll13, 2);
-                        oSaldo.Soll13 = 0;
+                            // The counter account must be an integer; otherwise Convert.ToInt64
+                            // throws and the row goes to ErrorResult. A value of 0 is replaced by
+                            // Neu_Skr_VerrechnungsKonto before the skip check.
+                            buchungstamm.AltGegenkonto = Convert.ToInt64(s3[iKontonummer].Replace("\"", "")).ToString();
 
-                        //dieser ersetzt HAB12
-                        oSaldo.Haben12 = Math.Round(oSaldo.Haben12 + oSaldo.Haben13, 2);
-                        oSaldo.Haben13 = 0;
+                            double d12;
+                            if (Double.TryParse(buchungstamm.AltGegenkonto, out d12))
+                            {
+                                buchungstamm.AltGegenkonto = d12.ToString();
+                            }
 
-                        // If the account conversion gave an empty number, the totals are read but
-                        // no booking is created.
-                        if (!string.IsNullOrEmpty(strKontoNeu))
+                            if (buchungstamm.AltGegenkonto == "0")
+                            {
+                                buchungstamm.AltGegenkonto = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            }
+
+
+                            // A counter account on the skip list drops the whole line, not only
+                            // the counter side.
+                            bool Konto = false;
+                            double Dtest;
+                            if (Double.TryParse(buchungstamm.AltGegenkonto, out Dtest))
+                            {
+                                Konto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchungstamm.AltGegenkonto).ToString());
+                            }
+                            else
+                            {
+                                Konto = kontenrahmen_Alt.SkipKonto_Check(buchungstamm.AltGegenkonto);
+                            }
+
+                            if (Konto == true)
+                            {
+                                continue;
+                            }
+
+                            // The source counter account is kept in BU_FREIESFELD1, because
+                            // GEGENKONTO is set further down from the fixed accounts.
+                            buchungstamm.BU_FREIESFELD1 = buchungstamm.AltGegenkonto;
+                        }
+                    }
+                    #endregion Gegenkonto
+
+                    #region Buchungsdatum
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Datum", out iKontonummer))
+                    {
+                        //*-----Buchungsdatum------*
+                        buchungstamm.BELEGDATUM = s3[iKontonummer].Replace("\"", "");
+                        // Convert.ToDateTime and DateTime.Parse use the current culture, so the
+                        // date text must be in the machine's date format.
+                        // BelegdatumsPruefung_mit_BuchungsdatumTag receives the parsed date and
+                        // faktoren before the text is copied to BUCHUNGSDATUMTAG.
+                        buchungstamm.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(buchungstamm.BELEGDATUM), faktoren);
+                        buchungstamm.BUCHUNGSDATUMTAG = buchungstamm.BELEGDATUM;
+                        // Calendar year and month come from the same text. WjMonat is the calendar
+                        // month itself, so a posting in the seventh month gets 7, with no shift
+                        // for a fiscal year that starts later.
+                        buchungstamm.KaldenderJahrJahr = DateTime.Parse(buchungstamm.BUCHUNGSDATUMTAG).Year.ToString();
+                        buchungstamm.KaldenderJahrMonat = DateTime.Parse(buchungstamm.BUCHUNGSDATUMTAG).Month.ToString();
+
+                        //*------Ermittlung Wirtschaftsjahr-----*
+                        buchungstamm.WjMonat = DateTime.Parse(buchungstamm.BUCHUNGSDATUMTAG).Month;
+                    }
+                    #endregion Buchungsdatum
+
+                    #region Belegnummer
+                    //*------Belegnummer------*
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Belegnummer", out iKontonummer))
+                    {
+                        buchungstamm.BELEGNR = s3[iKontonummer].Replace("\"", "");
+                    }
+                    #endregion Belegnummer
+
+                    #region Buchungstext
+                    //*-----Buchungstext------*
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Buchungstext", out iKontonummer))
+                    {
+                        // Semicolons are removed along with the quotes.
+                        buchungstamm.BUCHUNGSTEXT = s3[iKontonummer].Replace("\"", "").Replace(";", "");
+                    }
+                    #endregion Buchungstext
+
+                    #region Betrag
+                    //*----Betrag-----*
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Soll", out iKontonummer))
+                    {
+                        buchungstamm.BetragSoll = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Haben", out iKontonummer))
+                    {
+                        buchungstamm.BetragHaben = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+
+                    // The amount is debit minus credit, rounded to two places. Debit 100.00 with
+                    // credit 0 gives 100.00, and debit 0 with credit 40.00 gives -40.00. Equal
+                    // sides give 0, and that line is dropped.
+                    buchungstamm.BETRAG = Math.Round(buchungstamm.BetragSoll - buchungstamm.BetragHaben, 2);
+
+                    if (buchungstamm.BETRAG == 0)
+                    {
+                        continue;
+                    }
+                    #endregion Betrag
+
+                    #region Kostenstelle
+                    //*----Kostenstelle-----*
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("Kostenstelle", out iKontonummer))
+                    {
+                        // An empty cost centre stays empty, and an integer is kept as text.
+                        // Anything else becomes "99999" in both KOST1 and GKOST1.
+                        if (String.IsNullOrEmpty(s3[iKontonummer].Replace("\"", "")))
                         {
-                            //EB
-                            if (oSaldo.EbSaldo != 0)
+                            buchungstamm.KOST1 = "";
+                        }
+                        else
+                        {
+                            buchungstamm.KOST1 = s3[iKontonummer].Replace("\"", "");
+
+                            long d165 = 0;
+                            if (long.TryParse(buchungstamm.KOST1, out d165))
                             {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "7";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                // The opening-balance counter-account is chosen by the old number
-                                // times the multipliers. For example, AltKonto 1200 × 1 up to the
-                                // last general-ledger number gives the general-ledger
-                                // carry-forward account. Inside the debtor range it gives the
-                                // debtor carry-forward account. Anything else gives the creditor
-                                // one.
-                                if (Convert.ToInt64(oBuchung.AltKonto) * faktoren.Multiplikator_Sachkonten <= faktoren.Neu_Skr_Bis_Sachkonten)
-                                {
-                                    oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
-                                }
-                                else if (Convert.ToInt64(oBuchung.AltKonto) * faktoren.Multiplikator_Personenkonten >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(oBuchung.AltKonto) * faktoren.Multiplikator_Personenkonten <= faktoren.Neu_Skr_Bis_Debitoren)
-                                {
-                                    oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
-                                }
-                                else
-                                {
-                                    oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
-                                }
-                                oBuchung.BETRAG = oSaldo.EbSaldo;
-                                // Opening balances are dated in fiscal month 1. BuchungsMonat maps
-                                // the fiscal month to a date, so the calendar month and year
-                                // follow the fiscal-year start.
-                                oBuchung.WjMonat = 1;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                // The document number is account, underscore, fiscal month. For
-                                // example, account 1200 in month 3 gives "1200_3". All debit and
-                                // credit bookings of one account and month share that number.
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "EB-Vortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
+                                //Wert in Kost1 als NUMMER. Wird nicht geändert
+                                buchungstamm.KOST1 = buchungstamm.KOST1;
                             }
-                            //Soll 01
-                            if (oSaldo.Soll01 != 0)
+                            else
                             {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll01;
-                                oBuchung.WjMonat = 1;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 01
-                            if (oSaldo.Haben01 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                // A credit total is posted as a negative amount. For example,
-                                // Haben01 = 50 gives −50, which matches the debit-minus-credit
-                                // sign used for individual postings.
-                                oBuchung.BETRAG = oSaldo.Haben01 * -1;
-                                oBuchung.WjMonat = 1;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 02
-                            if (oSaldo.Soll02 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll02;
-                                oBuchung.WjMonat = 2;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 02
-                            if (oSaldo.Haben02 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben02 * -1;
-                                oBuchung.WjMonat = 2;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 03
-                            if (oSaldo.Soll03 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll03;
-                                oBuchung.WjMonat = 3;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 03
-                            if (oSaldo.Haben03 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben03 * -1;
-                                oBuchung.WjMonat = 3;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 04
-                            if (oSaldo.Soll04 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll04;
-                                oBuchung.WjMonat = 4;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 04
-                            if (oSaldo.Haben04 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben04 * -1;
-                                oBuchung.WjMonat = 4;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 05
-                            if (oSaldo.Soll05 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll05;
-                                oBuchung.WjMonat = 5;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 05
-                            if (oSaldo.Haben05 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben05 * -1;
-                                oBuchung.WjMonat = 5;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 06
-                            if (oSaldo.Soll06 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll06;
-                                oBuchung.WjMonat = 6;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 06
-                            if (oSaldo.Haben06 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben06 * -1;
-                                oBuchung.WjMonat = 6;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 07
-                            if (oSaldo.Soll07 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll07;
-                                oBuchung.WjMonat = 7;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 07
-                            if (oSaldo.Haben07 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben07 * -1;
-                                oBuchung.WjMonat = 7;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 08
-                            if (oSaldo.Soll08 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll08;
-                                oBuchung.WjMonat = 8;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 08
-                            if (oSaldo.Haben08 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben08 * -1;
-                                oBuchung.WjMonat = 8;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 09
-                            if (oSaldo.Soll09 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll09;
-                                oBuchung.WjMonat = 9;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 09
-                            if (oSaldo.Haben09 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben09 * -1;
-                                oBuchung.WjMonat = 9;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 10
-                            if (oSaldo.Soll10 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll10;
-                                oBuchung.WjMonat = 10;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 10
-                            if (oSaldo.Haben10 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben10 * -1;
-                                oBuchung.WjMonat = 10;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 11
-                            if (oSaldo.Soll11 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll11;
-                                oBuchung.WjMonat = 11;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 11
-                            if (oSaldo.Haben11 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben11 * -1;
-                                oBuchung.WjMonat = 11;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Soll 12
-                            if (oSaldo.Soll12 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Soll12;
-                                oBuchung.WjMonat = 12;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
-                            }
-                            //Haben 12
-                            if (oSaldo.Haben12 != 0)
-                            {
-                                oBuchung = new Buchung();
-                                oUnterkonto = new Unterkonto();
-                                oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                                oBuchung.BUCHUNGSKREIS = intBuchungskreis;
-                                oBuchung.BUCHUNGSSL = "4";
-                                oBuchung.AltKonto = strKontoNeu_Eroject;
-                                oBuchung.KONTO = strKontoNeu;
-                                oBuchung.UKONTO_KONTO = strUKonto;
-                                oBuchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                                oBuchung.BETRAG = oSaldo.Haben12 * -1;
-                                oBuchung.WjMonat = 12;
-                                oBuchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(oBuchung.WjMonat)).ToShortDateString();
-                                oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                                oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                                oBuchung.BELEGDATUM = oBuchung.BUCHUNGSDATUMTAG;
-                                oBuchung.BELEGNR = (oBuchung.KONTO + "_") + oBuchung.WjMonat.ToString();
-                                oBuchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
-                                thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
+                                //Wert in Kost1 nicht nummerisch. Platzhalter wird gesetzt
+                                buchungstamm.KOST1 = "99999";
+                                buchungstamm.GKOST1 = "99999";
                             }
                         }
                     }
+
+                    //Wenn KOSTENSTELLE  in der Datei "dtb_Kostenstelle.csv" enthalten ist, wird diese ersetzt.
+                    // Wenn in der dtb_Kostenstelle nicht vorhanden bleibt die jetzte Kostenstelle bestehen.
+                    if (kontenrahmen_Alt.Dict_Kost1.ContainsKey(buchungstamm.KOST1))
+                    {
+                        // A mapping in Dict_Kost1 replaces the cost centre, including the "99999"
+                        // value when that is mapped, and GKOST1 takes the same value.
+                        buchungstamm.KOST1 = kontenrahmen_Alt.Dict_Kost1[buchungstamm.KOST1];
+                        buchungstamm.GKOST1 = buchungstamm.KOST1;
+                    }
+                    #endregion Kostenstelle
+
+                    #region UstIdNr
+                    //*----UStID----*
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("UStId Nr", out iKontonummer))
+                    {
+                        buchungstamm.BUCH_USTID = s3[iKontonummer].Replace("\"", "");
+                    }
+                    #endregion UstIdNr
+
+                    #region USt
+                    //*----USt-----*
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("USt", out iKontonummer))
+                    {
+                        // VAT amount and rate are stored as text in free fields 2 and 3, without
+                        // conversion.
+                        buchungstamm.BU_FREIESFELD2 = s3[iKontonummer].Replace("\"", "");
+                    }
+                    if (thirdPartyProvidersImport.Dict_Buchungen.TryGetValue("USt Satz", out iKontonummer))
+                    {
+                        buchungstamm.BU_FREIESFELD3 = s3[iKontonummer].Replace("\"", "");
+                    }
+                    #endregion USt
+
+                    #region Konten_Sonderregelung
+                    // The counter account is compared with the three carry-forward accounts as a
+                    // number, so "9000" equals 9000. On a match, GEGENKONTO becomes that account,
+                    // the key is "7", and BETRAG is copied to BetragSaldovortrag. Every other line
+                    // posts against Neu_Skr_VerrechnungsKonto with key "4".
+                    if ((Convert.ToInt64(buchungstamm.AltGegenkonto) == faktoren.Neu_Skr_Sv_Sach))
+                    {
+                        buchungstamm.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
+                        buchungstamm.BUCHUNGSSL = "7";
+                        buchungstamm.BetragSaldovortrag = buchungstamm.BETRAG;
+                    }
+                    else if ((Convert.ToInt64(buchungstamm.AltGegenkonto) == faktoren.Neu_Skr_Sv_Deb))
+                    {
+                        buchungstamm.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
+                        buchungstamm.BUCHUNGSSL = "7";
+                        buchungstamm.BetragSaldovortrag = buchungstamm.BETRAG;
+                    }
+                    else if ((Convert.ToInt64(buchungstamm.AltGegenkonto) == faktoren.Neu_Skr_Sv_Kred))
+                    {
+                        buchungstamm.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
+                        buchungstamm.BUCHUNGSSL = "7";
+                        buchungstamm.BetragSaldovortrag = buchungstamm.BETRAG;
+                    }
+                    else
+                    {
+                        buchungstamm.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                        buchungstamm.BUCHUNGSSL = "4";
+                    }
+                    #endregion Konten_Sonderregelung
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(buchungstamm);
                 }
-                catch (Exception e)
+                catch (Exception ex)
                 {
-                    // OK continues with the next row. Any other answer ends the conversion.
-                    // Bookings already added stay in ListeBuchung.
-                    if (oBuchung.ErrorResult(e, zeile).ToString() == "OK") { continue; }
-                    return;
+                    // ErrorResult shows the exception with row number z. "OK" goes on with the
+                    // next line; otherwise the method returns, and postings already added remain.
+                    string result = buchungstamm.ErrorResult(ex, z);
+
+                    if (result.ToString() == "OK")
+                    {
+                        continue;
+                    }
+                    else
+                    {
+                        return;
+                    }
                 }
             }
-            liBuchungen.Clear();
+            liste_buchungen.Clear();
         }
-        #endregion
 
-        #region Saldenliste
+
         /// <summary>
-        /// Converts the balance list into balance records grouped by account type. In mode 0 it
-        /// also creates the opening-balance postings.
+        /// Mode 1 posting source: each balance line becomes up to 25 postings on the converted
+        /// account. One is for a non-zero opening balance, against the matching carry-forward
+        /// account with key "7". The others are one per non-zero monthly debit or credit, against
+        /// Neu_Skr_VerrechnungsKonto with key "4". Month 13 is folded into month 12 first.
         /// </summary>
-        private void Saldenliste(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void Buchungen_Saldenliste(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            var liSaldenliste = Faktoren.PrepareData(path, new[] { "\t" }, encoding);
-            var zeile = 0;
-            foreach (var items in liSaldenliste.Skip(1))
+            //*------Einlesen der Saldenliste-------*
+            String[] buchungssätze = { "\t" };
+            List<string[]> monatsverkehrszahlen = new List<string[]>();
+            monatsverkehrszahlen = Faktoren.PrepareData(path, buchungssätze, encoding);
+
+            int z = 0;
+            foreach (string[] s3 in monatsverkehrszahlen.Skip(1))
             {
-                zeile++;
-                var oSaldo = new Saldo();
-                var oBuchung = new Buchung();
+                z++;
+
+                Saldo saldo = new Saldo();
+                Buchung buchung = new Buchung();
+                Unterkonto unterkonto = new Unterkonto();
+
+                int iKontonummer;
+                // s is never changed, so every posting built here gets BUCHUNGSKREIS 0.
+                int s = 0;
+                // altKonto, konto and Ukonto keep the converted numbers from the first Buchung, so
+                // the new Buchung objects created below can copy them.
+                string altKonto = string.Empty;
+                string konto = string.Empty;
+                string Ukonto = string.Empty;
+
 
                 try
                 {
-                    // Balances are dated at the end of the fiscal year.
-                    oSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende;
-                    oSaldo.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    oSaldo.Gegenkonto = faktoren.Neu_Skr_VerrechnungsKonto;
-
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontonummer", out var intColName))
+                    #region Konto
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontonummer", out iKontonummer))
                     {
-                        oSaldo.AltKonto = items[intColName].Replace("\"", "");
-                        // Only the part before a dot is kept, so sub-account balances add up under
-                        // the main account number.
-                        oSaldo.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(oSaldo.AltKonto, faktoren.KrWechselAktiv);
-                        var s = oSaldo.KONTO.Split('.');
-                        if (s.Length > 1) 
+                        //*----Kontonummer----*
+                        buchung.AltKonto = s3[iKontonummer].Replace("\"", string.Empty);
+                        double d12;
+                        if (double.TryParse(buchung.AltKonto, out d12))
                         {
-                            oSaldo.KONTO = s[0];
+                            buchung.AltKonto = d12.ToString();
                         }
-                        // Convert.ToInt64 throws on a non-numeric converted number, and the row
-                        // then goes to ErrorResult.
-                        oSaldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(oSaldo.KONTO), oSaldo.AltKonto, faktoren);
+
+                        #region Überschlagen_von_Konten
+                        bool Konto = false;
+                        double Dtest;
+                        if (Double.TryParse(buchung.AltKonto, out Dtest))
+                        {
+                            Konto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
+                        }
+                        else
+                        {
+                            Konto = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
+                        }
+
+                        if (Konto == true)
+                        {
+                            continue;
+                        }
+                        #endregion Überschlagen_von_Konten
+
+                        #region Ermittlung Buchungskonto
+                        // Conversion and rejection work as in Buchungen. Only this first Buchung
+                        // goes to the hint list, and the line produces no postings.
+                        buchung.KONTO = buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, unterkonto).ToString();
+
+                        if (buchung.Abgelehnt == true)
+                        {
+                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(buchung);
+                            continue;
+                        }
+
+                        //*---Kontonummern speichern----*
+                        altKonto = buchung.AltKonto;
+                        konto = buchung.KONTO;
+                        // The sub-account number is copied as well, so every generated posting
+                        // carries it.
+                        Ukonto = buchung.UKONTO_KONTO;
+                        #endregion Ermittlung Buchungskonto
+
+                        // A line whose converted account is itself one of the carry-forward
+                        // accounts is skipped completely and yields neither an opening nor a
+                        // monthly posting.
+                        if (buchung.KONTO == faktoren.Neu_Skr_Sv_Deb.ToString() || buchung.KONTO == faktoren.Neu_Skr_Sv_Kred.ToString() || buchung.KONTO == faktoren.Neu_Skr_Sv_Sach.ToString())
+                        {
+                            continue;
+                        }
+
                     }
                     else { continue; }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontobezeichnung", out intColName))
+                    #endregion Konto
+
+                    #region Saldenvortrag
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Soll", out iKontonummer))
                     {
-                        oSaldo.BEZEICHNUNG = items[intColName].Replace("\"", "");
+                        saldo.EbSoll = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
                     }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Datum gebucht bis", out intColName))
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Haben", out iKontonummer))
                     {
-                        oSaldo.DatumGebuchtHoechst = items[intColName].Replace("\"", "");
+                        saldo.EbHaben = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    // Opening balance is carried debit minus carried credit, rounded: 500.00 and
+                    // 200.00 give 300.00, and the reverse gives -300.00.
+                    saldo.EbSaldo = Math.Round(saldo.EbSoll - saldo.EbHaben, 2);
+                    #endregion Saldenvortrag
+
+                    #region Monatssalden
+                    /*-------Monat 01---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Soll", out iKontonummer))
+                    {
+                        // Each month's debit and credit are read separately; a missing column
+                        // leaves that field unread.
+                        saldo.Soll01 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Haben", out iKontonummer))
+                    {
+                        saldo.Haben01 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 02---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Soll", out iKontonummer))
+                    {
+                        saldo.Soll02 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Haben", out iKontonummer))
+                    {
+                        saldo.Haben02 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 03---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Soll", out iKontonummer))
+                    {
+                        saldo.Soll03 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Haben", out iKontonummer))
+                    {
+                        saldo.Haben03 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 04---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Soll", out iKontonummer))
+                    {
+                        saldo.Soll04 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Haben", out iKontonummer))
+                    {
+                        saldo.Haben04 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 05--------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Soll", out iKontonummer))
+                    {
+                        saldo.Soll05 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Haben", out iKontonummer))
+                    {
+                        saldo.Haben05 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 06--------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Soll", out iKontonummer))
+                    {
+                        saldo.Soll06 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Haben", out iKontonummer))
+                    {
+                        saldo.Haben06 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 07--------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Soll", out iKontonummer))
+                    {
+                        saldo.Soll07 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Haben", out iKontonummer))
+                    {
+                        saldo.Haben07 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 08---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Soll", out iKontonummer))
+                    {
+                        saldo.Soll08 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Haben", out iKontonummer))
+                    {
+                        saldo.Haben08 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 09---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Soll", out iKontonummer))
+                    {
+                        saldo.Soll09 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Haben", out iKontonummer))
+                    {
+                        saldo.Haben09 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 10----------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Soll", out iKontonummer))
+                    {
+                        saldo.Soll10 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Haben", out iKontonummer))
+                    {
+                        saldo.Haben10 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 11----------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Soll", out iKontonummer))
+                    {
+                        saldo.Soll11 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Haben", out iKontonummer))
+                    {
+                        saldo.Haben11 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 12----------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Soll", out iKontonummer))
+                    {
+                        saldo.Soll12 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Haben", out iKontonummer))
+                    {
+                        saldo.Haben12 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    //*-------Monat 13----------*
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Soll", out iKontonummer))
+                    {
+                        saldo.Soll13 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Haben", out iKontonummer))
+                    {
+                        saldo.Haben13 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
                     }
 
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Soll", out intColName))
-                    {
-                        oSaldo.EbSoll = Convert.ToDouble(items[intColName].Replace("\"", "")); // EBSOLL
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Haben", out intColName))
-                    {
-                        oSaldo.EbHaben = Convert.ToDouble(items[intColName].Replace("\"", "")); // EBHABEN
-                    }
-                    oSaldo.EbSaldo = Math.Round(oSaldo.EbSoll - oSaldo.EbHaben, 2);
+                    //Monat 12 und 13 addieren und Monat 13 löschen
+                    saldo.Soll12 = Math.Round(saldo.Soll12 + saldo.Soll13, 2);
+                    // Month 13 is added into month 12 and then set to zero. Soll12 100.00 plus
+                    // Soll13 25.50 gives 125.50, so those amounts appear as month-12 postings, and
+                    // no month-13 posting is made.
+                    saldo.Soll13 = 0;
 
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Jahressaldo Soll", out intColName))
-                    {
-                        oSaldo.SaldoJahrSoll = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU1
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Jahressaldo Haben", out intColName))
-                    {
-                        oSaldo.SaldoJahrHaben = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB1
-                    }
+                    saldo.Haben12 = Math.Round(saldo.Haben12 + saldo.Haben13, 2);
+                    saldo.Haben13 = 0;
+                    #endregion Monatssalden
 
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Soll", out intColName))
+                    #region Buchung
+                    // Postings are produced only when a converted account number is present.
+                    if (!String.IsNullOrEmpty(konto))
                     {
-                        oSaldo.Soll01 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU1
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Haben", out intColName))
-                    {
-                        oSaldo.Haben01 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB1
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Soll", out intColName))
-                    {
-                        oSaldo.Soll02 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU2
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Haben", out intColName))
-                    {
-                        oSaldo.Haben02 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB2
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Soll", out intColName))
-                    {
-                        oSaldo.Soll03 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU3
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Haben", out intColName))
-                    {
-                        oSaldo.Haben03 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB3
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Soll", out intColName))
-                    {
-                        oSaldo.Soll04 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU4
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Haben", out intColName))
-                    {
-                        oSaldo.Haben04 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB4
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Soll", out intColName))
-                    {
-                        oSaldo.Soll05 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU5
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Haben", out intColName))
-                    {
-                        oSaldo.Haben05 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB5
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Soll", out intColName))
-                    {
-                        oSaldo.Soll06 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU6
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Haben", out intColName))
-                    {
-                        oSaldo.Haben06 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB6
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Soll", out intColName))
-                    {
-                        oSaldo.Soll07 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU7
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Haben", out intColName))
-                    {
-                        oSaldo.Haben07 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB7
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Soll", out intColName))
-                    {
-                        oSaldo.Soll08 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU8
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Haben", out intColName))
-                    {
-                        oSaldo.Haben08 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB8
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Soll", out intColName))
-                    {
-                        oSaldo.Soll09 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU9
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Haben", out intColName))
-                    {
-                        oSaldo.Haben09 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB9
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Soll", out intColName))
-                    {
-                        oSaldo.Soll10 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU10
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Haben", out intColName))
-                    {
-                        oSaldo.Haben10 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB10
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Soll", out intColName))
-                    {
-                        oSaldo.Soll11 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU11
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Haben", out intColName))
-                    {
-                        oSaldo.Haben11 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB11
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Soll", out intColName))
-                    {
-                        oSaldo.Soll12 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU12
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Haben", out intColName))
-                    {
-                        oSaldo.Haben12 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB12
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Soll", out intColName))
-                    {
-                        oSaldo.Soll13 = Convert.ToDouble(items[intColName].Replace("\"", "")); // SU13
-                    }
-                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Haben", out intColName))
-                    {
-                        oSaldo.Haben13 = Convert.ToDouble(items[intColName].Replace("\"", "")); // HAB13
-                    }
-
-                    // Soll14 and Haben14 are never read in this method, so they add their default
-                    // values to the yearly totals. Month 13 is not folded here, unlike in
-                    // Buchungen_Saldenliste; it counts as its own period.
-                    oSaldo.JvkzSoll = Math.Round(oSaldo.Soll01 + oSaldo.Soll02 + oSaldo.Soll03 + oSaldo.Soll04 + oSaldo.Soll05 + oSaldo.Soll06 + oSaldo.Soll07 + oSaldo.Soll08 + oSaldo.Soll09 + oSaldo.Soll10 + oSaldo.Soll11 + oSaldo.Soll12 + oSaldo.Soll13 + oSaldo.Soll14, 2);
-                    oSaldo.JvkZHaben = Math.Round(oSaldo.Haben01 + oSaldo.Haben02 + oSaldo.Haben03 + oSaldo.Haben04 + oSaldo.Haben05 + oSaldo.Haben06 + oSaldo.Haben07 + oSaldo.Haben08 + oSaldo.Haben09 + oSaldo.Haben10 + oSaldo.Haben11 + oSaldo.Haben12 + oSaldo.Haben13 + oSaldo.Haben14, 2);
-                    oSaldo.JahrBewegung = Math.Round(oSaldo.JvkzSoll - oSaldo.JvkZHaben, 2);
-                    // EndSaldo = opening balance + yearly debit − yearly credit. For example, EB
-                    // 1,000, debit 300 and credit 500 give 800.
-                    oSaldo.EndSaldo = Math.Round(oSaldo.EbSaldo + oSaldo.JvkzSoll - oSaldo.JvkZHaben, 2);
-
-                    // This classification uses the old number times the ledger multiplier, the
-                    // same rule Konten uses, so balances fall into the same groups as the master
-                    // accounts.
-                    if (Convert.ToInt64(oSaldo.AltKonto) * faktoren.Multiplikator_Sachkonten < faktoren.Neu_Skr_Von_Debitoren)
-                    {
-                        oSaldo.TypKonto = "S";
-                        thirdPartyProvidersImport.ListeSaldenSachkonten.Add(oSaldo);
-                    }
-                    else
-                    if (Convert.ToInt64(oSaldo.AltKonto) * faktoren.Multiplikator_Sachkonten > faktoren.Neu_Skr_Bis_Sachkonten && Convert.ToInt64(oSaldo.AltKonto) * faktoren.Multiplikator_Sachkonten < faktoren.Neu_Skr_Von_Kreditoren)
-                    {
-                        oSaldo.TypKonto = "D";
-                        thirdPartyProvidersImport.ListeSaldenDebitoren.Add(oSaldo);
-                    }
-                    else
-                    {
-                        oSaldo.TypKonto = "K";
-                        thirdPartyProvidersImport.ListeSaldenKreditoren.Add(oSaldo);
-                    }
-                    #region EBSALDI
-
-                    // The opening balance is booked here only in mode 0. In mode 1,
-                    // Buchungen_Saldenliste has already created an "EB-Vortrag" booking for each
-                    // account with a non-zero opening balance. Booking it here as well would count
-                    // it twice.
-                    if (oSaldo.EbSaldo != 0 && faktoren.Aufbereitung_Buchungssatz == 0)
-                    {
-                        oBuchung.MANDANT = faktoren.Mandant_Nummer_Neu;
-                        oBuchung.BELEGDATUM = faktoren.Wj_Beginn;
-                        oBuchung.BUCHUNGSDATUMTAG = oBuchung.BELEGDATUM;
-                        oBuchung.KaldenderJahrJahr = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Year.ToString();
-                        oBuchung.KaldenderJahrMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month.ToString();
-                        oBuchung.WjMonat = DateTime.Parse(oBuchung.BUCHUNGSDATUMTAG).Month;
-                        oBuchung.AltKonto = oSaldo.AltKonto;
-                        var skip = false;
-                        if (double.TryParse(oBuchung.AltKonto, out _))
+                        if (saldo.EbSaldo != 0)
                         {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(oBuchung.AltKonto).ToString());
+                            //*---------EB Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "7";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            // The opening balance's counter account is chosen from AltKonto.
+                            // Scaled by Multiplikator_Sachkonten and at most
+                            // Neu_Skr_Bis_Sachkonten, it gets Neu_Skr_Sv_Sach. Scaled by
+                            // Multiplikator_Personenkonten and inside the debtor range, it gets
+                            // Neu_Skr_Sv_Deb. Otherwise it gets Neu_Skr_Sv_Kred. The bounds are
+                            // inclusive here.
+                            if ((Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Sachkonten) <= faktoren.Neu_Skr_Bis_Sachkonten)
+                            {
+                                buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
+                            }
+                            else if ((Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten) >= faktoren.Neu_Skr_Von_Debitoren && (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten) <= faktoren.Neu_Skr_Bis_Debitoren)
+                            {
+                                buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
+                            }
+                            else
+                            {
+                                buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
+                            }
+
+                            // The opening balance keeps its sign, so a credit balance of -300.00
+                            // is posted as -300.00 on KONTO.
+                            buchung.BETRAG = saldo.EbSaldo;
+                            buchung.WjMonat = 1;
+                            // BuchungsMonat turns fiscal month 1 into a date. ToShortDateString
+                            // writes it in the current culture, and DateTime.Parse reads it back
+                            // for calendar month and year, so both steps rely on the same culture.
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            // BELEGNR joins account and fiscal month, so KONTO "1200" in month 3
+                            // gives "1200_3". The opening posting and the month-1 postings of an
+                            // account share "1200_1".
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "EB-Vortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                         }
-                        else
+
+                        // Each non-zero side of a month gets its own posting. A month with 100.00
+                        // debit and 40.00 credit yields +100.00 and -40.00, not one net posting of
+                        // 60.00.
+                        if (saldo.Soll01 != 0)
                         {
-                            skip = kontenrahmen_Alt.SkipKonto_Check(oBuchung.AltKonto);
+                            //*---------Soll_01 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll01;
+                            buchung.WjMonat = 1;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                         }
-                        // A skipped account loses only its opening-balance booking. Its balance
-                        // row was already added to one of the balance lists above.
-                        if (skip == true) { continue; }
-                        oBuchung.BETRAG = oSaldo.EbSaldo;
-                        // The document number is the data row number of the balance list, counted
-                        // from 1 after the header.
-                        oBuchung.BELEGNR = zeile.ToString();
-                        oBuchung.BUCHUNGSTEXT = "Saldovortrag";
-                        oBuchung.KONTO = oSaldo.KONTO;
-                        oBuchung.BUCHUNGSSL = "7";
-                        // Unlike the list classification above, this test uses the already
-                        // converted new number with no multiplier.
-                        if (Convert.ToInt64(oSaldo.KONTO) < faktoren.Neu_Skr_Von_Debitoren)
+                        if (saldo.Haben01 != 0)
                         {
-                            oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
-                            oBuchung.TypKonto = "S";
+                            //*---------Haben_01 Saldo--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            // Credit figures are negated, so 40.00 becomes -40.00.
+                            buchung.BETRAG = (saldo.Haben01 * -1);
+                            buchung.WjMonat = 1;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                         }
-                        else
-                            if (Convert.ToInt64(oSaldo.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten && Convert.ToInt64(oSaldo.KONTO) < faktoren.Neu_Skr_Von_Kreditoren)
+                        // Months 2 to 12 repeat the same pattern; only the field read and WjMonat
+                        // change.
+                        if (saldo.Soll02 != 0)
                         {
-                            oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
-                            oBuchung.TypKonto = "D";
+                            //*---------Soll_02 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll02;
+                            buchung.WjMonat = 2;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                         }
-                        else
+                        if (saldo.Haben02 != 0)
                         {
-                            oBuchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
-                            oBuchung.TypKonto = "K";
+                            //*---------Soll_02 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben02 * -1);
+                            buchung.WjMonat = 2;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
                         }
-                        thirdPartyProvidersImport.ListeBuchung.Add(oBuchung);
+                        if (saldo.Soll03 != 0)
+                        {
+                            //*---------Soll_03 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll03;
+                            buchung.WjMonat = 3;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben03 != 0)
+                        {
+                            //*---------Soll_03 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben03 * -1);
+                            buchung.WjMonat = 3;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll04 != 0)
+                        {
+                            //*---------Soll_04 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll04;
+                            buchung.WjMonat = 4;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben04 != 0)
+                        {
+                            //*---------Soll_04 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben04 * -1);
+                            buchung.WjMonat = 4;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll05 != 0)
+                        {
+                            //*---------Soll_05 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll05;
+                            buchung.WjMonat = 5;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben05 != 0)
+                        {
+                            //*---------Soll_05 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben05 * -1);
+                            buchung.WjMonat = 5;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll06 != 0)
+                        {
+                            //*---------Soll_06 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll06;
+                            buchung.WjMonat = 6;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben06 != 0)
+                        {
+                            //*---------Soll_06 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben06 * -1);
+                            buchung.WjMonat = 6;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll07 != 0)
+                        {
+                            //*---------Soll_07 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll07;
+                            buchung.WjMonat = 7;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben07 != 0)
+                        {
+                            //*---------Soll_07 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben07 * -1);
+                            buchung.WjMonat = 7;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll08 != 0)
+                        {
+                            //*---------Soll_08 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll08;
+                            buchung.WjMonat = 8;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben08 != 0)
+                        {
+                            //*---------Soll_08 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben08 * -1);
+                            buchung.WjMonat = 8;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll09 != 0)
+                        {
+                            //*---------Soll_09 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll09;
+                            buchung.WjMonat = 9;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben09 != 0)
+                        {
+                            //*---------Soll_09 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben09 * -1);
+                            buchung.WjMonat = 9;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll10 != 0)
+                        {
+                            //*---------Soll_10 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll10;
+                            buchung.WjMonat = 10;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+
+                        }
+                        if (saldo.Haben10 != 0)
+                        {
+                            //*---------Soll_10 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben10 * -1);
+                            buchung.WjMonat = 10;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll11 != 0)
+                        {
+                            //*---------Soll_11 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = saldo.Soll11;
+                            buchung.WjMonat = 11;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben11 != 0)
+                        {
+                            //*---------Soll_11 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben11 * -1);
+                            buchung.WjMonat = 11;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Soll12 != 0)
+                        {
+                            //*---------Soll_12 Saldo-------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            // Soll12 already includes month 13 from the folding above, and Haben12
+                            // below does too.
+                            buchung.BETRAG = saldo.Soll12;
+                            buchung.WjMonat = 12;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
+                        if (saldo.Haben12 != 0)
+                        {
+                            //*---------Soll_12 Haben--------*
+                            buchung = new Buchung();
+                            unterkonto = new Unterkonto();
+
+                            buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                            buchung.BUCHUNGSKREIS = s;
+                            buchung.BUCHUNGSSL = "4";
+                            buchung.AltKonto = altKonto;
+                            buchung.KONTO = konto;
+                            buchung.UKONTO_KONTO = Ukonto;
+
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                            buchung.BETRAG = (saldo.Haben12 * -1);
+                            buchung.WjMonat = 12;
+                            buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(buchung.WjMonat)).ToShortDateString();
+                            buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                            buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                            buchung.BELEGDATUM = buchung.BUCHUNGSDATUMTAG;
+                            buchung.BELEGNR = buchung.KONTO + "_" + buchung.WjMonat;
+                            buchung.BUCHUNGSTEXT = "Monatsvortrag aus Saldenliste";
+
+                            thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                        }
                     }
-                    #endregion
+                    #endregion Buchung
                 }
-                catch (Exception e)
+                catch (Exception ex)
                 {
-                    if (oSaldo.ErrorResult(e, zeile).ToString() == "OK") { continue; }
-                    return;
+                    // buchung is whichever Buchung was created last for this line; it is used only
+                    // to report the error through ErrorResult with row number z. "OK" goes on with
+                    // the next line; otherwise the method returns, keeping the postings already
+                    // added.
+                    string result = buchung.ErrorResult(ex, z);
+                    if (result.ToString() == "OK")
+                    {
+                        continue;
+                    }
+                    else
+                    {
+                        return;
+                    }
+                }
+
+            }
+            monatsverkehrszahlen.Clear();
+        }
+
+        /// <summary>
+        /// Builds one Saldo for each line of monatsverkehrszahlen.txt, holding the opening balance,
+        /// all monthly figures, the yearly totals and the end balance, and puts it into the ledger,
+        /// debtor or creditor balance list. In posting mode 0 it also adds one carry-forward
+        /// posting for every non-zero opening balance. Mode 1 already created those in
+        /// Buchungen_Saldenliste.
+        /// </summary>
+        private void Saldenliste(String path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        {
+            //*-------Einlesen der Zeilen mit dem Array----------*
+            String[] spltSaldenliste = { "\t" };
+            List<string[]> lst_Saldenliste = new List<string[]>();
+            // Read with the same tab separator and encoding as the other files; the header row is
+            // skipped below.
+            lst_Saldenliste = Faktoren.PrepareData(path, spltSaldenliste, encoding);
+
+            int z = 0;
+            foreach (string[] s3 in lst_Saldenliste.Skip(1))
+            {
+                z++;
+
+                Saldo saldo = new Saldo();
+                Buchung buchung = new Buchung();
+
+                int iKontonummer;
+
+                try
+                {
+
+                    // Balances carry Wj_Ende as their date, and the clearing account
+                    // Neu_Skr_VerrechnungsKonto as Gegenkonto.
+                    saldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende;
+                    saldo.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    saldo.Gegenkonto = faktoren.Neu_Skr_VerrechnungsKonto;
+
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontonummer", out iKontonummer))
+                    {
+                        //*-----Kontonummer------*
+                        saldo.AltKonto = s3[iKontonummer].Replace("\"", "");
+                        // AltKonto keeps the file text with only the quotes removed. The converted
+                        // KONTO loses any sub-account part after a dot, so "1200.5" is recorded as
+                        // "1200", and a sub-account balance lands on its main number.
+                        saldo.KONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(saldo.AltKonto, faktoren.KrWechselAktiv);
+
+                        string[] separatedSachUndUnterkonto = saldo.KONTO.Split('.');
+
+                        if (separatedSachUndUnterkonto.Length > 1)
+                        {
+                            saldo.KONTO = separatedSachUndUnterkonto[0];
+                        }
+
+                        // NEU_KontoNummernErweiternKonto needs KONTO as Int64. A non-numeric
+                        // converted number throws, and the line goes to ErrorResult.
+                        saldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(saldo.KONTO), saldo.AltKonto, faktoren);
+                    }
+                    else { continue; }
+
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Kontobezeichnung", out iKontonummer))
+                    {
+                        //*------Kontobezeichnung-----*
+                        saldo.BEZEICHNUNG = s3[iKontonummer].Replace("\"", "");
+                    }
+
+                    // The "Datum gebucht bis" value is stored as text without parsing.
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Datum gebucht bis", out iKontonummer))
+                    {
+                        //*------Datum gebucht bis------*
+                        saldo.DatumGebuchtHoechst = s3[iKontonummer].Replace("\"", "");
+                    }
+
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Soll", out iKontonummer))
+                    {
+                        //*------Saldovortag Sol------*
+                        saldo.EbSoll = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Saldovortrag Haben", out iKontonummer))
+                    {
+                        //*------Saldovortag Haben------*
+                        saldo.EbHaben = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    //*------Saldo_Vortrag------*
+                    saldo.EbSaldo = Math.Round(saldo.EbSoll - saldo.EbHaben, 2);
+
+                    // The yearly Soll and Haben figures are stored as they are read. EndSaldo is
+                    // not taken from them but rebuilt from the monthly values below.
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Jahressaldo Soll", out iKontonummer))
+                    {
+                        //*-------Jahressaldo_Soll-----*
+                        saldo.SaldoJahrSoll = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Jahressaldo Haben", out iKontonummer))
+                    {
+                        //*------Jahressaldo_Haben------*
+                        saldo.SaldoJahrHaben = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+
+                    #region Monatssalden
+                    /*-------Monat 01---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Soll", out iKontonummer))
+                    {
+                        saldo.Soll01 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 01 Haben", out iKontonummer))
+                    {
+                        saldo.Haben01 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 02---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Soll", out iKontonummer))
+                    {
+                        saldo.Soll02 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 02 Haben", out iKontonummer))
+                    {
+                        saldo.Haben02 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 03---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Soll", out iKontonummer))
+                    {
+                        saldo.Soll03 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 03 Haben", out iKontonummer))
+                    {
+                        saldo.Haben03 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 04---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Soll", out iKontonummer))
+                    {
+                        saldo.Soll04 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 04 Haben", out iKontonummer))
+                    {
+                        saldo.Haben04 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 05--------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Soll", out iKontonummer))
+                    {
+                        saldo.Soll05 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 05 Haben", out iKontonummer))
+                    {
+                        saldo.Haben05 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 06--------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Soll", out iKontonummer))
+                    {
+                        saldo.Soll06 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 06 Haben", out iKontonummer))
+                    {
+                        saldo.Haben06 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 07--------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Soll", out iKontonummer))
+                    {
+                        saldo.Soll07 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 07 Haben", out iKontonummer))
+                    {
+                        saldo.Haben07 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 08---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Soll", out iKontonummer))
+                    {
+                        saldo.Soll08 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 08 Haben", out iKontonummer))
+                    {
+                        saldo.Haben08 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 09---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Soll", out iKontonummer))
+                    {
+                        saldo.Soll09 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 09 Haben", out iKontonummer))
+                    {
+                        saldo.Haben09 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 10---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Soll", out iKontonummer))
+                    {
+                        saldo.Soll10 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 10 Haben", out iKontonummer))
+                    {
+                        saldo.Haben10 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 11---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Soll", out iKontonummer))
+                    {
+                        saldo.Soll11 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 11 Haben", out iKontonummer))
+                    {
+                        saldo.Haben11 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 12---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Soll", out iKontonummer))
+                    {
+                        saldo.Soll12 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 12 Haben", out iKontonummer))
+                    {
+                        saldo.Haben12 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    /*-------Monat 13---------*/
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Soll", out iKontonummer))
+                    {
+                        // Month 13 stays separate here, unlike in Buchungen_Saldenliste, and still
+                        // counts in the totals that follow. JvkzSoll and JvkZHaben add months 1 to
+                        // 14, and month 14 is never read in this method. JahrBewegung is their
+                        // difference, and EndSaldo adds the opening balance: EbSaldo 100.00,
+                        // debits 50.00 and credits 30.00 give JahrBewegung 20.00 and EndSaldo
+                        // 120.00.
+                        saldo.Soll13 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    if (thirdPartyProvidersImport.Dict_Saldenliste.TryGetValue("Monat 13 Haben", out iKontonummer))
+                    {
+                        saldo.Haben13 = Convert.ToDouble(s3[iKontonummer].Replace("\"", ""));
+                    }
+                    #endregion Monatssalden
+
+                    #region Jahressaldo_Monatssalden
+                    //*-----Jahresvektor Soll-----*
+                    saldo.JvkzSoll = Math.Round(
+                        saldo.Soll01 + saldo.Soll02 + saldo.Soll03 + saldo.Soll04 + saldo.Soll05 + saldo.Soll06 + saldo.Soll07 + saldo.Soll08 +
+                         saldo.Soll09 + saldo.Soll10 + saldo.Soll11 + saldo.Soll12 + saldo.Soll13 + saldo.Soll14, 2);
+
+                    //*-----Jahresvektor Haben----*
+                    saldo.JvkZHaben = Math.Round(
+                        saldo.Haben01 + saldo.Haben02 + saldo.Haben03 + saldo.Haben04 + saldo.Haben05 + saldo.Haben06 + saldo.Haben07 + saldo.Haben08 +
+                        saldo.Haben09 + saldo.Haben10 + saldo.Haben11 + saldo.Haben12 + saldo.Haben13 + saldo.Haben14, 2);
+
+                    //*-----Jahresbewegung------*
+                    saldo.JahrBewegung = Math.Round(saldo.JvkzSoll - saldo.JvkZHaben, 2);
+                    //*-------Endsaldo_Gesamt--------*
+                    saldo.EndSaldo = Math.Round(saldo.EbSaldo + saldo.JvkzSoll - saldo.JvkZHaben, 2);
+                    #endregion Jahressaldo_Monatssalden
+
+                    #region Privaten_Sachkonten
+                    // The list is chosen from AltKonto scaled by Multiplikator_Sachkonten, with
+                    // the same strict bounds as in Konten. Below Neu_Skr_Von_Debitoren is a ledger
+                    // account. Above Neu_Skr_Bis_Sachkonten and below Neu_Skr_Von_Kreditoren is a
+                    // debtor. Everything else is a creditor. A non-numeric AltKonto throws into
+                    // ErrorResult.
+                    if ((Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Sachkonten) < faktoren.Neu_Skr_Von_Debitoren)
+                    {
+                        saldo.TypKonto = "S";
+                        thirdPartyProvidersImport.ListeSaldenSachkonten.Add(saldo);
+                    }
+                    #endregion Privaten_Sachkonten
+
+                    #region Privaten_Debitoren
+                    else if ((Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Sachkonten) > faktoren.Neu_Skr_Bis_Sachkonten && (Convert.ToInt64(saldo.AltKonto) * faktoren.Multiplikator_Sachkonten) < faktoren.Neu_Skr_Von_Kreditoren)
+                    {
+                        saldo.TypKonto = "D";
+                        thirdPartyProvidersImport.ListeSaldenDebitoren.Add(saldo);
+                    }
+                    #endregion Privaten_Debitoren
+
+                    #region Privaten_Kreditoren
+                    else
+                    {
+                        saldo.TypKonto = "K";
+                        thirdPartyProvidersImport.ListeSaldenKreditoren.Add(saldo);
+                    }
+                    #endregion Privaten_Kreditoren
+
+                    //*----Saldenvorträge verbuchen----*
+                    if (saldo.EbSaldo != 0 && faktoren.Aufbereitung_Buchungssatz == 0)
+                    {
+                        // Carry-forward posting: made only for a non-zero opening balance and only
+                        // in posting mode 0. The Saldo is already in its list, so a skip below
+                        // removes only the posting.
+                        buchung = new Buchung();
+
+                        buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                        // Dated at Wj_Beginn; WjMonat is the calendar month of that date, for
+                        // example 1 when the fiscal year begins in the first month.
+                        buchung.BELEGDATUM = faktoren.Wj_Beginn;     //Buchungsdatum = Wirtschaftsjahr von     
+                        buchung.BUCHUNGSDATUMTAG = buchung.BELEGDATUM;
+
+                        //Aufbereiten für die Entscheidung, welches Wirtschaftsjahr
+                        buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
+                        buchung.KaldenderJahrMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                        buchung.WjMonat = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Month;
+
+                        buchung.AltKonto = saldo.AltKonto;
+                        bool Konto = false;
+                        double d16;
+                        if (double.TryParse(buchung.AltKonto, out d16))
+                        {
+                            Konto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(buchung.AltKonto).ToString());
+                        }
+                        else
+                        {
+                            Konto = kontenrahmen_Alt.SkipKonto_Check(buchung.AltKonto);
+                        }
+
+                        // A skipped account still appears in the balance lists, because its Saldo
+                        // was added before this check.
+                        if (Konto == true)
+                        {
+                            continue;
+                        }
+
+                        buchung.BETRAG = saldo.EbSaldo;
+                        // BELEGNR is the data row number z, so the fifth line after the header
+                        // gets "5".
+                        buchung.BELEGNR = z.ToString();
+                        buchung.BUCHUNGSTEXT = "Saldovortrag";
+                        buchung.KONTO = saldo.KONTO;
+                        buchung.BUCHUNGSSL = "7";
+
+
+                        // Here the counter account is chosen from the converted KONTO without any
+                        // multiplier, while the list above used the scaled AltKonto. The same
+                        // bounds select Neu_Skr_Sv_Sach, Neu_Skr_Sv_Deb or Neu_Skr_Sv_Kred
+                        // together with the type letter.
+                        if (Convert.ToInt64(saldo.KONTO) < faktoren.Neu_Skr_Von_Debitoren)                                                                           //Sachkonten
+                        {
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
+                            buchung.TypKonto = "S";
+                        }
+
+                        else if (Convert.ToInt64(saldo.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten && Convert.ToInt64(saldo.KONTO) < faktoren.Neu_Skr_Von_Kreditoren)      //Debitoren
+                        {
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Deb.ToString();
+                            buchung.TypKonto = "D";
+                        }
+
+                        else                                                                                                            //Kreditoren
+                        {
+                            buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Kred.ToString();
+                            buchung.TypKonto = "K";
+                        }
+
+                        thirdPartyProvidersImport.ListeBuchung.Add(buchung);
+                    }
+                }
+                catch (Exception ex)
+                {
+                    // ErrorResult receives the exception and row number z. "OK" goes on with the
+                    // next line; otherwise the method returns without sorting, keeping the
+                    // balances and postings already added.
+                    string result = saldo.ErrorResult(ex, z);
+
+                    if (result.ToString() == "OK")
+                    {
+                        continue;
+                    }
+                    else
+                    {
+                        return;
+                    }
                 }
             }
-            liSaldenliste.Clear();
-            // The balance lists are sorted numerically by the new account number.
-            thirdPartyProvidersImport.ListeSaldenSachkonten = (from k in thirdPartyProvidersImport.ListeSaldenSachkonten orderby Convert.ToInt64(k.KONTO) select k).ToList();
-            //Debitoren            
-            thirdPartyProvidersImport.ListeSaldenDebitoren = (from k in thirdPartyProvidersImport.ListeSaldenDebitoren orderby Convert.ToInt64(k.KONTO) select k).ToList();
-            //Kreditoren            
-            thirdPartyProvidersImport.ListeSaldenKreditoren = (from k in thirdPartyProvidersImport.ListeSaldenKreditoren orderby Convert.ToInt64(k.KONTO) select k).ToList();
+            //*----------Sortierung der Saldenlistensachkonten--------------*
+            lst_Saldenliste.Clear();
+
+            // The balance lists are re-sorted by numeric KONTO, which replaces the lists held by
+            // thirdPartyProvidersImport. Every KONTO must convert to Int64, otherwise the
+            // exception leaves this method.
+            thirdPartyProvidersImport.ListeSaldenSachkonten = thirdPartyProvidersImport.ListeSaldenSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeSaldenDebitoren = thirdPartyProvidersImport.ListeSaldenDebitoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+            thirdPartyProvidersImport.ListeSaldenKreditoren = thirdPartyProvidersImport.ListeSaldenKreditoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
+
         }
-        /// <summary>
-        /// Account numbers read from the balance list in DatenEinlesen. Konten only takes over an
-        /// account whose number is a key here, unless it is empty. Keys are stored without leading
-        /// zeros, so "00012" is stored as "12". DatenEinlesen clears it at the start of each run,
-        /// so entries never carry over between calls on the same object.
-        /// </summary>
-        private Dictionary<string, int> Dict_Konten_Einzeln = new Dictionary<string, int>();
-        #endregion
+
     }
+
 }

@@ -1,1767 +1,1549 @@
-/*
- * Detects a ledger export by its file names, reads the client's fiscal-year master data from it,
- * and converts its semicolon-separated CSV files into general ledger accounts, sub-accounts,
- * customer and supplier accounts, opening balances and postings. MandantenstammAusWirtschaftsjahr
- * fills one Parameter.Mandantenstamm from the parameter file, then derives account-number lengths
- * and chart parameters from the account, customer and supplier files. DatenEinlesen picks one file
- * per kind under faktoren.Path_Import and hands each to a private reader. Each reader appends to
- * lists on the ThirdPartyProvidersImport instance, and rejected accounts go to static hint lists
- * on that type. Every file is read with the encoding property.
- */
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
+using System.IO;
 using System.Windows.Forms;
+using TelroVo.Toolbox.Common.Ausgabe;
+using TelroVo.Toolbox.Common.Parameter;
+using System.Text;
 
 namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 {
     /// <summary>
-    /// Besides encoding and three settable flags, the class keeps no state; every method works on
-    /// locals and on the objects passed in. Per-run results therefore live in the
-    /// ThirdPartyProvidersImport, Kontenrahmen and Mandantenstamm arguments, not here.
+    /// Import provider for one export of a third-party accounting system. It detects the export by
+    /// its marker files, builds the client master record from the fiscal-year files, and fills the
+    /// converter's import lists with accounts, customers, suppliers, opening balances and postings.
+    /// All files are read as semicolon-separated text with a header row.
     /// </summary>
     public class Oracle : IThirdPartyProvider
     {
+
+        #region Properties
+
         /// <summary>
-        /// The value is fixed. It fits how the posting readers below work: each source row is
-        /// booked on its own account against faktoren.Neu_Skr_VerrechnungsKonto, so the other side
-        /// of every transaction collects on that clearing account. Opening balances are the
-        /// exception and use the opening-balance account.
+        /// Every file this class reads uses this encoding, including the parameter, account,
+        /// customer, supplier and posting files. Changing it affects all of them.
         /// </summary>
-        public string Aufbereitungsart => "Verrechnungskonto";
-        public bool Automatically { get; set; } = false;
-        public bool cbx_Aufbereitung_Enabled { get; set; } = false;
-        public bool Buchungskreisverwaltung { get; set; } = false;
-        public bool Controlling_Verwaltung => false;
-        public bool Steuerschluessel_Verwaltung => false;
+        public Encoding encoding { set; get; } = Encoding.UTF8;
+        public string Aufbereitungsart { get { return "Verrechnungskonto"; } }
+
+        public bool Automatically { get; set; }
+        public bool cbx_Aufbereitung_Enabled { get; set; }
+        public bool Buchungskreisverwaltung { get; set; }
+        public bool Controlling_Verwaltung { get { return false; } }
+        public bool Steuerschluessel_Verwaltung { get { return false; } }
+        public bool chk_Anlagenbuchhaltung_Enabled { get { return false; } }
+        public bool chk_Anlagenbuchhaltung_Checked { get { return false; } }
+        public bool chk_Buchungen_Enabled { get { return true; } }
+        public bool chk_Buchungen_Checked { get { return true; } }
+        public bool chk_Debitoren_Enabled { get { return true; } }
+        public bool chk_Debitoren_Checked { get { return true; } }
+        public bool chk_Finanzbuchhaltung_Enabled { get { return true; } }
+        public bool chk_Finanzbuchhaltung_Checked { get { return true; } }
+        public bool chk_Kreditoren_Enabled { get { return true; } }
+        public bool chk_Kreditoren_Checked { get { return true; } }
+        public bool chk_Mandant_Enabled { get { return false; } }
+        public bool chk_Mandant_Checked { get { return true; } }
+        public bool chk_OpListen_Enabled { get { return false; } }
+        public bool chk_OpListen_Checked { get { return false; } }
+        public bool chk_Sachkonten_Enabled { get { return true; } }
+        public bool chk_Sachkonten_Checked { get { return true; } }
+        public bool chk_SaldenListen_Enabled { get { return false; } }
+        public bool chk_SaldenListen_Checked { get { return false; } }
+        public bool Dokumente_Aufbereiten { get { return false; } }
+        public bool FreieFelder { get { return true; } }
+        public bool skipKonten_Standard { get { return false; } }
+        public bool Praefix_Freischalten { get { return false; } }
+        public bool Praefix_Chk_Ersetzen_Checked { get { return false; } }
+        public bool Praefix_Chk_Voranstellen_Checked { get { return false; } }
+        public bool Praefix_Chk_Ersetzen_Enabled { get { return false; } }
+        public bool Praefix_Chk_Voranstellen_Enabled { get { return false; } }
+        public int Praefix_Txt_Debitoren_Value { get { return 0; } }
+        public int Praefix_Txt_Kreditoren_Value { get { return 0; } }
         /// <summary>
-        /// These are constant answers to the interface. The Enabled/Checked pairs are true for
-        /// Buchungen, Debitoren, Finanzbuchhaltung, Kreditoren and Sachkonten, Mandant is checked
-        /// but not enabled, and Anlagenbuchhaltung, OpListen and SaldenListen are false on both.
-        /// Changing a value here does not change which files DatenEinlesen reads, because that
-        /// depends on the Chk_ flags in faktoren.
+        /// Returns the full type name. Callers take the part after the last dot as the provider
+        /// name, e.g. "Oracle".
         /// </summary>
-        public bool chk_Anlagenbuchhaltung_Enabled => false;
-        public bool chk_Anlagenbuchhaltung_Checked => false;
-        public bool chk_Buchungen_Enabled => true;
-        public bool chk_Buchungen_Checked => true;
-        public bool chk_Debitoren_Enabled => true;
-        public bool chk_Debitoren_Checked => true;
-        public bool chk_Finanzbuchhaltung_Enabled => true;
-        public bool chk_Finanzbuchhaltung_Checked => true;
-        public bool chk_Kreditoren_Enabled => true;
-        public bool chk_Kreditoren_Checked => true;
-        public bool chk_Mandant_Enabled => false;
-        public bool chk_Mandant_Checked => true;
-        public bool chk_OpListen_Enabled => false;
-        public bool chk_OpListen_Checked => false;
-        public bool chk_Sachkonten_Enabled => true;
-        public bool chk_Sachkonten_Checked => true;
-        public bool chk_SaldenListen_Enabled => false;
-        public bool chk_SaldenListen_Checked => false;
-        public bool Dokumente_Aufbereiten => false;
-        public bool FreieFelder => true;
-        public bool skipKonten_Standard => false;
+        public string NameDerKlasse { get { return this.ToString(); } }
+        #endregion
+
+        #region Fremdanbieter
+
         /// <summary>
-        /// Prefix handling is off and both prefix values are 0, so the caller gets no prefix to put
-        /// before or in place of customer and supplier numbers.
-        /// </summary>
-        public bool Praefix_Freischalten => false;
-        public bool Praefix_Chk_Ersetzen_Checked => false;
-        public bool Praefix_Chk_Voranstellen_Checked => false;
-        public bool Praefix_Chk_Ersetzen_Enabled => false;
-        public bool Praefix_Chk_Voranstellen_Enabled => false;
-        public int Praefix_Txt_Debitoren_Value => 0;
-        public int Praefix_Txt_Kreditoren_Value => 0;
-        /// <summary>
-        /// No ToString override is shown, so object.ToString returns the full type name,
-        /// "TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders." followed by the class name.
-        /// Callers use Split('.').Last() to reduce it to the bare class name.
-        /// </summary>
-        public string NameDerKlasse => ToString();
-        /// <summary>
-        /// Returns true when, among the given paths, one file name contains each of the three
-        /// marker strings. One name that contains several markers sets several flags at once. An
-        /// empty sequence returns false.
+        /// An export is accepted only if all three marker names occur among the given paths. The
+        /// check lower-cases each file name and uses a substring test, so "x_parameter.csv" also
+        /// counts. An empty list returns false.
         /// </summary>
         public bool CanConvert(IEnumerable<string> FremdanbieterInfos)
         {
-            // The markers are lowercase because each file name is lowercased before Contains, so
-            // "Parameter.CSV" and "INDEX.XML" match as well.
-            string search1 = "parameter.csv";
-            string search2 = "clx_job";
-            string search3 = "index.xml";
-            bool Result1 = false;
-            bool Result2 = false;
-            bool Result3 = false;
-            // The loop runs over every path without stopping early. The order of the files does
-            // not matter, and any path FileInfo rejects throws to the caller.
-            foreach (string item in FremdanbieterInfos)
+            var param = "parameter.csv";
+            var clx = "clx_job";
+            var indexXml = "index.xml";
+
+            var result = false;
+            var resultParam = false;
+            var resultClx = false;
+            var resultIndex = false;
+            foreach (var path in FremdanbieterInfos) 
             {
-                FileInfo autofible = new FileInfo(item);
-                if (autofible.Name.ToLower().Contains(search1))
-                {
-                    Result1 = true;
-                }
-                if (autofible.Name.ToLower().Contains(search2))
-                {
-                    Result2 = true;
-                }
-                if (autofible.Name.ToLower().Contains(search3))
-                {
-                    Result3 = true;
-                }
+                var fiPath = new FileInfo(path);
+
+                if (fiPath.Name.ToLower().Contains(param)) { resultParam = true; }
+                if (fiPath.Name.ToLower().Contains(clx)) { resultClx = true; }
+                if (fiPath.Name.ToLower().Contains(indexXml)) { resultIndex = true; }
             }
-            // All three markers must have been seen. Two out of three is not enough.
-            return (Result1 && Result2 && Result3);
+            // Non-short-circuit AND of three flags. One missing marker file is enough to reject
+            // the export.
+            result = resultParam & resultClx & resultIndex;
+            return result;
         }
-        /// <summary>
-        /// Builds a new one-element list on every call. The single name in it is what SetControls
-        /// compares against.
-        /// </summary>
+
         public List<string> EmbeddedProvider()
         {
-            return new List<string> { "Oracle" };
+            List<string> _ListeFremdprovider = new List<string>() { "Oracle" };
+            return _ListeFremdprovider;
         }
+
         /// <summary>
-        /// The == comparison is ordinal and case-sensitive, so a provider name that differs only in
-        /// case returns false. The break stops at the first match.
+        /// Returns true only when ProviderName exactly matches an entry of EmbeddedProvider(). The
+        /// match is case-sensitive.
         /// </summary>
         public bool SetControls(string ProviderName)
         {
-            bool Found = false;
-            EmbeddedProvider();
-            foreach (string item in EmbeddedProvider())
+            bool result = false;
+            foreach (var item in EmbeddedProvider())
             {
                 if (item == ProviderName)
                 {
-                    Found = true;
+                    result = true;
                     break;
                 }
+                else
+                { continue; }
             }
-            return Found;
+            return result;
         }
+
         /// <summary>
-        /// Builds one Parameter.Mandantenstamm for the fiscal year found under PathZeitraum and
-        /// returns it wrapped in a list. Every return statement hands back exactly one element, and
-        /// Result plus an empty or filled Mandantennummer tell the caller how detection went.
-        /// ErkennungArt "manuell" runs the analyse check first; any other value sets Result to true
-        /// and goes straight to reading. After reading, number lengths, chart parameters and saved
-        /// client data from dtb_mandant2.csv are merged into the same object.
+        /// Builds a single client master record for the given period folder. The returned list
+        /// always holds exactly one entry. An empty Mandantennummer with Result false tells the
+        /// caller the export was rejected.
         /// </summary>
-        public List<Parameter.Mandantenstamm> MandantenstammAusWirtschaftsjahr(string ProviderName, string PathZeitraum, string ErkennungArt, Parameter.Faktoren faktoren)
+        public List<Mandantenstamm> MandantenstammAusWirtschaftsjahr(string ProviderName, string PathZeitraum, string ErkennungArt, Faktoren faktoren)
         {
-            Parameter.Analyse analyse = new Parameter.Analyse();
-            List<Parameter.Mandantenstamm> Mandantenstamms = new List<Parameter.Mandantenstamm>();
-            FileInfo fileInfo;
-            string filePath;
-            List<string> linesCsvSachkonto = new List<string>();
-            List<string> ListinesMS = new List<string>();
-            List<string> Lines = new List<string>();
-            // These lists collect the digit counts of customer and supplier numbers. Which list
-            // gets which length is decided in the two reading blocks further down, and all three
-            // are passed to Personen_Laengen together.
-            List<int> AnzahlPersonenkonten = new List<int>();
-            List<int> AnzahlSachkonten = new List<int>();
-            List<int> SkrParamterVierDebitoren = new List<int>();
-            Parameter.Mandantenstamm Mandantenstamm = new Parameter.Mandantenstamm();
-            // In manual mode the analyse check receives Mandantenstamm, and the test below reads
-            // Mandantenstamm.Result after that call. In automatic mode Result is set to true here
-            // so the reading branch runs.
+
+            Analyse _analyse = new Analyse();
+            List<Mandantenstamm> _ListeMandantenstamm = new List<Mandantenstamm>();
+            FileInfo fi;
+            string path;
+            List<string> liste = new List<string>();
+            List<string> list = new List<string>();
+            List<string> _listZahlungskonditionen = new List<string>();
+            List<int> _ListeMinimumLength = new List<int>();
+            List<int> _ColumnLengthDebs = new List<int>();
+            List<int> _ColumnLengthCrdt = new List<int>();
+            Mandantenstamm _Mandantenstamm = new Mandantenstamm();
+
+            // Only manual recognition runs the provider check. Automatic recognition assumes the
+            // folder was already identified by CanConvert.
             if (ErkennungArt == "manuell")
-            {
-                analyse.FremdanbieterCheckManuell(ProviderName, PathZeitraum, Mandantenstamm);
-            }
+            { _analyse.FremdanbieterCheckManuell(ProviderName, PathZeitraum, _Mandantenstamm); }
             else
+            { _Mandantenstamm.Result = true; }
+
+            if (_Mandantenstamm.Result)
             {
-                Mandantenstamm.Result = true;
-            }
-            // A failed detection returns early with an empty Mandantennummer only when ErrorResult
-            // reads "OK". Any other answer skips the whole reading branch and falls through to the
-            // tail, which still adds the mostly empty Mandantenstamm and checks for
-            // dtb_mandant2.csv.
-            if (!Mandantenstamm.Result)
-            {
-                if (analyse.ErrorResult(ProviderName).ToString() == "OK")
+                // *************BEGIN CHK CASE >2 FP Years****************
+                List<string> _ListeIndexDateien = new List<string>();
+                // Each fiscal year brings its own index.xml, and the search includes subfolders.
+                // More than one hit means several years were exported together, and such an export
+                // is rejected.
+                _ListeIndexDateien = Directory.EnumerateFiles(@PathZeitraum, "*" + "index.xml".ToLower(), SearchOption.AllDirectories).ToList();
+                if (_ListeIndexDateien.Count > 1)
                 {
-                    Mandantenstamm.Mandantennummer = string.Empty;
-                    Mandantenstamms.Add(Mandantenstamm);
-                    return Mandantenstamms;
+                    // Shows the too-many-years error. The dialog result is converted to text but
+                    // not used, so the rejection happens regardless of the user's answer.
+                    var _ErrorMudak = _Mandantenstamm.Error_AnzahlJahre_Result(_ListeIndexDateien.Count, NameDerKlasse.Split('.').Last()).ToString();
+                    _ListeIndexDateien.Clear();
+                    _Mandantenstamm.Mandantennummer = string.Empty;
+                    _Mandantenstamm.Result = false;
+                    _ListeMandantenstamm.Add(_Mandantenstamm);
+                    return _ListeMandantenstamm;
                 }
-            }
-            else
-            {
-                List<string> IndexFile = new List<string>();
-                // Finding two or more files ending in index.xml anywhere below PathZeitraum counts
-                // as an error. Error_AnzahlJahre_Result gets the count and the bare class name,
-                // then Result is set to false and the method returns before any CSV is read. Zero
-                // or one index file passes.
-                IndexFile = Directory.EnumerateFiles(PathZeitraum, "*" + "index.xml".ToLower(), SearchOption.AllDirectories).ToList();
-                if (IndexFile.Count > 1)
-                {
-                    string result4 = Mandantenstamm.Error_AnzahlJahre_Result(IndexFile.Count, NameDerKlasse.Split('.').Last()).ToString();
-                    IndexFile.Clear();
-                    Mandantenstamm.Mandantennummer = string.Empty;
-                    Mandantenstamm.Result = false;
-                    Mandantenstamms.Add(Mandantenstamm);
-                    return Mandantenstamms;
-                }
+                // *************END CHK CASE >2 FP Years****************
+
+                // *************BEGIN EVAL MANDANTENSTAMM***************
                 try
                 {
-                    // Every file ending in parameter.csv below PathZeitraum is read. Each data row
-                    // overwrites the same fields, so the last row of the last file enumerated
-                    // decides the outcome. A file that has only a header row leaves the fields as
-                    // they were.
-                    var paths = Directory.EnumerateFiles(PathZeitraum, "*" + "Parameter.csv".ToLower(), SearchOption.AllDirectories);
-                    foreach (string path in paths)
+                    // Every parameter.csv below the folder is read. Each row after the header
+                    // overwrites the same record, so the last row of the last file found wins.
+                    foreach (var item in Directory.EnumerateFiles(@PathZeitraum, "*" + "Parameter.csv".ToLower(), SearchOption.AllDirectories))
                     {
-                        fileInfo = new FileInfo(path);
-                        string filename = fileInfo.Name.ToLower();
-                        filePath = fileInfo.FullName;
+                        fi = new FileInfo(item);
+                        var paramName = fi.Name.ToLower();
+                        path = fi.FullName;
                         try
                         {
-                            linesCsvSachkonto = File.ReadAllLines(filePath, encoding).ToList();
-                            // Index 0 is the header row and is skipped.
-                            for (int i = 1; i < linesCsvSachkonto.Count; i++)
+                            // A read or parse error in one file is shown as a hint, and the loop
+                            // continues with the next file.
+                            liste = File.ReadAllLines(@path, encoding).ToList();
+
+
+                            for (int i = 1; i < liste.Count; i++)
                             {
-                                string[] cols = linesCsvSachkonto[i].Split(';');
-                                // Column 9 holds the client name, with quotes removed and trailing
-                                // blanks trimmed. The same text also becomes Name1.
-                                Mandantenstamm.Kurzbezeichnung = cols[9].Replace("\"", "").TrimEnd();
-                                Mandantenstamm.Name1 = Mandantenstamm.Kurzbezeichnung;
-                                // The start date in column 10 is read by position. Characters 0 to
-                                // 3 give the year, the two characters at index 6 give the month,
-                                // and the day is fixed at 01. With year 2023 and month 04 this
-                                // yields WjBeginn "01.04.2023". A value shorter than eight
-                                // characters throws and is reported by the catch below.
-                                Mandantenstamm.WjBeginnMonat = cols[10].Replace("\"", "").Substring(6, 2);
-                                Mandantenstamm.WjBeginnJahr = cols[10].Replace("\"", "").Substring(0, 4);
-                                Mandantenstamm.WjBeginnTag = "01";
-                                Mandantenstamm.Jahr = Mandantenstamm.WjBeginnJahr;
-                                Mandantenstamm.WjBeginn = Mandantenstamm.WjBeginnTag + "." + Mandantenstamm.WjBeginnMonat + "." + Mandantenstamm.WjBeginnJahr;
-                                // WJ-Ende
-                                Mandantenstamm.WjEndeMonat = cols[11].Replace("\"", "").Substring(6, 2);
-                                // The end date in column 11 uses the same positions, and its day
-                                // is the last day of that month. Month 02 of 2024 gives 29 and
-                                // WjEnde "29.02.2024"; month 12 of 2023 gives "31.12.2023". A
-                                // non-numeric year or month throws in Convert.ToInt32.
-                                Mandantenstamm.WjEndeJahr = cols[11].Replace("\"", "").Substring(0, 4);
-                                Mandantenstamm.WjEndeTag = System.DateTime.DaysInMonth(Convert.ToInt32(Mandantenstamm.WjEndeJahr), Convert.ToInt32(Mandantenstamm.WjEndeMonat)).ToString();
-                                Mandantenstamm.WjEnde = Mandantenstamm.WjEndeTag + "." + Mandantenstamm.WjEndeMonat + "." + Mandantenstamm.WjEndeJahr;
-                                // PathOriginalFibu is the folder of the parameter file just read,
-                                // and Provider is the bare class name. Result is set to true once
-                                // per successful row.
-                                Mandantenstamm.PathOriginalFibu = fileInfo.DirectoryName;
-                                Mandantenstamm.Result = true;
-                                Mandantenstamm.Provider = NameDerKlasse.Split('.').Last();
+                                var mandant = liste[i].Split(';');
+                                // Columns 9, 10 and 11 hold the short name, fiscal-year start and
+                                // fiscal-year end. A row with fewer than 12 columns throws, which
+                                // ends processing of this file.
+                                _Mandantenstamm.Kurzbezeichnung = mandant[9].Replace("\"", "").TrimEnd();
+
+                                _Mandantenstamm.Name1 = _Mandantenstamm.Kurzbezeichnung;
+
+                                // The month is taken from characters 6-7 and the year from
+                                // characters 0-3 after quotes are removed. The value needs at
+                                // least 8 characters, otherwise Substring throws.
+                                _Mandantenstamm.WjBeginnMonat = mandant[10].Replace("\"", "").Substring(6, 2);
+                                _Mandantenstamm.WjBeginnJahr = mandant[10].Replace("\"", "").Substring(0, 4);
+                                // The fiscal year always starts on the 1st of the month. Only
+                                // month and year come from the file.
+                                _Mandantenstamm.WjBeginnTag = "01";
+                                _Mandantenstamm.Jahr = _Mandantenstamm.WjBeginnJahr;
+                                _Mandantenstamm.WjBeginn = _Mandantenstamm.WjBeginnTag + "." + _Mandantenstamm.WjBeginnMonat + "." + _Mandantenstamm.WjBeginnJahr;
+
+                                _Mandantenstamm.WjEndeMonat =  mandant[11].Replace("\"", "").Substring(6, 2);
+                                _Mandantenstamm.WjEndeJahr = mandant[11].Replace("\"", "").Substring(0, 4);
+                                // The end day is the last day of the end month. Example: year
+                                // 2024, month 02 gives 29, so WjEnde becomes "29.02.2024".
+                                _Mandantenstamm.WjEndeTag = DateTime.DaysInMonth(Convert.ToInt32(_Mandantenstamm.WjEndeJahr), Convert.ToInt32(_Mandantenstamm.WjEndeMonat)).ToString();
+                                _Mandantenstamm.WjEnde = _Mandantenstamm.WjEndeTag + "." + _Mandantenstamm.WjEndeMonat + "." + _Mandantenstamm.WjEndeJahr;
+
+                                _Mandantenstamm.PathOriginalFibu = fi.DirectoryName;
+                                _Mandantenstamm.Result = true;
+                                _Mandantenstamm.Provider = this.NameDerKlasse.Split('.').Last();
                             }
                         }
                         catch (Exception ex)
                         {
-                            // A failing file is reported in a message box, and the loop continues
-                            // with the next parameter file. Fields set before the exception keep
-                            // their values.
-                            MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                            MessageBox.Show(ex.Message, "Hinweis Mandantenstamm",
+                                   MessageBoxButtons.OK, MessageBoxIcon.Information);
                         }
                     }
+
                 }
                 catch (Exception ex)
                 {
-                    // This catch covers failures while enumerating PathZeitraum itself. After the
-                    // message the method goes on with the chart parameters.
-                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm",
+                           MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
+                //******************BEGIN SALDENVORTRAG konten erkennung sachkonten personenkonten*****************
                 try
                 {
-                    List<string> ListCashInHand = new List<string>();
-                    List<string> linesSachkontenStam = new List<string>();
-                    string SkrParameterEins = string.Empty;
-                    string SkrParameterZwei = string.Empty;
-                    string SkrParameterDrei = string.Empty;
-                    string SkrParameterVier = string.Empty;
-                    string SkrParameterFünf = string.Empty;
-                    string NeuSkrParameterSechs = string.Empty;
-                    string SkrParameterSieben = string.Empty;
 
-                    // The natural-account-values file supplies two chart parameters. Only the
-                    // first file found is read. When there is none, SkrParameter is not called and
-                    // Mandantenstamm keeps whatever it had.
-                    ListCashInHand = Directory.EnumerateFiles(PathZeitraum, "*" + "_naturalaccountvalues.csv".ToLower(), SearchOption.AllDirectories).ToList();
-                    if (ListCashInHand.Count > 0)
+                    // Uses the account list to find the private account and the EV account for
+                    // SkrParameter. The other parameters stay empty strings.
+                    List<string> list_naturalaccountvalues = new List<string>();
+                    List<string> liste_naturalaccountvalues = new List<string>();
+                    string PrivatKonto = string.Empty;
+                    string SachkontenLaenge = string.Empty;
+                    string EVSachkonto = string.Empty;
+                    string DebitorenSachkonto = string.Empty;
+                    string KreditorenSachkonto = string.Empty;
+                    string PrivatkontoVersteckt = string.Empty;
+                    string LaengeSachkonten = string.Empty;
+
+                    list_naturalaccountvalues = Directory.EnumerateFiles(@PathZeitraum, "*" + "_naturalaccountvalues.csv".ToLower(), SearchOption.AllDirectories).ToList();
+                    if (list_naturalaccountvalues.Count > 0)
                     {
-                        linesSachkontenStam = File.ReadAllLines(ListCashInHand[0], encoding).ToList();
-                        for (int i = 1; i < linesSachkontenStam.Count; i++)
+                        // Only the first matching account file is used, even if there are several.
+                        liste_naturalaccountvalues = File.ReadAllLines(list_naturalaccountvalues[0], encoding).ToList();
+
+                        
+                        for (int i = 1; i < liste_naturalaccountvalues.Count; i++)
                         {
-                            // Column 1 is compared case-insensitively by prefix, and the first row
-                            // that starts with "cash-in-hand" supplies its column-0 number. The
-                            // Int64 round trip drops leading zeros, so "00101" becomes "101". A
-                            // non-numeric number throws, and the empty catch below then abandons
-                            // the whole block, including the SkrParameter call.
-                            if (linesSachkontenStam[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("cash-in-hand"))
+
+                            // Column 1 is the account name, compared case-insensitively by prefix.
+                            // The first matching row wins.
+                            if (liste_naturalaccountvalues[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("Cash-in-hand".ToLower()))
                             {
-                                SkrParameterEins = linesSachkontenStam[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-                                SkrParameterEins = Convert.ToString(Convert.ToInt64(SkrParameterEins));
+                                PrivatKonto = liste_naturalaccountvalues[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
+                                // The Int64 round trip drops leading zeros, e.g. "001800" becomes
+                                // "1800". A non-numeric number throws, and the empty catch below
+                                // then skips SkrParameter entirely.
+                                PrivatKonto = Convert.ToString(Convert.ToInt64(PrivatKonto));
                                 break;
                             }
+
                         }
-                        // This is a second pass over the same rows with the prefix "computer
-                        // software". It is independent of the first search, so either number can
-                        // be found while the other stays empty.
-                        for (int i = 1; i < linesSachkontenStam.Count; i++)
+                        for (int i = 1; i < liste_naturalaccountvalues.Count; i++)
                         {
-                            if (linesSachkontenStam[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("computer software"))
+                            if (liste_naturalaccountvalues[i].Split(';').ElementAt(1).Replace("\"", string.Empty).ToLower().StartsWith("Computer software".ToLower()))
                             {
-                                SkrParameterFünf = linesSachkontenStam[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-                                SkrParameterFünf = Convert.ToString(Convert.ToInt64(SkrParameterFünf));
+                                EVSachkonto = liste_naturalaccountvalues[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
+                                EVSachkonto = Convert.ToString(Convert.ToInt64(EVSachkonto));
                                 break;
                             }
+
                         }
-                        // Only the cash-in-hand and software numbers are filled here; the other
-                        // five arguments stay empty strings. SkrParameterEins goes in the fourth
-                        // position and SkrParameterFünf in the fifth, so keep this order when
-                        // filling more values.
-                        Mandantenstamm.SkrParameter(Mandantenstamm, SkrParameterZwei, SkrParameterDrei, SkrParameterVier, SkrParameterEins, SkrParameterFünf, NeuSkrParameterSechs, SkrParameterSieben);
+
+                        // Called only when an account file exists. Without one, the SKR parameters
+                        // on the record stay unset.
+                        _Mandantenstamm.SkrParameter(_Mandantenstamm, SachkontenLaenge, DebitorenSachkonto, KreditorenSachkonto, PrivatKonto, EVSachkonto, PrivatkontoVersteckt, LaengeSachkonten);
                     }
-                    ListCashInHand.Clear();
-                    linesSachkontenStam.Clear();
+                    list_naturalaccountvalues.Clear();
+                    liste_naturalaccountvalues.Clear();
+
+
                 }
-                catch (Exception ex)
+                catch (Exception)
                 {
                 }
+                //******************END SALDENVORTRAG konten erkennung sachkonten personenkonten*****************
+
+                //******************BEGIN PERSONENKONTEN L?NGENERMITTLUNG*****************
+                try
                 {
-                    try
+                    // Collects the lengths of customer numbers so Personen_Laengen can derive the
+                    // personal-account length. _ListeMinimumLength gathers both customers and
+                    // suppliers, while the two column lists keep them apart.
+                    list = Directory.EnumerateFiles(@PathZeitraum, "*" + "_customersmasterdata.csv".ToLower(), SearchOption.AllDirectories).ToList();
+                    if (list.Count > 0)
                     {
-                        // Only the first customer file found is read, and its header row is
-                        // skipped. Each number is normalised through double, so "00012345" counts
-                        // as 5 digits, and its length goes into both AnzahlPersonenkonten and
-                        // AnzahlSachkonten. A number that does not parse keeps its raw length.
-                        ListinesMS = Directory.EnumerateFiles(PathZeitraum, "*" + "_customersmasterdata.csv".ToLower(), SearchOption.AllDirectories).ToList();
-                        if (ListinesMS.Count > 0)
+                        _listZahlungskonditionen = File.ReadAllLines(list[0], encoding).ToList();
+                        _ListeMinimumLength = new List<int>();
+                        for (int i = 1; i < _listZahlungskonditionen.Count; i++)
                         {
-                            Lines = File.ReadAllLines(ListinesMS[0], encoding).ToList();
-                            AnzahlPersonenkonten = new List<int>();
-                            for (int i = 1; i < Lines.Count; i++)
-                            {
-                                string vonPK4 = Lines[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-                                double d;
-                                if (double.TryParse(vonPK4, out d))
-                                {
-                                    vonPK4 = d.ToString();
-                                }
-                                AnzahlPersonenkonten.Add(vonPK4.Length);
-                                AnzahlSachkonten.Add(vonPK4.Length);
-                            }
+                            string item = _listZahlungskonditionen[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
+                            double value;
+                            // A numeric number is rewritten through double, which drops leading
+                            // zeros. Example: "010023" has length 6 but is counted as length 5.
+                            if (Double.TryParse(item, out value))
+                            { item = value.ToString(); }
+                            _ListeMinimumLength.Add(item.Length);
+                            _ColumnLengthDebs.Add(item.Length);
                         }
-                    }
-                    catch (Exception ex)
-                    {
-                    }
-                    try
-                    {
-                        // Supplier number lengths also go into AnzahlPersonenkonten, so that list
-                        // ends up holding customers and suppliers together. Supplier lengths alone
-                        // go into SkrParamterVierDebitoren. The normalisation works the same as
-                        // for customers.
-                        ListinesMS = Directory.EnumerateFiles(PathZeitraum, "*" + "_suppliermasterdata.csv".ToLower(), SearchOption.AllDirectories).ToList();
-                        if (ListinesMS.Count > 0)
-                        {
-                            Lines = new List<string>();
-                            Lines = File.ReadAllLines(ListinesMS[0], encoding).ToList();
-                            for (int i = 1; i < Lines.Count; i++)
-                            {
-                                string vonPK4 = Lines[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
-                                double d;
-                                if (double.TryParse(vonPK4, out d))
-                                {
-                                    vonPK4 = d.ToString();
-                                }
-                                AnzahlPersonenkonten.Add(vonPK4.Length);
-                                SkrParamterVierDebitoren.Add(vonPK4.Length);
-                            }
-                        }
-                    }
-                    catch (Exception ex)
-                    {
-                    }
-                    // The three lists go in as customer lengths, supplier lengths, then the
-                    // combined list. The outcome is read back through Mandantenstamm.Result and
-                    // the Laenge properties right after. Empty lists are passed as they are when
-                    // neither file exists.
-                    Mandantenstamm.Personen_Laengen(Mandantenstamm, AnzahlSachkonten, SkrParamterVierDebitoren, AnzahlPersonenkonten);
-                    // A false Result at this point returns with an empty Mandantennummer, the same
-                    // way the early detection failure does.
-                    if (!Mandantenstamm.Result)
-                    {
-                        Mandantenstamm.Mandantennummer = string.Empty;
-                        Mandantenstamms.Add(Mandantenstamm);
-                        return Mandantenstamms;
-                    }
-                    // A person-account length that is set is marked as derived rather than
-                    // entered. The same marking is repeated in the tail for paths that skipped
-                    // this block.
-                    if (!string.IsNullOrEmpty(Mandantenstamm.LaengePersonenkonten))
-                    {
-                        Mandantenstamm.Art_Laenge_Personenkonten = "ermittelt";
                     }
                 }
+                catch (Exception)
+                {
+                }
+
+                // Same length collection for suppliers. It appends to _ListeMinimumLength without
+                // clearing it, so the customer lengths stay in the list.
+                try
+                {
+                    list = Directory.EnumerateFiles(@PathZeitraum, "*" + "_suppliermasterdata.csv".ToLower(), SearchOption.AllDirectories).ToList();
+                    if (list.Count > 0)
+                    {
+                        _listZahlungskonditionen = new List<string>();
+                        _listZahlungskonditionen = File.ReadAllLines(list[0], encoding).ToList();
+                        for (int i = 1; i < _listZahlungskonditionen.Count; i++)
+                        {
+                            string item = _listZahlungskonditionen[i].Split(';').ElementAt(0).Replace("\"", string.Empty);
+                            double value;
+                            if (Double.TryParse(item, out value))
+                            { item = value.ToString(); }
+                            _ListeMinimumLength.Add(item.Length);
+                            _ColumnLengthCrdt.Add(item.Length);
+                        }
+                    }
+                }
+                catch (Exception)
+                {
+                }
+
+
+                // Called even if both person files are missing. In that case it receives empty
+                // lists.
+                _Mandantenstamm.Personen_Laengen(_Mandantenstamm, _ColumnLengthDebs, _ColumnLengthCrdt, _ListeMinimumLength);
+
+                // Personen_Laengen may reset Result. A false result returns the record with an
+                // empty Mandantennummer, just like a rejected export.
+                if (!_Mandantenstamm.Result)
+                {
+                    _Mandantenstamm.Mandantennummer = string.Empty;
+                    _ListeMandantenstamm.Add(_Mandantenstamm);
+                    return _ListeMandantenstamm;
+                }
+                else
+                {
+
+                    // Marks the personal-account length as detected only when a length was
+                    // actually set.
+                    if (!string.IsNullOrEmpty(_Mandantenstamm.LaengePersonenkonten))
+                    { _Mandantenstamm.Art_Laenge_Personenkonten = "ermittelt"; }
+                }
+
+                //******************END PERSONENKONTEN L?NGENERMITTLUNG*****************
             }
-            // The tail runs after a successful read and also after a failed detection whose
-            // ErrorResult did not read "OK". In the second case the Laenge properties are checked
-            // on a Mandantenstamm that went through no reading at all.
-            ListinesMS.Clear();
-            Lines.Clear();
-            AnzahlPersonenkonten.Clear();
-            // Art_Laenge_Sachkonten becomes "ermittelt" only when LaengeSachkonten holds text. An
-            // empty length leaves that marker untouched.
-            if (!string.IsNullOrEmpty(Mandantenstamm.LaengeSachkonten))
+            else
             {
-                Mandantenstamm.Art_Laenge_Sachkonten = "ermittelt";
+                // When the manual check fails and the dialog returns OK, the rejected record is
+                // returned. Any other dialog answer falls through and returns the record after the
+                // tax-number step.
+                if (_analyse.ErrorResult(ProviderName).ToString() == "OK")
+                {
+                    _Mandantenstamm.Mandantennummer = string.Empty;
+                    _ListeMandantenstamm.Add(_Mandantenstamm);
+                    return _ListeMandantenstamm;
+                }
             }
-            if (!string.IsNullOrEmpty(Mandantenstamm.LaengePersonenkonten))
+
+            list.Clear();
+            _listZahlungskonditionen.Clear();
+            _ListeMinimumLength.Clear();
+            // Sachkonten length may have been set by SkrParameter. Art_Laenge marks it as detected
+            // rather than entered.
+            if (!string.IsNullOrEmpty(_Mandantenstamm.LaengeSachkonten))
+            { _Mandantenstamm.Art_Laenge_Sachkonten = "ermittelt"; }
+            if (!string.IsNullOrEmpty(_Mandantenstamm.LaengePersonenkonten))
+            { _Mandantenstamm.Art_Laenge_Personenkonten = "ermittelt"; }
+
+            //******************BEGIN ELSTER STEUERNUMMER****************
+            List<string> _ListeSteuerNummer = new List<string>();
+
+            // Exact file name, not a pattern. The tax number is only loaded when this file exists
+            // somewhere below the folder.
+            _ListeSteuerNummer = Directory.EnumerateFiles(@PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList();
+            if (_ListeSteuerNummer.Count > 0)
             {
-                Mandantenstamm.Art_Laenge_Personenkonten = "ermittelt";
+                _Mandantenstamm.MandantenstammGespeichert(_Mandantenstamm, _ListeSteuerNummer);
             }
-            // The saved client file must be named dtb_mandant2.csv, with no wildcard. When any
-            // copy exists below PathZeitraum, MandantenstammGespeichert gets every match together
-            // with the Mandantenstamm. The values derived above are already in place when it runs.
-            List<string> files = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv", SearchOption.AllDirectories).ToList();
-            if (files.Count > 0)
-            {
-                Mandantenstamm.MandantenstammGespeichert(Mandantenstamm, files);
-            }
-            Mandantenstamms.Add(Mandantenstamm);
-            return Mandantenstamms;
+            // *************END ELSTER STEUERNUMMER***************
+            // *************END EVAL MANDANTENSTAMM***************
+
+            _ListeMandantenstamm.Add(_Mandantenstamm);
+            return _ListeMandantenstamm;
         }
         /// <summary>
-        /// Walks every CSV below faktoren.Path_Import, assigns each file to one of nine kinds by a
-        /// marker in its name, and then calls the readers in a fixed order. Master data comes
-        /// first, then opening balances, then the five posting files. The payables and receivables
-        /// files are each read twice. A kind whose checkbox in faktoren is off, or whose file is
-        /// missing, leaves its path empty, and its reader is skipped.
+        /// Picks the input files by name marker, then converts them in a fixed order. Account and
+        /// person master data are read before any postings.
         /// </summary>
-        public void DatenEinlesen(ThirdPartyProvidersImport thirdPartyProvidersImport, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, Parameter.Kontenrahmen kontenrahmen_Neu)
+        public void DatenEinlesen(ThirdPartyProvidersImport thirdPartyProvidersImport, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, Kontenrahmen kontenrahmen_Neu)
         {
-            FileInfo fileInfo;
-            string Path_Sachkonto = string.Empty;
-            string Path_Debitors = string.Empty;
-            string Path_Kreditors = string.Empty;
-            string Path_SV = string.Empty;
-            string Path_Anlagenbuchhaltung = string.Empty;
-            string Path_Finanzbuchhaltung = string.Empty;
-            string Path_Finanzbuchhaltung_Liquiditaet = string.Empty;
-            string Path_Fremdbuchungen_Sachkonten = string.Empty;
-            string Path_Fremdbuchungen_Kreditoren = string.Empty;
-            string Path_Fremdbuchungen_Debitoren = string.Empty;
+            FileInfo fi;
 
-            // The markers are matched with case-sensitive Contains, so "_customersmasterdata" in
-            // lower case is not picked up here, although the case-insensitive search in
-            // MandantenstammAusWirtschaftsjahr finds it. When several files carry the same marker,
-            // the last one enumerated wins.
-            var paths = Directory.EnumerateFiles(faktoren.Path_Import, "*" + ".csv", SearchOption.AllDirectories);
-            foreach (string path in paths)
+            string B__Sachkonten = string.Empty;
+            string B__Debitoren = string.Empty;
+            string B__Kreditoren = string.Empty;
+            string B__Saldo = string.Empty;
+            string B___Anlagenbuchhaltung = string.Empty;
+            string B___Verbindlichkeiten = string.Empty;
+            string B___Finanzbuchhaltung = string.Empty;
+            string B___Finanzbuchhaltung_OP = string.Empty;
+            string B___Forderungen = string.Empty;
+            string B___OP_Debitoren = string.Empty;
+            string B___OP_Kreditoren = string.Empty;
+
+            // Names are matched case-sensitively with Contains. This differs from the lower-case
+            // check in CanConvert. If several files carry the same marker, the last one enumerated
+            // wins. Each file is assigned to the first branch whose marker it contains.
+            foreach (var item in Directory.EnumerateFiles(@faktoren.Path_Import, "*.csv", SearchOption.AllDirectories))
             {
-                fileInfo = new FileInfo(path);
-                string file = fileInfo.Name;
-                // Each branch ends with continue, so a name that contains two markers is assigned
-                // only to the first one in this sequence.
-                if (file.Contains("_CustomersMasterData"))
+                fi = new FileInfo(item);
+                var paramName = fi.Name;
+
+
+                // Each file type is only recorded when its checkbox is on. All posting files
+                // depend on Chk_Buchungen alone.
+                if (paramName.Contains("_CustomersMasterData"))                                   // "Debitoren"
                 {
                     if (faktoren.Chk_Debitoren)
                     {
-                        Path_Debitors = fileInfo.FullName;
+                        B__Debitoren = fi.FullName;
                     }
-                    continue;
                 }
-                if (file.Contains("_SupplierMasterData"))
+
+
+                else if (paramName.Contains("_SupplierMasterData"))                               // "Kreditoren"
                 {
                     if (faktoren.Chk_Kreditoren)
                     {
-                        Path_Kreditors = fileInfo.FullName;
+                        B__Kreditoren = fi.FullName;
                     }
-                    continue;
                 }
-                if (file.Contains("_NaturalAccountValues"))
+
+                else if (paramName.Contains("_NaturalAccountValues"))                             // "Sachkonten"
                 {
                     if (faktoren.Chk_Sachkonten)
                     {
-                        Path_Sachkonto = fileInfo.FullName;
+                        B__Sachkonten = fi.FullName;
                     }
-                    continue;
                 }
-                // Opening balances, fixed assets, payables, general ledger entries, tax entries
-                // and receivables all depend on Chk_Buchungen alone.
-                if (file.Contains("_AccountsOpeningBalances"))
+
+                else if (paramName.Contains("_AccountsOpeningBalances"))                          // "Saldenvortrag"
                 {
                     if (faktoren.Chk_Buchungen)
                     {
-                        Path_SV = fileInfo.FullName;
+                        B__Saldo = fi.FullName;
                     }
-                    continue;
                 }
-                if (file.Contains("_FixedAssetsAccounting"))
+
+                else if (paramName.Contains("_FixedAssetsAccounting"))                            // "Anlagenbuchhaltung_Buchungen"
                 {
                     if (faktoren.Chk_Buchungen)
                     {
-                        Path_Anlagenbuchhaltung = fileInfo.FullName;
+                        B___Anlagenbuchhaltung = fi.FullName;
                     }
-                    continue;
                 }
-                // The payables file feeds two readers. BuchungenSachkonten2 posts the account in
-                // column 0, and BuchungenKreditoren posts the account in column 24 with the sign
-                // reversed.
-                if (file.Contains("_PayablesAccounting"))
+                
+                else if (paramName.Contains("_PayablesAccounting"))                               // Buchungen Kreditoren
+                {
+                    // The payables file feeds two passes: ledger-side postings and supplier
+                    // postings.
+                    if (faktoren.Chk_Buchungen)
+                    {
+                        B___Verbindlichkeiten = fi.FullName;
+                        B___OP_Kreditoren = fi.FullName;
+                    }
+                }
+
+                else if (paramName.Contains("_GeneralLedgerAccountingEntries"))                   // "Finanzbuchhaltung_Buchungen"
                 {
                     if (faktoren.Chk_Buchungen)
                     {
-                        Path_Fremdbuchungen_Kreditoren = fileInfo.FullName;
+                        B___Finanzbuchhaltung = fi.FullName;
                     }
-                    continue;
                 }
-                if (file.Contains("_GeneralLedgerAccountingEntries"))
+
+                else if (paramName.Contains("_TaxAccountingEntries"))                             // "Finanzbuchhaltung_OP"
                 {
                     if (faktoren.Chk_Buchungen)
                     {
-                        Path_Finanzbuchhaltung = fileInfo.FullName;
+                        B___Finanzbuchhaltung_OP = fi.FullName;
                     }
-                    continue;
                 }
-                if (file.Contains("_TaxAccountingEntries"))
+
+                else if (paramName.Contains("_ReceivablesAccounting"))                            // Buchungen Debitoren
                 {
+                    // The receivables file also feeds two passes: ledger-side postings and
+                    // customer postings, read from different account columns.
                     if (faktoren.Chk_Buchungen)
                     {
-                        Path_Finanzbuchhaltung_Liquiditaet = fileInfo.FullName;
+                        B___Forderungen = fi.FullName;
+                        B___OP_Debitoren = fi.FullName;
                     }
-                    continue;
                 }
-                // The receivables file also feeds two readers. BuchungenSachkonten5 posts the
-                // account in column 0, and BuchungenDebitoren posts the account in column 24.
-                if (file.Contains("_ReceivablesAccounting"))
-                {
-                    if (faktoren.Chk_Buchungen)
-                    {
-                        Path_Fremdbuchungen_Sachkonten = fileInfo.FullName;
-                        Path_Fremdbuchungen_Debitoren = fileInfo.FullName;
-                    }
-                    continue;
-                }
+
             }
-            // Master data is read before any posting. Entries that the customer and supplier
-            // readers add to kontenrahmen_Alt.dictSkipkonten therefore already exist when the
-            // posting readers call SkipKonto_Check on the same object.
-            if (!string.IsNullOrEmpty(Path_Sachkonto))
-            {
-                Sachkonten(Path_Sachkonto, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Debitors))
-            {
-                Debitoren(Path_Debitors, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Kreditors))
-            {
-                Kreditoren(Path_Kreditors, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            // Opening balances are appended to ListeBuchung before all other postings. None of the
-            // posting readers sorts the list, so it keeps this file order and, within each file,
-            // the row order.
-            if (!string.IsNullOrEmpty(Path_SV))
-            {
-                BuchungenSV_Sachkonten(Path_SV, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Anlagenbuchhaltung))
-            {
-                BuchungenSachkonten(Path_Anlagenbuchhaltung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Fremdbuchungen_Kreditoren))
-            {
-                BuchungenSachkonten2(Path_Fremdbuchungen_Kreditoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Finanzbuchhaltung))
-            {
-                BuchungenSachkonten3(Path_Finanzbuchhaltung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Finanzbuchhaltung_Liquiditaet))
-            {
-                BuchungenSachkonten4(Path_Finanzbuchhaltung_Liquiditaet, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Fremdbuchungen_Sachkonten))
-            {
-                BuchungenSachkonten5(Path_Fremdbuchungen_Sachkonten, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Fremdbuchungen_Debitoren))
-            {
-                BuchungenDebitoren(Path_Fremdbuchungen_Debitoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
-            if (!string.IsNullOrEmpty(Path_Fremdbuchungen_Kreditoren))
-            {
-                BuchungenKreditoren(Path_Fremdbuchungen_Kreditoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
-            }
+
+            // Sachkonten runs first. Any step that fails halfway leaves its list partly filled,
+            // and the following steps still run.
+            if (!string.IsNullOrEmpty(B__Sachkonten))
+            { Sachkonten(B__Sachkonten, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            // Customer master data registers its summary accounts in dictSkipkonten. That happens
+            // before the posting passes, which call SkipKonto_Check.
+            if (!string.IsNullOrEmpty(B__Debitoren))
+            { Debitoren(B__Debitoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B__Kreditoren))
+            { Kreditoren(B__Kreditoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+            
+            if (!string.IsNullOrEmpty(B__Saldo))
+            { BuchungenSV_Sachkonten(B__Saldo, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B___Anlagenbuchhaltung))
+            { BuchungenSachkonten(B___Anlagenbuchhaltung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B___Verbindlichkeiten))
+            { BuchungenSachkonten2(B___Verbindlichkeiten, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B___Finanzbuchhaltung))
+            { BuchungenSachkonten3(B___Finanzbuchhaltung, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B___Finanzbuchhaltung_OP))
+            { BuchungenSachkonten4(B___Finanzbuchhaltung_OP, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B___Forderungen))
+            { BuchungenSachkonten5(B___Forderungen, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            // Same file as B___Forderungen, read a second time with the customer account in column
+            // 24 instead of column 0.
+            if (!string.IsNullOrEmpty(B___OP_Debitoren))
+            { BuchungenDebitoren(B___OP_Debitoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
+
+            if (!string.IsNullOrEmpty(B___OP_Kreditoren))
+            { BuchungenKreditoren(B___OP_Kreditoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport); }
         }
-        /// <summary>
-        /// Turns customer master rows into Personenkonto entries on ListeStammDebitoren. Each old
-        /// number is normalised, converted to the new chart, scaled, checked against the customer
-        /// range and padded, and then name, address, VAT ID and collective account are copied. Rows
-        /// the conversion or the range check rejects go to the static hint list instead. The list
-        /// is sorted by number at the end.
-        /// </summary>
-        private void Debitoren(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+
+            // ********************************************************************************************************
+
+        private void Debitoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            // Skip(1) drops the header row. count numbers the data rows from 1 and is handed to
-            // ErrorResult, so a reported row number matches the data row.
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            // PrepareData_LF splits each line on ";". Skip(1) drops the header row, so Fcount is
+            // the data row number without the header.
+            var Debitoren = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Debitoren.Skip(1))
             {
-                count++;
-                Parameter.Personenkonto pker = new Parameter.Personenkonto();
+                Fcount = Fcount + 1;
+                Personenkonto Sachkonto = new Personenkonto();
+
                 try
                 {
-                    // Every master record is dated to the fiscal-year start and carries the new
-                    // client number.
-                    pker.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                    pker.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    // The double round trip drops leading zeros, so "0010005" becomes "10005".
-                    // Values that do not parse stay as read.
-                    pker.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(pker.AltKonto, out d))
+                // 1  AcntNr
+                // 2  AcntName
+                // 3  CntryCode
+                // 4  Pcode
+                // 5  City
+                // 6  Addr1
+                // 7  CrdtLmt
+                // 8  CrAcntNr
+                // 9  DbAcntNr
+                // 10 InTrade
+                // 11 VatNr
+                // 12 RedGrNr
+
+                    Sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
+                    Sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
+
+                    // The old number loses quotes and, when numeric, its leading zeros. Example:
+                    // "00010001" becomes "10001" before mapping.
+                    Sachkonto.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Sachkonto.AltKonto, out value)) { Sachkonto.AltKonto = value.ToString(); } }
+                    // Maps the old customer number to the new chart. The result is tested for
+                    // being numeric below.
+                    Sachkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(Sachkonto.AltKonto, faktoren.KrWechselAktiv);
+
+                    double valid = 0;
+                    // A non-numeric mapping result ends handling of the row. Without a chart
+                    // change it goes to the hint list marked rejected. With a chart change it is
+                    // dropped silently.
+                    if (!Double.TryParse(Sachkonto.KONTO, out valid))
                     {
-                        pker.AltKonto = d.ToString();
-                    }
-                    pker.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(pker.AltKonto, faktoren.KrWechselAktiv);
-                    // A converted number that is not numeric is rejected. Without a chart change
-                    // it is flagged Abgelehnt and listed for the user; with a chart change active,
-                    // the row is dropped without any entry.
-                    if (!double.TryParse(pker.KONTO, out d))
-                    {
-                        if (!faktoren.KrWechselAktiv)
-                        {
-                            pker.Abgelehnt = true;
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(pker);
-                            continue;
+                        if (!faktoren.KrWechselAktiv)  // muss hier filtern, da konto_konto immer ausgabe erstellt die kann 
+                        { 
+                            Sachkonto.Abgelehnt = true; 
+
+                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(Sachkonto); continue; 
                         }
-                        continue;
-                    }
-                    // Scaling happens before the range check. With multiplier 10, KONTO 10005
-                    // becomes 100050; a multiplier of 1 or less leaves the number unchanged.
+                        else if (faktoren.KrWechselAktiv == true) { continue; }
+                    }  
+
+                    // Scales the number only for a factor above 1. Example: 10001 with factor 10
+                    // gives 100010.
                     if (faktoren.Multiplikator_Personenkonten > 1)
+                    { Sachkonto.KONTO = Convert.ToString(Convert.ToInt64(Sachkonto.KONTO) * faktoren.Multiplikator_Personenkonten); }
+
+                    // A number outside the customer range of the new chart either goes to the hint
+                    // list, if the user confirms with OK, or ends the whole method. Ending the
+                    // method leaves the list unsorted.
+                    if (Convert.ToInt64(Sachkonto.KONTO) < faktoren.Neu_Skr_Von_Debitoren || Convert.ToInt64(Sachkonto.KONTO) > faktoren.Neu_Skr_Bis_Debitoren)
                     {
-                        pker.KONTO = Convert.ToString(Convert.ToInt64(pker.KONTO) * faktoren.Multiplikator_Personenkonten);
-                    }
-                    // The check runs against the new chart's customer bounds, both inclusive. When
-                    // Error_Multiplizieren answers OK, the account is listed and the row skipped.
-                    // Any other answer returns at once, so later rows are not read and the sort at
-                    // the end is not reached.
-                    if (Convert.ToInt64(pker.KONTO) < faktoren.Neu_Skr_Von_Debitoren || Convert.ToInt64(pker.KONTO) > faktoren.Neu_Skr_Bis_Debitoren)
-                    {
-                        if (pker.Error_Multiplizieren("Debitoren") == DialogResult.OK)
-                        {
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(pker);
-                            continue;
-                        }
+                        if (Sachkonto.Error_Multiplizieren("Debitoren") == DialogResult.OK)
+                        { ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(Sachkonto); continue; }
                         else
-                        {
-                            return;
-                        }
-                    }
-                    // Short numbers are padded on the right, not the left. With a target length of
-                    // 5, "123" becomes "12300" and "1234" becomes "12340". A shortfall of three or
-                    // more digits leaves the number as it is.
-                    if (Convert.ToInt64(pker.KONTO.Length) < faktoren.Neu_Skr_Laenge_Personenkonten)
-                    {
-                        if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(pker.KONTO.Length) == 2)
-                        {
-                            pker.KONTO = pker.KONTO + "00";
-                        }
-                        else if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(pker.KONTO.Length) == 1)
-                        {
-                            pker.KONTO = pker.KONTO + "0";
-                        }
+                        { return; }
                     }
 
-                    // Column 1 is used as both the short and the full name.
-                    pker.KURZBEZ = cols[1].Replace("\"", "");
-                    pker.BEZEICHNUNG = cols[1].Replace("\"", "");
-                    // Postcode, city and street come from columns 4, 5 and 6, and dots are
-                    // stripped from postcode and city.
-                    pker.PLZ = cols[4].Replace("\"", "").Replace(".", string.Empty);
-                    pker.ORT = cols[5].Replace("\"", "").Replace(".", string.Empty);
-                    pker.STRASSE = cols[6].Replace("\"", "");
-                    // Every "DE" in the country text becomes "D", so "DE" turns into "D".
-                    // LandIsoCode keeps the raw value only when it is exactly two characters long.
-                    pker.LAND = cols[3].Replace("\"", "").Replace("DE", "D").Replace(".", string.Empty);
-                    if (cols[3].Replace("\"", "").Length == 2)
+                    // Pads with zeros on the right when the number is one or two digits short.
+                    // Example: target length 6 and "1234" gives "123400". A gap of three or more
+                    // digits is left as is.
+                    if (Convert.ToInt64(Sachkonto.KONTO.Length) < faktoren.Neu_Skr_Laenge_Personenkonten)
                     {
-                        pker.LandIsoCode = cols[3].Replace("\"", "");
+                        if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(Sachkonto.KONTO.Length) == 2)
+                        { Sachkonto.KONTO = Sachkonto.KONTO + "00"; }
+                        else if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(Sachkonto.KONTO.Length) == 1)
+                        { Sachkonto.KONTO = Sachkonto.KONTO + "0"; }
                     }
-                    // Column 10 holds the VAT ID and column 11 the collective account.
-                    pker.USTID = cols[10].Replace("\"", "");
-                    pker.VERDICHTKONTO = cols[11].Replace("\"", "");
-                    // A non-empty collective account is first registered in
-                    // kontenrahmen_Alt.dictSkipkonten under its raw number, once per number and
-                    // with value 0, and only then converted. Anything after a dot in the converted
-                    // value is dropped, so "1400.01" becomes "1400". A non-empty result goes to
-                    // VerdichtungskontoErweitern as an Int64.
-                    if (!string.IsNullOrEmpty(pker.VERDICHTKONTO))
+
+                    Sachkonto.KURZBEZ = field[1].Replace("\"", "");
+                    Sachkonto.BEZEICHNUNG = field[1].Replace("\"", "");
+                    // Dots are removed from postal code and city. Columns 3-6 are country, postal
+                    // code, city and street.
+                    Sachkonto.PLZ = field[4].Replace("\"", "").Replace(".", string.Empty);
+                    Sachkonto.ORT = field[5].Replace("\"", "").Replace(".", string.Empty);
+                    Sachkonto.STRASSE = field[6].Replace("\"", "");
+                    // Every "DE" substring in the country is replaced by "D".
+                    Sachkonto.LAND = field[3].Replace("\"", "").Replace("DE", "D").Replace(".", string.Empty);
+
+                    // Only a two-character country value is kept as the ISO code.
+                    if (field[3].Replace("\"", "").Length == 2)
+                    { Sachkonto.LandIsoCode = field[3].Replace("\"", ""); }
+                            
+
+                Sachkonto.USTID = field[10].Replace("\"", "");
+                Sachkonto.VERDICHTKONTO = field[11].Replace("\"", "");
+
+                    // A summary account from column 11 is registered once in dictSkipkonten. The
+                    // ContainsKey guard is needed because Add throws on a duplicate key. The
+                    // account is then mapped to the new chart.
+                    if (!string.IsNullOrEmpty(Sachkonto.VERDICHTKONTO))
                     {
-                        if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(pker.VERDICHTKONTO))
-                        {
-                            kontenrahmen_Alt.dictSkipkonten.Add(pker.VERDICHTKONTO, 0);
-                        }
-                        pker.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(pker.VERDICHTKONTO, faktoren.KrWechselAktiv);
-                        string[] split = pker.VERDICHTKONTO.Split('.');
-                        if (split.Length > 1)
-                        {
-                            pker.VERDICHTKONTO = split[0];
-                        }
-                        if (!string.IsNullOrEmpty(pker.VERDICHTKONTO))
-                        {
-                            pker.VerdichtungskontoErweitern(Convert.ToInt64(pker.VERDICHTKONTO), faktoren);
-                        }
+                        if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(Sachkonto.VERDICHTKONTO)) 
+                        { kontenrahmen_Alt.dictSkipkonten.Add(Sachkonto.VERDICHTKONTO, 0); }
+
+                        Sachkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Sachkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
+                        // A mapped value like "4400.1" carries a sub-account. Only the main part
+                        // before the dot is kept as the summary account.
+                        string[] _Verdichtungskonto = Sachkonto.VERDICHTKONTO.Split('.'); 
+                        if (_Verdichtungskonto.Length > 1) 
+                        { Sachkonto.VERDICHTKONTO = _Verdichtungskonto[0]; }
+
+                        // The mapping can return empty. Only a non-empty result is extended, and
+                        // it must be convertible to Int64.
+                        if (!string.IsNullOrEmpty(Sachkonto.VERDICHTKONTO))
+                        { Sachkonto.VerdichtungskontoErweitern(Convert.ToInt64(Sachkonto.VERDICHTKONTO), faktoren); }
                     }
-                    // "D" marks customer accounts; the supplier reader uses "K".
-                    pker.TypKonto = "D";
-                    thirdPartyProvidersImport.ListeStammDebitoren.Add(pker);
+
+                    Sachkonto.TypKonto = "D";
+
+                    thirdPartyProvidersImport.ListeStammDebitoren.Add(Sachkonto);
                 }
                 catch (Exception ex)
                 {
-                    // ErrorResult with the row count decides what happens next. "OK" skips the row
-                    // and continues; any other answer stops reading and returns without sorting.
-                    if (pker.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    // The row error dialog decides what happens next: OK skips the row, any other
+                    // answer ends the method without sorting.
+                    var ErrorMudak = Sachkonto.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
-            // The sort converts KONTO to Int64, so it is numeric rather than textual: 900 comes
-            // before 10000.
+            Debitoren.Clear();
+            // Sorted numerically. Every stored KONTO already passed Convert.ToInt64 in the range
+            // check, so the sort key cannot fail on these entries.
             thirdPartyProvidersImport.ListeStammDebitoren = thirdPartyProvidersImport.ListeStammDebitoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
         }
         /// <summary>
-        /// Follows the same steps as Debitoren, but checks against the supplier range and reads the
-        /// supplier columns. Country is in column 2, postcode in 3, city in 4, street in 5 and
-        /// collective account in 8, and there is no VAT ID. Dots are stripped from the street as
-        /// well.
+        /// Supplier master data, built the same way as the customer data but with the supplier
+        /// range and column layout.
         /// </summary>
-        private void Kreditoren(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void Kreditoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Kreditoren = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Kreditoren.Skip(1))
             {
-                count++;
-                Parameter.Personenkonto pker = new Parameter.Personenkonto();
+                Fcount = Fcount + 1;
+                Personenkonto Sachkonto = new Personenkonto();
+
                 try
                 {
-                    pker.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                    pker.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    pker.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(pker.AltKonto, out d))
+                // 1  AcntNr
+                // 2  AcntName
+                // 3  CntryCode
+                // 4  Pcode
+                // 5  City
+                // 6  Addr1
+                // 7  InHand
+                // 8  LtrDelay
+                // 9  ChgDlTaxRt
+
+                    Sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
+                    Sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
+
+                    Sachkonto.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Sachkonto.AltKonto, out value)) { Sachkonto.AltKonto = value.ToString(); } }
+                    Sachkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(Sachkonto.AltKonto, faktoren.KrWechselAktiv);
+
+                    double valid = 0;
+                    if (!Double.TryParse(Sachkonto.KONTO, out valid))
                     {
-                        pker.AltKonto = d.ToString();
-                    }
-                    pker.KONTO = kontenrahmen_Alt.Konverter_Konto_Personenkonten(pker.AltKonto, faktoren.KrWechselAktiv);
-                    if (!double.TryParse(pker.KONTO, out d))
-                    {
-                        if (!faktoren.KrWechselAktiv)
+                        if (!faktoren.KrWechselAktiv)  // muss hier filtern, da konto_konto immer ausgabe erstellt die kann 
                         {
-                            pker.Abgelehnt = true;
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(pker);
-                            continue;
+                            Sachkonto.Abgelehnt = true; ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(Sachkonto); continue;
                         }
-                        continue;
-                    }
-                    if (faktoren.Multiplikator_Personenkonten > 1)
-                    {
-                        pker.KONTO = Convert.ToString(Convert.ToInt64(pker.KONTO) * faktoren.Multiplikator_Personenkonten);
-                    }
-                    // The bounds come from the new chart's supplier range. The answers from
-                    // Error_Multiplizieren are handled as on the customer side.
-                    if (Convert.ToInt64(pker.KONTO) < faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(pker.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
-                    {
-                        if (pker.Error_Multiplizieren("Kreditoren") == DialogResult.OK)
-                        {
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(pker);
-                            continue;
-                        }
-                        else
-                        {
-                            return;
-                        }
-                    }
-                    // Right-padding works as for customers: a shortfall of one or two digits gets
-                    // "0" or "00" appended.
-                    if (Convert.ToInt64(pker.KONTO.Length) < faktoren.Neu_Skr_Laenge_Personenkonten)
-                    {
-                        if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(pker.KONTO.Length) == 2)
-                        {
-                            pker.KONTO = pker.KONTO + "00";
-                        }
-                        else if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(pker.KONTO.Length) == 1)
-                        {
-                            pker.KONTO = pker.KONTO + "0";
-                        }
+                        else if (faktoren.KrWechselAktiv == true) { continue; }
                     }
 
-                    pker.KURZBEZ = cols[1].Replace("\"", "");
-                    pker.BEZEICHNUNG = cols[1].Replace("\"", "");
-                    pker.PLZ = cols[3].Replace("\"", "").Replace(".", string.Empty);
-                    pker.ORT = cols[4].Replace("\"", "").Replace(".", string.Empty);
-                    pker.STRASSE = cols[5].Replace("\"", "").Replace(".", string.Empty);
-                    // Column 2 gets the same "DE" to "D" replacement and the same two-character
-                    // ISO check as the customer country.
-                    pker.LAND = cols[2].Replace("\"", "").Replace("DE", "D").Replace(".", string.Empty);
-                    if (cols[2].Replace("\"", "").Length == 2)
+                    if (faktoren.Multiplikator_Personenkonten > 1)
+                    { Sachkonto.KONTO = Convert.ToString(Convert.ToInt64(Sachkonto.KONTO) * faktoren.Multiplikator_Personenkonten); }
+
+                    // Range check against the supplier range of the new chart. Cancelling the
+                    // dialog ends the method without sorting.
+                    if (Convert.ToInt64(Sachkonto.KONTO) < faktoren.Neu_Skr_Von_Kreditoren || Convert.ToInt64(Sachkonto.KONTO) > faktoren.Neu_Skr_Bis_Kreditoren)
                     {
-                        pker.LandIsoCode = cols[2].Replace("\"", "");
+                        if (Sachkonto.Error_Multiplizieren("Kreditoren") == DialogResult.OK)
+                        { ThirdPartyProvidersImport.Liste_Hinweis_Konten_Personenkonten.Add(Sachkonto); continue; }
+                        else
+                        { return; }
                     }
-                    // The collective account in column 8 is registered in dictSkipkonten,
-                    // converted and trimmed at the dot the same way as for customers.
-                    pker.VERDICHTKONTO = cols[8].Replace("\"", "");
-                    if (!string.IsNullOrEmpty(pker.VERDICHTKONTO))
+
+                    if (Convert.ToInt64(Sachkonto.KONTO.Length) < faktoren.Neu_Skr_Laenge_Personenkonten)
                     {
-                        if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(pker.VERDICHTKONTO))
-                        {
-                            kontenrahmen_Alt.dictSkipkonten.Add(pker.VERDICHTKONTO, 0);
-                        }
-                        pker.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(pker.VERDICHTKONTO, faktoren.KrWechselAktiv);
-                        string[] split = pker.VERDICHTKONTO.Split('.');
-                        if (split.Length > 1)
-                        {
-                            pker.VERDICHTKONTO = split[0];
-                        }
-                        if (!string.IsNullOrEmpty(pker.VERDICHTKONTO))
-                        {
-                            pker.VerdichtungskontoErweitern(Convert.ToInt64(pker.VERDICHTKONTO), faktoren);
-                        }
+                        if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(Sachkonto.KONTO.Length) == 2)
+                        { Sachkonto.KONTO = Sachkonto.KONTO + "00"; }
+                        else if (faktoren.Neu_Skr_Laenge_Personenkonten - Convert.ToInt64(Sachkonto.KONTO.Length) == 1)
+                        { Sachkonto.KONTO = Sachkonto.KONTO + "0"; }
                     }
-                    // "K" marks supplier accounts.
-                    pker.TypKonto = "K";
-                    thirdPartyProvidersImport.ListeStammKreditoren.Add(pker);
+
+                    Sachkonto.KURZBEZ = field[1].Replace("\"", "");
+                    Sachkonto.BEZEICHNUNG = field[1].Replace("\"", "");
+                    // In this file the columns are shifted by one against the customer file: 2 is
+                    // country, 3 postal code, 4 city, 5 street.
+                    Sachkonto.PLZ = field[3].Replace("\"", "").Replace(".", string.Empty);
+                    Sachkonto.ORT = field[4].Replace("\"", "").Replace(".", string.Empty);
+                    Sachkonto.STRASSE = field[5].Replace("\"", "").Replace(".", string.Empty);
+                    Sachkonto.LAND = field[2].Replace("\"", "").Replace("DE", "D").Replace(".", string.Empty);
+
+                    if (field[2].Replace("\"", "").Length == 2)
+                    { Sachkonto.LandIsoCode = field[2].Replace("\"", ""); }
+
+                    // Column 8 is used as the summary account and registered in dictSkipkonten as
+                    // with customers.
+                    Sachkonto.VERDICHTKONTO = field[8].Replace("\"", "");
+
+                    if (!string.IsNullOrEmpty(Sachkonto.VERDICHTKONTO))
+                    {
+                        if (!kontenrahmen_Alt.dictSkipkonten.ContainsKey(Sachkonto.VERDICHTKONTO))
+                        { kontenrahmen_Alt.dictSkipkonten.Add(Sachkonto.VERDICHTKONTO, 0); }
+
+                        Sachkonto.VERDICHTKONTO = kontenrahmen_Alt.Konverter_Konto_Kontenplan(Sachkonto.VERDICHTKONTO, faktoren.KrWechselAktiv);
+                        string[] _Verdichtungskonto = Sachkonto.VERDICHTKONTO.Split('.');
+                        if (_Verdichtungskonto.Length > 1)
+                        { Sachkonto.VERDICHTKONTO = _Verdichtungskonto[0]; }
+
+                        if (!string.IsNullOrEmpty(Sachkonto.VERDICHTKONTO))
+                        { Sachkonto.VerdichtungskontoErweitern(Convert.ToInt64(Sachkonto.VERDICHTKONTO), faktoren); }
+                    }
+
+                    Sachkonto.TypKonto = "K";
+
+                    thirdPartyProvidersImport.ListeStammKreditoren.Add(Sachkonto);
                 }
                 catch (Exception ex)
                 {
-                    if (pker.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Sachkonto.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
-            // ListeStammKreditoren is sorted numerically by Int64 KONTO, like the customer list.
+            Kreditoren.Clear();
             thirdPartyProvidersImport.ListeStammKreditoren = thirdPartyProvidersImport.ListeStammKreditoren.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
         }
         /// <summary>
-        /// Turns general ledger account rows into Sachkonto entries on ListeStammSachkonten. A
-        /// converted number with a dot is split into a main account and a sub-account, and the
-        /// sub-account is kept on ListeStammUnterkonten. Rows marked NICHT VERWENDEN and accounts
-        /// above the new chart's upper ledger bound are dropped. Both lists are sorted numerically
-        /// at the end.
+        /// General ledger accounts from the natural-account file. Some rows may also produce a
+        /// sub-account.
         /// </summary>
-        private void Sachkonten(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void Sachkonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Sachkonten = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Sachkonten.Skip(1))
             {
-                count++;
-                Parameter.Sachkonto sk1 = new Parameter.Sachkonto();
-                // A fresh Unterkonto is created for every row. It is added to
-                // ListeStammUnterkonten only when its SATZARTUKTO reads "UK" after the split
-                // below.
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Sachkonto Sachkonto = new Sachkonto();
+                Unterkonto Unterkonto = new Unterkonto();
+
                 try
                 {
-                    sk1.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
-                    sk1.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    sk1.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(sk1.AltKonto, out d))
+                // 1  AcntNr
+                // 2  AcntName
+                // 3  Nature
+                // 4  AcntTyp
+
+                    Sachkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
+                    Sachkonto.MANDANT = faktoren.Mandant_Nummer_Neu;
+
+                    Sachkonto.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Sachkonto.AltKonto, out value)) { Sachkonto.AltKonto = value.ToString(); } }
+                    // Uses the general-ledger mapping, not the personal-account one.
+                    Sachkonto.KONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(Sachkonto.AltKonto, faktoren.KrWechselAktiv);
+
+                    double kontoCheck;
+                    // A non-numeric result ends handling of the row, with the same rules as for
+                    // personal accounts.
+                    if (!Double.TryParse(Sachkonto.KONTO, out kontoCheck))
                     {
-                        sk1.AltKonto = d.ToString();
-                    }
-                    sk1.KONTO = kontenrahmen_Alt.Konverter_Konto_Sachkonten(sk1.AltKonto, faktoren.KrWechselAktiv);
-                    // A non-numeric converted number is flagged and listed when no chart change is
-                    // active. With a chart change the second test catches the remaining case, and
-                    // the row is skipped without an entry.
-                    if (!double.TryParse(sk1.KONTO, out d))
-                    {
-                        if (!faktoren.KrWechselAktiv)
-                        {
-                            sk1.Abgelehnt = true;
-                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Sachkonten.Add(sk1);
-                            continue;
+                        if (!faktoren.KrWechselAktiv)  // muss hier filtern, da konto_konto immer ausgabe erstellt die kann 
+                        { 
+                            Sachkonto.Abgelehnt = true; 
+
+                            ThirdPartyProvidersImport.Liste_Hinweis_Konten_Sachkonten.Add(Sachkonto); continue; 
                         }
-                        if (faktoren.KrWechselAktiv)
-                        {
-                            continue;
-                        }
-                    }
-                    sk1.KURZBEZ = cols[1].Replace("\"", "");
-                    // The marker is matched case-sensitively in upper case. Such rows are skipped
-                    // before anything is added.
-                    if (sk1.KURZBEZ.Contains("NICHT VERWENDEN"))
-                    {
-                        continue;
-                    }
-                    sk1.BEZEICHNUNG = cols[1].Replace("\"", "");
-                    string[] vonSplit;
-                    // A dotted number such as "1200.5" becomes main account "1200" with
-                    // sub-account "5". The row's name goes into the Unterkonto call together with
-                    // the client number, read as Int64, and the fiscal-year start, and the main
-                    // account's names are then cleared.
-                    vonSplit = sk1.KONTO.Split('.');
-                    if (vonSplit.Length > 1)
-                    {
-                        sk1.KONTO = vonSplit[0];
-                        uk.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, vonSplit[1], sk1.BEZEICHNUNG, vonSplit[0]);
-                        sk1.KURZBEZ = "";
-                        sk1.BEZEICHNUNG = "";
+                        else if (faktoren.KrWechselAktiv == true) { continue; }
                     }
 
+                    Sachkonto.KURZBEZ = field[1].Replace("\"", "");
 
-                    // Sachkonto_Nummern_Erweitern runs only for numbers that parse. The bound
-                    // check after it uses the extended number, and a KONTO that Int64 cannot read
-                    // throws into the catch.
-                    if (double.TryParse(sk1.KONTO, out d))
-                        sk1.Sachkonto_Nummern_Erweitern(sk1, faktoren);
-                    
-                    // Accounts above Neu_Skr_Bis_Sachkonten are dropped without a hint entry.
-                    // Their sub-account is dropped with them, because the Add calls below are
-                    // never reached.
-                    if (Convert.ToInt64(sk1.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten)
+                    // Accounts whose name contains "NICHT VERWENDEN" are skipped. The test is
+                    // case-sensitive.
+                    if (Sachkonto.KURZBEZ.Contains("NICHT VERWENDEN"))
+                    { continue; }
+
+                    Sachkonto.BEZEICHNUNG = field[1].Replace("\"", "");
+
+                    // A mapped number with a dot denotes a sub-account. Example: "4400.1" gives
+                    // main account 4400 and sub-account 1. The name moves to the sub-account, and
+                    // the main account's names are cleared.
+                    string[] Unterkonten = Sachkonto.KONTO.Split('.');
+
+                    if (Unterkonten.Length > 1)
                     {
-                        continue;
+                        Sachkonto.KONTO = Unterkonten[0];
+                        Unterkonto.UnterkontoSachkontoErmitteln(Convert.ToInt64(faktoren.Mandant_Nummer_Neu), faktoren.Wj_Beginn, Unterkonten[1], Sachkonto.BEZEICHNUNG, Unterkonten[0]);
+                        Sachkonto.KURZBEZ = "";
+                        Sachkonto.BEZEICHNUNG = "";
                     }
-                    thirdPartyProvidersImport.ListeStammSachkonten.Add(sk1);
-                    if (uk.SATZARTUKTO == "UK")
-                    {
-                        thirdPartyProvidersImport.ListeStammUnterkonten.Add(uk);
-                    }
+
+                    { double value; if (Double.TryParse(Sachkonto.KONTO, out value)) { Sachkonto.Sachkonto_Nummern_Erweitern(Sachkonto, faktoren); } }
+
+                    // Accounts above the upper ledger bound are dropped without a hint. A KONTO
+                    // that is still non-numeric throws here and goes to the row error dialog.
+                    if (Convert.ToInt64(Sachkonto.KONTO) > faktoren.Neu_Skr_Bis_Sachkonten) { continue; }
+
+                    thirdPartyProvidersImport.ListeStammSachkonten.Add(Sachkonto);
+                    // A sub-account is only added when UnterkontoSachkontoErmitteln set
+                    // SATZARTUKTO to "UK".
+                    if (Unterkonto.SATZARTUKTO == "UK") { thirdPartyProvidersImport.ListeStammUnterkonten.Add(Unterkonto); }
                 }
                 catch (Exception ex)
                 {
-                    if (sk1.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Sachkonto.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
-            // Both lists are sorted numerically by Int64 KONTO.
+
+            Sachkonten.Clear();
+            // Both lists are sorted numerically after all rows. An early return from the error
+            // dialog skips this step.
             thirdPartyProvidersImport.ListeStammSachkonten = thirdPartyProvidersImport.ListeStammSachkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
             thirdPartyProvidersImport.ListeStammUnterkonten = thirdPartyProvidersImport.ListeStammUnterkonten.OrderBy(k => Convert.ToInt64(k.KONTO)).ToList();
         }
-        /// <summary>
-        /// Turns opening-balance rows into postings on ListeBuchung. Each row is booked in fiscal
-        /// month 1 with document number "SV", text "Saldovortrag" and key "7", against the ledger
-        /// opening-balance account. Rows whose balance comes to zero are dropped.
-        /// </summary>
-        private void BuchungenSV_Sachkonten(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+
+        // ********************************************************************************************************
+
+        private void BuchungenSV_Sachkonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    // As in every posting reader, leading zeros are dropped first so that the skip
-                    // check and Ermitteln_Konto see the same form of the number.
-                    bu.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    // 1  AcntNr
+                    // 2  Scenario
+                    // 3  SuppId
+                    // 4  EntryDesc
+                    // 5  EntState
+                    // 6  BaType
+                    // 7  DocDate
+                    // 8  EntDate
+                    // 9  OpnBlnc
+                    // 10 OpnBlncAbs
+                    // 11 PostMth
+                    // 12 DbLcBlnc
+                    // 13 CrLcBlnc
+                    // 14 TotLcBlnc
+
+
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    // The skip check uses the integer form for numeric numbers, e.g. "0100" is
+                    // checked as "100". This matches the keys written without leading zeros.
+                    // Skipped accounts produce no posting.
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    // Ermitteln_Konto may flag the posting as rejected. Rejected postings go to
+                    // the hint list and are not imported.
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    // Numeric numbers are checked in their Int64 text form and anything else as
-                    // read. An account on the skip list drops the row before any conversion.
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    // Ermitteln_Konto receives the row's Unterkonto, and Abgelehnt is read right
-                    // after the call. A rejected row goes to the static posting hint list instead
-                    // of ListeBuchung.
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    // Opening balances are dated to fiscal month 1. BELEGDATUM is the fiscal-year
-                    // start, BUCHUNGSDATUMTAG comes from faktoren.BuchungsMonat(1), and calendar
-                    // month and year are parsed back from that short date string.
-                    bu.BELEGDATUM = faktoren.Wj_Beginn;
-                    bu.WjMonat = 1;
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR = "SV";
-                    bu.BUCHUNGSTEXT = "Saldovortrag";
-                    // Debit is in column 12 and credit in column 13. An empty cell counts as 0,
-                    // and a non-numeric one throws into the catch.
-                    if (string.IsNullOrEmpty(cols[12].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[12].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[13].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[13].Replace("\"", ""));
-                    }
-                    // The amount is debit minus credit, rounded to cents. A debit of 1500.00 and a
-                    // credit of 250.40 give 1249.6. A result of exactly 0.0 skips the row, so a
-                    // balanced account produces no posting.
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    // The amount is also kept in BetragSaldovortrag. The counter account is the
-                    // ledger opening-balance account, and the key is "7".
-                    bu.BetragSaldovortrag = bu.BETRAG;
-                    bu.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
-                    bu.BUCHUNGSSL = "7";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = faktoren.Wj_Beginn;
+                    // Opening balances are always booked in fiscal month 1, dated at the start of
+                    // the fiscal year.
+                    Buchung.WjMonat = 1;
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR = "SV";
+                    Buchung.BUCHUNGSTEXT = "Saldovortrag";
+
+                    // Columns 12 and 13 are the debit and credit balances. An empty value counts
+                    // as 0. A non-numeric value throws and goes to the row error dialog.
+                    if (string.IsNullOrEmpty(field[12].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[12].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[13].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[13].Replace("\"", "")); }
+                    // The amount is debit minus credit, rounded to cents. Example: 150.00 and
+                    // 40.25 give 109.75. A result of 0 produces no posting.
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.BetragSaldovortrag = Buchung.BETRAG;
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
+                    // Key "7" marks an opening-balance posting. The balance amount is carried in
+                    // BetragSaldovortrag as well.
+                    Buchung.BUCHUNGSSL = "7";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
         /// <summary>
-        /// Turns the rows of the fixed-asset file into postings on the column-0 account against the
-        /// clearing account. Postings that touch one of the three opening-balance accounts get key
-        /// "7" and a BetragSaldovortrag; all others get key "4". The document date is in column 29,
-        /// the document number in 30 and the text in 25.
+        /// Fixed-asset postings, booked against the clearing account with key "4". A posting that
+        /// touches an opening-balance account gets key "7" instead.
         /// </summary>
-        private void BuchungenSachkonten(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void BuchungenSachkonten(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)  // "FixedAssetsAccounting"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    bu.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    // 1  AcntNr
+                    // 2  Scenario
+                    // 3  SuppId
+                    // 4  AssetId
+                    // 5  EntryDesc
+                    // 6  EntDate
+                    // 7  PostMth
+                    // 8  DbLcBlnc
+                    // 9  CrLcBlnc
+                    // 10 TotLcBlnc
+
+
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    // Convert.ToDateTime reads the document date with the current culture, and an
-                    // unreadable value throws into the catch. The value is then passed to
-                    // BelegdatumsPruefung_mit_BuchungsdatumTag together with faktoren.
-                    bu.BELEGDATUM = cols[29].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    // The fiscal month is the number in the first two characters of column 11: a
-                    // value starting with "03" gives 3. A one-digit month followed by a non-digit,
-                    // such as "3-", throws.
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR = cols[30].Replace("\"", "");
-                    // Semicolons in the text become hyphens, because the semicolon is the export's
-                    // field separator.
-                    bu.BUCHUNGSTEXT = cols[25].Replace("\"", "").Replace(";", "-");
-                    // Debit is in column 20 and credit in column 21, here and in every posting
-                    // reader below. An empty cell counts as 0.
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    // The counter account is the clearing account and "4" is the default key. The
-                    // checks below change that to "7".
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    // Both sides are read as Int32, so an account number above 2147483647 throws
-                    // into the catch. The ledger, customer and supplier opening-balance accounts
-                    // are tried in that order, and a match on either side sets key "7" and copies
-                    // the amount into BetragSaldovortrag.
-                    if (Convert.ToInt32(bu.KONTO) == faktoren.Neu_Skr_Sv_Sach || Convert.ToInt32(bu.GEGENKONTO) == faktoren.Neu_Skr_Sv_Sach)
-                    {
-                        bu.BUCHUNGSSL = "7";
-                        bu.BetragSaldovortrag = bu.BETRAG;
-                    }
-                    else if (Convert.ToInt32(bu.KONTO) == faktoren.Neu_Skr_Sv_Deb || Convert.ToInt32(bu.GEGENKONTO) == faktoren.Neu_Skr_Sv_Deb)
-                    {
-                        bu.BUCHUNGSSL = "7";
-                        bu.BetragSaldovortrag = bu.BETRAG;
-                    }
-                    else if (Convert.ToInt32(bu.KONTO) == faktoren.Neu_Skr_Sv_Kred || Convert.ToInt32(bu.GEGENKONTO) == faktoren.Neu_Skr_Sv_Kred)
-                    {
-                        bu.BUCHUNGSSL = "7";
-                        bu.BetragSaldovortrag = bu.BETRAG;
-                    }
-                    else
-                    {
-                        bu.BUCHUNGSSL = "4";
-                    }
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    // Column 29 holds the document date, which must parse as a date. It is checked
+                    // against the booking day of the fiscal year.
+                    Buchung.BELEGDATUM = field[29].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    // The fiscal month is the first two characters of column 11. Example: "03..."
+                    // gives month 3, which BuchungsMonat turns into the booking day.
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0,2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR = field[30].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[25].Replace("\"", "").Replace(";", "-");
+
+                    // Columns 20 and 21 are debit and credit. This layout is shared by all posting
+                    // passes below.
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    // When either side is the opening-balance account for ledger, customers or
+                    // suppliers, the posting becomes key "7" with its amount as opening balance.
+                    // Convert.ToInt32 throws for numbers above the Int32 range, which sends the
+                    // row to the error dialog.
+                    if (Convert.ToInt32(Buchung.KONTO) == faktoren.Neu_Skr_Sv_Sach || Convert.ToInt32(Buchung.GEGENKONTO) == faktoren.Neu_Skr_Sv_Sach)
+                    { Buchung.BUCHUNGSSL = "7"; Buchung.BetragSaldovortrag = Buchung.BETRAG; }
+
+                    else if (Convert.ToInt32(Buchung.KONTO) == faktoren.Neu_Skr_Sv_Deb || Convert.ToInt32(Buchung.GEGENKONTO) == faktoren.Neu_Skr_Sv_Deb)
+                    { Buchung.BUCHUNGSSL = "7"; Buchung.BetragSaldovortrag = Buchung.BETRAG; }
+
+                    else if (Convert.ToInt32(Buchung.KONTO) == faktoren.Neu_Skr_Sv_Kred || Convert.ToInt32(Buchung.GEGENKONTO) == faktoren.Neu_Skr_Sv_Kred)
+                    { Buchung.BUCHUNGSSL = "7"; Buchung.BetragSaldovortrag = Buchung.BETRAG; }
+
+                    else { Buchung.BUCHUNGSSL = "4"; }
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
         /// <summary>
-        /// Posts the account in column 0 of the payables file against the clearing account with key
-        /// "4". There is no opening-balance switch here. The document date is in column 37, and
-        /// column 28 fills both BELEGNR and BELEGNR2.
+        /// Payables on the ledger side, booked against the clearing account. The document date is
+        /// in column 37, the document number in column 28.
         /// </summary>
-        private void BuchungenSachkonten2(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void BuchungenSachkonten2(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)   // "PayablesAccounting"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    bu.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    // The same column 37 and column 28 are read by BuchungenKreditoren, which
-                    // reads this file a second time.
-                    bu.BELEGDATUM = cols[37].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR2 = cols[28].Replace("\"", "");
-                    bu.BELEGNR = cols[28].Replace("\"", "");
-                    bu.BUCHUNGSTEXT = cols[25].Replace("\"", "").Replace(";", "-");
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    // Debit minus credit keeps its sign on this side. The column-24 posting of the
-                    // same row is negated, so the two postings point in opposite directions.
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = field[37].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0, 2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR2 = field[28].Replace("\"", ""); 
+                    Buchung.BELEGNR = field[28].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[25].Replace("\"", "").Replace(";", "-");
+
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
         /// <summary>
-        /// Posts the account in column 24 of the payables file against the clearing account. Rows
-        /// with an empty column 24 are skipped before any check. The sign of the amount is
-        /// reversed, so a credit of 80 with no debit gives -80 and is posted as 80.
+        /// General-ledger postings. The document date is in column 12 and the text in column 16,
+        /// which differs from the other files.
         /// </summary>
-        private void BuchungenKreditoren(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void BuchungenSachkonten3(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)   // "GeneralLedgerAccountingEntries"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    // Column 24 holds a second account for the row. Its column-0 account is posted
-                    // separately by BuchungenSachkonten2.
-                    bu.AltKonto = cols[24].Replace("\"", "");
-                    if (string.IsNullOrEmpty(bu.AltKonto))
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
-                        continue;
-                    }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    bu.BELEGDATUM = cols[37].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR2 = cols[28].Replace("\"", "");
-                    bu.BELEGNR = cols[28].Replace("\"", "");
-                    bu.BUCHUNGSTEXT = cols[25].Replace("\"", "").Replace(";", "-");
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    // The negation comes after the zero test, so a balanced row is still dropped
-                    // before its sign matters.
-                    bu.BETRAG = bu.BETRAG * -1;
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = field[12].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0, 2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR2 = field[28].Replace("\"", ""); 
+                    Buchung.BELEGNR = field[28].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[16].Replace("\"", "").Replace(";", "-");
+
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
         /// <summary>
-        /// Turns general ledger entries into postings on the column-0 account against the clearing
-        /// account with key "4". This file uses different columns: the document date is in column
-        /// 12 and the text in 16, while the document number is still in column 28 for both BELEGNR
-        /// fields.
+        /// Tax postings. The document date is in column 30 and the document number in column 24.
         /// </summary>
-        private void BuchungenSachkonten3(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void BuchungenSachkonten4(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)  // "TaxAccountingEntries"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    bu.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    // Column 12 gives the document date here, while column 11 still gives the
-                    // fiscal month.
-                    bu.BELEGDATUM = cols[12].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR2 = cols[28].Replace("\"", "");
-                    bu.BELEGNR = cols[28].Replace("\"", "");
-                    // The posting text comes from column 16 in this file, not column 25.
-                    bu.BUCHUNGSTEXT = cols[16].Replace("\"", "").Replace(";", "-");
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = field[30].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0, 2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR = field[24].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[25].Replace("\"", "").Replace(";", "-");
+
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
         /// <summary>
-        /// Turns tax entries into postings on the column-0 account against the clearing account
-        /// with key "4". The document date is in column 30, the document number in column 24 and
-        /// the text in column 25. BELEGNR2 is not set.
+        /// Receivables on the ledger side, using the account in column 0. The same file is read
+        /// again by BuchungenDebitoren with the customer account.
         /// </summary>
-        private void BuchungenSachkonten4(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void BuchungenSachkonten5(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)  // "ReceivablesAccounting"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    bu.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    // 01 AcntNr
+                    // 02 Scenario
+                    // 03 EntryNr
+                    // 04 EntryDesc
+                    // 05 Indx
+                    // 06 EntState
+                    // 07 BaType
+                    // 08 JnType
+                    // 09 AuxilOrBank
+                    // 10 Curr
+                    // 11 PostMth
+                    // 12 DocDate
+                    // 13 Duty
+                    // 14 Scale
+                    // 15 CurRate
+                    // 16 DocSeqNr
+                    // 17 SuppId
+                    // 18 CDim1
+                    // 19 CDim2
+                    // 20 CDim3
+                    // 21 RefEntryNr
+                    // 22 AcntVatSp
+                    // 23 FallBkVatSp
+                    // 24 DocType
+                    // 25 DocGrpId
+                    // 26 DocNr
+                    // 27 DocDate
+                    // 28 EntDate
+                    // 29 InvType
+                    // 30 InvNr
+                    // 31 DocBlnc
+                    // 32 OpnSettlOrder
+                    // 33 PayDate
+                    // 34 Ccys
+                    // 35 AgeLims
+                    // 36 AuxL4Name
+
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[0].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    // Column 30 gives the document date, and column 24 gives the document number
-                    // below.
-                    bu.BELEGDATUM = cols[30].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR = cols[24].Replace("\"", "");
-                    bu.BUCHUNGSTEXT = cols[25].Replace("\"", "").Replace(";", "-");
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = field[38].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0, 2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR = field[29].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[25].Replace("\"", "").Replace(";", "-");
+
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
-        /// <summary>
-        /// Posts the account in column 0 of the receivables file against the clearing account with
-        /// key "4". The document date is in column 38, the document number in column 29 and the
-        /// text in column 25. The same rows are read again by BuchungenDebitoren for column 24.
-        /// </summary>
-        private void BuchungenSachkonten5(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+
+        // ********************************************************************************************************
+
+        private void BuchungenDebitoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)  // "ReceivablesAccounting"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    bu.AltKonto = cols[0].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    // 01 AcntNr
+                    // 02 Scenario
+                    // 03 EntryNr
+                    // 04 EntryDesc
+                    // 05 Indx
+                    // 06 EntState
+                    // 07 BaType
+                    // 08 JnType
+                    // 09 AuxilOrBank
+                    // 10 Curr
+                    // 11 PostMth
+                    // 12 DocDate
+                    // 13 Duty
+                    // 14 Scale
+                    // 15 CurRate
+                    // 16 DocSeqNr
+                    // 17 SuppId
+                    // 18 CDim1
+                    // 19 CDim2
+                    // 20 CDim3
+                    // 21 RefEntryNr
+                    // 22 AcntVatSp
+                    // 23 FallBkVatSp
+                    // 24 DocType
+                    // 25 DocGrpId
+                    // 26 DocNr
+                    // 27 DocDate
+                    // 28 EntDate
+                    // 29 InvType
+                    // 30 InvNr
+                    // 31 DocBlnc
+                    // 32 OpnSettlOrder
+                    // 33 PayDate
+                    // 34 Ccys
+                    // 35 AgeLims
+                    // 36 AuxL4Name
+
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    // Column 24 holds the personal account number for this pass, not column 0.
+                    Buchung.AltKonto = field[24].Replace("\"", "");
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    // The document date is in column 38, as in BuchungenDebitoren, which reads the
-                    // same file.
-                    bu.BELEGDATUM = cols[38].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR = cols[29].Replace("\"", "");
-                    bu.BUCHUNGSTEXT = cols[25].Replace("\"", "").Replace(";", "-");
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = field[38].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0, 2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR = field[29].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[25].Replace("\"", "").Replace(";", "-");
+
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
         /// <summary>
-        /// Posts the account in column 24 of the receivables file against the clearing account with
-        /// key "4". Unlike BuchungenKreditoren, this reader has no early skip for an empty column
-        /// 24, and the amount keeps the sign of debit minus credit. The date, number and text
-        /// columns match BuchungenSachkonten5.
+        /// Supplier postings from the payables file, with the account from column 24. The amount
+        /// sign is inverted.
         /// </summary>
-        private void BuchungenDebitoren(string path, Parameter.Faktoren faktoren, Parameter.Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
+        private void BuchungenKreditoren(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)  // "PayablesAccounting"
         {
-            List<string[]> records = Parameter.Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
-            int count = 0;
-            foreach (var cols in records.Skip(1))
+            var Buchungssatz = Faktoren.PrepareData_LF(path, new string[] { ";" }, encoding);
+            int Fcount = 0;
+            foreach (var field in Buchungssatz.Skip(1))
             {
-                count++;
-                Parameter.Buchung bu = new Parameter.Buchung();
-                Parameter.Unterkonto uk = new Parameter.Unterkonto();
+                Fcount = Fcount + 1;
+                Buchung Buchung = new Buchung();
+                Unterkonto _Unterkonto = new Unterkonto();
+
                 try
                 {
-                    bu.MANDANT = faktoren.Mandant_Nummer_Neu;
-                    // An empty column 24 goes on to SkipKonto_Check and Ermitteln_Konto as an
-                    // empty string, and their results decide whether the row is kept.
-                    bu.AltKonto = cols[24].Replace("\"", "");
-                    double d;
-                    if (double.TryParse(bu.AltKonto, out d))
+                    Buchung.MANDANT = faktoren.Mandant_Nummer_Neu;
+                    Buchung.AltKonto = field[24].Replace("\"", "");
+                    // Rows without a supplier account are skipped before any mapping.
+                    if (string.IsNullOrEmpty(Buchung.AltKonto)) { continue; }
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { Buchung.AltKonto = value.ToString(); } }
+
+                    bool chk = false;
+                    { double value; if (Double.TryParse(Buchung.AltKonto, out value)) { chk = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(Buchung.AltKonto).ToString()); } else { chk = kontenrahmen_Alt.SkipKonto_Check(Buchung.AltKonto); } }
+                    if (chk) { continue; }
+
+                    Buchung.KONTO = Buchung.Ermitteln_Konto(faktoren, kontenrahmen_Alt, _Unterkonto).ToString();
+
+                    if (Buchung.Abgelehnt)
                     {
-                        bu.AltKonto = d.ToString();
-                    }
-                    bool skipKonto = false;
-                    if (double.TryParse(bu.AltKonto, out d))
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(Convert.ToInt64(bu.AltKonto).ToString());
-                    }
-                    else
-                    {
-                        skipKonto = kontenrahmen_Alt.SkipKonto_Check(bu.AltKonto);
-                    }
-                    if (skipKonto)
-                    {
+                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(Buchung);
                         continue;
                     }
-                    bu.KONTO = bu.Ermitteln_Konto(faktoren, kontenrahmen_Alt, uk).ToString();
-                    if (bu.Abgelehnt)
-                    {
-                        ThirdPartyProvidersImport.Liste_Hinweis_Konten_Buchungen.Add(bu);
-                        continue;
-                    }
-                    bu.BELEGDATUM = cols[38].Replace("\"", "");
-                    bu.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(bu.BELEGDATUM), faktoren);
-                    bu.WjMonat = Convert.ToInt32(cols[11].Replace("\"", "").Substring(0, 2));
-                    bu.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(bu.WjMonat)).ToShortDateString();
-                    bu.KaldenderJahrMonat = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Month.ToString();
-                    bu.KaldenderJahrJahr = DateTime.Parse(bu.BUCHUNGSDATUMTAG).Year.ToString();
-                    bu.BELEGNR = cols[29].Replace("\"", "");
-                    bu.BUCHUNGSTEXT = cols[25].Replace("\"", "").Replace(";", "-");
-                    if (string.IsNullOrEmpty(cols[20].Replace("\"", "")))
-                    {
-                        bu.BetragSoll = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragSoll = Convert.ToDouble(cols[20].Replace("\"", ""));
-                    }
-                    if (string.IsNullOrEmpty(cols[21].Replace("\"", "")))
-                    {
-                        bu.BetragHaben = 0.0;
-                    }
-                    else
-                    {
-                        bu.BetragHaben = Convert.ToDouble(cols[21].Replace("\"", ""));
-                    }
-                    bu.BETRAG = Math.Round(bu.BetragSoll - bu.BetragHaben, 2);
-                    if (bu.BETRAG == 0.0)
-                    {
-                        continue;
-                    }
-                    bu.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
-                    bu.BUCHUNGSSL = "4";
-                    thirdPartyProvidersImport.ListeBuchung.Add(bu);
+
+                    Buchung.BELEGDATUM = field[37].Replace("\"", "");
+                    Buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(Buchung.BELEGDATUM), faktoren);
+                    Buchung.WjMonat = Convert.ToInt32(field[11].Replace("\"", "").Substring(0, 2));
+                    Buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(Convert.ToInt32(Buchung.WjMonat)).ToShortDateString();
+                    Buchung.KaldenderJahrMonat = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Month.ToString();
+                    Buchung.KaldenderJahrJahr = DateTime.Parse(Buchung.BUCHUNGSDATUMTAG).Year.ToString();
+
+                    Buchung.BELEGNR2 = field[28].Replace("\"", "");
+                    Buchung.BELEGNR = field[28].Replace("\"", "");
+                    Buchung.BUCHUNGSTEXT = field[25].Replace("\"", "").Replace(";", "-");
+
+                    if (string.IsNullOrEmpty(field[20].Replace("\"", ""))) { Buchung.BetragSoll = 0; } else { Buchung.BetragSoll = Convert.ToDouble(field[20].Replace("\"", "")); }
+                    if (string.IsNullOrEmpty(field[21].Replace("\"", ""))) { Buchung.BetragHaben = 0; } else { Buchung.BetragHaben = Convert.ToDouble(field[21].Replace("\"", "")); }
+                    Buchung.BETRAG = Math.Round(Buchung.BetragSoll - Buchung.BetragHaben, 2);
+
+                    if (Buchung.BETRAG == 0) { continue; }
+
+                    // Kreditoren druncheln
+                    Buchung.BETRAG = Buchung.BETRAG * -1;
+
+                    Buchung.GEGENKONTO = faktoren.Neu_Skr_VerrechnungsKonto.ToString();
+                    Buchung.BUCHUNGSSL = "4";
+
+                    thirdPartyProvidersImport.ListeBuchung.Add(Buchung);
                 }
                 catch (Exception ex)
                 {
-                    if (bu.ErrorResult(ex, count).ToString() == "OK")
-                    {
-                        continue;
-                    }
-                    else
-                    {
-                        return;
-                    }
+                    var ErrorMudak = Buchung.ErrorResult(ex, (Fcount));
+                    if (ErrorMudak.ToString() == "OK") { continue; }
+                    else { return; }
                 }
             }
-            records.Clear();
+            Buchungssatz.Clear();
         }
-        /// <summary>
-        /// Every file access in this class reads with this encoding, through File.ReadAllLines and
-        /// PrepareData_LF. Set it before calling either public method when the export is not UTF-8.
-        /// </summary>
-        public System.Text.Encoding encoding { get; set; } = System.Text.Encoding.UTF8;
+        // ********************************************************************************************************
+
+
+        #endregion
+
+
     }
 }
