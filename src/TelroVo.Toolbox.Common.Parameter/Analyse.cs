@@ -2609,20 +2609,20 @@ namespace TelroVo.Toolbox.Common.Parameter
             }
             // The dialog says a listed name may also be only part of a file name, because many
             // cases use Contains.
-            DialogResult dsrg = MessageBox.Show("Für eine Konvertierung werden wenigstens folgende Dateien erwartet, aber nicht gefunden:\r\n\r\n" + strError + "\r\nGründe:\r\n\r\n1. Die Daten sind unvollständig oder\r\n\r\n2. Die Daten passen nicht zu " + ThirdPartyProvider + ".\r\n\r\nHinweis: Die aufgeführten Bezeichungen können auch Teile des Dateinamens darstellen.\r\n\r\nWeitere Bearbeitungshinweise:\r\n\r\n1. Lassen Sie sich eine neue, vollständige Datenausgabe geben. \r\n\r\n2. Ist ihr Anbieter nicht in der Liste enthalten, wenden Sie sich an unser Consulting Team und wir prüfen eine Aufnahme des Fremdanbieters in die Desktop Toolbox. Vielen Dank.", "Desktop Toolbox - Datenanalyse " + ThirdPartyProvider, MessageBoxButtons.OK, MessageBoxIcon.Information);
-            string text_1;
+            DialogResult result = MessageBox.Show("Für eine Konvertierung werden wenigstens folgende Dateien erwartet, aber nicht gefunden:\r\n\r\n" + strError + "\r\nGründe:\r\n\r\n1. Die Daten sind unvollständig oder\r\n\r\n2. Die Daten passen nicht zu " + ThirdPartyProvider + ".\r\n\r\nHinweis: Die aufgeführten Bezeichungen können auch Teile des Dateinamens darstellen.\r\n\r\nWeitere Bearbeitungshinweise:\r\n\r\n1. Lassen Sie sich eine neue, vollständige Datenausgabe geben. \r\n\r\n2. Ist ihr Anbieter nicht in der Liste enthalten, wenden Sie sich an unser Consulting Team und wir prüfen eine Aufnahme des Fremdanbieters in die Desktop Toolbox. Vielen Dank.", "Desktop Toolbox - Datenanalyse " + ThirdPartyProvider, MessageBoxButtons.OK, MessageBoxIcon.Information);
+            string resultString;
 
-            if (DialogResult.OK == dsrg)
+            if (DialogResult.OK == result)
             {
-                text_1 = "OK";
+                resultString = "OK";
             }
             else
             {
-                text_1 = "";
+                resultString = "";
             }
 
             FremdanbieterError.Clear();
-            return text_1;
+            return resultString;
         }
 
         #region Mandantenvorlage

@@ -574,8 +574,8 @@ public class Buchung
     /// </summary>
     public void BelegeKopieren(Faktoren faktoren, List<string> ListeOriginalBelege)
     {
-        string text = "";
-        string text2 = "";
+        string zielOrdner = "";
+        string quellOrdner = "";
         if (!faktoren.Chk_Buchungen)
         {
             return;
@@ -586,34 +586,34 @@ public class Buchung
         // "dd.mm.yyyy" becomes "ddmmyyyy" as the folder name.
         if (faktoren.ProviderName.ToLower() == "torderel")
         {
-            text = System.IO.Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Beraternummer.ToString(), faktoren.Mandant_Nummer_Alt.ToString(), "Fibu", faktoren.Wj_Beginn.Replace(".", ""));
+            zielOrdner = System.IO.Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Beraternummer.ToString(), faktoren.Mandant_Nummer_Alt.ToString(), "Fibu", faktoren.Wj_Beginn.Replace(".", ""));
         }
         else
         {
-            text = System.IO.Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Mandant_Nummer_Neu.ToString(), "Fibu", faktoren.Wj_Beginn.Replace(".", ""));
+            zielOrdner = System.IO.Path.Combine(faktoren.Path_Export_Konvertierung, faktoren.Mandant_Nummer_Neu.ToString(), "Fibu", faktoren.Wj_Beginn.Replace(".", ""));
         }
 
-        if (!System.IO.Directory.Exists(text))
+        if (!System.IO.Directory.Exists(zielOrdner))
         {
-            System.IO.Directory.CreateDirectory(text);
+            System.IO.Directory.CreateDirectory(zielOrdner);
         }
-        faktoren.PathExportBelege = text;
+        faktoren.PathExportBelege = zielOrdner;
 
         foreach (string ListeOriginalBeleg in ListeOriginalBelege)
         {
-            text2 = System.IO.Path.GetDirectoryName(ListeOriginalBeleg);
+            quellOrdner = System.IO.Path.GetDirectoryName(ListeOriginalBeleg);
             string fileName = System.IO.Path.GetFileName(ListeOriginalBeleg);
             try
             {
                 // A file already present in the target folder is never copied again, so an earlier
                 // copy wins. Files with the same name from different source folders keep only the
                 // first one.
-                if (!System.IO.File.Exists(System.IO.Path.Combine(text, fileName)))
+                if (!System.IO.File.Exists(System.IO.Path.Combine(zielOrdner, fileName)))
                 {
                     if (faktoren.DokumenteBewegen == 1)
-                        FileSystem.MoveFile(System.IO.Path.Combine(text2, fileName), System.IO.Path.Combine(text, fileName), overwrite: true);
+                        FileSystem.MoveFile(System.IO.Path.Combine(quellOrdner, fileName), System.IO.Path.Combine(zielOrdner, fileName), overwrite: true);
                     else
-                        FileSystem.CopyFile(System.IO.Path.Combine(text2, fileName), System.IO.Path.Combine(text, fileName), overwrite: true);
+                        FileSystem.CopyFile(System.IO.Path.Combine(quellOrdner, fileName), System.IO.Path.Combine(zielOrdner, fileName), overwrite: true);
                 }
             }
             catch (Exception)
@@ -629,17 +629,17 @@ public class Buchung
     /// </summary>
     public object ErrorResult(Exception e, long i)
     {
-        string text = "";
+        string resultString = "";
         if (DialogResult.OK == MessageBox.Show(string.Concat(e.Message, "\r\n\r\nin Zeile: " + i + "\r\n\r\nAltkonto: " + AltKonto + "\r\nKonto: " + KONTO + "\r\nBelegdatum: " + BELEGDATUM + "\r\n\r\nGegenkonto: " + AltGegenkonto + "\r\n\r\nBetrag: " + BETRAG + "\r\n\r\n\r\nOK = Nächster Buchungssatz\r\n\r\nAbbrechen = Aufbereitung abbrechen"), "Hinweis Buchungssätze", MessageBoxButtons.OKCancel, MessageBoxIcon.Hand))
         {
-            text = "OK";
+            resultString = "OK";
         }
         else
         {
-            text = "";
+            resultString = "";
         }
 
-        return text;
+        return resultString;
     }
 
     /// <summary>

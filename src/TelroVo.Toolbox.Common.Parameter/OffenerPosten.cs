@@ -471,19 +471,19 @@ namespace TelroVo.Toolbox.Common.Parameter
             var result = MessageBox.Show("Fehler bei Konto: " + this.KONTO + " in Zeile: " + i + Environment.NewLine + Environment.NewLine +
             "Fehlermeldung:" + Environment.NewLine + e.Message + Environment.NewLine + Environment.NewLine + "OK = Nächster Datensatz" + Environment.NewLine + Environment.NewLine + "Abbrechen = Aufbereitung abbrechen", "Hinweis offene Posten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error);
 
-            var ExportVorhanden = string.Empty;
+            var resultString = string.Empty;
 
             if (DialogResult.OK == result)
             {
-                ExportVorhanden = "OK";
+                resultString = "OK";
             }
             else
             {
                 // Cancel or closing the dialog both give "", which means stop.
-                ExportVorhanden = "";
+                resultString = "";
             }
 
-            return ExportVorhanden;
+            return resultString;
         }
 
     }
