@@ -772,7 +772,7 @@ public class Faktoren
             while (!fileReader.EndOfStream)
             {
                 string readText = fileReader.ReadLine();
-                string[] text = null;
+                string[] fields = null;
 
                 // Each line is parsed with its own parser, so a quoted field can never span lines.
                 // Quoted parsing is tried first. A line the parser rejects, such as one with an
@@ -785,7 +785,7 @@ public class Faktoren
                     parser.Delimiters = delimiters;
                     parser.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited;
                     parser.HasFieldsEnclosedInQuotes = true;
-                    text = parser.ReadFields();
+                    fields = parser.ReadFields();
                     // The parser and reader are disposed by hand on this path. If ReadFields
                     // throws, the catch block builds new ones.
                     parser.Dispose();
@@ -798,16 +798,16 @@ public class Faktoren
                     parser.Delimiters = delimiters;
                     parser.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited;
                     parser.HasFieldsEnclosedInQuotes = false;
-                    text = parser.ReadFields();
+                    fields = parser.ReadFields();
                     parser.Dispose();
                     stringReader.Dispose();
                 }
 
                 // ReadFields returns null for a line with no fields, such as a blank line, so
                 // those lines are skipped and do not add empty rows.
-                if (text != null)
+                if (fields != null)
                 {
-                    data.Add(text);
+                    data.Add(fields);
                 }
             }
         }
@@ -836,7 +836,7 @@ public class Faktoren
             while (!fileReader.EndOfStream)
             {
                 string readText = fileReader.ReadLine();
-                string[] text = null;
+                string[] fields = null;
 
                 // Quoted parsing is tried first. A rejected line is parsed again without quote
                 // handling, and a second failure is passed on to the caller.
@@ -847,7 +847,7 @@ public class Faktoren
                     parser.Delimiters = delimiters;
                     parser.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited;
                     parser.HasFieldsEnclosedInQuotes = true;
-                    text = parser.ReadFields();
+                    fields = parser.ReadFields();
                     parser.Dispose();
                     stringReader.Dispose();
                 }
@@ -858,16 +858,16 @@ public class Faktoren
                     parser.Delimiters = delimiters;
                     parser.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited;
                     parser.HasFieldsEnclosedInQuotes = false;
-                    text = parser.ReadFields();
+                    fields = parser.ReadFields();
                     parser.Dispose();
                     stringReader.Dispose();
                 }
 
                 // Lines that give no fields are dropped, so the row count can be lower than the
                 // line count.
-                if (text != null)
+                if (fields != null)
                 {
-                    data.Add(text);
+                    data.Add(fields);
                 }
             }
         }

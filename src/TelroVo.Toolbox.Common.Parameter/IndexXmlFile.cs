@@ -1462,19 +1462,19 @@ namespace TelroVo.Toolbox.Common.Parameter
                             return;
                         }
 
-                        string[] z1;
+                        string[] teile;
                         // The comment is split on spaces. Word 1 holds the begin and word 3 the
                         // end, each as "MM.YY". Example: "Zeitraum 01.22 bis 12.22" gives
                         // "01.01.2022-31.12.2022".
-                        z1 = this.XmlComment.Split(' ');
+                        teile = this.XmlComment.Split(' ');
                         string[] LocoSoftBeginn;
-                        LocoSoftBeginn = z1[1].Split('.');
+                        LocoSoftBeginn = teile[1].Split('.');
                         this.XmlWjBeginnTag = "01";
                         this.XmlWjBeginnMonat = LocoSoftBeginn[0];
                         this.XmlWjBeginnJahr = "20" + LocoSoftBeginn[1];
                         this.XmlWirtschaftsjahrBeginn = this.XmlWjBeginnTag + "." + this.XmlWjBeginnMonat + "." + this.XmlWjBeginnJahr;
                         string[] LocoSoftEnde;
-                        LocoSoftEnde = z1[3].Split('.');
+                        LocoSoftEnde = teile[3].Split('.');
                         this.XmlWjEndeMonat = LocoSoftEnde[0];
                         this.XmlWjEndeJahr = "20" + LocoSoftEnde[1];
                         int TageImMonat = DateTime.DaysInMonth(Convert.ToInt32(this.XmlWjEndeJahr), Convert.ToInt32(this.XmlWjEndeMonat));
@@ -1532,18 +1532,18 @@ namespace TelroVo.Toolbox.Common.Parameter
                             return;
                         }
 
-                        string[] z1;
+                        string[] teile;
                         // The comment is split on spaces. Words 8 and 10 must be dates as
                         // "dd.MM.yyyy"; fewer words make the index throw.
-                        z1 = this.XmlComment.Split(' ');
+                        teile = this.XmlComment.Split(' ');
                         string[] HscBeginn;
-                        HscBeginn = z1[8].Split('.');
+                        HscBeginn = teile[8].Split('.');
                         this.XmlWjBeginnTag = HscBeginn[0];
                         this.XmlWjBeginnMonat = HscBeginn[1];
                         this.XmlWjBeginnJahr = HscBeginn[2];
                         this.XmlWirtschaftsjahrBeginn = this.XmlWjBeginnTag + "." + this.XmlWjBeginnMonat + "." + this.XmlWjBeginnJahr;
                         string[] HscEnde;
-                        HscEnde = z1[10].Split('.');
+                        HscEnde = teile[10].Split('.');
                         this.XmlWjEndeTag = HscEnde[0];
                         this.XmlWjEndeMonat = HscEnde[1];
                         this.XmlWjEndeJahr = HscEnde[2];
@@ -2152,16 +2152,16 @@ namespace TelroVo.Toolbox.Common.Parameter
                             {
                                 XmlAbbruchIndex = 0;
 
-                                string[] z1;
+                                string[] teile;
                                 // The name is split on "_". Part 1 is the year, and part 2,
                                 // without "TXW", holds "MM-MM" or similar. Example: year "2023"
                                 // with "01-12" gives "01.01.2023-31.12.2023". Begin and end always
                                 // share the same year.
-                                z1 = DateiNamen[i].Split('_');
+                                teile = DateiNamen[i].Split('_');
                                 this.XmlWjBeginnTag = "01";
-                                this.XmlWjBeginnJahr = z1[1];
-                                this.XmlWjBeginnMonat = z1[2].Replace("TXW", "").Substring(0, 2);
-                                this.XmlWjEndeMonat = z1[2].Replace("TXW", "").Substring(3, 2);
+                                this.XmlWjBeginnJahr = teile[1];
+                                this.XmlWjBeginnMonat = teile[2].Replace("TXW", "").Substring(0, 2);
+                                this.XmlWjEndeMonat = teile[2].Replace("TXW", "").Substring(3, 2);
                                 this.XmlWjEndeJahr = this.XmlWjBeginnJahr;
                                 int TageImMonat = DateTime.DaysInMonth(Convert.ToInt32(this.XmlWjEndeJahr), Convert.ToInt32(this.XmlWjEndeMonat));
                                 this.XmlWjEndeTag = TageImMonat.ToString();
@@ -2204,12 +2204,12 @@ namespace TelroVo.Toolbox.Common.Parameter
                             {
                                 XmlAbbruchIndex = 0;
 
-                                string[] z1;
+                                string[] teile;
                                 // The number comes from the first sorted file name, not from the
                                 // ".ASC" file that matched. Example: "1001_Konten.ASC" gives
                                 // "1001".
-                                z1 = DateiNamen[0].Split('_');
-                                this.XmlMandantenNummer = z1[0];
+                                teile = DateiNamen[0].Split('_');
+                                this.XmlMandantenNummer = teile[0];
                                 break;
                             }
                             else
