@@ -935,10 +935,10 @@ namespace TelroVo.Toolbox.Common.Ausgabe
             //  Buchungen aufteilen auf Monatsebene und je Monat eine Datei schreiben
             foreach (var Group in ListeBuchung.GroupBy(position => position.WjMonat).Select(Group => Group))
             {
-                var tmp = Group.ToList();
+                var buchungenMonat = Group.ToList();
                 // A group is never empty, so FirstOrDefault always returns a posting here. Its
                 // WjMonat is the group key.
-                var Monat = tmp.FirstOrDefault().WjMonat;
+                var Monat = buchungenMonat.FirstOrDefault().WjMonat;
                 try
                 {
                     // The month number goes into the file name as it is, e.g. month 3 gives
@@ -947,7 +947,7 @@ namespace TelroVo.Toolbox.Common.Ausgabe
                     using (StreamWriter sw = new StreamWriter(filePath, false, Encoding.GetEncoding(1252)))
                     {
                         sw.WriteLine(Header_Buchungen(faktoren));
-                        foreach (var it in tmp)
+                        foreach (var it in buchungenMonat)
                         {
                             if (faktoren.FreieFelderUebernehmen)
                             {
