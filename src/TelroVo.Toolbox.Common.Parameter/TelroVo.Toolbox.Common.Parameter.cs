@@ -182,8 +182,7 @@ namespace TelroVo.Toolbox.Common.Parameter
         public object ErrorResult(Exception e, long i)
         {
             var errorresult = MessageBox.Show("Fehler bei Konto: " + KONTO + " in Zeile: " + i + "\r\n\r\n" + "Fehlermeldung:" + "\r\n" + e.Message + "\r\n\r\n" + "OK = Nächster Datensatz" + "\r\n\r\n" + "Abbrechen = Aufbereitung abbrechen", "Hinweis Personenkonten", MessageBoxButtons.OKCancel, MessageBoxIcon.Error);
-            String result = (DialogResult.OK == errorresult) ?  "OK" : "";
-            return result;
+            return (DialogResult.OK == errorresult) ?  "OK" : "";
         }
     }
     /// <summary>
@@ -244,8 +243,7 @@ namespace TelroVo.Toolbox.Common.Parameter
         public object ErrorResult(Exception e, long i)
         {
             var errorresult = MessageBox.Show("Fehler bei Konto: " + KONTO + " in Zeile: " + i + Environment.NewLine + Environment.NewLine + "Fehlermeldung:" + Environment.NewLine + e.Message + Environment.NewLine + Environment.NewLine + "OK = Nächster Datensatz" + Environment.NewLine + Environment.NewLine + "Abbrechen = Aufbereitung abbrechen", "Hinweis Kontenstamm", MessageBoxButtons.OKCancel, MessageBoxIcon.Error);
-            String result = (DialogResult.OK == errorresult) ? "OK" : "";
-            return result;
+            return (DialogResult.OK == errorresult) ? "OK" : "";
         }
         public Sachkonto()
         {
