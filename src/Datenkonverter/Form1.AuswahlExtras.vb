@@ -149,7 +149,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Same rule as for debtors, with default "7".
     ''' </summary>
-    Private Sub TxtPraefixKreditorenK_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxtPraefixKreditoren.TextChanged
+    Private Sub TxtPraefixKreditoren_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxtPraefixKreditoren.TextChanged
         If ChkPraefixJN.Checked Then
             If TxtPraefixKreditoren.Text = "" Then
                 TxtPraefixKreditoren.Text = "7"

@@ -597,7 +597,7 @@ Partial Public Class Form1
 #End Region
 
 #Region "TsTxt"
-    Private Sub TsTxtImportPath_Click(sender As Object, e As EventArgs) Handles tsTxtImportPath.LostFocus
+    Private Sub TsTxtImportPath_LostFocus(sender As Object, e As EventArgs) Handles tsTxtImportPath.LostFocus
         If Not Directory.Exists(tsTxtImportPath.Text) Then
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Importpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' An invalid path is reset to the configured import folder and reselected for
@@ -608,7 +608,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub TsTxtExportPath_Click(sender As Object, e As EventArgs) Handles tsTxtExportPath.LostFocus
+    Private Sub TsTxtExportPath_LostFocus(sender As Object, e As EventArgs) Handles tsTxtExportPath.LostFocus
         If Not Directory.Exists(tsTxtExportPath.Text) Then
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Exportpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' An invalid path is reset to the configured export folder and reselected for
