@@ -247,7 +247,7 @@ Partial Public Class Form1
     ''' Despite its name, this runs on LostFocus. Eight characters without dots get dots after positions 2 and 4,
     ''' so 12345678 becomes 12.34.5678. Other lengths are left as typed.
     ''' </summary>
-    Private Sub TxtWjVon_TextChanged(sender As Object, e As EventArgs) Handles TxtWjVon.LostFocus
+    Private Sub TxtWjVon_LostFocus(sender As Object, e As EventArgs) Handles TxtWjVon.LostFocus
         Dim laenge As Integer
         laenge = Len(TxtWjVon.Text)
 
@@ -274,7 +274,7 @@ Partial Public Class Form1
     ''' Same rules as the start field: runs on LostFocus, dots are inserted for eight characters without dots,
     ''' and anything under 10 characters is rejected.
     ''' </summary>
-    Private Sub TxtWjBis_TextChanged(sender As Object, e As EventArgs) Handles TxtWjBis.LostFocus
+    Private Sub TxtWjBis_LostFocus(sender As Object, e As EventArgs) Handles TxtWjBis.LostFocus
 
         Dim laenge As Integer
         laenge = Len(TxtWjBis.Text)
