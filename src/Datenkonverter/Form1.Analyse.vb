@@ -61,12 +61,12 @@ Partial Public Class Form1
                     ' The folder name is the fiscal-year start as a current-culture short date
                     ' with the dots removed. In a dd.MM.yyyy culture that gives eight digits;
                     ' separators other than dots stay in the name.
-                    Dim WjNwp As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
+                    Dim WjBeginnOhnePunkte As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
 
                     ' For Torderel the advisor number adds a folder level:
                     ' export\Beraternummer\Mandant\Fibu\WjBeginn. Other providers skip that level
                     ' (see the Else branch).
-                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, bnr, TxtMandantNummer.Text, "Fibu", WjNwp)
+                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, bnr, TxtMandantNummer.Text, "Fibu", WjBeginnOhnePunkte)
                     ' The existing folder only triggers a notice; the analysis and a later
                     ' conversion still go ahead.
                     If Directory.Exists(verzeichnisName) Then
@@ -85,8 +85,8 @@ Partial Public Class Form1
                     End If
                 Else
                     ' Same folder-name rule as the Torderel branch, without the advisor-number level.
-                    Dim WjNwp As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
-                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, TxtMandantNummer.Text, "Fibu", WjNwp)
+                    Dim WjBeginnOhnePunkte As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
+                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, TxtMandantNummer.Text, "Fibu", WjBeginnOhnePunkte)
                     If Directory.Exists(verzeichnisName) Then
                         MessageBox.Show("Unter dieser Mandantennummer ist das Wirtschaftsjahr im Ordner" &
                                         NewLine & NewLine &
@@ -422,9 +422,9 @@ Partial Public Class Form1
             If parameterImport.PruefMandantImport = True Then
                 If CbxThirdPartyProvider.SelectedItem = "Torderel" Then
                     Dim bnr As String = thirdPartyProvidersImport.ListeStammMandanten(0).Beraternummer
-                    Dim WjNwp As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
+                    Dim WjBeginnOhnePunkte As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
 
-                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, bnr, TxtMandantNummer.Text, "Fibu", WjNwp)
+                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, bnr, TxtMandantNummer.Text, "Fibu", WjBeginnOhnePunkte)
                     If Directory.Exists(verzeichnisName) Then
                         MessageBox.Show("Unter dieser Mandantennummer ist das Wirtschaftsjahr im Ordner" &
                                         NewLine & NewLine &
@@ -440,8 +440,8 @@ Partial Public Class Form1
                                         MessageBoxIcon.Information)
                     End If
                 Else
-                    Dim WjNwp As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
-                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, TxtMandantNummer.Text, "Fibu", WjNwp)
+                    Dim WjBeginnOhnePunkte As String = Replace(dtpWjVon.Value.ToShortDateString, ".", "")
+                    Dim verzeichnisName As String = Path.Combine(tsTxtExportPath.Text, TxtMandantNummer.Text, "Fibu", WjBeginnOhnePunkte)
                     If Directory.Exists(verzeichnisName) Then
                         MessageBox.Show("Unter dieser Mandantennummer ist das Wirtschaftsjahr im Ordner" &
                                         NewLine & NewLine &
