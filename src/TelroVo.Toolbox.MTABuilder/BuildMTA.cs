@@ -264,12 +264,12 @@ namespace TelroVo.Toolbox.MTABuilder
                                 // the failure returns false silently.
                                 switch (ProgrammName)
                                 {
-                                    case "GDPdU-Konverter":
+                                    case Static.ProgGDPDU:
                                         _Meldetext = "Die Erstellung der MTA-Datei für die Anlagenbuchhaltung war nicht möglich. Einzelheiten entnehmen Sie bitte der Protokolldatei 'MTA-Konvertierung.LOG'" +
                                                      "\n\r" +
                                                      "im Verzeichnis '" + System.IO.Path.Combine(_AusgabeRoot, this._BeraterNr, this._Mandant.MandNr) + "'";
                                         break;
-                                    case "DVD-Konverter":
+                                    case Static.ProgDVD:
                                         // Each listed client number is compared whole, so a number
                                         // that is part of one already listed, e.g. "12" inside "123",
                                         // is still added.
@@ -383,7 +383,7 @@ namespace TelroVo.Toolbox.MTABuilder
             string _Meldung;
             switch (_ProgrammName)
             {
-                case "GDPdU-Konverter":
+                case Static.ProgGDPDU:
                     _Meldung = "Datei" + (_AnzahlAusgabeDateien > 1 ? "en" : "") + " gespeichert unter " + _AusgabePfad;
                     if (_Meldetext.Length > 0)
                     {
@@ -394,7 +394,7 @@ namespace TelroVo.Toolbox.MTABuilder
                         MessageBox.Show(_Meldung, "Hinweis Akte MTA", MessageBoxButtons.OK, MessageBoxIcon.Information);
                     }
                     break;
-                case "DVD-Konverter":
+                case Static.ProgDVD:
                     if (_MandListeFehlerhaft.Length > 0)
                     {
                         // A comma means at least two failed clients, which selects the plural

@@ -124,7 +124,7 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
             LogdateiSchreiben logger = new LogdateiSchreiben();
 
             //DVD-Konverter bei Mandantenwechsel (nicht erster Mandant in der Liste) schon LOG-Footer einfügen, da kein weiterer Aufruf vorgesehen.
-            if (ProgrammName.Equals("DVD-Konverter") & MandantWechsel == 1)
+            if (ProgrammName.Equals(Static.ProgDVD) & MandantWechsel == 1)
             {
                 logger.StarteLOGAusgabe();
                 logger.SchreibeFooter();

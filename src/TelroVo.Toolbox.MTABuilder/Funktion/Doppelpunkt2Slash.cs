@@ -181,7 +181,7 @@ namespace TelroVo.Toolbox.MTABuilder.Funktion
                             System.IO.Directory.CreateDirectory(Pfad);
                         // Example: root C:\Log, advisor 100, client 2000 gives
                         // C:\Log\100\2000\MTA-Konvertierung.LOG.
-                        RootProg = System.IO.Path.Combine(Pfad, "MTA-Konvertierung.LOG");
+                        RootProg = System.IO.Path.Combine(Pfad, Static.LogdateiName);
                     }
                 }
             }
