@@ -6,11 +6,13 @@ using TelroVo.Toolbox.Common.Parameter;
 namespace TelroVo.Toolbox.MTABuilder
 {
     /// <summary>
-    /// One asset movement, mapped from a source movement number to a target movement code and
-    /// written as a [Bewegung] block.
+    /// Writes one "[Bewegung]" block for a single asset movement and maps the internal movement
+    /// numbers onto target movement types.
     /// </summary>
     public class MtaWGBewegung
     {
+        private bool NeuZugangVorhanden;
+
         public string pbyBewegungsart = "";
         public string pcBetrag = "";
         public string pcBetrag1 = "";
@@ -34,22 +36,17 @@ namespace TelroVo.Toolbox.MTABuilder
         public string pdtIABDatum = "";
         public string psIABBez = "";
 
-        private bool NeuZugangVorhanden = false;
-
+        /// <summary>
+        /// Returns without writing anything when the movement type is unmapped ("0") or KzIntExt is
+        /// empty.
+        /// </summary>
         public void SchreibeMtaObjekt(BuildMtaBuchung buildMtaAusgabe, DateTime wjBeginn, DateTime wjEnde, Wirtschaftsgut inventarStamm, InventarBewegung inventarBewegung, Inventarentwicklung inventarentwicklung, List<Investitionsabzugsbetrag> listinvestitionsabzugsbetrag, List<InvestitionsabzugsbetragInvZuordnung> listInvestitionsabzugsbetragInvZuordnung, int Einzug = 4)
         {
-            // Movements mapped to "0" are dropped: unknown types, and 2100 on an asset with no
-            // cost at year start. Movements without KzIntExt are dropped too.
-            if (BestimmeBewegungArt(wjBeginn, wjEnde, inventarStamm, inventarBewegung, inventarentwicklung, false).Equals("0"))
-            {
-                return;
-            }
+            if (BestimmeBewegungArt(wjBeginn, wjEnde, inventarStamm, inventarBewegung, inventarentwicklung, false).Equals("0")) return;
+            if (string.IsNullOrEmpty(inventarBewegung.KzIntExt)) return;
 
-            if (string.IsNullOrEmpty(inventarBewegung.KzIntExt))
-            {
-                return;
-            }
-
+            // The type is worked out a second time here; the flag passed differs from the check
+            // above, but the same mapping is produced.
             pbyBewegungsart = BestimmeBewegungArt(wjBeginn, wjEnde, inventarStamm, inventarBewegung, inventarentwicklung, true);
             pcBetragBrutto = BewegungBrutto(inventarBewegung, inventarentwicklung);
 
@@ -63,39 +60,49 @@ namespace TelroVo.Toolbox.MTABuilder
             pcBetrag1 = inventarBewegung.NAfa.ToString("0.00");
             pcBetrag = Convert.ToDouble(pcBetragBrutto).ToString("0.00");
 
-            // For depreciation code "6" the amount is the tax value at year start instead of the
-            // gross figure.
+            // For type 6 the amount becomes (gross − NAfa) / 100. Example: 250.00 and 50.00 give
+            // 2. Parsing is invariant, so the "0.00" strings must use a dot as the decimal
+            // separator.
             if (pbyBewegungsart.Equals("6"))
             {
-                pcBetrag = inventarStamm.StWertWjBeg.ToString("0.00");
-                pbyBerechnungskenner = "4"; //*** Gewinn ** Verlust
-                pcProzentVonAHK = "100";    //*** Abgang Anlagevermoegen: 100 %
+                //Durch das Ändern der AbschreibungsBasis wird bei uns die Abschreibung
+                //buchhalterisch umgebucht (auf das neue Gewand). MTA will aber lieber
+                //den Nettobetrag, diesen müssen wir also ermitteln.
+                var dBruttoBetrag = decimal.Parse(pcBetrag, System.Globalization.CultureInfo.InvariantCulture);
+                var dNettoBetrag = decimal.Parse(pcBetrag1, System.Globalization.CultureInfo.InvariantCulture);
+
+                var diff = (dBruttoBetrag - dNettoBetrag) / 100;
+                pcBetrag = diff.ToString();
             }
+
+            // For the "addison" provider this replaces pcBetrag for every movement; any number
+            // other than 8000 comes back as "0".
+            if (buildMtaAusgabe.Faktoren.ProviderName.ToLower().Equals("addison"))
+                pcBetrag = BewegungBetrag(inventarBewegung, pcBetrag, pcBetrag1);
 
             pdtBelegdatum = inventarBewegung.BewegDatum;
 
-            // Booking text wins over movement-type text; if both are empty, psText stays empty.
-            if (!string.IsNullOrEmpty(inventarBewegung.BuchTxt))
-            {
-                psText = inventarBewegung.BuchTxt;
-            }
+            // The booking text takes precedence; the movement-type text is used only when no
+            // booking text exists.
+            if (!string.IsNullOrEmpty(inventarBewegung.BuchTxt)) psText = inventarBewegung.BuchTxt;
             else if (!string.IsNullOrEmpty(inventarBewegung.BewegArtText))
-            {
                 psText = inventarBewegung.BewegArtText;
-            }
+
 
             pcErlösVerkauf = BewegungErloes(inventarBewegung);
 
-            // Format "0" rounds the book gain to a whole number, e.g. 1234.56 becomes "1235".
+            // Book gain is rounded to a whole number with no decimals.
             plAbgangGewinnVerlust = inventarBewegung.Buchgewinn.ToString("0");
 
-            // Positive tax value gives "3", zero or negative gives "2", unparseable text gives
-            // "0", and a missing value gives "2". The parse follows the current culture.
             if (!string.IsNullOrEmpty(inventarBewegung.StWert))
             {
                 try
                 {
-                    pbyBerechnungskenner = Convert.ToDecimal(inventarBewegung.StWert) > 0 ? "3" : "2"; //*** Brutto Preis und Bewertungsbewegung ** AHK und EUR-Bewegung
+                    // A positive StWert gives "3", zero or negative gives "2", and a value that
+                    // cannot be converted gives "0".
+                    pbyBerechnungskenner = Convert.ToDecimal(inventarBewegung.StWert) > (decimal)0
+                        ? "3"
+                        : "2";
                 }
                 catch
                 {
@@ -104,31 +111,29 @@ namespace TelroVo.Toolbox.MTABuilder
             }
             else
             {
-                pbyBerechnungskenner = "2"; //*** Brutto Preis und Bewertungsbewegung ** AHK und EUR-Bewegung
+                pbyBerechnungskenner = "2";
             }
 
-            // Only disposals (2300) with BewegKey "1" get investment deduction fields. They
-            // default to a single space when no deduction matches.
-            if (inventarBewegung.BewegKey == "1" && inventarBewegung.BewegArtNr == "2300")
+            // Investitionsabzugsbetrag
+            if (inventarBewegung.BewegKey == "1" && inventarBewegung.BewegArtNr == "2300") //Sonderabschreibung
             {
+                // A single space is the default, so the lines are still written when no matching
+                // IAB is found.
                 pdtIABDatum = " ";
                 psIABBez = " ";
-
                 if (listInvestitionsabzugsbetragInvZuordnung.Count > 0 && listinvestitionsabzugsbetrag.Count > 0)
                 {
-                    // Assignments are matched by asset id and booking circle, compared as text;
-                    // only the first match is used.
-                    List<InvestitionsabzugsbetragInvZuordnung> listIABInvZuordnung = listInvestitionsabzugsbetragInvZuordnung.FindAll(x => x.WgID == inventarBewegung.WgId & x.BereichsId == inventarBewegung.Buchungskreis.ToString());
-
-                    if (listIABInvZuordnung.Count > 0)
+                    // Matches on asset ID and on the booking circle compared as a string; if
+                    // several match, only the first is used.
+                    var listInvZuordnung = listInvestitionsabzugsbetragInvZuordnung.FindAll(x => x.WgID == inventarBewegung.WgId & x.BereichsId == inventarBewegung.Buchungskreis.ToString());
+                    if (listInvZuordnung.Count > 0)
                     {
-                        InvestitionsabzugsbetragInvZuordnung IABZuordnung = listIABInvZuordnung.First();
-                        List<Investitionsabzugsbetrag> listIAB = listinvestitionsabzugsbetrag.FindAll(x => x.BereichsId == IABZuordnung.BereichsId & x.InvestID == IABZuordnung.InvestID);
-
-                        if (listIAB.Count > 0)
+                        var IABZuordnung = listInvZuordnung.First();
+                        // Matches the deduction on booking circle and on the assignment's InvestID.
+                        var listIab = listinvestitionsabzugsbetrag.FindAll(x => x.BereichsId == IABZuordnung.BereichsId & x.InvestID == IABZuordnung.InvestID);
+                        if (listIab.Count > 0)
                         {
-                            // The first matching deduction supplies start date and description.
-                            Investitionsabzugsbetrag IAB = listIAB.First();
+                            Investitionsabzugsbetrag IAB = listIab.First();
                             pdtIABDatum = IAB.InvestAnfDat;
                             psIABBez = IAB.InvestBez;
                         }
@@ -136,137 +141,124 @@ namespace TelroVo.Toolbox.MTABuilder
                 }
             }
 
-            /*
-             * **************************************************************************
-             * Dateiausgabe
-             * **************************************************************************
-            */
-            string ZeileMta = "";
+            var mtaString = "";
 
-            ZeileMta += Static.AusgabeZeile(pbyBewegungsart, "pbyBewegungsart", Einzug);
-            ZeileMta += Static.AusgabeZeile(pcBetrag, "pcBetrag", Einzug);
-            ZeileMta += Static.AusgabeZeile(pcBetrag1, "pcBetrag1", Einzug);
-            ZeileMta += Static.AusgabeZeile(pcBetragBrutto, "pcBetragBrutto", Einzug);
-            ZeileMta += Static.AusgabeZeile(pdtBelegdatum, "pdtBelegdatum", Einzug);
-            ZeileMta += Static.AusgabeZeile(psText, "psText", Einzug);
-            ZeileMta += Static.AusgabeZeile(psBelegNr, "psBelegNr", Einzug);
-            ZeileMta += Static.AusgabeZeile(pcBetragFremdWährung, "pcBetragFremdWährung", Einzug);
-            ZeileMta += Static.AusgabeZeile(plLandNr, "plLandNr", Einzug);
-            ZeileMta += Static.AusgabeZeile(pcErlösVerkauf, "pcErlösVerkauf", Einzug);
-            ZeileMta += Static.AusgabeZeile(plBuchMonat, "plBuchMonat", Einzug);
-            ZeileMta += Static.AusgabeZeile(plBuchungsnummer, "plBuchungsnummer", Einzug);
-            ZeileMta += Static.AusgabeZeile(plNrKtoUmbuchung, "plNrKtoUmbuchung", Einzug);
-            ZeileMta += Static.AusgabeZeile(plNrWGUmbuchung, "plNrWGUmbuchung", Einzug);
-            ZeileMta += Static.AusgabeZeile(plAbgangGewinnVerlust, "plAbgangGewinnVerlust", Einzug);
-            ZeileMta += Static.AusgabeZeile(pbyZuschussTyp, "pbyZuschussTyp", Einzug);
-            ZeileMta += Static.AusgabeZeile(pcWaehrung, "pcWaehrung", Einzug);
-            ZeileMta += Static.AusgabeZeile(pbyBerechnungskenner, "pbyBerechnungskenner", Einzug, false);
-            ZeileMta += Static.AusgabeZeile(pcProzentVonAHK, "pcProzentVonAHK", Einzug);
-            ZeileMta += Static.AusgabeZeile(pdtIABDatum, "pdtIABDatum", Einzug);
-            ZeileMta += Static.AusgabeZeile(psIABBez, "psIABBez", Einzug);
+            mtaString += Static.AusgabeZeile(pbyBewegungsart, "pbyBewegungsart", Einzug);
+            mtaString += Static.AusgabeZeile(pcBetrag, "pcBetrag", Einzug);
+            mtaString += Static.AusgabeZeile(pcBetrag1, "pcBetrag1", Einzug);
+            mtaString += Static.AusgabeZeile(pcBetragBrutto, "pcBetragBrutto", Einzug);
+            mtaString += Static.AusgabeZeile(pdtBelegdatum, "pdtBelegdatum", Einzug);
+            mtaString += Static.AusgabeZeile(psText, "psText", Einzug);
+            mtaString += Static.AusgabeZeile(psBelegNr, "psBelegNr", Einzug);
+            mtaString += Static.AusgabeZeile(pcBetragFremdWährung, "pcBetragFremdWährung", Einzug);
+            mtaString += Static.AusgabeZeile(plLandNr, "plLandNr", Einzug);
+            mtaString += Static.AusgabeZeile(pcErlösVerkauf, "pcErlösVerkauf", Einzug);
+            mtaString += Static.AusgabeZeile(plBuchMonat, "plBuchMonat", Einzug);
+            mtaString += Static.AusgabeZeile(plBuchungsnummer, "plBuchungsnummer", Einzug);
+            mtaString += Static.AusgabeZeile(plNrKtoUmbuchung, "plNrKtoUmbuchung", Einzug);
+            mtaString += Static.AusgabeZeile(plNrWGUmbuchung, "plNrWGUmbuchung", Einzug);
+            mtaString += Static.AusgabeZeile(plAbgangGewinnVerlust, "plAbgangGewinnVerlust", Einzug);
+            mtaString += Static.AusgabeZeile(pbyZuschussTyp, "pbyZuschussTyp", Einzug);
+            mtaString += Static.AusgabeZeile(pcWaehrung, "pcWaehrung", Einzug);
+            // The extra false argument is passed to AusgabeZeile for this field only.
+            mtaString += Static.AusgabeZeile(pbyBerechnungskenner, "pbyBerechnungskenner", Einzug, false);
+            mtaString += Static.AusgabeZeile(pcProzentVonAHK, "pcProzentVonAHK", Einzug);
+            mtaString += Static.AusgabeZeile(pdtIABDatum, "pdtIABDatum", Einzug);
+            mtaString += Static.AusgabeZeile(psIABBez, "psIABBez", Einzug);
 
-            // The block is written only if at least one field produced a line.
-            if (ZeileMta.Length > 0)
+            if (mtaString.Length > 0)
             {
-                ZeileMta = Static.Einzug(Einzug) + "[Bewegung]" + ZeileMta;
-                ZeileMta = ZeileMta + "\r\n" + Static.Einzug(Einzug) + "[END]";
-                buildMtaAusgabe.SchreibeMtaDatei(ZeileMta);
+                mtaString = Static.Einzug(Einzug) + "[Bewegung]" + mtaString;
+                mtaString = mtaString + "\r\n" + Static.Einzug(Einzug) + "[END]";
+
+                buildMtaAusgabe.SchreibeMtaDatei(mtaString);
             }
         }
-
-        /*
-         * **************************************************************************
-         * Bewegungsarten im  MTA-Satz zuordnen
-         * **************************************************************************
-        */
+        
+        /// <summary>
+        /// Maps the source movement number to the target type. "0" means the movement is not
+        /// exported; 8000 is mapped only for Addison movements. The NeuzugangMerken flag is not
+        /// read.
+        /// </summary>
         private string BestimmeBewegungArt(DateTime wjBeginn, DateTime wjEnde, Wirtschaftsgut inventarStamm, InventarBewegung inventarBewegung, Inventarentwicklung inventarentwicklung, bool NeuzugangMerken)
         {
-            // Maps the source movement number to the target code; "0" means the movement is not
-            // exported. 2500 and 6100 both give "9".
-            string Result;
-
+            var pbyBewegungsart = "";
             switch (inventarBewegung.BewegArtNr)
             {
-                case "9999": // Bruttopreisbewegung
-                    Result = "3";
+                case "9999": pbyBewegungsart = "3";
                     break;
-                case "1100": // Zubehör
-                    Result = "8";
+                case "1100": pbyBewegungsart = "8";
                     break;
                 case "1300":
-                    // Zero cost at year start marks a new acquisition ("1"); otherwise the
-                    // movement is an activation ("2").
-                    if (inventarStamm.AKHKBeginnWj == 0)
                     {
-                        Result = "1"; //*** Neuzugang
+                        // A movement with no acquisition cost at the start of the year counts as
+                        // type 1, otherwise type 2.
+                        if (inventarStamm.AKHKBeginnWj == 0)
+                            pbyBewegungsart = "1";
+                        else
+                            pbyBewegungsart = "2";
+
+                        break;
                     }
-                    else
-                    {
-                        Result = "2"; //*** Aktivierung
-                    }
+
+                case "1400": pbyBewegungsart = "17";
                     break;
-                case "1400":
-                    Result = "17";
-                    break;
-                case "1500":
-                    Result = "4"; //*** Zuschreibung
+                case "1500": pbyBewegungsart = "4";
                     break;
                 case "2100":
                     if (inventarStamm.AKHKBeginnWj == 0)
-                    {
-                        Result = "0"; //*** Ohne Auswahl
-                    }
+                        pbyBewegungsart = "0";
                     else
-                    {
-                        Result = "14"; //*** Abgang AV
-                    }
+                        pbyBewegungsart = "14";
                     break;
-                case "2300": // Verkauf/Verschrottung/Entnahme
-                    Result = "15"; //*** Abgang AV (Abschaffen/Verkaufen)
+                case "2300": pbyBewegungsart = "15";
                     break;
-                case "2500":
-                    Result = "9"; //*** Komplettabschreibung
+                case "2500": pbyBewegungsart = "9";
                     break;
-                case "2700":
-                    Result = "5"; //*** Sonderabschreibung
+                case "2700": pbyBewegungsart = "5";
                     break;
                 case "4100":
-                    // Depreciation without NAfa counts as tax depreciation ("7"); with NAfa it is
-                    // ordinary depreciation ("6").
+                    // For 4100, zero NAfa gives 7; for Addison 8000 the mapping is reversed.
                     if (inventarBewegung.NAfa == 0)
+                        pbyBewegungsart = "7";
+                    else
+                        pbyBewegungsart = "6";
+                    break;
+                case "8000":
+                    if (inventarBewegung.isAddison)
                     {
-                        Result = "7"; //*** Steuerliche AfA
+                        if (inventarBewegung.NAfa == 0)
+                            pbyBewegungsart = "6";
+                        else
+                            pbyBewegungsart = "7";
                     }
                     else
-                    {
-                        Result = "6"; //*** Abschreibung
-                    }
+                        pbyBewegungsart = "0";
                     break;
-                case "6100":
-                    Result = "9"; //*** Komplettabschreibung
+
+                case "6100": pbyBewegungsart = "9";
                     break;
-                default:
-                    Result = "0"; //*** Ohne Auswahl
+                default: pbyBewegungsart = "0";
                     break;
             }
 
-            return Result;
+            return pbyBewegungsart;
         }
 
-        //*** Netto-Werte
+        /// <summary>
+        /// Net amount per movement number; nothing in this file calls it.
+        /// </summary>
         private string BewegungNetto(InventarBewegung inventarBewegung, Inventarentwicklung inventarentwicklung)
         {
-            string Result;
+            string pcBetrag;
             switch (inventarBewegung.BewegArtNr)
             {
                 case "1100":
-                case "1300":
-                    // A missing development record yields the literal "0,00" instead of a
-                    // formatted number.
-                    Result = inventarentwicklung != null ? inventarentwicklung.Akhk_Zugang.ToString("0.00") : "0,00";
+                // Falls back to "0,00" with a comma, unlike the "0.00" formatting used when the
+                // value is present.
+                case "1300": pcBetrag = inventarentwicklung != null ? inventarentwicklung.Akhk_Zugang.ToString("0.00") : "0,00"; // AHK-Zugang
                     break;
-                case "2100":
-                    Result = inventarentwicklung != null ? inventarentwicklung.Buchwert_Abgang.ToString("0.00") : "0,00";
+                case "2100": pcBetrag = inventarentwicklung != null ? inventarentwicklung.Buchwert_Abgang.ToString("0.00") : "0,00"; // Restbuchwert
                     break;
                 case "4100":
                 case "4300":
@@ -274,34 +266,31 @@ namespace TelroVo.Toolbox.MTABuilder
                 case "1900":
                 case "2500":
                 case "2700":
-                    Result = string.IsNullOrEmpty(inventarBewegung.StWert) ? "0" : inventarBewegung.StWert;
+                    pcBetrag = string.IsNullOrEmpty(inventarBewegung.StWert) ? "0" : inventarBewegung.StWert;
                     break;
                 case "1500":
-                    Result = inventarBewegung.NAfa > 0 ? Convert.ToString(inventarBewegung.NAfa) : "0";
+                    pcBetrag = inventarBewegung.NAfa > 0 ? Convert.ToString(inventarBewegung.NAfa) : "0";
                     break;
                 case "2300":
-                case "2400":
-                    Result = string.IsNullOrEmpty(inventarBewegung.FoerderErst) ? "0" : inventarBewegung.FoerderErst;
+                case "2400": pcBetrag = string.IsNullOrEmpty(inventarBewegung.FoerderErst) ? "0" : inventarBewegung.FoerderErst;
                     break;
-                default:
-                    Result = "0";
+                default: pcBetrag = "0";
                     break;
             }
 
-            return Result;
+            return pcBetrag;
         }
 
         /// <summary>
-        /// Gross amount by movement type: development-record figures for 1100, 1500 and 9999, the
-        /// AhkBetrag text for cost-based types, FoerderErst for 2300/2400, and "0" otherwise.
+        /// Gross amount as a string. Depending on the movement it comes from the development
+        /// record, the raw AhkBetrag or FoerderErst, or "0"/"0,00".
         /// </summary>
         private string BewegungBrutto(InventarBewegung inventarBewegung, Inventarentwicklung inventarentwicklung)
         {
-            string Result;
+            string pcBetrag;
             switch (inventarBewegung.BewegArtNr)
             {
-                case "1100":
-                    Result = inventarentwicklung != null ? inventarentwicklung.Akhk_UmbuchungPlus.ToString("0.00") : "0,00";
+                case "1100": pcBetrag = inventarentwicklung != null ? inventarentwicklung.Akhk_UmbuchungPlus.ToString("0.00") : "0,00"; // Umbuchung plus
                     break;
                 case "2100":
                 case "4100":
@@ -311,45 +300,79 @@ namespace TelroVo.Toolbox.MTABuilder
                 case "1900":
                 case "2500":
                 case "2700":
-                    Result = string.IsNullOrEmpty(inventarBewegung.AhkBetrag) ? "0" : inventarBewegung.AhkBetrag;
+                    pcBetrag = string.IsNullOrEmpty(inventarBewegung.AhkBetrag) ? "0" : inventarBewegung.AhkBetrag;
                     break;
-                case "1500":
-                    Result = inventarentwicklung != null ? inventarentwicklung.Buchwert_Zuschreibung.ToString("0.00") : "0,00";
+                case "8000":
+                    if (inventarBewegung.isAddison)
+                        pcBetrag = string.IsNullOrEmpty(inventarBewegung.AhkBetrag) ? "0" : inventarBewegung.AhkBetrag;
+                    else
+                        pcBetrag = "0";
+                    break;  
+
+                case "1500": pcBetrag = inventarentwicklung != null ? inventarentwicklung.Buchwert_Zuschreibung.ToString("0.00") : "0,00"; // Buchwert Zuschreibung
                     break;
                 case "2300":
-                case "2400":
-                    Result = string.IsNullOrEmpty(inventarBewegung.FoerderErst) ? "0" : inventarBewegung.FoerderErst;
+                case "2400": pcBetrag = string.IsNullOrEmpty(inventarBewegung.FoerderErst) ? "0" : inventarBewegung.FoerderErst;
                     break;
-                case "9999":
-                    Result = inventarentwicklung != null ? inventarentwicklung.Akhk_Zuschreibung.ToString("0.00") : "0,00";
+                case "9999": pcBetrag = inventarentwicklung != null ? inventarentwicklung.Akhk_Zuschreibung.ToString("0.00") : "0,00"; // Zuschreibungsbetrag
+
                     break;
-                default:
-                    Result = "0";
+                default: pcBetrag = "0";
                     break;
             }
 
-            return Result;
+            return pcBetrag;
         }
 
         /// <summary>
-        /// Only 2700 and 4100 carry sale proceeds; every other type, and an empty Erloes, gives
-        /// "0,00".
+        /// Sale proceeds only for 2700, 4100 and Addison 8000; every other movement gets "0,00".
         /// </summary>
         private string BewegungErloes(InventarBewegung inventarBewegung)
         {
-            string Result;
+            string x;
             switch (inventarBewegung.BewegArtNr)
             {
                 case "2700":
                 case "4100":
-                    Result = string.IsNullOrEmpty(inventarBewegung.Erloes) ? "0,00" : inventarBewegung.Erloes;
+                    x = string.IsNullOrEmpty(inventarBewegung.Erloes) ? "0,00" : inventarBewegung.Erloes;
                     break;
-                default:
-                    Result = "0,00";
+                case "8000":
+                    {
+                        if (inventarBewegung.isAddison)
+                            x = string.IsNullOrEmpty(inventarBewegung.Erloes) ? "0,00" : inventarBewegung.Erloes;
+                        else
+                            x = "0,00";
+                        break;
+                    }
+
+                default: x = "0,00";
                     break;
             }
 
-            return Result;
+            return x;
+        }
+
+        /// <summary>
+        /// Applies only to movement 8000: returns (pcBetrag − pcBetrag1) / 100, and otherwise "0".
+        /// Example: 120.00 and 20.00 give 1.
+        /// </summary>
+        private string BewegungBetrag(InventarBewegung inventarBewegung, string pcBetrag, string pcBetrag1)
+        {
+            var Ergebnis = "0";
+
+            if (inventarBewegung.BewegArtNr == "8000")
+            {
+                //Bereits an anderer Stelle wurde "pcAfA" von den "AHK_UmbuchungPlus" abgezogen.
+                //Somit sind wir hier gezwungen, dies rückgängig zu machen
+                var dBruttoBetrag = decimal.Parse(pcBetrag, System.Globalization.CultureInfo.InvariantCulture);
+                var dNettoBetrag = decimal.Parse(pcBetrag1, System.Globalization.CultureInfo.InvariantCulture);
+
+                var diff2 = (dBruttoBetrag - dNettoBetrag) / 100;
+                pcBetrag = diff2.ToString();
+                Ergebnis = pcBetrag;
+            }
+            
+            return Ergebnis;
         }
     }
 }
