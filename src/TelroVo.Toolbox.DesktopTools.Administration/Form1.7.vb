@@ -1,6 +1,0 @@
-Imports TelroVo.Toolbox.DesktopTools.Parameter
-
-Partial Public Class Form1
-
-    Inherits System.Windows.Forms.Form
-End Class
