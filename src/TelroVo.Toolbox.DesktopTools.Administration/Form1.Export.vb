@@ -141,69 +141,69 @@ Partial Public Class Form1
         Dim strManIndiv6 As String
         Dim strManIndiv7 As String
         Dim strManIndiv8 As String
-        Dim Str1 As String
-        Dim Str2 As String
-        Dim Str3 As String
-        Dim Str4 As String
-        Dim Str5 As String
-        Dim Str6 As String
-        Dim Str7 As String
-        Dim Str8 As String
+        Dim ManIndiv1Name As String
+        Dim ManIndiv2Name As String
+        Dim ManIndiv3Name As String
+        Dim ManIndiv4Name As String
+        Dim ManIndiv5Name As String
+        Dim ManIndiv6Name As String
+        Dim ManIndiv7Name As String
+        Dim ManIndiv8Name As String
         If ChkBoxManIndiv1.Checked = True Then
             strManIndiv1 = 1
-            Str1 = TxtManIndiv1.Text
+            ManIndiv1Name = TxtManIndiv1.Text
         ElseIf ChkBoxManIndiv1.Checked = False Then
             strManIndiv1 = 0
-            Str1 = TxtManIndiv1.Text
+            ManIndiv1Name = TxtManIndiv1.Text
         End If
         If ChkBoxManIndiv2.Checked = True Then
             strManIndiv2 = 1
-            Str2 = TxtManIndiv2.Text
+            ManIndiv2Name = TxtManIndiv2.Text
         ElseIf ChkBoxManIndiv2.Checked = False Then
             strManIndiv2 = 0
-            Str2 = TxtManIndiv2.Text
+            ManIndiv2Name = TxtManIndiv2.Text
         End If
         If ChkBoxManIndiv3.Checked = True Then
             strManIndiv3 = 1
-            Str3 = TxtManIndiv3.Text
+            ManIndiv3Name = TxtManIndiv3.Text
         ElseIf ChkBoxManIndiv3.Checked = False Then
             strManIndiv3 = 0
-            Str3 = TxtManIndiv3.Text
+            ManIndiv3Name = TxtManIndiv3.Text
         End If
         If ChkBoxManIndiv4.Checked = True Then
             strManIndiv4 = 1
-            Str4 = TxtManIndiv4.Text
+            ManIndiv4Name = TxtManIndiv4.Text
         ElseIf ChkBoxManIndiv4.Checked = False Then
             strManIndiv4 = 0
-            Str4 = TxtManIndiv4.Text
+            ManIndiv4Name = TxtManIndiv4.Text
         End If
         If ChkBoxManIndiv5.Checked = True Then
             strManIndiv5 = 1
-            Str5 = TxtManIndiv5.Text
+            ManIndiv5Name = TxtManIndiv5.Text
         ElseIf ChkBoxManIndiv5.Checked = False Then
             strManIndiv5 = 0
-            Str5 = TxtManIndiv5.Text
+            ManIndiv5Name = TxtManIndiv5.Text
         End If
         If ChkBoxManIndiv6.Checked = True Then
             strManIndiv6 = 1
-            Str6 = TxtManIndiv6.Text
+            ManIndiv6Name = TxtManIndiv6.Text
         ElseIf ChkBoxManIndiv6.Checked = False Then
             strManIndiv6 = 0
-            Str6 = TxtManIndiv6.Text
+            ManIndiv6Name = TxtManIndiv6.Text
         End If
         If ChkBoxManIndiv7.Checked = True Then
             strManIndiv7 = 1
-            Str7 = TxtManIndiv7.Text
+            ManIndiv7Name = TxtManIndiv7.Text
         ElseIf ChkBoxManIndiv7.Checked = False Then
             strManIndiv7 = 0
-            Str7 = TxtManIndiv7.Text
+            ManIndiv7Name = TxtManIndiv7.Text
         End If
         If ChkBoxManIndiv8.Checked = True Then
             strManIndiv8 = 1
-            Str8 = TxtManIndiv8.Text
+            ManIndiv8Name = TxtManIndiv8.Text
         ElseIf ChkBoxManIndiv8.Checked = False Then
             strManIndiv8 = 0
-            Str8 = TxtManIndiv8.Text
+            ManIndiv8Name = TxtManIndiv8.Text
         End If
         strManSachkonten = ToBase64(strManSachkonten)
         strManUnterkonten = ToBase64(strManUnterkonten)
@@ -234,14 +234,14 @@ Partial Public Class Form1
         strManIndiv6 = ToBase64(strManIndiv6)
         strManIndiv7 = ToBase64(strManIndiv7)
         strManIndiv8 = ToBase64(strManIndiv8)
-        Str1 = ToBase64(Str1)
-        Str2 = ToBase64(Str2)
-        Str3 = ToBase64(Str3)
-        Str4 = ToBase64(Str4)
-        Str5 = ToBase64(Str5)
-        Str6 = ToBase64(Str6)
-        Str7 = ToBase64(Str7)
-        Str8 = ToBase64(Str8)
+        ManIndiv1Name = ToBase64(ManIndiv1Name)
+        ManIndiv2Name = ToBase64(ManIndiv2Name)
+        ManIndiv3Name = ToBase64(ManIndiv3Name)
+        ManIndiv4Name = ToBase64(ManIndiv4Name)
+        ManIndiv5Name = ToBase64(ManIndiv5Name)
+        ManIndiv6Name = ToBase64(ManIndiv6Name)
+        ManIndiv7Name = ToBase64(ManIndiv7Name)
+        ManIndiv8Name = ToBase64(ManIndiv8Name)
         strManAuszifferteOP = ToBase64(strManAuszifferteOP)
         If Not System.IO.Directory.Exists(PathLizenz) Then
             My.Computer.FileSystem.CreateDirectory(PathLizenz)
@@ -278,14 +278,14 @@ Partial Public Class Form1
                 writer.WriteLine(strManIndiv6)
                 writer.WriteLine(strManIndiv7)
                 writer.WriteLine(strManIndiv8)
-                writer.WriteLine(Str1)
-                writer.WriteLine(Str2)
-                writer.WriteLine(Str3)
-                writer.WriteLine(Str4)
-                writer.WriteLine(Str5)
-                writer.WriteLine(Str6)
-                writer.WriteLine(Str7)
-                writer.WriteLine(Str8)
+                writer.WriteLine(ManIndiv1Name)
+                writer.WriteLine(ManIndiv2Name)
+                writer.WriteLine(ManIndiv3Name)
+                writer.WriteLine(ManIndiv4Name)
+                writer.WriteLine(ManIndiv5Name)
+                writer.WriteLine(ManIndiv6Name)
+                writer.WriteLine(ManIndiv7Name)
+                writer.WriteLine(ManIndiv8Name)
                 writer.WriteLine(strManAuszifferteOP)
 
                 writer.Close()
@@ -425,69 +425,69 @@ Partial Public Class Form1
         Dim strAutoIndiv6 As String
         Dim strAutoIndiv7 As String
         Dim strAutoIndiv8 As String
-        Dim Str1 As String
-        Dim Str2 As String
-        Dim Str3 As String
-        Dim Str4 As String
-        Dim Str5 As String
-        Dim Str6 As String
-        Dim Str7 As String
-        Dim Str8 As String
+        Dim AutoIndivText1 As String
+        Dim AutoIndivText2 As String
+        Dim AutoIndivText3 As String
+        Dim AutoIndivText4 As String
+        Dim AutoIndivText5 As String
+        Dim AutoIndivText6 As String
+        Dim AutoIndivText7 As String
+        Dim AutoIndivText8 As String
         If ChkBoxAutoIndiv1.Checked = True Then
             strAutoIndiv1 = 1
-            Str1 = TxtAutoIndiv1.Text
+            AutoIndivText1 = TxtAutoIndiv1.Text
         ElseIf ChkBoxAutoIndiv1.Checked = False Then
             strAutoIndiv1 = 0
-            Str1 = TxtAutoIndiv1.Text
+            AutoIndivText1 = TxtAutoIndiv1.Text
         End If
         If ChkBoxAutoIndiv2.Checked = True Then
             strAutoIndiv2 = 1
-            Str2 = TxtAutoIndiv2.Text
+            AutoIndivText2 = TxtAutoIndiv2.Text
         ElseIf ChkBoxAutoIndiv2.Checked = False Then
             strAutoIndiv2 = 0
-            Str2 = TxtAutoIndiv2.Text
+            AutoIndivText2 = TxtAutoIndiv2.Text
         End If
         If ChkBoxAutoIndiv3.Checked = True Then
             strAutoIndiv3 = 1
-            Str3 = TxtAutoIndiv3.Text
+            AutoIndivText3 = TxtAutoIndiv3.Text
         ElseIf ChkBoxAutoIndiv3.Checked = False Then
             strAutoIndiv3 = 0
-            Str3 = TxtAutoIndiv3.Text
+            AutoIndivText3 = TxtAutoIndiv3.Text
         End If
         If ChkBoxAutoIndiv4.Checked = True Then
             strAutoIndiv4 = 1
-            Str4 = TxtAutoIndiv4.Text
+            AutoIndivText4 = TxtAutoIndiv4.Text
         ElseIf ChkBoxAutoIndiv4.Checked = False Then
             strAutoIndiv4 = 0
-            Str4 = TxtAutoIndiv4.Text
+            AutoIndivText4 = TxtAutoIndiv4.Text
         End If
         If ChkBoxAutoIndiv5.Checked = True Then
             strAutoIndiv5 = 1
-            Str5 = TxtAutoIndiv5.Text
+            AutoIndivText5 = TxtAutoIndiv5.Text
         ElseIf ChkBoxAutoIndiv5.Checked = False Then
             strAutoIndiv5 = 0
-            Str5 = TxtAutoIndiv5.Text
+            AutoIndivText5 = TxtAutoIndiv5.Text
         End If
         If ChkBoxAutoIndiv6.Checked = True Then
             strAutoIndiv6 = 1
-            Str6 = TxtAutoIndiv6.Text
+            AutoIndivText6 = TxtAutoIndiv6.Text
         ElseIf ChkBoxAutoIndiv6.Checked = False Then
             strAutoIndiv6 = 0
-            Str6 = TxtAutoIndiv6.Text
+            AutoIndivText6 = TxtAutoIndiv6.Text
         End If
         If ChkBoxAutoIndiv7.Checked = True Then
             strAutoIndiv7 = 1
-            Str7 = TxtAutoIndiv7.Text
+            AutoIndivText7 = TxtAutoIndiv7.Text
         ElseIf ChkBoxAutoIndiv7.Checked = False Then
             strAutoIndiv7 = 0
-            Str7 = TxtAutoIndiv7.Text
+            AutoIndivText7 = TxtAutoIndiv7.Text
         End If
         If ChkBoxAutoIndiv8.Checked = True Then
             strAutoIndiv8 = 1
-            Str8 = TxtAutoIndiv8.Text
+            AutoIndivText8 = TxtAutoIndiv8.Text
         ElseIf ChkBoxAutoIndiv8.Checked = False Then
             strAutoIndiv8 = 0
-            Str8 = TxtAutoIndiv8.Text
+            AutoIndivText8 = TxtAutoIndiv8.Text
         End If
         Dim strAdminWjAktuell0 As String
         Dim strAdminWjAktuell1 As String
@@ -580,14 +580,14 @@ Partial Public Class Form1
         strAutoIndiv6 = ToBase64(strAutoIndiv6)
         strAutoIndiv7 = ToBase64(strAutoIndiv7)
         strAutoIndiv8 = ToBase64(strAutoIndiv8)
-        Str1 = ToBase64(Str1)
-        Str2 = ToBase64(Str2)
-        Str3 = ToBase64(Str3)
-        Str4 = ToBase64(Str4)
-        Str5 = ToBase64(Str5)
-        Str6 = ToBase64(Str6)
-        Str7 = ToBase64(Str7)
-        Str8 = ToBase64(Str8)
+        AutoIndivText1 = ToBase64(AutoIndivText1)
+        AutoIndivText2 = ToBase64(AutoIndivText2)
+        AutoIndivText3 = ToBase64(AutoIndivText3)
+        AutoIndivText4 = ToBase64(AutoIndivText4)
+        AutoIndivText5 = ToBase64(AutoIndivText5)
+        AutoIndivText6 = ToBase64(AutoIndivText6)
+        AutoIndivText7 = ToBase64(AutoIndivText7)
+        AutoIndivText8 = ToBase64(AutoIndivText8)
         strAdminWjAktuell0 = ToBase64(strAdminWjAktuell0)
         strAdminWjAktuell1 = ToBase64(strAdminWjAktuell1)
         strAdminWjAktuell2 = ToBase64(strAdminWjAktuell2)
@@ -633,14 +633,14 @@ Partial Public Class Form1
                 writer.WriteLine(strAutoIndiv6)
                 writer.WriteLine(strAutoIndiv7)
                 writer.WriteLine(strAutoIndiv8)
-                writer.WriteLine(Str1)
-                writer.WriteLine(Str2)
-                writer.WriteLine(Str3)
-                writer.WriteLine(Str4)
-                writer.WriteLine(Str5)
-                writer.WriteLine(Str6)
-                writer.WriteLine(Str7)
-                writer.WriteLine(Str8)
+                writer.WriteLine(AutoIndivText1)
+                writer.WriteLine(AutoIndivText2)
+                writer.WriteLine(AutoIndivText3)
+                writer.WriteLine(AutoIndivText4)
+                writer.WriteLine(AutoIndivText5)
+                writer.WriteLine(AutoIndivText6)
+                writer.WriteLine(AutoIndivText7)
+                writer.WriteLine(AutoIndivText8)
                 writer.WriteLine(strAdminWjAktuell0)
                 writer.WriteLine(strAdminWjAktuell1)
                 writer.WriteLine(strAdminWjAktuell2)

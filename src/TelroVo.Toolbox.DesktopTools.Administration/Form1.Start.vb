@@ -263,11 +263,11 @@ Partial Public Class Form1
         Dim AdminSkipSusa As Long
         Dim AdminSkipOpliste As Long
         Dim TimestampExportXml As Long
-        Dim AIINILZH As String = "EinstellungenDesktoptools.ini"
+        Dim Dateiname As String = "EinstellungenDesktoptools.ini"
         Dim str As String
         Dim strarray As New List(Of String)
         Dim strDir As String = Directory.GetCurrentDirectory & "\Config\"
-        Dim strDatei1 As String = AIINILZH
+        Dim strDatei1 As String = Dateiname
 
         If File.Exists(strDir + strDatei1) Then
             Try
@@ -508,13 +508,13 @@ Partial Public Class Form1
         Dim ManIndiv7Name As String
         Dim ManIndiv8Name As String
         Dim ManAusgeziferteOP As Long
-        Dim AIINILZH As String = "Manuell.ini"
+        Dim Dateiname As String = "Manuell.ini"
 
 
         Dim str As String
         Dim strarray As New List(Of String)
         Dim strDir As String = Directory.GetCurrentDirectory & "\Config\"
-        Dim strDatei1 As String = AIINILZH
+        Dim strDatei1 As String = Dateiname
 
         If File.Exists(strDir + strDatei1) Then
             Try
