@@ -136,15 +136,15 @@ Partial Public Class AdexportAuslesen
                         Try
                         ' ParameterUsed is read only when skipping is switched on.
                         If SkipStammdaten = True Then
-                            Dim devtlt As DataTable
-                            devtlt = ParameterUsed.DtlSkipKreditoren
+                            Dim DtlSkipRows As DataTable
+                            DtlSkipRows = ParameterUsed.DtlSkipKreditoren
                             ' Each account is checked against every exclusion row, so the cost
                             ' grows with the number of suppliers times the number of excluded
                             ' accounts.
-                            For i = 0 To devtlt.Rows.Count - 1 Step 1
+                            For i = 0 To DtlSkipRows.Rows.Count - 1 Step 1
                                 ' Only the first column of the exclusion table is compared with
                                 ' the account number.
-                                If objScan.m_KontoNr = devtlt.Rows(i).Item(0) Then
+                                If objScan.m_KontoNr = DtlSkipRows.Rows(i).Item(0) Then
                                     ' Jumping to the label still reaches GetNext, so the loop
                                     ' advances past a skipped account; a target placed after
                                     ' GetNext would make the same account repeat without end.
