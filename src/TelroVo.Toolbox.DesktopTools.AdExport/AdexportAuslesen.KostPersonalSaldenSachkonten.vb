@@ -338,7 +338,7 @@ Partial Public Class AdexportAuslesen
 				Sachkonten.KONTENART = RW_Fibu_Konto.m_Kontenart
 				' The m_SaldoSoll values are treated as running totals. Each month is that
 				' period's total minus the sum of the months already derived.
-				Sachkonten.SOLL01 = Convert.ToDouble(Math.Round(RW_Fibu_Konto.m_SaldoSoll(CType(1, Integer)), 2))
+				Sachkonten.SOLL01 = Convert.ToDouble(Math.Round(RW_Fibu_Konto.m_SaldoSoll(1), 2))
 				' Example: running totals of 100, 250 and 250 give monthly figures of 100, 150 and
 				' 0. Each subtraction uses already rounded values, so the months add up to the
 				' rounded running total to within a cent.
@@ -356,7 +356,7 @@ Partial Public Class AdexportAuslesen
 				Sachkonten.SOLL13 = Math.Round((Convert.ToDouble(RW_Fibu_Konto.m_SaldoSoll(13))) - Sachkonten.SOLL12 - Sachkonten.SOLL11 - Sachkonten.SOLL10 - Sachkonten.SOLL09 - Sachkonten.SOLL08 - Sachkonten.SOLL07 - Sachkonten.SOLL06 - Sachkonten.SOLL05 - Sachkonten.SOLL04 - Sachkonten.SOLL03 - Sachkonten.SOLL02 - Sachkonten.SOLL01, 2)
 				Sachkonten.SOLL14 = Math.Round((Convert.ToDouble(RW_Fibu_Konto.m_SaldoSoll(14))) - Sachkonten.SOLL13 - Sachkonten.SOLL12 - Sachkonten.SOLL11 - Sachkonten.SOLL10 - Sachkonten.SOLL09 - Sachkonten.SOLL08 - Sachkonten.SOLL07 - Sachkonten.SOLL06 - Sachkonten.SOLL05 - Sachkonten.SOLL04 - Sachkonten.SOLL03 - Sachkonten.SOLL02 - Sachkonten.SOLL01, 2)
 				' Credit side, derived exactly like the debit months above.
-				Sachkonten.HABEN01 = Convert.ToDouble(Math.Round(RW_Fibu_Konto.m_SaldoHaben(CType(1, Integer)), 2))
+				Sachkonten.HABEN01 = Convert.ToDouble(Math.Round(RW_Fibu_Konto.m_SaldoHaben(1), 2))
 				Sachkonten.HABEN02 = Math.Round((Convert.ToDouble(RW_Fibu_Konto.m_SaldoHaben(2))) - Sachkonten.HABEN01, 2)
 				Sachkonten.HABEN03 = Math.Round((Convert.ToDouble(RW_Fibu_Konto.m_SaldoHaben(3))) - Sachkonten.HABEN02 - Sachkonten.HABEN01, 2)
 				Sachkonten.HABEN04 = Math.Round((Convert.ToDouble(RW_Fibu_Konto.m_SaldoHaben(4))) - Sachkonten.HABEN03 - Sachkonten.HABEN02 - Sachkonten.HABEN01, 2)

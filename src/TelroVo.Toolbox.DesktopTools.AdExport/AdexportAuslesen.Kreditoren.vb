@@ -298,7 +298,7 @@ Partial Public Class AdexportAuslesen
                         ' 1 becomes "Ja" and 0 becomes "Nein", and any other value passes through
                         ' unchanged; unlike GESPERRT and the Kost columns, the result is not
                         ' quoted.
-                        DtlKreditoren.MAHNKONTO = CStr(CStr(Replace(CStr(objScan.m_pPersonenKontoData.m_KontoMahnen), CStr(1), "Ja")).Replace(CStr(0), "Nein"))
+                        DtlKreditoren.MAHNKONTO = Replace(CStr(objScan.m_pPersonenKontoData.m_KontoMahnen), "1", "Ja").Replace("0", "Nein")
                         ' CStr of this Boolean later writes True or False, not Ja/Nein like the
                         ' neighbouring flag columns.
                         DtlKreditoren.MISCHKONTO = CBool(objScan.m_pPersonenKontoData.m_MischKonto)
