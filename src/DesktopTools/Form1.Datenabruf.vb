@@ -36,7 +36,7 @@ Partial Public Class Form1
 
         If (intMandant > 0) Then
             intMandant = CType(LblMandantNr.Text, Long)
-            BomMandant = Mybom.GetMandant(CType(intMandant, Long))
+            BomMandant = Mybom.GetMandant(intMandant)
 
             ' Years are listed only when the client has a bookkeeping project; otherwise both year
             ' lists stay empty.
