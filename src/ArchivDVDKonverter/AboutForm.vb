@@ -71,10 +71,10 @@ Public Class AboutForm
 
     Private Sub Versionsnummern()
 
-        Dim ex42Fi As System.IO.FileInfo
-        ex42Fi = Microsoft.VisualBasic.FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe"))
+        Dim exeInfo As System.IO.FileInfo
+        exeInfo = Microsoft.VisualBasic.FileIO.FileSystem.GetFileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe"))
         TxtVersion.Text = My.Application.Info.Version.ToString
-        TxtStand.Text = ex42Fi.LastWriteTime.ToShortDateString
+        TxtStand.Text = exeInfo.LastWriteTime.ToShortDateString
     End Sub
 
 End Class

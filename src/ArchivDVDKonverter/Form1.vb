@@ -175,7 +175,7 @@ Public Class Form1
     ''' konverter.json there, which ParameterEinlesen reads on the next start.
     ''' </summary>
     Private Sub Beenden()
-        Dim pfadameinder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox")
+        Dim pfadToolboxData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox")
         Dim parameterfilename As String = "PfadangabenArchivDVDKonverter.ini"
 
         Dim pathImport, pathExport As String
@@ -184,13 +184,13 @@ Public Class Form1
         pathImport = TsTxtImportPath.Text
         pathExport = TsTxtExportPath.Text
 
-        If Not System.IO.Directory.Exists(pfadameinder) Then                 'Ordner abfragen, gibt es den Ordner bereits? Wenn nein dann anlegen
-            System.IO.Directory.CreateDirectory(pfadameinder)
+        If Not System.IO.Directory.Exists(pfadToolboxData) Then                 'Ordner abfragen, gibt es den Ordner bereits? Wenn nein dann anlegen
+            System.IO.Directory.CreateDirectory(pfadToolboxData)
         End If
 
 
         Try
-            Using sw As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Path.Combine(pfadameinder, parameterfilename), False, Encoding.Default)
+            Using sw As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Path.Combine(pfadToolboxData, parameterfilename), False, Encoding.Default)
 
                 sw.WriteLine(pathImport)
                 sw.WriteLine(pathExport)
