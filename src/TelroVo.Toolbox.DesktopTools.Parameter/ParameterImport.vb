@@ -551,7 +551,6 @@ Public Class ParameterImport
         Dim Konfiguration As New List(Of String)
         Dim Konfiguration2 As String()
         Dim i As Long
-        Dim m As Long
 
         DtlSkipSachKonten.Rows.Clear()
 
@@ -560,8 +559,7 @@ Public Class ParameterImport
         End If
 
         'Daten einlesen - MandantenAbfrage 
-        m = Mandant
-        PathSkipImport = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", m)
+        PathSkipImport = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", Mandant)
         SkipDateiname = "SkipSachkonten.csv"
         If File.Exists(System.IO.Path.Combine(PathSkipImport, SkipDateiname)) Then
             Konfiguration = System.IO.File.ReadAllLines(System.IO.Path.Combine(PathSkipImport, SkipDateiname), System.Text.Encoding.Default).ToList()
@@ -586,7 +584,6 @@ Public Class ParameterImport
         Dim SkipDateiname As String
         Dim Konfiguration As New List(Of String)
         Dim Konfiguration2 As String()
-        Dim m As Long
 
         DtlSkipDebitoren.Rows.Clear()
         If Not DtlSkipDebitoren.Columns.Contains("Konto") Then
@@ -594,8 +591,7 @@ Public Class ParameterImport
         End If
 
         'Daten einlesen - MandantenAbfrage 
-        m = Mandant
-        PathSkipImport = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", m)
+        PathSkipImport = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", Mandant)
         SkipDateiname = "SkipDebitoren.csv"
         If File.Exists(System.IO.Path.Combine(PathSkipImport, SkipDateiname)) Then
             Konfiguration = System.IO.File.ReadAllLines(System.IO.Path.Combine(PathSkipImport, SkipDateiname), System.Text.Encoding.Default).ToList()
@@ -619,7 +615,6 @@ Public Class ParameterImport
         Dim SkipDateiname As String
         Dim Konfiguration As New List(Of String)
         Dim Konfiguration2 As String()
-        Dim m As Long
 
         DtlSkipKreditoren.Rows.Clear()
         If Not DtlSkipKreditoren.Columns.Contains("Konto") Then
@@ -627,8 +622,7 @@ Public Class ParameterImport
         End If
 
         'Daten einlesen - MandantenAbfrage 
-        m = Mandant
-        PathSkipImport = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", m)
+        PathSkipImport = System.IO.Path.Combine(PathLizenz, "Exporttoolbox", Mandant)
         SkipDateiname = "SkipKreditoren.csv"
         If File.Exists(System.IO.Path.Combine(PathSkipImport, SkipDateiname)) Then
             Konfiguration = System.IO.File.ReadAllLines(System.IO.Path.Combine(PathSkipImport, SkipDateiname), System.Text.Encoding.Default).ToList()
