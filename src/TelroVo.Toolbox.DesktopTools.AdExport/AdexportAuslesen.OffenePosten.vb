@@ -88,7 +88,7 @@ Partial Public Class AdexportAuslesen
 
 	Public Sub OpDebitoren(ByVal statusBar As StatusBarValues)
 
-		Dim liste As New Personenkonten()
+		Dim personenkonto As New Personenkonten()
 
 		Dim debitor As afibu.RwFibuKonto
 		' One OffenePosten object and one Personenkonten object are reused for every item.
@@ -176,9 +176,9 @@ Partial Public Class AdexportAuslesen
 
 								' Same rule for the short name, using ReplaceCharKurzBez.
 								If SemikolonKurzbez = True Then
-									liste.KURZBEZ = Replace("""" & debitor.m_Kurzbezeichnung & """", ";", ReplaceCharKurzBez)
+									personenkonto.KURZBEZ = Replace("""" & debitor.m_Kurzbezeichnung & """", ";", ReplaceCharKurzBez)
 								ElseIf SemikolonKurzbez = False Then
-									liste.KURZBEZ = """" & debitor.m_Kurzbezeichnung & """"
+									personenkonto.KURZBEZ = """" & debitor.m_Kurzbezeichnung & """"
 								End If
 
 								op.BELEGNR = """" & opposten.m_BelegNr & """"
@@ -239,7 +239,7 @@ Partial Public Class AdexportAuslesen
                                    ' fields, with BuchungsId last. Header "Mahndatum 1" to
                                    ' "Mahndatum 3" hold MahnDatum0 to MahnDatum2; MahnDatum3 to
                                    ' MahnDatum8 are read but not written.
-                                   ListeOpDebitoren.Add(MandantenNummer & Dlm & op.KONTO & Dlm & liste.KURZBEZ & Dlm & op.BELEGDATUM & Dlm & op.BELEGNR & Dlm & op.BELEGNR2 & Dlm & op.NETTODATUM & Dlm & op.GEGENKONTO & Dlm & op.BETRAG & Dlm & op.BUCHUNGSTEXT & Dlm & op.KOST1 & Dlm & op.KOST2 & Dlm & op.Mahnstufe & Dlm & op.MahnDatum0 & Dlm & op.MahnDatum1 & Dlm & op.MahnDatum2 & Dlm & op.Mahnstatus & Dlm & op.MahnSperre & Dlm & op.SteuerArt & Dlm & op.SteuerProzent & Dlm & op.WaehrungsID & Dlm & op.WKURS & Dlm & op.ZahlStatus & Dlm & op.ZahlungsArt & Dlm & op.Vermerk & Dlm & opposten.GetBuchung.m_BuchungsId)
+                                   ListeOpDebitoren.Add(MandantenNummer & Dlm & op.KONTO & Dlm & personenkonto.KURZBEZ & Dlm & op.BELEGDATUM & Dlm & op.BELEGNR & Dlm & op.BELEGNR2 & Dlm & op.NETTODATUM & Dlm & op.GEGENKONTO & Dlm & op.BETRAG & Dlm & op.BUCHUNGSTEXT & Dlm & op.KOST1 & Dlm & op.KOST2 & Dlm & op.Mahnstufe & Dlm & op.MahnDatum0 & Dlm & op.MahnDatum1 & Dlm & op.MahnDatum2 & Dlm & op.Mahnstatus & Dlm & op.MahnSperre & Dlm & op.SteuerArt & Dlm & op.SteuerProzent & Dlm & op.WaehrungsID & Dlm & op.WKURS & Dlm & op.ZahlStatus & Dlm & op.ZahlungsArt & Dlm & op.Vermerk & Dlm & opposten.GetBuchung.m_BuchungsId)
 
 								' The status text is updated per item, not per account.
 								' DoEvents lets the form repaint while this loop runs on the
@@ -279,7 +279,7 @@ SkipDebitor:
 
        Public Sub OpKreditoren(ByVal statusBar As StatusBarValues)
 
-           Dim liste As New Personenkonten()
+           Dim personenkonto As New Personenkonten()
 
            Dim kreditor As afibu.RwFibuKonto
            Dim op As New OffenePosten()
@@ -358,9 +358,9 @@ SkipDebitor:
 
 
                                    If SemikolonKurzbez = True Then
-                                       liste.KURZBEZ = Replace("""" & kreditor.m_Kurzbezeichnung & """", ";", ReplaceCharKurzBez)
+                                       personenkonto.KURZBEZ = Replace("""" & kreditor.m_Kurzbezeichnung & """", ";", ReplaceCharKurzBez)
                                    ElseIf SemikolonKurzbez = False Then
-                                       liste.KURZBEZ = """" & kreditor.m_Kurzbezeichnung & """"
+                                       personenkonto.KURZBEZ = """" & kreditor.m_Kurzbezeichnung & """"
                                    End If
 
 
@@ -419,7 +419,7 @@ SkipDebitor:
 
                                    ' Same 26-column layout as the header above and as the debtor
                                    ' list.
-                                   ListeOpKreditoren.Add(MandantenNummer & Dlm & op.KONTO & Dlm & liste.KURZBEZ & Dlm & op.BELEGDATUM & Dlm & op.BELEGNR & Dlm & op.BELEGNR2 & Dlm & op.NETTODATUM & Dlm & op.GEGENKONTO & Dlm & op.BETRAG & Dlm & op.BUCHUNGSTEXT & Dlm & op.KOST1 & Dlm & op.KOST2 & Dlm & op.Mahnstufe & Dlm & op.MahnDatum0 & Dlm & op.MahnDatum1 & Dlm & op.MahnDatum2 & Dlm & op.Mahnstatus & Dlm & op.MahnSperre & Dlm & op.SteuerArt & Dlm & op.SteuerProzent & Dlm & op.WaehrungsID & Dlm & op.WKURS & Dlm & op.ZahlStatus & Dlm & op.ZahlungsArt & Dlm & op.Vermerk & Dlm & opposten.GetBuchung.m_BuchungsId)
+                                   ListeOpKreditoren.Add(MandantenNummer & Dlm & op.KONTO & Dlm & personenkonto.KURZBEZ & Dlm & op.BELEGDATUM & Dlm & op.BELEGNR & Dlm & op.BELEGNR2 & Dlm & op.NETTODATUM & Dlm & op.GEGENKONTO & Dlm & op.BETRAG & Dlm & op.BUCHUNGSTEXT & Dlm & op.KOST1 & Dlm & op.KOST2 & Dlm & op.Mahnstufe & Dlm & op.MahnDatum0 & Dlm & op.MahnDatum1 & Dlm & op.MahnDatum2 & Dlm & op.Mahnstatus & Dlm & op.MahnSperre & Dlm & op.SteuerArt & Dlm & op.SteuerProzent & Dlm & op.WaehrungsID & Dlm & op.WKURS & Dlm & op.ZahlStatus & Dlm & op.ZahlungsArt & Dlm & op.Vermerk & Dlm & opposten.GetBuchung.m_BuchungsId)
 
                                    statusBar.SetTsLabel2("Konto: " & kreditor.m_KontoNr)
 
