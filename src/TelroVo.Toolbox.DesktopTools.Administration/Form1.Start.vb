@@ -23,16 +23,16 @@ Partial Public Class Form1
     Public ReadOnly PathLizenz As [String] =
            Path.Combine(Directory.GetCurrentDirectory, "Config")
 
-    Public ReadOnly ToolboxData As [String] =
+    Public ReadOnly ToolboxData As String =
            Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 
-    Public ReadOnly PathToolBoxData As [Object] =
+    Public ReadOnly PathToolBoxData As Object =
            Path.Combine(ToolboxData, "DesktopToolbox")
 
     ''' <summary>
     ''' The 32-bit registry view is read. If the ZMIS value or its key is missing, "" is used.
     ''' </summary>
-    Public ReadOnly PathZmis As [Object] = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
+    Public ReadOnly PathZmis As Object = If(Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", ""), "")
 
     Public MandantDefault As Long = 0
 
@@ -41,7 +41,7 @@ Partial Public Class Form1
     ''' and is built once. Changing MandantDefault later does not update it: the path always ends in
     ''' "Exporttoolbox\0".
     ''' </summary>
-    Public ReadOnly PathExportStandard As [String] =
+    Public ReadOnly PathExportStandard As String =
             Path.Combine(CStr(PathZmis), "Daten", "DesktopToolbox", "Exporttoolbox", CStr(MandantDefault))
 
 
@@ -55,7 +55,7 @@ Partial Public Class Form1
 
 #Region "Form Handling"
 
-    Private Sub Form1_Load(sender As [Object], e As EventArgs) Handles MyBase.Load
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
 #Region "Controle Inhalt und Sichtbarkeit"
 
