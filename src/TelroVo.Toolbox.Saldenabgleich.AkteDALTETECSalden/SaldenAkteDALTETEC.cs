@@ -49,7 +49,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
         {
             // The decoded plain text is kept in the public ConnectionString property, so callers
             // can read the pipe-separated parts including the password.
-            ConnectionString = EnCrypt(connectionstring); 
+            ConnectionString = DecodeBase64(connectionstring); 
 
             string[] cn = ConnectionString.Split('|');
             if (cn.Count() == 4)
@@ -71,7 +71,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
         /// Only Base64 decoding to UTF-8 takes place. Invalid Base64 throws FormatException, which
         /// the constructor catches.
         /// </summary>
-        private string EnCrypt(string value)
+        private string DecodeBase64(string value)
         {
 
             byte[] data = Convert.FromBase64String(value); 
@@ -94,7 +94,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                             AND m.dlNr > 0
                             ORDER BY m.dlNr";
 
-            var l = new List<string>();
+            var mandanten = new List<string>();
             try
             {
                 using (var cn = new SqlConnection(_ConnectionString))
@@ -113,7 +113,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                                 _ = rd.GetInt32(1);
                                 _ = rd.GetString(2);
 
-                                l.Add(mandant);
+                                mandanten.Add(mandant);
                             }
                         }
                     }
@@ -124,7 +124,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                 MessageBox.Show("Fehler beim Lesen der Mandanten" + Environment.NewLine + Environment.NewLine + ex.Message, "Saldenabgleich", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
 
-            return l;
+            return mandanten;
 
             
         }
@@ -181,7 +181,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                         ORDER BY 
                         m.dlNr, m.dbKanzlei, zt.Zt_Von, sk.Sk_Nr";
 
-            var l = new List<SaldoAkteDALTETEC>();
+            var salden = new List<SaldoAkteDALTETEC>();
             try
             {
                 using (var cn = new SqlConnection(_ConnectionString))
@@ -213,8 +213,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                                 double jvkzhaben = rd.GetSqlDecimal(5).ToDouble();
                                 double endsaldo = rd.GetSqlDecimal(6).ToDouble();
 
-                                SaldoAkteDALTETEC s = new SaldoAkteDALTETEC { KTOART = ktoart, KONTO = konto.ToString(), BEZEICHNUNG = bezeichnung, EbSaldo = ebsaldo, JvkzSoll = jvkzsoll, JvkZHaben = jvkzhaben, EndSaldo = endsaldo };
-                                l.Add(s);
+                                SaldoAkteDALTETEC saldo = new SaldoAkteDALTETEC { KTOART = ktoart, KONTO = konto.ToString(), BEZEICHNUNG = bezeichnung, EbSaldo = ebsaldo, JvkzSoll = jvkzsoll, JvkZHaben = jvkzhaben, EndSaldo = endsaldo };
+                                salden.Add(saldo);
                             }
                         }
                     }
@@ -225,7 +225,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                 MessageBox.Show("Fehler beim Lesen der Salden"  + Environment.NewLine + Environment.NewLine + ex.Message, "Saldenabgleich", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
 
-            return l;
+            return salden;
         }
 
         /// <summary>
@@ -244,7 +244,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                             AND wj.dlWJTyp = 1
                             ORDER BY zt.Zt_Von desc";
 
-            var l = new List<string>();
+            var wirtschaftsjahre = new List<string>();
             try
             {
                 using (var cn = new SqlConnection(_ConnectionString))
@@ -259,7 +259,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                             {
                                 var wj = rd.GetString(0);
 
-                                l.Add(wj);
+                                wirtschaftsjahre.Add(wj);
                             }
                         }
                     }
@@ -270,7 +270,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.AkteDALTETECSalden
                 MessageBox.Show("Fehler beim Lesen der Wirtschaftsjahre" + Environment.NewLine + Environment.NewLine + ex.Message, "Saldenabgleich", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
 
-            return l;
+            return wirtschaftsjahre;
 
         }
 
