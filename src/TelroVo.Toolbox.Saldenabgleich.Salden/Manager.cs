@@ -152,14 +152,14 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
         #region Import-Logfile
         public void ImportKonvertierungLog(string PathImportLogfile)
         {
-            List<string> lines0 = new List<string>();
+            List<string> lines = new List<string>();
             try
             {
                 // A missing log file is not an error; the lines simply stay empty.
                 if (File.Exists(Path.Combine(PathImportLogfile, "dtb_konvertierung.txt")))
                 {
                     
-                    lines0 = File.ReadAllLines(Path.Combine(PathImportLogfile, "dtb_konvertierung.txt"), Encoding.Default).ToList();
+                    lines = File.ReadAllLines(Path.Combine(PathImportLogfile, "dtb_konvertierung.txt"), Encoding.Default).ToList();
                 }
             }
             catch (Exception x)

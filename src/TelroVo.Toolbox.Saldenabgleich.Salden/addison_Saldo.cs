@@ -132,8 +132,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     }
                     else
                     {
-                        double debit = 0;
-                        double credit = 0;
+                        double ebSaldo = 0;
+                        double endSaldo = 0;
 
                         addison_saldo.KONTO = Konto.First().KONTO;
                         addison_saldo.BEZEICHNUNG = Konto.First().BEZEICHNUNG;
@@ -142,14 +142,14 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                         {
                             // Rounded to two places after each addition to keep float drift out of
                             // the later exact comparison, e.g. 0.1 + 0.2 stays 0.3.
-                            debit = Math.Round(debit + k.EbSaldo, 2);
-                            credit = Math.Round(credit + k.EndSaldo, 2);
+                            ebSaldo = Math.Round(ebSaldo + k.EbSaldo, 2);
+                            endSaldo = Math.Round(endSaldo + k.EndSaldo, 2);
                             addison_saldo.JvkzSoll = Math.Round(addison_saldo.JvkzSoll + k.JvkzSoll, 2);
                             addison_saldo.JvkZHaben = Math.Round(addison_saldo.JvkZHaben + k.JvkZHaben, 2);
                         }
 
-                        addison_saldo.EbSaldo = debit;
-                        addison_saldo.EndSaldo = credit;
+                        addison_saldo.EbSaldo = ebSaldo;
+                        addison_saldo.EndSaldo = endSaldo;
 
                         manager.list_Salden_Alle.Add(addison_saldo);
                         manager.list_Salden_Sachkonten.Add(addison_saldo);
@@ -264,22 +264,22 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     }
                     else
                     {
-                        double debit = 0;
-                        double credit = 0;
+                        double ebSaldo = 0;
+                        double endSaldo = 0;
 
                         addison_saldo.KONTO = Konto.First().KONTO;
                         addison_saldo.BEZEICHNUNG = Konto.First().BEZEICHNUNG;
 
                         foreach (var k in Konto)
                         {
-                            debit = Math.Round(debit + k.EbSaldo, 2);
-                            credit = Math.Round(credit + k.EndSaldo, 2);
+                            ebSaldo = Math.Round(ebSaldo + k.EbSaldo, 2);
+                            endSaldo = Math.Round(endSaldo + k.EndSaldo, 2);
                             addison_saldo.JvkzSoll = Math.Round(addison_saldo.JvkzSoll + k.JvkzSoll, 2);
                             addison_saldo.JvkZHaben = Math.Round(addison_saldo.JvkZHaben + k.JvkZHaben, 2);
                         }
 
-                        addison_saldo.EbSaldo = debit;
-                        addison_saldo.EndSaldo = credit;
+                        addison_saldo.EbSaldo = ebSaldo;
+                        addison_saldo.EndSaldo = endSaldo;
 
                         manager.list_Salden_Alle.Add(addison_saldo);
                         manager.list_Salden_Debitoren.Add(addison_saldo);
@@ -391,22 +391,22 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                     }
                     else
                     {
-                        double debit = 0;
-                        double credit = 0;
+                        double ebSaldo = 0;
+                        double endSaldo = 0;
 
                         addison_saldo.KONTO = Konto.First().KONTO;
                         addison_saldo.BEZEICHNUNG = Konto.First().BEZEICHNUNG;
 
                         foreach (var k in Konto)
                         {
-                            debit = Math.Round(debit + k.EbSaldo, 2);
-                            credit = Math.Round(credit + k.EndSaldo, 2);
+                            ebSaldo = Math.Round(ebSaldo + k.EbSaldo, 2);
+                            endSaldo = Math.Round(endSaldo + k.EndSaldo, 2);
                             addison_saldo.JvkzSoll = Math.Round(addison_saldo.JvkzSoll + k.JvkzSoll, 2);
                             addison_saldo.JvkZHaben = Math.Round(addison_saldo.JvkZHaben + k.JvkZHaben, 2);
                         }
 
-                        addison_saldo.EbSaldo = debit;
-                        addison_saldo.EndSaldo = credit;
+                        addison_saldo.EbSaldo = ebSaldo;
+                        addison_saldo.EndSaldo = endSaldo;
 
                         manager.list_Salden_Alle.Add(addison_saldo);                   
                         manager.list_Salden_Kreditoren.Add(addison_saldo);
@@ -536,25 +536,25 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
             foreach (Addison_Saldo addison_saldo in manager.list_Salden_Alle)
             {
 
-                Addison_Saldo sad = new Addison_Saldo();
-                Differenzen diffe = new Differenzen();
+                Addison_Saldo saldo = new Addison_Saldo();
+                Differenzen differenz = new Differenzen();
 
-                sad.KONTO = addison_saldo.KONTO;
-                sad.BEZEICHNUNG = addison_saldo.BEZEICHNUNG;
-                sad.EbSaldo = addison_saldo.EbSaldo;
-                sad.EndSaldo = addison_saldo.EndSaldo;
+                saldo.KONTO = addison_saldo.KONTO;
+                saldo.BEZEICHNUNG = addison_saldo.BEZEICHNUNG;
+                saldo.EbSaldo = addison_saldo.EbSaldo;
+                saldo.EndSaldo = addison_saldo.EndSaldo;
 
-                if (manager.Dict_Konten_Toolbox.ContainsKey(sad.KONTO))
+                if (manager.Dict_Konten_Toolbox.ContainsKey(saldo.KONTO))
                 {
 
-                    diffe.KONTO = manager.Dict_Konten_Toolbox[sad.KONTO].KONTO;
-                    diffe.BEZEICHNUNG = manager.Dict_Konten_Toolbox[sad.KONTO].BEZEICHNUNG;
-                    diffe.EbSaldo_Differenz = sad.EbSaldo - manager.Dict_Konten_Toolbox[sad.KONTO].EbSaldo;
-                    diffe.EndSaldo_Differenz = sad.EndSaldo - manager.Dict_Konten_Toolbox[sad.KONTO].EndSaldo;
+                    differenz.KONTO = manager.Dict_Konten_Toolbox[saldo.KONTO].KONTO;
+                    differenz.BEZEICHNUNG = manager.Dict_Konten_Toolbox[saldo.KONTO].BEZEICHNUNG;
+                    differenz.EbSaldo_Differenz = saldo.EbSaldo - manager.Dict_Konten_Toolbox[saldo.KONTO].EbSaldo;
+                    differenz.EndSaldo_Differenz = saldo.EndSaldo - manager.Dict_Konten_Toolbox[saldo.KONTO].EndSaldo;
 
-                    if (diffe.EbSaldo_Differenz != 0 || diffe.EndSaldo_Differenz != 0)
+                    if (differenz.EbSaldo_Differenz != 0 || differenz.EndSaldo_Differenz != 0)
                     {
-                        manager.list_Salden_Differenzen_WK_Toolbox.Add(diffe);
+                        manager.list_Salden_Differenzen_WK_Toolbox.Add(differenz);
                     }
 
                 }
@@ -562,9 +562,9 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                 {
                     // Accounts missing from the CSV are reported only if they have a nonzero
                     // opening or closing balance.
-                    if (!(sad.EbSaldo == 0 && sad.EndSaldo == 0))
+                    if (!(saldo.EbSaldo == 0 && saldo.EndSaldo == 0))
                     {
-                        manager.list_Salden_NotFound_WK_Toolbox.Add(sad);
+                        manager.list_Salden_NotFound_WK_Toolbox.Add(saldo);
                     }
 
 
@@ -584,25 +584,25 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
             foreach (Addison_Saldo addison_saldo in manager.list_Salden_DesktopToolbox)
             {
 
-                Addison_Saldo sad = new Addison_Saldo();
-                Differenzen diffe = new Differenzen();
+                Addison_Saldo saldo = new Addison_Saldo();
+                Differenzen differenz = new Differenzen();
 
-                sad.KONTO = addison_saldo.KONTO;
-                sad.BEZEICHNUNG = addison_saldo.BEZEICHNUNG;
-                sad.EbSaldo = addison_saldo.EbSaldo;
-                sad.EndSaldo = addison_saldo.EndSaldo;
+                saldo.KONTO = addison_saldo.KONTO;
+                saldo.BEZEICHNUNG = addison_saldo.BEZEICHNUNG;
+                saldo.EbSaldo = addison_saldo.EbSaldo;
+                saldo.EndSaldo = addison_saldo.EndSaldo;
 
-                if (manager.Dict_Konten_WK.ContainsKey(sad.KONTO))
+                if (manager.Dict_Konten_WK.ContainsKey(saldo.KONTO))
                 {
 
-                    diffe.KONTO = manager.Dict_Konten_WK[sad.KONTO].KONTO;
-                    diffe.BEZEICHNUNG = manager.Dict_Konten_WK[sad.KONTO].BEZEICHNUNG;
-                    diffe.EbSaldo_Differenz = sad.EbSaldo - manager.Dict_Konten_WK[sad.KONTO].EbSaldo;
-                    diffe.EndSaldo_Differenz = sad.EndSaldo - manager.Dict_Konten_WK[sad.KONTO].EndSaldo;
+                    differenz.KONTO = manager.Dict_Konten_WK[saldo.KONTO].KONTO;
+                    differenz.BEZEICHNUNG = manager.Dict_Konten_WK[saldo.KONTO].BEZEICHNUNG;
+                    differenz.EbSaldo_Differenz = saldo.EbSaldo - manager.Dict_Konten_WK[saldo.KONTO].EbSaldo;
+                    differenz.EndSaldo_Differenz = saldo.EndSaldo - manager.Dict_Konten_WK[saldo.KONTO].EndSaldo;
 
-                    if (diffe.EbSaldo_Differenz != 0 || diffe.EndSaldo_Differenz != 0)
+                    if (differenz.EbSaldo_Differenz != 0 || differenz.EndSaldo_Differenz != 0)
                     {
-                        manager.list_Salden_Differenzen_Toolbox_WK.Add(diffe);
+                        manager.list_Salden_Differenzen_Toolbox_WK.Add(differenz);
                     }
 
                 }
@@ -610,7 +610,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                 {
                     // Unlike the other direction, CSV accounts absent from the system are reported
                     // even with zero balances.
-                    manager.list_Salden_NotFound_Toolbox_WK.Add(sad);
+                    manager.list_Salden_NotFound_Toolbox_WK.Add(saldo);
                 }
 
             }
