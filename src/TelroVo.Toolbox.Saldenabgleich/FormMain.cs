@@ -85,7 +85,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
             bar_Txt_Datei.SuperTip.MaxWidth = 1000;
             
             // The text field is only 220 pixels wide, so the full path is also shown as a tooltip.
-            var tti = bar_Txt_Datei.SuperTip.Items.Add(bar_Txt_Datei.EditValue.ToString());
+            bar_Txt_Datei.SuperTip.Items.Add(bar_Txt_Datei.EditValue.ToString());
 
             
 
@@ -153,16 +153,16 @@ namespace TelroVo.Toolbox.Saldenabgleich
 
                 foreach (var m in MandantenauswahlList)
                 {
-                    Mandanten mnd = new();
+                    Mandanten mandant = new();
                     // Entries have the form "number|name". For example, "1001|Example" gives
                     // Nummer 1001 and Bezeichnung "Example". A non-numeric number part or a
                     // missing '|' throws and lands in the catch below. Entries added before the
                     // failing one stay in the list.
-                    mnd.Nummer = Convert.ToInt32(m.Split('|').ElementAt(0));
+                    mandant.Nummer = Convert.ToInt32(m.Split('|').ElementAt(0));
                     // Only the second field is kept, so a name that itself contains '|' is cut off
                     // at that point.
-                    mnd.Bezeichnung = m.Split('|').ElementAt(1);
-                    _Mandantenauswahl_Search.Add(mnd);
+                    mandant.Bezeichnung = m.Split('|').ElementAt(1);
+                    _Mandantenauswahl_Search.Add(mandant);
                 }
 
             }
@@ -202,7 +202,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
                     bar_Txt_Datei.SuperTip = new DevExpress.Utils.SuperToolTip();
                     bar_Txt_Datei.SuperTip.FixedTooltipWidth = false;
                     bar_Txt_Datei.SuperTip.MaxWidth = 1000;
-                    var tti = bar_Txt_Datei.SuperTip.Items.Add(bar_Txt_Datei.EditValue.ToString());
+                    bar_Txt_Datei.SuperTip.Items.Add(bar_Txt_Datei.EditValue.ToString());
 
                     // This lets the closed dialog area repaint before Action blocks the UI thread.
                     Application.DoEvents();
@@ -330,7 +330,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
                 {
                     // Records from the second source are copied into Addison_Saldo so that all
                     // grids and manager lists work with one row type.
-                    Addison_Saldo sado = new()
+                    Addison_Saldo saldo = new()
                     {
                         KONTO = item.KONTO,
                         BEZEICHNUNG = item.BEZEICHNUNG,
@@ -342,21 +342,21 @@ namespace TelroVo.Toolbox.Saldenabgleich
                     // This appends to the manager lists. They are emptied only in
                     // bar_Btn_New_ItemClick, so a second run without "Neu" adds to the rows of the
                     // first.
-                    manager.list_Salden_Alle.Add(sado);
+                    manager.list_Salden_Alle.Add(saldo);
                     // KTOART 0, 1 and 2 select the Sachkonten, Debitoren and Kreditoren lists. Any
                     // other value appears only in the all-accounts list.
                     if (item.KTOART == 0)
-                        manager.list_Salden_Sachkonten.Add(sado);
+                        manager.list_Salden_Sachkonten.Add(saldo);
                     if (item.KTOART == 1)
-                        manager.list_Salden_Debitoren.Add(sado);
+                        manager.list_Salden_Debitoren.Add(saldo);
                     if (item.KTOART == 2)
-                        manager.list_Salden_Kreditoren.Add(sado);
+                        manager.list_Salden_Kreditoren.Add(saldo);
 
 
                     // The first record for a KONTO wins in the dictionary. Later duplicates still
                     // go into the lists above.
-                    if (!manager.Dict_Konten_WK.ContainsKey(sado.KONTO))
-                        manager.Dict_Konten_WK.Add(item.KONTO, sado);
+                    if (!manager.Dict_Konten_WK.ContainsKey(saldo.KONTO))
+                        manager.Dict_Konten_WK.Add(item.KONTO, saldo);
                 }
             }
             
@@ -917,14 +917,14 @@ namespace TelroVo.Toolbox.Saldenabgleich
 
             fms.ShowDialog();
 
-            string test = fms.Nummer_Mandant.ToString() ;
+            string nummerMandant = fms.Nummer_Mandant.ToString() ;
             // A value that is not a positive number leaves the current client and the year list
             // unchanged.
-            if (long.TryParse(test, out _))
-                if (Convert.ToInt64(test) > 0)
+            if (long.TryParse(nummerMandant, out _))
+                if (Convert.ToInt64(nummerMandant) > 0)
                 {
                     bar_Txt_Mandant.EditValue = fms.Nummer_Mandant + " | " + fms.Bezeichnung_Mandant;
-                    faktoren.Mandant_Nummer = Convert.ToInt64(test);
+                    faktoren.Mandant_Nummer = Convert.ToInt64(nummerMandant);
 
                     // Kalenderjahre
                     repositoryItemComboBox_Jahr.Items.Clear();
