@@ -129,16 +129,16 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // FirstOrDefault is never null here because the item was added just
                             // above. The list holds at most this one item in direct mode, since it
                             // is cleared after each write.
-                            IDataItem cls = AddKostenMandant.FirstOrDefault();
+                            IDataItem first = AddKostenMandant.FirstOrDefault();
                             // The header is written only when the file does not exist yet, so
                             // later appends in the same run or to an existing untimestamped file
                             // add data rows only.
                             if (!File.Exists(Path.Combine(strPfad, strDatei)))
-                                buffer.Add(cls.AusgabeHeader(faktoren).ToString());
+                                buffer.Add(first.AusgabeHeader(faktoren).ToString());
 
-                            foreach (IDataItem list in AddKostenMandant)
+                            foreach (IDataItem item in AddKostenMandant)
                             {
-                                buffer.Add(list.AusgabeAddison(faktoren).ToString());
+                                buffer.Add(item.AusgabeAddison(faktoren).ToString());
                             }
 
                             // Each record is appended and flushed separately, so a failure

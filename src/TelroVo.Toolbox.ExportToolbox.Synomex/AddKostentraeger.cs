@@ -115,16 +115,16 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 Directory.CreateDirectory(strPfad);
 
                             List<string> buffer = new List<string>();
-                            // The list holds only the item just added, so cls is not null.
-                            IDataItem cls = AddKostenMandant.FirstOrDefault();
+                            // The list holds only the item just added, so first is not null.
+                            IDataItem first = AddKostenMandant.FirstOrDefault();
                             // The header is added only when creating a new file, so rows appended
                             // to an existing file come without one.
                             if (!File.Exists(Path.Combine(strPfad, strDatei)))
-                                buffer.Add(cls.AusgabeHeader(faktoren).ToString());
+                                buffer.Add(first.AusgabeHeader(faktoren).ToString());
 
-                            foreach (IDataItem list in AddKostenMandant)
+                            foreach (IDataItem item in AddKostenMandant)
                             {
-                                buffer.Add(list.AusgabeAddison(faktoren).ToString());
+                                buffer.Add(item.AusgabeAddison(faktoren).ToString());
                             }
 
                             // One append per record, in the system ANSI code page; earlier rows

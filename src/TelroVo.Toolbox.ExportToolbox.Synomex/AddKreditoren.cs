@@ -858,7 +858,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             {
                                 Directory.CreateDirectory(pfad);
                             }
-                            var export001 = new List<string>();
+                            var exportZeilen = new List<string>();
                             // Because the list is cleared after each write, this is the record
                             // that was just added. It is only used to produce the header line.
                             var item = kreditoren.FirstOrDefault();
@@ -870,21 +870,21 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // header.
                             if (!File.Exists(exportDatei))
                             {
-                                export001.Add(item.AusgabeHeader(faktoren).ToString());
+                                exportZeilen.Add(item.AusgabeHeader(faktoren).ToString());
                             }
                             foreach (var it in kreditoren)
                             {
-                                export001.Add(it.AusgabeAddison(faktoren).ToString());
+                                exportZeilen.Add(it.AusgabeAddison(faktoren).ToString());
                             }
 
                             // Appends in the system's default ANSI code page (Encoding.Default),
                             // not UTF-8. Readers of the file must use the same encoding.
-                            File.AppendAllLines(exportDatei, export001.ToArray(), Encoding.Default);
+                            File.AppendAllLines(exportDatei, exportZeilen.ToArray(), Encoding.Default);
 
                             // Clearing the list keeps each record from being written again on the
                             // next pass. This is why the returned list is empty in this mode.
                             kreditoren.Clear();
-                            export001.Clear();
+                            exportZeilen.Clear();
                             // In direct mode the counter is raised once per written account. It is
                             // not reset here, so it adds to whatever value faktoren already holds.
                             faktoren.AnzahlKreditoren += 1;

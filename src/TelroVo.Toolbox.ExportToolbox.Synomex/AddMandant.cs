@@ -504,34 +504,34 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 {
                     // The folder is export path / client number / "JahrVon-JahrBis" in short date
                     // format, so each client and period gets its own folder.
-                    string exportPathWithGuid = Path.Combine(faktoren.PathExport, faktoren.MandantNummer.ToString(), faktoren.JahrVon.ToShortDateString() + "-" + faktoren.JahrBis.ToShortDateString());
+                    string exportPath = Path.Combine(faktoren.PathExport, faktoren.MandantNummer.ToString(), faktoren.JahrVon.ToShortDateString() + "-" + faktoren.JahrBis.ToShortDateString());
 
-                    if (!Directory.Exists(exportPathWithGuid))
+                    if (!Directory.Exists(exportPath))
                     {
-                        Directory.CreateDirectory(exportPathWithGuid);
+                        Directory.CreateDirectory(exportPath);
                     }
 
 
-                    List<string> tmp = new List<string>();
+                    List<string> lines = new List<string>();
                     IDataItem first = exportItems.FirstOrDefault();
                     // The header goes in only when the file does not exist yet, so later runs
                     // without a timestamp append rows under the first header.
-                    if (!File.Exists(Path.Combine(exportPathWithGuid, exportFileName)))
+                    if (!File.Exists(Path.Combine(exportPath, exportFileName)))
                     {
-                        tmp.Add(first.AusgabeHeader(faktoren).ToString());
+                        lines.Add(first.AusgabeHeader(faktoren).ToString());
                     }
                     
                     foreach (IDataItem row in exportItems)
                     {
-                        tmp.Add(row.AusgabeAddison(faktoren).ToString());
+                        lines.Add(row.AusgabeAddison(faktoren).ToString());
                     }
                     
                     // Encoding.Default is the system ANSI code page, so umlauts are written in
                     // that code page rather than UTF-8.
-                    File.AppendAllLines(Path.Combine(exportPathWithGuid, exportFileName), tmp.ToArray(), Encoding.Default);
+                    File.AppendAllLines(Path.Combine(exportPath, exportFileName), lines.ToArray(), Encoding.Default);
 
                     exportItems.Clear();
-                    tmp.Clear();
+                    lines.Clear();
 
                 }
             }

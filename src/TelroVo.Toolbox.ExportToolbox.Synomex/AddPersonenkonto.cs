@@ -746,9 +746,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 writecontentoutputDirekt.Add(firstStammItem.AusgabeHeader(faktoren).ToString());
                             }
 
-                            foreach (var itemHeader in stammContent)
+                            foreach (var stammItem in stammContent)
                             {
-                                writecontentoutputDirekt.Add(itemHeader.AusgabeAddison(faktoren).ToString());
+                                writecontentoutputDirekt.Add(stammItem.AusgabeAddison(faktoren).ToString());
                             }
 
                             // AppendAllLines opens, appends and closes the file for every account.

@@ -238,9 +238,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                       {
                       textLinie.Add(changelast.AusgabeHeader(faktoren).ToString());
                       }
-                      foreach (var item1 in list)
+                      foreach (var listItem in list)
                       {
-                        textLinie.Add(item1.AusgabeAddison(faktoren).ToString());
+                        textLinie.Add(listItem.AusgabeAddison(faktoren).ToString());
                       }
                       // Encoding.Default is the system ANSI code page, so the bytes in the file
                       // depend on the machine that runs the export.
