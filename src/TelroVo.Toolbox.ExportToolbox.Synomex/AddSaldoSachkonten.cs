@@ -229,7 +229,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     var textLinie = new List<string>();
                     // The header is taken from the first buffered item. This is enough because
                     // every item of this type writes the same header.
-                    var last = list.FirstOrDefault();var changelast = last as IDataItem;
+                    var first = list.FirstOrDefault();
                     try
                     {
                       // The header is written only when the file does not exist yet. Later
@@ -237,7 +237,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                       // under the existing header.
                       if(!File.Exists(System.IO.Path.Combine(pfadausgabe,outstr)))
                       {
-                      textLinie.Add(changelast.AusgabeHeader(faktoren).ToString());
+                      textLinie.Add(first.AusgabeHeader(faktoren).ToString());
                       }
                       foreach (var listItem in list)
                       {
