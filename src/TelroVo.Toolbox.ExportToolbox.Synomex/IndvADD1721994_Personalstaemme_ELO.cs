@@ -18,8 +18,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
         internal List<IDataItem> GetPersonalstaemme(Steuerung steuerung, AddBOManager addBOManager, Faktoren faktoren, Parameter paramater)
         {
-            List<IDataItem> result1 = new List<IDataItem>();
-            List<IndvADD1721994_Personalstamm_ELO> result2 = new List<IndvADD1721994_Personalstamm_ELO>();
+            List<IDataItem> personalstaemme = new List<IDataItem>();
+            List<IndvADD1721994_Personalstamm_ELO> gelesenePersonalstaemme = new List<IndvADD1721994_Personalstamm_ELO>();
 
             // The client is looked up by the number in faktoren. Without a payroll project, the
             // empty result list is returned.
@@ -36,20 +36,20 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     IEnumerable<IPersonal> dynamicCollection = lohn.Personal;
                     foreach (Personal personal in dynamicCollection)
                     {
-                        result2.Add(abrufenMitarbeiter(personal, addMandant, exportdatum));
+                        gelesenePersonalstaemme.Add(abrufenMitarbeiter(personal, addMandant, exportdatum));
                     }
                     // Null entries are removed before grouping so that the key selector never
                     // reads PersNummer from null.
-                    result2.RemoveAll(s => s == null);
+                    gelesenePersonalstaemme.RemoveAll(s => s == null);
 
                     // Records are grouped by personnel number as text. Each group puts exactly one
-                    // record into result1.
-                    var payeNummerGroup = result2.GroupBy((p) => p.PersNummer);
+                    // record into personalstaemme.
+                    var payeNummerGroup = gelesenePersonalstaemme.GroupBy((p) => p.PersNummer);
                     foreach (var pers in payeNummerGroup)
                     {
                         if (pers.Count() == 1)
                         {
-                            result1.Add(pers.First());
+                            personalstaemme.Add(pers.First());
                         }
                         else
                         {
@@ -58,7 +58,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // compare character by character: in a day-first format, "01.03.2020"
                             // sorts before "15.01.2019".
                             var personalDens = from d in pers orderby d.Austritt select d;
-                            result1.Add(personalDens.First());
+                            personalstaemme.Add(personalDens.First());
                         }
                     }
 
@@ -66,7 +66,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // returned to the caller.
                     if (faktoren.OptExportSql)
                     {
-                        result1 = verarbeitungSQL(paramater, faktoren, result1);
+                        personalstaemme = verarbeitungSQL(paramater, faktoren, personalstaemme);
                     }
                 }
                 catch (Exception errorMessage)
@@ -74,7 +74,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 }
             }
 
-            return result1;
+            return personalstaemme;
         }
 
         private IndvADD1721994_Personalstamm_ELO abrufenMitarbeiter(Personal personal, IAddMandant addMandant, DateTime exportdatum)
@@ -84,73 +84,71 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // for DateTime.MinValue. All fields below are read from that version.
             personalVersion = personal[DateTime.MinValue, 0];
 
-            IndvADD1721994_Personalstamm_ELO result1 = new IndvADD1721994_Personalstamm_ELO();
-            result1.Mandant = addMandant.m_MandantenNr.ToString();
-            result1.Exportdatum = exportdatum.ToShortDateString();
-            result1.PersNummer = personalVersion["PersNummer"].ToString();
-            result1.NameVorname = personalVersion["NameVorname"];
-            result1.GebName = personalVersion["GebName"];
+            IndvADD1721994_Personalstamm_ELO personalstamm = new IndvADD1721994_Personalstamm_ELO();
+            personalstamm.Mandant = addMandant.m_MandantenNr.ToString();
+            personalstamm.Exportdatum = exportdatum.ToShortDateString();
+            personalstamm.PersNummer = personalVersion["PersNummer"].ToString();
+            personalstamm.NameVorname = personalVersion["NameVorname"];
+            personalstamm.GebName = personalVersion["GebName"];
             // GebDatum comes as an OLE Automation date number, so 0 yields 30.12.1899.
             DateTime date = DateTime.FromOADate(Convert.ToDouble(personalVersion["GebDatum"]));
-            result1.GebDatum = date.ToShortDateString();
+            personalstamm.GebDatum = date.ToShortDateString();
             date = DateTime.MinValue;
-            result1.Geschlecht = personalVersion["GeschlechtAls_mw"];
-            result1.Strasse = personalVersion["Strasse"];
-            result1.PLZ = personalVersion["PLZ"];
-            result1.Ort = personalVersion["Ort"];
-            result1.TelefonNummer = personalVersion["TelefonNummer"];
-            result1.MobiltelefonNummer = personalVersion["MobiltelefonNummer"];
-            result1.EmailAdresse = personalVersion["EmailAdresse"];
-            result1.StammkstBez = personalVersion["StammkstBez"];
-            result1.Staatsangeh = personalVersion["Staatsangeh"];
+            personalstamm.Geschlecht = personalVersion["GeschlechtAls_mw"];
+            personalstamm.Strasse = personalVersion["Strasse"];
+            personalstamm.PLZ = personalVersion["PLZ"];
+            personalstamm.Ort = personalVersion["Ort"];
+            personalstamm.TelefonNummer = personalVersion["TelefonNummer"];
+            personalstamm.MobiltelefonNummer = personalVersion["MobiltelefonNummer"];
+            personalstamm.EmailAdresse = personalVersion["EmailAdresse"];
+            personalstamm.StammkstBez = personalVersion["StammkstBez"];
+            personalstamm.Staatsangeh = personalVersion["Staatsangeh"];
             // Eintritt is converted like GebDatum, and a value of 0 is not treated specially here.
             date = DateTime.FromOADate(Convert.ToDouble(personalVersion["Eintritt"]));
-            result1.Eintritt = date.ToShortDateString();
+            personalstamm.Eintritt = date.ToShortDateString();
             date = DateTime.MinValue;
             date = DateTime.FromOADate(Convert.ToDouble(personalVersion["Austritt"]));
             // An OLE Automation date of 0 converts to 30.12.1899, which stands for "no leaving
             // date" and is written as an empty string.
             if (date.Date == new DateTime(1899, 12, 30))
             {
-                result1.Austritt = "";
+                personalstamm.Austritt = "";
             }
             else
             {
                 date = DateTime.FromOADate(Convert.ToDouble(personalVersion["Austritt"]));
-                result1.Austritt = date.ToShortDateString();
+                personalstamm.Austritt = date.ToShortDateString();
                 date = DateTime.MinValue;
             }
-            result1.KVKasseBez = personalVersion["KVKasseBez"];
-            result1.Steuerklasse0Bis6 = personalVersion["Steuerklasse0Bis6"].ToString();
-            result1.Konfession = personalVersion["KonfessionKuerzel"].ToString();
-            result1.KonfessionEG = personalVersion["KonfessionEGKuerzel"].ToString();
-            result1.AnzKiFreibetr = personalVersion["AnzKiFreibetr"].ToString();
-            result1.STIDNR = personalVersion["STIDNR"];
-            result1.StFreibetrMon = personalVersion["StFreibetrMon"].ToString();
-            result1.StFreibetrJhr = personalVersion["StFreibetrJhr"].ToString();
+            personalstamm.KVKasseBez = personalVersion["KVKasseBez"];
+            personalstamm.Steuerklasse0Bis6 = personalVersion["Steuerklasse0Bis6"].ToString();
+            personalstamm.Konfession = personalVersion["KonfessionKuerzel"].ToString();
+            personalstamm.KonfessionEG = personalVersion["KonfessionEGKuerzel"].ToString();
+            personalstamm.AnzKiFreibetr = personalVersion["AnzKiFreibetr"].ToString();
+            personalstamm.STIDNR = personalVersion["STIDNR"];
+            personalstamm.StFreibetrMon = personalVersion["StFreibetrMon"].ToString();
+            personalstamm.StFreibetrJhr = personalVersion["StFreibetrJhr"].ToString();
             // SchBePersgruppe is checked for null before ToString is called. The other fields
             // converted with ToString have no such check.
             if (personalVersion["SchBePersgruppe"] == null)
             {
-                result1.SchBePersgruppe = "";
+                personalstamm.SchBePersgruppe = "";
             }
             else
             {
-                result1.SchBePersgruppe = personalVersion["SchBePersgruppe"].ToString();
+                personalstamm.SchBePersgruppe = personalVersion["SchBePersgruppe"].ToString();
             }
-            result1.PersID = personalVersion["PersId"].ToString();
+            personalstamm.PersID = personalVersion["PersId"].ToString();
 
-            return result1;
+            return personalstamm;
         }
 
         /// <summary>
         /// This replaces all rows of one client in table 1721994_ELO_Personal with the given
         /// records, creating the table first if it is missing.
         /// </summary>
-        private List<IDataItem> verarbeitungSQL(Parameter paramater, Faktoren faktoren, List<IDataItem> result1)
+        private List<IDataItem> verarbeitungSQL(Parameter paramater, Faktoren faktoren, List<IDataItem> personalstaemme)
         {
-            List<IDataItem> result2 = result1;
-
             verbindenSQLDatenbank(paramater);
 
             if (connection != null)
@@ -166,18 +164,18 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // The delete leaves the connection open. Each later insert reuses it and then
                     // closes it, so the next insert reopens it.
                     loeschenInhaltSQLTabelle(faktoren.MandantNummer);
-                    foreach (var item in result2)
+                    foreach (var item in personalstaemme)
                     {
                         anlegenPersonalstamm(item);
                     }
-                    // result2 is the same list object as result1, so clearing it also empties the
+                    // This is the caller's list object, so clearing it also empties the
                     // caller's list. After a successful SQL export, GetPersonalstaemme returns an
                     // empty list.
-                    result2.Clear();
+                    personalstaemme.Clear();
                 }
             }
 
-            return result2;
+            return personalstaemme;
         }
 
         private void verbindenSQLDatenbank(Parameter parameter)

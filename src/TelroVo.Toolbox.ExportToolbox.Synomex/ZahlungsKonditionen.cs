@@ -61,7 +61,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                 // Colons and spaces from the local date format are replaced with hyphens so the
                 // timestamp can sit in a file name.
-                var tester1 = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
+                var zeitstempel = DateTime.Now.ToString().Replace(":", "-").Replace(" ", "-");
 
                 string endung = @".csv";
 
@@ -71,7 +71,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 // The file name is built but not used further in this method.
                 string datei = string.Empty;
                 if (faktoren.OptTimestampYes)
-                    datei = faktoren.MandantNummer + "_Direkt_Zahlungskonditionen" + "_" + tester1 + endung;
+                    datei = faktoren.MandantNummer + "_Direkt_Zahlungskonditionen" + "_" + zeitstempel + endung;
                 else
                     datei = faktoren.MandantNummer + "_Direkt_Zahlungskonditionen" + endung;
 
