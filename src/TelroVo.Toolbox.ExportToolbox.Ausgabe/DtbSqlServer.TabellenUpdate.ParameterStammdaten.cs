@@ -34,19 +34,19 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                     // The SQL text comes from ToString() on whatever the builder returns, so that
                     // result must be one complete batch that SQL Server can run as a single
                     // command.
-                    var cmdMandant = new SqlCommand(Update_Columns_2023_09_Kontenblatt("KontenblattDebitoren").ToString(), conn);
-                    cmdMandant.ExecuteNonQuery();
+                    var cmdKontenblattDebitoren = new SqlCommand(Update_Columns_2023_09_Kontenblatt("KontenblattDebitoren").ToString(), conn);
+                    cmdKontenblattDebitoren.ExecuteNonQuery();
 
-                    var cmdMandant2 = new SqlCommand(Update_Columns_2023_09_Kontenblatt("KontenblattKreditoren").ToString(), conn);
-                    cmdMandant2.ExecuteNonQuery();
+                    var cmdKontenblattKreditoren = new SqlCommand(Update_Columns_2023_09_Kontenblatt("KontenblattKreditoren").ToString(), conn);
+                    cmdKontenblattKreditoren.ExecuteNonQuery();
 
-                    var cmdMandant3 = new SqlCommand(Update_Columns_2023_09_Kontenblatt("KontenblattSachkonten").ToString(), conn);
-                    cmdMandant3.ExecuteNonQuery();
+                    var cmdKontenblattSachkonten = new SqlCommand(Update_Columns_2023_09_Kontenblatt("KontenblattSachkonten").ToString(), conn);
+                    cmdKontenblattSachkonten.ExecuteNonQuery();
 
                     // StammMandant is changed last, so if a Kontenblatt statement fails, this
                     // table keeps its old layout.
-                    var cmdMandant4 = new SqlCommand(Update_Columns_2023_09_Mandant("StammMandant").ToString(), conn);
-                    cmdMandant4.ExecuteNonQuery();
+                    var cmdMandant = new SqlCommand(Update_Columns_2023_09_Mandant("StammMandant").ToString(), conn);
+                    cmdMandant.ExecuteNonQuery();
                 }
             }
             catch (Exception ex)
@@ -78,25 +78,25 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
                 {
                     // The order is Sachkonten, Debitoren, Kreditoren. A failure part way through
                     // leaves these tables at mixed layout versions.
-                    var cmd1 = new SqlCommand(Update_Columns_2024_01_Saldenliste("SaldenlisteSachkonten").ToString(), conn);
-                    cmd1.ExecuteNonQuery();
+                    var cmdSaldenlisteSachkonten = new SqlCommand(Update_Columns_2024_01_Saldenliste("SaldenlisteSachkonten").ToString(), conn);
+                    cmdSaldenlisteSachkonten.ExecuteNonQuery();
 
-                    var cmd2 = new SqlCommand(Update_Columns_2024_01_Saldenliste("SaldenlisteDebitoren").ToString(), conn);
-                    cmd2.ExecuteNonQuery();
+                    var cmdSaldenlisteDebitoren = new SqlCommand(Update_Columns_2024_01_Saldenliste("SaldenlisteDebitoren").ToString(), conn);
+                    cmdSaldenlisteDebitoren.ExecuteNonQuery();
 
-                    var cmd3 = new SqlCommand(Update_Columns_2024_01_Saldenliste("SaldenlisteKreditoren").ToString(), conn);
-                    cmd3.ExecuteNonQuery();
+                    var cmdSaldenlisteKreditoren = new SqlCommand(Update_Columns_2024_01_Saldenliste("SaldenlisteKreditoren").ToString(), conn);
+                    cmdSaldenlisteKreditoren.ExecuteNonQuery();
 
                     // The Kontenblatt statements run only after all three Saldenliste statements
                     // have succeeded.
-                    var cmd4 = new SqlCommand(Update_Columns_2024_01_Kontenblatt("KontenblattSachkonten").ToString(), conn);
-                    cmd4.ExecuteNonQuery();
+                    var cmdKontenblattSachkonten = new SqlCommand(Update_Columns_2024_01_Kontenblatt("KontenblattSachkonten").ToString(), conn);
+                    cmdKontenblattSachkonten.ExecuteNonQuery();
 
-                    var cmd5 = new SqlCommand(Update_Columns_2024_01_Kontenblatt("KontenblattDebitoren").ToString(), conn);
-                    cmd5.ExecuteNonQuery();
+                    var cmdKontenblattDebitoren = new SqlCommand(Update_Columns_2024_01_Kontenblatt("KontenblattDebitoren").ToString(), conn);
+                    cmdKontenblattDebitoren.ExecuteNonQuery();
 
-                    var cmd6 = new SqlCommand(Update_Columns_2024_01_Kontenblatt("KontenblattKreditoren").ToString(), conn);
-                    cmd6.ExecuteNonQuery();
+                    var cmdKontenblattKreditoren = new SqlCommand(Update_Columns_2024_01_Kontenblatt("KontenblattKreditoren").ToString(), conn);
+                    cmdKontenblattKreditoren.ExecuteNonQuery();
                 }
             }
             catch (Exception ex)
