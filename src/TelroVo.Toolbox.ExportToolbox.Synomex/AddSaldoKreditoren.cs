@@ -54,8 +54,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             AddProject fibu_project;
             IAddMandant mand;
             AddFibuProjectImp fibu_project2;
-            var klist = new RwKreditorkonten();
-            var k = new RwFibuKonto();
+            var kreditorkonten = new RwKreditorkonten();
+            var fibukonto = new RwFibuKonto();
             var wj = new RwFibuWJ();
             RwBuchungskreisTool BKTool = new RwBuchungskreisTool();
 
@@ -84,18 +84,18 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 // The fiscal year is located from the month and year of JahrBis, so JahrVon plays
                 // no part in choosing which balances are read.
                 wj = fibu_project2.get_SearchFibuWJ(faktoren.JahrBis.Month, faktoren.JahrBis.Year);
-                klist = wj.m_Kreditorkonten;
-                k = klist.GetFirst;
-                while (k != null)
+                kreditorkonten = wj.m_Kreditorkonten;
+                fibukonto = kreditorkonten.GetFirst;
+                while (fibukonto != null)
                 {
                     // Skipped accounts move straight to the next entry. Their COM object is
                     // released before the next is fetched.
                     if (faktoren.ChkSkipSaldenlisten)
                     {
-                        if (steuerung.dictSkipkonten.ContainsKey(k.m_KontoNr))
+                        if (steuerung.dictSkipkonten.ContainsKey(fibukonto.m_KontoNr))
                         {
-                            if (System.Runtime.InteropServices.Marshal.IsComObject(k)) System.Runtime.InteropServices.Marshal.ReleaseComObject(k);
-                            k = klist.GetNext;
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(fibukonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(fibukonto);
+                            fibukonto = kreditorkonten.GetNext;
                             continue;
                         }
                     }
@@ -121,25 +121,25 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         // The circle must be applied before any balance is read below, because
                         // every m_AB, m_SaldoSoll, m_SaldoHaben and get_m_Saldo value depends on
                         // it.
-                        k.SetBuchungskreis(BKTool);
+                        fibukonto.SetBuchungskreis(BKTool);
 
                         data.BUCHUNGSKREIS = buk;
                         data.Mandant = faktoren.MandantNummer;
-                        data.KONTO = k.m_KontoNr;
-                        data.BEZEICHNUNG = k.m_Kurzbezeichnung;
+                        data.KONTO = fibukonto.m_KontoNr;
+                        data.BEZEICHNUNG = fibukonto.m_Kurzbezeichnung;
                         // The four summary values use the cumulative figure at PeriodeBis without
                         // rounding, unlike the per-period columns.
-                        data.EbSaldo = Convert.ToDouble(k.m_AB[faktoren.PeriodeBis]);
-                        data.JvkzSoll = Convert.ToDouble(k.m_SaldoSoll[faktoren.PeriodeBis]);
-                        data.JvkZHaben = Convert.ToDouble(k.m_SaldoHaben[faktoren.PeriodeBis]);
-                        data.EndSaldo = Convert.ToDouble(k.get_m_Saldo(faktoren.PeriodeBis));
-                        data.KontenArt = k.m_Kontenart;
+                        data.EbSaldo = Convert.ToDouble(fibukonto.m_AB[faktoren.PeriodeBis]);
+                        data.JvkzSoll = Convert.ToDouble(fibukonto.m_SaldoSoll[faktoren.PeriodeBis]);
+                        data.JvkZHaben = Convert.ToDouble(fibukonto.m_SaldoHaben[faktoren.PeriodeBis]);
+                        data.EndSaldo = Convert.ToDouble(fibukonto.get_m_Saldo(faktoren.PeriodeBis));
+                        data.KontenArt = fibukonto.m_Kontenart;
                         if (1 <= faktoren.PeriodeBis)
                         {
                             // Period 1 has no predecessor, so its cumulative value is already its
                             // movement. Periods beyond PeriodeBis keep their initial 0.00.
-                            data.Soll01 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[1])), 2);
-                            data.Haben01 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[1])), 2);
+                            data.Soll01 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[1])), 2);
+                            data.Haben01 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[1])), 2);
                         }
 
                         if (2 <= faktoren.PeriodeBis)
@@ -149,86 +149,86 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // rounded to two places first. Example: cumulative debit 150.004 after
                             // period 2 and 100.00 after period 1 gives Soll02 = 150.00 - 100.00 =
                             // 50.00.
-                            data.Soll02 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[2])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[1])), 2);
-                            data.Haben02 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[2])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[1])), 2);
+                            data.Soll02 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[2])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[1])), 2);
+                            data.Haben02 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[2])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[1])), 2);
                         }
 
                         if (3 <= faktoren.PeriodeBis)
                         {
-                            data.Soll03 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[3])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[2])), 2);
-                            data.Haben03 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[3])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[2])), 2);
+                            data.Soll03 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[3])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[2])), 2);
+                            data.Haben03 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[3])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[2])), 2);
                         }
 
                         if (4 <= faktoren.PeriodeBis)
                         {
-                            data.Soll04 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[4])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[3])), 2);
-                            data.Haben04 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[4])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[3])), 2);
+                            data.Soll04 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[4])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[3])), 2);
+                            data.Haben04 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[4])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[3])), 2);
                         }
 
                         if (5 <= faktoren.PeriodeBis)
                         {
-                            data.Soll05 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[5])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[4])), 2);
-                            data.Haben05 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[5])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[4])), 2);
+                            data.Soll05 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[5])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[4])), 2);
+                            data.Haben05 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[5])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[4])), 2);
                         }
 
                         if (6 <= faktoren.PeriodeBis)
                         {
-                            data.Soll06 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[6])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[5])), 2);
-                            data.Haben06 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[6])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[5])), 2);
+                            data.Soll06 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[6])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[5])), 2);
+                            data.Haben06 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[6])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[5])), 2);
                         }
 
                         if (7 <= faktoren.PeriodeBis)
                         {
-                            data.Soll07 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[7])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[6])), 2);
-                            data.Haben07 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[7])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[6])), 2);
+                            data.Soll07 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[7])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[6])), 2);
+                            data.Haben07 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[7])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[6])), 2);
                         }
 
                         if (8 <= faktoren.PeriodeBis)
                         {
-                            data.Soll08 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[8])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[7])), 2);
-                            data.Haben08 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[8])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[7])), 2);
+                            data.Soll08 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[8])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[7])), 2);
+                            data.Haben08 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[8])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[7])), 2);
                         }
 
                         if (9 <= faktoren.PeriodeBis)
                         {
-                            data.Soll09 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[9])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[8])), 2);
-                            data.Haben09 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[9])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[8])), 2);
+                            data.Soll09 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[9])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[8])), 2);
+                            data.Haben09 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[9])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[8])), 2);
                         }
 
                         if (10 <= faktoren.PeriodeBis)
                         {
-                            data.Soll10 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[10])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[9])), 2);
-                            data.Haben10 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[10])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[9])), 2);
+                            data.Soll10 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[10])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[9])), 2);
+                            data.Haben10 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[10])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[9])), 2);
                         }
 
                         if (11 <= faktoren.PeriodeBis)
                         {
-                            data.Soll11 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[11])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[10])), 2);
-                            data.Haben11 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[11])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[10])), 2);
+                            data.Soll11 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[11])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[10])), 2);
+                            data.Haben11 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[11])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[10])), 2);
                         }
 
                         if (12 <= faktoren.PeriodeBis)
                         {
-                            data.Soll12 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[12])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[11])), 2);
-                            data.Haben12 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[12])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[11])), 2);
+                            data.Soll12 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[12])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[11])), 2);
+                            data.Haben12 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[12])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[11])), 2);
                         }
 
                         if (13 <= faktoren.PeriodeBis)
                         {
-                            data.Soll13 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[13])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[12])), 2);
-                            data.Haben13 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[13])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[12])), 2);
+                            data.Soll13 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[13])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[12])), 2);
+                            data.Haben13 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[13])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[12])), 2);
                         }
 
                         if (14 <= faktoren.PeriodeBis)
                         {
-                            data.Soll14 = Math.Round((Convert.ToDouble(k.m_SaldoSoll[14])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoSoll[13])), 2);
-                            data.Haben14 = Math.Round((Convert.ToDouble(k.m_SaldoHaben[14])), 2) - Math.Round((Convert.ToDouble(k.m_SaldoHaben[13])), 2);
+                            data.Soll14 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[14])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoSoll[13])), 2);
+                            data.Haben14 = Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[14])), 2) - Math.Round((Convert.ToDouble(fibukonto.m_SaldoHaben[13])), 2);
                         }
 
 
                         // Rows are kept only when the account reports HasBuchungen == 1. Accounts
                         // without postings produce no output in any circle.
-                        if (k.HasBuchungen == 1)
+                        if (fibukonto.HasBuchungen == 1)
                         {
                             result.Add(data);
                             if (faktoren.OptDirektAusgabeJa)
@@ -271,10 +271,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         }
                     }
                     // Each account's COM object is released before the next is fetched, so
-                    // references do not pile up across a long account list. k must not be used
+                    // references do not pile up across a long account list. fibukonto must not be used
                     // after this point.
-                    if (System.Runtime.InteropServices.Marshal.IsComObject(k)) System.Runtime.InteropServices.Marshal.ReleaseComObject(k);
-                    k = klist.GetNext;
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(fibukonto)) System.Runtime.InteropServices.Marshal.ReleaseComObject(fibukonto);
+                    fibukonto = kreditorkonten.GetNext;
                 }
                 // In the non-direct mode the count is the number of collected rows. If neither
                 // option flag is set, the counter is left untouched.
