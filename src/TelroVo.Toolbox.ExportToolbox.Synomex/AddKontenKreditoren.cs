@@ -154,7 +154,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     // bookings for the account and periods.
                     rwKontenblatt.SetBuchungskreis(rwBuchungskreis.m_Buchungskreis);
                     rwKontenblatt.LoadBuchungen(faktoren.MandantNummer, rwFibuKonto.m_KontoNr, faktoren.JahrVon, faktoren.PeriodeVon, faktoren.PeriodeBis);
-                    var tesRow = 0;
+                    var index = 0;
 
                     // Set before the row loop, so it applies to every row read from this sheet.
                     if (faktoren.OptVerdichtExpandJa)
@@ -166,13 +166,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         rwKontenblatt.ExpandVerdichtung = 0;
                     }
 
-                    // The indexer moves the sheet to row tesRow and returns 0 while that row
+                    // The indexer moves the sheet to the row at index and returns 0 while that row
                     // exists. KontenblattNormalKreditoren then reads the fields of that current
                     // row, so the call must stay between the index and the increment.
-                    while (rwKontenblatt[tesRow] == 0)
+                    while (rwKontenblatt[index] == 0)
                     {
                         KontenblattNormalKreditoren(rwKontenblatt, faktoren, returnList, dateiDirektausgabe);
-                        tesRow++;
+                        index++;
                     }
 
                     if (System.Runtime.InteropServices.Marshal.IsComObject(rwBuchungskreis)) System.Runtime.InteropServices.Marshal.ReleaseComObject(rwBuchungskreis);

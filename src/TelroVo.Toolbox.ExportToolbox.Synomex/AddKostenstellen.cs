@@ -60,14 +60,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Colons, spaces and slashes are replaced so the timestamp can go into a file name.
             // The text comes from the current culture.
             string strDatumZeit = Faktoren.Zeitstempel;
-            string strString = ".csv";
-            if (faktoren.OptExportTxt) strString = ".txt";
+            string endung = ".csv";
+            if (faktoren.OptExportTxt) endung = ".txt";
             
             string strDatei = string.Empty;
             if (faktoren.OptTimestampYes)
-                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostenstellen" + "_" + strDatumZeit + strString;
+                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostenstellen" + "_" + strDatumZeit + endung;
             else
-                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostenstellen" + strString;
+                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostenstellen" + endung;
 
             clMandant = addBOManager[faktoren.MandantNummer];
             if (clMandant != null)

@@ -57,14 +57,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // Colons, spaces and slashes are removed for the file name; other culture-specific
             // characters remain.
             string strDatumZeit = Faktoren.Zeitstempel;
-            string strString = ".csv";
-            if (faktoren.OptExportTxt) strString = ".txt";
+            string endung = ".csv";
+            if (faktoren.OptExportTxt) endung = ".txt";
             
             string strDatei = string.Empty;
             if (faktoren.OptTimestampYes)
-                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostentraeger" + "_" + strDatumZeit + strString;
+                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostentraeger" + "_" + strDatumZeit + endung;
             else
-                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostentraeger" + strString;
+                strDatei = faktoren.MandantNummer.ToString() + "_Direkt_Stamm_Kostentraeger" + endung;
 
             clMandant = addBOManager[faktoren.MandantNummer];
             if (clMandant != null)

@@ -283,7 +283,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             RwFibuWJ fibuWJ = new RwFibuWJ();
 
             /***Für Auswahl Mandant und Wirtschaftsjahr muss dieser Code wiederholt werden...*/
-            string sAppenddiedatime = Faktoren.Zeitstempel;
+            string zeitstempel = Faktoren.Zeitstempel;
             string sExtension = ".csv";
             if (faktoren.OptExportTxt)
             {
@@ -296,7 +296,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // are appended.
             if (faktoren.OptTimestampYes)
             {
-                exportFileName = faktoren.MandantNummer + "_Direkt_Stamm_Mandant" + "_" + sAppenddiedatime + sExtension;
+                exportFileName = faktoren.MandantNummer + "_Direkt_Stamm_Mandant" + "_" + zeitstempel + sExtension;
             }
             else
             {

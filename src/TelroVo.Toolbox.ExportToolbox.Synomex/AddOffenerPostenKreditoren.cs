@@ -57,7 +57,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             AddProject addProject;
             IAddMandant addMandant;
-            AddFibuProjectImp addFibuProjedctImp;
+            AddFibuProjectImp addFibuProjectImp;
             RwKreditorkonten kreditorkonten = new RwKreditorkonten();
             RwFibuKonto konto = new RwFibuKonto();
             RwFibuWJ fibuWJ = new RwFibuWJ();
@@ -83,11 +83,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             if (addProject != null)
             {
-                addFibuProjedctImp = new AddFibuProjectImp();
-                addFibuProjedctImp.AttachMandantenNr(faktoren.MandantNummer);
+                addFibuProjectImp = new AddFibuProjectImp();
+                addFibuProjectImp.AttachMandantenNr(faktoren.MandantNummer);
                 // The fiscal year is found from the month and year of JahrVon. JahrBis only
                 // appears in the output.
-                fibuWJ = addFibuProjedctImp.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
+                fibuWJ = addFibuProjectImp.get_SearchFibuWJ(faktoren.JahrVon.Month, faktoren.JahrVon.Year);
 
                 kreditorkonten = fibuWJ.m_Kreditorkonten;
                 // Walks the creditor accounts with GetFirst and GetNext until null.

@@ -855,37 +855,37 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     if (konten.Count > 0)
                     {
                         //Sälltliche offene Posten der entsprechenden Konten auslesen
-                        RwOPSuche okList = wj.CreateOPSuche;
+                        RwOPSuche opSuche = wj.CreateOPSuche;
                         // 0 searches the open area, 1 the settled area of the item search.
                         if (!(ausgeziffert))
                         {
-                            okList.m_AusgezifferterBereich = 0;
+                            opSuche.m_AusgezifferterBereich = 0;
                         }
                         else
                         {
-                            okList.m_AusgezifferterBereich = 1;
+                            opSuche.m_AusgezifferterBereich = 1;
                         }
 
                         // "*" for both document numbers matches every item, so filtering happens
                         // afterwards.
-                        okList.SearchBelegNr("*", "*");
+                        opSuche.SearchBelegNr("*", "*");
 
-                        if (okList.m_Count > 0)
+                        if (opSuche.m_Count > 0)
                         {
                             List<RwOP> opAusgeziffert = new List<RwOP>();
 
                             if (ausgeziffert == false)
                             {
-                                for (int i = 0; i < okList.m_Count; i++)
+                                for (int i = 0; i < opSuche.m_Count; i++)
                                 {
-                                    opAusgeziffert.Add(okList[i]);
+                                    opAusgeziffert.Add(opSuche[i]);
                                 }
                             }
                             else
                             {
-                                for (int i = 0; i < okList.m_Count; i++)
+                                for (int i = 0; i < opSuche.m_Count; i++)
                                 {
-                                    RwOP auszifferung = okList[i];
+                                    RwOP auszifferung = opSuche[i];
                                     // Both limits are inclusive and compared with time of day. A
                                     // settlement at 00:00 on the last day is still inside.
                                     if (auszifferung.m_Auszifferungsdatum >= faktoren.AusgezifferteDatumVon && auszifferung.m_Auszifferungsdatum <= faktoren.AusgezifferteDatumBis)
