@@ -957,58 +957,58 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             foreach (var konto in opKonto)
             {
                 // Cannot be empty, because opListe holds only accounts found in konten.
-                RwFibuKonto konto2 = konten.Where(x => x.m_KontoNr.Equals(konto.Key)).First();
-                RwPersKontoData persDaten = konto2.m_pPersonenKontoData;
+                RwFibuKonto fibuKonto = konten.Where(x => x.m_KontoNr.Equals(konto.Key)).First();
+                RwPersKontoData persDaten = fibuKonto.m_pPersonenKontoData;
 
                 foreach (RwOP op in konto)
                 {
-                    IndvADD2513575_Choice_OffenePosten oposList = new IndvADD2513575_Choice_OffenePosten();
-                    oposList.Mandant = mandant.m_MandantenNr.ToString();
-                    oposList.Konto = op.m_Konto;
-                    oposList.Belegdatum = op.m_BelegDatum.ToShortDateString();
-                    oposList.BelegNr1 = op.m_BelegNr;
-                    oposList.BelegNr2 = op.m_BelegNr2;
-                    oposList.Fälligkeit = op.m_NettoFaelligkeit.ToShortDateString();
-                    oposList.Ggkto = op.m_Gegenkonto;
-                    oposList.Betrag = op.m_Betrag.ToString("F2");
+                    IndvADD2513575_Choice_OffenePosten offenerPosten = new IndvADD2513575_Choice_OffenePosten();
+                    offenerPosten.Mandant = mandant.m_MandantenNr.ToString();
+                    offenerPosten.Konto = op.m_Konto;
+                    offenerPosten.Belegdatum = op.m_BelegDatum.ToShortDateString();
+                    offenerPosten.BelegNr1 = op.m_BelegNr;
+                    offenerPosten.BelegNr2 = op.m_BelegNr2;
+                    offenerPosten.Fälligkeit = op.m_NettoFaelligkeit.ToShortDateString();
+                    offenerPosten.Ggkto = op.m_Gegenkonto;
+                    offenerPosten.Betrag = op.m_Betrag.ToString("F2");
                     // Line breaks are removed and long texts are cut so they fit the VARCHAR(255)
                     // columns.
-                    oposList.Text = op.m_Buchungstext.Replace("\r\n", "").Length <= 255 ? op.m_Buchungstext.Replace("\r\n", "") : op.m_Buchungstext.Replace("\r\n", "").Substring(0, 254);
-                    oposList.Kost1 = op.m_Kost1;
-                    oposList.Kost2 = op.m_Kost2;
-                    oposList.Mahnstufe = op.m_Mahnstufe.ToString();
+                    offenerPosten.Text = op.m_Buchungstext.Replace("\r\n", "").Length <= 255 ? op.m_Buchungstext.Replace("\r\n", "") : op.m_Buchungstext.Replace("\r\n", "").Substring(0, 254);
+                    offenerPosten.Kost1 = op.m_Kost1;
+                    offenerPosten.Kost2 = op.m_Kost2;
+                    offenerPosten.Mahnstufe = op.m_Mahnstufe.ToString();
                     // 30.12.1899 is the zero date of OLE automation and stands for a missing
                     // reminder date, which is written as an empty field.
-                    oposList.Mahndatum1 = op[0].Date == new DateTime(1899, 12, 30) ? "" : op[0].ToShortDateString();
-                    oposList.Mahndatum2 = op[1].Date == new DateTime(1899, 12, 30) ? "" : op[1].ToShortDateString();
-                    oposList.Mahndatum3 = op[2].Date == new DateTime(1899, 12, 30) ? "" : op[2].ToShortDateString();
-                    oposList.Mahnstatus = op.m_MahnStatus;
+                    offenerPosten.Mahndatum1 = op[0].Date == new DateTime(1899, 12, 30) ? "" : op[0].ToShortDateString();
+                    offenerPosten.Mahndatum2 = op[1].Date == new DateTime(1899, 12, 30) ? "" : op[1].ToShortDateString();
+                    offenerPosten.Mahndatum3 = op[2].Date == new DateTime(1899, 12, 30) ? "" : op[2].ToShortDateString();
+                    offenerPosten.Mahnstatus = op.m_MahnStatus;
                     // 0 means reminders are not blocked. Any other value gives "Ja".
-                    oposList.Mahnsperre = op.m_IsMahnungGesperrt == 0 ? "Nein" : "Ja";
-                    oposList.Steuerart = op.m_Steuerart;
-                    oposList.Steuer = op.m_SteuerProzentsatz.ToString("F2");
-                    oposList.WID = op.m_WaehrungsID.ToString();
-                    oposList.Kurs = op.m_WaehrungsKurs.ToString("F2");
-                    oposList.Zahlstatus = op.m_Zahlstatus;
-                    oposList.Vermerk = op.m_Vermerk.Replace("\r\n", "").Length <= 255 ? op.m_Vermerk.Replace("\r\n", "") : op.m_Vermerk.Replace("\r\n", "").Substring(0, 254);
+                    offenerPosten.Mahnsperre = op.m_IsMahnungGesperrt == 0 ? "Nein" : "Ja";
+                    offenerPosten.Steuerart = op.m_Steuerart;
+                    offenerPosten.Steuer = op.m_SteuerProzentsatz.ToString("F2");
+                    offenerPosten.WID = op.m_WaehrungsID.ToString();
+                    offenerPosten.Kurs = op.m_WaehrungsKurs.ToString("F2");
+                    offenerPosten.Zahlstatus = op.m_Zahlstatus;
+                    offenerPosten.Vermerk = op.m_Vermerk.Replace("\r\n", "").Length <= 255 ? op.m_Vermerk.Replace("\r\n", "") : op.m_Vermerk.Replace("\r\n", "").Substring(0, 254);
                     // A missing settlement date is written as empty, in the same way as the
                     // reminder dates.
-                    oposList.Ausgleichsdatum = op.m_Auszifferungsdatum.Date == new DateTime(1899, 12, 30) ? "" : op.m_Auszifferungsdatum.ToShortDateString();
+                    offenerPosten.Ausgleichsdatum = op.m_Auszifferungsdatum.Date == new DateTime(1899, 12, 30) ? "" : op.m_Auszifferungsdatum.ToShortDateString();
                     if (ausgeziffert)
                     {
                         // Only settled items have the latest ring document date. For open items
                         // the field is empty.
-                        oposList.HighestBelegdatumausgleich = dictHighestBelegdatum[op.m_ObjectID].ToShortDateString();
+                        offenerPosten.HighestBelegdatumausgleich = dictHighestBelegdatum[op.m_ObjectID].ToShortDateString();
                     }
                     else
                     {
-                        oposList.HighestBelegdatumausgleich = "";
+                        offenerPosten.HighestBelegdatumausgleich = "";
                     }
-                    oposList.BuchDatum = op.m_BuchungsDatum.ToShortDateString();
+                    offenerPosten.BuchDatum = op.m_BuchungsDatum.ToShortDateString();
                     var buchung = op.GetBuchung;
                     if (buchung != null)
                     {
-                        oposList.BuchID = buchung.m_BuchungsId;
+                        offenerPosten.BuchID = buchung.m_BuchungsId;
                         // Free fields 1 to 15 of the posting. A null field is written as an empty
                         // string, and long values are cut to fit the columns.
                         for (int i = 1; i < 16; i++)
@@ -1023,86 +1023,86 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             switch (i)
                             {
                                 case 1:
-                                    oposList.FF1 = ff_value;
+                                    offenerPosten.FF1 = ff_value;
                                     break;
 
                                 case 2:
-                                    oposList.FF2 = ff_value;
+                                    offenerPosten.FF2 = ff_value;
                                     break;
 
                                 case 3:
-                                    oposList.FF3 = ff_value;
+                                    offenerPosten.FF3 = ff_value;
                                     break;
 
                                 case 4:
-                                    oposList.FF4 = ff_value;
+                                    offenerPosten.FF4 = ff_value;
                                     break;
 
                                 case 5:
-                                    oposList.FF5 = ff_value;
+                                    offenerPosten.FF5 = ff_value;
                                     break;
 
                                 case 6:
-                                    oposList.FF6 = ff_value;
+                                    offenerPosten.FF6 = ff_value;
                                     break;
 
                                 case 7:
-                                    oposList.FF7 = ff_value;
+                                    offenerPosten.FF7 = ff_value;
                                     break;
 
                                 case 8:
-                                    oposList.FF8 = ff_value;
+                                    offenerPosten.FF8 = ff_value;
                                     break;
 
                                 case 9:
-                                    oposList.FF9 = ff_value;
+                                    offenerPosten.FF9 = ff_value;
                                     break;
 
                                 case 10:
-                                    oposList.FF10 = ff_value;
+                                    offenerPosten.FF10 = ff_value;
                                     break;
 
                                 case 11:
-                                    oposList.FF11 = ff_value;
+                                    offenerPosten.FF11 = ff_value;
                                     break;
 
                                 case 12:
-                                    oposList.FF12 = ff_value;
+                                    offenerPosten.FF12 = ff_value;
                                     break;
 
                                 case 13:
-                                    oposList.FF13 = ff_value;
+                                    offenerPosten.FF13 = ff_value;
                                     break;
 
                                 case 14:
-                                    oposList.FF14 = ff_value;
+                                    offenerPosten.FF14 = ff_value;
                                     break;
 
                                 case 15:
-                                    oposList.FF15 = ff_value;
+                                    offenerPosten.FF15 = ff_value;
                                     break;
                             }
                         }
                         // The posting COM object is released once its fields are copied.
                         if (Marshal.IsComObject(buchung)) Marshal.ReleaseComObject(buchung);
                     }
-                    if (konto2 != null)
+                    if (fibuKonto != null)
                     {
-                        oposList.Kurzbezeichnung = konto2.m_Kurzbezeichnung;
+                        offenerPosten.Kurzbezeichnung = fibuKonto.m_Kurzbezeichnung;
                     }
                     if (persDaten != null)
                     {
-                        oposList.Zahlungsart = persDaten.m_Zahlungsart;
+                        offenerPosten.Zahlungsart = persDaten.m_Zahlungsart;
                     }
 
-                    oposList.Exportdatum = exportdatum;
+                    offenerPosten.Exportdatum = exportdatum;
                     // Sorts the account by its flags. Debitor takes precedence over Kreditor, and
                     // everything else counts as Sachkonto.
-                    oposList.KontenBereich = AuslesenKontenbereich(konto2);
+                    offenerPosten.KontenBereich = AuslesenKontenbereich(fibuKonto);
 
-                    oposList.OPID = op.m_ObjectID;
+                    offenerPosten.OPID = op.m_ObjectID;
 
-                    posten.Add(oposList);
+                    posten.Add(offenerPosten);
                 }
             }
 
