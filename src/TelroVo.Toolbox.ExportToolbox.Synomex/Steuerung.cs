@@ -203,9 +203,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         {
 
             AddPersonenkonto addPersonenkonto = new AddPersonenkonto();
-            List<IDataItem> mandanten = addPersonenkonto.GetDebitoren(this, this.addBOManager, faktoren);
+            List<IDataItem> debitoren = addPersonenkonto.GetDebitoren(this, this.addBOManager, faktoren);
 
-            return mandanten;
+            return debitoren;
         }
 
         /// <summary>
@@ -471,9 +471,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         /// <returns></returns>
         public List<IDataItem> getPersonalstamm1721994(Faktoren faktoren, Parameter parameter)
         {
-            IndvADD1721994_Personalstaemme_ELO indvADD5010264_SepaMandate = new IndvADD1721994_Personalstaemme_ELO();
-            List<IDataItem> sepamandate = indvADD5010264_SepaMandate.GetPersonalstaemme(this, this.addBOManager, faktoren, parameter);
-            return sepamandate;
+            IndvADD1721994_Personalstaemme_ELO personalstaemmeELO = new IndvADD1721994_Personalstaemme_ELO();
+            List<IDataItem> personalstaemme = personalstaemmeELO.GetPersonalstaemme(this, this.addBOManager, faktoren, parameter);
+            return personalstaemme;
         }
 #if INDV_IMMOPAC
         // IndvADD2220402_Immopac and IndvADD2741427_ChromeRiver are not in the repository (only their item types are); nothing calls these two.
