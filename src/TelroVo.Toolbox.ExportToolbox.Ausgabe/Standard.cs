@@ -57,19 +57,19 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
 
             // The folder is PathExport\<client number>\<JahrVon>-<JahrBis> in short date form, for
             // example ...\1001\01.01.2024-31.12.2024 in a German culture.
-            string dataFileFullname = System.IO.Path.Combine(faktoren.PathExport, faktoren.MandantNummer.ToString(), faktoren.JahrVon.ToShortDateString() + "-" + faktoren.JahrBis.ToShortDateString());
+            string dataFolder = System.IO.Path.Combine(faktoren.PathExport, faktoren.MandantNummer.ToString(), faktoren.JahrVon.ToShortDateString() + "-" + faktoren.JahrBis.ToShortDateString());
 
-            if (!System.IO.Directory.Exists(dataFileFullname))
+            if (!System.IO.Directory.Exists(dataFolder))
             {
-                System.IO.Directory.CreateDirectory(dataFileFullname);
+                System.IO.Directory.CreateDirectory(dataFolder);
             }
             // CreateNew below throws if the file still exists. A failed delete therefore leads to
             // a second message and no file is written.
-            if (System.IO.File.Exists(System.IO.Path.Combine(dataFileFullname, dataFileName)))
+            if (System.IO.File.Exists(System.IO.Path.Combine(dataFolder, dataFileName)))
             {
                 try
                 {
-                    System.IO.File.Delete(System.IO.Path.Combine(dataFileFullname, dataFileName));
+                    System.IO.File.Delete(System.IO.Path.Combine(dataFolder, dataFileName));
                     Application.DoEvents();
                 }
                 catch (Exception ex)
@@ -80,7 +80,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Ausgabe
             try
             {
                 //schreiben
-                using (System.IO.FileStream fileStream = new System.IO.FileStream(System.IO.Path.Combine(dataFileFullname, dataFileName), System.IO.FileMode.CreateNew))
+                using (System.IO.FileStream fileStream = new System.IO.FileStream(System.IO.Path.Combine(dataFolder, dataFileName), System.IO.FileMode.CreateNew))
                 {
                     // Unicode, UTF8 and UTF32 write their byte order mark at the start of the new
                     // file.
