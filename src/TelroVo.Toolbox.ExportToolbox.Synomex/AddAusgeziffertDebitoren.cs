@@ -234,15 +234,15 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             }
 
                             List<string> Lines = new List<string>();
-                            IDataItem dataHelp = exportData.FirstOrDefault();
-                            if (dataHelp != null)
+                            IDataItem first = exportData.FirstOrDefault();
+                            if (first != null)
                             {
                                 // The header is written only when the file does not exist yet.
                                 // Later rows, and later runs without a timestamp in the name,
                                 // append to the same file without repeating it.
                                 if (!File.Exists(Path.Combine(pathExportJahr, exportDateiName)))
                                 {
-                                    Lines.Add(dataHelp.AusgabeHeader(faktoren).ToString());
+                                    Lines.Add(first.AusgabeHeader(faktoren).ToString());
                                 }
 
                                 foreach (var item in exportData)

@@ -413,13 +413,13 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 var exportList = new List<string>();
                 // The list is cleared after every write, so it only holds the row just added. That
                 // row is used for the header.
-                var firstOrDefault = list.FirstOrDefault();
+                var first = list.FirstOrDefault();
 
                 // The header is written only when the file does not exist yet. Later rows and
                 // later runs with the same file name just append.
                 if (!File.Exists(Path.Combine(pfad, DateiDirektausgabe)))
                 {
-                    exportList.Add(firstOrDefault.AusgabeHeader(faktoren).ToString());
+                    exportList.Add(first.AusgabeHeader(faktoren).ToString());
                 }
 
                 foreach (IDataItem item in list)
