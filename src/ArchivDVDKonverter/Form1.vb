@@ -780,7 +780,7 @@ Public Class Form1
     ''' Runs when the box loses focus. A path that does not exist is replaced by the saved import
     ''' path and selected for editing.
     ''' </summary>
-    Private Sub TsTxtImportPath_Click(sender As Object, e As EventArgs) Handles TsTxtImportPath.LostFocus
+    Private Sub TsTxtImportPath_LostFocus(sender As Object, e As EventArgs) Handles TsTxtImportPath.LostFocus
 
         If Not Directory.Exists(TsTxtImportPath.Text) Then
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Importpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -793,7 +793,7 @@ Public Class Form1
     ''' <summary>
     ''' Same check for the export path, which reverts to the saved conversion export path.
     ''' </summary>
-    Private Sub TsTxtExportPath_Click(sender As Object, e As EventArgs) Handles TsTxtExportPath.LostFocus
+    Private Sub TsTxtExportPath_LostFocus(sender As Object, e As EventArgs) Handles TsTxtExportPath.LostFocus
 
         If Not Directory.Exists(TsTxtExportPath.Text) Then
             MessageBox.Show("Pfadangabe unügltig", "Hinweis Exportpfad", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -202,7 +202,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub TxtWjVon_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtWjVon.LostFocus
+    Private Sub TxtWjVon_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtWjVon.LostFocus
         ' Exactly eight digits are treated as DDMMYYYY, e.g. "01012024" becomes "01.01.2024";
         ' other input is kept as typed.
         If Len(Me.TxtWjVon.Text) = 8 AndAlso Not Me.TxtWjVon.Text.Contains(".") Then
@@ -232,7 +232,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub TxtWjBis_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtWjBis.LostFocus
+    Private Sub TxtWjBis_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TxtWjBis.LostFocus
         ' Same DDMMYYYY rule as the fiscal-year start, e.g. "31122024" becomes "31.12.2024".
         If Len(Me.TxtWjBis.Text) = 8 AndAlso Not Me.TxtWjBis.Text.Contains(".") Then
 
