@@ -582,9 +582,9 @@ Partial Public Class Form1
     ''' Documents\DesktopToolbox\konverter.json, which Form1_Load reads on the next start.
     ''' </summary>
     Private Sub Beenden()
-        Dim pfadameinder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox")
-        If Not Directory.Exists(pfadameinder) Then
-            Directory.CreateDirectory(pfadameinder)
+        Dim pfadToolboxData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "DesktopToolbox")
+        If Not Directory.Exists(pfadToolboxData) Then
+            Directory.CreateDirectory(pfadToolboxData)
         End If
 
         Try
