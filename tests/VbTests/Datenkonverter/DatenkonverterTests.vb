@@ -493,25 +493,25 @@ Public Class DatenkonverterTests
     ''' Addisonimport.csv, or AKTE's posting file, and the same names of the free fields.
     ''' </summary>
     <Theory>
-    <InlineData("MicrosoftDynamicsDE", "Navision", "Providers", "MicrosoftDynamicsDE", True, 0)>
-    <InlineData("Diamant", "Candis", "Providers", "Diamant", False, 0)>
-    <InlineData("Vectron Kassensystem", "bluepos", "Providers", "VectronKasse", False, 0)>
-    <InlineData("Vectron Kassensystem", "bluepos", "Providers", "VectronKasse", False, 1)>
-    <InlineData("Eurodata", "edRewe-bwa", "Providers", "Eurodata", False, 0)>
-    <InlineData("eGECKO", "pds", "Providers", "Egecko", False, 0)>
-    <InlineData("MicrosoftDynamicsCHE", "MicrosoftDynamicsLI", "Providers", "MicrosoftDynamicsCHE", False, 0)>
-    Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer)
-        Assert.Equal(Aufbereiten(erster, bereich, ordner, praefix, ausgabe), Aufbereiten(anderer, bereich, ordner, praefix, ausgabe))
+    <InlineData("MicrosoftDynamicsDE", "Navision", "MicrosoftDynamicsDE", True, 0)>
+    <InlineData("Diamant", "Candis", "Diamant", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "VectronKasse", False, 0)>
+    <InlineData("Vectron Kassensystem", "bluepos", "VectronKasse", False, 1)>
+    <InlineData("Eurodata", "edRewe-bwa", "Eurodata", False, 0)>
+    <InlineData("eGECKO", "pds", "Egecko", False, 0)>
+    <InlineData("MicrosoftDynamicsCHE", "MicrosoftDynamicsLI", "MicrosoftDynamicsCHE", False, 0)>
+    Public Sub Aufbereiten_AndererName_WieErsterName(erster As String, anderer As String, ordner As String, praefix As Boolean, ausgabe As Integer)
+        Assert.Equal(Aufbereiten(erster, ordner, praefix, ausgabe), Aufbereiten(anderer, ordner, praefix, ausgabe))
     End Sub
 
     ''' <summary>
-    ''' Reads a copy of TestData\bereich\ordner with the provider name given, chooses SKR 03 (the
+    ''' Reads a copy of TestData\Providers\ordner with the provider name given, chooses SKR 03 (the
     ''' Diamant, eGECKO and Vectron exports name no chart), ticks "Ziffer voranstellen" if asked
     ''' and converts to ADDISON (ausgabe 0) or AKTE (1); returns the lines of Addisonimport.csv or
     ''' of the AKTE posting file (without its creation time) and the names of the free fields.
     ''' </summary>
-    Private Function Aufbereiten(anbieter As String, bereich As String, ordner As String, praefix As Boolean, ausgabe As Integer) As String()
-        Dim daten = Kopie(bereich, ordner)
+    Private Function Aufbereiten(anbieter As String, ordner As String, praefix As Boolean, ausgabe As Integer) As String()
+        Dim daten = Kopie("Providers", ordner)
         Dim felder As String()
         Using m As New Meldungen, f As New HauptForm
             f.Show()
