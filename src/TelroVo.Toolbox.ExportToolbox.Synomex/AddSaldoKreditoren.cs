@@ -61,9 +61,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             mand = addBOManager[faktoren.MandantNummer];
             fibu_project = mand.GetFibuProject;
-            // The timestamp comes from the current culture's DateTime format, with ':', ' ' and '/'
-            // replaced by '-' to make it usable in a file name.
-            string datetimeforexport = DateTime.Now.ToString().Replace(':', '-').Replace(' ', '-').Replace('/', '-');
+            string datetimeforexport = Faktoren.Zeitstempel;
             string Fileendung = ".csv";
             if (faktoren.OptExportTxt) { Fileendung = ".txt"; }
             var filenameSaldenlisteKreditoren = string.Empty;

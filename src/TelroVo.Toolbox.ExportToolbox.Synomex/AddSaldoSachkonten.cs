@@ -69,9 +69,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
           new Addison.Connect.AFibu.RwBuchungskreisTool();
       addMandant = addBOManager[faktoren.MandantNummer];
       addProject = addMandant.GetFibuProject;
-      // DateTime.Now.ToString() follows the current culture. Colons, spaces and slashes are swapped
-      // for dashes so the time can go into a file name.
-      string append = DateTime.Now.ToString().Replace(":","-").Replace(" ","-").Replace("/","-");
+      string append = Faktoren.Zeitstempel;
       string appenddatei = ".csv";
       if(faktoren.OptExportTxt){appenddatei=".txt";}
       string outstr = String.Empty;
