@@ -876,9 +876,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 Buchungen_Temp.BUCHUNGSTEXT = dataParts[datenfeld].Replace("\"", "").Replace(";", "-");
                             }
 
-                            // Opening entries get posting key 7 and the opening-balance account
-                            // for ledger accounts as counter account, on both sides of
-                            // Neu_Skr_Bis_Sachkonten. All other rows get key 4.
+                            // Opening entries get posting key 7 and as counter account the
+                            // opening-balance account for ledger accounts up to
+                            // Neu_Skr_Bis_Sachkonten, above it the one for debtors or creditors
+                            // by the debtor range. All other rows get key 4.
                             if (EB_Wert_Vorhanden)
                             {
                                 if (Convert.ToInt64(Buchungen_Temp.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
@@ -891,7 +892,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 {
                                     Buchungen_Temp.BUCHUNGSSL = "7";
                                     Buchungen_Temp.BetragSaldovortrag = Buchungen_Temp.BETRAG;
-                                    Buchungen_Temp.GEGENKONTO = (faktoren.Neu_Skr_Sv_Sach).ToString();
+                                    Buchungen_Temp.GEGENKONTO = (Convert.ToInt64(Buchungen_Temp.KONTO) >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(Buchungen_Temp.KONTO) <= faktoren.Neu_Skr_Bis_Debitoren ? faktoren.Neu_Skr_Sv_Deb : faktoren.Neu_Skr_Sv_Kred).ToString();
                                 }
                             }
                             else

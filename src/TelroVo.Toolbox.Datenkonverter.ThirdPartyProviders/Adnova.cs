@@ -994,11 +994,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             _Buchung.BUCHUNGSTEXT = item_Line[value].Replace("\"", "").Replace(";", "-");
                         }
 
-                        // Rows with an opening-balance value get posting key "7", carry BETRAG as
-                        // BetragSaldovortrag and take Neu_Skr_Sv_Sach as counter account. Both
-                        // branches set the same values, so the comparison with
-                        // Neu_Skr_Bis_Sachkonten only decides whether Convert.ToInt64 throws for a
-                        // non-numeric KONTO.
+                        // Rows with an opening-balance value get posting key "7" and carry BETRAG
+                        // as BetragSaldovortrag. The counter account is Neu_Skr_Sv_Sach for a
+                        // ledger account up to Neu_Skr_Bis_Sachkonten; above it, Neu_Skr_Sv_Deb
+                        // for a KONTO in the debtor range and Neu_Skr_Sv_Kred otherwise. A
+                        // non-numeric KONTO makes Convert.ToInt64 throw.
                         if (Soll_Haben)
                         {
                             if (Convert.ToInt64(_Buchung.KONTO) <= faktoren.Neu_Skr_Bis_Sachkonten)
@@ -1011,7 +1011,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             {
                                 _Buchung.BUCHUNGSSL = "7";
                                 _Buchung.BetragSaldovortrag = _Buchung.BETRAG;
-                                _Buchung.GEGENKONTO = faktoren.Neu_Skr_Sv_Sach.ToString();
+                                _Buchung.GEGENKONTO = (Convert.ToInt64(_Buchung.KONTO) >= faktoren.Neu_Skr_Von_Debitoren && Convert.ToInt64(_Buchung.KONTO) <= faktoren.Neu_Skr_Bis_Debitoren ? faktoren.Neu_Skr_Sv_Deb : faktoren.Neu_Skr_Sv_Kred).ToString();
                             }
                         }
                         else
