@@ -312,20 +312,21 @@ namespace TelroVo.Toolbox.Datenkonverter.Bab
                     string _datum = _split2[5];
                     string[] _split3 = { "(Fibu ", ")", "-" };
 
-                    // The comment is expected to hold "(Fibu MM.JJJJ - MM.JJJJ)". Splitting on
+                    // The comment is expected to hold "(Fibu MM.JJJJ - MM.JJJJ)" or, with the
+                    // slashes removed above, "(Fibu MM/JJJJ - MM/JJJJ)". Splitting on
                     // "(Fibu ", ")" and "-" puts the start at index 1 and the end at index 2.
-                    // After spaces are removed, characters 0–1 are the month and 3–6 the year. A
-                    // comment that lacks this pattern throws.
+                    // After spaces are removed, characters 0–1 are the month and the last four
+                    // the year. A comment that lacks this pattern throws.
                     string[] _split4 = _datum.Split(_split3, StringSplitOptions.None);
                     string _datumVon = _split4[1].Replace(" ", "");
                     string _monatVon = _datumVon.Substring(0, 2);
-                    string _jahrVon = _datumVon.Substring(3, 4);
+                    string _jahrVon = _datumVon.Substring(_datumVon.Length - 4);
                     // The fiscal year always starts on the first day of its start month.
                     string _tagVon = "01";
 
                     string _datumBis = _split4[2].Replace(" ", "");
                     string _monatBis = _datumBis.Substring(0, 2);
-                    string _jahrBis = _datumBis.Substring(3, 4);
+                    string _jahrBis = _datumBis.Substring(_datumBis.Length - 4);
                     // The end day is the last day of the end month, so February gets 28 or 29
                     // depending on the year.
                     int _tagBis = DateTime.DaysInMonth(Convert.ToInt32(_jahrBis), Convert.ToInt32(_monatBis));

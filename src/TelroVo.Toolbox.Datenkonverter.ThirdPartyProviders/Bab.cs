@@ -205,23 +205,23 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             string Name = test[1].Replace("&amp;", "und");
                             string Ort = test[3];
                             string Wj = test[5];
-                            // The comment is expected in the form "(Fibu MM/YYYY - MM/YYYY)".
-                            // Splitting on "(Fibu ", ")" and "-" leaves the start period at index
-                            // 1 and the end period at index 2. "(Fibu 01/2023 - 12/2023)" gives
-                            // "01/2023" and "12/2023".
+                            // The comment is expected in the form "(Fibu MM.YYYY - MM.YYYY)" or
+                            // "(Fibu MM/YYYY - MM/YYYY)". Splitting on "(Fibu ", ")" and "-" leaves
+                            // the start period at index 1 and the end period at index 2.
+                            // "(Fibu 01/2023 - 12/2023)", whose slashes went with the tags', gives
+                            // "012023" and "122023".
                             var wjl = new string[] { "(Fibu ", ")", "-" };
                             string[] wj = Wj.Split(wjl, StringSplitOptions.None);
                             string TestVon = wj[1].Replace(" ", "");
-                            // Once spaces are removed, characters 0–1 are the month and 3–6 the
-                            // year. The separator at position 3 is skipped, whatever character it
-                            // is.
+                            // Once spaces are removed, characters 0–1 are the month and the last
+                            // four the year, with or without a separator between them.
                             string VonMonat = TestVon.Substring(0, 2);
-                            string VonJahr = TestVon.Substring(3, 4);
+                            string VonJahr = TestVon.Substring(TestVon.Length - 4);
                             // The fiscal year always starts on the first of the start month.
                             string VonTag = "01";
                             string TestBis = wj[2].Replace(" ", "");
                             string BisMonat = TestBis.Substring(0, 2);
-                            string BisJahr = TestBis.Substring(3, 4);
+                            string BisJahr = TestBis.Substring(TestBis.Length - 4);
                             // The end day is the last day of the end month, so February 2024 gives
                             // 29.
                             int BisTag = DateTime.DaysInMonth(Convert.ToInt32(BisJahr), Convert.ToInt32(BisMonat));

@@ -712,24 +712,26 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             string strManDatenBemerkung = strManDatenSplit[5];
 
                             string[] strSplitChar = { "(Fibu ", ")", "-" };
-                            // The comment must hold the period as "(Fibu MM.YYYY - MM.YYYY)":
+                            // The comment must hold the period as "(Fibu MM.YYYY - MM.YYYY)" or
+                            // "(Fibu MM/YYYY - MM/YYYY)", whose slashes are gone by now:
                             // splitting "(Fibu 01.2023 - 12.2023)" at "(Fibu ", "-" and ")" gives
                             // "", "01.2023 ", " 12.2023", "", so piece 1 is the start and piece 2
                             // the end. An extra hyphen or parenthesis before the end date shifts
                             // the pieces.
                             string[] strManDatenBemerkungSplit = strManDatenBemerkung.Split(strSplitChar, StringSplitOptions.None);
 
-                            // After removing blanks, characters 0-1 are the month and 3-6 the
-                            // four-digit year, with character 2 skipped as separator: "01.2023"
-                            // gives month "01" and year "2023". The start day is always the first.
+                            // After removing blanks, characters 0-1 are the month and the last four
+                            // the year, with or without a separator between them: "01.2023" and
+                            // "012023" give month "01" and year "2023". The start day is always the
+                            // first.
                             string strBjBeginn = strManDatenBemerkungSplit[1].Replace(" ", "");
                             string strMonatBeginn = strBjBeginn.Substring(0, 2);
-                            string strJahrBeginn = strBjBeginn.Substring(3, 4);
+                            string strJahrBeginn = strBjBeginn.Substring(strBjBeginn.Length - 4);
                             string strTagBeginn = "01";
 
                             string strBjEnde = strManDatenBemerkungSplit[2].Replace(" ", "");
                             string strMonatEnde = strBjEnde.Substring(0, 2);
-                            string strJahrEnde = strBjEnde.Substring(3, 4);
+                            string strJahrEnde = strBjEnde.Substring(strBjEnde.Length - 4);
                             // The end day is the last day of the end month, e.g. 02.2024 gives 29
                             // and 12.2023 gives 31; a month outside 1 to 12 makes DaysInMonth
                             // throw, which the catch below reports.

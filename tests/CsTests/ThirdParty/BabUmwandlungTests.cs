@@ -169,6 +169,22 @@ public class BabUmwandlungTests : IDisposable
         Assert.Equal(wirtschaftsjahr, File.ReadAllLines(datei, Encoding.GetEncoding(1252)).Where(z => z.StartsWith("1 WJ ")));
     }
 
+    /// <summary>The comment of index.xml may give the fiscal year in month/year form.</summary>
+    [Fact]
+    public void Bab_IndexXml_ZeitraumMitSchraegstrich()
+    {
+        string datei = Path.Combine(Import, "index.xml");
+        File.WriteAllText(datei, File.ReadAllText(datei).Replace("(Fibu 01.2024 - 12.2024)", "(Fibu 01/2024 - 12/2024)"));
+        var faktoren = new Faktoren();
+        using (var m = new Meldungen())
+        {
+            Einlesen("addison", faktoren);
+            Assert.Empty(m.Texte);
+        }
+
+        Assert.Equal(new[] { "Muster GmbH", "01.01.2024", "31.12.2024" }, new[] { faktoren.Mandant_Name, faktoren.Wj_Beginn, faktoren.Wj_Ende });
+    }
+
     [Fact]
     public void Bab_NachAkte_MtaDatei()
     {
