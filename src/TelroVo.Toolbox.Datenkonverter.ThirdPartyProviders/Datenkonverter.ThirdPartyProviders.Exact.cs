@@ -563,7 +563,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         for (int i = 0; i < listeARechtesSachkonto.Count; i++)
                         {
                             listeDebitorenkontenaenge.Add(Convert.ToInt32(listeARechtesSachkonto[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
-                            listeKreditorenkontenaenge.Add(Convert.ToInt32(listeARechtesSachkonto[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
+                            listeSachkontenaenge.Add(Convert.ToInt32(listeARechtesSachkonto[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                         }
                     }
                     listeALeerZeichen.Clear();
@@ -574,15 +574,17 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         listeARechtesSachkonto = System.IO.File.ReadAllLines(listeALeerZeichen.FirstOrDefault(), encoding).ToList();
                         for (int i = 0; i < listeARechtesSachkonto.Count; i++)
                         {
-                            listeDebitorenkontenaenge.Add(Convert.ToInt32(listeARechtesSachkonto[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
+                            listeKreditorenkontenaenge.Add(Convert.ToInt32(listeARechtesSachkonto[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                             listeSachkontenaenge.Add(Convert.ToInt32(listeARechtesSachkonto[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                         }
                     }
 
+                    // Receivable lengths are the debtors', payable lengths the creditors';
+                    // listeSachkontenaenge holds both for the person-account length.
                     // Result is tested right after this call; when it is false the entry is
                     // returned with an empty Mandantennummer and the dtb_mandant2.csv lookup is
                     // skipped.
-                    mandStamm.Personen_Laengen(mandStamm, listeSachkontenaenge, listeKreditorenkontenaenge, listeDebitorenkontenaenge);
+                    mandStamm.Personen_Laengen(mandStamm, listeDebitorenkontenaenge, listeKreditorenkontenaenge, listeSachkontenaenge);
 
                     if (!mandStamm.Result)
                     {                    

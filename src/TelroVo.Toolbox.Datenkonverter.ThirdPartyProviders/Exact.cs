@@ -623,9 +623,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
 
                             // The length is taken from column 1 with quotes removed. For example,
-                            // "\"10001\"" counts as 5. Receivable lengths go into both the Kr and
+                            // "\"10001\"" counts as 5. Receivable lengths go into both the Pe and
                             // De lists.
-                            tempListKrKontoLaenge.Add(Convert.ToInt32(listOriginalDebitoren[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
+                            tempListPeKontoLaenge.Add(Convert.ToInt32(listOriginalDebitoren[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                             tempListDeKontoLaenge.Add(Convert.ToInt32(listOriginalDebitoren[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                         }
                     }
@@ -638,14 +638,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         listOriginalKreditoren = File.ReadAllLines(faListMandantenstamm_balancesaccountspayable.FirstOrDefault(), encoding).ToList();
                         for (int i = 0; i < listOriginalKreditoren.Count; i++)
                         {
-                            // Payable lengths go into both the Kr and Pe lists, so the Kr list
+                            // Payable lengths go into both the Kr and Pe lists, so the Pe list
                             // holds the lengths from both files.
                             tempListKrKontoLaenge.Add(Convert.ToInt32(listOriginalKreditoren[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                             tempListPeKontoLaenge.Add(Convert.ToInt32(listOriginalKreditoren[i].Split(';').ElementAt(1).Replace("\"", string.Empty).Length));
                         }
                     }
 
-                    lmdt.Personen_Laengen(lmdt, tempListPeKontoLaenge, tempListDeKontoLaenge, tempListKrKontoLaenge);
+                    lmdt.Personen_Laengen(lmdt, tempListDeKontoLaenge, tempListKrKontoLaenge, tempListPeKontoLaenge);
                     // If Personen_Laengen rejects the lengths, the client is returned with an
                     // empty number. The saved-client file further down is then not applied.
                     if (lmdt.Result == false)
