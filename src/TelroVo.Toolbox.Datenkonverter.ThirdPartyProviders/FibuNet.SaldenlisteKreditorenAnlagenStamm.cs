@@ -472,12 +472,12 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         iebewegung.Akhk_UmbuchungPlus = 0;
                     }
 
-                    // For the book-value transfer, a negative value always ends as 0. The flipped
-                    // amount is overwritten on the next line and is not kept anywhere.
+                    // The same for the book-value transfer in field 37: a negative value moves
+                    // to Buchwert_UmbuchungMinus as a positive amount.
                     iebewegung.Buchwert_UmbuchungPlus = Convert.ToDouble(fields[37].Replace("\"", ""));
                     if (iebewegung.Buchwert_UmbuchungPlus < 0)
                     {
-                        iebewegung.Buchwert_UmbuchungPlus = iebewegung.Buchwert_UmbuchungPlus * -1;
+                        iebewegung.Buchwert_UmbuchungMinus = iebewegung.Buchwert_UmbuchungPlus * -1;
                         iebewegung.Buchwert_UmbuchungPlus = 0;
                     }
 

@@ -1,3 +1,4 @@
+using System.IO;
 using System.Linq;
 using Xunit;
 
@@ -42,5 +43,22 @@ public class FibuNetTests : ProviderLauf
 
         string[] kunde = Ausgabe("Addisonimport.csv").Single(z => z.StartsWith("K;" + faktoren.Mandant_Nummer_Neu + ";01.01.2024;10001;")).Split(';');
         Assert.Equal("1400", kunde[16]);
+    }
+
+    /// <summary>A negative book-value transfer in inventar.txt becomes a positive minus transfer of the development row.</summary>
+    [Fact]
+    public void FibuNet_Anlage_NegativeBuchwertUmbuchung()
+    {
+        string quelle = Kopie(Daten("FibuNet"));
+        string[] felder = Enumerable.Repeat("0", 39).ToArray();
+        felder[0] = "A1"; felder[2] = "Maschine"; felder[10] = "01.01.2020"; felder[11] = "01.01.2020"; felder[14] = "0480";
+        felder[16] = "5"; felder[19] = "lineare afa"; felder[21] = "1000"; felder[25] = "1000"; felder[37] = "-200";
+        File.WriteAllText(Path.Combine(quelle, "inventar.txt"), string.Join(";", felder) + "\r\n");
+        faktoren.Chk_Anlagenbuchhaltung = true;
+
+        var tpi = Lauf("Fibu.Net", quelle);
+
+        var entwicklung = tpi.ListeInventarEntwicklung.Single();
+        Assert.Equal(new[] { 0d, 200d }, new[] { entwicklung.Buchwert_UmbuchungPlus, entwicklung.Buchwert_UmbuchungMinus });
     }
 }
