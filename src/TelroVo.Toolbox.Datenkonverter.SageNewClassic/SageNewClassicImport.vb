@@ -1147,12 +1147,12 @@ Public Class SageNewClassicImport
                             kontenNummer = kontenNummer.Substring(0, 6)
                         End If
 
-                        ' The converted number is what KonverterBanken compares against later.
-                        ' Bank lines and customer/supplier masters must therefore go through
-                        ' the same KonverterKonto call with the same KrWechselAktiv.
+                        ' The converted and widened number is what KonverterBanken compares
+                        ' against later. Bank lines and customer/supplier masters must therefore
+                        ' go through the same KonverterKonto and KontoNummernErweitern calls.
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(kontenNummer, faktoren.KrWechselAktiv)
 
-                        StammDebitoren.KONTO = Buchung.KONTO
+                        StammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Personenkonten)
 
 
                     Case "K"
@@ -1166,7 +1166,7 @@ Public Class SageNewClassicImport
 
                         Buchung.KONTO = krUmleitungImport.KonverterKonto(kontenNummer, faktoren.KrWechselAktiv)
 
-                        StammDebitoren.KONTO = Buchung.KONTO
+                        StammDebitoren.KontoNummernErweitern(faktoren.KrWechselAktiv, Buchung.KONTO, faktoren.Multiplikator_Personenkonten)
                 End Select
 
                 ' Multiplying by 1 forces a numeric conversion, so a non-numeric bank type
@@ -1351,9 +1351,9 @@ Public Class SageNewClassicImport
                 StammDebitor.EMAIL = CurrentRow(64) 'email
 
 
-                ' This is called with the converted account number, which must match column 0
-                ' of DtlAdressenBank as written by BankenEinlesen.
-                KonverterBanken(StammDebitor.KONTO)
+                ' This is called with the converted and widened account number, which must match
+                ' column 0 of DtlAdressenBank as written by BankenEinlesen.
+                KonverterBanken(StammDebitor.KONTO, StammDebitor)
 
                 ListeStammDebitoren.Add(StammDebitor)
 
@@ -1468,7 +1468,7 @@ Public Class SageNewClassicImport
                 StammKreditor.WEBADRESSE = CurrentRow(48) 'webadresse
                 StammKreditor.EMAIL = CurrentRow(49) 'email
 
-                KonverterBanken(StammKreditor.KONTO)
+                KonverterBanken(StammKreditor.KONTO, StammKreditor)
 
                 ListeStammKreditoren.Add(StammKreditor)
 
@@ -2589,12 +2589,12 @@ Public Class SageNewClassicImport
     End Sub
 
     ''' <summary>
-    ''' Looks up the bank details of one converted account in DtlAdressenBank.
+    ''' Looks up the bank details of one converted account in DtlAdressenBank and sets them on
+    ''' the given customer or supplier.
     ''' </summary>
-    Private Function KonverterBanken(ByVal KONTO As String) As Object
+    Private Function KonverterBanken(ByVal KONTO As String, ByVal StammDebitoren As Personenkonto) As Object
 
         Dim DtlBank As DataTable
-        Dim StammDebitoren As New Personenkonto
 
         DtlBank = DtlAdressenBank
 

@@ -1,0 +1,53 @@
+Imports System.Windows.Forms
+Imports TelroVo.Toolbox.Common.Parameter
+Imports TelroVo.Toolbox.Datenkonverter.SageNewClassic
+
+''' <summary>
+''' SageNewClassicImport (Datenkonverter.SageNewClassic), driven directly: nothing in the programs
+''' calls it yet.
+''' </summary>
+Public Class SageNewClassicImportTests
+    Private ReadOnly Ordner As String = Path.Combine(Path.GetTempPath(), "SageNewClassic_" & Guid.NewGuid().ToString("N"))
+
+    Private Shared Function Zeile(anzahl As Integer, ParamArray felder() As KeyValuePair(Of Integer, String)) As String
+        Dim werte = Enumerable.Repeat("", anzahl).ToArray()
+        For Each feld In felder
+            werte(feld.Key) = feld.Value
+        Next
+        Return String.Join(";", werte)
+    End Function
+
+    Private Shared Function F(index As Integer, wert As String) As KeyValuePair(Of Integer, String)
+        Return New KeyValuePair(Of Integer, String)(index, wert)
+    End Function
+
+    ''' <summary>
+    ''' The lines of bankverbindungen.csv reach the customer (slot 1) and the supplier (slot 2) of
+    ''' the same account, also when the person accounts are widened.
+    ''' </summary>
+    <Fact>
+    Public Sub SageNewClassic_BankverbindungenAmPersonenkonto()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "bankverbindungen.csv"), {"Kopf",
+            Zeile(21, F(0, "D"), F(1, "00001"), F(2, "1"), F(3, "DE02100100100000123456"), F(4, "PBNKDEFF"), F(5, "Postbank"), F(19, "10010010"), F(20, "123456")),
+            Zeile(21, F(0, "K"), F(1, "00002"), F(2, "2"), F(3, "DE89370400440532013000"), F(4, "COBADEFF"), F(5, "Commerzbank"), F(19, "37040044"), F(20, "532013000"))})
+        File.WriteAllLines(Path.Combine(Ordner, "kunden.csv"), {"Kopf", Zeile(65, F(0, "00001"), F(1, "Kunde Muster"))})
+        File.WriteAllLines(Path.Combine(Ordner, "lieferanten.csv"), {"Kopf", Zeile(50, F(0, "00002"), F(1, "Lieferant Beispiel"))})
+        Using m As New Meldungen
+            Dim import As New SageNewClassicImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Mandant_Nummer_Neu = 1000,
+                .Wj_Beginn = "01.01.2024", .Alt_Skr_Laenge_Personenkonten = 5, .Multiplikator_Personenkonten = 10,
+                .Chk_Debitoren = True, .Chk_Kreditoren = True}})
+            import.OrdnerAuslesen(New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel()))
+            Assert.Empty(m.Texte)
+
+            Dim kunde = import.ListeStammDebitoren.Single()
+            Assert.Equal({"1000010", "Postbank", "123456", "10010010", "DE02100100100000123456", "PBNKDEFF"},
+                         {kunde.KONTO, kunde.BANKNAME1, kunde.BANKKONTO1, kunde.BLZ1, kunde.IBAN1, kunde.SWIFT1})
+            Dim lieferant = import.ListeStammKreditoren.Single()
+            Assert.Equal({"7000020", "Commerzbank", "532013000", "37040044", "DE89370400440532013000", "COBADEFF"},
+                         {lieferant.KONTO, lieferant.BANKNAME2, lieferant.BANKKONTO2, lieferant.BLZ2, lieferant.IBAN2, lieferant.SWIFT2})
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
+End Class
