@@ -426,8 +426,11 @@ Public Class AkteDALTETECImport
 
                         ' This matches on the class field BuchungssatzID, so it must come
                         ' after that field is set from column 21 above. Its result goes to the
-                        ' class-level buchung, not to stammBuchungen.
+                        ' class-level buchung, emptied first so that no link of an earlier
+                        ' posting stays, and is taken over by stammBuchungen.
+                        buchung.BELEGLINK = ""
                         BelegLinkFinden(ListeBeleglinkOhneErsteZeile)
+                        stammBuchungen.BELEGLINK = buchung.BELEGLINK
 
                         stammBuchungen.KontoTyp(stammBuchungen.AltKonto, faktoren.Multiplikator_Personenkonten,
                                                 faktoren.Neu_Skr_Von_Debitoren, faktoren.Neu_Skr_Bis_Debitoren,

@@ -41,4 +41,20 @@ Public Class AkteDaltetecImportTests
             Assert.True(File.Exists(Path.Combine(fibu, "RE1.pdf")))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' With documents taken from the file system, the posting whose id has a link in *buchungsliste*
+    ''' carries the link to the copied document below the ADDISON data folder; the others carry none.
+    ''' </summary>
+    <Fact>
+    Public Sub AkteDaltetec_BeleglinkAnDerBuchung()
+        Using u As New VbImportUmwandlung("AkteDaltetec"), m As New Meldungen
+            Dim faktoren As New Faktoren() With {.Dokumente_Filesystem = 1, .PathAddisonDaten = "X:\Addison\"}
+            Dim tpi = u.Umwandeln("cs:Plus", faktoren)
+            Assert.Empty(m.Texte)
+
+            Dim links = tpi.ListeBuchung.ToDictionary(Function(b) b.KONTO, Function(b) b.BELEGLINK)
+            Assert.Equal({"file://X:\Addison\99999\Belege\RE1.pdf", "", ""}, {"10000", "70000", "1200"}.Select(Function(k) links(k)))
+        End Using
+    End Sub
 End Class
