@@ -528,7 +528,7 @@ Public Class BrzImport
 
                 'Unterkonto auflösen
                 Dim Kontoteile As String()
-                Kontoteile = Split(BuchungsartTYP, ".")
+                Kontoteile = Split(Buchung.KONTO, ".")
                 If Kontoteile.Length = 2 Then
                     Unterkonto.UnterkontoBuchungErmitteln(Kontoteile(0), Kontoteile(1))
                     Buchung.UKONTO_KONTO = Unterkonto.UKTO_KONTONR
