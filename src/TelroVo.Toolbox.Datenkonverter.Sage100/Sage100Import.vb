@@ -892,20 +892,20 @@ Public Class Sage100Import
                         ' ggf. FaktorAltKonto festlegen
                         If stammBuchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
                             stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
-                            SachPer = "D"
                         End If
+                        SachPer = "D"
                     Case "2"
                         ' ggf. FaktorAltKonto festlegen
                         If stammBuchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
                             stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
-                            SachPer = "K"
                         End If
+                        SachPer = "K"
                     Case "3"
                         ' ggf. FaktorAltKonto festlegen
                         If stammBuchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Sachkonten Then
                             stammBuchung.AltKonto = stammBuchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten)
-                            SachPer = "S"
                         End If
+                        SachPer = "S"
                     Case Else
                         stammBuchung.AltKonto = stammBuchung.AltKonto
                         SachPer = "S"

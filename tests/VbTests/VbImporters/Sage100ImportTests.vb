@@ -1,4 +1,6 @@
+Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Parameter
+Imports TelroVo.Toolbox.Datenkonverter.Sage100
 
 ''' <summary>
 ''' Sage100Import (Datenkonverter.Sage100), joined as provider "Sage100" of ThirdPartyProviders: the
@@ -39,6 +41,24 @@ Public Class Sage100ImportTests
             Dim op = File.ReadAllLines(Path.Combine(fibu, "OpListe.csv"), System.Text.Encoding.GetEncoding(1252)).Skip(1).Select(Function(z) z.Split(";"c)).ToDictionary(Function(z) z(3))
             Assert.Equal({"15.03.2024", "RE1", "100", "1410"}, {5, 6, 8, 18}.Select(Function(i) op("10000")(i)))
             Assert.Equal({"-50", "1610"}, {8, 18}.Select(Function(i) op("70000")(i)))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A debtor account that already has the old person account length (D10000, kind 1) is widened
+    ''' by the person account multiplier like a shorter one, general ledger accounts by theirs.
+    ''' </summary>
+    <Fact>
+    Public Sub Sage100_Buchungen_VolleLaengePersonenkonto()
+        Using u As New VbImportUmwandlung("Sage100"), m As New Meldungen
+            Dim faktoren As New Faktoren With {.Path_Import = u.Import, .Wj_Beginn = "01.01.2024", .Wj_Ende = "31.12.2024",
+                .Alt_Skr_Laenge_Personenkonten = 5, .Alt_Skr_Laenge_Sachkonten = 4,
+                .Multiplikator_Personenkonten = 10, .Multiplikator_Sachkonten = 1, .Chk_Buchungen = True}
+            Dim import As New Sage100Import()
+            import.FaktorenImportieren(New List(Of Faktoren) From {faktoren})
+            import.OrdnerAuslesen(New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel()))
+            Assert.Empty(m.Texte)
+            Assert.Equal({"100000", "8400", "1200"}, import.ListeBuchung.Select(Function(b) b.KONTO))
         End Using
     End Sub
 End Class
