@@ -19,6 +19,8 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
         public string NameMandant { get; set; }
 
         public string PathExportKonvertierung { get; set; } = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+        public string AddisonUser { get; set; }
+        public string AddisonPassword { get; set; }
         /// <summary>
         /// One saldo instance is shared by the data retrieval and processing steps, so both run
         /// against the same manager state.
@@ -70,7 +72,7 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                 }
                 // If ConnectEx or the client selection throws, the catch falls back to Connect,
                 // and the client selection is not rebuilt in that path.
-                addBOManager.ConnectEx("ADMIN", "<password>");
+                addBOManager.ConnectEx(AddisonUser, AddisonPassword);
                 mandant.MandantenauswahlErstellen(this, addBOManager);
             }
             catch (Exception)

@@ -48,7 +48,7 @@ namespace TelroVo.Toolbox.Saldenabgleich
             Application.DoEvents();
 
             // Datenbankverbindung und versch. Voreinstellungen
-            manager = new Manager();
+            manager = new Manager { AddisonUser = Properties.Settings.Default.AddisonUser, AddisonPassword = Properties.Settings.Default.AddisonPassword };
             // faktoren must exist before the client search writes Mandant_Nummer into it.
             faktoren = new();
 

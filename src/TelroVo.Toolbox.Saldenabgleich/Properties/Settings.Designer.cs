@@ -12,5 +12,23 @@ namespace TelroVo.Toolbox.Saldenabgleich.Properties {
                 return defaultInstance;
             }
         }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("ADMIN")]
+        public string AddisonUser {
+            get {
+                return ((string)(this["AddisonUser"]));
+            }
+        }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("<password>")]
+        public string AddisonPassword {
+            get {
+                return ((string)(this["AddisonPassword"]));
+            }
+        }
     }
 }

@@ -121,6 +121,31 @@ namespace CsTests.Saldenabgleich
             }
         }
 
+        /// <summary>The sign-in to the host takes its user and password from the program's settings.</summary>
+        [Fact]
+        public void AnmeldungMitDenEinstellungen()
+        {
+            var einstellungen = (System.Configuration.ApplicationSettingsBase)typeof(FormMain).Assembly
+                .GetType("TelroVo.Toolbox.Saldenabgleich.Properties.Settings").GetProperty("Default").GetValue(null);
+            using (var ordner = new Arbeitsordner())
+            using (var meldungen = new Meldungen())
+            {
+                string daten = Path.Combine(ordner.Pfad, "AddisonDaten.json");
+                File.WriteAllText(daten, File.ReadAllText(daten, Encoding.UTF8).Replace("\"Passwort\": \"<password>\"", "\"Passwort\": \"anders\""), Encoding.UTF8);
+                try
+                {
+                    einstellungen["AddisonPassword"] = "anders";
+                    var form = Starten();
+                    Assert.Equal(new[] { "1001 | Beispiel", "1002 | Muster KG" }, form.manager.ListMandantenauswahl);
+                    form.Close();
+                }
+                finally
+                {
+                    einstellungen.Reload();
+                }
+            }
+        }
+
         /// <summary>A double-click on a client's row takes that client, as Übernehmen does.</summary>
         [Fact]
         public void DoppelklickAufEinenMandanten()
