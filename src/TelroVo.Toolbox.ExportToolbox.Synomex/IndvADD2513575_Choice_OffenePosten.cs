@@ -4,8 +4,8 @@ using System;
 namespace TelroVo.Toolbox.ExportToolbox.Synomex
 {
     /// <summary>
-    /// One open item row, already held as preformatted strings; nothing is quoted or escaped on
-    /// output.
+    /// One open item row, already held as preformatted strings; on output the text fields are
+    /// enclosed in quotes.
     /// </summary>
     public class IndvADD2513575_Choice_OffenePosten
     {
@@ -124,19 +124,20 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             string del = faktoren.Delimiter;
 
-            // Values go out as stored; a delimiter inside any text such as Text or Kurzbezeichnung
-            // shifts every following column.
+            // Text fields are enclosed in quotes, so a delimiter inside them such as in Text or
+            // Kurzbezeichnung stays in its column; quote characters inside the value are not
+            // escaped.
             ergebnis += Mandant + del;
             ergebnis += Konto + del;
-            ergebnis += Kurzbezeichnung + del;
+            ergebnis += "\"" + Kurzbezeichnung + "\"" + del;
             ergebnis += Belegdatum + del;
-            ergebnis += BelegNr1 + del;
-            ergebnis += BelegNr2 + del;
+            ergebnis += "\"" + BelegNr1 + "\"" + del;
+            ergebnis += "\"" + BelegNr2 + "\"" + del;
             ergebnis += Fälligkeit + del;
             ergebnis += Ggkto + del;
             ergebnis += Betrag + del;
             ergebnis += Restbetrag + del;
-            ergebnis += Text + del;
+            ergebnis += "\"" + Text + "\"" + del;
             ergebnis += Kost1 + del;
             ergebnis += Kost2 + del;
             ergebnis += Mahnstufe + del;
@@ -151,26 +152,26 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             ergebnis += Kurs + del;
             ergebnis += Zahlstatus + del;
             ergebnis += Zahlungsart + del;
-            ergebnis += Vermerk + del;
+            ergebnis += "\"" + Vermerk + "\"" + del;
             ergebnis += BuchID + del;
             // Posting date comes after the booking ID and before the free fields, in line with the
             // header.
             ergebnis += BuchDatum + del;
-            ergebnis += FF1 + del;
-            ergebnis += FF2 + del;
-            ergebnis += FF3 + del;
-            ergebnis += FF4 + del;
-            ergebnis += FF5 + del;
-            ergebnis += FF6 + del;
-            ergebnis += FF7 + del;
-            ergebnis += FF8 + del;
-            ergebnis += FF9 + del;
-            ergebnis += FF10 + del;
-            ergebnis += FF11 + del;
-            ergebnis += FF12 + del;
-            ergebnis += FF13 + del;
-            ergebnis += FF14 + del;
-            ergebnis += FF15 + del;
+            ergebnis += "\"" + FF1 + "\"" + del;
+            ergebnis += "\"" + FF2 + "\"" + del;
+            ergebnis += "\"" + FF3 + "\"" + del;
+            ergebnis += "\"" + FF4 + "\"" + del;
+            ergebnis += "\"" + FF5 + "\"" + del;
+            ergebnis += "\"" + FF6 + "\"" + del;
+            ergebnis += "\"" + FF7 + "\"" + del;
+            ergebnis += "\"" + FF8 + "\"" + del;
+            ergebnis += "\"" + FF9 + "\"" + del;
+            ergebnis += "\"" + FF10 + "\"" + del;
+            ergebnis += "\"" + FF11 + "\"" + del;
+            ergebnis += "\"" + FF12 + "\"" + del;
+            ergebnis += "\"" + FF13 + "\"" + del;
+            ergebnis += "\"" + FF14 + "\"" + del;
+            ergebnis += "\"" + FF15 + "\"" + del;
             ergebnis += Ausgleichsdatum + del;
             ergebnis += HighestBelegdatumausgleich + del;
             ergebnis += KontenBereich + del;

@@ -112,5 +112,37 @@ namespace CsTests.ExportToolbox
                 if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
             }
         }
+
+        /// <summary>
+        /// A short name and a posting text that hold the delimiter stay one column each in the
+        /// open-item file of the individual export 2513575.
+        /// </summary>
+        [Fact]
+        public void ChoiceOffenePostenTexteMitTrennzeichen()
+        {
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Faktoren faktoren = new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel };
+                IndvADD2513575_Choice_OffenePosten posten = new IndvADD2513575_Choice_OffenePosten { Mandant = "2000", Konto = "10000", Kurzbezeichnung = "Müller; Söhne", Betrag = "119,00", Text = "Rechnung 1; 2", OPID = "1" };
+                new IndvADD2513575_Choice().SchreibenDateien(faktoren, new List<IndvADD2513575_Choice_OffenePosten> { posten }, "OffenePosten");
+
+                using (var leser = new Microsoft.VisualBasic.FileIO.TextFieldParser(Directory.GetFiles(ziel, "*", SearchOption.AllDirectories).Single(), Encoding.UTF8))
+                {
+                    leser.SetDelimiters(";");
+                    leser.HasFieldsEnclosedInQuotes = true;
+                    int spalten = leser.ReadFields().Length;
+                    string[] felder = leser.ReadFields();
+                    Assert.Equal(spalten, felder.Length);
+                    Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
+                    Assert.Equal(new[] { "119,00", "", "Rechnung 1; 2" }, felder.Skip(8).Take(3));
+                    Assert.Equal("1", felder.Last());
+                }
+            }
+            finally
+            {
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
     }
 }
