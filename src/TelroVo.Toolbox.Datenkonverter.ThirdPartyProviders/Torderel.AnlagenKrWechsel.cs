@@ -88,9 +88,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         anlagenstammParser.Delimiters = new string[] { ";" };
                         anlagenstammParser.TextFieldType = FieldType.Delimited;
                         anlagenstammParser.HasFieldsEnclosedInQuotes = true;
-                        // ReadFields returns null for an empty line, and the a[1] access below
-                        // then throws. That exception is outside the try, so a blank line stops
-                        // the whole file.
+                        // ReadFields returns null for an empty line, which is passed over below.
                         a = anlagenstammParser.ReadFields()!;
                     }
                                       
@@ -114,6 +112,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     reader.Dispose();
                     reader = null;
                 }
+
+                if (a == null)
+                    continue;
 
                 // Column 1 holds the account number in the asset development file. The surrounding
                 // quotes are removed before conversion.
@@ -204,6 +205,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     reader.Dispose();
                     reader = null;
                 }
+
+                if (a == null)
+                    continue;
+
                 // Column 33 holds the account number in the asset master file.
                 string tempKonto = a[33].Replace("\"", "");
 

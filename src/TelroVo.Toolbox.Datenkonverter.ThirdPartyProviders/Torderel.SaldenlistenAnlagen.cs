@@ -605,8 +605,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         foreach (string strZeile in strZeilen)
                         {
                             // Columns 28 and 29 (zero-based) are read as numbers. Every row with a
-                            // non-zero value counts one addition or disposal. A line with fewer
-                            // columns, or a text value there such as a header, throws.
+                            // non-zero value counts one addition or disposal. A blank line is
+                            // passed over; a line with fewer columns, or a text value there such as
+                            // a header, throws.
+                            if (strZeile.Length == 0)
+                                continue;
                             if (Convert.ToDouble(strZeile.Split(';').ElementAt(28).Replace("\"", string.Empty)) != 0)
                             {
                                 faktoren.Anzahl_Inventar_Zugang = faktoren.Anzahl_Inventar_Zugang + 1;
@@ -740,6 +743,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     reader.Dispose();
                     reader = null;
                 }
+
+                // ReadFields gives null for a blank line, which holds no asset.
+                if (strArray == null)
+                    continue;
 
                 //Zunächst Kontenrahmen Konvertieren
                 string altKonto = strArray[17].Replace("\"", "");

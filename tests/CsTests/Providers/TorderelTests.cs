@@ -29,4 +29,29 @@ public class TorderelTests : ProviderLauf
         Assert.Contains(salden, z => z.Split(';').Contains("1200") && z.Split(';').Contains("1119"));
         Assert.Contains(salden, z => z.Split(';').Contains("8400") && z.Split(';').Contains("-119"));
     }
+
+    [Fact]
+    public void Torderel_AnlagenMitLeerzeileAmEnde_WerdenUmgeschrieben()
+    {
+        // Under a chart change the asset files are rewritten line by line; the blank line that ends
+        // each file holds no asset and is passed over.
+        string quelle = Kopie(Daten("Torderel"));
+        string stamm = "1;" + string.Join(";", Enumerable.Repeat("0", 32)) + ";4930";
+        string entwicklung = "1;480;" + string.Join(";", Enumerable.Repeat("0", 28));
+        string bewegung = "1;" + string.Join(";", Enumerable.Repeat("0", 16)) + ";480";
+        File.WriteAllText(Path.Combine(quelle, "InventarStamm.csv"), stamm + "\r\n\r\n");
+        File.WriteAllText(Path.Combine(quelle, "Inventarentwicklung.csv"), entwicklung + "\r\n\r\n");
+        File.WriteAllText(Path.Combine(quelle, "InventarBewegung.csv"), bewegung + "\r\n\r\n");
+        faktoren.Beraternummer = 1234;
+        faktoren.Chk_Anlagenbuchhaltung = true;
+        faktoren.KrWechselAktiv = true;
+
+        Lauf("Torderel", quelle);
+
+        string anl = Path.Combine(Export, "1234", "1001", "ANL", "01012024");
+        System.Func<string, string> umgeschrieben = z => string.Join(";", z.Split(';').Select((f, i) => i == 0 ? f : "\"" + f + "\""));
+        Assert.Equal(new[] { umgeschrieben(stamm) }, File.ReadAllLines(Path.Combine(anl, "InventarStamm.csv")));
+        Assert.Equal(new[] { umgeschrieben(entwicklung) }, File.ReadAllLines(Path.Combine(anl, "Inventarentwicklung.csv")));
+        Assert.Equal(new[] { umgeschrieben(bewegung) }, File.ReadAllLines(Path.Combine(anl, "InventarBewegung.csv")));
+    }
 }
