@@ -1089,7 +1089,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // Account 10000 stands in for the opening-balance account: when a person
                         // account is set on the row, that person number replaces it, so the
                         // carried-forward balance lands on the individual customer or supplier.
-                        if (Convert.ToInt64(stammBuchung.AltKonto) == 10000 && Convert.ToInt64(stammPerson.AltKonto) > 0) // Erweiterung Saldovortragskonto 10.000 = wert aus History übernehmen
+                        if (stammBuchung.AltKonto == "10000" && !String.IsNullOrEmpty(stammPerson.AltKonto) && Convert.ToInt64(stammPerson.AltKonto) > 0) // Erweiterung Saldovortragskonto 10.000 = wert aus History übernehmen
                         {
                             stammBuchung.AltKonto = stammPerson.AltKonto;
                         }
@@ -1142,10 +1142,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
 
                         // Same substitution as for KONTO: a contra account of 10000 takes the
-                        // person account number when one is present. This relies on
-                        // stammPerson.AltKonto being numeric or the conversion throwing into the
-                        // row handler.
-                        if (Convert.ToInt64(stammBuchung.AltGegenkonto) == 10000 && Convert.ToInt64(stammPerson.AltKonto) > 0) // Erweiterung Saldovortragskonto 10.000 = wert aus History übernehmen
+                        // person account number when one is present. A non-numeric person
+                        // account has already thrown into the row handler above.
+                        if (stammBuchung.AltGegenkonto == "10000" && !String.IsNullOrEmpty(stammPerson.AltKonto) && Convert.ToInt64(stammPerson.AltKonto) > 0) // Erweiterung Saldovortragskonto 10.000 = wert aus History übernehmen
                         {
                             stammBuchung.AltGegenkonto = stammPerson.AltKonto;
                         }

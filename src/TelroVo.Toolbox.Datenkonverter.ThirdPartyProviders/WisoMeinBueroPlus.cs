@@ -1099,7 +1099,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         // When the posting's account is 10000 and a person account exists, the
                         // person account replaces it before conversion; the contra account gets
                         // the same treatment below.
-                        if (Convert.ToInt64(stammBuchung.AltKonto) == 10000 && Convert.ToInt64(stammPersonenkonto.AltKonto) > 0)
+                        if (stammBuchung.AltKonto == "10000" && !string.IsNullOrEmpty(stammPersonenkonto.AltKonto) && Convert.ToInt64(stammPersonenkonto.AltKonto) > 0)
                         {
                             stammBuchung.AltKonto = stammPersonenkonto.AltKonto;
                         }
@@ -1143,7 +1143,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
                             stammBuchung.AltGegenkonto = result_Gegenkonto.ToString();
                         }
-                        if (Convert.ToInt64(stammBuchung.AltGegenkonto) == 10000 && Convert.ToInt64(stammPersonenkonto.AltKonto) > 0)
+                        if (stammBuchung.AltGegenkonto == "10000" && !string.IsNullOrEmpty(stammPersonenkonto.AltKonto) && Convert.ToInt64(stammPersonenkonto.AltKonto) > 0)
                         {
                             stammBuchung.AltGegenkonto = stammPersonenkonto.AltKonto;
                         }
