@@ -168,8 +168,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             string zeile = "";
             zeile = datei.ReadLine();
 
+            int zaehler = 0;
             while (!String.IsNullOrEmpty(zeile))
             {
+                zaehler++;
                 Buchung neuBuchung = new Buchung();
                 Unterkonto neuWjUnterkonto = new Unterkonto();
                 StringReader datenstream;
@@ -281,7 +283,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     // Currency id, rate and foreign amount come from fixed positions 175, 178 and
                     // 190. The rate stays text, while the foreign amount must parse as a number or
-                    // the line is skipped.
+                    // the line goes to ErrorResult.
                     neuBuchung.WAEHRUNGSID = zeilenFelder[0].Replace("\"", "").Substring(175, 2).Trim();
                     neuBuchung.WKURS = zeilenFelder[0].Replace("\"", "").Substring(178, 9).Trim();
                     neuBuchung.BetragFW = Convert.ToDouble(zeilenFelder[0].Replace("\"", "").Substring(190, 14).Trim());
@@ -337,10 +339,18 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception exextraktion)
                 {
-                    // Any error while extracting a booking silently skips that line. No message is
-                    // shown and no record is kept.
-                    zeile = datei.ReadLine();
-                    continue;
+                    // On OK the faulty line is skipped and reading goes on. Any other answer ends
+                    // the import at once.
+                    if ((neuBuchung.ErrorResult(exextraktion, zaehler)).ToString() == System.Windows.Forms.DialogResult.OK.ToString())
+                    {
+                        zeile = datei.ReadLine();
+                        continue;
+                    }
+                    else
+                    {
+                        datei.Dispose();
+                        return;
+                    }
                 }
 
                 zeile = datei.ReadLine();

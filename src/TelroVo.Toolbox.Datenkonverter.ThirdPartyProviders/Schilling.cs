@@ -209,12 +209,15 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
         /// </summary>
         private void Buchungen(string path, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
+            int zeilen_nr = 0;
+
             using (StreamReader _srBuchungsdateiDesErpAnbieterslesen = new StreamReader(path, encoding))
             {
                 string zeile = _srBuchungsdateiDesErpAnbieterslesen.ReadLine();
                 // As with accounts, a blank line ends the reading of postings.
                 while (!string.IsNullOrEmpty(zeile))
                 {
+                    zeilen_nr++;
                     Buchung buchung = new Buchung();
                     Unterkonto stammUnterkonto = new Unterkonto();
 
@@ -266,7 +269,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         buchung.KaldenderJahrJahr = DateTime.Parse(buchung.BUCHUNGSDATUMTAG).Year.ToString();
                         buchung.BELEGDATUM = felder[0].Replace("\"", "").Substring(46, 10).TrimEnd();
                         // The document date at offset 46 is checked against the posting date. A
-                        // date that cannot be parsed throws, and the catch below drops the line.
+                        // date that cannot be parsed throws into the catch below.
                         buchung.BelegdatumsPruefung_mit_BuchungsdatumTag(Convert.ToDateTime(buchung.BELEGDATUM), faktoren);
 
                         buchung.AltKonto = felder[0].Replace("\"", "").Substring(56, 8).TrimEnd();
@@ -367,7 +370,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // new debtor range first, then with the creditor range. Anything
                             // outside both is a ledger posting. For example, 10005 with a
                             // multiplier of 10 becomes 100050 and is tested against both ranges. A
-                            // non-numeric old account throws here, and the line is dropped.
+                            // non-numeric old account throws here into the catch below.
                             buchung.TypKonto = "D";
                         }
                         else if (Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten >= Convert.ToInt64(faktoren.Neu_Skr_Von_Kreditoren) & Convert.ToInt64(buchung.AltKonto) * faktoren.Multiplikator_Personenkonten <= Convert.ToInt64(faktoren.Neu_Skr_Bis_Kreditoren))
@@ -412,12 +415,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                         #endregion
                     }
-                    catch (Exception)
+                    catch (Exception ausnahme)
                     {
-                        // Any failure on a posting line drops only that line, with no message and
-                        // no notice entry, and reading goes on.
-                        zeile = _srBuchungsdateiDesErpAnbieterslesen.ReadLine();
-                        continue;
+                        // As in Sachkonten: if ErrorResult reports "OK", the failing line is
+                        // skipped and reading goes on. Any other result ends the method at once.
+                        if (buchung.ErrorResult(ausnahme, zeilen_nr).ToString() == "OK")
+                        {
+                            zeile = _srBuchungsdateiDesErpAnbieterslesen.ReadLine();
+                            continue;
+                        }
+                        else
+                        {
+                            return;
+                        }
                     }
 
                     zeile = _srBuchungsdateiDesErpAnbieterslesen.ReadLine();

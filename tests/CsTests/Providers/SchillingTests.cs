@@ -2,6 +2,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using Xunit;
+using Xunit.Sdk;
 
 /// <summary>AS400-Schilling (cp1252): fixed-width records in sachstamm, debistamm, kredstamm, bubew, sachsusa/debisusa/kredsusa and debiop; the client from index.xml. The open item also goes to AKTE.</summary>
 public class SchillingTests : ProviderLauf
@@ -64,5 +65,22 @@ public class SchillingTests : ProviderLauf
 
         Assert.Equal(-119, tpi.ListeBuchung.Where(b => b.KONTO == "8400").Sum(b => b.BETRAG));
         EnthaeltSaldo("8400", "-119");
+    }
+
+    [Fact]
+    public void Schilling_BuchungMitUngueltigemBelegdatum_WirdGemeldet()
+    {
+        string daten = Kopie(Daten("Schilling"));
+        // A seventh posting line like the fifth, with the document date 32.03.2024.
+        string bubew = Path.Combine(daten, "bubew.txt");
+        string fuenfte = File.ReadAllLines(bubew, Encoding.GetEncoding(1252))[4];
+        File.AppendAllText(bubew, "7" + fuenfte.Substring(1, 45) + "32.03.2024" + fuenfte.Substring(56) + "\r\n", Encoding.GetEncoding(1252));
+
+        // Lauf fails on the message box the run shows: the posting notice names the line and its date.
+        var fehler = Assert.Throws<TrueException>(() => Lauf("AS400-Schilling", daten, 8, 8));
+
+        string[] meldung = fehler.Message.Split(new[] { "\r\n" }, System.StringSplitOptions.None);
+        Assert.Equal("in Zeile: 7", meldung[2]);
+        Assert.Equal("Belegdatum: 32.03.2024", meldung[6]);
     }
 }
