@@ -18,7 +18,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// </summary>
         /// <param name="list">Liste der zu importierenden OffenePostenKreditoren-Objekte</param>
         /// <param name="tabellenname">Name der Zieltabelle in der Datenbank</param>
-        internal void Insert_OffenePostenKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_OffenePostenKreditoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -28,7 +28,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!isNew)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy sbc = new SqlBulkCopy(cnSql))
@@ -111,11 +111,13 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (Statics.ApplicationRunOnpremise)
                     MessageBox.Show(ex.Message, "Insert_OffenePostenKreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -123,7 +125,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// </summary>
         /// <param name="list"></param>
         /// <param name="tabellenname"></param>
-        internal void Insert_TaxElster(List<IDataItem> list, string tabellenname)
+        internal bool Insert_TaxElster(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -133,7 +135,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!isNew)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy sbc = new SqlBulkCopy(cnSql))
@@ -214,11 +216,13 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (Statics.ApplicationRunOnpremise)
                     MessageBox.Show(ex.Message, "Insert_TaxElster", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -226,7 +230,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// </summary>
         /// <param name="list"></param>
         /// <param name="tabellenname"></param>
-        internal void Insert_Zahlungskonditionen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Zahlungskonditionen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -236,7 +240,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!isNew)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
             string testOrg = null;
@@ -255,7 +259,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     cmd.Parameters.AddWithValue("@OrgIdName", testOrg);
                     int existing = (int)cmd.ExecuteScalar();
-                    if (existing > 0) return;
+                    if (existing > 0) return true;
                 }
             }
 
@@ -313,11 +317,13 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (Statics.ApplicationRunOnpremise)
                     MessageBox.Show(ex.Message, "Insert_Zahlungskonditionen", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
     }
 

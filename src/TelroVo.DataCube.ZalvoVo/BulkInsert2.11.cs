@@ -19,235 +19,237 @@ namespace TelroVo.DataCube.ZalvoVo
       /// <summary>
       /// Chooses the insert routine by table name. An unknown name matches no case and returns
       /// without any log entry. An empty list is skipped before any connection is opened, so the
-      /// routines below always get at least one item.
+      /// routines below always get at least one item. Returns false only when the chosen routine
+      /// could not connect or failed.
       /// </summary>
-      public void BulkInsert_To_SqlDatabase( List<IDataItem> list, string TabelleName )
+      public bool BulkInsert_To_SqlDatabase( List<IDataItem> list, string TabelleName )
       {
          switch ( TabelleName )
          {
             case "BilanzGuv":
                if ( list.Count > 0 )
                {
-                  Insert_BilanzGuv( list, TabelleName );
+                  return Insert_BilanzGuv( list, TabelleName );
                }
                break;
             case "AusgeziffertePostenDebitoren":
                if ( list.Count > 0 )
                {
-                  Insert_AusgeziffertePostenDebitoren( list, TabelleName );
+                  return Insert_AusgeziffertePostenDebitoren( list, TabelleName );
                }
                break;
             case "AusgeziffertePostenKreditoren":
                if ( list.Count > 0 )
                {
-                  Insert_AusgeziffertePostenKreditoren( list, TabelleName );
+                  return Insert_AusgeziffertePostenKreditoren( list, TabelleName );
                }
                break;
             case "FreieFelderMandant":
                if ( list.Count > 0 )
                {
-                  Insert_FreieFelderMandant( list, TabelleName );
+                  return Insert_FreieFelderMandant( list, TabelleName );
                }
                break;
             case "FreieFelderStamm":
                if ( list.Count > 0 )
                {
-                  Insert_FreieFelderStamm( list, TabelleName );
+                  return Insert_FreieFelderStamm( list, TabelleName );
                }
                break;
             case "KanzLeistungen":
                if ( list.Count > 0 )
                {
-                  Insert_KanzLeistungen( list, TabelleName );
+                  return Insert_KanzLeistungen( list, TabelleName );
                }
                break;
             case "KanzMitarbeiter":
                if ( list.Count > 0 )
                {
-                  Insert_KanzMitarbeiter( list, TabelleName );
+                  return Insert_KanzMitarbeiter( list, TabelleName );
                }
                break;
             case "KanzRechnungsausgangsbuch":
                if ( list.Count > 0 )
                {
-                  Insert_KanzRechnungsausgangsbuch( list, TabelleName );
+                  return Insert_KanzRechnungsausgangsbuch( list, TabelleName );
                }
                break;
             case "KanzRechnungspositionen":
                if ( list.Count > 0 )
                {
-                  Insert_KanzRechnungspositionen( list, TabelleName );
+                  return Insert_KanzRechnungspositionen( list, TabelleName );
                }
                break;
             case "KanzVorgaenge":
                if ( list.Count > 0 )
                {
-                  Insert_KanzVorgaenge( list, TabelleName );
+                  return Insert_KanzVorgaenge( list, TabelleName );
                }
                break;
             case "KontenblattDebitoren":
                if ( list.Count > 0 )
                {
-                  Insert_KontenblattDebitoren( list, TabelleName );
+                  return Insert_KontenblattDebitoren( list, TabelleName );
                }
                break;
             case "KontenblattKreditoren":
                if ( list.Count > 0 )
                {
-                  Insert_KontenblattKreditoren( list, TabelleName );
+                  return Insert_KontenblattKreditoren( list, TabelleName );
                }
                break;
             case "KontenblattSachkonten":
                if ( list.Count > 0 )
                {
-                  Insert_KontenblattSachkonten( list, TabelleName );
+                  return Insert_KontenblattSachkonten( list, TabelleName );
                }
                break;
             case "Kost1Bewegung":
                if ( list.Count > 0 )
                {
-                  Insert_Kost1Bewegung( list, TabelleName );
+                  return Insert_Kost1Bewegung( list, TabelleName );
                }
                break;
             case "Kost1Plan":
                if ( list.Count > 0 )
                {
-                  Insert_Kost1Plan( list, TabelleName );
+                  return Insert_Kost1Plan( list, TabelleName );
                }
                break;
             case "Kost2Bewegung":
                if ( list.Count > 0 )
                {
-                  Insert_Kost2Bewegung( list, TabelleName );
+                  return Insert_Kost2Bewegung( list, TabelleName );
                }
                break;
             case "Kost2Plan":
                if ( list.Count > 0 )
                {
-                  Insert_Kost2Plan( list, TabelleName );
+                  return Insert_Kost2Plan( list, TabelleName );
                }
                break;
             case "LohnKrankenkassen":
                if ( list.Count > 0 )
                {
-                  Insert_Lohn_Krankenkassen( list, TabelleName );
+                  return Insert_Lohn_Krankenkassen( list, TabelleName );
                }
                break;
             case "LohnLohnarten":
                if ( list.Count > 0 )
                {
-                  Insert_Lohn_Lohnarten( list, TabelleName );
+                  return Insert_Lohn_Lohnarten( list, TabelleName );
                }
                break;
             case "LohnBewegungen":
                if ( list.Count > 0 )
                {
-                  Insert_Lohn_Bewegungen( list, TabelleName );
+                  return Insert_Lohn_Bewegungen( list, TabelleName );
                }
                break;
             case "LohnKonten":
                if ( list.Count > 0 )
                {
-                  Insert_Lohn_LohnKonten( list, TabelleName );
+                  return Insert_Lohn_LohnKonten( list, TabelleName );
                }
                break;
             case "LohnStatus":
                if ( list.Count > 0 )
                {
-                  Insert_Lohn_LohnStatus( list, TabelleName );
+                  return Insert_Lohn_LohnStatus( list, TabelleName );
                }
                break;
             case "OffenePostenDebitoren":
                if ( list.Count > 0 )
                {
-                  Insert_OffenePostenDebitoren( list, TabelleName );
+                  return Insert_OffenePostenDebitoren( list, TabelleName );
                }
                break;
             case "OffenePostenKreditoren":
                if ( list.Count > 0 )
                {
-                  Insert_OffenePostenKreditoren( list, TabelleName );
+                  return Insert_OffenePostenKreditoren( list, TabelleName );
                }
                break;
             case "SaldenDebitoren":
                if ( list.Count > 0 )
                {
-                  Insert_SaldenDebitoren( list, TabelleName );
+                  return Insert_SaldenDebitoren( list, TabelleName );
                }
                break;
             case "SaldenKreditoren":
                if ( list.Count > 0 )
                {
-                  Insert_SaldenKreditoren( list, TabelleName );
+                  return Insert_SaldenKreditoren( list, TabelleName );
                }
                break;
             case "SaldenSachkonten":
                if ( list.Count > 0 )
                {
-                  Insert_SaldenSachkonten( list, TabelleName );
+                  return Insert_SaldenSachkonten( list, TabelleName );
                }
                break;
             case "StammDebitoren":
                if ( list.Count > 0 )
                {
-                  Insert_StammDebitoren( list, TabelleName );
+                  return Insert_StammDebitoren( list, TabelleName );
                }
                break;
             case "StammKreditoren":
                if ( list.Count > 0 )
                {
-                  Insert_StammKreditoren( list, TabelleName );
+                  return Insert_StammKreditoren( list, TabelleName );
                }
                break;
             case "StammKost1":
                if ( list.Count > 0 )
                {
-                  Insert_StammKost1( list, TabelleName );
+                  return Insert_StammKost1( list, TabelleName );
                }
                break;
             case "StammKost2":
                if ( list.Count > 0 )
                {
-                  Insert_StammKost2( list, TabelleName );
+                  return Insert_StammKost2( list, TabelleName );
                }
                break;
             case "StammPersonal":
                if ( list.Count > 0 )
                {
-                  Insert_StammPersonal( list, TabelleName );
+                  return Insert_StammPersonal( list, TabelleName );
                }
                break;
             case "StammSachkonten":
                if ( list.Count > 0 )
                {
-                  Insert_StammSachkonten( list, TabelleName );
+                  return Insert_StammSachkonten( list, TabelleName );
                }
                break;
             case "StammUnterkonten":
                if ( list.Count > 0 )
                {
-                  Insert_StammUnterkonten( list, TabelleName );
+                  return Insert_StammUnterkonten( list, TabelleName );
                }
                break;
             case "SteuerSL":
                if ( list.Count > 0 )
                {
-                  Insert_SteuerSL( list, TabelleName );
+                  return Insert_SteuerSL( list, TabelleName );
                }
                break;
             case "TaxElster":
                if ( list.Count > 0 )
                {
-                  Insert_TaxElster( list, TabelleName );
+                  return Insert_TaxElster( list, TabelleName );
                }
                break;
             case "Zahlungskonditionen":
                if ( list.Count > 0 )
                {
-                  Insert_Zahlungskonditionen( list, TabelleName );
+                  return Insert_Zahlungskonditionen( list, TabelleName );
                }
                break;
          }
+         return true;
       }
       /// <summary>
       /// Bulk-copies cleared receivable items into the table named by tabellenname. Every item must
@@ -255,7 +257,7 @@ namespace TelroVo.DataCube.ZalvoVo
       /// it. The caller's list is always emptied, on success, on failure and when the connection
       /// cannot be made.
       /// </summary>
-      internal void Insert_AusgeziffertePostenDebitoren( List<IDataItem> list, string tabellenname )
+      internal bool Insert_AusgeziffertePostenDebitoren( List<IDataItem> list, string tabellenname )
       {
          try
          {
@@ -268,7 +270,7 @@ namespace TelroVo.DataCube.ZalvoVo
                if ( !ok )
                {
                   ErrorLogger.Log( "Verbindungsfehler SqlBulkCopy" );
-                  return;
+                  return false;
                }
 
                // No transaction is passed in, so batches already sent stay in the table if a later
@@ -380,12 +382,13 @@ namespace TelroVo.DataCube.ZalvoVo
          catch ( Exception exp )
          {
             // On local installations the user also sees the error. In every case it is logged, and
-            // the exception is not rethrown, so the caller cannot tell success from failure.
+            // the exception is not rethrown; the method returns false instead.
             if (Statics.ApplicationRunOnpremise )
             {
                MessageBox.Show( exp.Message, nameof( Insert_AusgeziffertePostenDebitoren ), MessageBoxButtons.OK, MessageBoxIcon.Error );
             }
             ErrorLogger.Log( "Fehler: ", exp );
+            return false;
          }
          finally
          {
@@ -393,12 +396,13 @@ namespace TelroVo.DataCube.ZalvoVo
             // must not expect its list to hold data after this call.
             list.Clear();
          }
+         return true;
       }
       /// <summary>
       /// Same as the receivables routine, but for AusgezifferteKreditoren items, with the same
       /// mappings, the same 50000-row batching and the same clearing of the caller's list.
       /// </summary>
-      internal void Insert_AusgeziffertePostenKreditoren( List<IDataItem> list, string tabellenname )
+      internal bool Insert_AusgeziffertePostenKreditoren( List<IDataItem> list, string tabellenname )
       {
          try
          {
@@ -407,7 +411,7 @@ namespace TelroVo.DataCube.ZalvoVo
                if ( !ok )
                {
                   ErrorLogger.Log( "Verbindungsfehler SqlBulkCopy" );
-                  return;
+                  return false;
                }
 
                using ( SqlBulkCopy bulkCopy = new SqlBulkCopy( conn ) )
@@ -500,18 +504,20 @@ namespace TelroVo.DataCube.ZalvoVo
                MessageBox.Show( exp.Message, nameof( Insert_AusgeziffertePostenKreditoren ), MessageBoxButtons.OK, MessageBoxIcon.Error );
             }
             ErrorLogger.Log( "Fehler: ", exp );
+            return false;
          }
          finally
          {
             list.Clear();
          }
+         return true;
       }
       /// <summary>
       /// Writes Report_Bilanz items in a single WriteToServer call with no batching, so the whole
       /// list is held twice in memory, once as objects and once as DataTable rows, until list.Clear
       /// runs.
       /// </summary>
-      internal void Insert_BilanzGuv( List<IDataItem> list, string tabellenname )
+      internal bool Insert_BilanzGuv( List<IDataItem> list, string tabellenname )
       {
          try
          {
@@ -520,7 +526,7 @@ namespace TelroVo.DataCube.ZalvoVo
                if ( !ok )
                {
                   ErrorLogger.Log( "Verbindungsfehler SqlBulkCopy" );
-                  return;
+                  return false;
                }
 
                using ( SqlBulkCopy bulkCopy = new SqlBulkCopy( conn ) )
@@ -599,17 +605,19 @@ namespace TelroVo.DataCube.ZalvoVo
                MessageBox.Show( exp.Message, nameof( Insert_BilanzGuv ), MessageBoxButtons.OK, MessageBoxIcon.Error );
             }
             ErrorLogger.Log( "Fehler: ", exp );
+            return false;
          }
          finally
          {
             list.Clear();
          }
+         return true;
       }
       /// <summary>
       /// Writes FreieFelderMandant items in one unbatched call. Only the eight mapped properties
       /// are sent, and any other public property is buffered but ignored.
       /// </summary>
-      internal void Insert_FreieFelderMandant( List<IDataItem> list, string tabellenname )
+      internal bool Insert_FreieFelderMandant( List<IDataItem> list, string tabellenname )
       {
          try
          {
@@ -618,7 +626,7 @@ namespace TelroVo.DataCube.ZalvoVo
                if ( !ok )
                {
                   ErrorLogger.Log( "Verbindungsfehler SqlBulkCopy" );
-                  return;
+                  return false;
                }
 
                using ( SqlBulkCopy bulkCopy = new SqlBulkCopy( conn ) )
@@ -670,17 +678,19 @@ namespace TelroVo.DataCube.ZalvoVo
                MessageBox.Show( exp.Message, nameof( Insert_FreieFelderMandant ), MessageBoxButtons.OK, MessageBoxIcon.Error );
             }
             ErrorLogger.Log( "Fehler: ", exp );
+            return false;
          }
          finally
          {
             list.Clear();
          }
+         return true;
       }
       /// <summary>
       /// Writes FreiefelderStamm items in one unbatched call. The class name differs in case from
       /// the table key FreieFelderStamm, which is used only as the destination table name.
       /// </summary>
-      internal void Insert_FreieFelderStamm( List<IDataItem> list, string tabellenname )
+      internal bool Insert_FreieFelderStamm( List<IDataItem> list, string tabellenname )
       {
          try
          {
@@ -689,7 +699,7 @@ namespace TelroVo.DataCube.ZalvoVo
                if ( !ok )
                {
                   ErrorLogger.Log( "Verbindungsfehler SqlBulkCopy" );
-                  return;
+                  return false;
                }
 
                using ( SqlBulkCopy bulkCopy = new SqlBulkCopy( conn ) )
@@ -740,11 +750,13 @@ namespace TelroVo.DataCube.ZalvoVo
                MessageBox.Show( exp.Message, nameof( Insert_FreieFelderStamm ), MessageBoxButtons.OK, MessageBoxIcon.Error );
             }
             ErrorLogger.Log( "Fehler: ", exp );
+            return false;
          }
          finally
          {
             list.Clear();
          }
+         return true;
       }
    }
 }

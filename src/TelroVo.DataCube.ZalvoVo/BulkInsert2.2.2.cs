@@ -19,10 +19,10 @@ namespace TelroVo.DataCube.ZalvoVo
         /// block clears it. Every element must be a KanzleiLeistungen; any other IDataItem makes
         /// the foreach cast throw InvalidCastException, which the catch below logs.
         /// </summary>
-        internal void Insert_KanzLeistungen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzLeistungen(List<IDataItem> list, string tabellenname)
         {
-            // Every failure is caught here and never reaches the caller, so the caller cannot tell
-            // a full copy from a partial or skipped one. Batches already sent by WriteToServer
+            // Every failure is caught here and reaches the caller only as false, so the caller
+            // cannot tell a partial copy from a skipped one. Batches already sent by WriteToServer
             // before an error stay in the destination table. No transaction is shown around them.
             try
             {
@@ -36,7 +36,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // When the out flag is false, nothing is copied. The return still runs the
                         // finally block, so the list is cleared and its data is dropped.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
 
@@ -161,6 +161,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -168,6 +169,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Callers must not expect the list to still hold its items afterwards.
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -175,7 +177,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// the list must be a KanzleiMitarbeiter, and the list is always cleared when the method
         /// ends.
         /// </summary>
-        internal void Insert_KanzMitarbeiter(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzMitarbeiter(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -189,7 +191,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // When the out flag is false, nothing is copied, and the finally block
                         // still clears the list.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
 
@@ -265,18 +267,20 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Same flow for the invoice ledger, reading KanzleiRab items. Every element must be a
         /// KanzleiRab, and the list is always cleared when the method ends.
         /// </summary>
-        internal void Insert_KanzRechnungsausgangsbuch(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzRechnungsausgangsbuch(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -290,7 +294,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // When the out flag is false, nothing is copied, and the finally block
                         // still clears the list.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
 
@@ -372,18 +376,20 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Same flow for invoice line items, reading KanzleiRechPos items. Every element must be a
         /// KanzleiRechPos, and the list is always cleared when the method ends.
         /// </summary>
-        internal void Insert_KanzRechnungspositionen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzRechnungspositionen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -397,7 +403,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // When the out flag is false, nothing is copied, and the finally block
                         // still clears the list.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
 
@@ -515,18 +521,20 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Same flow for work processes, reading KanzleiVorgang items. Every element must be a
         /// KanzleiVorgang, and the list is always cleared when the method ends.
         /// </summary>
-        internal void Insert_KanzVorgaenge(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzVorgaenge(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -540,7 +548,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // When the out flag is false, nothing is copied, and the finally block
                         // still clears the list.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy sbc = new SqlBulkCopy(conn))
@@ -635,11 +643,13 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         #endregion
     }

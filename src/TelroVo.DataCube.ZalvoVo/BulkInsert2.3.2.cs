@@ -17,11 +17,10 @@ namespace TelroVo.DataCube.ZalvoVo
         /// succeeds, fails or never starts, the caller's list is empty afterwards because of the
         /// finally block. An empty list still opens a connection and writes zero rows.
         /// </summary>
-        internal void Insert_Kost1Bewegung(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost1Bewegung(List<IDataItem> list, string tabellenname)
         {
             // Every failure inside, from connecting through the server write, ends in the catch
-            // below, so this method never throws to its caller. The caller cannot tell from here
-            // whether the rows arrived.
+            // below, so this method never throws to its caller; it returns false instead.
             try
             {
                 using (var sqlConnection = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool success))
@@ -32,7 +31,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (success == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (var bulkCopy = new SqlBulkCopy(sqlConnection))
                     {
@@ -130,6 +129,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost1Bewegung", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -138,6 +138,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 list.Clear();
             }
 
+            return true;
         }
 
         /// <summary>
@@ -146,7 +147,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// type throws InvalidCastException, which is logged, and the list is cleared in every
         /// case.
         /// </summary>
-        internal void Insert_Kost1Plan(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost1Plan(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -155,7 +156,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (success == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (var bulkCopy = new SqlBulkCopy(sqlConnection))
                     {
@@ -225,12 +226,14 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost1Plan", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
 
+            return true;
         }
 
         /// <summary>
@@ -238,7 +241,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// mapping names. Those names must therefore also exist as public properties on
         /// Kost2Bewegung.
         /// </summary>
-        internal void Insert_Kost2Bewegung(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost2Bewegung(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -247,7 +250,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (success == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (var bulkCopy = new SqlBulkCopy(sqlConnection))
                     {
@@ -322,19 +325,21 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost2Bewegung", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
 
+            return true;
         }
 
         /// <summary>
         /// Same flow as Insert_Kost1Plan for Kost2Plan items, with the identical Ist and Plan
         /// mapping set.
         /// </summary>
-        internal void Insert_Kost2Plan(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost2Plan(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -343,7 +348,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (success == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (var bulkCopy = new SqlBulkCopy(sqlConnection))
                     {
@@ -413,12 +418,14 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost2Plan", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
 
+            return true;
         }
 
         /// <summary>
@@ -426,7 +433,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Otherwise it follows the same flow as the methods above, including clearing the list on
         /// every path.
         /// </summary>
-        internal void Insert_Lohn_Krankenkassen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_Krankenkassen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -435,7 +442,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (success == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (var bulkCopy = new SqlBulkCopy(sqlConnection))
                     {
@@ -500,19 +507,21 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Lohn_Krankenkassen", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
 
+            return true;
         }
 
         /// <summary>
         /// Writes LohnLohnarten items. Otherwise it follows the same flow as the methods above,
         /// including clearing the list on every path.
         /// </summary>
-        internal void Insert_Lohn_Lohnarten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_Lohnarten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -521,7 +530,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (success == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (var bulkCopy = new SqlBulkCopy(sqlConnection))
                     {
@@ -583,12 +592,14 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Lohn_Lohnarten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
 
+            return true;
         }
     }
 }

@@ -22,11 +22,11 @@ namespace TelroVo.DataCube.ZalvoVo
         /// LohnBewegungenTko, otherwise the cast in the row loop throws and the whole batch is
         /// not written.
         /// </summary>
-        internal void Insert_Lohn_Bewegungen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_Bewegungen(List<IDataItem> list, string tabellenname)
         {
             bool gespeichert = false;
             // Errors are logged, and shown in a dialog only in on-premise mode; they are never
-            // rethrown, so the caller cannot tell a failed load from a successful one.
+            // rethrown, and the method returns false instead.
             try
             {
                 using (SqlConnection cn = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out var b))
@@ -37,7 +37,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
 
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy copy = new SqlBulkCopy(cn))
@@ -142,7 +142,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
-
+                return false;
             }
             finally
             {
@@ -151,6 +151,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (gespeichert)
                     list.Clear();
             }
+            return true;
         }
     }
 }

@@ -16,10 +16,10 @@ namespace TelroVo.DataCube.ZalvoVo
         /// bulk copy, then empties the list. The list is always cleared when the method ends,
         /// whether the write succeeded, the connection failed or an exception was caught. Callers
         /// must not expect to reuse the items afterwards. Errors are never rethrown; they only
-        /// reach the log and, when running on site, a message box. A caller cannot tell from the
-        /// return value whether anything was written.
+        /// reach the log and, when running on site, a message box, and the method returns false
+        /// when the connection failed or an exception was caught.
         /// </summary>
-        internal void Insert_Lohn_LohnKonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_LohnKonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -33,7 +33,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // This path only logs. Unlike the catch block, it never shows a message
                         // box, even when running on site.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;                        
+                        return false;
                     }
                     using (SqlBulkCopy bulkCopy1 = new SqlBulkCopy(conn))
                     {
@@ -467,6 +467,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // The full exception is logged after any message box, so the log keeps the details
                 // that the box reduces to ex.Message.
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -475,6 +476,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // stored.
                 list.Clear();
             }
+            return true;
         }
     }
 }

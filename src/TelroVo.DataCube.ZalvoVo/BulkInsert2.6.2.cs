@@ -16,7 +16,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// mappings only name columns that must exist on both sides; they do not decide the order
         /// of the DataTable columns.
         /// </summary>
-        internal void Insert_Lohn_LohnStatus(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_LohnStatus(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -27,7 +27,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!bIsOpen)
                     {
                         ErrorLogger.Log($"Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(connection))
@@ -130,16 +130,18 @@ namespace TelroVo.DataCube.ZalvoVo
             catch (Exception exw)
             {
                 // The message box only appears on local installations. The error is logged in
-                // every case, and the exception is never rethrown, so callers cannot tell success
-                // from failure.
+                // every case, and the exception is never rethrown; the method returns false
+                // instead.
                 if (Statics.ApplicationRunOnpremise)
                     _ = MessageBox.Show($"{exw.Message}", "Insert_LohnStatus", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log($"Fehler: ", exw);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -147,7 +149,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// the DataTable never holds more than 50,000 rows. This method has no finally block, so
         /// after a failure the list keeps its items.
         /// </summary>
-        internal void Insert_KontenblattDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KontenblattDebitoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -156,7 +158,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!bIsOpen)
                     {
                         ErrorLogger.Log($"Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var transaction = connection.BeginTransaction())
@@ -291,7 +293,9 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (Statics.ApplicationRunOnpremise)
                     _ = MessageBox.Show($"{exw.Message}", "Insert_KontenblattDebitoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log($"Fehler: ", exw);
+                return false;
             }
+            return true;
         }
 
         /// <summary>
@@ -299,7 +303,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// with batches of 50,000 rows written in one transaction. It has no finally block, so
         /// the list stays filled after an error.
         /// </summary>
-        internal void Insert_KontenblattKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KontenblattKreditoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -308,7 +312,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!bIsOpen)
                     {
                         ErrorLogger.Log($"Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var transaction = connection.BeginTransaction())
@@ -435,7 +439,9 @@ namespace TelroVo.DataCube.ZalvoVo
                 if (Statics.ApplicationRunOnpremise)
                     _ = MessageBox.Show($"{exw.Message}", "Insert_KontenblattKreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log($"Fehler: ", exw);
+                return false;
             }
+            return true;
         }
     }
 }

@@ -14,7 +14,7 @@ namespace TelroVo.DataCube.ZalvoVo
 		/// Bulk-loads general-ledger account sheet rows into the given table in batches. The list
 		/// is always emptied on return, whether the load succeeded, failed, or never connected.
 		/// </summary>
-		internal void Insert_KontenblattSachkonten(List<IDataItem> list, string tabellenname)
+		internal bool Insert_KontenblattSachkonten(List<IDataItem> list, string tabellenname)
 		{
 			try
 			{
@@ -25,7 +25,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					if (!erfolgreich)
 					{
 						ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-						return;
+						return false;
 					}
 					using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(sqlConnection))
 					{
@@ -173,6 +173,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					MessageBox.Show(ex2.Message, "Insert_KontenblattSachkonten", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 				}
 				ErrorLogger.Log("Fehler: ", ex2);
+				return false;
 			}
 			finally
 			{
@@ -180,6 +181,7 @@ namespace TelroVo.DataCube.ZalvoVo
 				// and any caught exception, so the caller's list is always empty afterwards.
 				list.Clear();
 			}
+			return true;
 		}
 
 		/// <summary>
@@ -187,7 +189,7 @@ namespace TelroVo.DataCube.ZalvoVo
 		/// pairs, into the given table in a single write. Errors are logged only, never shown, and
 		/// the list is always emptied.
 		/// </summary>
-		internal void Insert_SaldenDebitoren(List<IDataItem> list, string tabellenname)
+		internal bool Insert_SaldenDebitoren(List<IDataItem> list, string tabellenname)
 		{
 			try
 			{
@@ -196,7 +198,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					if (!erfolgreich)
 					{
 						ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-						return;
+						return false;
 					}
 					using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(sqlConnection))
 					{
@@ -276,18 +278,20 @@ namespace TelroVo.DataCube.ZalvoVo
 			catch (Exception ex)
 			{
 				ErrorLogger.Log("Fehler: ", ex);
+				return false;
 			}
 			finally
 			{
 				list.Clear();
 			}
+			return true;
 		}
 
 		/// <summary>
 		/// Bulk-loads creditor balances with the same column layout as the debtor load, in a single
 		/// write; errors are logged only and the list is always emptied.
 		/// </summary>
-		internal void Insert_SaldenKreditoren(List<IDataItem> list, string tabellenname)
+		internal bool Insert_SaldenKreditoren(List<IDataItem> list, string tabellenname)
 		{
 			try
 			{
@@ -296,7 +300,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					if (!erfolgreich)
 					{
 						ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-						return;
+						return false;
 					}
 					using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(sqlConnection))
 					{
@@ -373,11 +377,13 @@ namespace TelroVo.DataCube.ZalvoVo
 			catch (Exception ex)
 			{
 				ErrorLogger.Log("Fehler: ", ex);
+				return false;
 			}
 			finally
 			{
 				list.Clear();
 			}
+			return true;
 		}
 
 		/// <summary>
@@ -385,7 +391,7 @@ namespace TelroVo.DataCube.ZalvoVo
 		/// creditor loads, in a single write; errors are logged only and the list is always
 		/// emptied.
 		/// </summary>
-		internal void Insert_SaldenSachkonten(List<IDataItem> list, string tabellenname)
+		internal bool Insert_SaldenSachkonten(List<IDataItem> list, string tabellenname)
 		{
 			try
 			{
@@ -394,7 +400,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					if (!erfolgreich)
 					{
 						ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-						return;
+						return false;
 					}
 					using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(sqlConnection))
 					{
@@ -471,11 +477,13 @@ namespace TelroVo.DataCube.ZalvoVo
 			catch (Exception ex)
 			{
 				ErrorLogger.Log("Fehler: ", ex);
+				return false;
 			}
 			finally
 			{
 				list.Clear();
 			}
+			return true;
 		}
 	}
 }

@@ -28,7 +28,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// in the list must be a StammDebitoren. Any other type throws InvalidCastException in the
         /// loop, and that is only logged or shown.
         /// </summary>
-        internal void Insert_StammDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammDebitoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -42,7 +42,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!_erfolgsmeldung)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(_verbindung))
@@ -193,6 +193,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammDebitoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -200,6 +201,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // connection. The caller's list is always empty afterwards.
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -207,7 +209,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// 50000-row batches. The items must be StammKreditoren, and the mapped names must match
         /// that class and the target table.
         /// </summary>
-        internal void Insert_StammKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammKreditoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -220,7 +222,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!_erfolgsmeldung)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(_verbindung))
@@ -356,18 +358,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammKreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // Always leaves the caller's list empty, including after a connection failure.
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Copies StammSachkonto records in one write, without batching, so the whole list is held
         /// in the DataTable at once. Every item must be a StammSachkonto.
         /// </summary>
-        internal void Insert_StammSachkonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammSachkonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -380,7 +384,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!_erfolgsmeldung)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(_verbindung))
@@ -461,18 +465,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammSachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // The caller's list is always empty after this method returns.
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Copies StammUnterkonto records in one write, without batching. Every item must be a
         /// StammUnterkonto.
         /// </summary>
-        internal void Insert_StammUnterkonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammUnterkonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -485,7 +491,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!_erfolgsmeldung)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(_verbindung))
@@ -561,19 +567,21 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammUnterkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // The caller's list is always empty after this method returns.
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Copies StammKost1 records in one write, without batching. These mappings use other names
         /// than the account methods, for example KostId and Nummer. Every item must be a
         /// StammKost1.
         /// </summary>
-        internal void Insert_StammKost1(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammKost1(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -586,7 +594,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!_erfolgsmeldung)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(_verbindung))
@@ -654,12 +662,14 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammKost1", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // The caller's list is always empty after this method returns.
                 list.Clear();
             }
+            return true;
         }
     }
 }

@@ -17,10 +17,10 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Writes all items as Report_Bilanz rows to tabellenname in one bulk copy. Errors are
-        /// logged, not rethrown, so the caller cannot tell success from failure. The list is always
+        /// logged, not rethrown, and the method returns false. The list is always
         /// empty afterwards.
         /// </summary>
-        internal void Insert_BilanzGuv(List<IDataItem> list, string tabellenname)
+        internal bool Insert_BilanzGuv(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -33,7 +33,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!ok)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(connection))
                     {
@@ -121,17 +121,19 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 // Errors here are only logged, never shown to the user, even on local installs.
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Same pattern as Insert_BilanzGuv for FreieFelderMandant items, in one write without
         /// batches; errors are also shown on local installs.
         /// </summary>
-        internal void Insert_FreieFelderMandant(List<IDataItem> list, string tabellenname)
+        internal bool Insert_FreieFelderMandant(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -140,7 +142,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!ok)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(connection))
                     {
@@ -193,16 +195,18 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_FreieFelderMandant", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Same pattern for FreiefelderStamm items, one write without batches.
         /// </summary>
-        internal void Insert_FreieFelderStamm(List<IDataItem> list, string tabellenname)
+        internal bool Insert_FreieFelderStamm(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -211,7 +215,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!ok)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(connection))
                     {
@@ -258,17 +262,19 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_FreieFelderStamm", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Writes KanzleiLeistungen items in batches of 50000 rows over one connection and one
         /// SqlBulkCopy. A failure after the first batch leaves a partial load in the target table.
         /// </summary>
-        internal void Insert_KanzLeistungen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzLeistungen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -277,7 +283,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!ok)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(connection))
                     {
@@ -392,17 +398,19 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_KanzLeistungen", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Writes KanzleiMitarbeiter items in batches of 50000 rows. A failure after the first
         /// batch leaves the earlier batches in the target table.
         /// </summary>
-        internal void Insert_KanzMitarbeiter(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzMitarbeiter(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -411,7 +419,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!ok)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(connection))
                     {
@@ -480,17 +488,19 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_KanzMitarbeiter", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Writes KanzleiRab items in batches of 50000 rows. Earlier batches remain written if a
         /// later one fails.
         /// </summary>
-        internal void Insert_KanzRechnungsausgangsbuch(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzRechnungsausgangsbuch(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -499,7 +509,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!ok)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sqlBulkCopy = new SqlBulkCopy(connection))
                     {
@@ -573,12 +583,14 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_KanzRechnungsausgangsbuch", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // The list is emptied whether the insert succeeded, failed or never connected.
                 list.Clear();
             }
+            return true;
         }
 
         #endregion

@@ -12,7 +12,7 @@ namespace TelroVo.DataCube.ZalvoVo
     {
         #region ***** Rechnungspositionen
 
-        internal void Insert_KanzRechnungspositionen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzRechnungspositionen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -21,7 +21,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!success)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(myConnection))
@@ -137,18 +137,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_KanzRechnungspositionen", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);           
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         #endregion
 
         #region ***** Vorgänge
 
-        internal void Insert_KanzVorgaenge(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KanzVorgaenge(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -157,7 +159,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!success)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(myConnection))
@@ -249,18 +251,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_KanzVorgaenge", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         #endregion
 
         #region ***** KOST1 Bewegungen
 
-        internal void Insert_Kost1Bewegung(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost1Bewegung(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -269,7 +273,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!success)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(myConnection))
@@ -348,18 +352,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost1Bewegung", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         #endregion
 
         #region ***** KOST1 Planungen
 
-        internal void Insert_Kost1Plan(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost1Plan(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -368,7 +374,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!success)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(myConnection))
@@ -442,18 +448,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost1Plan", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         #endregion
 
         #region ***** KOST2 Bewegungen
 
-        internal void Insert_Kost2Bewegung(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost2Bewegung(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -462,7 +470,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!success)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(myConnection))
@@ -541,11 +549,13 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_Kost2Bewegung", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         #endregion

@@ -16,7 +16,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// element of list must be a KontenblattKreditoren. Errors are logged and, on-premise,
         /// shown in a message box. Nothing is rethrown.
         /// </summary>
-        internal void Insert_KontenblattKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KontenblattKreditoren(List<IDataItem> list, string tabellenname)
         {
 
             try
@@ -31,7 +31,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (verbunden == false)
                     {
                        ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new System.Data.SqlClient.SqlBulkCopy(connection))
@@ -182,11 +182,13 @@ namespace TelroVo.DataCube.ZalvoVo
             catch (Exception ex)
             {
                 // Only on-premise installations show the dialog, and it blocks this thread until
-                // the user closes it. The exception is logged and not rethrown, so the caller
-                // cannot tell a failed insert from a successful one.
+                // the user closes it. The exception is logged and not rethrown; the method
+                // returns false.
                 if (Statics.ApplicationRunOnpremise) System.Windows.Forms.MessageBox.Show(ex.Message, "Insert_KontenblattKreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log($"Fehler: ", ex);
+                return false;
             }
+            return true;
         }
 
 
@@ -195,7 +197,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Insert_KontenblattKreditoren. Every element must be a KontenblattSachkonten, and the
         /// list is emptied on every way out of the method.
         /// </summary>
-        internal void Insert_KontenblattSachkonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KontenblattSachkonten(List<IDataItem> list, string tabellenname)
         {
 
             try
@@ -207,7 +209,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (verbunden == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
                    
@@ -341,10 +343,11 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-                // The exception is not rethrown. The caller learns of the failure only through the
-                // log or, on-premise, the dialog.
+                // The exception is not rethrown. The caller learns of the failure through the
+                // return value false; the user through the log or, on-premise, the dialog.
                 if (Statics.ApplicationRunOnpremise) System.Windows.Forms.MessageBox.Show(ex.Message, "Insert_KontenblattSachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 ErrorLogger.Log($"Fehler: ", ex);
+                return false;
             }
              finally
             {
@@ -354,6 +357,7 @@ namespace TelroVo.DataCube.ZalvoVo
             }
 
 
+            return true;
         }
 
 
@@ -361,7 +365,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Copies debtor balance records into tabellenname with a single write. Every element must
         /// be a SaldenDebitoren. The list is empty whenever the method returns.
         /// </summary>
-        internal void Insert_SaldenDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_SaldenDebitoren(List<IDataItem> list, string tabellenname)
         {
 
             try
@@ -375,7 +379,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (verbunden == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new System.Data.SqlClient.SqlBulkCopy(connection))
@@ -477,6 +481,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Errors here are only logged and never shown on screen, even on-premise. Nothing
                 // is rethrown.
                 ErrorLogger.Log($"Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -485,6 +490,7 @@ namespace TelroVo.DataCube.ZalvoVo
             }
 
 
+            return true;
         }
 
 
@@ -492,7 +498,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Copies creditor balance records into tabellenname with a single write. Every element
         /// must be a SaldenKreditoren. The list is empty whenever the method returns.
         /// </summary>
-        internal void Insert_SaldenKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_SaldenKreditoren(List<IDataItem> list, string tabellenname)
         {
 
             try
@@ -505,7 +511,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (verbunden == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new System.Data.SqlClient.SqlBulkCopy(connection))
@@ -602,9 +608,9 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-                // Logged only. No dialog and no rethrow, so the caller cannot tell that the insert
-                // failed.
+                // Logged only. No dialog and no rethrow; the method returns false.
                 ErrorLogger.Log($"Fehler: ", ex);
+                return false;
             }
            finally
             {
@@ -612,6 +618,7 @@ namespace TelroVo.DataCube.ZalvoVo
             }
 
 
+            return true;
         }
 
 

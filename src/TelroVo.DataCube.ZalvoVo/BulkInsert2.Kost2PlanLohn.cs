@@ -17,7 +17,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// caller's list is emptied on every path, even after a failed connection, so no rows are
         /// kept for a retry. Connection failures and other exceptions are logged and not rethrown.
         /// </summary>
-        internal void Insert_Kost2Plan(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Kost2Plan(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -30,7 +30,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // There is no exception here, so null is passed. The finally block still
                         // empties the list after this return.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
@@ -118,18 +118,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     _ = MessageBox.Show(_Exception.Message, "Insert_Kost2Plan", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", _Exception);
+                return false;
             }
             finally
             {
                 // This runs after success, after failure and after the early return alike.
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Same flow as Insert_Kost2Plan, but for health-insurer rows. Errors are only logged and
         /// are never shown to the user. The list is emptied on every path.
         /// </summary>
-        internal void Insert_Lohn_Krankenkassen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_Krankenkassen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -142,7 +144,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // There is no exception here, so null is passed. The list is still cleared
                         // in the finally block.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
@@ -215,17 +217,19 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 // The error is only logged, even in a local installation.
                 ErrorLogger.Log("Fehler: ", _Exception);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Same flow as Insert_Kost2Plan, but for wage types built from LohnLohnarten. Errors are
         /// only logged. The list is emptied on every path.
         /// </summary>
-        internal void Insert_Lohn_Lohnarten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_Lohnarten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -238,7 +242,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // There is no exception here, so null is passed. The list is still cleared
                         // in the finally block.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
@@ -302,17 +306,19 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 // The error is only logged, even in a local installation.
                 ErrorLogger.Log("Fehler: ", _Exception);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         /// <summary>
         /// Same flow as Insert_Kost2Plan, but for payroll entries built from LohnBewegungenTko.
         /// Errors are only logged. The list is emptied on every path.
         /// </summary>
-        internal void Insert_Lohn_Bewegungen(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_Bewegungen(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -325,7 +331,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // There is no exception here, so null is passed. The list is still cleared
                         // in the finally block.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy copy = new SqlBulkCopy(conn))
                     {
@@ -416,11 +422,13 @@ namespace TelroVo.DataCube.ZalvoVo
             {
                 // The error is only logged, even in a local installation.
                 ErrorLogger.Log("Fehler: ", _Exception);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         #endregion

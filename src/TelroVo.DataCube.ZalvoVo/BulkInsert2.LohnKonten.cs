@@ -14,10 +14,11 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Writes payroll account records into the table named by tabellenname in one bulk copy.
         /// Every element of list must be a non-null LohnKonten. Its public properties become
         /// DataTable columns, and the mappings below decide which of them are sent. The list is
-        /// consumed and is empty on return. Failures are logged instead of thrown, except when list
-        /// itself is null. An empty list still opens the connection and builds an empty table.
+        /// consumed and is empty on return. Failures are logged and return false instead of being
+        /// thrown, except when list itself is null. An empty list still opens the connection and
+        /// builds an empty table.
         /// </summary>
-        internal void Insert_Lohn_LohnKonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_LohnKonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -33,7 +34,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         // finally block still clears the list, so these records are not kept for
                         // another attempt.
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
                     using (SqlBulkCopy sql_bulkCopy = new SqlBulkCopy(sql_conn))
                     {
@@ -453,10 +454,11 @@ namespace TelroVo.DataCube.ZalvoVo
             catch (Exception ex)
             {
                 // Every exception from opening the connection, building the rows or writing ends
-                // here and is only logged. The method then returns normally, so a caller cannot
-                // tell a failed load from a successful one. On this path the table is not cleared
+                // here and is only logged. The method then returns false, so the caller can tell
+                // a failed load from a successful one. On this path the table is not cleared
                 // or disposed after the write.
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -467,6 +469,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // NullReferenceException that leaves the method, so list must not be null.
                 list.Clear();
             }
+            return true;
         }
 
 

@@ -17,10 +17,10 @@ namespace TelroVo.DataCube.ZalvoVo
     {
         /// <summary>
         /// Bulk-copies the LohnStatus items of the list into the table named by tabellenname in a
-        /// single write. Exceptions raised in the try are logged and not rethrown, so the caller
-        /// cannot tell from the call whether rows were written.
+        /// single write. Exceptions raised in the try are logged and not rethrown; the method then
+        /// returns false.
         /// </summary>
-        internal void Insert_Lohn_LohnStatus(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_LohnStatus(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -32,7 +32,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!connectionSucceeded)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy bulkCopy = new SqlBulkCopy(myConnection))
@@ -144,6 +144,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -151,13 +152,14 @@ namespace TelroVo.DataCube.ZalvoVo
                 // exception, so the caller's list is empty whenever this method returns.
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Bulk-copies the StammPersonal items of the list into the table named by tabellenname in
         /// a single write. Exceptions raised in the try are logged and not rethrown.
         /// </summary>
-        internal void Insert_Lohn_StammPersonal(List<IDataItem> list, string tabellenname)
+        internal bool Insert_Lohn_StammPersonal(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -166,7 +168,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!connectionSucceeded)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy bulkCopy = new SqlBulkCopy(myConnection))
@@ -334,6 +336,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
@@ -341,6 +344,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 // whenever this method returns.
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -348,7 +352,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Exceptions are logged and not rethrown, and on-premise installations also show them in a
         /// message box.
         /// </summary>
-        internal void Insert_KontenblattDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_KontenblattDebitoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -357,7 +361,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!connectionSucceeded)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (SqlBulkCopy bulkCopy = new SqlBulkCopy(myConnection))
@@ -506,7 +510,9 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
 
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
+            return true;
         }
     }
 }

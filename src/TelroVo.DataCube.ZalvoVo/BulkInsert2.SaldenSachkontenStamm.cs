@@ -15,7 +15,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// item must be a SaldenSachkonten, or the cast in the loop below throws. The method never
         /// rethrows: failures are only logged, and the caller's list is always empty afterwards.
         /// </summary>
-        internal void Insert_SaldenSachkonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_SaldenSachkonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -27,7 +27,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     // On a failed connection nothing is written. The return still runs the finally
                     // block, so the list is cleared and those items are dropped.
-                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return; }
+                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return false; }
 
                     using (SqlBulkCopy copy = new SqlBulkCopy(rcbCon))
                     {
@@ -135,9 +135,9 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     MessageBox.Show(ex.Message, "Insert_SaldenSachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
-                // The exception is logged and not rethrown, so the caller cannot tell a failed
-                // load from a successful one.
+                // The exception is logged and not rethrown; the method returns false.
                 ErrorLogger.Log("Fehler: ", ex); ;
+                return false;
             }
             finally
             {
@@ -146,6 +146,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 list.Clear();
             }
 
+            return true;
         }
 
         /// <summary>
@@ -153,7 +154,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// be a StammDebitoren. As with the balances, errors are logged rather than thrown, and the
         /// list is always emptied.
         /// </summary>
-        internal void Insert_StammDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammDebitoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -163,7 +164,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     // Without a connection the method logs and returns. The finally block still
                     // empties the list.
-                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return; }
+                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return false; }
 
                     using (SqlBulkCopy copy = new SqlBulkCopy(rcbCon))
                     {
@@ -310,19 +311,21 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammDebitoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // The list is emptied whether the load succeeded, returned early or threw.
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Loads StammKreditoren items into tabellenname, in batches of 50000 rows. Every item must
         /// be a StammKreditoren. Errors are logged, not thrown, and the list is always emptied.
         /// </summary>
-        internal void Insert_StammKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammKreditoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -332,7 +335,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     // Without a connection nothing is written, and the finally block still clears
                     // the list.
-                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return; }
+                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return false; }
 
                     using (SqlBulkCopy copy = new SqlBulkCopy(rcbCon))
                     {
@@ -472,19 +475,21 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammKreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 // The list is empty after every outcome.
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Loads StammSachkonto items into tabellenname in one single write. Every item must be a
         /// StammSachkonto. Errors are logged, not thrown, and the list is always emptied.
         /// </summary>
-        internal void Insert_StammSachkonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammSachkonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -493,7 +498,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 using (SqlConnection rcbCon = Sql_Helper.ErstelleVerbindung_Datenbank(server, database, user, password, out bool verb))
                 {
                     // A failed connection writes nothing, and the finally block clears the list.
-                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return; }
+                    if (verb == false) { ErrorLogger.Log("Verbindungsfehler SqlBulkCopy"); return false; }
 
                     using (SqlBulkCopy copy = new SqlBulkCopy(rcbCon))
                     {
@@ -583,12 +588,14 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_StammSachkonten", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex); ;
+                return false;
             }
             finally
             {
                 // The list ends up empty on success, early return or failure.
                 list.Clear();
             }
+            return true;
         }
 
     }

@@ -17,7 +17,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// this returns, whether the write succeeded, the connection failed or an exception was
         /// caught.
         /// </summary>
-        internal void Insert_StammUnterkonten(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammUnterkonten(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -31,7 +31,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (Rueckgabe == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     // SqlBulkCopy Initialisieren
@@ -131,22 +131,24 @@ namespace TelroVo.DataCube.ZalvoVo
                     // MessageBox.Show is modal and blocks this thread until the user closes it.
                     MessageBox.Show(e.Message, "Insert_StammUnterkonten", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 };
-                // The exception is not rethrown, so the caller cannot tell a failed insert from a
-                // successful one; only the log and, on local installs, the message box show it.
+                // The exception is not rethrown; the method returns false, and the log and, on
+                // local installs, the message box show it.
                 ErrorLogger.Log("Fehler: ", e);
+                return false;
             }
             finally
             {
                 // Clear List 
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Writes first cost-centre master rows in a single bulk copy with the same mapping as
         /// Insert_StammKost2. The list is always empty when this returns.
         /// </summary>
-        internal void Insert_StammKost1(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammKost1(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -156,7 +158,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (Rueckgabe == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     // SqlBulkCopy Initialisieren
@@ -239,22 +241,24 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(e.Message, "Insert_StammKost1", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 };
 
-                // Not rethrown, so the caller sees no failure; the finally block still empties the
+                // Not rethrown; the method returns false, and the finally block still empties the
                 // list.
                 ErrorLogger.Log("Fehler: ", e);
+                return false;
             }
             finally
             {
                 // Clear List 
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Writes second cost-centre master rows in a single bulk copy with the same mapping as
         /// Insert_StammKost1. The list is always empty when this returns.
         /// </summary>
-        internal void Insert_StammKost2(List<IDataItem> list, string tabellenname)
+        internal bool Insert_StammKost2(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -264,7 +268,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (Rueckgabe == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     // SqlBulkCopy Initialisieren
@@ -347,15 +351,17 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(e.Message, "Insert_StammKost2", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 };
 
-                // Not rethrown, so the caller sees no failure; the finally block still empties the
+                // Not rethrown; the method returns false, and the finally block still empties the
                 // list.
                 ErrorLogger.Log("Fehler: ", e);
+                return false;
             }
             finally
             {
                 // Clear List 
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
@@ -363,7 +369,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// the same OrgIdName and KontenRahmen. The list is always empty when this returns, also
         /// when the insert is skipped.
         /// </summary>
-        internal void Insert_SteuerSL(List<IDataItem> list, string tabellenname)
+        internal bool Insert_SteuerSL(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -373,7 +379,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (Rueckgabe == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     // Hier prüfen wir, ob die Daten bereits in der Datenbank vorhanden sind
@@ -417,7 +423,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             if (result > 0)
                             {
                                 // Wenn der Eintrag bereits vorhanden ist, brechen wir ab
-                                return;
+                                return true;
                             }
                         }
                     }
@@ -503,15 +509,16 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(e.Message, "Insert_SteuerSL", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 };
 
-                // Not rethrown, so a failed duplicate check or write looks like success to the
-                // caller.
+                // Not rethrown; a failed duplicate check or write returns false.
                 ErrorLogger.Log("Fehler: ", e);
+                return false;
             }
             finally
             {
                 // Clear List 
                 list.Clear();
             }
+            return true;
         }
 
         #endregion
@@ -522,7 +529,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// Writes open receivables in batches of up to 50,000 rows over one connection and one
         /// SqlBulkCopy. The list is always empty when this returns.
         /// </summary>
-        internal void Insert_OffenePostenDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_OffenePostenDebitoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -532,7 +539,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (Rueckgabe == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     // SqlBulkCopy Initialisieren
@@ -659,19 +666,21 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Not rethrown, so the caller cannot tell how many batches reached the table
                 // before a failure.
                 ErrorLogger.Log("Fehler: ", e);
+                return false;
             }
             finally
             {
                 // Clear List 
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Writes open payables in batches of up to 50,000 rows over one connection and one
         /// SqlBulkCopy. The list is always empty when this returns.
         /// </summary>
-        internal void Insert_OffenePostenKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_OffenePostenKreditoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -682,7 +691,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (Rueckgabe == false)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     // SqlBulkCopy Initialisieren
@@ -806,12 +815,14 @@ namespace TelroVo.DataCube.ZalvoVo
                 // Not rethrown, so the caller cannot tell how many batches reached the table
                 // before a failure.
                 ErrorLogger.Log("Fehler: ", e);
+                return false;
             }
             finally
             {
                 // Clear List 
                 list.Clear();
             }
+            return true;
         }
 
         #endregion

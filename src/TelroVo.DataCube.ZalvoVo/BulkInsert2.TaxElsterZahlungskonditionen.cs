@@ -22,7 +22,7 @@ namespace TelroVo.DataCube.ZalvoVo
 		private static readonly Dictionary<string, HashSet<string>> NullableDateColumnCache = new Dictionary<string, HashSet<string>>();
 		private static readonly object NullableDateColumnCacheLock = new object();
 
-		internal void Insert_TaxElster(List<IDataItem> list, string tabellenname)
+		internal bool Insert_TaxElster(List<IDataItem> list, string tabellenname)
 		{
 			try
 			{
@@ -32,7 +32,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					if (!verbunden)
 					{
 						ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-						return;
+						return false;
 					}
 					using (SqlBulkCopy bulkCopy = new SqlBulkCopy(verbindung))
 					{
@@ -107,14 +107,16 @@ namespace TelroVo.DataCube.ZalvoVo
 					MessageBox.Show(ex.Message, "Insert_TaxElster", MessageBoxButtons.OK, MessageBoxIcon.Error);
 				}
 				ErrorLogger.Log("Fehler: ", ex);
+				return false;
 			}
 			finally
 			{
 				list.Clear();
 			}
+			return true;
 		}
 
-		internal void Insert_Zahlungskonditionen(List<IDataItem> list, string tabellenname)
+		internal bool Insert_Zahlungskonditionen(List<IDataItem> list, string tabellenname)
 		{
 			try
 			{
@@ -124,7 +126,7 @@ namespace TelroVo.DataCube.ZalvoVo
 					if (!verbunden)
 					{
 						ErrorLogger.Log("Verbindungsfehler SqlBulkCopy", null);
-						return;
+						return false;
 					}
 
 					// Bereits vorhandene Daten derselben Organisation werden nicht erneut eingefügt
@@ -146,7 +148,7 @@ namespace TelroVo.DataCube.ZalvoVo
 							int anzahl = (int)befehl.ExecuteScalar();
 							if (anzahl > 0)
 							{
-								return;
+								return true;
 							}
 						}
 					}
@@ -200,11 +202,13 @@ namespace TelroVo.DataCube.ZalvoVo
 					MessageBox.Show(ex.Message, "Insert_Zahlungskonditionen", MessageBoxButtons.OK, MessageBoxIcon.Error);
 				}
 				ErrorLogger.Log("Fehler: ", ex);
+				return false;
 			}
 			finally
 			{
 				list.Clear();
 			}
+			return true;
 		}
 
 		// Tabellenname als SQL-Bezeichner quotieren (auch mehrteilige Namen wie Schema.Tabelle)

@@ -466,124 +466,126 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Dispatches on the exact, case-sensitive table name, which is also the destination table.
-        /// Unknown names and empty lists do nothing and leave the list untouched.
+        /// Unknown names and empty lists do nothing, leave the list untouched and return true.
+        /// Otherwise the insert's result is returned: false when it could not connect or failed.
         /// </summary>
-        public void BulkInsert_To_SqlDatabase(List<IDataItem> list, string TabelleName)
+        public bool BulkInsert_To_SqlDatabase(List<IDataItem> list, string TabelleName)
         {
             switch (TabelleName)
             {
                 case "BilanzGuv":
-                    if (list.Count > 0) { Insert_BilanzGuv(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_BilanzGuv(list, TabelleName); }
                     break;
                 case "AusgeziffertePostenDebitoren":
-                    if (list.Count > 0) { Insert_AusgeziffertePostenDebitoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_AusgeziffertePostenDebitoren(list, TabelleName); }
                     break;
                 case "AusgeziffertePostenKreditoren":
-                    if (list.Count > 0) { Insert_AusgeziffertePostenKreditoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_AusgeziffertePostenKreditoren(list, TabelleName); }
                     break;
                 case "FreieFelderMandant":
-                    if (list.Count > 0) { Insert_FreieFelderMandant(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_FreieFelderMandant(list, TabelleName); }
                     break;
                 case "FreieFelderStamm":
-                    if (list.Count > 0) { Insert_FreieFelderStamm(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_FreieFelderStamm(list, TabelleName); }
                     break;
                 case "KanzLeistungen":
-                    if (list.Count > 0) { Insert_KanzLeistungen(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KanzLeistungen(list, TabelleName); }
                     break;
                 case "KanzMitarbeiter":
-                    if (list.Count > 0) { Insert_KanzMitarbeiter(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KanzMitarbeiter(list, TabelleName); }
                     break;
                 case "KanzRechnungsausgangsbuch":
-                    if (list.Count > 0) { Insert_KanzRechnungsausgangsbuch(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KanzRechnungsausgangsbuch(list, TabelleName); }
                     break;
                 case "KanzRechnungspositionen":
-                    if (list.Count > 0) { Insert_KanzRechnungspositionen(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KanzRechnungspositionen(list, TabelleName); }
                     break;
                 case "KanzVorgaenge":
-                    if (list.Count > 0) { Insert_KanzVorgaenge(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KanzVorgaenge(list, TabelleName); }
                     break;
                 case "KontenblattDebitoren":
-                    if (list.Count > 0) { Insert_KontenblattDebitoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KontenblattDebitoren(list, TabelleName); }
                     break;
                 case "KontenblattKreditoren":
-                    if (list.Count > 0) { Insert_KontenblattKreditoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KontenblattKreditoren(list, TabelleName); }
                     break;
                 case "KontenblattSachkonten":
-                    if (list.Count > 0) { Insert_KontenblattSachkonten(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_KontenblattSachkonten(list, TabelleName); }
                     break;
                 case "Kost1Bewegung":
-                    if (list.Count > 0) { Insert_Kost1Bewegung(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Kost1Bewegung(list, TabelleName); }
                     break;
                 case "Kost1Plan":
-                    if (list.Count > 0) { Insert_Kost1Plan(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Kost1Plan(list, TabelleName); }
                     break;
                 case "Kost2Bewegung":
-                    if (list.Count > 0) { Insert_Kost2Bewegung(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Kost2Bewegung(list, TabelleName); }
                     break;
                 case "Kost2Plan":
-                    if (list.Count > 0) { Insert_Kost2Plan(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Kost2Plan(list, TabelleName); }
                     break;
                 case "LohnKrankenkassen":
-                    if (list.Count > 0) { Insert_Lohn_Krankenkassen(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Lohn_Krankenkassen(list, TabelleName); }
                     break;
                 case "LohnLohnarten":
-                    if (list.Count > 0) { Insert_Lohn_Lohnarten(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Lohn_Lohnarten(list, TabelleName); }
                     break;
                 case "LohnBewegungen":
-                    if (list.Count > 0) { Insert_Lohn_Bewegungen(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Lohn_Bewegungen(list, TabelleName); }
                     break;
                 case "LohnKonten":
-                    if (list.Count > 0) { Insert_Lohn_LohnKonten(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Lohn_LohnKonten(list, TabelleName); }
                     break;
                 case "LohnStatus":
-                    if (list.Count > 0) { Insert_Lohn_LohnStatus(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Lohn_LohnStatus(list, TabelleName); }
                     break;
                 case "OffenePostenDebitoren":
-                    if (list.Count > 0) { Insert_OffenePostenDebitoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_OffenePostenDebitoren(list, TabelleName); }
                     break;
                 case "OffenePostenKreditoren":
-                    if (list.Count > 0) { Insert_OffenePostenKreditoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_OffenePostenKreditoren(list, TabelleName); }
                     break;
                 case "SaldenDebitoren":
-                    if (list.Count > 0) { Insert_SaldenDebitoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_SaldenDebitoren(list, TabelleName); }
                     break;
                 case "SaldenKreditoren":
-                    if (list.Count > 0) { Insert_SaldenKreditoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_SaldenKreditoren(list, TabelleName); }
                     break;
                 case "SaldenSachkonten":
-                    if (list.Count > 0) { Insert_SaldenSachkonten(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_SaldenSachkonten(list, TabelleName); }
                     break;
                 case "StammDebitoren":
-                    if (list.Count > 0) { Insert_StammDebitoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_StammDebitoren(list, TabelleName); }
                     break;
                 case "StammKreditoren":
-                    if (list.Count > 0) { Insert_StammKreditoren(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_StammKreditoren(list, TabelleName); }
                     break;
                 case "StammKost1":
-                    if (list.Count > 0) { Insert_StammKost1(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_StammKost1(list, TabelleName); }
                     break;
                 case "StammKost2":
-                    if (list.Count > 0) { Insert_StammKost2(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_StammKost2(list, TabelleName); }
                     break;
                 case "StammPersonal":
-                    if (list.Count > 0) { Insert_Lohn_StammPersonal(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Lohn_StammPersonal(list, TabelleName); }
                     break;
                 case "StammSachkonten":
-                    if (list.Count > 0) { Insert_StammSachkonten(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_StammSachkonten(list, TabelleName); }
                     break;
                 case "StammUnterkonten":
-                    if (list.Count > 0) { Insert_StammUnterkonten(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_StammUnterkonten(list, TabelleName); }
                     break;
                 case "SteuerSL":
-                    if (list.Count > 0) { Insert_SteuerSL(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_SteuerSL(list, TabelleName); }
                     break;
                 case "TaxElster":
-                    if (list.Count > 0) { Insert_TaxElster(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_TaxElster(list, TabelleName); }
                     break;
                 case "Zahlungskonditionen":
-                    if (list.Count > 0) { Insert_Zahlungskonditionen(list, TabelleName); }
+                    if (list.Count > 0) { return Insert_Zahlungskonditionen(list, TabelleName); }
                     break;
             }
+            return true;
         }
 
         /// <summary>
@@ -591,7 +593,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// the cast in the loop throws. After this method the caller's list is always empty,
         /// whether it succeeded or failed.
         /// </summary>
-        internal void Insert_AusgeziffertePostenDebitoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_AusgeziffertePostenDebitoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -602,7 +604,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!verbunden)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(conn))
@@ -715,18 +717,20 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_AusgeziffertePostenDebitoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
 
         /// <summary>
         /// Same flow as Insert_AusgeziffertePostenDebitoren, with items of type
         /// AusgezifferteKreditoren.
         /// </summary>
-        internal void Insert_AusgeziffertePostenKreditoren(List<IDataItem> list, string tabellenname)
+        internal bool Insert_AusgeziffertePostenKreditoren(List<IDataItem> list, string tabellenname)
         {
             try
             {
@@ -737,7 +741,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     if (!verbunden)
                     {
                         ErrorLogger.Log("Verbindungsfehler SqlBulkCopy");
-                        return;
+                        return false;
                     }
 
                     using (var bulkCopy = new SqlBulkCopy(conn))
@@ -843,11 +847,13 @@ namespace TelroVo.DataCube.ZalvoVo
                     MessageBox.Show(ex.Message, "Insert_AusgeziffertePostenKreditoren", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 ErrorLogger.Log("Fehler: ", ex);
+                return false;
             }
             finally
             {
                 list.Clear();
             }
+            return true;
         }
         #endregion
     }

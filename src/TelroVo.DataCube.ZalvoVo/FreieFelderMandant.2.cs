@@ -222,7 +222,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     // All files are collected first and inserted once. The list is then replaced
                     // by an empty one, so the caller receives an empty list after a successful
-                    // load.
+                    // load. A failed insert keeps the files.
+                    bool gespeichert = true;
                     if (dataList != null)
                         if (dataList.Count > 0)
                         {
@@ -233,7 +234,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                 password = SqlPassword,
                                 server = SqlServer
                             };
-                            bulk.BulkInsert_To_SqlDatabase(dataList, "FreieFelderStamm");
+                            gespeichert = bulk.BulkInsert_To_SqlDatabase(dataList, "FreieFelderStamm");
                             dataList.TrimExcess();
                             dataList.Clear();
                             dataList = null;
@@ -244,7 +245,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         // The file is deleted even when some rows failed. Those rows cannot be
                         // read again from this file.
-                        if (File.Exists(filePath))
+                        if (gespeichert && File.Exists(filePath))
                         {
                             try
                             {

@@ -33,8 +33,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Reads every datatablefreiefelder.csv below the data folder and turns each data row into
-        /// one item per entry of Dict_FreieFelder. It loads all items in one bulk insert and then
-        /// deletes the processed files. The returned list is always empty, because it is replaced
+        /// one item per entry of Dict_FreieFelder. It loads all items in one bulk insert and then,
+        /// if it succeeded, deletes the processed files. The returned list is always empty, because it is replaced
         /// by a new list after the insert.
         /// </summary>
         public List<IDataItem> Get_Mandant_FreieFelder(GallaNex gallaNex, Faktoren faktoren)
@@ -232,8 +232,8 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
 
                     // One insert covers the items of all client folders. The source files are
-                    // only deleted after the insert. The insert logs its errors and does not
-                    // report them, so the files are deleted even when it fails.
+                    // only deleted after the insert, and kept when it fails.
+                    bool gespeichert = true;
                     if (_freieFelderMandantArray?.Count > 0)
                     {
                         BulkInsert2 bulkInsert = new BulkInsert2()
@@ -244,7 +244,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             server = _sqlServer,
                         };
 
-                        bulkInsert.BulkInsert_To_SqlDatabase(_freieFelderMandantArray, "FreieFelderMandant");
+                        gespeichert = bulkInsert.BulkInsert_To_SqlDatabase(_freieFelderMandantArray, "FreieFelderMandant");
 
                         _freieFelderMandantArray.TrimExcess();
                         _freieFelderMandantArray.Clear();
@@ -254,7 +254,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                     foreach (var item in _processedFiles)
                     {
-                        if (File.Exists(item))
+                        if (gespeichert && File.Exists(item))
                         {
                             try
                             {

@@ -101,6 +101,8 @@ namespace TelroVo.DataCube.ZalvoVo
             if (Directory.Exists(faktoren.Path_AddisonData))
             {
                 var filePaths = Directory.EnumerateFiles(Path.Combine(faktoren.Path_AddisonData), "datatableleistungen.csv".ToLower(), SearchOption.AllDirectories).ToList();
+                // A failed insert keeps the files not yet deleted.
+                bool gespeichert = true;
 
                 foreach (var filePath in filePaths)
                 {
@@ -364,7 +366,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                     password = SqlPassword,
                                                     server = SqlServer
                                                 };
-                                                bulk.BulkInsert_To_SqlDatabase(dataList, "KanzLeistungen");
+                                                gespeichert &= bulk.BulkInsert_To_SqlDatabase(dataList, "KanzLeistungen");
                                                 dataList.TrimExcess();
                                                 dataList.Clear();
                                                 dataList = null;
@@ -390,7 +392,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                         // The file is deleted even if some rows were dropped, so those rows cannot
                         // be re-read.
-                        if (File.Exists(filePath))
+                        if (gespeichert && File.Exists(filePath))
                         {
                             try
                             {

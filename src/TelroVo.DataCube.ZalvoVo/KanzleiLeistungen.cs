@@ -84,8 +84,9 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Clears this organisation's rows in KanzLeistungen and reads every
         /// datatableleistungen.csv below the data folder, loading rows in batches. It deletes each
-        /// file and its "-konvertiert" copy and rebuilds gallaNex.Dict_Taetigkeiten. It returns
-        /// null when a final insert ran, otherwise an empty list.
+        /// file once its rows are stored, and its "-konvertiert" copy, and rebuilds
+        /// gallaNex.Dict_Taetigkeiten. It returns null when a final insert ran, otherwise an empty
+        /// list.
         /// </summary>
         public List<IDataItem> Get_Kanzlei_Leistungen(GallaNex gallaNex, Faktoren faktoren)
         {
@@ -131,6 +132,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
+                            // Stays true only while every insert of this file succeeds; otherwise
+                            // the file is kept for the next run.
+                            bool gespeichert = true;
                             // Each file becomes a list of field arrays, split on ";" and read as
                             // code page 1252.
                             var _values = Faktoren.PrepareData(item, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252));
@@ -469,7 +473,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                             server = _sqlServer,
                                                         };
 
-                                                        _bulk.BulkInsert_To_SqlDatabase(_dataItemArray, "KanzLeistungen");
+                                                        gespeichert &= _bulk.BulkInsert_To_SqlDatabase(_dataItemArray, "KanzLeistungen");
 
                                                         _dataItemArray.TrimExcess();
                                                         _dataItemArray.Clear();
@@ -499,7 +503,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                             // The file is deleted after its rows are read, even when rows were
                             // dropped. Rows still waiting are loaded first, so they are in the
-                            // database before the file is removed.
+                            // database before the file is removed; a failed insert keeps the file.
                             if (_dataItemArray.Count > 0)
                             {
                                 var _bulkFile = new BulkInsert2()
@@ -510,12 +514,12 @@ namespace TelroVo.DataCube.ZalvoVo
                                     server = _sqlServer,
                                 };
 
-                                _bulkFile.BulkInsert_To_SqlDatabase(_dataItemArray, "KanzLeistungen");
+                                gespeichert &= _bulkFile.BulkInsert_To_SqlDatabase(_dataItemArray, "KanzLeistungen");
 
                                 _dataItemArray.Clear();
                             }
 
-                            if (File.Exists(item))
+                            if (gespeichert && File.Exists(item))
                             {
                                 try
                                 {

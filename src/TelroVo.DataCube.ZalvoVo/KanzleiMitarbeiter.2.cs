@@ -374,6 +374,7 @@ namespace TelroVo.DataCube.ZalvoVo
           }
 
 
+            bool gespeichert = true;
             if (lstKanzMa != null)
             {
               // All employees from all files are sent in one insert, so duplicates across offices
@@ -382,7 +383,7 @@ namespace TelroVo.DataCube.ZalvoVo
               {
                 #region BulkInsert: KanzMitarbeiter
                 BulkInsert2 bulkInsert2 = new BulkInsert2 { database = strSqlDbo, user = strSqlUser, password = strSqlPassword, server = strSqlServer };
-                bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzMa, "KanzMitarbeiter");
+                gespeichert = bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzMa, "KanzMitarbeiter");
 
               lstKanzMa.TrimExcess();
               lstKanzMa.Clear();
@@ -397,8 +398,8 @@ namespace TelroVo.DataCube.ZalvoVo
               #region Skript: Datei löschen
 
               // The file is deleted even if some of its rows were skipped, but only after the bulk
-              // insert above has run.
-              if (File.Exists(text_File))
+              // insert above has succeeded.
+              if (gespeichert && File.Exists(text_File))
               {
                 try
                 {

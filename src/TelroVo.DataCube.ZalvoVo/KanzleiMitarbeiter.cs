@@ -295,6 +295,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
                  }
 
+                bool gespeichert = true;
                 // Earlier rows are cleared only when at least one record was built, so a run
                 // without usable rows keeps the existing table content.
                 if (lstKanzleiMitarbeiter?.Count > 0)
@@ -316,7 +317,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         server = _server
                     };
                     // All employee records are inserted in a single call.
-                    bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzleiMitarbeiter, "KanzMitarbeiter");
+                    gespeichert = bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzleiMitarbeiter, "KanzMitarbeiter");
                     lstKanzleiMitarbeiter.TrimExcess();
                     lstKanzleiMitarbeiter.Clear();
                     lstKanzleiMitarbeiter = null;
@@ -326,10 +327,10 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 foreach (string path_file in lstReadFiles)
                 {
-                    // The export is deleted even when some of its rows were skipped. If the
-                    // delete fails, the error is logged (and shown on premise) and the file
-                    // stays, so it is read again on the next run.
-                    if (System.IO.File.Exists(path_file))
+                    // The export is deleted even when some of its rows were skipped, but kept when
+                    // the insert failed. If the delete fails, the error is logged (and shown on
+                    // premise) and the file stays, so it is read again on the next run.
+                    if (gespeichert && System.IO.File.Exists(path_file))
                     {
                         try
                         {

@@ -204,6 +204,7 @@ namespace TelroVo.DataCube.ZalvoVo
         // Unlike the employee import, this does not check whether the folder exists. A missing
         // folder throws out of this method.
         List<string> lst_directoryFiles = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechnungen.csv".ToLower(), SearchOption.AllDirectories).ToList<string>();
+        bool gespeichert = true;
 
         foreach (string text_File in lst_directoryFiles)
         {
@@ -404,7 +405,7 @@ namespace TelroVo.DataCube.ZalvoVo
                   {
                     #region BulkInsert
                     BulkInsert2 bulkInsert2 = new BulkInsert2 { database = strSqlDbo, user = strSqlUser, password = strSqlPassword, server = strSqlServer };
-                    bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzRab, "KanzRechnungsausgangsbuch");
+                    gespeichert &= bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzRab, "KanzRechnungsausgangsbuch");
 
                     lstKanzRab.TrimExcess();
                     lstKanzRab.Clear();
@@ -422,7 +423,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
             #region Skript: Datei löschen
 
-            // The source is queued here and deleted only after the final insert has run.
+            // The source is queued here and deleted only after the final insert has succeeded.
             lstFilesToDelete.Add(text_File);
 
 
@@ -469,7 +470,7 @@ namespace TelroVo.DataCube.ZalvoVo
           {
             #region BulkInsert
             BulkInsert2 bulkInsert2 = new BulkInsert2 { database = strSqlDbo, user = strSqlUser, password = strSqlPassword, server = strSqlServer };
-            bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzRab, "KanzRechnungsausgangsbuch");
+            gespeichert &= bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzRab, "KanzRechnungsausgangsbuch");
 
             lstKanzRab.TrimExcess();
             lstKanzRab.Clear();
@@ -480,9 +481,10 @@ namespace TelroVo.DataCube.ZalvoVo
           }
         }
 
+        // A failed insert keeps every file, since a batch can hold rows of several files.
         foreach (string fileToDelete in lstFilesToDelete)
         {
-          if (File.Exists(fileToDelete))
+          if (gespeichert && File.Exists(fileToDelete))
           {
             try
             {

@@ -79,7 +79,7 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Reads every datatablerechnungen.csv below Path_AddisonData and replaces the
         /// organisation's KanzRechnungsausgangsbuch rows. Records are inserted in batches and each
-        /// file is deleted after reading.
+        /// file is deleted once its records are inserted; a failed insert keeps the file.
         /// </summary>
         public List<IDataItem> Get_Kanzlei_Rechnungsausgangsbuch(GallaNex gallaNex, Parameter.Faktoren faktoren)
         {
@@ -115,6 +115,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     line = 0;
                     DictRab = new Dictionary<string, int>();
+                    bool gespeichert = true;
                     
                     // Files are split on ";" and decoded as Windows-1252. The "Gebühr" header only
                     // matches under this decoding.
@@ -325,7 +326,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                     };
                                     // Each flush writes the current list and then starts a new
                                     // empty one.
-                                    bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzleiRechnungsausgangsbuch, "KanzRechnungsausgangsbuch");
+                                    gespeichert &= bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzleiRechnungsausgangsbuch, "KanzRechnungsausgangsbuch");
                                     lstKanzleiRechnungsausgangsbuch.TrimExcess();
                                     lstKanzleiRechnungsausgangsbuch.Clear();
                                     lstKanzleiRechnungsausgangsbuch = null;
@@ -335,9 +336,23 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                     }
 
-                    // If the delete fails, the error is logged (and shown on premise) and the file
-                    // stays, so it is read again on the next run.
-                    if (System.IO.File.Exists(path_file))
+                    // Rows still waiting are written before the file is deleted.
+                    if (lstKanzleiRechnungsausgangsbuch.Count > 0)
+                    {
+                        var bulkInsert2 = new BulkInsert2
+                        {
+                            database = _db,
+                            user = _user,
+                            password = _pass,
+                            server = _server
+                        };
+                        gespeichert &= bulkInsert2.BulkInsert_To_SqlDatabase(lstKanzleiRechnungsausgangsbuch, "KanzRechnungsausgangsbuch");
+                    }
+
+                    // A failed insert keeps the file. If the delete fails, the error is logged
+                    // (and shown on premise) and the file stays, so it is read again on the next
+                    // run.
+                    if (gespeichert && System.IO.File.Exists(path_file))
                     {
                         try
                         {

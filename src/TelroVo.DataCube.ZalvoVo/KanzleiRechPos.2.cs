@@ -393,6 +393,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
             // With batching off, source files are deleted only after the final insert has run.
             List<string> pendingDeletes = new List<string>();
+            // A failed insert keeps the files not yet deleted.
+            bool gespeichert = true;
 
             // Every subfolder of the export path is searched. Each match is expected to lie
             // directly in a folder named after the office number.
@@ -1228,7 +1230,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 password = sqlpassword,
                                                 server = sqlserver
                                             };
-                                            bulkInsert.BulkInsert_To_SqlDatabase(iTables, "KanzRechnungspositionen");
+                                            gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(iTables, "KanzRechnungspositionen");
 
                                             // The list is released and rebuilt so the next batch
                                             // starts empty. Nothing in the list is read again
@@ -1274,7 +1276,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         pendingDeletes.Add(fname);
                     }
-                    else if (File.Exists(fname))
+                    else if (gespeichert && File.Exists(fname))
                     {
                         try
                         {
@@ -1338,7 +1340,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         password = sqlpassword,
                         server = sqlserver
                     };
-                    bulkInsert.BulkInsert_To_SqlDatabase(iTables, "KanzRechnungspositionen");
+                    gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(iTables, "KanzRechnungspositionen");
 
                     iTables.TrimExcess();
                     iTables.Clear();
@@ -1350,7 +1352,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
             foreach (string pending in pendingDeletes)
             {
-                if (File.Exists(pending))
+                if (gespeichert && File.Exists(pending))
                 {
                     try
                     {

@@ -189,6 +189,7 @@ namespace TelroVo.DataCube.ZalvoVo
             // export, and its parent folder name becomes the Kanzlei number.
             var files = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablerechpos.csv", SearchOption.AllDirectories).ToList();
             var zuLoeschendeDateien = new List<string>();
+            bool gespeichert = true;
 
             if (files.Count > 0)
             {
@@ -1052,7 +1053,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                 server = serverName
                                             };
 
-                                            bulkInsert.BulkInsert_To_SqlDatabase(list_Sap, "KanzRechnungspositionen");
+                                            gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(list_Sap, "KanzRechnungspositionen");
 
                                             // A new list replaces the flushed one, so rows added
                                             // later start a fresh batch. Nothing is inserted
@@ -1114,7 +1115,7 @@ namespace TelroVo.DataCube.ZalvoVo
             }
 
             // The last partial batch is written after every file has been processed. The source
-            // files are deleted only after this insert has run.
+            // files are deleted only after this insert has succeeded.
             if (list_Sap?.Count > 0)
             {
                 var bulkInsert = new BulkInsert2
@@ -1125,17 +1126,18 @@ namespace TelroVo.DataCube.ZalvoVo
                     server = serverName
                 };
 
-                bulkInsert.BulkInsert_To_SqlDatabase(list_Sap, "KanzRechnungspositionen");
+                gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(list_Sap, "KanzRechnungspositionen");
                 
                 list_Sap.TrimExcess();
                 list_Sap.Clear();
                 list_Sap = null;
             }
 
+            // A failed insert keeps every file, since a batch can hold rows of several files.
             // Delete errors are logged, and shown in a message box only on premise.
             foreach (var pfad in zuLoeschendeDateien)
             {
-                if (File.Exists(pfad))
+                if (gespeichert && File.Exists(pfad))
                 {
                     try
                     {

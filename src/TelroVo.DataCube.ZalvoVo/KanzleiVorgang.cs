@@ -113,6 +113,9 @@ namespace TelroVo.DataCube.ZalvoVo
                     // The list is set to null after each file's final insert, so it is recreated
                     // here for the next file.
                     if (_Kanzleien == null) _Kanzleien = new List<IDataItem>();
+                    // Stays true only while every insert of this file succeeds; otherwise the
+                    // file is kept for the next run.
+                    bool gespeichert = true;
 
                     // get the data correct separated as well as the right stlye codepage 1252
                     List<string[]> _dataList = Faktoren.PrepareData(pathName, new[] { ";" }, System.Text.Encoding.GetEncoding(1252));
@@ -405,7 +408,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                             password = sqlPwd,
                                             server = sqlServer
                                         };
-                                        bulkInsert2.BulkInsert_To_SqlDatabase(_Kanzleien, "KanzVorgaenge");
+                                        gespeichert &= bulkInsert2.BulkInsert_To_SqlDatabase(_Kanzleien, "KanzVorgaenge");
                                         _Kanzleien.TrimExcess();
                                         _Kanzleien.Clear();
                                         _Kanzleien = null;
@@ -439,7 +442,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             password = sqlPwd,
                             server = sqlServer
                         };
-                        bulkInsert2.BulkInsert_To_SqlDatabase(_Kanzleien, "KanzVorgaenge");
+                        gespeichert &= bulkInsert2.BulkInsert_To_SqlDatabase(_Kanzleien, "KanzVorgaenge");
                         _Kanzleien.TrimExcess();
                         _Kanzleien.Clear();
                         // After this the list is null; the next file recreates it, and the
@@ -448,7 +451,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     }
 
                     // delete big csv file
-                    if (File.Exists(pathName))
+                    if (gespeichert && File.Exists(pathName))
                     {
                         try
                         {

@@ -340,6 +340,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 if (addAufbereitungPfadList.Count > 0)
                 {
+                    // A failed insert keeps the files not yet deleted.
+                    bool gespeichert = true;
                     foreach (var t in addAufbereitungPfadList)
                     {
                         try
@@ -692,7 +694,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                         password = sqlPassword,
                                                         server = sqlServer
                                                     };
-                                                bulkInsert
+                                                gespeichert &= bulkInsert
                                                     .BulkInsert_To_SqlDatabase(dataItemList, nameof(TaxElster));
 
                                                 // The batch is emptied and released and a collection
@@ -724,7 +726,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
 
                             // delete old file
-                            if (File.Exists(t))
+                            if (gespeichert && File.Exists(t))
                             {
                                 try
                                 {

@@ -242,6 +242,7 @@ namespace TelroVo.DataCube.ZalvoVo
                     {
                         try
                         {
+                            bool gespeichert = true;
                             // Each row comes back as an array of cells split on ";", read with the
                             // Windows-1252 code page.
                             List<string[]> faktorenDaten = Faktoren.PrepareData(file, new string[] { ";" }, Encoding.GetEncoding(1252));
@@ -604,7 +605,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                     password = sqlPassword,
                                                     server = sqlServer,
                                                 };
-                                                bulkInsert.BulkInsert_To_SqlDatabase(uniqueTaxElster, "TaxElster");
+                                                gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(uniqueTaxElster, "TaxElster");
 
                                                 uniqueTaxElster.TrimExcess();
                                                 uniqueTaxElster.Clear();
@@ -639,13 +640,14 @@ namespace TelroVo.DataCube.ZalvoVo
                                     password = sqlPassword,
                                     server = sqlServer
                                 };
-                                bulkInsert.BulkInsert_To_SqlDatabase(uniqueTaxElster, "TaxElster");
+                                gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(uniqueTaxElster, "TaxElster");
                                 uniqueTaxElster = new List<IDataItem>();
                             }
                             // Lösche alte Datei
-                            if (File.Exists(file))
+                            if (gespeichert && File.Exists(file))
                             {
-                                // Deletion runs only when no exception escaped to the outer catch;
+                                // Deletion runs only when every insert of the file succeeded and
+                                // no exception escaped to the outer catch;
                                 // a failed delete shows a message box only when the
                                 // application runs on-premise.
                                 try

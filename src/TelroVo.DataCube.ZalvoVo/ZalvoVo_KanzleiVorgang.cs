@@ -83,7 +83,7 @@ namespace TelroVo.DataCube.ZalvoVo
             string _SqlPassword = Profile.Base64Decode(faktoren.SqlPassword);
 
             // The file name is matched case-insensitively on Windows, and all subdirectories are
-            // searched. Every matching file is processed and then deleted.
+            // searched. Every matching file is processed and then deleted, unless an insert fails.
             var allFiles = Directory.EnumerateFiles(faktoren.Path_AddisonData, $"{"vorgang.csv"}".ToLower(), SearchOption.AllDirectories).ToList();
             foreach (var pathCSV in allFiles)
             {
@@ -91,6 +91,7 @@ namespace TelroVo.DataCube.ZalvoVo
                 {
                     if (list == null) { list = new List<IDataItem>(); }
                     string fileName = pathCSV;
+                    bool gespeichert = true;
 
                     //Reading CSV file and Store all lines into string array
                     var allLines = Faktoren.PrepareData(pathCSV, new string[] { ";" }, System.Text.Encoding.GetEncoding(1252));
@@ -355,7 +356,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                             password = _SqlPassword,
                                             server = _SqlServer
                                         };
-                                        bulk.BulkInsert_To_SqlDatabase(list, "KanzVorgaenge");
+                                        gespeichert &= bulk.BulkInsert_To_SqlDatabase(list, "KanzVorgaenge");
                                         list.TrimExcess();
                                         // Clearing and replacing the local reference does not
                                         // reach the caller's list. Rows already flushed stay on
@@ -407,7 +408,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                 password = _SqlPassword,
                                 server = _SqlServer
                             };
-                            bulk.BulkInsert_To_SqlDatabase(list, "KanzVorgaenge");
+                            gespeichert &= bulk.BulkInsert_To_SqlDatabase(list, "KanzVorgaenge");
                             list.TrimExcess();
                             // After the final flush list is null, so the next CSV file in the loop
                             // starts with a new list.
@@ -415,9 +416,9 @@ namespace TelroVo.DataCube.ZalvoVo
                             GC.Collect(); GC.WaitForPendingFinalizers();
                         }
                     }
-                    // The CSV is deleted only after its remaining rows are inserted. The insert
-                    // logs its errors and does not report them, so the file goes even when it fails.
-                    if (System.IO.File.Exists(pathCSV)) {
+                    // The CSV is deleted only after its remaining rows are inserted, and kept when
+                    // an insert fails.
+                    if (gespeichert && System.IO.File.Exists(pathCSV)) {
                         try
                         {
                             System.IO.File.Delete(pathCSV); //Delete Original File

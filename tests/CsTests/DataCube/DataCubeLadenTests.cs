@@ -110,6 +110,36 @@ CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportda
         }
 
         [Fact]
+        public void Kanzleidateien_bleiben_liegen_wenn_das_Speichern_scheitert()
+        {
+            // tables without the loaders' columns: the old rows go, the bulk copy then fails
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzVorgaenge, KanzLeistungen;
+CREATE TABLE KanzVorgaenge (OrgIdName VARCHAR(100)); CREATE TABLE KanzLeistungen (OrgIdName VARCHAR(100))");
+            string ordner = Ordner();
+            Directory.CreateDirectory(Path.Combine(ordner, "7"));
+            string vorgang = Path.Combine(ordner, "7", "vorgang.csv");
+            string leistungen = Path.Combine(ordner, "7", "datatableleistungen.csv");
+            File.WriteAllText(vorgang, "KanzleiNr;Mandant;Mandantenname\r\n7;1000;Muster GmbH\r\n", Encoding.GetEncoding(1252));
+            File.WriteAllText(leistungen, "MandantNr;Mandant\r\n1000;Muster GmbH\r\n", Encoding.GetEncoding(1252));
+            bool onpremise = Statics.ApplicationRunOnpremise;
+            Statics.ApplicationRunOnpremise = false;
+            try
+            {
+                GallaNex gallaNex = new GallaNex();
+                // as in a run: the activities of the services come first
+                gallaNex.Get_Kanzlei_Leistungen(Faktoren(ordner));
+                gallaNex.Get_Kanzlei_Vorgaenge(Faktoren(ordner));
+
+                Assert.Equal(new[] { true, true }, new[] { File.Exists(vorgang), File.Exists(leistungen) });
+            }
+            finally
+            {
+                Statics.ApplicationRunOnpremise = onpremise;
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
         public void Elster_Auftraege_werden_mit_Status_Projekt_und_Zeitraum_geladen()
         {
             SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS TaxElster;
