@@ -311,11 +311,12 @@ namespace TelroVo.DataCube.Parameter
             return faktoren;
         }
         /// <summary>
-        /// Loads the profile at the given full path for unattended runs; unlike Profil_Load there
-        /// is no default data path and no fallback to the standard profile.
+        /// Loads the profile at the given full path for unattended runs; a missing data path gets
+        /// the default of Profil_Load, but unlike it there is no fallback to the standard profile.
         /// </summary>
         public Faktoren Profil_Automatik(Faktoren faktoren, string PathProfil)
         {
+            string configFile = Path.Combine(Registry.GetValue(@"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations", "ZMIS", "")?.ToString() ?? string.Empty, "Daten");
             string PathApp = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ADDISON", "AddisonDataCube");
 
             if (File.Exists(Path.Combine(PathApp, "AddisonDataCube.json")) == true)
@@ -328,6 +329,10 @@ namespace TelroVo.DataCube.Parameter
 
                     if (faktoren != null)
                     {
+                        if (string.IsNullOrEmpty(faktoren.Path_AddisonData))
+                        {
+                            faktoren.Path_AddisonData = Path.Combine(configFile, "OfficeProfile", "5");
+                        }
                         //Zusätzlich Profildateien in den Statics hinzufügen
                         Statics.Path_Addison_Data = faktoren.Path_AddisonData;
                     }

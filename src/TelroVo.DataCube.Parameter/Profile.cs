@@ -275,6 +275,8 @@ namespace TelroVo.DataCube.Parameter
         /// <returns></returns>
         public Faktoren Profil_Automatik(Faktoren faktoren, string PathProfil)
         {
+            string APP_Key_AppDir = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\WOW6432Node\\DORRINEX\\Setup\\Destinations", "ZMIS", "")?.ToString() ?? string.Empty;
+            string Path_Dorrinex_Daten = Path.Combine(APP_Key_AppDir, "Daten");
             string Path_Profilordner = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DORRINEX", "DorrinexDataCube");
 
             if (File.Exists(Path.Combine(Path_Profilordner, "DorrinexDataCube.json")))
@@ -285,6 +287,11 @@ namespace TelroVo.DataCube.Parameter
                     faktoren = JsonSerializer.Deserialize<Faktoren>(jsonString_Profil);
                     if (faktoren != null)
                     {
+                        // A missing data path gets the default of Profil_Load.
+                        if (string.IsNullOrEmpty(faktoren.Path_AddisonData))
+                        {
+                            faktoren.Path_AddisonData = Path.Combine(Path_Dorrinex_Daten, "OfficeProfile", "5");
+                        }
                         Statics.Path_Addison_Data = faktoren.Path_AddisonData;
                     }
                 }

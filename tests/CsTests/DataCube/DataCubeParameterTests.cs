@@ -90,6 +90,37 @@ namespace CsTests.DataCube
         }
 
         [Fact]
+        public void Automatik_Profil_ohne_Datenpfad_nimmt_den_Standardpfad_wie_Profil_Load()
+        {
+            const string schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\DORRINEX\Setup\Destinations";
+            string profilordner = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DORRINEX", "DorrinexDataCube");
+            string master = Path.Combine(profilordner, "DorrinexDataCube.json");
+            bool masterNeu = !File.Exists(master);
+            string zmis = Path.Combine(Path.GetTempPath(), "DataCubeZmis" + Guid.NewGuid().ToString("N"));
+            string profil = Path.Combine(Path.GetTempPath(), "DataCubeProfil" + Guid.NewGuid().ToString("N") + ".json");
+            // a profile as the generated standard.json: no data path
+            File.WriteAllText(profil, "{\"ProfileFile\":\"standard.json\",\"SqlDbo\":\"\"}");
+            Directory.CreateDirectory(profilordner);
+            if (masterNeu) File.WriteAllText(master, "{\"Master\":\"standard.json\"}");
+            object altZmis = Microsoft.Win32.Registry.GetValue(schluessel, "ZMIS", null);
+            Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", zmis);
+            try
+            {
+                Faktoren faktoren = new Profile().Profil_Automatik(new Faktoren(), profil);
+
+                string standard = Path.Combine(zmis, "Daten", "OfficeProfile", "5");
+                Assert.Equal(new[] { standard, standard }, new[] { faktoren.Path_AddisonData, Statics.Path_Addison_Data });
+            }
+            finally
+            {
+                if (altZmis != null) Microsoft.Win32.Registry.SetValue(schluessel, "ZMIS", altZmis);
+                else using (var key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SOFTWARE\WOW6432Node\DORRINEX\Setup\Destinations", true)) key?.DeleteValue("ZMIS", false);
+                if (masterNeu) File.Delete(master);
+                File.Delete(profil);
+            }
+        }
+
+        [Fact]
         public void ToMain_liest_jeden_ldb_Abschnitt_mit_seinen_eigenen_Werten()
         {
             const string schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations";
