@@ -533,10 +533,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
         }
 
         /// <summary>
-        /// Builds one data row in the same column order as HeaderPersonenkonto. Values are joined
-        /// as they stand, with no quoting or escaping, so a value that holds the delimiter or a
-        /// line break adds fields or rows to the output. Null strings come out as empty fields,
-        /// because string concatenation treats null as empty.
+        /// Builds one data row in the same column order as HeaderPersonenkonto. The short name is
+        /// enclosed in quotes, as in the open-item rows; other values are joined as they stand, so
+        /// a value that holds the delimiter or a line break adds fields or rows to the output. Null
+        /// strings come out as empty fields, because string concatenation treats null as empty.
         /// </summary>
         public string StringAusgabe(Faktoren faktoren)
         {
@@ -546,7 +546,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
             bodyString += MANDANT.ToString() + delimeter;
             bodyString += KONTO.ToString() + delimeter;
-            bodyString += KURZBEZ + delimeter;
+            bodyString += "\"" + KURZBEZ + "\"" + delimeter;
             bodyString += BEZEICHNUNG + delimeter;
             bodyString += BEZEICHNUNG2 + delimeter;
             bodyString += BEZEICHNUNG3 + delimeter;

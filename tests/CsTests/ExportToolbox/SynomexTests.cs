@@ -144,5 +144,42 @@ namespace CsTests.ExportToolbox
                 if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
             }
         }
+
+        /// <summary>
+        /// The individual export 2513575 run on a customer whose short name holds the delimiter:
+        /// the short name stays one column in the customer master file.
+        /// </summary>
+        [Fact]
+        public void ChoiceStammDebitorenKurzbezeichnungMitTrennzeichen()
+        {
+            string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Directory.CreateDirectory(ziel);
+                string daten = Path.Combine(ziel, "AddisonDaten.json");
+                File.WriteAllText(daten, File.ReadAllText(Daten).Replace("\"Kunde Müller\"", "\"Müller; Söhne\""));
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", daten);
+                Steuerung steuerung = new Steuerung();
+                steuerung.DatenbankVerbinden(new Parameter { AddisonUser = "ADMIN", AddisonPassword = "geheim" });
+
+                steuerung.Get_Indv_2513575_Choice(new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel }, new Parameter());
+
+                using (var leser = new Microsoft.VisualBasic.FileIO.TextFieldParser(Directory.GetFiles(ziel, "*_Stamm_Debitoren_*", SearchOption.AllDirectories).Single(), Encoding.UTF8))
+                {
+                    leser.SetDelimiters(";");
+                    leser.HasFieldsEnclosedInQuotes = true;
+                    int spalten = leser.ReadFields().Length;
+                    string[] felder = leser.ReadFields();
+                    Assert.Equal(spalten, felder.Length);
+                    Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
+                }
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
     }
 }
