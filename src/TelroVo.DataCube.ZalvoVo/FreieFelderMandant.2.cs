@@ -28,9 +28,9 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Reads every datatablefreiefelder.csv under Path_AddisonData and its subfolders,
         /// bulk-loads all records into FreieFelderStamm in one call, and deletes each file read once
-        /// the insert has run. The returned list is only non-empty when no insert ran. Rows are checked
-        /// against gallaNex.Dict_FreieFelder, so that map must hold one entry per CSV column, in
-        /// column order, before this is called.
+        /// the insert has succeeded. The returned list is only non-empty when no insert ran. Rows
+        /// are checked against gallaNex.Dict_FreieFelder, so that map must hold one entry per CSV
+        /// column, in column order, before this is called.
         /// </summary>
         public List<IDataItem> Get_Mandant_FreieFelder(GallaNex gallaNex, Faktoren faktoren)
         {
@@ -49,7 +49,7 @@ namespace TelroVo.DataCube.ZalvoVo
             if (Directory.Exists(faktoren.Path_AddisonData))
             {
                 // AllDirectories means a file at any depth is picked up, and every one of them is
-                // deleted after reading.
+                // deleted once stored.
                 var filePaths = Directory.EnumerateFiles(faktoren.Path_AddisonData, "datatablefreiefelder.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
                 if (filePaths.Count > 0)
                 {

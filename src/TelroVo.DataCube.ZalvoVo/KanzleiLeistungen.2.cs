@@ -79,9 +79,9 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Reads every datatableleistungen.csv below Path_AddisonData, maps columns by their header
         /// names, and loads rows into KanzLeistungen. When batching is enabled this happens in
-        /// batches, otherwise all at the end. Processed files and their "-konvertiert" copies are
-        /// deleted. Dict_Taetigkeiten on gallaNex is reset here and filled with activity number
-        /// to name.
+        /// batches, otherwise once per file. Each file is deleted once its rows are stored, and
+        /// its "-konvertiert" copy. Dict_Taetigkeiten on gallaNex is reset here and filled with
+        /// activity number to name.
         /// </summary>
         public List<IDataItem> Get_Kanzlei_Leistungen(GallaNex gallaNex, Faktoren faktoren)
         {
@@ -101,13 +101,14 @@ namespace TelroVo.DataCube.ZalvoVo
             if (Directory.Exists(faktoren.Path_AddisonData))
             {
                 var filePaths = Directory.EnumerateFiles(Path.Combine(faktoren.Path_AddisonData), "datatableleistungen.csv".ToLower(), SearchOption.AllDirectories).ToList();
-                // A failed insert keeps the files not yet deleted.
-                bool gespeichert = true;
 
                 foreach (var filePath in filePaths)
                 {
                     try
                     {
+                        // Stays true only while every insert of this file succeeds; otherwise the
+                        // file is kept for the next run.
+                        bool gespeichert = true;
                         var path = filePath;
                         // PrepareData returns the file split into field arrays using ";" and code
                         // page 1252.
@@ -391,7 +392,21 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
 
                         // The file is deleted even if some rows were dropped, so those rows cannot
-                        // be re-read.
+                        // be re-read. Rows still waiting are loaded first, so they are in the
+                        // database before the file is removed; a failed insert keeps the file.
+                        if (dataList.Count > 0)
+                        {
+                            var bulkFile = new BulkInsert2
+                            {
+                                database = SqlDbo,
+                                user = SqlUser,
+                                password = SqlPassword,
+                                server = SqlServer
+                            };
+                            gespeichert &= bulkFile.BulkInsert_To_SqlDatabase(dataList, "KanzLeistungen");
+                            dataList.Clear();
+                        }
+
                         if (gespeichert && File.Exists(filePath))
                         {
                             try

@@ -150,8 +150,8 @@ namespace TelroVo.DataCube.ZalvoVo
     /// <summary>
     /// Finds every datatablemitarbeiter.csv below Path_AddisonData and reads them as
     /// semicolon-separated text in code page 1252. It bulk-inserts the records into KanzMitarbeiter
-    /// and deletes each source file and its "-konvertiert" companion. It returns an empty list
-    /// after a successful insert. If nothing was read, it returns the unsent records.
+    /// and deletes each source file once stored, and its "-konvertiert" companion. It returns an
+    /// empty list after a successful insert. If nothing was read, it returns the unsent records.
     /// </summary>
     public List<IDataItem> Get_Kanzlei_Mitarbeiter(
       GallaNex gallaNex,

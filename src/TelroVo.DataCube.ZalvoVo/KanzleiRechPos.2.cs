@@ -1268,10 +1268,24 @@ namespace TelroVo.DataCube.ZalvoVo
                         }
                     }
 
-                    // With batching on, deletion runs after every row of the file has been read,
-                    // whether or not any row was kept; with batching off it waits for the final
-                    // insert. Rows that were skipped or failed are not written anywhere
-                    // else, so they are gone once the file is deleted.
+                    // With batching on, the rows still waiting are written and deletion runs
+                    // after every row of the file has been read, whether or not any row was kept;
+                    // with batching off it waits for the final insert. Rows that were skipped or
+                    // failed are not written anywhere else, so they are gone once the file is
+                    // deleted. A failed insert keeps the file.
+                    if (Statics.BatchSizeAktiviert && iTables?.Count > 0)
+                    {
+                        BulkInsert2 bulkInsert = new BulkInsert2()
+                        {
+                            database = sqldatabase,
+                            user = sqluser,
+                            password = sqlpassword,
+                            server = sqlserver
+                        };
+                        gespeichert &= bulkInsert.BulkInsert_To_SqlDatabase(iTables, "KanzRechnungspositionen");
+                        iTables = new List<IDataItem>();
+                    }
+
                     if (!Statics.BatchSizeAktiviert)
                     {
                         pendingDeletes.Add(fname);
@@ -1327,8 +1341,8 @@ namespace TelroVo.DataCube.ZalvoVo
                 }
             }
 
-            // Whatever is left from the last partial batch, or every row when batching is off, is
-            // inserted here. An empty list causes no database call.
+            // Every row when batching is off, or what a file that stopped early left, is inserted
+            // here. An empty list causes no database call.
             if (iTables != null)
             {
                 if (iTables.Count > 0)

@@ -307,9 +307,10 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Reads every datatableelsterauftraege.csv under Path_AddisonData. It bulk-inserts the
-        /// rows in batches of more than 50000 and deletes each file after reading it. Rows go to
-        /// the database as they are read, so the return value is not the full data set: it is null
-        /// when a batch was written at the end, and an empty list when nothing was left to write.
+        /// rows in batches of more than 50000 and once more after each file, and deletes each file
+        /// once its rows are stored. Rows go to the database as they are read, so the return value
+        /// is not the full data set: it is null when a batch was written at the end, and an empty
+        /// list when nothing was left to write.
         /// </summary>
         public List<IDataItem> Get_Tax_Elster(GallaNex gallaNex, Faktoren faktoren)
         {
@@ -340,12 +341,11 @@ namespace TelroVo.DataCube.ZalvoVo
 
                 if (addAufbereitungPfadList.Count > 0)
                 {
-                    // A failed insert keeps the files not yet deleted.
-                    bool gespeichert = true;
                     foreach (var t in addAufbereitungPfadList)
                     {
                         try
                         {
+                            bool gespeichert = true;
                             var tEreignisPfad = t;
                             var lZeilen_DataTableElsterAuftraege =
                                 Faktoren.PrepareData(tEreignisPfad, new[] { ";" }, Encoding.GetEncoding(1252));
@@ -725,6 +725,21 @@ namespace TelroVo.DataCube.ZalvoVo
                                 }
                             }
 
+                            // Rows still waiting are written before the file is deleted.
+                            if (dataItemList.Count > 0)
+                            {
+                                var bulkInsert = new BulkInsert2()
+                                {
+                                    database = sqlDbo,
+                                    user = sqlUser,
+                                    password = sqlPassword,
+                                    server = sqlServer
+                                };
+                                gespeichert &= bulkInsert
+                                    .BulkInsert_To_SqlDatabase(dataItemList, nameof(TaxElster));
+                                dataItemList = new List<IDataItem>();
+                            }
+
                             // delete old file
                             if (gespeichert && File.Exists(t))
                             {
@@ -770,8 +785,7 @@ namespace TelroVo.DataCube.ZalvoVo
             }
 
             #region ReaminingEntries
-            // Writes the last, partial batch. It runs once after all files, so rows from several
-            // files can share it.
+            // Writes rows still waiting after all files, left when reading a file stopped early.
             if (dataItemList != null)
             {
                 if (dataItemList.Count > 0)
