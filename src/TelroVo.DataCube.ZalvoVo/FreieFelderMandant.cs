@@ -34,8 +34,8 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// Reads every datatablefreiefelder.csv below the data folder and turns each data row into
         /// one item per entry of Dict_FreieFelder. It loads all items in one bulk insert and then,
-        /// if it succeeded, deletes the processed files. The returned list is always empty, because it is replaced
-        /// by a new list after the insert.
+        /// if it succeeded, deletes the processed files. The returned list is always empty, because
+        /// it is replaced by a new list after the insert.
         /// </summary>
         public List<IDataItem> Get_Mandant_FreieFelder(GallaNex gallaNex, Faktoren faktoren)
         {

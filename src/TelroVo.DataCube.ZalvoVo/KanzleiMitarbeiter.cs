@@ -64,7 +64,8 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Reads every datatablemitarbeiter.csv below Path_AddisonData, replaces the organisation's
-        /// KanzMitarbeiter rows with the parsed records and then deletes each file that was read.
+        /// KanzMitarbeiter rows with the parsed records and then deletes each file that was read,
+        /// unless an insert fails.
         /// The returned list is always empty, because loaded records are cleared after the
         /// insert.
         /// </summary>

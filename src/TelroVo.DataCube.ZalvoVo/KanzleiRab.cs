@@ -314,7 +314,7 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                 // When batching is enabled, a flush happens once the list exceeds
                                 // the batch size. With a size of 1000, the flush comes at 1001
-                                // rows. Batches can span several files.
+                                // rows.
                                 if (lstKanzleiRechnungsausgangsbuch.Count > Statics.BatchSizeValueInsert && Statics.BatchSizeAktiviert)
                                 {
                                     var bulkInsert2 = new BulkInsert2

@@ -162,8 +162,9 @@ namespace TelroVo.DataCube.ZalvoVo
 
         /// <summary>
         /// Reads every export file below faktoren.Path_AddisonData, clears this organisation's
-        /// earlier rows, bulk-loads the parsed rows and deletes the processed files. Rows that fail
-        /// to parse are dropped individually, so a partly bad file still loads its good rows.
+        /// earlier rows, bulk-loads the parsed rows and, unless an insert fails, deletes the
+        /// processed files. Rows that fail to parse are dropped individually, so a partly bad file
+        /// still loads its good rows.
         /// </summary>
         public List<IDataItem> Get_Kanzlei_RechPos(GallaNex gallaNex, Faktoren faktoren)
         {

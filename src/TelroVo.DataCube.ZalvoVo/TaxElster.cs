@@ -5,7 +5,8 @@
  * with header positions, and every later row is read by column name, checked, converted and
  * labelled through the private enums and GetEnumDescription. Records collect in one list that is
  * written to the database each time it grows past 50000 entries and once more after each file.
- * Each file is then deleted together with a "-konvertiert" file of the same name in its folder.
+ * Each file is then deleted once its records are stored, and a "-konvertiert" file of the same
+ * name in its folder is deleted as well.
  */
 using System;
 using System.Collections.Generic;
@@ -647,9 +648,8 @@ namespace TelroVo.DataCube.ZalvoVo
                             if (gespeichert && File.Exists(file))
                             {
                                 // Deletion runs only when every insert of the file succeeded and
-                                // no exception escaped to the outer catch;
-                                // a failed delete shows a message box only when the
-                                // application runs on-premise.
+                                // no exception escaped to the outer catch; a failed delete shows a
+                                // message box only when the application runs on-premise.
                                 try
                                 {
                                     File.Delete(file);

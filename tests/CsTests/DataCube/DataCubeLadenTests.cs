@@ -113,14 +113,17 @@ CREATE TABLE LohnLohnarten (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportda
         public void Kanzleidateien_bleiben_liegen_wenn_das_Speichern_scheitert()
         {
             // tables without the loaders' columns: the old rows go, the bulk copy then fails
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzVorgaenge, KanzLeistungen;
-CREATE TABLE KanzVorgaenge (OrgIdName VARCHAR(100)); CREATE TABLE KanzLeistungen (OrgIdName VARCHAR(100))");
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzVorgaenge, KanzLeistungen, KanzRechnungsausgangsbuch;
+CREATE TABLE KanzVorgaenge (OrgIdName VARCHAR(100)); CREATE TABLE KanzLeistungen (OrgIdName VARCHAR(100));
+CREATE TABLE KanzRechnungsausgangsbuch (OrgIdName VARCHAR(100))");
             string ordner = Ordner();
             Directory.CreateDirectory(Path.Combine(ordner, "7"));
             string vorgang = Path.Combine(ordner, "7", "vorgang.csv");
             string leistungen = Path.Combine(ordner, "7", "datatableleistungen.csv");
+            string rechnungen = Path.Combine(ordner, "7", "datatablerechnungen.csv");
             File.WriteAllText(vorgang, "KanzleiNr;Mandant;Mandantenname\r\n7;1000;Muster GmbH\r\n", Encoding.GetEncoding(1252));
             File.WriteAllText(leistungen, "MandantNr;Mandant\r\n1000;Muster GmbH\r\n", Encoding.GetEncoding(1252));
+            File.WriteAllText(rechnungen, "MandantNr;RechnungsNr\r\n1000;4711\r\n", Encoding.GetEncoding(1252));
             bool onpremise = Statics.ApplicationRunOnpremise;
             Statics.ApplicationRunOnpremise = false;
             try
@@ -129,8 +132,10 @@ CREATE TABLE KanzVorgaenge (OrgIdName VARCHAR(100)); CREATE TABLE KanzLeistungen
                 // as in a run: the activities of the services come first
                 gallaNex.Get_Kanzlei_Leistungen(Faktoren(ordner));
                 gallaNex.Get_Kanzlei_Vorgaenge(Faktoren(ordner));
+                gallaNex.Get_Kanzlei_Rab(Faktoren(ordner));
 
-                Assert.Equal(new[] { true, true }, new[] { File.Exists(vorgang), File.Exists(leistungen) });
+                Assert.Equal(new[] { true, true, true },
+                    new[] { File.Exists(vorgang), File.Exists(leistungen), File.Exists(rechnungen) });
             }
             finally
             {
