@@ -127,17 +127,10 @@ namespace CsTests.ExportToolbox
                 IndvADD2513575_Choice_OffenePosten posten = new IndvADD2513575_Choice_OffenePosten { Mandant = "2000", Konto = "10000", Kurzbezeichnung = "Müller; Söhne", Betrag = "119,00", Text = "Rechnung 1; 2", OPID = "1" };
                 new IndvADD2513575_Choice().SchreibenDateien(faktoren, new List<IndvADD2513575_Choice_OffenePosten> { posten }, "OffenePosten");
 
-                using (var leser = new Microsoft.VisualBasic.FileIO.TextFieldParser(Directory.GetFiles(ziel, "*", SearchOption.AllDirectories).Single(), Encoding.UTF8))
-                {
-                    leser.SetDelimiters(";");
-                    leser.HasFieldsEnclosedInQuotes = true;
-                    int spalten = leser.ReadFields().Length;
-                    string[] felder = leser.ReadFields();
-                    Assert.Equal(spalten, felder.Length);
-                    Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
-                    Assert.Equal(new[] { "119,00", "", "Rechnung 1; 2" }, felder.Skip(8).Take(3));
-                    Assert.Equal("1", felder.Last());
-                }
+                string[] felder = ErsteZeileMitKopf(Directory.GetFiles(ziel, "*", SearchOption.AllDirectories).Single());
+                Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
+                Assert.Equal(new[] { "119,00", "", "Rechnung 1; 2" }, felder.Skip(8).Take(3));
+                Assert.Equal("1", felder.Last());
             }
             finally
             {
@@ -165,20 +158,30 @@ namespace CsTests.ExportToolbox
 
                 steuerung.Get_Indv_2513575_Choice(new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel }, new Parameter());
 
-                using (var leser = new Microsoft.VisualBasic.FileIO.TextFieldParser(Directory.GetFiles(ziel, "*_Stamm_Debitoren_*", SearchOption.AllDirectories).Single(), Encoding.UTF8))
-                {
-                    leser.SetDelimiters(";");
-                    leser.HasFieldsEnclosedInQuotes = true;
-                    int spalten = leser.ReadFields().Length;
-                    string[] felder = leser.ReadFields();
-                    Assert.Equal(spalten, felder.Length);
-                    Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
-                }
+                string[] felder = ErsteZeileMitKopf(Directory.GetFiles(ziel, "*_Stamm_Debitoren_*", SearchOption.AllDirectories).Single());
+                Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
             }
             finally
             {
                 Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
                 if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+
+        /// <summary>
+        /// Reads a written file as quoted CSV: the first data row, once it has as many fields as
+        /// the header.
+        /// </summary>
+        private static string[] ErsteZeileMitKopf(string datei)
+        {
+            using (var leser = new Microsoft.VisualBasic.FileIO.TextFieldParser(datei, Encoding.UTF8))
+            {
+                leser.SetDelimiters(";");
+                leser.HasFieldsEnclosedInQuotes = true;
+                int spalten = leser.ReadFields().Length;
+                string[] felder = leser.ReadFields();
+                Assert.Equal(spalten, felder.Length);
+                return felder;
             }
         }
     }
