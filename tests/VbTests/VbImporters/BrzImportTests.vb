@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Datenkonverter.BrzBau
 
@@ -23,7 +22,7 @@ Public Class BrzImportTests
             import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Wj_Beginn = "01.01.2024",
                 .KrWechselAktiv = True, .Multiplikator_Personenkonten = 1, .Multiplikator_Sachkonten = 1, .Chk_Buchungen = True}})
             import.krUmleitungImport.dictUmleitung.Add("4400", "8400.1")
-            import.OrdnerAuslesen(New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel()))
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
             Assert.Empty(m.Texte)
 
             Dim buchung = import.ListeBuchung.Single()

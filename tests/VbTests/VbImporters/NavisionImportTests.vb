@@ -1,5 +1,4 @@
 Imports System.Data
-Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Datenkonverter.Navision
 Imports TelroVo.Toolbox.Datenkonverter.NavisionExcel
@@ -20,10 +19,6 @@ Public Class NavisionImportTests
             .Chk_Debitoren = True, .Chk_Sachkonten = True, .Chk_Saldenlisten = True}
     End Function
 
-    Private Shared Function Status() As StatusBarValues
-        Return New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel())
-    End Function
-
     ''' <summary>A blank line in debitor.txt is passed over; the customers after it are read.</summary>
     <Fact>
     Public Sub Navision_LeerzeileInDebitoren()
@@ -36,7 +31,7 @@ Public Class NavisionImportTests
         Using m As New Meldungen
             Dim import As New NavisionImport()
             import.FaktorenImportieren(New List(Of Faktoren) From {NeueFaktoren()})
-            import.OrdnerAuslesen(Status())
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
             Assert.Empty(m.Texte)
             Assert.Equal({"10001", "10002"}, import.ListeStammDebitoren.Select(Function(k) k.KONTO))
         End Using
@@ -59,7 +54,7 @@ Public Class NavisionImportTests
         Using m As New Meldungen
             Dim import As New NavisionExcelImport()
             import.FaktorenImportieren(New List(Of Faktoren) From {NeueFaktoren()})
-            import.OrdnerAuslesen(Status())
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
             Assert.Empty(m.Texte)
             Assert.Equal(New Object() {"B", "1000", "31.12.2024", "10001", 10001.0, "Kunde Eins", 100.0, 0.0, 0.0, 100.0, 0.0, 100.0,
                                        1360.0, 9008L, "SV", "Saldovortrag"}, import.DtlSaldenlisteDebitoren.Rows.Cast(Of DataRow).Single().ItemArray)

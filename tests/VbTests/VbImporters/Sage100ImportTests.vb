@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Datenkonverter.Sage100
 
@@ -56,7 +55,7 @@ Public Class Sage100ImportTests
                 .Multiplikator_Personenkonten = 10, .Multiplikator_Sachkonten = 1, .Chk_Buchungen = True}
             Dim import As New Sage100Import()
             import.FaktorenImportieren(New List(Of Faktoren) From {faktoren})
-            import.OrdnerAuslesen(New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel()))
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
             Assert.Empty(m.Texte)
             Assert.Equal({"100000", "8400", "1200"}, import.ListeBuchung.Select(Function(b) b.KONTO))
         End Using

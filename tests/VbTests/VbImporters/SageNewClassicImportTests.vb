@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Datenkonverter.SageNewClassic
 
@@ -38,7 +37,7 @@ Public Class SageNewClassicImportTests
             import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Mandant_Nummer_Neu = 1000,
                 .Wj_Beginn = "01.01.2024", .Alt_Skr_Laenge_Personenkonten = 5, .Multiplikator_Personenkonten = 10,
                 .Chk_Debitoren = True, .Chk_Kreditoren = True}})
-            import.OrdnerAuslesen(New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel()))
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
             Assert.Empty(m.Texte)
 
             Dim kunde = import.ListeStammDebitoren.Single()

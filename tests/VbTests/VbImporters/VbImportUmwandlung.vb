@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Windows.Forms
 Imports TelroVo.Toolbox.Common.Parameter
 Imports TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
@@ -93,6 +94,11 @@ Public Class VbImportUmwandlung
         Dim datei As String = Path.Combine(Export, mandant.ToString(), "Fibu", "01012024", "Addisonimport.csv")
         Assert.True(File.Exists(datei), String.Join(", ", Directory.GetFiles(Export, "*", SearchOption.AllDirectories)))
         Return File.ReadAllLines(datei, Encoding.GetEncoding(1252)).Select(Function(z) z.Split(";"c)).ToArray()
+    End Function
+
+    ''' <summary>The status bar an importer that is driven directly reports to.</summary>
+    Public Shared Function Status() As StatusBarValues
+        Return New StatusBarValues(New ToolStripProgressBar(), New ToolStripLabel(), New ToolStripLabel(), New ToolStripLabel())
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
