@@ -210,14 +210,10 @@ namespace TelroVo.DataCube.ZalvoVo
                         try
                         {
                             objDebitor.KONTO = myRwFibuKonto.m_KontoNr;
-                            objDebitor.KURZBEZ = myRwFibuKonto.m_Kurzbezeichnung;
                             // Text fields are cut to their first 250 characters. For example, a
                             // 300-character short name keeps characters 0 to 249. BUCHUNGSTEXT
                             // below keeps 254.
-                            if (!string.IsNullOrEmpty(objDebitor.KURZBEZ) && Convert.ToInt64(objDebitor.KURZBEZ.Length) > 250)
-                            {
-                                objDebitor.KURZBEZ = objDebitor.KURZBEZ.Substring(0, 250);
-                            }
+                            objDebitor.KURZBEZ = Statics.Truncate(myRwFibuKonto.m_Kurzbezeichnung, 250);
                             objDebitor.BEZEICHNUNG = myRwFibuKonto.m_Name;
                             if (Convert.ToInt64(objDebitor.BEZEICHNUNG.Length) > 250)
                             {

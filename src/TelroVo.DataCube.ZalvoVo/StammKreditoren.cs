@@ -126,12 +126,10 @@ namespace TelroVo.DataCube.ZalvoVo
                         try
                         {
                             dataLine.KONTO = pSource.m_KontoNr;
-                            dataLine.KURZBEZ = pSource.m_Kurzbezeichnung;
                             // BEZEICHNUNG is not null-checked like the fields below. A null value
                             // throws and drops this record into the catch. Longer texts keep their
                             // first 250 characters, so 300 characters become 250.
-                            if (!string.IsNullOrEmpty(dataLine.KURZBEZ) && Convert.ToInt64(dataLine.KURZBEZ.Length) > 250)
-                                dataLine.KURZBEZ = dataLine.KURZBEZ.Substring(0, 250);
+                            dataLine.KURZBEZ = Statics.Truncate(pSource.m_Kurzbezeichnung, 250);
                             dataLine.BEZEICHNUNG = pSource.m_Name;
                             if (Convert.ToInt64(dataLine.BEZEICHNUNG.Length) > 250)
                                 dataLine.BEZEICHNUNG = dataLine.BEZEICHNUNG.Substring(0, 250);
