@@ -477,15 +477,16 @@ namespace TelroVo.Toolbox.Common.Ausgabe
                 }
 
                 // Zmis-Mandantenstamm
-                bool appendMandant = false;
-                foreach (var it in ListeStammMandanten)
+                if (ListeStammMandanten.Count > 0)
                 {
                     string filePath = Path.Combine(Path_Export_Finanzbuchhaltung, "mandantenErweitert.csv");
-                    using (StreamWriter sw = new StreamWriter(filePath, appendMandant, Encoding.GetEncoding(1252)))
+                    using (StreamWriter sw = new StreamWriter(filePath, false, Encoding.GetEncoding(1252)))
                     {
-                        sw.WriteLine(it.MandantenstammZMIS(faktoren));
+                        foreach (var it in ListeStammMandanten)
+                        {
+                            sw.WriteLine(it.MandantenstammZMIS(faktoren));
+                        }
                     }
-                    appendMandant = true;
                 }
                 string filePath4 = Path.Combine(Path_Export_Finanzbuchhaltung, "mandantenErweitert.cfg");
                 // Konfiguration, welche mandantenErweitert.csv beschreibt
