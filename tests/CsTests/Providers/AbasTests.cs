@@ -32,7 +32,7 @@ public class AbasTests : ProviderLauf
     [Fact]
     public void Abas_ZweiJahre_WerdenAbgewiesen()
     {
-        string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers", "Abas");
+        string quelle = Daten("Abas");
         foreach (string jahr in new[] { "2023", "2024" })
         {
             Directory.CreateDirectory(Path.Combine(Import, jahr));

@@ -46,7 +46,7 @@ public abstract class ProviderLauf : IDisposable
 
     protected ThirdPartyProvidersImport Lauf(string uiName, string beispiel, int laengeSach = 4, int laengePersonen = 5)
     {
-        string quelle = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TestData", "Providers", beispiel);
+        string quelle = Daten(beispiel);
         foreach (string datei in Directory.GetFiles(quelle, "*", SearchOption.AllDirectories))
         {
             string ziel = Path.Combine(Import, datei.Substring(quelle.Length + 1));
