@@ -330,7 +330,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             }
                         }
                         // The caller's list is emptied before the last write. If that write fails,
-                        // the items are gone and only the log records the failure.
+                        // the items are gone; the failure is logged and the method returns false.
                         list.Clear();
                         WriteToServerWithStringLengthHandling(connection, bulkCopy, table);
                         table.Clear();
@@ -464,7 +464,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             table.Rows.Add(propertyValues);
                         }
                         // The caller's list is emptied before the write. If the write fails, the
-                        // items are gone and only the log shows it.
+                        // items are gone; the log shows it and the method returns false.
                         list.Clear();
                         WriteToServerWithStringLengthHandling(connection, bulkCopy, table);
 
