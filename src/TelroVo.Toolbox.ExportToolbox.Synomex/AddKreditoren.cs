@@ -418,9 +418,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     AddKreditoren kreditor = new AddKreditoren();
                     kreditor.Mandant = faktoren.MandantNummer;
 
-                    // Any exception not caught inside is swallowed by the outer catch. The account
-                    // is then skipped without being added or written. The COM objects are still
-                    // released after the catch.
+                    // Any exception not caught inside, such as a failed write, is recorded in
+                    // steuerung.Exceptions by the outer catch and rethrown, so the export stops
+                    // instead of going on without this account.
                     try
                     {
                         kreditor.KONTO = rwFibuKonto.m_KontoNr;
@@ -538,12 +538,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                     kreditor.LAND = string.Empty;
                                 }
 
-                                // These three postbox fields have no empty check. If any of them
-                                // is null, Replace throws and the outer catch drops the whole
-                                // account.
-                                kreditor.PLZPOSTFACH = bIAddGeschaeftspartner.m_PLZPostfach.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.PLZ_GROSS = bIAddGeschaeftspartner.m_PLZGrossempf.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.POSTFACH = bIAddGeschaeftspartner.m_Postfach.Replace(";", faktoren.ReplaceCharStammdaten);
+                                // These three postbox fields have no empty check. A null value
+                                // is read as empty text, so the account is kept.
+                                kreditor.PLZPOSTFACH = (bIAddGeschaeftspartner.m_PLZPostfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.PLZ_GROSS = (bIAddGeschaeftspartner.m_PLZGrossempf ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.POSTFACH = (bIAddGeschaeftspartner.m_Postfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                             }
                             else
                             {
@@ -557,24 +556,23 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                             if (rwPersKontoData != null)
                             {
-                                // These fields are read without null checks. A null value throws
-                                // and the outer catch skips the account. Telephone uses indices 1
-                                // and 2 of m_Telefon.
-                                kreditor.ANSPRECHPARTNER = rwPersKontoData.m_Ansprechpartner.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.STRASSE = rwPersKontoData.m_Strasse.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.ORT = rwPersKontoData.m_Ort.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.TELEFON1 = rwPersKontoData.m_Telefon[1].Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.TELEFON2 = rwPersKontoData.m_Telefon[2].Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.MOBIL = rwPersKontoData.m_Autotelefon.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.TELEFAX = rwPersKontoData.m_Fax.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.DFUE = rwPersKontoData.m_DFUE.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.EMAIL = rwPersKontoData.m_Email.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.WEBADRESSE = rwPersKontoData.m_Webadresse.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.USTID = rwPersKontoData.m_USTID.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.STEUERNUMMER = rwPersKontoData.m_Steuernummer.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.BRANCHE = rwPersKontoData.m_Branche.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.KUNDENNUMMER = rwPersKontoData.m_Kundennummer.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.BUCHUNGSTEXT = rwPersKontoData.m_BuchungstextVorschlag.Replace(";", faktoren.ReplaceCharStammdaten);
+                                // A null value in these fields is read as empty text, so the
+                                // account is kept. Telephone uses indices 1 and 2 of m_Telefon.
+                                kreditor.ANSPRECHPARTNER = (rwPersKontoData.m_Ansprechpartner ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.STRASSE = (rwPersKontoData.m_Strasse ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.ORT = (rwPersKontoData.m_Ort ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.TELEFON1 = (rwPersKontoData.m_Telefon[1] ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.TELEFON2 = (rwPersKontoData.m_Telefon[2] ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.MOBIL = (rwPersKontoData.m_Autotelefon ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.TELEFAX = (rwPersKontoData.m_Fax ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.DFUE = (rwPersKontoData.m_DFUE ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.EMAIL = (rwPersKontoData.m_Email ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.WEBADRESSE = (rwPersKontoData.m_Webadresse ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.USTID = (rwPersKontoData.m_USTID ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.STEUERNUMMER = (rwPersKontoData.m_Steuernummer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.BRANCHE = (rwPersKontoData.m_Branche ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.KUNDENNUMMER = (rwPersKontoData.m_Kundennummer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.BUCHUNGSTEXT = (rwPersKontoData.m_BuchungstextVorschlag ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
 
                                 // Limits the posting text to 254 characters. Count() counts chars,
                                 // so a text of 300 chars keeps its first 254. This runs after the
@@ -615,14 +613,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
                             // The insurance, association, member and note fields come from the
                             // account, not from the personal account data. They are read even when
-                            // rwPersKontoData is null, and a null value here drops the account
-                            // through the outer catch.
-                            kreditor.VERSICHERUNGSNR = rwFibuKonto.m_VersicherungsNr.Replace(";", faktoren.ReplaceCharStammdaten);
-                            kreditor.VERSICHERUNG = rwFibuKonto.m_NameVersicherer.Replace(";", faktoren.ReplaceCharStammdaten);
-                            kreditor.VERBANDSNR = rwFibuKonto.m_VerbandsNr.Replace(";", faktoren.ReplaceCharStammdaten);
-                            kreditor.VERBAND = rwFibuKonto.m_Verband.Replace(";", faktoren.ReplaceCharStammdaten);
-                            kreditor.MITGLIEDSNR = rwFibuKonto.m_MitgliedsNr.Replace(";", faktoren.ReplaceCharStammdaten);
-                            kreditor.HINWEIS = rwFibuKonto.m_Hinweis.Replace(";", faktoren.ReplaceCharStammdaten);
+                            // rwPersKontoData is null, and a null value here is read as empty
+                            // text.
+                            kreditor.VERSICHERUNGSNR = (rwFibuKonto.m_VersicherungsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            kreditor.VERSICHERUNG = (rwFibuKonto.m_NameVersicherer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            kreditor.VERBANDSNR = (rwFibuKonto.m_VerbandsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            kreditor.VERBAND = (rwFibuKonto.m_Verband ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            kreditor.MITGLIEDSNR = (rwFibuKonto.m_MitgliedsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            kreditor.HINWEIS = (rwFibuKonto.m_Hinweis ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
 
                         }
                         else
@@ -725,10 +723,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 }
 
                                 // The postbox fields are replaced in both branches, and a null
-                                // value drops the account through the outer catch.
-                                kreditor.PLZPOSTFACH = bIAddGeschaeftspartner.m_PLZPostfach.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.PLZ_GROSS = bIAddGeschaeftspartner.m_PLZGrossempf.Replace(";", faktoren.ReplaceCharStammdaten);
-                                kreditor.POSTFACH = bIAddGeschaeftspartner.m_Postfach.Replace(";", faktoren.ReplaceCharStammdaten);
+                                // value is read as empty text.
+                                kreditor.PLZPOSTFACH = (bIAddGeschaeftspartner.m_PLZPostfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.PLZ_GROSS = (bIAddGeschaeftspartner.m_PLZGrossempf ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                kreditor.POSTFACH = (bIAddGeschaeftspartner.m_Postfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                             }
                             else
                             {
@@ -758,10 +756,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 kreditor.STEUERNUMMER = rwPersKontoData.m_Steuernummer;
                                 kreditor.BRANCHE = rwPersKontoData.m_Branche;
                                 kreditor.KUNDENNUMMER = rwPersKontoData.m_Kundennummer;
-                                kreditor.BUCHUNGSTEXT = rwPersKontoData.m_BuchungstextVorschlag;
+                                kreditor.BUCHUNGSTEXT = rwPersKontoData.m_BuchungstextVorschlag ?? "";
 
                                 // The same 254-character limit as in the replacing branch. A null
-                                // posting text throws here and the account is skipped.
+                                // posting text was read as empty text above.
                                 if (kreditor.BUCHUNGSTEXT.Count() > 254)
                                 {
                                     kreditor.BUCHUNGSTEXT = kreditor.BUCHUNGSTEXT.Substring(0, 254);
@@ -841,7 +839,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         kreditor.KREDITLIMITVERSICHERT = rwFibuKonto.m_KreditlimitVersichert;
 
                         // The record is only added once every field has been read. An exception
-                        // above leaves it out entirely.
+                        // above stops the export through the outer catch.
                         kreditoren.Add(kreditor);
 
                         // Direct output writes each record as soon as it is built, instead of
@@ -890,11 +888,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             faktoren.AnzahlKreditoren += 1;
                         }
                     }
-                    catch (Exception ex) { }
+                    catch (Exception ex)
+                    {
+                        steuerung.Exceptions.Add(new Helpers.Exceptions(faktoren.MandantNummer, 0, 0, ex.Message, "Direkt OLE", this.GetType().Name));
+                        throw;
+                    }
 
                     // The partner, personal data and account COM objects are released on every
-                    // pass, also after a swallowed exception. This keeps references from piling up
-                    // across many accounts.
+                    // pass. This keeps references from piling up across many accounts.
                     if (bIAddGeschaeftspartner != null)
                     {
                         if (System.Runtime.InteropServices.Marshal.IsComObject(bIAddGeschaeftspartner)) System.Runtime.InteropServices.Marshal.ReleaseComObject(bIAddGeschaeftspartner);

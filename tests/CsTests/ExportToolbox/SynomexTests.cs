@@ -168,6 +168,47 @@ namespace CsTests.ExportToolbox
             }
         }
 
+        private static readonly Dictionary<string, Func<Steuerung, Faktoren, List<IDataItem>>> Direktausgaben = new Dictionary<string, Func<Steuerung, Faktoren, List<IDataItem>>>
+        {
+            { "Stamm_Kreditoren", (steuerung, faktoren) => steuerung.GetKreditoren(faktoren) },
+        };
+
+        /// <summary>
+        /// Direct output while another program holds the export file open without sharing: the
+        /// write error is recorded for the class and thrown, instead of the rows being left out
+        /// of an export that looks complete.
+        /// </summary>
+        [Theory]
+        [InlineData("Stamm_Kreditoren", "AddKreditoren")]
+        public void DirektausgabeInGesperrteDateiMeldetFehler(string datei, string klasse)
+        {
+            string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Directory.CreateDirectory(ziel);
+                string daten = Path.Combine(ziel, "AddisonDaten.json");
+                File.WriteAllText(daten, File.ReadAllText(Daten).Replace("\"Sachkonten\":", "\"Kreditoren\": [ { \"KontoNr\": \"70000\", \"Kurzbezeichnung\": \"Lieferant Schmidt\" } ], \"Sachkonten\":"));
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", daten);
+                Steuerung steuerung = new Steuerung();
+                steuerung.DatenbankVerbinden(new Parameter { AddisonUser = "ADMIN", AddisonPassword = "geheim" });
+                Faktoren faktoren = new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel, OptExportCsv = true, OptDirektAusgabeJa = true };
+
+                string pfad = Path.Combine(ziel, "2000", faktoren.JahrVon.ToShortDateString() + "-" + faktoren.JahrBis.ToShortDateString());
+                Directory.CreateDirectory(pfad);
+                using (new FileStream(Path.Combine(pfad, "2000_Direkt_" + datei + ".csv"), FileMode.Create, FileAccess.ReadWrite, FileShare.None))
+                {
+                    Assert.ThrowsAny<IOException>(() => Direktausgaben[datei](steuerung, faktoren));
+                }
+                Assert.Equal(new[] { klasse }, steuerung.Exceptions.Select(e => e.Klasse));
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+
         /// <summary>
         /// Reads a written file as quoted CSV: the first data row, once it has as many fields as
         /// the header.
