@@ -254,9 +254,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     RwPersKontoData personenKontoObject = rwDebitorObject.m_pPersonenKontoData;
                     IAddGeschaeftspartner rwgpObject = rwDebitorObject.GetGP;
 
-                    // Any exception while reading or writing one account is swallowed. That
-                    // account gets no list entry or file line, and the loop still releases the COM
-                    // objects and continues with the next account.
+                    // Any exception while reading or writing one account, such as a failed
+                    // write, is recorded in steuerung.Exceptions and rethrown, so the export stops
+                    // instead of going on without that account.
                     try
                     {
                         item.KONTO = rwDebitorObject.m_KontoNr;
@@ -369,11 +369,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                     item.LAND = string.Empty;
                                 }
 
-                                // These three reads have no null check. A null value throws, which
-                                // drops the whole account through the outer catch.
-                                item.PLZPOSTFACH = rwgpObject.m_PLZPostfach.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.PLZ_GROSS = rwgpObject.m_PLZGrossempf.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.POSTFACH = rwgpObject.m_Postfach.Replace(";", faktoren.ReplaceCharStammdaten);
+                                // These three reads have no null check. A null value is read as
+                                // empty text, so the account is kept.
+                                item.PLZPOSTFACH = (rwgpObject.m_PLZPostfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.PLZ_GROSS = (rwgpObject.m_PLZGrossempf ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.POSTFACH = (rwgpObject.m_Postfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                             }
                             else
                             {
@@ -390,21 +390,21 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             // fields.
                             if (personenKontoObject != null)
                             {
-                                item.ANSPRECHPARTNER = personenKontoObject.m_Ansprechpartner.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.STRASSE = personenKontoObject.m_Strasse.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.ORT = personenKontoObject.m_Ort.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.TELEFON1 = personenKontoObject.get_m_Telefon(1).Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.TELEFON2 = personenKontoObject.get_m_Telefon(2).Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.MOBIL = personenKontoObject.m_Autotelefon.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.TELEFAX = personenKontoObject.m_Fax.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.DFUE = personenKontoObject.m_DFUE.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.EMAIL = personenKontoObject.m_Email.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.WEBADRESSE = personenKontoObject.m_Webadresse.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.USTID = personenKontoObject.m_USTID.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.STEUERNUMMER = personenKontoObject.m_Steuernummer.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.BRANCHE = personenKontoObject.m_Branche.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.KUNDENNUMMER = personenKontoObject.m_Kundennummer.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.BUCHUNGSTEXT = personenKontoObject.m_BuchungstextVorschlag.Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.ANSPRECHPARTNER = (personenKontoObject.m_Ansprechpartner ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.STRASSE = (personenKontoObject.m_Strasse ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.ORT = (personenKontoObject.m_Ort ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.TELEFON1 = (personenKontoObject.get_m_Telefon(1) ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.TELEFON2 = (personenKontoObject.get_m_Telefon(2) ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.MOBIL = (personenKontoObject.m_Autotelefon ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.TELEFAX = (personenKontoObject.m_Fax ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.DFUE = (personenKontoObject.m_DFUE ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.EMAIL = (personenKontoObject.m_Email ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.WEBADRESSE = (personenKontoObject.m_Webadresse ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.USTID = (personenKontoObject.m_USTID ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.STEUERNUMMER = (personenKontoObject.m_Steuernummer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.BRANCHE = (personenKontoObject.m_Branche ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.KUNDENNUMMER = (personenKontoObject.m_Kundennummer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.BUCHUNGSTEXT = (personenKontoObject.m_BuchungstextVorschlag ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
 
 
                                 // Booking text is cut to its first 254 characters. For example, a
@@ -443,14 +443,14 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             }
 
                             // These debitor fields are read without null checks. A null value
-                            // throws and drops the account.
-                            item.VERSICHERUNGSNR = rwDebitorObject.m_VersicherungsNr.Replace(";", faktoren.ReplaceCharStammdaten);
-                            item.VERSICHERUNG = rwDebitorObject.m_NameVersicherer.Replace(";", faktoren.ReplaceCharStammdaten);
-                            item.VERBANDSNR = rwDebitorObject.m_VerbandsNr.Replace(";", faktoren.ReplaceCharStammdaten);
-                            item.VERBAND = rwDebitorObject.m_Verband.Replace(";", faktoren.ReplaceCharStammdaten);
-                            item.MITGLIEDSNR = rwDebitorObject.m_MitgliedsNr.Replace(";", faktoren.ReplaceCharStammdaten);
+                            // is read as empty text.
+                            item.VERSICHERUNGSNR = (rwDebitorObject.m_VersicherungsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            item.VERSICHERUNG = (rwDebitorObject.m_NameVersicherer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            item.VERBANDSNR = (rwDebitorObject.m_VerbandsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            item.VERBAND = (rwDebitorObject.m_Verband ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                            item.MITGLIEDSNR = (rwDebitorObject.m_MitgliedsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                             item.GESPERRT = rwDebitorObject.m_Gesperrt;
-                            item.HINWEIS = rwDebitorObject.m_Hinweis.Replace(";", faktoren.ReplaceCharStammdaten);
+                            item.HINWEIS = (rwDebitorObject.m_Hinweis ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
 
                             #endregion
 
@@ -565,10 +565,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 }
 
                                 // These three are not covered by a per-field catch. A null value
-                                // here drops the whole account.
-                                item.PLZPOSTFACH = rwgpObject.m_PLZPostfach.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.PLZ_GROSS = rwgpObject.m_PLZGrossempf.Replace(";", faktoren.ReplaceCharStammdaten);
-                                item.POSTFACH = rwgpObject.m_Postfach.Replace(";", faktoren.ReplaceCharStammdaten);
+                                // here is read as empty text.
+                                item.PLZPOSTFACH = (rwgpObject.m_PLZPostfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.PLZ_GROSS = (rwgpObject.m_PLZGrossempf ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
+                                item.POSTFACH = (rwgpObject.m_Postfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                             }
                             else
                             {
@@ -598,11 +598,11 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 item.STEUERNUMMER = personenKontoObject.m_Steuernummer;
                                 item.BRANCHE = personenKontoObject.m_Branche;
                                 item.KUNDENNUMMER = personenKontoObject.m_Kundennummer;
-                                item.BUCHUNGSTEXT = personenKontoObject.m_BuchungstextVorschlag;
+                                item.BUCHUNGSTEXT = personenKontoObject.m_BuchungstextVorschlag ?? "";
 
 
-                                // A null booking text throws here and drops the account. Longer
-                                // texts are cut to 254 characters as in the other branch.
+                                // A null booking text was read as empty text above. Longer texts
+                                // are cut to 254 characters as in the other branch.
                                 if (item.BUCHUNGSTEXT.Count() > 254)
                                 {
                                     item.BUCHUNGSTEXT = item.BUCHUNGSTEXT.Substring(0, 254);
@@ -760,19 +760,19 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                             stammContent.Clear();
                             writecontentoutputDirekt.Clear();
 
-                            // Counts only accounts that reached the file. Accounts dropped by an
-                            // exception are not counted.
+                            // Counts only accounts that reached the file. A failed write throws
+                            // before this line.
                             faktoren.AnzahlDebitoren++;
                         }
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
-
+                        steuerung.Exceptions.Add(new Helpers.Exceptions(faktoren.MandantNummer, 0, 0, ex.Message, "Direkt OLE", this.GetType().Name));
+                        throw;
                     }
 
-                    // The partner, person-account and account RCWs are released on every pass,
-                    // including failed ones, so that COM references do not pile up while the
-                    // collection is walked.
+                    // The partner, person-account and account RCWs are released on every pass, so
+                    // that COM references do not pile up while the collection is walked.
                     if (rwgpObject != null)
                     {
                         if (Marshal.IsComObject(rwgpObject)) Marshal.ReleaseComObject(rwgpObject);
@@ -788,8 +788,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                 }
             }
 
-            // In non-direct mode, the count equals the accounts that survived reading without an
-            // exception.
+            // In non-direct mode, the count equals the accounts read.
             if (faktoren.OptDirektAusgabeNein)
             {
                 faktoren.AnzahlDebitoren = stammContent.Count;

@@ -171,6 +171,7 @@ namespace CsTests.ExportToolbox
         private static readonly Dictionary<string, Func<Steuerung, Faktoren, List<IDataItem>>> Direktausgaben = new Dictionary<string, Func<Steuerung, Faktoren, List<IDataItem>>>
         {
             { "Stamm_Kreditoren", (steuerung, faktoren) => steuerung.GetKreditoren(faktoren) },
+            { "Stamm_Debitoren", (steuerung, faktoren) => steuerung.GetDebitoren(faktoren) },
         };
 
         /// <summary>
@@ -180,6 +181,7 @@ namespace CsTests.ExportToolbox
         /// </summary>
         [Theory]
         [InlineData("Stamm_Kreditoren", "AddKreditoren")]
+        [InlineData("Stamm_Debitoren", "AddPersonenkonto")]
         public void DirektausgabeInGesperrteDateiMeldetFehler(string datei, string klasse)
         {
             string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
