@@ -244,16 +244,17 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                       // depend on the machine that runs the export.
                       File.AppendAllLines(System.IO.Path.Combine(pfadausgabe,outstr), textLinie.ToArray(), Encoding.Default);
                       // In direct mode the list is emptied after each append, so each line is
-                      // written only once. It also means the returned list holds only items whose
-                      // write failed and were not cleared.
+                      // written only once.
                       list.Clear();
                       textLinie.Clear();
                     }
-                    catch (Exception)
+                    catch (Exception ex)
                     {
+                      steuerung.Exceptions.Add(new Helpers.Exceptions(faktoren.MandantNummer, 0, 0, ex.Message, "Direkt OLE", this.GetType().Name));
+                      throw;
                     }
-                    // This counter goes up even when the write threw. It therefore counts accounts
-                    // and area passes that had bookings, not lines that were really written.
+                    // A failed write throws before this, so the counter counts the lines written:
+                    // one per account and area pass that had bookings.
                     faktoren.AnzahlSaldenlisteDebitoren += 1;
                   }
                   //Export in Datei Direkt - End

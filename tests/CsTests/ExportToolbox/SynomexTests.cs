@@ -172,6 +172,8 @@ namespace CsTests.ExportToolbox
         {
             { "Stamm_Kreditoren", (steuerung, faktoren) => steuerung.GetKreditoren(faktoren) },
             { "Stamm_Debitoren", (steuerung, faktoren) => steuerung.GetDebitoren(faktoren) },
+            { "Saldenliste_Debitoren", (steuerung, faktoren) => steuerung.GetSaldenDebitoren(faktoren) },
+            { "Saldenliste_Sachkonten", (steuerung, faktoren) => steuerung.GetSaldenSachkonten(faktoren) },
         };
 
         /// <summary>
@@ -182,6 +184,8 @@ namespace CsTests.ExportToolbox
         [Theory]
         [InlineData("Stamm_Kreditoren", "AddKreditoren")]
         [InlineData("Stamm_Debitoren", "AddPersonenkonto")]
+        [InlineData("Saldenliste_Debitoren", "AddSaldoDebitoren")]
+        [InlineData("Saldenliste_Sachkonten", "AddSaldoSachkonten")]
         public void DirektausgabeInGesperrteDateiMeldetFehler(string datei, string klasse)
         {
             string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
