@@ -89,9 +89,10 @@ namespace TelroVo.Toolbox.MTABuilder
             // Format "0" rounds the book gain to a whole number, e.g. 1234.56 becomes "1235".
             plAbgangGewinnVerlust = inventarBewegung.Buchgewinn.ToString("0");
 
-            // Positive tax value gives "3", zero or negative gives "2", unparseable text gives
-            // "0", and a missing value gives "2". The parse follows the current culture.
-            if (!string.IsNullOrEmpty(inventarBewegung.StWert))
+            // Except for code "6", which keeps the "4" set above: positive tax value gives "3",
+            // zero or negative gives "2", unparseable text gives "0", and a missing value gives
+            // "2". The parse follows the current culture.
+            if (!pbyBewegungsart.Equals("6") && !string.IsNullOrEmpty(inventarBewegung.StWert))
             {
                 try
                 {
@@ -102,7 +103,7 @@ namespace TelroVo.Toolbox.MTABuilder
                     pbyBerechnungskenner = "0";
                 }
             }
-            else
+            else if (!pbyBewegungsart.Equals("6"))
             {
                 pbyBerechnungskenner = "2"; //*** Brutto Preis und Bewertungsbewegung ** AHK und EUR-Bewegung
             }
