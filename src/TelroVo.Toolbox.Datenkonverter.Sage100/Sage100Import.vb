@@ -578,6 +578,11 @@ Public Class Sage100Import
                 stammPerson.AltKonto = Replace(stammPerson.AltKonto, "K", "")
                 SachPer = Replace(cells(2), Chr(34), "")
 
+                ' The round trip through Double removes leading zeros before the length check, so
+                ' "01234" becomes "1234" and then "11234". A non-numeric value throws into the row
+                ' dialog.
+                stammPerson.AltKonto = CDbl(stammPerson.AltKonto) * 1
+
                 Dim laengeAltKonto = stammPerson.AltKonto.Length
                 ' Example with AltLaengePersonenkonten 5: "D1234" becomes "1234" and then "11234",
                 ' and "K1234" becomes "71234". "D123456" is cut to "12345". Only one digit is ever
@@ -593,10 +598,6 @@ Public Class Sage100Import
                 Else
                     stammPerson.AltKonto = stammPerson.AltKonto
                 End If
-
-                ' The round trip through Double removes leading zeros, so "01234" becomes "1234".
-                ' A non-numeric value throws into the row dialog.
-                stammPerson.AltKonto = CDbl(stammPerson.AltKonto) * 1
 
                 ' The redirect and the extension run on the normalized old number. The
                 ' normalization here must therefore match the one used for bookings, balances and
@@ -1507,6 +1508,7 @@ Public Class Sage100Import
                         stammOpMitKto.AltKonto = Replace(stammOpMitKto.AltKonto, "D", "")
                         stammOpMitKto.AltKonto = Replace(stammOpMitKto.AltKonto, "K", "")
                         stammOpMitKto.AltKonto = Replace(stammOpMitKto.AltKonto, "S", "")
+                        stammOpMitKto.AltKonto = CDbl(stammOpMitKto.AltKonto) * 1
                         Dim laengeAltKonto = stammOpMitKto.AltKonto.Length
                         ' Prüfung für Personenkontonummer aufbereiten
                         If laengeAltKonto > faktoren.Alt_Skr_Laenge_Personenkonten Then
@@ -1520,7 +1522,6 @@ Public Class Sage100Import
                         Else
                             stammOpMitKto.AltKonto = stammOpMitKto.AltKonto
                         End If
-                        stammOpMitKto.AltKonto = CDbl(stammOpMitKto.AltKonto) * 1
                         ' Neu ermitteln das Konto umsetzen
                         stammOpMitKto.KONTO = krUmleitungImport.KonverterKonto(stammOpMitKto.AltKonto, faktoren.KrWechselAktiv)
                         If altKonto = "D" OrElse altKonto = "K" Then

@@ -60,4 +60,31 @@ Public Class Sage100ImportTests
             Assert.Equal({"100000", "8400", "1200"}, import.ListeBuchung.Select(Function(b) b.KONTO))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A person account with a leading zero (D01234, K01234; five-digit old person accounts) gets the
+    ''' same new number in master data, bookings and open items: the zero goes first, then the 1 or 7
+    ''' is put before the shorter number.
+    ''' </summary>
+    <Fact>
+    Public Sub Sage100_PersonenkontoMitFuehrenderNull_StammBuchungOpGleich()
+        Using u As New VbImportUmwandlung("Sage100"), m As New Meldungen
+            For Each datei In {"khkkontokorrent.csv", "khkbuchungsjournal.csv", "khkophauptsatz.csv"}
+                Dim pfad = Path.Combine(u.Import, datei)
+                File.WriteAllText(pfad, File.ReadAllText(pfad).Replace("D10000", "D01234").Replace("K70000", "K01234"))
+            Next
+            Dim faktoren As New Faktoren With {.Path_Import = u.Import, .Wj_Beginn = "01.01.2024", .Wj_Ende = "31.12.2024",
+                .Alt_Skr_Laenge_Personenkonten = 5, .Alt_Skr_Laenge_Sachkonten = 4,
+                .Multiplikator_Personenkonten = 1, .Multiplikator_Sachkonten = 1,
+                .Chk_Debitoren = True, .Chk_Kreditoren = True, .Chk_Buchungen = True, .Chk_OpListen = True}
+            Dim import As New Sage100Import()
+            import.FaktorenImportieren(New List(Of Faktoren) From {faktoren})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal({"11234"}, import.ListeStammDebitoren.Select(Function(p) p.KONTO))
+            Assert.Equal({"71234"}, import.ListeStammKreditoren.Select(Function(p) p.KONTO))
+            Assert.Equal({"11234", "8400", "1200"}, import.ListeBuchung.Select(Function(b) b.KONTO))
+            Assert.Equal({"11234", "71234"}, import.ListeOffenePosten.Select(Function(o) o.KONTO))
+        End Using
+    End Sub
 End Class
