@@ -498,21 +498,22 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 Saldo saldo = new Saldo();
                 strReader = new StringReader(listeOriginalSaldenlisteSachkonten[i]);
-                // This parse runs outside the try, so a malformed line throws out of the method
-                // and is not passed to ErrorResult. There is no unquoted fallback here.
-                TextFieldParser parser = new TextFieldParser(strReader);
-                parser.Delimiters = new string[] { "|" };
-                parser.TextFieldType = FieldType.Delimited;
-                parser.HasFieldsEnclosedInQuotes = true;
-
-                var lineFields = parser.ReadFields();
-                parser.Dispose();
-                parser = null;
-                strReader.Dispose();
-                strReader = null;
-
+                // The parse runs inside the try, so a malformed line, for example one with a stray
+                // quote, is passed to ErrorResult like any other faulty row. There is no unquoted
+                // fallback here.
                 try
                 {
+                    TextFieldParser parser = new TextFieldParser(strReader);
+                    parser.Delimiters = new string[] { "|" };
+                    parser.TextFieldType = FieldType.Delimited;
+                    parser.HasFieldsEnclosedInQuotes = true;
+
+                    var lineFields = parser.ReadFields();
+                    parser.Dispose();
+                    parser = null;
+                    strReader.Dispose();
+                    strReader = null;
+
                     //IS Konto//"Nr."//", Bezeichnung"//", EB"//", Vorzeichen EB"//",Jv., DjS, DjH, Jv. Sp., Jvkz,SL,BGrd.,SgA..."
                     saldo.AltKonto = lineFields[0].Replace("\"", "");
                     // Lines without an account number, such as subtotal or blank lines, are
@@ -598,21 +599,19 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 Saldo saldo = new Saldo();
                 strReader = new StringReader(listeOriginalSaldenlisteDebitoren[i]);
-                // A malformed line throws out of the method, because this parse is outside the
-                // try.
-                TextFieldParser parser = new TextFieldParser(strReader);
-                parser.Delimiters = new string[] { "|" };
-                parser.TextFieldType = FieldType.Delimited;
-                parser.HasFieldsEnclosedInQuotes = true;
-
-                var lineFields = parser.ReadFields();
-                parser.Dispose();
-                parser = null;
-                strReader.Dispose();
-                strReader = null;
-
+                // A malformed line is passed to ErrorResult, because this parse is inside the try.
                 try
                 {   //IS Konto//"Nr."//", Bezeichnung"//", EB"//", Vorzeichen EB"//",Jv., DjS, DjH, Jv. Sp., Jvkz,SL,BGrd.,SgA..."
+                    TextFieldParser parser = new TextFieldParser(strReader);
+                    parser.Delimiters = new string[] { "|" };
+                    parser.TextFieldType = FieldType.Delimited;
+                    parser.HasFieldsEnclosedInQuotes = true;
+
+                    var lineFields = parser.ReadFields();
+                    parser.Dispose();
+                    parser = null;
+                    strReader.Dispose();
+                    strReader = null;
 
                     saldo.AltKonto = lineFields[0].Replace("\"", "");
                     // Lines without an account number are skipped.
@@ -689,21 +688,20 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 Saldo saldo = new Saldo();
                 strReader = new StringReader(listeOriginalSaldenlisteKreditoren[i]);
-                // A malformed line throws out of the method, because this parse is outside the
-                // try.
-                TextFieldParser parser = new TextFieldParser(strReader);
-                parser.Delimiters = new string[] { "|" };
-                parser.TextFieldType = FieldType.Delimited;
-                parser.HasFieldsEnclosedInQuotes = true;
-
-                var lineFields = parser.ReadFields();
-                parser.Dispose();
-                parser = null;
-                strReader.Dispose();
-                strReader = null;
-
+                // A malformed line is passed to ErrorResult, because this parse is inside the try.
                 try
                 {
+                    TextFieldParser parser = new TextFieldParser(strReader);
+                    parser.Delimiters = new string[] { "|" };
+                    parser.TextFieldType = FieldType.Delimited;
+                    parser.HasFieldsEnclosedInQuotes = true;
+
+                    var lineFields = parser.ReadFields();
+                    parser.Dispose();
+                    parser = null;
+                    strReader.Dispose();
+                    strReader = null;
+
                     //IS Konto//"Nr."//", Bezeichnung"//", EB"//", Vorzeichen EB"//",Jv., DjS, DjH, Jv. Sp., Jvkz,SL,BGrd.,SgA..."
 
                     saldo.AltKonto = lineFields[0].Replace("\"", "");
