@@ -152,9 +152,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             List<string> listpath = new List<string>();
 
             // Only the first index.csv that is found decides the folder in which index.xml is
-            // looked for. If none exists anywhere, the four field dictionaries stay empty without
-            // any message, because the error message further down is shown only when index.csv
-            // exists but index.xml does not.
+            // looked for. If index.xml is missing there, loading it throws and index.csv is read
+            // instead. If no index.csv exists anywhere, the four field dictionaries stay empty and
+            // the error message further down is shown.
             listpath = Directory.EnumerateFiles(faktoren.Path_Import, "index.csv".ToLower(), System.IO.SearchOption.AllDirectories).ToList();
 
             if (listpath.Count > 0)
@@ -162,275 +162,272 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 DirectoryInfo di = new DirectoryInfo(listpath.First());
                 di = di.Parent;
 
-                if (File.Exists(Path.Combine(di.FullName, pathSymbolIndex)))
+                XmlDocument xmlMain = new();
+
+                try
                 {
-                    XmlDocument xmlMain = new();
+                    xmlMain.Load(Path.Combine(di.FullName, pathSymbolIndex));
 
-                    try
+                    XmlNode root = xmlMain.DocumentElement;
+                    // Every Table below Media is scanned. A Table with no URL child throws a
+                    // NullReferenceException, which lands in the outer catch and switches to
+                    // reading index.csv after part of the dictionaries may already have been
+                    // filled.
+                    XmlNodeList itemNodes = root.SelectNodes("//Media//Table");
+
+                    foreach (XmlNode node in itemNodes)
                     {
-                        xmlMain.Load(Path.Combine(di.FullName, pathSymbolIndex));
-
-                        XmlNode root = xmlMain.DocumentElement;
-                        // Every Table below Media is scanned. A Table with no URL child throws a
-                        // NullReferenceException, which lands in the outer catch and switches to
-                        // reading index.csv after part of the dictionaries may already have been
-                        // filled.
-                        XmlNodeList itemNodes = root.SelectNodes("//Media//Table");
-
-                        foreach (XmlNode node in itemNodes)
+                        // Index-Datei/Sachkonten
+                        if (node.SelectSingleNode("URL").InnerText?.ToLower() == "sachkontenstamm.csv")
                         {
-                            // Index-Datei/Sachkonten
-                            if (node.SelectSingleNode("URL").InnerText?.ToLower() == "sachkontenstamm.csv")
-                            {
-                                XmlNode variableLength = node.SelectSingleNode("VariableLength");
+                            XmlNode variableLength = node.SelectSingleNode("VariableLength");
 
-                                try
-                                {
-                                    // Alle Felder einlesen
-                                    int sachindex = 0;
-                                    // Field positions are assigned in the order of the
-                                    // VariableLength children. Those positions are later used
-                                    // directly as column indices into each CSV row, so this order
-                                    // has to match the column order of the file.
-                                    foreach (XmlNode feld in variableLength.ChildNodes)
-                                    {
-                                        Datenfeld df = new Datenfeld();
-
-                                        try
-                                        {
-                                            df.Feld = feld.SelectSingleNode("Name").InnerText;
-                                        }
-                                        catch (System.Exception)
-                                        {
-                                            continue;
-                                        }
-
-                                        // A repeated field name keeps its first position but
-                                        // still advances the counter, so every later field keeps
-                                        // the index of its actual column.
-                                        if (!thirdPartyProvidersImport.Dict_Sachkonten.ContainsKey(df.Feld))
-                                        {
-                                            thirdPartyProvidersImport.Dict_Sachkonten.Add(df.Feld, sachindex);
-                                        }
-
-                                        sachindex++;
-                                    }
-                                }
-                                catch (System.Exception)
-                                {
-                                    continue;
-                                }
-                            }
-
-                            // Index-Datei/Personenkonten
-                            if (node.SelectSingleNode("URL").InnerText?.ToLower() == "debitorenkreditorenstammdaten.csv")
-                            {
-                                XmlNode variableLength = node.SelectSingleNode("VariableLength");
-
-                                try
-                                {
-                                    // Alle Felder einlesen
-                                    int persindex = 0;
-                                    foreach (XmlNode feld in variableLength.ChildNodes)
-                                    {
-                                        Datenfeld df = new();
-
-                                        try
-                                        {
-                                            df.Feld = feld.SelectSingleNode("Name").InnerText;
-                                        }
-                                        catch (System.Exception)
-                                        {
-                                            continue;
-                                        }
-
-                                        if (!thirdPartyProvidersImport.Dict_Personenkonten.ContainsKey(df.Feld))
-                                        {
-                                            thirdPartyProvidersImport.Dict_Personenkonten.Add(df.Feld, persindex);
-                                        }
-
-                                        persindex++;
-                                    }
-                                }
-                                catch (System.Exception)
-                                {
-                                    continue;
-                                }
-                            }
-
-                            // Index-Datei/Buchungssatzprotokoll
-                            if (node.SelectSingleNode("URL").InnerText?.ToLower() == "buchungssatzprotokoll.csv")
-                            {
-                                XmlNode variableLength = node.SelectSingleNode("VariableLength");
-
-                                try
-                                {
-                                    // Alle Felder einlesen
-                                    int buchindex = 0;
-                                    foreach (XmlNode feld in variableLength.ChildNodes)
-                                    {
-                                        Datenfeld df = new();
-
-                                        try
-                                        {
-                                            df.Feld = feld.SelectSingleNode("Name").InnerText;
-                                        }
-                                        catch (System.Exception)
-                                        {
-                                            continue;
-                                        }
-
-                                        if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(df.Feld))
-                                        {
-                                            thirdPartyProvidersImport.Dict_Buchungen.Add(df.Feld, buchindex);
-                                        }
-
-                                        buchindex++;
-                                    }
-                                }
-                                catch (System.Exception)
-                                {
-                                    continue;
-                                }
-                            }
-
-                            // Index-Datei/Saldenliste
-                            if (node.SelectSingleNode("URL").InnerText?.ToLower() == "mvz.csv")
-                            {
-                                XmlNode variableLength = node.SelectSingleNode("VariableLength");
-
-                                try
-                                {
-                                    // Alle Felder einlesen
-                                    int saldenindex = 0;
-                                    foreach (XmlNode feld in variableLength.ChildNodes)
-                                    {
-                                        Datenfeld df = new();
-
-                                        try
-                                        {
-                                            df.Feld = feld.SelectSingleNode("Name").InnerText;
-                                        }
-                                        catch (System.Exception)
-                                        {
-                                            continue;
-                                        }
-
-                                        if (!thirdPartyProvidersImport.Dict_Saldenliste.ContainsKey(df.Feld))
-                                        {
-                                            thirdPartyProvidersImport.Dict_Saldenliste.Add(df.Feld, saldenindex);
-                                        }
-
-                                        saldenindex++;
-                                    }
-                                }
-                                catch (System.Exception)
-                                {
-                                }
-                            }
-                        }
-                    }
-                    catch (System.Exception)
-                    {
-                        // Wenn index.xml nicht gelesen werden kann, dann index.csv einlesen
-                        List<string> listIndex = new List<string>();
-                        List<string> listSK = new List<string>();
-                        List<string> listPK = new List<string>();
-                        List<string> listBS = new List<string>();
-                        List<string> listSA = new List<string>();
-
-                        foreach (string pfad in Directory.EnumerateFiles(faktoren.Path_Import, "index.csv", System.IO.SearchOption.AllDirectories))
-                        {
-                            FileInfo fi = new FileInfo(pfad);
-
-                            // Index files inside a folder whose path contains "Lohn" are skipped,
-                            // so a payroll index cannot supply the field layout. Only the first
-                            // remaining index.csv is read.
-                            if (!fi.DirectoryName.Contains("Lohn"))
-                            {
-                                listIndex = File.ReadAllLines(fi.FullName, encoding).ToList();
-                                break;
-                            }
-                        }
-
-                        for (int i = 0; i < listIndex.Count; i++)
-                        {
-                            string[] items;
-
-                            // A first parse with quote handling is tried; if the line has
-                            // unbalanced quotes, it is parsed again without quote handling, and
-                            // any leftover quote characters are removed below.
                             try
                             {
-                                using (System.IO.StringReader reader = new System.IO.StringReader(listIndex[i]))
+                                // Alle Felder einlesen
+                                int sachindex = 0;
+                                // Field positions are assigned in the order of the
+                                // VariableLength children. Those positions are later used
+                                // directly as column indices into each CSV row, so this order
+                                // has to match the column order of the file.
+                                foreach (XmlNode feld in variableLength.ChildNodes)
                                 {
-                                    using TextFieldParser parser = new TextFieldParser(reader);
-                                    parser.Delimiters = new string[] { ";" };
-                                    parser.TextFieldType = FieldType.Delimited;
-                                    parser.HasFieldsEnclosedInQuotes = true;
-                                    items = parser.ReadFields();
+                                    Datenfeld df = new Datenfeld();
+
+                                    try
+                                    {
+                                        df.Feld = feld.SelectSingleNode("Name").InnerText;
+                                    }
+                                    catch (System.Exception)
+                                    {
+                                        continue;
+                                    }
+
+                                    // A repeated field name keeps its first position but
+                                    // still advances the counter, so every later field keeps
+                                    // the index of its actual column.
+                                    if (!thirdPartyProvidersImport.Dict_Sachkonten.ContainsKey(df.Feld))
+                                    {
+                                        thirdPartyProvidersImport.Dict_Sachkonten.Add(df.Feld, sachindex);
+                                    }
+
+                                    sachindex++;
                                 }
                             }
                             catch (System.Exception)
                             {
-                                using (System.IO.StringReader reader = new StringReader(listIndex[i]))
+                                continue;
+                            }
+                        }
+
+                        // Index-Datei/Personenkonten
+                        if (node.SelectSingleNode("URL").InnerText?.ToLower() == "debitorenkreditorenstammdaten.csv")
+                        {
+                            XmlNode variableLength = node.SelectSingleNode("VariableLength");
+
+                            try
+                            {
+                                // Alle Felder einlesen
+                                int persindex = 0;
+                                foreach (XmlNode feld in variableLength.ChildNodes)
                                 {
-                                    using TextFieldParser parser = new TextFieldParser(reader);
-                                    parser.Delimiters = new string[] { ";" };
-                                    parser.TextFieldType = FieldType.Delimited;
-                                    parser.HasFieldsEnclosedInQuotes = false;
-                                    items = parser.ReadFields();
+                                    Datenfeld df = new();
+
+                                    try
+                                    {
+                                        df.Feld = feld.SelectSingleNode("Name").InnerText;
+                                    }
+                                    catch (System.Exception)
+                                    {
+                                        continue;
+                                    }
+
+                                    if (!thirdPartyProvidersImport.Dict_Personenkonten.ContainsKey(df.Feld))
+                                    {
+                                        thirdPartyProvidersImport.Dict_Personenkonten.Add(df.Feld, persindex);
+                                    }
+
+                                    persindex++;
                                 }
                             }
-
-                            // Sachkontenstamm
-                            if (items[0].Replace("\"", string.Empty).ToLower().Equals("sachkontenstamm.csv"))
-                                listSK.Add(items[2].Replace("\"", string.Empty));
-                            // Personenkontenstamm
-                            else if (items[0].Replace("\"", string.Empty).ToLower().Equals("debitorenkreditorenstammdaten.csv"))
-                                listPK.Add(items[2].Replace("\"", string.Empty));
-                            // Buchungssatzprotokoll
-                            else if (items[0].Replace("\"", string.Empty).ToLower().Equals("buchungssatzprotokoll.csv"))
-                                listBS.Add(items[2].Replace("\"", string.Empty));
-                            // Saldenliste
-                            else if (items[0].Replace("\"", string.Empty).ToLower().Equals("mvz.csv"))
-                                listSA.Add(items[2].Replace("\"", string.Empty));
+                            catch (System.Exception)
+                            {
+                                continue;
+                            }
                         }
 
-                        // As in the XML path, a duplicate name here still uses up its position,
-                        // because the index is taken from the loop counter and does not depend on
-                        // how many names have been added.
-                        for (int i = 0; i < listSK.Count; i++)
+                        // Index-Datei/Buchungssatzprotokoll
+                        if (node.SelectSingleNode("URL").InnerText?.ToLower() == "buchungssatzprotokoll.csv")
                         {
-                            if (!thirdPartyProvidersImport.Dict_Sachkonten.ContainsKey(listSK[i]))
-                                thirdPartyProvidersImport.Dict_Sachkonten.Add(listSK[i], i);
+                            XmlNode variableLength = node.SelectSingleNode("VariableLength");
+
+                            try
+                            {
+                                // Alle Felder einlesen
+                                int buchindex = 0;
+                                foreach (XmlNode feld in variableLength.ChildNodes)
+                                {
+                                    Datenfeld df = new();
+
+                                    try
+                                    {
+                                        df.Feld = feld.SelectSingleNode("Name").InnerText;
+                                    }
+                                    catch (System.Exception)
+                                    {
+                                        continue;
+                                    }
+
+                                    if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(df.Feld))
+                                    {
+                                        thirdPartyProvidersImport.Dict_Buchungen.Add(df.Feld, buchindex);
+                                    }
+
+                                    buchindex++;
+                                }
+                            }
+                            catch (System.Exception)
+                            {
+                                continue;
+                            }
                         }
 
-                        for (int i = 0; i < listPK.Count; i++)
+                        // Index-Datei/Saldenliste
+                        if (node.SelectSingleNode("URL").InnerText?.ToLower() == "mvz.csv")
                         {
-                            if (!thirdPartyProvidersImport.Dict_Personenkonten.ContainsKey(listPK[i]))
-                                thirdPartyProvidersImport.Dict_Personenkonten.Add(listPK[i], i);
-                        }
+                            XmlNode variableLength = node.SelectSingleNode("VariableLength");
 
-                        for (int i = 0; i < listBS.Count; i++)
-                        {
-                            if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(listBS[i]))
-                                thirdPartyProvidersImport.Dict_Buchungen.Add(listBS[i], i);
-                        }
+                            try
+                            {
+                                // Alle Felder einlesen
+                                int saldenindex = 0;
+                                foreach (XmlNode feld in variableLength.ChildNodes)
+                                {
+                                    Datenfeld df = new();
 
-                        for (int i = 0; i < listSA.Count; i++)
-                        {
-                            if (!thirdPartyProvidersImport.Dict_Saldenliste.ContainsKey(listSA[i]))
-                                thirdPartyProvidersImport.Dict_Saldenliste.Add(listSA[i], i);
+                                    try
+                                    {
+                                        df.Feld = feld.SelectSingleNode("Name").InnerText;
+                                    }
+                                    catch (System.Exception)
+                                    {
+                                        continue;
+                                    }
+
+                                    if (!thirdPartyProvidersImport.Dict_Saldenliste.ContainsKey(df.Feld))
+                                    {
+                                        thirdPartyProvidersImport.Dict_Saldenliste.Add(df.Feld, saldenindex);
+                                    }
+
+                                    saldenindex++;
+                                }
+                            }
+                            catch (System.Exception)
+                            {
+                            }
                         }
                     }
                 }
-                else
+                catch (System.Exception)
                 {
-                    MessageBox.Show("Keine index.xml oder index.csv gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    // Wenn index.xml nicht gelesen werden kann, dann index.csv einlesen
+                    List<string> listIndex = new List<string>();
+                    List<string> listSK = new List<string>();
+                    List<string> listPK = new List<string>();
+                    List<string> listBS = new List<string>();
+                    List<string> listSA = new List<string>();
+
+                    foreach (string pfad in Directory.EnumerateFiles(faktoren.Path_Import, "index.csv", System.IO.SearchOption.AllDirectories))
+                    {
+                        FileInfo fi = new FileInfo(pfad);
+
+                        // Index files inside a folder whose path contains "Lohn" are skipped,
+                        // so a payroll index cannot supply the field layout. Only the first
+                        // remaining index.csv is read.
+                        if (!fi.DirectoryName.Contains("Lohn"))
+                        {
+                            listIndex = File.ReadAllLines(fi.FullName, encoding).ToList();
+                            break;
+                        }
+                    }
+
+                    for (int i = 0; i < listIndex.Count; i++)
+                    {
+                        string[] items;
+
+                        // A first parse with quote handling is tried; if the line has
+                        // unbalanced quotes, it is parsed again without quote handling, and
+                        // any leftover quote characters are removed below.
+                        try
+                        {
+                            using (System.IO.StringReader reader = new System.IO.StringReader(listIndex[i]))
+                            {
+                                using TextFieldParser parser = new TextFieldParser(reader);
+                                parser.Delimiters = new string[] { ";" };
+                                parser.TextFieldType = FieldType.Delimited;
+                                parser.HasFieldsEnclosedInQuotes = true;
+                                items = parser.ReadFields();
+                            }
+                        }
+                        catch (System.Exception)
+                        {
+                            using (System.IO.StringReader reader = new StringReader(listIndex[i]))
+                            {
+                                using TextFieldParser parser = new TextFieldParser(reader);
+                                parser.Delimiters = new string[] { ";" };
+                                parser.TextFieldType = FieldType.Delimited;
+                                parser.HasFieldsEnclosedInQuotes = false;
+                                items = parser.ReadFields();
+                            }
+                        }
+
+                        // Sachkontenstamm
+                        if (items[0].Replace("\"", string.Empty).ToLower().Equals("sachkontenstamm.csv"))
+                            listSK.Add(items[2].Replace("\"", string.Empty));
+                        // Personenkontenstamm
+                        else if (items[0].Replace("\"", string.Empty).ToLower().Equals("debitorenkreditorenstammdaten.csv"))
+                            listPK.Add(items[2].Replace("\"", string.Empty));
+                        // Buchungssatzprotokoll
+                        else if (items[0].Replace("\"", string.Empty).ToLower().Equals("buchungssatzprotokoll.csv"))
+                            listBS.Add(items[2].Replace("\"", string.Empty));
+                        // Saldenliste
+                        else if (items[0].Replace("\"", string.Empty).ToLower().Equals("mvz.csv"))
+                            listSA.Add(items[2].Replace("\"", string.Empty));
+                    }
+
+                    // As in the XML path, a duplicate name here still uses up its position,
+                    // because the index is taken from the loop counter and does not depend on
+                    // how many names have been added.
+                    for (int i = 0; i < listSK.Count; i++)
+                    {
+                        if (!thirdPartyProvidersImport.Dict_Sachkonten.ContainsKey(listSK[i]))
+                            thirdPartyProvidersImport.Dict_Sachkonten.Add(listSK[i], i);
+                    }
+
+                    for (int i = 0; i < listPK.Count; i++)
+                    {
+                        if (!thirdPartyProvidersImport.Dict_Personenkonten.ContainsKey(listPK[i]))
+                            thirdPartyProvidersImport.Dict_Personenkonten.Add(listPK[i], i);
+                    }
+
+                    for (int i = 0; i < listBS.Count; i++)
+                    {
+                        if (!thirdPartyProvidersImport.Dict_Buchungen.ContainsKey(listBS[i]))
+                            thirdPartyProvidersImport.Dict_Buchungen.Add(listBS[i], i);
+                    }
+
+                    for (int i = 0; i < listSA.Count; i++)
+                    {
+                        if (!thirdPartyProvidersImport.Dict_Saldenliste.ContainsKey(listSA[i]))
+                            thirdPartyProvidersImport.Dict_Saldenliste.Add(listSA[i], i);
+                    }
                 }
 
                 listpath.Clear();
+            }
+            else
+            {
+                MessageBox.Show("Keine index.xml oder index.csv gefunden. Konvertierung kann nicht durchgeführt werden.", "DatenfelderErmitteln", MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
 

@@ -54,4 +54,26 @@ public class TorderelTests : ProviderLauf
         Assert.Equal(new[] { umgeschrieben(entwicklung) }, File.ReadAllLines(Path.Combine(anl, "Inventarentwicklung.csv")));
         Assert.Equal(new[] { umgeschrieben(bewegung) }, File.ReadAllLines(Path.Combine(anl, "InventarBewegung.csv")));
     }
+
+    [Fact]
+    public void Torderel_OhneIndexXml_FeldlisteAusIndexCsv()
+    {
+        // An export without index.xml names its fields in index.csv (file; position; field), one
+        // line per field in column order; the postings are read by that list.
+        string quelle = Kopie(Daten("Torderel"));
+        var felder = System.Xml.Linq.XDocument.Load(Path.Combine(quelle, "index.xml")).Descendants("Table")
+            .SelectMany(t => t.Descendants("VariableColumn").Select((c, i) => (string)t.Element("URL") + ";" + (i + 1) + ";" + (string)c.Element("Name")));
+        File.WriteAllLines(Path.Combine(quelle, "index.csv"), felder, Encoding.GetEncoding(1252));
+        File.Delete(Path.Combine(quelle, "index.xml"));
+        faktoren.Beraternummer = 1234;
+
+        Lauf("Torderel", quelle);
+
+        string fibu = Path.Combine(Export, "1234", "1001", "Fibu", "01012024");
+        string[][] b = File.ReadAllLines(Path.Combine(fibu, "Addisonimport.csv"), Encoding.GetEncoding(1252)).Where(z => z.StartsWith("B;1001;")).Select(z => z.Split(';')).ToArray();
+        EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "1200", "BA1", "119", "10001");
+        EnthaeltBuchung(b, "4930", "ER7", "50", "70001");
+        Assert.Equal(3, b.Length);
+    }
 }
