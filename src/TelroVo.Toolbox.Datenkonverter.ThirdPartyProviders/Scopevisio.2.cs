@@ -539,9 +539,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 Kreditoren(path_Kreditoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 
 
-            // Postings are converted only when Buchungen.txt was found. If Sachkontenblaetter.txt
-            // was missing, the sheet list stays empty and no postings result.
-            if (!string.IsNullOrEmpty(path_Buchungen))
+            // Postings are converted when Sachkontenblaetter.txt was found; without a Buchungen.txt
+            // the collective accounts stay as they are.
+            if (!string.IsNullOrEmpty(path_Sachkontenblaetter))
                 Buchungen(originalSachkontenblaetter, originalBuchungen, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
 
         }

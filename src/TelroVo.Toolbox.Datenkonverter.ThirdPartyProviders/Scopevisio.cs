@@ -700,10 +700,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             {
                 Kreditoren(pathKreditoren, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
             }
-            // Postings are converted only when a Buchungen.txt was found with postings selected; a
-            // posting-sheet file alone is not enough, and Buchungen then uses the lines from both
-            // files.
-            if (!string.IsNullOrEmpty((pathBuchungen)))
+            // Postings are converted when a Sachkontenblaetter.txt was found with postings
+            // selected; Buchungen then uses the lines from both files, and without a Buchungen.txt
+            // the collective accounts stay as they are.
+            if (!string.IsNullOrEmpty((pathSachkontenblaetter)))
             {
                 Buchungen(listeOriginalSachkontenblaetter, listeOriginalBuchungen, faktoren, kontenrahmen_Alt, thirdPartyProvidersImport);
             }

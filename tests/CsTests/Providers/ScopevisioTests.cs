@@ -43,4 +43,21 @@ public class ScopevisioTests : ProviderLauf
         EnthaeltBuchung(b, "10001", "RE1", "119", "8400");
         Assert.Equal(3, b.Length);
     }
+
+    [Fact]
+    public void Scopevisio_OhneBuchungenTxt_SachkontenblaetterWerdenGebucht()
+    {
+        // Buchungen.txt only names the personal accounts behind 1400/1600; without it the sheets
+        // are still booked, on the collective accounts.
+        string quelle = Kopie(Daten("Scopevisio"));
+        File.Delete(Path.Combine(quelle, "Buchungen.txt"));
+
+        Lauf("Scopevisio", quelle);
+
+        string[][] b = Buchungen();
+        EnthaeltBuchung(b, "1400", "RE1", "119", "8400");
+        EnthaeltBuchung(b, "1400", "BA1", "-119", "1200");
+        EnthaeltBuchung(b, "1600", "ER7", "-50", "4930");
+        Assert.Equal(3, b.Length);
+    }
 }
