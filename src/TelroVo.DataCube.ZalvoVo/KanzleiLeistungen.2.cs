@@ -291,17 +291,22 @@ namespace TelroVo.DataCube.ZalvoVo
                                             }
                                         }
 
-                                        if (DictKanzLeistungen.TryGetValue("LEStunden", out var LeStunden))
-                                            data2.Stunden = Convert.ToDouble(array[LeStunden]);
+                                        // An empty or non-numeric value leaves the hours or
+                                        // costs at 0 instead of dropping the row.
+                                        if (DictKanzLeistungen.TryGetValue("LEStunden", out var LeStunden)
+                                            && double.TryParse(array[LeStunden], out var stunden))
+                                            data2.Stunden = stunden;
 
                                         // The euro sign and trailing blanks are removed before
                                         // conversion. The number itself is read with the current
                                         // culture, so "1.234,50" needs German settings.
-                                        if (DictKanzLeistungen.TryGetValue("interneKosten", out var interneKosten))
-                                            data2.KostenIntern = Convert.ToDouble(array[interneKosten].Replace("€", string.Empty).TrimEnd());
+                                        if (DictKanzLeistungen.TryGetValue("interneKosten", out var interneKosten)
+                                            && double.TryParse(array[interneKosten].Replace("€", string.Empty).TrimEnd(), out var kostenIntern))
+                                            data2.KostenIntern = kostenIntern;
 
-                                        if (DictKanzLeistungen.TryGetValue("externeKosten", out var externeKosten))
-                                            data2.KostenExtern = Convert.ToDouble(array[externeKosten].Replace("€", string.Empty).TrimEnd());
+                                        if (DictKanzLeistungen.TryGetValue("externeKosten", out var externeKosten)
+                                            && double.TryParse(array[externeKosten].Replace("€", string.Empty).TrimEnd(), out var kostenExtern))
+                                            data2.KostenExtern = kostenExtern;
 
                                         if (DictKanzLeistungen.TryGetValue("HauptansprechpartnerNr", out var HANR))
                                             data2.HauptansprechpartnerNummer = Convert.ToInt32(array[HANR]);

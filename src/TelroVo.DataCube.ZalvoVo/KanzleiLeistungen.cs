@@ -367,19 +367,31 @@ namespace TelroVo.DataCube.ZalvoVo
 
                                                 if (DictKanzLeistungen.TryGetValue("LEStunden", out bnr))
                                                 {
-                                                    _kanzLeistungen.Stunden = Convert.ToDouble(_wert[bnr]);
+                                                    // An empty or non-numeric value leaves the
+                                                    // hours at 0 instead of dropping the row.
+                                                    if (double.TryParse(_wert[bnr], out double _stunden))
+                                                    {
+                                                        _kanzLeistungen.Stunden = _stunden;
+                                                    }
                                                 }
 
                                                 if (DictKanzLeistungen.TryGetValue("interneKosten", out bnr))
                                                 {
                                                     // The euro sign and trailing spaces are removed
                                                     // first, so "12,50 €" is converted as "12,50".
-                                                    _kanzLeistungen.KostenIntern = Convert.ToDouble(_wert[bnr].Replace("€", string.Empty).TrimEnd());
+                                                    // An empty value leaves the costs at 0.
+                                                    if (double.TryParse(_wert[bnr].Replace("€", string.Empty).TrimEnd(), out double _kostenIntern))
+                                                    {
+                                                        _kanzLeistungen.KostenIntern = _kostenIntern;
+                                                    }
                                                 }
 
                                                 if (DictKanzLeistungen.TryGetValue("externeKosten", out bnr))
                                                 {
-                                                    _kanzLeistungen.KostenExtern = Convert.ToDouble(_wert[bnr].Replace("€", string.Empty).TrimEnd());
+                                                    if (double.TryParse(_wert[bnr].Replace("€", string.Empty).TrimEnd(), out double _kostenExtern))
+                                                    {
+                                                        _kanzLeistungen.KostenExtern = _kostenExtern;
+                                                    }
                                                 }
 
                                                 if (DictKanzLeistungen.TryGetValue("HauptansprechpartnerNr", out bnr))

@@ -76,6 +76,42 @@ CREATE TABLE KanzRechnungsausgangsbuch (OrgId VARCHAR(100), OrgIdName VARCHAR(10
         }
 
         [Fact]
+        public void Leistungen_ohne_Stunden_und_Kosten_werden_mit_0_geladen()
+        {
+            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzLeistungen;
+CREATE TABLE KanzLeistungen (OrgId VARCHAR(255), OrgIdName VARCHAR(255), Exportdatum DATETIME, MandantId VARCHAR(255), KanzleiId VARCHAR(255),
+  Kanzlei BIGINT, Mandant BIGINT, Name1 VARCHAR(255), Nr_Name1 VARCHAR(255), MitarbeiterNr BIGINT, MitarbeiterId VARCHAR(255),
+  MitarbeiterName VARCHAR(255), MitarbeiterNachname VARCHAR(255), MitarbeiterVorname VARCHAR(255), Nr_MitarbeiterNachname VARCHAR(255),
+  Auftrag BIGINT, Auftragsbezeichnung VARCHAR(255), Nr_Auftragsbezeichnung VARCHAR(255), Taetigkeit BIGINT, Taetigkeitsbezeichnung VARCHAR(255),
+  Nr_Taetigkeitsbezeichnung VARCHAR(255), LfdNr BIGINT, Art VARCHAR(255), Status VARCHAR(255), LeDatum DATETIME, LeDatum_Jahr BIGINT,
+  LeDatum_Monat BIGINT, LeDatum_Tag BIGINT, Fakturierzeitraum DATETIME, FakturierzeitraumPeriode BIGINT, FakturierzeitraumJahr BIGINT,
+  Vorgangszeitraum DATETIME, VorgangszeitraumPeriode BIGINT, VorgangszeitraumJahr BIGINT, Stunden FLOAT, KostenIntern FLOAT, KostenExtern FLOAT,
+  Kost1 BIGINT, Kost1Bezeichnung VARCHAR(255), UnterTaetigkeit BIGINT, UnterTaetigkeitsBezeichnung VARCHAR(255), HauptansprechpartnerNummer BIGINT,
+  Hauptansprechpartner VARCHAR(255), ZustApNummer BIGINT, ZustAp VARCHAR(255), LeVon VARCHAR(255), LeBis VARCHAR(255), RechNummer BIGINT,
+  RechDatum DATETIME, JahrRgDatum BIGINT)");
+            string ordner = Ordner();
+            Directory.CreateDirectory(Path.Combine(ordner, "7"));
+            File.WriteAllText(Path.Combine(ordner, "7", "datatableleistungen.csv"),
+                "MandantNr;Mandant;MitarbeiterNr;AuftragNr;LEStunden;interneKosten;externeKosten\r\n" +
+                "1000;Muster GmbH;12;5;1,5;60,00 €;90,00 €\r\n" +
+                "1001;Beta AG;12;5;;;\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                new GallaNex().Get_Kanzlei_Leistungen(Faktoren(ordner));
+
+                var zeilen = Zeilen("SELECT Mandant, Stunden, KostenIntern, KostenExtern FROM KanzLeistungen ORDER BY Mandant");
+                // a service entry without hours and costs is kept with 0
+                Assert.Equal(2, zeilen.Count);
+                Assert.Equal(new object[] { 1000L, 1.5, 60.0, 90.0 }, zeilen[0]);
+                Assert.Equal(new object[] { 1001L, 0.0, 0.0, 0.0 }, zeilen[1]);
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
         public void Rechnungspositionen_jeder_Kanzlei_mit_eigener_Kopfzeile_und_Zehntelsatz_mit_Punkt_nach_dem_Bruchstrich()
         {
             SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzRechnungspositionen;
