@@ -160,8 +160,9 @@ namespace TelroVo.DataCube.DALTETEC
                                     }
                                 }
                             }
-                            catch (System.Exception)
+                            catch (System.Exception ex)
                             {
+                                TelroVo.DataCube.Parameter.ErrorLogger.Log("LohnKrankenkassen", ex);
                             }
                             // After each file the batch goes to the database and a new list
                             // starts, so rows never carry over between files.

@@ -107,8 +107,9 @@ namespace TelroVo.DataCube.DALTETEC
                                     }
                                 }
                             }
-                            catch (System.Exception)
+                            catch (System.Exception ex)
                             {
+                                TelroVo.DataCube.Parameter.ErrorLogger.Log("LohnLohnarten", ex);
                             }
                             // Flushing after each file keeps every batch limited to one file.
                             if (list != null && list.Count > 0)

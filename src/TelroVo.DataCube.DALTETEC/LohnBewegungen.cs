@@ -231,8 +231,9 @@ namespace TelroVo.DataCube.DALTETEC
                                     }
                                 }
                             }
-                            catch (System.Exception)
+                            catch (System.Exception ex)
                             {
+                                TelroVo.DataCube.Parameter.ErrorLogger.Log("LohnBewegungen", ex);
                             }
                             // Writes the rest of the current file so no batch spans two files.
                             if (list != null && list.Count > 0)

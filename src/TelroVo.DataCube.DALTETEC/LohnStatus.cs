@@ -547,7 +547,7 @@ namespace TelroVo.DataCube.DALTETEC
                   }
                 }
 
-              catch(Exception) { }
+              catch(Exception ex) { ErrorLogger.Log("LohnStatus", ex); }
 
               // Runs once per file, even when that file threw part way, so rows read before the
               // failure are still inserted. The list is then replaced with a new one, so each file

@@ -1,9 +1,11 @@
 using System;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Text;
 using System.Threading;
 using CsTests.SqlServer;
+using TelroVo.DataCube.Parameter;
 using Xunit;
 
 namespace CsTests.DataCube
@@ -39,6 +41,34 @@ namespace CsTests.DataCube
             }
             finally
             {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
+        public void Daltetec_Lohnarten_eine_zu_kurze_Zeile_beendet_die_Datei_mit_Protokollzeile()
+        {
+            SqlServerStandIn.Execute(Db, TabelleLohnLohnarten);
+            string ordner = Ordner();
+            File.WriteAllText(Path.Combine(ordner, "datacubelohnarten.txt"),
+                "PlanLoA;Nummer;Bezeichnung\r\n" +
+                "1;100;Gehalt\r\n" +
+                "2;200\r\n", Encoding.GetEncoding(1252));
+            Directory.CreateDirectory(Statics.Path_Logfile);
+            string protokoll = Path.Combine(Statics.Path_Logfile, "logfileDataCube_" + DateTime.Now.ToString("yyyyMM") + ".txt");
+            try
+            {
+                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Lohn_LohnArten(Faktoren(ordner));
+
+                // the rows before it are stored, and the log has an entry "date time: [caller] text" for it
+                var zeilen = Zeilen("SELECT PlanLoA, Nummer, Bezeichnung FROM LohnLohnarten");
+                Assert.Equal(new object[] { 1, 100, "Gehalt" }, Assert.Single(zeilen));
+                Assert.Contains("LohnLohnarten - Index was outside the bounds of the array.",
+                    File.ReadLines(protokoll).Select(z => z.Substring(z.IndexOf("] ") + 2)));
+            }
+            finally
+            {
+                Directory.Delete(Statics.Path_Logfile, true);
                 Directory.Delete(ordner, true);
             }
         }
