@@ -527,10 +527,10 @@ namespace TelroVo.DataCube.ZalvoVo
                                 server = sqlServer
                             };
                             // All years and months go to the database in this single call, after
-                            // every read has finished. A failure here sends control to the outer
-                            // catch with the full list still in memory.
+                            // every read has finished. A failed write is logged there and the list
+                            // is emptied all the same.
                             ObjBulkInsert.BulkInsert_To_SqlDatabase(LohnStatus_List, "LohnStatus");
-                            // After a successful write the list is swapped for a new empty one. A
+                            // After the write the list is swapped for a new empty one. A
                             // run that wrote records therefore returns an empty list, and the
                             // caller must not expect the inserted items back.
                             LohnStatus_List.TrimExcess();
@@ -546,9 +546,8 @@ namespace TelroVo.DataCube.ZalvoVo
             }
             catch (Exception ex)
             {
-                // If anything fails, including the bulk insert, the error is logged, and the
-                // method ends here and returns the records gathered so far. They have not been
-                // written to the database.
+                // If a read fails, the error is logged, and the method ends here and returns the
+                // records gathered so far. They have not been written to the database.
                 TelroVo.DataCube.Parameter.ErrorLogger.Log("Fehler: ", ex);
                 return LohnStatus_List;
             }
