@@ -185,7 +185,7 @@ namespace TelroVo.DataCube.ZalvoVo
                                                                            out var X_MitarbeiterNr))
                                         {
                                             // Convert on a non-numeric value throws, and the catch
-                                            // below then drops the whole row without a message.
+                                            // below then logs it and drops the whole row.
                                             data2.MitarbeiterNr = Convert.ToInt64(array[X_MitarbeiterNr]);
                                         }
 
