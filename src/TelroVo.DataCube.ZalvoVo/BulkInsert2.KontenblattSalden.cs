@@ -121,7 +121,7 @@ namespace TelroVo.DataCube.ZalvoVo
                             // The DataTable columns are the public properties of
                             // KontenblattKreditoren. Every mapped source name must be one of them
                             // and every target name a column of the destination table, or the
-                            // write throws and the error is only logged. Properties without a
+                            // write throws, is logged and returns false. Properties without a
                             // mapping stay in the DataTable but are not copied.
                             DataTable table = new DataTable(typeof(KontenblattKreditoren).Name);
 
@@ -521,7 +521,7 @@ namespace TelroVo.DataCube.ZalvoVo
                         bulkCopy.BulkCopyTimeout = Statics.TimeoutInsert;
                         // Only these mapped columns reach the destination. Each name must exist
                         // both as a property of SaldenKreditoren and as a column of the target
-                        // table, or the write throws and is only logged.
+                        // table, or the write throws, is logged and returns false.
                         bulkCopy.ColumnMappings.Add("OrgIdName", "OrgIdName");
                         bulkCopy.ColumnMappings.Add("MandantId", "MandantId");
                         bulkCopy.ColumnMappings.Add("WjId", "WjId");

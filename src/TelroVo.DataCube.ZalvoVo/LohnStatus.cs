@@ -99,7 +99,8 @@ namespace TelroVo.DataCube.ZalvoVo
         /// <summary>
         /// For the client in faktoren, reads every month of the configured years, writes all
         /// records in one bulk insert into table "LohnStatus", and returns a list. That list is
-        /// empty after a successful write and partly filled after a failure.
+        /// empty after the write (a failed one is logged by the insert) and partly filled after a
+        /// failed read.
         /// </summary>
         public List<IDataItem> Get_LohnStatus(ZalvoVo.GallaNex gallaNex, Addison.Connect.ABasic.AddBOManager addBOManager, TelroVo.DataCube.Parameter.Faktoren faktoren)
         {

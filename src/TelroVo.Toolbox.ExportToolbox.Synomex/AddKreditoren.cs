@@ -895,7 +895,8 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                     }
 
                     // The partner, personal data and account COM objects are released on every
-                    // pass. This keeps references from piling up across many accounts.
+                    // pass that does not throw. This keeps references from piling up across many
+                    // accounts.
                     if (bIAddGeschaeftspartner != null)
                     {
                         if (System.Runtime.InteropServices.Marshal.IsComObject(bIAddGeschaeftspartner)) System.Runtime.InteropServices.Marshal.ReleaseComObject(bIAddGeschaeftspartner);

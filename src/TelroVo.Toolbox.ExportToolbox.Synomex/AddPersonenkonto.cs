@@ -369,7 +369,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                     item.LAND = string.Empty;
                                 }
 
-                                // These three reads have no null check. A null value is read as
+                                // These three reads have no empty check. A null value is read as
                                 // empty text, so the account is kept.
                                 item.PLZPOSTFACH = (rwgpObject.m_PLZPostfach ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                                 item.PLZ_GROSS = (rwgpObject.m_PLZGrossempf ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
@@ -442,7 +442,7 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                                 }
                             }
 
-                            // These debitor fields are read without null checks. A null value
+                            // These debitor fields are read without empty checks. A null value
                             // is read as empty text.
                             item.VERSICHERUNGSNR = (rwDebitorObject.m_VersicherungsNr ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
                             item.VERSICHERUNG = (rwDebitorObject.m_NameVersicherer ?? "").Replace(";", faktoren.ReplaceCharStammdaten);
@@ -771,8 +771,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
                         throw;
                     }
 
-                    // The partner, person-account and account RCWs are released on every pass, so
-                    // that COM references do not pile up while the collection is walked.
+                    // The partner, person-account and account RCWs are released on every pass that
+                    // does not throw, so that COM references do not pile up while the collection
+                    // is walked.
                     if (rwgpObject != null)
                     {
                         if (Marshal.IsComObject(rwgpObject)) Marshal.ReleaseComObject(rwgpObject);
