@@ -83,6 +83,7 @@ Partial Public Class NavisionImport
                 DebitorSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
                 DebitorSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
+                Debconto = Replace(FelderDebitoren(0), """", "")
                 Debitorsatz.KONTO = krUmleitungImport.KonverterKonto(Debconto, faktoren.KrWechselAktiv)
                 Debitorsatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Debitorsatz.KONTO, faktoren.Multiplikator_Personenkonten)
 
@@ -205,6 +206,7 @@ Partial Public Class NavisionImport
                 KreditorSaldo.MANDANT = faktoren.Mandant_Nummer_Neu
                 KreditorSaldo.BUCHUNGSDATUMTAG = faktoren.Wj_Ende
 
+                KrKonto = Replace(FelderKreditoren(0), """", "")
                 Kreditorsatz.KONTO = krUmleitungImport.KonverterKonto(KrKonto, faktoren.KrWechselAktiv)
                 Kreditorsatz.KontoNummernErweitern(faktoren.KrWechselAktiv, Kreditorsatz.KONTO, faktoren.Multiplikator_Personenkonten)
 

@@ -39,6 +39,33 @@ Public Class NavisionImportTests
     End Sub
 
     ''' <summary>
+    ''' In a Swiss folder (fibuposten.txt) the customer and supplier accounts are taken from field 0;
+    ''' the lines carry no balance.
+    ''' </summary>
+    <Fact>
+    Public Sub Navision_SchweizPersonenkonten()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllText(Path.Combine(Ordner, "fibuposten.txt"), "")
+        File.WriteAllLines(Path.Combine(Ordner, "debitor.txt"), {
+            "10001;Kunde Müller;;Hauptstr. 1;Zürich;8001;0,00",
+            "10002;Kunde Zwei;;Weg 2;Basel;4001;0,00"})
+        File.WriteAllLines(Path.Combine(Ordner, "kreditor.txt"), {"70001;Lieferant Beispiel;;Nebenweg 2;Bern;3001;-50,00"})
+        Using m As New Meldungen
+            Dim faktoren As Faktoren = NeueFaktoren()
+            faktoren.Chk_Kreditoren = True
+            Dim import As New NavisionImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {faktoren})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal({"10001", "10002"}, import.ListeStammDebitoren.Select(Function(k) k.KONTO))
+            Assert.Equal({"70001"}, import.ListeStammKreditoren.Select(Function(k) k.KONTO))
+            Assert.Empty(import.ListeSaldenDebitoren)
+            Assert.Empty(import.ListeSaldenKreditoren)
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
+
+    ''' <summary>
     ''' Customer balances in the 13-field layout fill all 16 columns of the table, and a list with
     ''' a single record is written.
     ''' </summary>
