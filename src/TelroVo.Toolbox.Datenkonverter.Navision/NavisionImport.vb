@@ -38,7 +38,7 @@ Partial Public Class NavisionImport
     Private ListeInventarBewegung As New List(Of InventarBewegung)
 
     ' Mandanten Daten
-    Private ListeStammMandanten As List(Of Mandantenstamm)
+    Private ListeStammMandanten As New List(Of Mandantenstamm)
 
 
     ''' <summary>

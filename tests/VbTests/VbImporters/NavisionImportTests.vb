@@ -39,8 +39,8 @@ Public Class NavisionImportTests
     End Sub
 
     ''' <summary>
-    ''' In a Swiss folder (fibuposten.txt) the customer and supplier accounts are taken from field 0;
-    ''' the lines carry no balance.
+    ''' In a Swiss folder (fibuposten.txt) the customer and supplier accounts are taken from field 0
+    ''' and written to Addisonimport.csv; the lines carry no balance.
     ''' </summary>
     <Fact>
     Public Sub Navision_SchweizPersonenkonten()
@@ -53,6 +53,8 @@ Public Class NavisionImportTests
         Using m As New Meldungen
             Dim faktoren As Faktoren = NeueFaktoren()
             faktoren.Chk_Kreditoren = True
+            faktoren.ZalvoVo = "Addison"
+            faktoren.ProviderName = "Navision"
             Dim import As New NavisionImport()
             import.FaktorenImportieren(New List(Of Faktoren) From {faktoren})
             import.OrdnerAuslesen(VbImportUmwandlung.Status())
@@ -61,6 +63,10 @@ Public Class NavisionImportTests
             Assert.Equal({"70001"}, import.ListeStammKreditoren.Select(Function(k) k.KONTO))
             Assert.Empty(import.ListeSaldenDebitoren)
             Assert.Empty(import.ListeSaldenKreditoren)
+
+            import.DateienErstellen()
+            Assert.Empty(m.Texte)
+            Assert.Equal({"10001", "10002", "70001"}, File.ReadAllLines(Path.Combine(Ordner, "out", "1000", "Fibu", "01012024", "Addisonimport.csv")).SkipWhile(Function(z) z <> "ENDKONFIGURATION").Skip(1).Select(Function(z) z.Split(";"c)(3)))
         End Using
         Directory.Delete(Ordner, True)
     End Sub
