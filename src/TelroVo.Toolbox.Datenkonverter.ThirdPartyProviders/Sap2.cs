@@ -2080,10 +2080,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // give 50 on the debit side. The same calculation with a balance of 80
                             // gives 20 on the credit side. Several lines for the same period add
                             // up.
+                            if (saldenSachkonto.EbSaldo == 0) saldenSachkonto.EbSaldo = grpXFibu[i].EbSaldo;
                             if (grpXFibu[i].Periode == 1)
                             {
-                                // Only the period-1 line sets the opening balance of the whole
-                                // account.
+                                // Every line carries the opening balance of the whole account, so
+                                // the line above takes it from any line while EbSaldo is still
+                                // zero, also without a period-1 line; the period-1 line sets it
+                                // again.
                                 saldenSachkonto.EbSaldo = grpXFibu[i].EbSaldo;
                                 double pBt = Math.Round(grpXFibu[i].Saldoperiode - saldenSachkonto.EbSaldo,2);
                                 if (pBt < 0)
@@ -2545,6 +2548,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             saldenSachkonto.NEU_KontoNummernErweiternKonto(Convert.ToUInt64(saldenSachkonto.KONTO), saldenSachkonto.AltKonto, faktoren);
                             saldenSachkonto.KONTO = faktoren.PraefixDebitor + saldenSachkonto.KONTO;
 
+                            if (saldenSachkonto.EbSaldo == 0) saldenSachkonto.EbSaldo = grpXFibu[i].EbSaldo;
                             if (grpXFibu[i].Periode == 1)
                             {
                                 // The period fields are assigned, not added. A second line for the
@@ -2977,6 +2981,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                             // As for customers, each period value is assigned. The last line for a
                             // period wins.
+                            if (saldenSachkonto.EbSaldo == 0) saldenSachkonto.EbSaldo = grpXFibu[i].EbSaldo;
                             if (grpXFibu[i].Periode == 1)
                             {
                                 saldenSachkonto.EbSaldo = grpXFibu[i].EbSaldo;

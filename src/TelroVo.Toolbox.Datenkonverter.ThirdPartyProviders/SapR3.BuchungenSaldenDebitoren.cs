@@ -247,9 +247,11 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                             // konto_sv_neu, which was captured before.
                                             buchung.KONTO = faktoren.Praefix_Debitor + buchung.KONTO;
 
-                                            // Only the row for period 1 supplies the opening
-                                            // balance. If a group has no period 1 row, EbSaldo
-                                            // stays zero and no opening posting is made.
+                                            // Every row carries the opening balance, so it is
+                                            // taken from any row while EbSaldo is still zero,
+                                            // also for a group without a period 1 row; the
+                                            // period 1 row sets it again.
+                                            if (einzelSaldo.EbSaldo == 0) einzelSaldo.EbSaldo = werte[k].EbSaldo;
                                             if (werte[k].Periode == 1)
                                             {
                                                 einzelSaldo.EbSaldo = werte[k].EbSaldo;

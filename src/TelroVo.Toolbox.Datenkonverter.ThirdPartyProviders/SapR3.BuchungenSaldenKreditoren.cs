@@ -250,11 +250,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                                 //******* EB
 
+                                if (saldo.EbSaldo == 0) saldo.EbSaldo = listSapSusaHelp[n].EbSaldo;
                                 if (listSapSusaHelp[n].Periode == 1)
                                 {
-                                    // The opening balance is taken only from the period 1 row.
-                                    // Without such a row, EbSaldo stays at its initial value and
-                                    // no opening posting is written below.
+                                    // Every row carries the account's opening balance, so the
+                                    // line above takes it from any row while EbSaldo is still
+                                    // zero, also for an account without a period 1 row; the
+                                    // period 1 row sets it again.
                                     saldo.EbSaldo = listSapSusaHelp[n].EbSaldo;
 
                                     // The monthly amount is the period balance minus the opening
@@ -274,8 +276,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 if (listSapSusaHelp[n].Periode == 2)
                                 {
                                     // Periods 2 to 15 follow the same rule as period 1, each row
-                                    // against its own opening-balance field, but they leave
-                                    // saldo.EbSaldo untouched.
+                                    // against its own opening-balance field, but these branches
+                                    // leave saldo.EbSaldo untouched.
                                     double iEb = listSapSusaHelp[n].EbSaldo;
 
                                     double tmp = Math.Round((listSapSusaHelp[n].Saldoperiode - iEb), 2);

@@ -205,10 +205,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                                 // period balance of 1250.00 the month gets Soll
                                                 // 250.00. With a period balance of 900.00 it gets
                                                 // Haben 100.00. Credit movements are stored as
-                                                // positive numbers. Only the period-1 row stores
-                                                // EbSaldo on the Saldo, so the opening booking below
-                                                // uses the opening balance from that row. Periods
+                                                // positive numbers. Every row carries the opening
+                                                // balance, so it is stored on the Saldo from any row
+                                                // while EbSaldo is still zero, also without a
+                                                // period-1 row; the period-1 row stores it again,
+                                                // and the opening booking below uses it. Periods
                                                 // outside 1 to 15 are ignored.
+                                                if (saldo.EbSaldo == 0) saldo.EbSaldo = groupingList[j].EbSaldo;
                                                 if (groupingList[j].Periode == 1) { saldo.EbSaldo = groupingList[j].EbSaldo; double saldo01 = Math.Round(groupingList[j].Saldoperiode - saldo.EbSaldo, 2); if (saldo01 < 0) { saldo.Haben01 += saldo01 * -1; } else { saldo.Soll01 += saldo01; } }
                                                 else if (groupingList[j].Periode == 2) { double ebsaldo = groupingList[j].EbSaldo; double saldo02 = Math.Round(groupingList[j].Saldoperiode - ebsaldo, 2); if (saldo02 < 0) { saldo.Haben02 += saldo02 * -1; } else { saldo.Soll02 += saldo02; } }
                                                 else if (groupingList[j].Periode == 3) { double ebsaldo = groupingList[j].EbSaldo; double saldo03 = Math.Round(groupingList[j].Saldoperiode - ebsaldo, 2); if (saldo03 < 0) { saldo.Haben03 += saldo03 * -1; } else { saldo.Soll03 += saldo03; } }

@@ -209,10 +209,13 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 // prefixed form.
                                 saldoDebitoren.KONTO = faktoren.Praefix_Debitor + saldoDebitoren.KONTO;
 
-                                // Only the period 1 row sets the account's opening balance. The
-                                // other periods use their row's EbSaldo solely to compute their
+                                // Every row carries the account's opening balance, so it is
+                                // taken from any row while EbSaldo is still zero, also for an
+                                // account without a period 1 row; the period 1 row sets it again.
+                                // The other periods use their row's EbSaldo to compute their
                                 // movement. Periods outside 1 to 15 are ignored, and a repeated
                                 // period overwrites the earlier value.
+                                if (saldoDebitoren.EbSaldo == 0) saldoDebitoren.EbSaldo = susa[iSusa].EbSaldo;
                                 if (susa[iSusa].Periode == 1)
                                 {
                                     saldoDebitoren.EbSaldo = susa[iSusa].EbSaldo;

@@ -187,11 +187,14 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             // well.
                             saldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(saldo.KONTO), saldo.AltKonto,faktoren);
                             saldo.KONTO = faktoren.Praefix_Kreditor + saldo.KONTO;
+                            if (saldo.EbSaldo == 0) saldo.EbSaldo = listeSapSusaKrediotren[j].EbSaldo;
                             if (listeSapSusaKrediotren[j].Periode == 1)
                             {
-                                // Only the period 1 row sets the account's opening balance; rows
-                                // of later periods leave saldo.EbSaldo as it is, so the period 1
-                                // value is used for EndSaldo and for the carry-forward booking.
+                                // Every row carries the account's opening balance, so the line
+                                // above takes it from any row while saldo.EbSaldo is still zero,
+                                // also for an account without a period 1 row; the period 1 row
+                                // sets it again. That value is used for EndSaldo and for the
+                                // carry-forward booking.
                                 saldo.EbSaldo = listeSapSusaKrediotren[j].EbSaldo;
 
                                 // The export carries a cumulative balance per period that includes

@@ -237,9 +237,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                             thirdParty_Saldo.NEU_KontoNummernErweiternKonto(Convert.ToInt64(thirdParty_Saldo.KONTO), thirdParty_Saldo.AltKonto, faktoren);
                             #endregion
 
-                            // Only a period 1 row sets the record's opening balance. Without such
-                            // a row, EbSaldo stays at its default, and no carry-forward booking is
-                            // made for the account.
+                            // Every row carries the account's opening balance, so it is taken
+                            // from any row while EbSaldo is still zero, also for an account
+                            // without a period 1 row; the period 1 row sets it again.
+                            if (thirdParty_Saldo.EbSaldo == 0) thirdParty_Saldo.EbSaldo = SalenSach[j].EbSaldo;
                             if (SalenSach[j].Periode == 1)
                             {
                                 thirdParty_Saldo.EbSaldo = SalenSach[j].EbSaldo;

@@ -36,6 +36,19 @@ public class SapR3Tests : ProviderLauf
     }
 
     [Fact]
+    public void SapR3_KreditorOhneZeileDerPeriode1BehaeltEroeffnungssaldo()
+    {
+        string quelle = Kopie(Daten("SapR3"));
+        File.WriteAllText(Path.Combine(quelle, "TXW_BBVEN.TXT"), "TXW_BBVEN\r\nMandant 800\r\nSAP Muster AG\r\nExportdatum 31.01.2025\r\nBuchungskreis 0001\r\nFeldliste\r\n----\r\nMANDT\t...\r\n"
+            + "800\t70001\t0001\t2024\t3\t500.00-\t650.00-\tEUR\r\n");
+
+        Lauf("SAP R/3", quelle);
+
+        Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "2800;\"Bank\";1000;1119", "4930;\"Bürobedarf\";0;50", "8400;\"Erlöse 19%\";0;-119", "770001;\"Lieferant Beispiel\";-500;-650" }, Ausgabe("Saldenliste.csv"));
+        EnthaeltBuchung(Buchungen(), "770001", "SV_770001", "-500", "9009");
+    }
+
+    [Fact]
     public void SapR3_SummenzeileDerSaldenlisteWirdUebergangen()
     {
         string quelle = Kopie(Daten("SapR3"));
