@@ -173,7 +173,8 @@ namespace TelroVo.DataCube.Parameter
                     _Faktoren.Lohn_AnzahlVorjahre = 1;
                     _Faktoren.Lohn_JuengstesJahr = Convert.ToInt32(DateTime.Now.Year);
                     string jsonString = JsonSerializer.Serialize(_Faktoren);
-                    File.WriteAllText(Path.Combine(AddisonConfigFolder, file), jsonString);
+                    if (File.Exists(Path.Combine(AddisonConfigFolder, file)) == false)
+                        File.WriteAllText(Path.Combine(AddisonConfigFolder, file), jsonString);
 
                     //AddisonDataCube.json anlegen
                     string file2 = "AddisonDataCube.json";

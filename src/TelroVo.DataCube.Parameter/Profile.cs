@@ -125,7 +125,7 @@ namespace TelroVo.DataCube.Parameter
                     }
                 }
 
-                // Wird Profilfile nicht gefunden, dann generiere ein Masterjson-File als Datei und ein standard.json Profil-Datei Datei mit Default-Einträgen.
+                // Wird Profilfile nicht gefunden, dann generiere ein Masterjson-File als Datei und ein standard.json Profil-Datei Datei mit Default-Einträgen, sofern es sie noch nicht gibt.
                 if (!File.Exists(Path.Combine(Path_Profilordner, "DorrinexDataCube.json")))
                 {
                     Faktoren fak = new Faktoren();
@@ -163,7 +163,8 @@ namespace TelroVo.DataCube.Parameter
                     fak.Lohn_AnzahlVorjahre = 1;
                     fak.Lohn_JuengstesJahr = Convert.ToInt32(DateTime.Now.Year);
                     string jsonString = JsonSerializer.Serialize(fak);
-                    File.WriteAllText(Path.Combine(Path_Profilordner, profilStandard), jsonString);
+                    if (!File.Exists(Path.Combine(Path_Profilordner, profilStandard)))
+                        File.WriteAllText(Path.Combine(Path_Profilordner, profilStandard), jsonString);
 
                     string masterfile = "DorrinexDataCube.json";
                     MasterJson masterJson = new MasterJson();

@@ -121,6 +121,33 @@ namespace CsTests.DataCube
         }
 
         [Fact]
+        public void Fehlende_Masterdatei_laesst_das_gespeicherte_Standardprofil_stehen()
+        {
+            string profilordner = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "DORRINEX", "DorrinexDataCube");
+            string master = Path.Combine(profilordner, "DorrinexDataCube.json");
+            string standard = Path.Combine(profilordner, "standard.json");
+            Directory.CreateDirectory(profilordner);
+            string altMaster = File.Exists(master) ? File.ReadAllText(master) : null;
+            string altStandard = File.Exists(standard) ? File.ReadAllText(standard) : null;
+            const string gespeichert = "{\"ProfileFile\":\"standard.json\",\"SqlServer\":\"SRV1\",\"SqlUser\":\"sa\"}";
+            File.Delete(master);
+            File.WriteAllText(standard, gespeichert);
+            try
+            {
+                using (new Meldungen())
+                    new Profile().Get_Profile_Dateien(new Profile());
+
+                Assert.Equal(gespeichert, File.ReadAllText(standard));
+                Assert.Equal("{\"Master\":\"standard.json\"}", File.ReadAllText(master));
+            }
+            finally
+            {
+                if (altMaster != null) File.WriteAllText(master, altMaster); else File.Delete(master);
+                if (altStandard != null) File.WriteAllText(standard, altStandard); else File.Delete(standard);
+            }
+        }
+
+        [Fact]
         public void ToMain_liest_jeden_ldb_Abschnitt_mit_seinen_eigenen_Werten()
         {
             const string schluessel = @"HKEY_LOCAL_MACHINE\SOFTWARE\WOW6432Node\ADDISON\Setup\Destinations";
