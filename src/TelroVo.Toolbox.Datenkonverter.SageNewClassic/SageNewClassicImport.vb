@@ -1133,15 +1133,15 @@ Public Class SageNewClassicImport
                         kontenNummer = "1" & kontenNummer
                         ' Personal account numbers get a one-digit type prefix ("1" for
                         ' customers, "7" for suppliers) and are then cut to a fixed length. A
-                        ' setting above 5 applies when the prefixed number is longer than the
-                        ' setting: with setting 7, "1" & "1234567" gives "1123456". With a
+                        ' setting above 5 applies when the prefixed number is at least as long
+                        ' as the setting: with setting 7, "1" & "1234567" gives "1123456". With a
                         ' setting of 5 or less, the result is always the first 6 characters:
                         ' "1" & "12345" gives "112345". A prefixed number shorter than 6
                         ' characters makes Substring throw, and the row goes to the error
                         ' dialog. Every method that reads personal accounts repeats this rule.
                         ' The copies must stay alike, or bank details, masters, postings and
                         ' balances stop landing on the same account.
-                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And kontenNummer.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And kontenNummer.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                             kontenNummer = kontenNummer.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             kontenNummer = kontenNummer.Substring(0, 6)
@@ -1158,7 +1158,7 @@ Public Class SageNewClassicImport
                     Case "K"
                         kontenNummer = Replace(CurrentRow(1), Chr(34), "",,, vbBinaryCompare)
                         kontenNummer = "7" & kontenNummer
-                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And kontenNummer.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And kontenNummer.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                             kontenNummer = kontenNummer.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             kontenNummer = kontenNummer.Substring(0, 6)
@@ -1312,7 +1312,7 @@ Public Class SageNewClassicImport
 
                 StammDebitor.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                 StammDebitor.AltKonto = "1" & StammDebitor.AltKonto
-                If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammDebitor.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammDebitor.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                     StammDebitor.AltKonto = StammDebitor.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                 Else
                     StammDebitor.AltKonto = StammDebitor.AltKonto.Substring(0, 6)
@@ -1436,7 +1436,7 @@ Public Class SageNewClassicImport
                 ' Suppliers get "7" ahead of the number; the shortening rule is the same as
                 ' for customers.
                 StammKreditor.AltKonto = "7" & StammKreditor.AltKonto
-                If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammKreditor.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammKreditor.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                     StammKreditor.AltKonto = StammKreditor.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                 Else
                     StammKreditor.AltKonto = StammKreditor.AltKonto.Substring(0, 6)
@@ -1717,7 +1717,7 @@ Public Class SageNewClassicImport
                         End If
 
                         If KontenNummer = 1 Or KontenNummer = 2 Then
-                            If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And Buchung.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                            If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And Buchung.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                                 Buchung.AltKonto = Buchung.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                             Else
                                 Buchung.AltKonto = Buchung.AltKonto.Substring(0, 6)
@@ -1975,7 +1975,7 @@ Public Class SageNewClassicImport
 
                     addOP.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                     addOP.AltKonto = "1" & addOP.AltKonto
-                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And addOP.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And addOP.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                         addOP.AltKonto = addOP.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                     Else
                         addOP.AltKonto = addOP.AltKonto.Substring(0, 6)
@@ -2094,7 +2094,7 @@ Public Class SageNewClassicImport
 
                         addOP.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
                         addOP.AltKonto = "7" & addOP.AltKonto
-                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And addOP.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And addOP.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                             addOP.AltKonto = addOP.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                         Else
                             addOP.AltKonto = addOP.AltKonto.Substring(0, 6)
@@ -2371,7 +2371,7 @@ Public Class SageNewClassicImport
                     ' end up on different accounts.
                     StammDebitoren.AltKonto = 1 & StammDebitoren.AltKonto
 
-                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammDebitoren.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammDebitoren.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                         StammDebitoren.AltKonto = StammDebitoren.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                     Else
                         StammDebitoren.AltKonto = StammDebitoren.AltKonto.Substring(0, 6)
@@ -2514,7 +2514,7 @@ Public Class SageNewClassicImport
                     StammKreditoren.AltKonto = Replace(CurrentRow(0), Chr(34), "",,, vbBinaryCompare)
 
                     StammKreditoren.AltKonto = 7 & StammKreditoren.AltKonto
-                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammKreditoren.AltKonto.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                    If faktoren.Alt_Skr_Laenge_Personenkonten > 5 And StammKreditoren.AltKonto.Length >= faktoren.Alt_Skr_Laenge_Personenkonten Then
                         StammKreditoren.AltKonto = StammKreditoren.AltKonto.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
                     Else
                         StammKreditoren.AltKonto = StammKreditoren.AltKonto.Substring(0, 6)

@@ -49,4 +49,23 @@ Public Class SageNewClassicImportTests
         End Using
         Directory.Delete(Ordner, True)
     End Sub
+
+    ''' <summary>
+    ''' With person accounts of length 7, a customer number whose prefixed form has exactly 7
+    ''' characters keeps all of them, so neighbouring customers stay apart.
+    ''' </summary>
+    <Fact>
+    Public Sub SageNewClassic_PersonenkontoVollerLaenge()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "kunden.csv"), {"Kopf", Zeile(65, F(0, "123456"), F(1, "Kunde A")), Zeile(65, F(0, "123457"), F(1, "Kunde B"))})
+        Using m As New Meldungen
+            Dim import As New SageNewClassicImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Mandant_Nummer_Neu = 1000,
+                .Wj_Beginn = "01.01.2024", .Alt_Skr_Laenge_Personenkonten = 7, .Multiplikator_Personenkonten = 1, .Chk_Debitoren = True}})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal({"1123456", "1123457"}, import.ListeStammDebitoren.Select(Function(k) k.KONTO).ToArray())
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
 End Class
