@@ -1996,7 +1996,7 @@ Public Class SageNewClassicImport
                     addOP.BUCHUNGSTEXT = CurrentRow(8) 'Buchungstext
 
                     addOP.WAEHRUNGSID = CurrentRow(9) 'Währungsid
-                    addOP.WKURS = (Convert.ToString(Convert.ToDouble(CurrentRow(10)), MyCulture) * 1)
+                    addOP.WKURS = Convert.ToString(Convert.ToDouble(CurrentRow(10), MyCulture) * 1)
 
                     addOP.VALUTADATUM = CurrentRow(20)
                     ' Invoice and payment amounts follow the same en-US parsing and
@@ -2110,7 +2110,7 @@ Public Class SageNewClassicImport
                         addOP.BUCHUNGSTEXT = Replace(CurrentRow(8), Chr(34), "",,, vbBinaryCompare) 'Buchungstext
 
                         addOP.WAEHRUNGSID = Replace(CurrentRow(9), Chr(34), "",,, vbBinaryCompare) 'Währungsid
-                        addOP.WKURS = (Convert.ToString(Convert.ToDouble(CurrentRow(10)), MyCulture) * 1)
+                        addOP.WKURS = Convert.ToString(Convert.ToDouble(CurrentRow(10), MyCulture) * 1)
 
                         addOP.VALUTADATUM = Replace(CurrentRow(20), Chr(34), "",,, vbBinaryCompare)
                         addOP.BetragRechnung = Convert.ToString(Convert.ToDouble(CurrentRow(23), MyCulture) * 1)

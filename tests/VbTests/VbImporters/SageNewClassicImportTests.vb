@@ -68,4 +68,27 @@ Public Class SageNewClassicImportTests
         End Using
         Directory.Delete(Ordner, True)
     End Sub
+
+    ''' <summary>
+    ''' The exchange rate of an open item is written with a decimal point, like its amounts, and
+    ''' is read as such on a machine with German settings.
+    ''' </summary>
+    <Fact>
+    Public Sub SageNewClassic_OpWechselkurs()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "opdebitoren.csv"), {"Kopf",
+            Zeile(48, F(0, "12345"), F(9, "USD"), F(10, "1.0850"), F(23, "119.00"), F(25, "0.00"), F(40, "1"), F(47, "119.00"))})
+        File.WriteAllLines(Path.Combine(Ordner, "opkreditoren.csv"), {"Kopf",
+            Zeile(48, F(0, "23456"), F(9, "USD"), F(10, "1.0850"), F(23, "150.00"), F(25, "0.00"), F(40, "1"), F(47, "150.00"))})
+        Using m As New Meldungen
+            Dim import As New SageNewClassicImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Mandant_Nummer_Neu = 1000,
+                .Wj_Beginn = "01.01.2024", .Alt_Skr_Laenge_Personenkonten = 5, .Multiplikator_Personenkonten = 1, .Chk_OpListen = True}})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal("1,085", import.ListeAddOpDebitoren.Single().WKURS)
+            Assert.Equal("1,085", import.ListeAddOpKreditoren.Single().WKURS)
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
 End Class
