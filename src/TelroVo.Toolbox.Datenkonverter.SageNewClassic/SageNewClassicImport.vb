@@ -2033,8 +2033,9 @@ Public Class SageNewClassicImport
     End Sub
 
     ''' <summary>
-    ''' Same flow as OffenePostenDebitorenEinlesen for opkreditoren.csv, with prefix "7" and the
-    ''' amount sign reversed. Lines whose column 0 is not numeric are skipped without a message.
+    ''' Same flow as OffenePostenDebitorenEinlesen for opkreditoren.csv, with prefix "7", the
+    ''' supplier clearing account as counter-account and the amount sign reversed. Lines whose
+    ''' column 0 is not numeric are skipped without a message.
     ''' </summary>
     Private Sub OffenePostenKreditorenEinlesen(ByVal ListeOriginalOpKreditoren As List(Of String))
 
@@ -2123,7 +2124,7 @@ Public Class SageNewClassicImport
                         ' The sign is reversed compared with the customer side: an export
                         ' amount of 150.00 is stored as -150.
                         addOP.BETRAG = Convert.ToString(Convert.ToDouble(CurrentRow(47), MyCulture) * -1) 'Buchungsbetrag
-                        addOP.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Debitoren
+                        addOP.GEGENKONTO = faktoren.Neu_Skr_Verrechnung_Op_Kreditoren
                         addOP.BUCHUNGSSL = "90"
                         ListeAddOpKreditoren.Add(addOP)
                         ListeOffenePosten.Add(addOP)

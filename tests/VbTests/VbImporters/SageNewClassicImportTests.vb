@@ -91,4 +91,24 @@ Public Class SageNewClassicImportTests
         End Using
         Directory.Delete(Ordner, True)
     End Sub
+
+    ''' <summary>
+    ''' An open item of a supplier is set against the clearing account for supplier items.
+    ''' </summary>
+    <Fact>
+    Public Sub SageNewClassic_OpKreditorGegenkonto()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "opkreditoren.csv"), {"Kopf",
+            Zeile(48, F(0, "23456"), F(10, "1.00"), F(23, "150.00"), F(25, "0.00"), F(40, "1"), F(47, "150.00"))})
+        Using m As New Meldungen
+            Dim import As New SageNewClassicImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Mandant_Nummer_Neu = 1000,
+                .Wj_Beginn = "01.01.2024", .Alt_Skr_Laenge_Personenkonten = 5, .Multiplikator_Personenkonten = 1, .Chk_OpListen = True,
+                .Neu_Skr_Verrechnung_Op_Debitoren = 1410, .Neu_Skr_Verrechnung_Op_Kreditoren = 1610}})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal(1610L, import.ListeAddOpKreditoren.Single().GEGENKONTO)
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
 End Class
