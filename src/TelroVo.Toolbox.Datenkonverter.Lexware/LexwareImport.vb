@@ -999,10 +999,10 @@ Public Class LexwareImport
                 buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                 buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
 
-                ' Day and two-digit year come from the document date in field 3, but the month
-                ' comes from the booking month. That month is an integer without a leading zero,
-                ' so day "05" with month 3 gives "05.3.20yy". The prefix "20" turns yy into 20yy.
-                buchung.BELEGDATUM = splittBelegdatum(0) & "." & buchung.KaldenderJahrMonat & "." & "20" & splittBelegdatum(2)
+                ' Day, month and two-digit year come from the document date in field 3, so
+                ' "31.01.24" booked in February stays "31.01.2024". The prefix "20" turns yy
+                ' into 20yy.
+                buchung.BELEGDATUM = splittBelegdatum(0) & "." & splittBelegdatum(1) & "." & "20" & splittBelegdatum(2)
 
                 buchung.BELEGNR = splittedHeader(4)
                 ' The parser already strips the enclosing quotes, and embedded quotes are removed
@@ -1256,7 +1256,7 @@ Public Class LexwareImport
                     buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(CInt(buchung.WjMonat))
                     buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                     buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
-                    buchung.BELEGDATUM = splittBelegdatum(0) & "." & buchung.KaldenderJahrMonat & "." & "20" & splittBelegdatum(2)
+                    buchung.BELEGDATUM = splittBelegdatum(0) & "." & splittBelegdatum(1) & "." & "20" & splittBelegdatum(2)
                     buchung.BELEGNR = "Steuer_" & i & "_" & splittedHeader(4)
                     buchung.BUCHUNGSTEXT = Chr(34) & Replace(splittedHeader(5), Chr(34), "") & Chr(34)
                     buchung.BUCHUNGSSL = 4
@@ -1329,7 +1329,7 @@ Public Class LexwareImport
                     buchung.BUCHUNGSDATUMTAG = faktoren.BuchungsMonat(CInt(buchung.WjMonat))
                     buchung.KaldenderJahrMonat = Date.Parse(buchung.BUCHUNGSDATUMTAG).Month
                     buchung.KaldenderJahrJahr = Date.Parse(buchung.BUCHUNGSDATUMTAG).Year
-                    buchung.BELEGDATUM = splittBelegdatum(0) & "." & buchung.KaldenderJahrMonat & "." & "20" & splittBelegdatum(2)
+                    buchung.BELEGDATUM = splittBelegdatum(0) & "." & splittBelegdatum(1) & "." & "20" & splittBelegdatum(2)
                     buchung.BELEGNR = "Steuer_" & i & "_" & splittedHeader(4)
                     buchung.BUCHUNGSTEXT = Chr(34) & Replace(splittedHeader(5), Chr(34), "") & Chr(34)
                     buchung.BUCHUNGSSL = 4

@@ -798,15 +798,14 @@ Public Class LexwarePremiumImport
                         Try
                             ' With a period column, the booking date comes from
                             ' mFaktoren.BuchungsMonat for that period. The voucher date takes
-                            ' its day and two-digit year from column 3 but its month from the
-                            ' booking date. Month is an Integer, so it has no leading zero:
-                            ' for example "15.3.2023", not "15.03.2023". If any step throws,
+                            ' its day, month and two-digit year from column 3, for example
+                            ' "15.03.2023", whatever the booking month. If any step throws,
                             ' the catch rebuilds everything from column 3 alone.
                             objBuchungsstapel.WjMonat = MandantDaten(18)
                             objBuchungsstapel.BUCHUNGSDATUMTAG = mFaktoren.BuchungsMonat(objBuchungsstapel.WjMonat)
                             objBuchungsstapel.KaldenderJahrMonat = Date.Parse(objBuchungsstapel.BUCHUNGSDATUMTAG).Month
                             objBuchungsstapel.KaldenderJahrJahr = Date.Parse(objBuchungsstapel.BUCHUNGSDATUMTAG).Year
-                            objBuchungsstapel.BELEGDATUM = DatumJahrTagMonat(0) & "." & objBuchungsstapel.KaldenderJahrMonat & "." & "20" & DatumJahrTagMonat(2)
+                            objBuchungsstapel.BELEGDATUM = DatumJahrTagMonat(0) & "." & DatumJahrTagMonat(1) & "." & "20" & DatumJahrTagMonat(2)
                         Catch ex As Exception
                             ' Fallback. The fiscal month is computed from column 3 and
                             ' WjBeginn, and both dates keep day and month exactly as in column
@@ -1041,7 +1040,7 @@ Public Class LexwarePremiumImport
                                 objBuchungsstapel.BUCHUNGSDATUMTAG = mFaktoren.BuchungsMonat(objBuchungsstapel.WjMonat)
                                 objBuchungsstapel.KaldenderJahrMonat = Date.Parse(objBuchungsstapel.BUCHUNGSDATUMTAG).Month
                                 objBuchungsstapel.KaldenderJahrJahr = Date.Parse(objBuchungsstapel.BUCHUNGSDATUMTAG).Year
-                                objBuchungsstapel.BELEGDATUM = BuchungsDatum(0) & "." & objBuchungsstapel.KaldenderJahrMonat & "." & "20" & BuchungsDatum(2)
+                                objBuchungsstapel.BELEGDATUM = BuchungsDatum(0) & "." & BuchungsDatum(1) & "." & "20" & BuchungsDatum(2)
                             Catch ex As Exception
                                 objBuchungsstapel.BUCHUNGSDATUMTAG = MandantDaten(3)
                                 objBuchungsstapel.WjMonat = mFaktoren.ErmittelnWirtschaftJahresMonat(mFaktoren.WjBeginn, objBuchungsstapel.BUCHUNGSDATUMTAG)
@@ -1118,7 +1117,7 @@ Public Class LexwarePremiumImport
                                 objBuchungsstapel.BUCHUNGSDATUMTAG = mFaktoren.BuchungsMonat(objBuchungsstapel.WjMonat)
                                 objBuchungsstapel.KaldenderJahrMonat = Date.Parse(objBuchungsstapel.BUCHUNGSDATUMTAG).Month
                                 objBuchungsstapel.KaldenderJahrJahr = Date.Parse(objBuchungsstapel.BUCHUNGSDATUMTAG).Year
-                                objBuchungsstapel.BELEGDATUM = BuchungsDatum(0) & "." & objBuchungsstapel.KaldenderJahrMonat & "." & "20" & BuchungsDatum(2)
+                                objBuchungsstapel.BELEGDATUM = BuchungsDatum(0) & "." & BuchungsDatum(1) & "." & "20" & BuchungsDatum(2)
                             Catch ex As Exception
                                 objBuchungsstapel.BUCHUNGSDATUMTAG = MandantDaten(3)
                                 objBuchungsstapel.WjMonat = mFaktoren.ErmittelnWirtschaftJahresMonat(mFaktoren.WjBeginn, objBuchungsstapel.BUCHUNGSDATUMTAG)
