@@ -492,21 +492,21 @@ namespace TelroVo.Toolbox.Saldenabgleich.Salden
                 }
 
                 // Four fields are account, name, opening and closing balance; with five, the third
-                // field is skipped.
+                // field is skipped. An empty or non-numeric balance counts as 0.
                 if (fields.Length == 4)
                 {
                     addison_saldoTool.KONTO = fields[0].Replace("\"", String.Empty);
                     addison_saldoTool.BEZEICHNUNG = fields[1].Replace("\"", String.Empty).Replace(";", " ");
-                    addison_saldoTool.EbSaldo = Convert.ToDouble(fields[2].Replace("\"", String.Empty));
-                    addison_saldoTool.EndSaldo = Convert.ToDouble(fields[3].Replace("\"", String.Empty));
+                    addison_saldoTool.EbSaldo = double.TryParse(fields[2].Replace("\"", String.Empty), out double ebSaldo) ? ebSaldo : 0;
+                    addison_saldoTool.EndSaldo = double.TryParse(fields[3].Replace("\"", String.Empty), out double endSaldo) ? endSaldo : 0;
                 }
 
                 else if (fields.Length == 5)
                 {
                     addison_saldoTool.KONTO = fields[0].Replace("\"", String.Empty);
                     addison_saldoTool.BEZEICHNUNG = fields[1].Replace("\"", String.Empty).Replace(";", " ");
-                    addison_saldoTool.EbSaldo = Convert.ToDouble(fields[3].Replace("\"", String.Empty));
-                    addison_saldoTool.EndSaldo = Convert.ToDouble(fields[4].Replace("\"", String.Empty));
+                    addison_saldoTool.EbSaldo = double.TryParse(fields[3].Replace("\"", String.Empty), out double ebSaldo) ? ebSaldo : 0;
+                    addison_saldoTool.EndSaldo = double.TryParse(fields[4].Replace("\"", String.Empty), out double endSaldo) ? endSaldo : 0;
                 }
 
                 else

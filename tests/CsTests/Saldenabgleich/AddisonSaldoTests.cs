@@ -33,6 +33,25 @@ namespace CsTests.Saldenabgleich
             }
         }
 
+        /// <summary>An empty opening balance in the list is read as 0, and the list is compared.</summary>
+        [Fact]
+        public void LeererSaldoInDerSaldenlisteGiltAlsNull()
+        {
+            using (var ordner = new Arbeitsordner())
+            using (var meldungen = new Meldungen())
+            {
+                var unterordner = Directory.CreateDirectory(Path.Combine(ordner.Pfad, "leerfeld")).FullName;
+                File.WriteAllText(Path.Combine(unterordner, "Saldenliste.csv"), Gleich.Replace(";0;0;-2000", ";0;;-2000") + GleichPersonen, Encoding.GetEncoding(1252));
+                var form = Starten();
+                MandantWaehlen(form, "Beispiel");
+                SaldenlisteOeffnen(form, unterordner);
+
+                Assert.Equal("4400;Erlöse 19%;0,00;-2.000,00", Zeilen(form, "gridControl_Toolbox_Alle")[1]);
+                Assert.Equal(new[] { "Keine Differenzen vorhanden" }, meldungen.Texte);
+                form.Close();
+            }
+        }
+
         /// <summary>
         /// The client changed to the calendar year: 16.01.2023-15.01.2024, then the short year
         /// 16.01.2024-31.12.2024. The ledger accounts of the short year are compared, as the
