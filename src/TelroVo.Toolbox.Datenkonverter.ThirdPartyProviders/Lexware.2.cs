@@ -2931,10 +2931,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
                     Inventarentwicklung.Afa_BeginnWj = Convert.ToDouble(StringTextFieldReader[7].Replace("\"", ""));
-                    // In the summary row the acquisition amount is taken from the mirror's
-                    // year-end tax value (column 14). This replaces the year-end cost that was
-                    // read from the asset list earlier.
-                    Inventarstamm.AKHKEndeWj = Inventarstamm.StWertWjEnd;
                     Inventarentwicklung.Afa_Zugang = Nafa;
                     InventarenBewegung.BewegArtNr = "8000";
                     InventarenBewegung.BewegArtText = "\"" + "Summe" + "\"";

@@ -3457,9 +3457,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
         /// <summary>
         /// Creates a closing Summe movement per inventory row, dated at the fiscal-year end and
-        /// marked internal. AhkBetrag is the year-end book value from mirror column 14, NAfa is
-        /// NAfaWjEnd from column 13, and SAfa is 0. Every parsed row yields this movement, and
-        /// unlike the other asset steps no depreciation code is read.
+        /// marked internal. AhkBetrag is the year-end acquisition cost from inventory column 6,
+        /// NAfa is NAfaWjEnd from column 13, and SAfa is 0. Every parsed row yields this movement,
+        /// and unlike the other asset steps no depreciation code is read.
         /// </summary>
         private void AnlagenbuchhaltungBewegungSumme(List<string> listeOriginalAnlagenInventarStamm, List<string> listeOriginalAnlagenSpiegel, Faktoren faktoren, Kontenrahmen kontenrahmen_Alt, ThirdPartyProvidersImport thirdPartyProvidersImport)
         {
@@ -3583,9 +3583,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
                     inventarentwicklung.Afa_BeginnWj = Convert.ToDouble(zeilenLesen[7].Replace("\"", ""));
-                    // AKHKEndeWj from inventory column 6 is replaced here by the year-end book
-                    // value StWertWjEnd, and that value becomes AhkBetrag below.
-                    wirtschaftsgut.AKHKEndeWj = wirtschaftsgut.StWertWjEnd;
 
                     inventarentwicklung.Afa_Zugang = afaZugang;
 

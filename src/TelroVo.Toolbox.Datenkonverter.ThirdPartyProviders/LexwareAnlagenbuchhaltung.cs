@@ -1888,10 +1888,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
                     //Afa des Vorjahres
                     INVEW.Afa_BeginnWj = Convert.ToDouble(bez[7].Replace("\"", ""));
-                    // From here on, AKHKEndeWj holds the tax value at year end from spiegel column
-                    // 14, not inventory column 6. The 8000 line's AhkBetrag therefore carries that
-                    // value.
-                    WG_Partner.AKHKEndeWj = WG_Partner.StWertWjEnd;
                     INVEW.Afa_Zugang = NAfa;
 
                     //BEW
@@ -1905,8 +1901,6 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         BEW.StWert = "0";
                     }
 
-                    // Because of the reassignment above, AhkBetrag on the summary is the year-end
-                    // tax value.
                     BEW.AhkBetrag = WG_Partner.AKHKEndeWj.ToString();
                     BEW.NAfa = WG_Partner.NAfaWjEnd;
                     BEW.SAfa = 0;

@@ -31,4 +31,14 @@ public class LexwareAnlagenbuchhaltungTests : ProviderLauf
 
         Assert.Equal(500d, tpi.ListeInventarEntwicklung.Single(e => e.Inventarnummer == "4201").Buchwert_UmbuchungMinus);
     }
+
+    /// <summary>The sum movement (8000) of an asset carries its acquisition cost at year end (1500), not its tax value (750).</summary>
+    [Fact]
+    public void LexwareAnlagenbuchhaltung_SummeMitAhkEndeWj()
+    {
+        faktoren.Chk_Anlagenbuchhaltung = true;
+        var tpi = Lauf("Lexware Anlagenbuchhaltung Pro", Daten("LexwareAnlagenbuchhaltung"));
+
+        Assert.Equal("1500", tpi.ListeInventarBewegung.Single(b => b.WgId == "4202" && b.BewegArtNr == "8000").AhkBetrag);
+    }
 }

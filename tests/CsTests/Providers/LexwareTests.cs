@@ -1,3 +1,5 @@
+using System.IO;
+using System.Linq;
 using Xunit;
 
 /// <summary>Lexware, chosen as "Lexware Financial Office" (TAB, header rows): firma_bp2024 (client, chart, fiscal year), ktpl_bp2024 (only accounts of the balance list), jour_bp2024 (period in the last column, tax account as its own posting), sald_bp2024.</summary>
@@ -25,5 +27,18 @@ public class LexwareTests : ProviderLauf
         Assert.Contains(b, z => z[4] == "1200" && z[6] == "EB1" && z[9] == "1000" && z[15] == "7");
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-100");
+    }
+
+    /// <summary>With the asset lists beside the journal, an asset's sum movement (8000) carries its acquisition cost at year end (1500), not its tax value (750).</summary>
+    [Fact]
+    public void Lexware_AnlagenSummeMitAhkEndeWj()
+    {
+        string quelle = Kopie(Daten("Lexware"));
+        foreach (string datei in new[] { "listeas_bp2024.txt", "spiegeas_bp2024.txt" })
+            File.Copy(Path.Combine(Daten("LexwareAnlagenbuchhaltung"), datei), Path.Combine(quelle, datei));
+        faktoren.Chk_Anlagenbuchhaltung = true;
+        var tpi = Lauf("Lexware Financial Office", quelle);
+
+        Assert.Equal("1500", tpi.ListeInventarBewegung.Single(b => b.WgId == "4202" && b.BewegArtNr == "8000").AhkBetrag);
     }
 }
