@@ -778,7 +778,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     // A length below 5 asks the user. Yes only clears the working lists and
                     // continues. No returns a brand-new, empty client record. A
                     // LaengePersonenkonten that cannot be converted to an integer throws here, the
-                    // catch below absorbs it, and no prompt appears.
+                    // catch below shows it, and no prompt appears.
                     if (Convert.ToInt32(mandantenstamm.LaengePersonenkonten) < 5)
                     {
                         if (System.Windows.Forms.MessageBox.Show("Die Personenkonten haben eine Länge kleiner 5-stellig.\r\n\r\nBitte fertigen Sie eine Umleitungstabelle an.\r\n\r\nDiese können nicht mit dem Schalter Präfix voranstellen umgeleitet werden.\r\n\r\nWollen Sie die Daten dennoch einlesen?", "Microsoft Dynamics + Navision - Länge Personenkonten", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Asterisk) == System.Windows.Forms.DialogResult.Yes)
@@ -812,7 +812,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     Wj2.Clear();
                     contents.Clear();
                 }
-                catch (Exception) { }
+                catch (Exception ex)
+                {
+                    System.Windows.Forms.MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Asterisk);
+                }
                 #endregion
 
                 List<string> Mandantenstamm2 = new List<string>();

@@ -684,8 +684,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                     lines.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
 
 

@@ -1,4 +1,6 @@
+using System;
 using System.IO;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>Microsoft Dynamics CHE (UTF-8, no header rows): fibukonto, debitor, kreditor, fibuposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
@@ -35,5 +37,20 @@ public class MicrosoftDynamicsCHETests : ProviderLauf
         Lauf("MicrosoftDynamicsCHE", quelle);
 
         Assert.Equal(new[] { "Konto;Bezeichnung;AB;Saldo;", "1200;\"Bank\";0;1119", "4930;\"Bürobedarf\";0;50", "8400;\"Erlöse 19%\";0;-119" }, Ausgabe("Saldenliste.csv"));
+    }
+
+    /// <summary>A reference account that is not a whole number ends the detection of the reference accounts and person account lengths; the error is shown, not dropped.</summary>
+    [Fact]
+    public void MicrosoftDynamicsCHE_FehlerBeiBezugskontenWirdGemeldet()
+    {
+        string quelle = Kopie(Daten("MicrosoftDynamicsCHE"));
+        string konten = Path.Combine(quelle, "fibukonto.txt");
+        File.WriteAllText(konten, File.ReadAllText(konten).Replace("1200;Bank", "1200.1;Bank"));
+        var tpi = new ThirdPartyProvidersImport();
+        using (var m = new Meldungen())
+        {
+            tpi.MandantenDaten("MicrosoftDynamicsCHE", quelle, faktoren);
+            Assert.Equal(new[] { Assert.Throws<FormatException>(() => Convert.ToInt64("1200.1")).Message }, m.Texte);
+        }
     }
 }
