@@ -376,8 +376,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         }
 
                         // All seven account numbers go to the range setup together. An exception
-                        // in any lookup above jumps to the empty catch, so SkrParameter and
-                        // PathOriginalFibu are then never set.
+                        // in any lookup above jumps to the catch, which shows it, so SkrParameter
+                        // and PathOriginalFibu are then never set.
                         Neuer_Mandantenstamm.SkrParameter(
                             Neuer_Mandantenstamm,
                             _Bank,
@@ -398,8 +398,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     list_files_saldenliste.Clear();
                     list_files_bilanzsatz.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
                 /* ---------- Einlesung für Saldenliste-------------- */
 

@@ -192,10 +192,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     mandantenstammLIST.Add(mandantenstamm);
                     return mandantenstammLIST;
                 }
-                // Any exception in this block is absorbed, such as a line without a semicolon
-                // (ElementAt(1) fails) or a non-numeric amount cell. SkrParameter and
-                // PathOriginalFibu are then not reached, and the method continues with the common
-                // tail.
+                // Any exception in this block, such as a line without a semicolon (ElementAt(1)
+                // fails) or a non-numeric amount cell, is shown. SkrParameter and PathOriginalFibu
+                // are then not reached, and the method continues with the common tail.
                 try
                 {
                     List<string> listFiles = new List<string>();
@@ -302,8 +301,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     listFiles.Clear();
                     lines.Clear();
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 }
             }
             // Runs on every path that reaches this point, including a failed check whose

@@ -1,3 +1,7 @@
+using System;
+using System.IO;
+using System.Linq;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>Mesonic (cp1252, no index.xml): saldenliste.txt (accounts, customers and suppliers with opening and year balances), kontoblatt.txt (one line per account side, each posted against the clearing account), journal.txt (only recognised).</summary>
@@ -20,5 +24,19 @@ public class MesonicTests : ProviderLauf
         Assert.Equal(6, b.Length);
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    /// <summary>A blank last line in the balance list ends the detection of the account ranges; the error is shown, not dropped.</summary>
+    [Fact]
+    public void Mesonic_FehlerBeiKontenbereichenWirdGemeldet()
+    {
+        string quelle = Kopie(Daten("Mesonic"));
+        File.AppendAllText(Path.Combine(quelle, "saldenliste.txt"), "\r\n");
+        var tpi = new ThirdPartyProvidersImport();
+        using (var m = new Meldungen())
+        {
+            tpi.MandantenDaten("Mesonic", quelle, faktoren);
+            Assert.Equal(new[] { Assert.Throws<ArgumentOutOfRangeException>(() => "".Split(';').ElementAt(1)).Message }, m.Texte);
+        }
     }
 }
