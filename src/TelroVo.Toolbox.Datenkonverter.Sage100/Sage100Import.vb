@@ -1631,9 +1631,10 @@ Public Class Sage100Import
         ' Bankdaten
         Dim dt As DataTable = DtlAdressenBank                                    ' Datentabelle temporär
 
-        ' Only the first row with this address ID is copied. A column holding DBNull leaves the
-        ' current value in stammPerson. Personenkonto is a reference type, so the changes reach
-        ' the caller.
+        ' Every row with this address ID is copied, so the rows of connection 1 and 2 fill bank 1
+        ' and bank 2. A column holding DBNull leaves the current value in stammPerson; the spaces a
+        ' connection 1 row holds for bank 2 do not, so that row must come first. Personenkonto is a
+        ' reference type, so the changes reach the caller.
         For i As Integer = 0 To (dt.Rows.Count - 1)
             If AdressID = dt.Rows(i)(0) Then
                 ' Wenn Datenbank-Feld nicht leer, dann übertragen in
@@ -1649,7 +1650,6 @@ Public Class Sage100Import
                 If Not IsDBNull(dt.Rows(i)(8)) Then stammPerson.BLZ2 = dt.Rows(i)(8)
                 If Not IsDBNull(dt.Rows(i)(9)) Then stammPerson.IBAN2 = dt.Rows(i)(9)
                 If Not IsDBNull(dt.Rows(i)(10)) Then stammPerson.SWIFT2 = dt.Rows(i)(10)
-                Exit For
             End If
         Next
     End Function

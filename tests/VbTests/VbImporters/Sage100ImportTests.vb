@@ -87,4 +87,33 @@ Public Class Sage100ImportTests
             Assert.Equal({"11234", "71234"}, import.ListeOffenePosten.Select(Function(o) o.KONTO))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' An address with two bank connections (indicator 1 and 2, two rows) gives its account both banks.
+    ''' </summary>
+    <Fact>
+    Public Sub Sage100_ZweiBankverbindungen_BeideBanken()
+        Using u As New VbImportUmwandlung("Sage100"), m As New Meldungen
+            File.AppendAllText(Path.Combine(u.Import, "khkbankverbindungend.csv"), ";;1;;;2;;;654321;20020020;DE12200200200000654321;Sparkasse;;SPKADEFF" & vbCrLf)
+            Dim import = Einlesen(u, New Faktoren With {.Chk_Debitoren = True})
+            Assert.Empty(m.Texte)
+            Dim p = import.ListeStammDebitoren.Single()
+            Assert.Equal({"Postbank", "123456", "10010010", "DE02100100100000123456", "PBNKDEFF", "Sparkasse", "654321", "20020020", "DE12200200200000654321", "SPKADEFF"},
+                         {p.BANKNAME1, p.BANKKONTO1, p.BLZ1, p.IBAN1, p.SWIFT1, p.BANKNAME2, p.BANKKONTO2, p.BLZ2, p.IBAN2, p.SWIFT2})
+        End Using
+    End Sub
+
+    Private Shared Function Einlesen(u As VbImportUmwandlung, faktoren As Faktoren) As Sage100Import
+        faktoren.Path_Import = u.Import
+        faktoren.Wj_Beginn = "01.01.2024"
+        faktoren.Wj_Ende = "31.12.2024"
+        faktoren.Alt_Skr_Laenge_Personenkonten = 5
+        faktoren.Alt_Skr_Laenge_Sachkonten = 4
+        faktoren.Multiplikator_Personenkonten = 1
+        faktoren.Multiplikator_Sachkonten = 1
+        Dim import As New Sage100Import()
+        import.FaktorenImportieren(New List(Of Faktoren) From {faktoren})
+        import.OrdnerAuslesen(VbImportUmwandlung.Status())
+        Return import
+    End Function
 End Class
