@@ -1238,14 +1238,16 @@ Public Class Sage100Import
                     ' the third field. The account check compares the inner form with
                     ' kontoNummerSaldo as strings. Only the first partner found is added, then the
                     ' search stops. Example: two rows for account 1200, period 3, with Soll 100
-                    ' and 50 each end up with Soll 150.
+                    ' and 50 each end up with Soll 150. The partner's carry-forward is added only
+                    ' in period 1, where one row sets the opening balance; periods 2 to 12 add
+                    ' every row's own carry-forward to it.
                     If Replace(cells2(2), Chr(34), "") <> saldoVortrag AndAlso kontoNummerSaldoSub = kontoNummerSaldo And JahrMonatSaldo = MonatSaldoSub Then
                         betragSollSub = Convert.ToString(Convert.ToDouble(cells2(9), culture) * 1)
                         betragHabenSub = Convert.ToString(Convert.ToDouble(cells2(11), culture) * 1)
                         DatermVSub = Convert.ToString(Convert.ToDouble(cells2(13), culture) * 1)
                         betragSoll = Convert.ToDouble(betragSoll) + Convert.ToDouble(betragSollSub)
                         betragHaben = Convert.ToDouble(betragHaben) + Convert.ToDouble(betragHabenSub)
-                        DatermV = Convert.ToDouble(DatermV) + Convert.ToDouble(DatermVSub)
+                        If JahrMonatSaldo = 1 Then DatermV = Convert.ToDouble(DatermV) + Convert.ToDouble(DatermVSub)
                         Exit For
                     End If
                 Next

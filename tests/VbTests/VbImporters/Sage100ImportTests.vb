@@ -103,6 +103,21 @@ Public Class Sage100ImportTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Two balance rows of account 1200 in period 3 with carry-forward 1000 and 500 give an opening
+    ''' balance of 1500.
+    ''' </summary>
+    <Fact>
+    Public Sub Sage100_Salden_ZweiZeilenMitVortrag_EbSaldoEinmal()
+        Using u As New VbImportUmwandlung("Sage100"), m As New Meldungen
+            File.WriteAllText(Path.Combine(u.Import, "khkkontenumsatz.csv"), "Konto;Periode;;;;;;;;;;;;" & vbCrLf &
+                "1200;2024,03,3;0;;;3;;;;0.00;;0.00;;1000.00" & vbCrLf & "1200;2024,03,3;1;;;3;;;;0.00;;0.00;;500.00" & vbCrLf)
+            Dim import = Einlesen(u, New Faktoren With {.Chk_Saldenlisten = True})
+            Assert.Empty(m.Texte)
+            Assert.Equal(1500.0, import.ListeSaldenSachkonten.Single().EbSaldo)
+        End Using
+    End Sub
+
     Private Shared Function Einlesen(u As VbImportUmwandlung, faktoren As Faktoren) As Sage100Import
         faktoren.Path_Import = u.Import
         faktoren.Wj_Beginn = "01.01.2024"
