@@ -1212,25 +1212,20 @@ Public Class Sage100Import
                     kontoNummerSaldoSub = Replace(cells2(0), Chr(34), "")
                     kontoNummerSaldoSub = kontoNummerSaldoSub
 
-                    ' Kontokennzeichen in Ziffern umsetzen
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K00", "70")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K10", "71")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K20", "72")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K30", "73")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K40", "74")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K50", "75")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K60", "76")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D00", "10")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D10", "11")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D20", "12")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D30", "13")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D40", "14")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D50", "15")
-                    kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D60", "16")
+                    ' Same normalization as kontoNummerSaldo, so that rows of one account match.
                     kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "D", "")
                     kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "K", "")
                     kontoNummerSaldoSub = Replace(kontoNummerSaldoSub, "S", "")
                     kontoNummerSaldoSub = CDbl(kontoNummerSaldoSub)
+                    If kontoNummerSaldoSub.Length > faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        kontoNummerSaldoSub = kontoNummerSaldoSub.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten)
+                    ElseIf kontoNummerSaldoSub.Length < faktoren.Alt_Skr_Laenge_Personenkonten Then
+                        If Replace(cells2(5), Chr(34), "") = "1" Then
+                            kontoNummerSaldoSub = 1 & kontoNummerSaldoSub
+                        ElseIf Replace(cells2(5), Chr(34), "") = "2" Then
+                            kontoNummerSaldoSub = 7 & kontoNummerSaldoSub
+                        End If
+                    End If
                     cellsKontoSub = Split(cells2(1), ",")
                     monatSubsaldo = cellsKontoSub(0) + cellsKonto(1)
                     MonatSaldoSub = CDbl(cellsKontoSub(2))

@@ -104,6 +104,22 @@ Public Class Sage100ImportTests
     End Sub
 
     ''' <summary>
+    ''' Two balance rows of the debtor D01234 (leading zero, five-digit old person accounts) in period 3
+    ''' are merged: account 11234 gets Soll 100 + 50.
+    ''' </summary>
+    <Fact>
+    Public Sub Sage100_Salden_FuehrendeNull_ZeilenZusammengefasst()
+        Using u As New VbImportUmwandlung("Sage100"), m As New Meldungen
+            File.WriteAllText(Path.Combine(u.Import, "khkkontenumsatz.csv"), "Konto;Periode;;;;;;;;;;;;" & vbCrLf &
+                "D01234;2024,03,3;0;;;1;;;;100.00;;0.00;;0.00" & vbCrLf & "D01234;2024,03,3;1;;;1;;;;50.00;;0.00;;0.00" & vbCrLf)
+            Dim import = Einlesen(u, New Faktoren With {.Chk_Saldenlisten = True})
+            Assert.Empty(m.Texte)
+            Dim s = import.ListeSaldenDebitoren.Single()
+            Assert.Equal({"11234", "150"}, {s.KONTO, CStr(s.Soll03)})
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Two balance rows of account 1200 in period 3 with carry-forward 1000 and 500 give an opening
     ''' balance of 1500.
     ''' </summary>
