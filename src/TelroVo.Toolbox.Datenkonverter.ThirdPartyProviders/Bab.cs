@@ -682,7 +682,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
                     }
-                    else if (Convert.ToInt64(Test2) >= faktoren.Neu_Skr_Von_Debitoren)
+                    else
                     {
                         personenkonto.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;
                         personenkonto.MANDANT = faktoren.Mandant_Nummer_Neu;

@@ -1255,9 +1255,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     #endregion debitoren & kreditoren & Unterkonten
 
                     #region Sachkonten
-                    // Second half of the row, same rules with columns 16 and 17. Unlike the first
-                    // half, the person branch is guarded: the raw number must be at least
-                    // Neu_Skr_Von_Debitoren, otherwise nothing is stored for the counter account.
+                    // Second half of the row, same rules with columns 16 and 17.
                     konto = splitted[16].Replace("\"", "");
                     sachkonten = new Sachkonto();
                     unterkonten = new Unterkonto();
@@ -1291,7 +1289,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     #endregion Sachkonten
 
                     #region debitoren & kreditoren & Unterkonten
-                    else if (Convert.ToInt64(konto) >= faktoren.Neu_Skr_Von_Debitoren)
+                    else
                     {
                         // debitoren & kreditoren & Unterkonten
                         kreditoren_Debitoren.BUCHUNGSDATUMTAG = faktoren.Wj_Beginn;

@@ -41,7 +41,7 @@ public class BabUmwandlungTests : IDisposable
     /// What the form takes over from the chosen client and its settings (SKR 03, four-digit
     /// general ledger and five-digit person accounts, no chart change).
     /// </summary>
-    private ThirdPartyProvidersImport Einlesen(string zalvoVo, Faktoren faktoren)
+    private ThirdPartyProvidersImport Einlesen(string zalvoVo, Faktoren faktoren, Action<Faktoren> einstellen = null)
     {
         var tpi = new ThirdPartyProvidersImport();
         tpi.MandantenDaten("BAB", Import, faktoren);
@@ -83,6 +83,7 @@ public class BabUmwandlungTests : IDisposable
         faktoren.Chk_Buchungen = true;
         faktoren.Chk_Saldenlisten = true;
         faktoren.Aufbereitung_Buchungssatz = 0;
+        einstellen?.Invoke(faktoren);
 
         var kontenrahmen = new Kontenrahmen();
         tpi.Ordnerauslesen(faktoren, kontenrahmen, kontenrahmen);
@@ -205,5 +206,33 @@ public class BabUmwandlungTests : IDisposable
         Assert.Contains(zeilen, z => z.Trim() == "plSkNr_Haben=8400");
         Assert.Contains(zeilen, z => z.Trim() == "pcBetrag=119");
         Assert.Contains(zeilen, z => z.Trim() == "psText=Papier");
+    }
+
+    /// <summary>
+    /// A new chart one digit longer (multiplier 10, ranges widened): the supplier 70000, met only
+    /// as offset account, becomes creditor 700000 like an account in the first field.
+    /// </summary>
+    [Fact]
+    public void Bab_Multiplikator_GegenkontoKreditor()
+    {
+        using (var m = new Meldungen())
+        {
+            Einlesen("addison", new Faktoren(), f =>
+            {
+                f.Neu_Skr_Laenge_Sachkonten = 5;
+                f.Neu_Skr_Laenge_Personenkonten = 6;
+                f.Multiplikator_Sachkonten = 10;
+                f.Multiplikator_Personenkonten = 10;
+                f.Neu_Skr_Bis_Sachkonten = 99999;
+                f.Neu_Skr_Von_Debitoren = 100000;
+                f.Neu_Skr_Bis_Debitoren = 699999;
+                f.Neu_Skr_Von_Kreditoren = 700000;
+                f.Neu_Skr_Bis_Kreditoren = 999999;
+            });
+            Assert.Empty(m.Texte);
+        }
+
+        string[] import = File.ReadAllLines(Path.Combine(Export, "1001", "Fibu", "01012024", "Addisonimport.csv"), Encoding.GetEncoding(1252));
+        Assert.Contains("K;1001;01.01.2024;700000;\"Lieferant Beispiel\";\"Lieferant Beispiel\";\"\";\"\";\"\";;\"\";;;;;;;;;;;;;;;;;;;;;;;;;;;;;;", import);
     }
 }
