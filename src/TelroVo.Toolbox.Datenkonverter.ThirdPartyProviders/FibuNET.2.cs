@@ -390,8 +390,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                 sachkontoBank = stammdateien[i].Split(';').ElementAt(sachkontonummerIndex).Replace("\"", string.Empty);
                                 // Parsing as Int64 drops leading zeros, so "0001200" becomes
                                 // "1200". A non-numeric number throws and, through the outer
-                                // catch, skips the rest of length detection, SkrParameter
-                                // included.
+                                // catch, fails the detection.
                                 sachkontoBank = Convert.ToString(Convert.ToInt64(sachkontoBank));
                                 break;
                             }
@@ -523,6 +522,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
+                    mandantenstamm.Mandantennummer = string.Empty;
+                    mandantenstamm.Result = false;
+                    mandantenstammen.Add(mandantenstamm);
+                    return mandantenstammen;
                 }
                 #endregion
             }

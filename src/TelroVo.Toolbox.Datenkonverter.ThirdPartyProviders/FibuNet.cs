@@ -707,8 +707,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
 
                 // Second pass: key accounts of the chart of accounts and the lengths of personal
-                // account numbers, both taken from fibukonto.txt. Any exception in this block is
-                // swallowed, which also skips the Result test and the length marking further down.
+                // account numbers, both taken from fibukonto.txt. Any exception in this block
+                // returns the record with an empty number and Result false, as a failed check does.
                 try
                 {
 
@@ -762,7 +762,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                         {
 
                             // Column 1 holds the account kind once quotes are removed. A line with
-                            // fewer than two fields throws here, which ends this whole pass
+                            // fewer than two fields throws here, which fails the detection
                             // through the catch at the end of the block.
                             string Datenzeile = fibukontoDatei[i].Split(';').ElementAt(1).Replace("\"", string.Empty);
 
@@ -779,8 +779,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     konto_bank = fibukontoDatei[i].Split(';').ElementAt(index_konto).Replace("\"", string.Empty);
                                     // Converting to Int64 and back removes leading zeros, so
                                     // "01200" becomes "1200". A number that is not numeric throws
-                                    // and, through the outer catch, skips every later lookup as
-                                    // well as SkrParameter.
+                                    // and, through the outer catch, fails the detection.
                                     konto_bank = Convert.ToString(Convert.ToInt64(konto_bank));
                                     break;
                                 }
@@ -1067,6 +1066,10 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception)
                 {
+                    mandantenstamm.Mandantennummer = string.Empty;
+                    mandantenstamm.Result = false;
+                    _tmp_Mandantenstamm.Add(mandantenstamm);
+                    return _tmp_Mandantenstamm;
                 }
 
 
@@ -1084,8 +1087,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
             #region Import Mandant2 - gespeicherter Mandantenstamm
 
             // Looks for a saved client master anywhere below the folder. This is reached after a
-            // successful parse, after a swallowed exception, and after a failed structure check
-            // whose error result is not "OK".
+            // successful parse and after a failed structure check whose error result is not "OK".
             List<string> dtb_mandant2_Datei_ = Directory.EnumerateFiles(PathZeitraum, "dtb_mandant2.csv",
                 SearchOption.AllDirectories).ToList();
 

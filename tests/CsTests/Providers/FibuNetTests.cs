@@ -1,5 +1,8 @@
 using System.IO;
 using System.Linq;
+using System.Text;
+using TelroVo.Toolbox.Common.Parameter;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>Fibu.Net: mandant.txt, fibukonto.txt (accounts and persons), debitor/kreditor.txt, fibujournal.txt, *vz.txt balance lists.</summary>
@@ -60,5 +63,24 @@ public class FibuNetTests : ProviderLauf
 
         var entwicklung = tpi.ListeInventarEntwicklung.Single();
         Assert.Equal(new[] { 0d, 200d }, new[] { entwicklung.Buchwert_UmbuchungPlus, entwicklung.Buchwert_UmbuchungMinus });
+    }
+
+    /// <summary>A non-numeric bank account number in fibukonto.txt fails the client detection (empty number, Result false).</summary>
+    [Fact]
+    public void FibuNet_Erkennung_KontonummerNichtNumerisch()
+    {
+        string quelle = Kopie(Daten("FibuNet"));
+        string datei = Path.Combine(quelle, "fibukonto.txt");
+        File.WriteAllText(datei, File.ReadAllText(datei, Encoding.GetEncoding(1252)).Replace("1200;Sachkonto;Bank", "B1200;Sachkonto;Bank"), Encoding.GetEncoding(1252));
+
+        var tpi = new ThirdPartyProvidersImport();
+        using (var m = new Meldungen())
+        {
+            tpi.MandantenDaten("Fibu.Net", quelle, faktoren);
+            Assert.Empty(m.Texte);
+        }
+
+        Mandantenstamm erkannt = tpi.ListeStammMandanten.Single();
+        Assert.Equal(new object[] { "", false }, new object[] { erkannt.Mandantennummer, erkannt.Result });
     }
 }
