@@ -820,6 +820,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
                 catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm Wirtschatfsjahr", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
                 #endregion SKR Parameter
                 // MandantenstammGespeichert

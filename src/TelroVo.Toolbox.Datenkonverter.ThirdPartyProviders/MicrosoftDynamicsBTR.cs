@@ -520,10 +520,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                 }
 
                 #region Erkennung Kontennummernlänge anhand Konto < 5000
-                // This catch is silent. Any exception, such as a non-numeric account number, a
-                // line with a single field, or an empty length, abandons the rest of the region,
-                // including the person account lengths and the length question. The method still
-                // returns the entry.
+                // Any exception, such as a non-numeric account number, a line with a single
+                // field, or an empty length, is shown and abandons the rest of the region,
+                // including the person account lengths and the length question.
                 try
                 {
                     // Konten
@@ -606,7 +605,7 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                                     Bank = txt_sachkonten[i].Split(';').ElementAt(Feld_Nr).Replace("\"", string.Empty).Replace("„", string.Empty).Replace("“", string.Empty);
                                     // The Int64 round trip drops leading zeros, so "01800" becomes
                                     // "1800". A number with letters or a dot throws and ends the
-                                    // whole region through the silent catch.
+                                    // whole region through the catch, which shows it.
                                     Bank = System.Convert.ToString(System.Convert.ToInt64(Bank));
                                     break;
                                 }
@@ -875,8 +874,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     }
 
                     // With 4-digit person accounts such as 1234, the user must confirm. An empty
-                    // LaengePersonenkonten makes ToInt32 throw, and the silent catch then skips
-                    // the question.
+                    // LaengePersonenkonten makes ToInt32 throw, and the catch then shows it and
+                    // skips the question.
                     if (System.Convert.ToInt32(mandantenstamm.LaengePersonenkonten) < 5)
                     {
                         DialogResult result = MessageBox.Show("Die Personenkonten haben eine Länge kleiner 5-stellig.\r\n\r\n" +
@@ -918,8 +917,9 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
                     txt_sachkonten.Clear();
                     #endregion
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    MessageBox.Show(ex.Message, "Hinweis Mandantenstamm Wirtschatfsjahr", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
                 #endregion
 

@@ -425,8 +425,8 @@ namespace TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders
 
                 #region Ermitteln Skrlaenge
                 // The ledger scan and the person-account length share one try. Any exception here
-                // is swallowed silently and everything up to the dtb_mandant2.csv lookup is
-                // skipped, including the length prompt. Examples are a line with fewer fields than
+                // is shown, and everything up to the dtb_mandant2.csv lookup is skipped,
+                // including the length prompt. Examples are a line with fewer fields than
                 // an index used, or a matched account number that is not an integer.
                 try
                 {

@@ -1,3 +1,6 @@
+using System;
+using System.IO;
+using TelroVo.Toolbox.Datenkonverter.ThirdPartyProviders;
 using Xunit;
 
 /// <summary>Microsoft Dynamics BTR (UTF-8, no header rows): 02_Sachkonto, 04_Debitor, 06_Kreditor, 03_Sachposten .txt; lines on the collective accounts go to the customer or supplier named as origin, the lines of one transaction are joined into postings.</summary>
@@ -21,5 +24,23 @@ public class MicrosoftDynamicsBTRTests : ProviderLauf
         Assert.Equal(4, b.Length);
         EnthaeltSaldo("1200", "1119");
         EnthaeltSaldo("8400", "-119");
+    }
+
+    /// <summary>A non-numeric bank account number in 02_Sachkonto.txt ends the detection of the person account lengths; the error is shown, not dropped.</summary>
+    [Fact]
+    public void MicrosoftDynamicsBTR_Erkennung_KontonummerNichtNumerisch()
+    {
+        string quelle = Kopie(Daten("MicrosoftDynamicsBTR"));
+        // Named in lower case as the detection searches for it (the file system here tells case apart).
+        string datei = Path.Combine(quelle, "02_Sachkonto.txt");
+        File.WriteAllText(Path.Combine(quelle, "02_sachkonto.txt"), File.ReadAllText(datei).Replace("1200;Bank;", "B1200;Bank;"));
+        File.Delete(datei);
+
+        var tpi = new ThirdPartyProvidersImport();
+        using (var m = new Meldungen())
+        {
+            tpi.MandantenDaten("MicrosoftDynamicsBTR", quelle, faktoren);
+            Assert.Equal(new[] { Assert.Throws<FormatException>(() => Convert.ToInt64("B1200")).Message }, m.Texte);
+        }
     }
 }
