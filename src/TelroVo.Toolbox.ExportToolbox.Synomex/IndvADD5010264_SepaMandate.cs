@@ -118,10 +118,10 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
 
 
                     RwDebitorkonten addFibuDebitorkonten = wfjAktiv.m_Debitorkonten;
-                    // Positions the cursor at 10000000 and then steps once, so the account found
-                    // at that position is skipped and reading starts with the next one.
+                    // Positions the cursor at 10000000 and reads the account found there; only
+                    // when there is none does it step once.
                     RwFibuKonto addFibuKonto = addFibuDebitorkonten.get_SearchAndPosKonto("10000000");
-                    addFibuKonto = addFibuDebitorkonten.GetNext;
+                    addFibuKonto = addFibuKonto ?? addFibuDebitorkonten.GetNext;
 
                     i = 0;
                     // Loop stops when the cursor runs out or, below, at the first account number

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
+using Addison.Connect.ABasic;
 using TelroVo.Toolbox.ExportToolbox.Synomex;
 using Xunit;
 
@@ -165,6 +166,37 @@ namespace CsTests.ExportToolbox
             {
                 Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
                 if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+
+        /// <summary>
+        /// The SEPA mandate export of 5010264 on a debtor at 10000000, where its search starts,
+        /// with a direct-debit payment type and an IBAN whose mandate the client holds: the
+        /// debtor's mandate is exported.
+        /// </summary>
+        [Fact]
+        public void SepaMandatDesDebitorsAmSuchbeginn()
+        {
+            string alt = Environment.GetEnvironmentVariable("ADDISON_DATEN");
+            string daten = Path.Combine(Path.GetTempPath(), "AddisonDaten_" + Guid.NewGuid().ToString("N") + ".json");
+            try
+            {
+                File.WriteAllText(daten, File.ReadAllText(Daten).Replace("\"Salden\": [] }", "\"Salden\": [] }, { \"KontoNr\": \"10000000\", \"Kurzbezeichnung\": \"Kunde Lastschrift\", \"Personenkonto\": { \"Zahlungsart\": \"Einzugsermächtigung\", \"IBAN\": [ \"DE02120300000000202051\" ] } }"));
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", daten);
+                AddSEPAMandatVerwaltung.MandateJeMandant[2000] = new List<AddSEPAMandat> { new AddSEPAMandat { IBAN = "DE02120300000000202051", Unterschriftsdatum = new DateTime(2024, 2, 1) } };
+                Steuerung steuerung = new Steuerung();
+                steuerung.DatenbankVerbinden(new Parameter { AddisonUser = "ADMIN", AddisonPassword = "geheim" });
+
+                List<IDataItem> mandate = steuerung.getSEPAMandate(new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31) });
+
+                IndvADD5010264_SepaMandate mandat = Assert.IsType<IndvADD5010264_SepaMandate>(Assert.Single(mandate));
+                Assert.Equal(new[] { "10000000", "DE02120300000000202051", "Ja", new DateTime(2024, 2, 1).ToShortDateString() }, new[] { mandat.Debitorennummer, mandat.IBAN, mandat.SEPA, mandat.gueltig_ab });
+            }
+            finally
+            {
+                AddSEPAMandatVerwaltung.MandateJeMandant.Remove(2000);
+                Environment.SetEnvironmentVariable("ADDISON_DATEN", alt);
+                File.Delete(daten);
             }
         }
 
