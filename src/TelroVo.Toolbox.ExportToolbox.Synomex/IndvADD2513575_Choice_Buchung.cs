@@ -327,9 +327,9 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             ergebnis += BUCHUNGSKREIS.ToString() + del;
             ergebnis += BUCHUNGSSL + del;
             ergebnis += pruefungdatum(BELEGDATUM) + del;
-            // Quotes are added around text fields, but quote characters inside the value are not
-            // escaped.
-            ergebnis += "\"" + BELEGNR + "\"" + del;
+            // Quotes are added around text fields. A quote character inside the document numbers
+            // or the posting text is doubled; in the other text fields it is not escaped.
+            ergebnis += "\"" + BELEGNR.Replace("\"", "\"\"") + "\"" + del;
             ergebnis += BUCHSTEUERSL + del;
             ergebnis += GEGENKONTO + del;
             ergebnis += BETRAG.ToString() + del;
@@ -337,16 +337,16 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             // keep any delimiter characters.
             if(faktoren.ChkSemikolonBuchungstext == false)
             {
-                ergebnis += "\"" + BUCHUNGSTEXT + "\"" + del;
+                ergebnis += "\"" + BUCHUNGSTEXT.Replace("\"", "\"\"") + "\"" + del;
             }
             else
             {
-                ergebnis += "\"" + BUCHUNGSTEXT.Replace(";", faktoren.ReplaceCharBuchungstext) + "\"" + del;
+                ergebnis += "\"" + BUCHUNGSTEXT.Replace(";", faktoren.ReplaceCharBuchungstext).Replace("\"", "\"\"") + "\"" + del;
             }
             ergebnis += KOST1 + del;
             ergebnis += KOST2 + del;
             ergebnis += KOSTMENGE.ToString() + del;
-            ergebnis += "\"" + BELEGNR2 + "\"" + del;
+            ergebnis += "\"" + BELEGNR2.Replace("\"", "\"\"") + "\"" + del;
             ergebnis += Periode + del;
             ergebnis += pruefungdatum(ErfassungsDatum) + del;
             ergebnis += "\"" + ErfasstVon + "\"" + del;

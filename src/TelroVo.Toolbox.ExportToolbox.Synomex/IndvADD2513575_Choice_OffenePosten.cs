@@ -125,19 +125,19 @@ namespace TelroVo.Toolbox.ExportToolbox.Synomex
             string del = faktoren.Delimiter;
 
             // Text fields are enclosed in quotes, so a delimiter inside them such as in Text or
-            // Kurzbezeichnung stays in its column; quote characters inside the value are not
-            // escaped.
+            // Kurzbezeichnung stays in its column; a quote character inside the document numbers
+            // or Text is doubled, in the other text fields it is not escaped.
             ergebnis += Mandant + del;
             ergebnis += Konto + del;
             ergebnis += "\"" + Kurzbezeichnung + "\"" + del;
             ergebnis += Belegdatum + del;
-            ergebnis += "\"" + BelegNr1 + "\"" + del;
-            ergebnis += "\"" + BelegNr2 + "\"" + del;
+            ergebnis += "\"" + (BelegNr1 ?? "").Replace("\"", "\"\"") + "\"" + del;
+            ergebnis += "\"" + (BelegNr2 ?? "").Replace("\"", "\"\"") + "\"" + del;
             ergebnis += Fälligkeit + del;
             ergebnis += Ggkto + del;
             ergebnis += Betrag + del;
             ergebnis += Restbetrag + del;
-            ergebnis += "\"" + Text + "\"" + del;
+            ergebnis += "\"" + (Text ?? "").Replace("\"", "\"\"") + "\"" + del;
             ergebnis += Kost1 + del;
             ergebnis += Kost2 + del;
             ergebnis += Mahnstufe + del;

@@ -1,12 +1,15 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
 using Addison.Connect.ABasic;
+using Addison.Connect.AFibu;
 using TelroVo.Toolbox.ExportToolbox.Synomex;
 using Xunit;
 
@@ -132,6 +135,59 @@ namespace CsTests.ExportToolbox
                 Assert.Equal(new[] { "2000", "10000", "Müller; Söhne" }, felder.Take(3));
                 Assert.Equal(new[] { "119,00", "", "Rechnung 1; 2" }, felder.Skip(8).Take(3));
                 Assert.Equal("1", felder.Last());
+            }
+            finally
+            {
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+
+        /// <summary>
+        /// Document numbers and a posting text with quote characters stay whole, each in its own
+        /// column, in the open-item file of the individual export 2513575.
+        /// </summary>
+        [Fact]
+        public void ChoiceOffenePostenTexteMitAnfuehrungszeichen()
+        {
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Faktoren faktoren = new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel };
+                IndvADD2513575_Choice_OffenePosten posten = new IndvADD2513575_Choice_OffenePosten { Mandant = "2000", Konto = "10000", BelegNr1 = "R\"17", BelegNr2 = "\"A\"", Betrag = "119,00", Text = "Lieferung \"Express\"; Teil 2", OPID = "1" };
+                new IndvADD2513575_Choice().SchreibenDateien(faktoren, new List<IndvADD2513575_Choice_OffenePosten> { posten }, "OffenePosten");
+
+                string[] felder = ErsteZeileMitKopf(Directory.GetFiles(ziel, "*", SearchOption.AllDirectories).Single());
+                Assert.Equal(new[] { "R\"17", "\"A\"" }, felder.Skip(4).Take(2));
+                Assert.Equal(new[] { "119,00", "", "Lieferung \"Express\"; Teil 2" }, felder.Skip(8).Take(3));
+                Assert.Equal("1", felder.Last());
+            }
+            finally
+            {
+                if (Directory.Exists(ziel)) Directory.Delete(ziel, true);
+            }
+        }
+
+        /// <summary>
+        /// A posting whose document numbers and text hold quote characters: the posting file of
+        /// the individual export 2513575 gives each back whole in its own column.
+        /// </summary>
+        [Fact]
+        public void ChoiceBuchungTexteMitAnfuehrungszeichen()
+        {
+            string ziel = Path.Combine(Path.GetTempPath(), "ExportToolbox_" + Guid.NewGuid().ToString("N"));
+            try
+            {
+                Faktoren faktoren = new Faktoren { MandantNummer = 2000, JahrVon = new DateTime(2024, 1, 1), JahrBis = new DateTime(2024, 12, 31), PathExport = ziel };
+                RwKontenblatt zeile = new RwKontenblatt { m_Konto = "1200", m_BelegNr = "R\"17", m_BelegNr2 = "\"A\"", m_Buchungstext = "Lieferung \"Express\"; Teil 2" };
+                // the posting row and the file writer are internal to the export
+                Type typ = typeof(IndvADD2513575_Choice).Assembly.GetType("TelroVo.Toolbox.ExportToolbox.Synomex.IndvADD2513575_Choice_Buchung");
+                IList buchungen = (IList)Activator.CreateInstance(typeof(List<>).MakeGenericType(typ));
+                buchungen.Add(Activator.CreateInstance(typ, zeile, 0m, null, 0m, 2000, 0, new List<IndvADD2513575_Choice_CustomerSettings>(), new RwFibuWJ(), null, DateTime.Now));
+                typeof(IndvADD2513575_Choice).GetMethod("schreibenBuchungen", BindingFlags.Instance | BindingFlags.NonPublic)
+                    .Invoke(new IndvADD2513575_Choice(), new object[] { faktoren, buchungen, "Kontenblaetter", null, null });
+
+                string[] felder = ErsteZeileMitKopf(Directory.GetFiles(ziel, "*", SearchOption.AllDirectories).Single());
+                Assert.Equal(new[] { "R\"17", "", "", "0", "Lieferung \"Express\"; Teil 2", "", "", "0", "\"A\"" }, felder.Skip(6).Take(9));
             }
             finally
             {
