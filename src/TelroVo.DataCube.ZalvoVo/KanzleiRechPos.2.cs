@@ -1245,12 +1245,13 @@ namespace TelroVo.DataCube.ZalvoVo
                                         }
                                     }
                                 }
-                                catch (Exception)
+                                catch (Exception ex)
                                 {
                                     // Any parse failure in a data row, such as a non-numeric
                                     // AuftragNr passed to Convert.ToInt64 or an index past the end
-                                    // of the row, drops only that row, silently. Processing goes
-                                    // on with the next line.
+                                    // of the row, drops only that row and is logged. Processing
+                                    // goes on with the next line.
+                                    ErrorLogger.Log("Fehler: ", ex);
                                     continue;
                                 }
                             }

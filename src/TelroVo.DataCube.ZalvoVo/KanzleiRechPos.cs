@@ -1067,13 +1067,13 @@ namespace TelroVo.DataCube.ZalvoVo
                                         }
                                     }
                                 }
-                                catch (Exception)
+                                catch (Exception ex)
                                 {
-                                    // This continue moves on to the next row without logging. Any
-                                    // exception thrown while filling the fields, such as a
+                                    // Any exception thrown while filling the fields, such as a
                                     // non-numeric AuftragNr or an index past the end of the row,
-                                    // silently drops that row. Only errors outside this block
-                                    // reach the logger below.
+                                    // drops that row; it is logged and the loop moves on to the
+                                    // next row.
+                                    ErrorLogger.Log("Fehler: ", ex);
                                     continue;
                                 }
 

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Text;
 using CsTests.SqlServer;
 using TelroVo.DataCube.Parameter;
@@ -13,6 +14,18 @@ namespace CsTests.DataCube
     /// </summary>
     public partial class DataCubeLadenTests
     {
+        internal const string TabelleKanzRechnungspositionen = @"DROP TABLE IF EXISTS KanzRechnungspositionen;
+CREATE TABLE KanzRechnungspositionen (OrgId VARCHAR(255), OrgIdName VARCHAR(255), Exportdatum DATETIME, MandantId VARCHAR(255), KanzleiId VARCHAR(255),
+  Kanzlei BIGINT, Mandant BIGINT, Name1 VARCHAR(255), Nr_Name1 VARCHAR(255), Auftrag BIGINT, Auftragsbezeichnung VARCHAR(255),
+  Nr_Auftragsbezeichnung VARCHAR(255), LfdNr BIGINT, Taetigkeit BIGINT, Taetigkeitsbezeichnung VARCHAR(255),
+  Nr_Taetigkeitsbezeichnung VARCHAR(255), Priorität INT, Art VARCHAR(255), Status VARCHAR(255), RgNr VARCHAR(255), RgDatum DATE,
+  FkRgDatum DATE, RgDatum_Jahr INT, RgDatum_Monat INT, RgDatum_Tag INT, Zeitraum DATE, ZeitraumPeriode INT, ZeitraumJahr INT, Gebuehr FLOAT,
+  USt VARCHAR(255), Standort VARCHAR(255), GGW FLOAT, Zehntelsatz VARCHAR(255), Multiplikator VARCHAR(255), Stunden FLOAT, Stundensatz FLOAT,
+  Stueckzahl FLOAT, Stueckpreis FLOAT, Festbetrag FLOAT, Pauschale FLOAT, Postpauschale FLOAT, Auslagen FLOAT, Reisekosten FLOAT,
+  VZintKosten FLOAT, VZextKosten FLOAT, Vorauszahlung FLOAT, Erloesaufteilung VARCHAR(255), LEStunden FLOAT, KostenIntern FLOAT,
+  KostenExtern FLOAT, DB1 FLOAT, DB2 FLOAT, DB3 FLOAT, DB4 FLOAT, HauptansprechpartnerNummer INT, Hauptansprechpartner VARCHAR(255),
+  ZustApNummer INT, ZustAp VARCHAR(255), VolleGebuehr FLOAT, GebuehrabzglVZ FLOAT, UStLeistungsdatum DATE)";
+
         [Fact]
         public void Kanzlei_Mitarbeiter_jeder_Kanzlei_werden_nach_ihrer_eigenen_Kopfzeile_gelesen()
         {
@@ -114,17 +127,7 @@ CREATE TABLE KanzLeistungen (OrgId VARCHAR(255), OrgIdName VARCHAR(255), Exportd
         [Fact]
         public void Rechnungspositionen_jeder_Kanzlei_mit_eigener_Kopfzeile_und_Zehntelsatz_mit_Punkt_nach_dem_Bruchstrich()
         {
-            SqlServerStandIn.Execute(Db, @"DROP TABLE IF EXISTS KanzRechnungspositionen;
-CREATE TABLE KanzRechnungspositionen (OrgId VARCHAR(255), OrgIdName VARCHAR(255), Exportdatum DATETIME, MandantId VARCHAR(255), KanzleiId VARCHAR(255),
-  Kanzlei BIGINT, Mandant BIGINT, Name1 VARCHAR(255), Nr_Name1 VARCHAR(255), Auftrag BIGINT, Auftragsbezeichnung VARCHAR(255),
-  Nr_Auftragsbezeichnung VARCHAR(255), LfdNr BIGINT, Taetigkeit BIGINT, Taetigkeitsbezeichnung VARCHAR(255),
-  Nr_Taetigkeitsbezeichnung VARCHAR(255), Priorität INT, Art VARCHAR(255), Status VARCHAR(255), RgNr VARCHAR(255), RgDatum DATE,
-  FkRgDatum DATE, RgDatum_Jahr INT, RgDatum_Monat INT, RgDatum_Tag INT, Zeitraum DATE, ZeitraumPeriode INT, ZeitraumJahr INT, Gebuehr FLOAT,
-  USt VARCHAR(255), Standort VARCHAR(255), GGW FLOAT, Zehntelsatz VARCHAR(255), Multiplikator VARCHAR(255), Stunden FLOAT, Stundensatz FLOAT,
-  Stueckzahl FLOAT, Stueckpreis FLOAT, Festbetrag FLOAT, Pauschale FLOAT, Postpauschale FLOAT, Auslagen FLOAT, Reisekosten FLOAT,
-  VZintKosten FLOAT, VZextKosten FLOAT, Vorauszahlung FLOAT, Erloesaufteilung VARCHAR(255), LEStunden FLOAT, KostenIntern FLOAT,
-  KostenExtern FLOAT, DB1 FLOAT, DB2 FLOAT, DB3 FLOAT, DB4 FLOAT, HauptansprechpartnerNummer INT, Hauptansprechpartner VARCHAR(255),
-  ZustApNummer INT, ZustAp VARCHAR(255), VolleGebuehr FLOAT, GebuehrabzglVZ FLOAT, UStLeistungsdatum DATE)");
+            SqlServerStandIn.Execute(Db, TabelleKanzRechnungspositionen);
             string ordner = Ordner();
             Directory.CreateDirectory(Path.Combine(ordner, "7"));
             Directory.CreateDirectory(Path.Combine(ordner, "8"));
@@ -145,6 +148,34 @@ CREATE TABLE KanzRechnungspositionen (OrgId VARCHAR(255), OrgIdName VARCHAR(255)
             }
             finally
             {
+                Directory.Delete(ordner, true);
+            }
+        }
+
+        [Fact]
+        public void Rechnungspositionen_eine_Zeile_ohne_Auftragsnummer_wird_protokolliert()
+        {
+            SqlServerStandIn.Execute(Db, TabelleKanzRechnungspositionen);
+            string ordner = Ordner();
+            Directory.CreateDirectory(Path.Combine(ordner, "7"));
+            File.WriteAllText(Path.Combine(ordner, "7", "datatablerechpos.csv"),
+                "MandantNr;Mandant;AuftragNr\r\n" +
+                "1000;Muster GmbH;5\r\n" +
+                "1001;Beta AG;\r\n", Encoding.GetEncoding(1252));
+            Directory.CreateDirectory(Statics.Path_Logfile);
+            string protokoll = Path.Combine(Statics.Path_Logfile, "logfileDataCube_" + DateTime.Now.ToString("yyyyMM") + ".txt");
+            try
+            {
+                new GallaNex().Get_Kanzlei_Rechnungspositionen(Faktoren(ordner));
+
+                // the row without an order number is not stored, and the log has an entry "date time: [caller] text" for it
+                Assert.Equal(new object[] { 1000L, 5L }, Assert.Single(Zeilen("SELECT Mandant, Auftrag FROM KanzRechnungspositionen")));
+                Assert.Contains("Fehler:  - Input string was not in a correct format.",
+                    File.ReadLines(protokoll).Select(z => z.Substring(z.IndexOf("] ") + 2)));
+            }
+            finally
+            {
+                Directory.Delete(Statics.Path_Logfile, true);
                 Directory.Delete(ordner, true);
             }
         }
