@@ -135,8 +135,8 @@ namespace TelroVo.DataCube.DALTETEC
         public int MandatBeginnAm_Monat => MandatBeginnAm.Month;
         public int MandatBeginnAm_Tag => MandatBeginnAm.Day;
         /// <summary>
-        /// Whole calendar years between the start year and the current year. Months and days are
-        /// not counted.
+        /// Whole calendar years between the start year and the current year, 0 while MandatBeginnAm
+        /// is the placeholder. Months and days are not counted.
         /// </summary>
         public int MandatBeginnAm_Alter { get; private set; }
         /// <summary>
@@ -301,8 +301,9 @@ namespace TelroVo.DataCube.DALTETEC
                                                 if (daten2.MandatBeginnAm.Year <= 1753) daten2.MandatBeginnAm = new DateTime(1899, 12, 30);
                                                 if (daten2.MandatEndetAm.Year <= 1753) daten2.MandatEndetAm = new DateTime(1899, 12, 30);
 
-                                                // Altersberechnung:
-                                                daten2.MandatBeginnAm_Alter = DateTime.Now.Year - daten2.MandatBeginnAm.Year;
+                                                // Altersberechnung: a start year of 1899 or earlier
+                                                // means no start date, and the age is 0.
+                                                daten2.MandatBeginnAm_Alter = daten2.MandatBeginnAm.Year <= 1899 ? 0 : DateTime.Now.Year - daten2.MandatBeginnAm.Year;
                                                 // An end year of 1899 or earlier means the client
                                                 // has no end date. The age is forced to 0 and the
                                                 // date is set back to the exact placeholder.

@@ -113,5 +113,31 @@ CREATE TABLE LohnBewegungen (OrgId VARCHAR(100), OrgIdName VARCHAR(100), Exportd
                 Directory.Delete(ordner, true);
             }
         }
+
+        [Fact]
+        public void Daltetec_Mandantenstamm_ohne_Mandatsbeginn_mit_Alter_0()
+        {
+            // the cube's own StammMandant table
+            string skript = new System.Resources.ResourceManager("TelroVo.DataCube.Parameter.Properties.Resources", typeof(Faktoren).Assembly).GetString("_001_Datacube_CreateTables_WithDB");
+            SqlServerStandIn.Execute(Db, "DROP TABLE IF EXISTS StammMandant; " + System.Text.RegularExpressions.Regex.Match(skript, @"CREATE TABLE StammMandant \(.*?\);", System.Text.RegularExpressions.RegexOptions.Singleline).Value);
+            string ordner = Ordner();
+            File.WriteAllText(Path.Combine(ordner, "datacubefirmenstamm.txt"),
+                "Mandant;Name1;MandatBeginnAm;MandatEndetAm\r\n" +
+                "1000;Muster GmbH;;\r\n" +
+                "1001;Beta AG;03.2015;\r\n", Encoding.GetEncoding(1252));
+            try
+            {
+                new TelroVo.DataCube.DALTETEC.FactoryDALTETEC().Get_Mandantenstamm(Faktoren(ordner));
+
+                var zeilen = Zeilen("SELECT Mandant, MandatBeginnAm_Alter, MandatEndetAm_Alter FROM StammMandant ORDER BY Mandant");
+                Assert.Equal(2, zeilen.Count);
+                Assert.Equal(new object[] { 1000L, 0L, 0L }, zeilen[0]);
+                Assert.Equal(new object[] { 1001L, (long)(DateTime.Now.Year - 2015), 0L }, zeilen[1]);
+            }
+            finally
+            {
+                Directory.Delete(ordner, true);
+            }
+        }
     }
 }
