@@ -112,9 +112,9 @@ Public Class AkteDALTETECImport
                     ' C:\Import\A\Dokumente\123.
                     PathBelegeOriginal = Path.Combine(Path.GetDirectoryName(FileName), "Dokumente", faktoren.Mandant_Nummer_Alt)
                     If Directory.Exists(PathBelegeOriginal) Then
-                        ' The list is replaced, not extended, so with several journals only
-                        ' the last one's document folder is kept.
-                        ListeOriginalBelege = FileIO.FileSystem.GetFiles(PathBelegeOriginal, FileIO.SearchOption.SearchTopLevelOnly).ToList
+                        ' The list is extended, so with several journals every journal's
+                        ' document folder is kept for copying after the loop.
+                        ListeOriginalBelege.AddRange(FileIO.FileSystem.GetFiles(PathBelegeOriginal, FileIO.SearchOption.SearchTopLevelOnly))
                     End If
                     BuchungenEinlesen(faktoren.Path_Import, DirectoryName)
                 End If
@@ -653,7 +653,7 @@ Public Class AkteDALTETECImport
 
     ''' <summary>
     ''' Documents are copied only if the Dokumente folder exists under PathAkteImport. The
-    ''' copied files are the list taken from the last journal's folder.
+    ''' copied files are the lists taken from every journal's folder.
     ''' </summary>
     Sub DateienErstellen()
         Dim ausgabe As TelroVo.Toolbox.Common.Ausgabe.IAusgabe = TelroVo.Toolbox.Common.Ausgabe.Factory.GetAusgabe(faktoren.ZalvoVo)

@@ -57,4 +57,23 @@ Public Class AkteDaltetecImportTests
             Assert.Equal({"file://X:\Addison\99999\Belege\RE1.pdf", "", ""}, {"10000", "70000", "1200"}.Select(Function(k) links(k)))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' With a second journal folder below the import folder, the documents of both journals'
+    ''' Dokumente\&lt;client&gt; folders are copied into the export.
+    ''' </summary>
+    <Fact>
+    Public Sub AkteDaltetec_BelegeAllerBuchungslistenOrdnerKopiert()
+        Using u As New VbImportUmwandlung("AkteDaltetec"), m As New Meldungen
+            Dim ordner2 As String = Path.Combine(u.Import, "Teil2")
+            Directory.CreateDirectory(Path.Combine(ordner2, "Dokumente", "99999"))
+            File.WriteAllText(Path.Combine(ordner2, "y_buchungsliste.csv"), "")
+            File.WriteAllText(Path.Combine(ordner2, "Dokumente", "99999", "ER7.pdf"), "ER7")
+            u.Umwandeln("cs:Plus", New Faktoren())
+            Assert.Empty(m.Texte)
+
+            Dim fibu As String = Path.Combine(u.Export, "99999", "Fibu", "01012024")
+            Assert.Equal({"ER7.pdf", "RE1.pdf"}, Directory.GetFiles(fibu, "*.pdf").Select(Function(d) Path.GetFileName(d)).OrderBy(Function(d) d))
+        End Using
+    End Sub
 End Class
