@@ -524,6 +524,8 @@ Public Class NavisionExcelImport
                 ' The three ledger balance layouts are told apart only by their field count (20,
                 ' 19 or 12). A semicolon inside a quoted text field raises the count, and the row
                 ' is then read with the wrong column positions.
+                ' 20-field layout: opening balance in column 3 with its flag in 5, month debit 6,
+                ' month credit 7, year debit 10, year credit 11, balance 13 with its flag in 17.
                 If SplitArray.Length = 20 Then
 
                     ' Rows with an empty name, the header row "Name", total rows containing
@@ -586,14 +588,14 @@ Public Class NavisionExcelImport
 
                     ' Soll-Monat
                     Try
-                        saldo1Wert = SplitArray(10)
+                        saldo1Wert = SplitArray(6)
                     Catch ex As Exception
                         saldo1Wert = 0.00
                     End Try
 
                     ' Haben-Monat
                     Try
-                        haben = SplitArray(10)
+                        haben = SplitArray(7)
                     Catch ex As Exception
                         haben = 0.00
                     End Try
@@ -717,14 +719,14 @@ Public Class NavisionExcelImport
 
                     ' Soll-Monat
                     Try
-                        saldo1Wert = SplitArray(10)
+                        saldo1Wert = SplitArray(6)
                     Catch ex As Exception
                         saldo1Wert = 0.00
                     End Try
 
                     ' Haben-Monat
                     Try
-                        haben = SplitArray(10)
+                        haben = SplitArray(7)
                     Catch ex As Exception
                         haben = 0.00
                     End Try

@@ -97,4 +97,29 @@ Public Class NavisionImportTests
         End Using
         Directory.Delete(Ordner, True)
     End Sub
+
+    ''' <summary>
+    ''' Ledger balances in the 20- and 19-field layouts take month debit from column 6, month credit
+    ''' from 7 and year debit from 10, each into its own column of the table.
+    ''' </summary>
+    <Fact>
+    Public Sub NavisionExcel_SachkontensaldenMonatsUndJahreswerteAusEigenenSpalten()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "sach-sal.csv"), {
+            "Nr.;Name;;EB;;S/H;Soll-Monat;Haben-Monat;;;Jahr-Soll;Jahr-Haben;;Saldo;;;;S/H;;",
+            "1200;Bank;;100,00;;S;30,00;20,00;;;250,00;80,00;;270,00;;;;S;;",
+            "1400;Kasse;;10,00;;S;3,00;2,00;;;25,00;8,00;27,00;;;;S;;"})
+        Using m As New Meldungen
+            Dim import As New NavisionExcelImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {NeueFaktoren()})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Assert.Equal(2, import.DtlSaldenlisteSach.Rows.Count)
+            Assert.Equal(New Object() {"B", "1000", "31.12.2024", 1200.0, 1200.0, DBNull.Value, "Bank", 100.0, 30.0, 20.0, 250.0, 80.0, 270.0,
+                                       1360.0, 0L, "SV", "Saldovortrag"}, import.DtlSaldenlisteSach.Rows(0).ItemArray)
+            Assert.Equal(New Object() {"B", "1000", "31.12.2024", 1400.0, 1400.0, DBNull.Value, "Kasse", 10.0, 3.0, 2.0, 25.0, 8.0, 27.0,
+                                       1360.0, 0L, "SV", "Saldovortrag"}, import.DtlSaldenlisteSach.Rows(1).ItemArray)
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
 End Class
