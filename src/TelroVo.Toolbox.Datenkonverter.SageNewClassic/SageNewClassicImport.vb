@@ -1780,15 +1780,16 @@ Public Class SageNewClassicImport
                         If KontenSaldo = 1 Then
                             ' * binds tighter than &, so the multiplier applies before the
                             ' prefix. For example, "23456" with length 5 and multiplier 10
-                            ' gives 234560, and then "1234560". A number shorter than
-                            ' AltLaengePersonenkonten makes Substring throw, and the row goes
-                            ' to the dialog. A counter account of "0" (or "DIV") skips this
-                            ' block and stays "0".
+                            ' gives 234560, and then "1234560". A ledger counter account
+                            ' (type 3) is cut to AltLaengeSachkonten instead, as the booked
+                            ' account is. A number shorter than its length makes Substring
+                            ' throw, and the row goes to the dialog. A counter account of "0"
+                            ' (or "DIV") skips this block and stays "0".
                             Buchung.AltGegenkonto = 1 & Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten) * faktoren.Multiplikator_Personenkonten
                         ElseIf KontenSaldo = 2 Then
                             Buchung.AltGegenkonto = 7 & Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten) * faktoren.Multiplikator_Personenkonten
                         ElseIf KontenSaldo = 3 Then
-                            Buchung.AltGegenkonto = Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Personenkonten) * faktoren.Multiplikator_Sachkonten
+                            Buchung.AltGegenkonto = Buchung.AltGegenkonto.ToString.Substring(0, faktoren.Alt_Skr_Laenge_Sachkonten) * faktoren.Multiplikator_Sachkonten
                         End If
 
                     End If

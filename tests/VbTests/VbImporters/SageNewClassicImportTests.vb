@@ -111,4 +111,28 @@ Public Class SageNewClassicImportTests
         End Using
         Directory.Delete(Ordner, True)
     End Sub
+
+    ''' <summary>
+    ''' A journal posting whose counter account is a general ledger account (type 3) cuts that account
+    ''' to the ledger length, as the booked account is cut, so the carry-forward account is found.
+    ''' </summary>
+    <Fact>
+    Public Sub SageNewClassic_BuchungSachkontoAlsGegenkonto()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "v00_buchungsjournal.csv"), {"Kopf",
+            Zeile(45, F(4, "3"), F(5, "12000000"), F(6, "R1"), F(7, "15.01.2024"), F(8, "3"), F(9, "90000000"), F(10, "EUR"), F(11, "1.0"),
+                  F(12, "100.00"), F(13, "100.00"), F(15, "0"), F(17, "0"), F(20, "1"), F(22, "0"), F(23, "EB-Wert"), F(31, "0"))})
+        Using m As New Meldungen
+            Dim import As New SageNewClassicImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Mandant_Nummer_Neu = 1000,
+                .Wj_Beginn = "01.01.2024", .Wj_Ende = "31.12.2024", .Alt_Skr_Laenge_Sachkonten = 4, .Alt_Skr_Laenge_Personenkonten = 5,
+                .Multiplikator_Sachkonten = 1, .Multiplikator_Personenkonten = 1, .Alt_Skr_Sv_Sach = 9000, .Neu_Skr_Sv_Sach = 9000,
+                .Neu_Skr_VerrechnungsKonto = 1360, .Chk_Buchungen = True}})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            Assert.Empty(m.Texte)
+            Dim buchung = import.ListeBuchung.Single()
+            Assert.Equal({"1200", "9000", "9000", "7"}, {buchung.KONTO, buchung.BU_FREIESFELD1, buchung.GEGENKONTO, buchung.BUCHUNGSSL})
+        End Using
+        Directory.Delete(Ordner, True)
+    End Sub
 End Class
