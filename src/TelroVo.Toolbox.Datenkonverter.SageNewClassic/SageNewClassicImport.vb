@@ -1839,7 +1839,7 @@ Public Class SageNewClassicImport
 
                     Buchung.BU_FREIESFELD5 = Replace(CurrentRow(19), Chr(34), "",,, vbBinaryCompare)
 
-                    Buchung.BUCHUNGSTEXT = Chr(34) & Replace(CurrentRow(23), Chr(34), "",,, vbBinaryCompare) & Chr(34)
+                    Buchung.BUCHUNGSTEXT = Replace(CurrentRow(23), Chr(34), "",,, vbBinaryCompare)
 
                     Buchung.BELEGNR2 = Replace(CurrentRow(25), Chr(34), "",,, vbBinaryCompare)
 
@@ -1855,7 +1855,7 @@ Public Class SageNewClassicImport
                     Buchung.BU_FREIESFELD10 = Replace(Buchung.BU_FREIESFELD10, Chr(34), "",,, vbBinaryCompare)
 
 
-                    Buchung.BUCHUNGSTEXT = Chr(34) & Buchung.BUCHUNGSTEXT & Buchung.BU_FREIESFELD10 & Chr(34)
+                    Buchung.BUCHUNGSTEXT = Buchung.BUCHUNGSTEXT & Buchung.BU_FREIESFELD10
 
                     Buchung.MOSSEULAND_ISO = Replace(CurrentRow(43), Chr(34), "",,, vbBinaryCompare)
                     Buchung.BUCH_USTID = Replace(CurrentRow(44), Chr(34), "",,, vbBinaryCompare)

@@ -135,4 +135,30 @@ Public Class SageNewClassicImportTests
         End Using
         Directory.Delete(Ordner, True)
     End Sub
+
+    ''' <summary>
+    ''' The posting text of a journal posting, with the third text column appended, stands in one pair
+    ''' of quotes in the written Addisonimport.csv.
+    ''' </summary>
+    <Fact>
+    Public Sub SageNewClassic_BuchungstextEinmalInAnfuehrungszeichen()
+        Directory.CreateDirectory(Ordner)
+        File.WriteAllLines(Path.Combine(Ordner, "v00_buchungsjournal.csv"), {"Kopf",
+            Zeile(45, F(4, "1"), F(5, "12345"), F(6, "R1"), F(7, "15.01.2024"), F(8, "3"), F(9, "DIV"), F(10, "EUR"), F(11, "1.0"),
+                  F(12, "100.00"), F(13, "100.00"), F(15, "0"), F(17, "0"), F(20, "1"), F(22, "0"), F(23, "Miete Januar"), F(31, "0"), F(41, "/Raum 2"))})
+        Dim export As String = Path.Combine(Ordner, "out")
+        Using m As New Meldungen
+            Dim import As New SageNewClassicImport()
+            import.FaktorenImportieren(New List(Of Faktoren) From {New Faktoren With {.Path_Import = Ordner, .Path_Export_Konvertierung = export,
+                .ZalvoVo = "Addison", .ProviderName = "SageNewClassic", .Mandant_Nummer_Neu = 1000, .Wj_Beginn = "01.01.2024", .Wj_Ende = "31.12.2024",
+                .Alt_Skr_Laenge_Personenkonten = 5, .Multiplikator_Sachkonten = 1, .Multiplikator_Personenkonten = 1,
+                .Neu_Skr_VerrechnungsKonto = 1360, .Chk_Buchungen = True}})
+            import.OrdnerAuslesen(VbImportUmwandlung.Status())
+            import.DateienErstellen()
+            Assert.Empty(m.Texte)
+        End Using
+        Dim zeilen = File.ReadAllLines(Path.Combine(export, "1000", "Fibu", "01012024", "Addisonimport.csv"), System.Text.Encoding.GetEncoding(1252))
+        Assert.Equal("""Miete Januar/Raum 2""", zeilen.Single(Function(z) z.StartsWith("B;1000;")).Split(";"c)(14))
+        Directory.Delete(Ordner, True)
+    End Sub
 End Class
